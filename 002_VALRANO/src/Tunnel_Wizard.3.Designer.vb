@@ -1,0 +1,74 @@
+Partial Class Tunnel_Wizard
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label42 As System.Windows.Forms.Label
+    Friend WithEvents Label43 As System.Windows.Forms.Label
+    Friend WithEvents CBX_HDD_startingstage As System.Windows.Forms.ComboBox
+    Friend WithEvents GroupBox12 As System.Windows.Forms.GroupBox
+    Friend WithEvents BTN_HDD_editsection As System.Windows.Forms.Button
+    Friend WithEvents LBL_L4 As System.Windows.Forms.Label
+    Friend WithEvents TXT_HDD_pipeRadius As System.Windows.Forms.TextBox
+    Friend WithEvents Label45 As System.Windows.Forms.Label
+    Friend WithEvents Label46 As System.Windows.Forms.Label
+    Friend WithEvents CBX_HDD_pipesection As System.Windows.Forms.ComboBox
+    Friend WithEvents LBL_stress2 As System.Windows.Forms.Label
+    Friend WithEvents TXT_HDD_pilotPre As System.Windows.Forms.TextBox
+    Friend WithEvents Label37 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L7 As System.Windows.Forms.Label
+    Friend WithEvents TXT_HDD_pilotRadius As System.Windows.Forms.TextBox
+    Friend WithEvents Label35 As System.Windows.Forms.Label
+    Friend WithEvents LBL_stress3 As System.Windows.Forms.Label
+    Friend WithEvents TXT_HDD_roamPress As System.Windows.Forms.TextBox
+    Friend WithEvents Label39 As System.Windows.Forms.Label
+    Friend WithEvents Label50 As System.Windows.Forms.Label
+    Friend WithEvents CBX_SEM_SH_ExcSteps As System.Windows.Forms.ComboBox
+
+    Friend WithEvents GRB_rockbolt As System.Windows.Forms.GroupBox
+    Friend WithEvents BTN_SEM_editRockboltSection As System.Windows.Forms.Button
+    Friend WithEvents Label53 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L19 As System.Windows.Forms.Label
+    Friend WithEvents CBX_SEM_rockboltsection As System.Windows.Forms.ComboBox
+    Friend WithEvents Label52 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_rockboltDepth As System.Windows.Forms.TextBox
+    Friend WithEvents Label44 As System.Windows.Forms.Label
+    Friend WithEvents CHK_useRockbolts As System.Windows.Forms.CheckBox
+    Friend WithEvents LBL_L13 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_HS_Hb As System.Windows.Forms.TextBox
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L12 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_HS_Wb As System.Windows.Forms.TextBox
+    Friend WithEvents Label34 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L11 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_HS_H As System.Windows.Forms.TextBox
+    Friend WithEvents Label38 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L10 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_HS_W As System.Windows.Forms.TextBox
+    Friend WithEvents Label41 As System.Windows.Forms.Label
+    Friend WithEvents DataGridView1 As System.Windows.Forms.DataGridView
+    Friend WithEvents TAB_SEM_excsteps As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage6 As System.Windows.Forms.TabPage
+    Friend WithEvents LBL_k1 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_Seq_s_k1 As System.Windows.Forms.TextBox
+    Friend WithEvents TXT_SEM_Seq_s_h1 As System.Windows.Forms.TextBox
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L14 As System.Windows.Forms.Label
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents TabPage7 As System.Windows.Forms.TabPage
+    Friend WithEvents LBL_K3 As System.Windows.Forms.Label
+    Friend WithEvents TXT_SEM_Seq_d_k2 As System.Windows.Forms.TextBox
+    Friend WithEvents TXT_SEM_Seq_d_h2 As System.Windows.Forms.TextBox
+    Friend WithEvents TXT_SEM_Seq_d_k1 As System.Windows.Forms.TextBox
+    Friend WithEvents TXT_SEM_Seq_d_h1 As System.Windows.Forms.TextBox
+    Friend WithEvents Label47 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L16 As System.Windows.Forms.Label
+    Friend WithEvents Label49 As System.Windows.Forms.Label
+    Friend WithEvents LBL_K2 As System.Windows.Forms.Label
+    Friend WithEvents Label27 As System.Windows.Forms.Label
+    Friend WithEvents LBL_L15 As System.Windows.Forms.Label
+    Friend WithEvents Label30 As System.Windows.Forms.Label
+    Friend WithEvents TabPage13 As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage12 As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage14 As System.Windows.Forms.TabPage
+    Friend WithEvents BTN_SEM_editLiningSection As System.Windows.Forms.Button
+
+End Class
