@@ -510,7 +510,7 @@ Public Class ExponentialCohOpt
     ''' Built from the current co and ph, which already include any strength reduction.
     ''' </summary>
     Public Function CopyMat()
-        Return New DruckerPragerOpt(MATid, E, v, co, ph, ps, Kw, TensionCUTOFF)
+        Return New ExponentialCohOpt(MATid, E, v, co, ph, ps, Kw, TensionCUTOFF)
 
 
     End Function

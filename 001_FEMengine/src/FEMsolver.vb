@@ -118,7 +118,7 @@ Partial Public Class FemSolver
     ' optional variable used to endudre that all the temporary input or ouput files are stored in the same space
     Public Sub addAnalysisUrl(analurl, outputurl)
         analysisUrl = analurl
-        outputUrlPath = outputurl
+        Me.outputUrl = outputurl
     End Sub
 
 #End Region

@@ -11,8 +11,8 @@ Partial Public Class FemSolver
     ''' <summary>
     ''' Assembles stiffness and residual from active elements and solves when the residual norm
     ''' exceeds SolverAcceptanceTolerance. The increment, after the line search, is added to du.
-    ''' Element matrices come from calculateStiffnessForce when SolverAlgorithm is 0 and
-    ''' calculateStiffnessForceElastic when it is 1; any other value leaves them zero. MATrow and
+    ''' Element matrices come from calculateStiffnessForceElastic when SolverAlgorithm is 1 and
+    ''' calculateStiffnessForce otherwise (algorithm 2 falls back here with the tangent). MATrow and
     ''' MATval hold one index list and one value list per renumbered free dof.
     ''' </summary>
     Sub dynamicStorageCSRassemblyLSS(ByRef du() As Double, ByRef loadvector() As Double,
@@ -86,13 +86,13 @@ Partial Public Class FemSolver
                 'create the local stiffness matrix assuming that it will be stored in the MATrow and MATval 
                 Dim locstiffness As DenseMatrix = DenseMatrix.Create(elementdofs, elementdofs, 0)
                 Dim locforce As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)    'Vector f
-                If SolverAlgorithm = 0 Then
-
-                    elements(el).calculateStiffnessForce(vari, locstiffness, locforce)
-
-                ElseIf SolverAlgorithm = 1 Then
+                If SolverAlgorithm = 1 Then
 
                     elements(el).calculateStiffnessForceElastic(vari, locstiffness, locforce)
+
+                Else
+
+                    elements(el).calculateStiffnessForce(vari, locstiffness, locforce)
 
                 End If
 

@@ -105,7 +105,7 @@ Partial Public Class FemSolver
                     disp(i - numPoints - 3) = line(i)
                 Next
 
-                addElement(New multilinearSpring2D(Nodes(line(1) - 1), line(2), disp, forces))
+                addElement(New multilinearSpring2D(Nodes(line(1) - 1), line(2), forces, disp))
 
             Else
                 ' The line is skipped and reading continues.

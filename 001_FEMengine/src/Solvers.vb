@@ -6,7 +6,9 @@ Imports MathNet.Numerics.LinearAlgebra
 ''' </summary>
 Module Solvers
 
-    Public Declare Function SuperLUsolve Lib "superLUforVB.dll" (<System.Runtime.InteropServices.MarshalAs(UnmanagedType.SafeArray)> ByRef aSafe As Double(), <System.Runtime.InteropServices.MarshalAs(UnmanagedType.SafeArray)> ByRef rhsSafe As Double(), <System.Runtime.InteropServices.MarshalAs(UnmanagedType.SafeArray)> ByRef asubSafe As Integer(), <System.Runtime.InteropServices.MarshalAs(UnmanagedType.SafeArray)> ByRef xaSafe As Integer(), ByVal nnz As Integer, ByVal n As Integer) As Integer
+    Public Function SuperLUsolve(ByRef aSafe As Double(), ByRef rhsSafe As Double(), ByRef asubSafe As Integer(), ByRef xaSafe As Integer(), ByVal nnz As Integer, ByVal n As Integer) As Integer
+        Return superLUforVB.SuperLUsolve(aSafe, rhsSafe, asubSafe, xaSafe, nnz, n)
+    End Function
 
 
     ''' <summary>

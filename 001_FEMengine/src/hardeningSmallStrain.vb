@@ -93,6 +93,9 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
         Eur = CalcEur(0)
         G0 = CalcG0(0)
         Hccap = CalcHccap(0)
+        ' The elastic tangent is asked for before the first stress call.
+        G = G0
+        K = 2.0 * G * (1.0 + v) / 3.0 / (1.0 - 2.0 * v)
     End Sub
 
 #Region "calculations"

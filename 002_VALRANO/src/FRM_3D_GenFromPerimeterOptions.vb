@@ -78,7 +78,7 @@ Public Class FRM_3D_GenFromPerimeterOptions
             RB_TYPE_4_TOPO_EXC.Enabled = False
         End If
 
-        If Project3D.GeneralInfo.UnitSystem = UnitsEnum.unitsEnglish Then
+        If Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then
             TXT_CantileverMax.Text = 10
             TXT_SupportVert.Text = 10
             TXT_DSTEP.Text = 2

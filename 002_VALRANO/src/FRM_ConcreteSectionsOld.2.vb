@@ -408,7 +408,7 @@ Partial Public Class FRM_ConcreteSectionsOld
 
     Private Sub UpdateMyUnits(ByVal MyI As ProjectInformation)
         Dim myUL, myUS, mydimL, myDimS, my2dimS, myDimF, myDimC, my2DimL, myDim3L As String
-        If MyI.UnitSystem = USTR1.UnitSystems.imperialUS Then
+        If MyI.UnitSystem = eUNIT_SYSTEM.US Then
             myUL = "ft"
             myUS = "in^4"
             mydimL = "in^3"
@@ -420,7 +420,7 @@ Partial Public Class FRM_ConcreteSectionsOld
             myDim3L = "in4/ft"
 
         End If
-        If MyI.UnitSystem = USTR1.UnitSystems.SI Then
+        If MyI.UnitSystem = eUNIT_SYSTEM.SI Then
             myUL = "m"
             myUS = "cm4"
             mydimL = "cm3"
@@ -466,7 +466,7 @@ Partial Public Class FRM_ConcreteSectionsOld
     Private Sub UpdateYieldStrengths(ByRef MyI As ProjectInformation)
 
         ' Only SI fills these lists. For any other unit system they keep their current items.
-        If MyI.UnitSystem = ModMain.USTR1.UnitSystems.SI Then
+        If MyI.UnitSystem = eUNIT_SYSTEM.SI Then
             CBX_Fc.Items.Clear()
             CBX_Fc.Items.Add(20)
             CBX_Fc.Items.Add(25)

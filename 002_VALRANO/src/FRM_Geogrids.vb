@@ -136,7 +136,7 @@ Public Class FRM_Geogrids
         LAB_TJ.Text = uD
         LAB_TLR.Text = uD
         LAB_TTR.Text = uD
-        If Project3D.GeneralInfo.UnitSystem = UnitSystemEnumeration.English Then
+        If Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then
             LAB_Rweight.Text = "lbs"
 
             LAB_Uweight.Text = "lbs/ft2"

@@ -126,8 +126,8 @@ Partial Public Class FRM_Helical
                 MinValue = 0.8
                 MaxValue = 4
                 'convert using fractions
-                MinValue *= (UnitConvert(UnitSys.english).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
-                MaxValue *= (UnitConvert(UnitSys.english).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
+                MinValue *= (UnitConvert(eUNIT_SYSTEM.US).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
+                MaxValue *= (UnitConvert(eUNIT_SYSTEM.US).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
             End If
             ValidatePositiveNumber(sender)
             ' Reading the text as Double throws on non-numeric text. The Catch then cancels, so a
@@ -199,8 +199,8 @@ Partial Public Class FRM_Helical
                 MinValue = 0.12
                 MaxValue = 0.6
                 'convert using fractions
-                MinValue *= (UnitConvert(UnitSys.english).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
-                MaxValue *= (UnitConvert(UnitSys.english).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
+                MinValue *= (UnitConvert(eUNIT_SYSTEM.US).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
+                MaxValue *= (UnitConvert(eUNIT_SYSTEM.US).L / UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).L)
             End If
             ValidatePositiveNumber(sender)
             Dim tempv As Double = sender.text

@@ -433,7 +433,7 @@ Partial Public Class FRM_TunnelSec
 
         ' In metric units the preset is multiplied by 3.3. Example: a tag of 1E-10 becomes
         ' 3.3E-10.
-        If (MOD_3D_Project.Project3D.GeneralInfo.UnitSystem = SystemUnits.Metric) Then
+        If (MOD_3D_Project.Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI) Then
             val *= 3.3
         End If
         Me.TXT_Permeability.Text = val

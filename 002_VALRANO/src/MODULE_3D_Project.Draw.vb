@@ -31,7 +31,7 @@ Partial Module MOD_3D_ProjectDraw
 
             Dim Fscale As Double
             Dim NominalLength As Double = 3
-            If MyI.UnitSystem = unitSystem.Imperial Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 NominalLength = 10
             End If
             ' Nothing is drawn when the nominal length is under 30 px on screen. For example,
@@ -172,7 +172,7 @@ Partial Module MOD_3D_ProjectDraw
             Dim PageDown As Double = -15
             ' Example: metric with moments and shears on puts moment labels at 0 and shear labels
             ' at -4.
-            If MyI.UnitSystem > unitSystem.Imperial Then PageDown = -4
+            If MyI.UnitSystem > eUNIT_SYSTEM.US Then PageDown = -4
 
             Dim DoStressChecks As Boolean
             If P3.Frame3DisCalculated Then

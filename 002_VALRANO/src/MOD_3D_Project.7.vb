@@ -11,7 +11,7 @@ Imports VALRANO.MOD_Materials
 Imports VALRANO.MODsoils5
 Imports GeoLib.Shapes
 Imports GeoLib.MathFunctions
-Imports CalnotoCadMark2
+Imports VALRANO.calnotoCad
 Imports GeoLib.Primitives3D
 Imports VALRANO.MOD_DesignSections
 Imports netDxf
@@ -20,7 +20,7 @@ Imports GeoLib
 Imports VALRANO.ModMain
 Imports System.Reflection
 Imports VALRANO.MODDxfClass
-Imports CalnotoCadMark2.Dtm
+Imports VALRANO.calnotoCad.Dtm
 Imports DeepExLink.Utilities
 Imports System.Math
 Imports VALRANO.OmniProjectClass
@@ -523,7 +523,7 @@ Partial Module MOD_3D_Project
             OffSetNode(nd, DX, AngD, 0)
             ' Sampling spacing along the line is 1.5 in SI units and 5 in US units.
             Dim dv As Double = 1.5
-            If DS.ProjectInfo.UnitSystem = enumUnitSystem.US Then dv = 5
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.US Then dv = 5
             Dim L As List(Of NODE) = MOD_3D_Project.Project3D_Deep.GenerateTopoSectionPointElevationList(nd, nd1, P3, dv)
             If L Is Nothing Then Exit Sub
             If L.Count = 0 Then Exit Sub

@@ -9,7 +9,7 @@ Imports DevExpress.XtraPrinting
 Imports ZedGraph
 Imports dxSectionTriangulator
 Imports CalnotoCadMark2
-Imports CalnotoCadMark2.Dtm
+Imports VALRANO.calnotoCad.Dtm
 Imports TopoMarkMapProjections
 Imports DxfForNet
 Imports DevExpress.XtraReports.UI

@@ -1,4 +1,4 @@
-Imports CalnotoCadMark2
+Imports VALRANO.calnotoCad
 Imports VALRANO.MODprojectInfo
 Imports VALRANO.Mod_Math
 

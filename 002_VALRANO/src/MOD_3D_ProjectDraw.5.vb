@@ -219,7 +219,7 @@ Partial Module MOD_3D_ProjectDraw
 
                     Dim Lfont As New Font("Arial", 12, FontStyle.Bold)
 
-                    If DS.MyInfo.UnitSystem <> eUNIT_SYSTEM.Metric Then
+                    If DS.MyInfo.UnitSystem <> eUNIT_SYSTEM.SI Then
                         ' Prestress is divided by the spacing S to give a load per unit length of
                         ' wall. For example, 200 kN at S = 4 m prints "p 50 kN/m".
                         Label = "p " & CStr(Math.Round(MySP.Prestress(MyStage) / MySP.S)) & " k/ft"
@@ -263,7 +263,7 @@ Partial Module MOD_3D_ProjectDraw
             End If
 
             Dim Factor As Double = 3
-            If MyI.UnitSystem = eUNIT_SYSTEM.Metric Then Factor = 10
+            If MyI.UnitSystem = eUNIT_SYSTEM.SI Then Factor = 10
 
             ' Converts the largest line load into a drawing factor so that it spans 0.5*Factor
             ' plan units. For example, metric (Factor 10) with ScaleX 8 and a maximum of 250 gives
@@ -295,7 +295,7 @@ Partial Module MOD_3D_ProjectDraw
                 End If
             Else
                 Dim ZTOL As Double = 1.5
-                If p3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                If p3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 ' Level mode draws only walers whose Z lies within ZTOL of the lowest level for
                 ' this stage and level. ZTOL is 1.5 in imperial units and 5 in metric.
                 Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, p3.WaleSegments, MyCurrentLevel, p3)
@@ -316,7 +316,7 @@ Partial Module MOD_3D_ProjectDraw
             ' exists.
             If Not OptShowAll And WalerDisplacement <> 0 Then
                 Dim ZTOL As Double = 1.5
-                If p3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                If p3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, p3.WaleSegments, MyCurrentLevel, p3)
                 If WL3 IsNot Nothing Then
                     For W = 0 To WL3.Count - 1
@@ -353,7 +353,7 @@ END_Sub:
                 WalerDisplacement = WL3(0).ReturnMaxDisplacements(WL3)
             End If
             Dim Factor As Double = 3
-            If MyI.UnitSystem = eUNIT_SYSTEM.Metric Then Factor = 10
+            If MyI.UnitSystem = eUNIT_SYSTEM.SI Then Factor = 10
 
             ' The negative factor draws displacements on the opposite side of the waler to the
             ' other result diagrams.
@@ -375,7 +375,7 @@ END_Sub:
 
                 Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                 Dim ZTOL As Double = 1.5
-                If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 If WL3 IsNot Nothing Then
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
@@ -409,7 +409,7 @@ END_Sub:
                 WallerMaxMoment = WL3(0).ReturnMaxMoments(WL3)
             End If
             Dim Factor As Double = 3
-            If MyI.UnitSystem = eUNIT_SYSTEM.Metric Then Factor = 10
+            If MyI.UnitSystem = eUNIT_SYSTEM.SI Then Factor = 10
 
             If WallerMaxMoment <> 0 Then WallerMaxMoment = (0.5 * Factor * MyG.ScaleX) / WallerMaxMoment
 
@@ -427,7 +427,7 @@ END_Sub:
                 End If
             Else
                 Dim ZTOL As Double = 1.5
-                If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                 If WL3 IsNot Nothing Then
                     For W = 0 To WL3.Count - 1
@@ -464,7 +464,7 @@ END_Sub:
 
 
             Dim Factor As Double = 3
-            If MyI.UnitSystem = eUNIT_SYSTEM.Metric Then Factor = 10
+            If MyI.UnitSystem = eUNIT_SYSTEM.SI Then Factor = 10
 
             If WallerMaxShear <> 0 Then WallerMaxShear = (0.5 * Factor * MyG.ScaleX) / WallerMaxShear
             If OptShowAll Then
@@ -482,7 +482,7 @@ END_Sub:
 
                 If WL3 IsNot Nothing Then
                     Dim ZTOL As Double = 1.5
-                    If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                    If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                     Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
@@ -523,7 +523,7 @@ END_Sub:
 
 
             Dim Factor As Double = 3
-            If MyI.UnitSystem = eUNIT_SYSTEM.Metric Then Factor = 10
+            If MyI.UnitSystem = eUNIT_SYSTEM.SI Then Factor = 10
 
             If WallerMaxAxial <> 0 Then WallerMaxAxial = (0.5 * Factor * MyG.ScaleX) / WallerMaxAxial
             If OptShowAll Then
@@ -541,7 +541,7 @@ END_Sub:
 
                 If WL3 IsNot Nothing Then
                     Dim ZTOL As Double = 1.5
-                    If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                    If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                     Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
@@ -603,7 +603,7 @@ END_Sub:
                 Next
             Else
                 Dim ZTOL As Double = 1.5
-                If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.Metric Then ZTOL = 5
+                If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 ' Errors in level mode are swallowed here, but the show-all branch above has no
                 ' such guard.
                 Try

@@ -2,7 +2,7 @@ Imports YieldPointLink
 Imports System.Drawing.Drawing2D
 Imports YieldPointLink.MODtts
 Imports GMap.NET.WindowsForms
-Imports CalnotoCadMark2
+Imports VALRANO.calnotoCad
 Partial Module MOD_3D_ProjectDraw
 
 

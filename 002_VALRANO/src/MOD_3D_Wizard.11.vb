@@ -252,7 +252,7 @@ Partial Module MOD_3D_Wizard
             reply = MsgBox(TXT, MsgBoxStyle.YesNo, MyProgName & ": Generate Basement Walls?")
             If reply = vbYes Then
                 Dim V As Double = 3.0
-                If P3.GeneralInfo.UnitSystem > eUnitSystem.US Then V = 0.9
+                If P3.GeneralInfo.UnitSystem > eUNIT_SYSTEM.US Then V = 0.9
                 Dim Frm As FRM_GenericInput = New FRM_GenericInput(TXT, "Thick (" & P3.GeneralInfo.UnitL & ")", V)
                 Frm.ShowDialog()
                 V = Frm.getValue()
@@ -282,7 +282,7 @@ Partial Module MOD_3D_Wizard
             Next
 
             Dim TWALL As Double = 3.0
-            If P3.GeneralInfo.UnitSystem > eUnitSystem.US Then TWALL = 0.9
+            If P3.GeneralInfo.UnitSystem > eUNIT_SYSTEM.US Then TWALL = 0.9
 
             If TWALLBASE < 0.0 Then
                 Dim DS As DesignSection = P3.DesignSections(P3.WallPerimeters(iWP).DS_Index)

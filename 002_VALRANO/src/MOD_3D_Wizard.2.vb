@@ -207,7 +207,7 @@ Partial Module MOD_3D_Wizard
             ' Default vertical spacing is 14 for English units and 5 for any unit system ranked
             ' above it.
             hr = 14.0#
-            If P3.GeneralInfo.UnitSystem > enumUnitSystem.english_ Then hr = 5.0#
+            If P3.GeneralInfo.UnitSystem > eUNIT_SYSTEM.US Then hr = 5.0#
             Dim b As Integer = 0
             If nseg >= 0 Then
                 sname = iName - 1

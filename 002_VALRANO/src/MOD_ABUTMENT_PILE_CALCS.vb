@@ -546,10 +546,10 @@ Module MOD_ABUTMENT_PILE_CALCS
             ' It is 0.375 in FPS; in other unit systems it is 1, scaled by the factor from FPS to
             ' unit system MyI.UnitSystem - 1.
             Dim MyCFM As Double = 0.375
-            If MyI.UnitSystem > UnitSysType.FPS Then
+            If MyI.UnitSystem > eUNIT_SYSTEM.US Then
                 MyCFM = 1
-                If Not MyI.UnitSystem = UnitSysType.FPS Then
-                    Dim Dx = MOD_UnitConversions.DetermineUnitConvertor(MOD_UnitConversions.UnitConvert(UnitSysType.FPS), MOD_UnitConversions.UnitConvert(MyI.UnitSystem - 1))
+                If Not MyI.UnitSystem = eUNIT_SYSTEM.US Then
+                    Dim Dx = MOD_UnitConversions.DetermineUnitConvertor(MOD_UnitConversions.UnitConvert(eUNIT_SYSTEM.US), MOD_UnitConversions.UnitConvert(MyI.UnitSystem - 1))
                     MyCFM *= Dx.Dx
                 End If
             End If
@@ -1102,7 +1102,7 @@ ENSE2:
             ' This is the target spacing of trap loads along the pile: 3 in FPS and 1 in other
             ' unit systems.
             Dim SpacingFT As Double = 3
-            If DS.ProjectInfo.UnitSystem > UnitSysType.FPS Then
+            If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then
                 SpacingFT = 1
             End If
             Dim PileTotalLoadList As New List(Of BasicLoadTrap)

@@ -245,7 +245,7 @@ Module MOD_Anchors3D
             i = TB_Index
             ' An anchor whose end is on a wale is drawn as strand only, with no bond length.
             If UseWale2() = False Then
-                If MyI.UnitSystem = UNITS.IMPERIAL Then P.Width = CSng(Min(MyTB(i).Dfix * SCLx / 12, 1)) Else P.Width = CSng(Min(1, MyTB(i).Dfix * SCLx * MyI.ConvDX))
+                If MyI.UnitSystem = eUNIT_SYSTEM.US Then P.Width = CSng(Min(MyTB(i).Dfix * SCLx / 12, 1)) Else P.Width = CSng(Min(1, MyTB(i).Dfix * SCLx * MyI.ConvDX))
                 g.DrawLine(P, XP, YP, XP_STR, YP_STR)
                 P.Color = MyTB(i).FixColor
                 ' The coloured pass is drawn over the black one and is never narrower than 6
@@ -319,7 +319,7 @@ Module MOD_Anchors3D
 
             i = TB_Index
             If UseWale2() = False Then
-                If MyI.UnitSystem = UNITS.IMPERIAL Then P.Width = CSng(Max(MyTB(i).Dfix * SCLx / 12, 1)) Else P.Width = CSng(Max(1, MyTB(i).Dfix * SCLx * MyI.ConvDX))
+                If MyI.UnitSystem = eUNIT_SYSTEM.US Then P.Width = CSng(Max(MyTB(i).Dfix * SCLx / 12, 1)) Else P.Width = CSng(Max(1, MyTB(i).Dfix * SCLx * MyI.ConvDX))
                 g.DrawLine(P, XP, YP, XP_STR, YP_STR)
                 ' Result colours replace the section colours only when result display 25 is on and
                 ' the frame is calculated.
@@ -334,7 +334,7 @@ Module MOD_Anchors3D
             DeterminePath(XP_GEO, YP_GEO, XP_STR, YP_STR, XP, YP, MyTB(TB_Index), MyI, MyG.ScaleX)
 
             Dim CutOffsize As Double = 3
-            If MyI.UnitSystem = UNITS.IMPERIAL Then CutOffsize = 10
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then CutOffsize = 10
             ' Stress labels are skipped when zoomed out. Metric drawings need ScaleX of at least
             ' 10, and imperial ones at least 3.
             If CutOffsize * MyG.ScaleX < 30 Then Exit Sub
@@ -460,7 +460,7 @@ Module MOD_Anchors3D
 
             i = TB_Index
             If UseWale2() = False Then
-                If MyI.UnitSystem = UNITS.IMPERIAL Then P.Width = CSng(Min(MyTB(i).Dfix * SCLx / 12, 1)) Else P.Width = CSng(Min(1, MyTB(i).Dfix * SCLx / 100))
+                If MyI.UnitSystem = eUNIT_SYSTEM.US Then P.Width = CSng(Min(MyTB(i).Dfix * SCLx / 12, 1)) Else P.Width = CSng(Min(1, MyTB(i).Dfix * SCLx / 100))
                 g.DrawLine(P, XP, YP, XP_STR, YP_STR)
                 P.Color = MyTB(i).FixColor
                 P.Width = CSng(Max(P.Width - 2, 6))
@@ -1719,8 +1719,8 @@ skip:
         Public Sub Cost_AddQuantities(ByRef MyTB As Tieback, ByRef MyI As ProjectInformation, ByRef STC As StageCost, ByRef C As COST, ByRef B As Boring, ByRef OptAddToCost As Boolean, ByRef P3 As Project3D_Deep)
             Dim ROCK_DENSITY As Double = 7.85 'kg / dm2
             Dim ROCK_DENSITY2 As Double = 1000 'kg / m3
-            If MyI.UnitSystem = UNITS.IMPERIAL Then ROCK_DENSITY = 245 / 1000 ' lb / ft2
-            If MyI.UnitSystem = UNITS.IMPERIAL Then ROCK_DENSITY2 = 1000 ' lb / ft2
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then ROCK_DENSITY = 245 / 1000 ' lb / ft2
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then ROCK_DENSITY2 = 1000 ' lb / ft2
 
             Dim Lrock As Double
             Dim Lsoil As Double
@@ -1780,7 +1780,7 @@ skip:
                 Dim Scl As Double = 1
                 ' Metric projects scale the Fy class limits by the ratio of the modulus
                 ' conversions.
-                If MyI.UnitSystem <> UNITS.IMPERIAL Then Scl = UnitConvert(0).E / UnitConvert(MyI.UnitSystem - 1).E
+                If MyI.UnitSystem <> eUNIT_SYSTEM.US Then Scl = UnitConvert(0).E / UnitConvert(MyI.UnitSystem - 1).E
 
                 Dim mySCODE As Integer
                 ' Fy is sorted into one of four steel classes that select the strand material

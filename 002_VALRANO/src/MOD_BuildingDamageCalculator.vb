@@ -2,7 +2,7 @@ Imports System.Math
 Imports System.Xml
 Imports VALRANO.MOD_BuildingDamageCalculator.BuildingDamageCalculator
 Imports VALRANO.MOD_BuildingDamageCalculator.BuildingDamageCalculatorWithThreads
-Imports CalnotoCadMark2.Dtm
+Imports VALRANO.calnotoCad.Dtm
 Module MOD_BuildingDamageCalculator
     ''' <summary>
     ''' These module-level fields are shared by the calculator and its worker threads.

@@ -75,7 +75,7 @@ Partial Module MOD_DeepCommandCenter
                         ' The pile gets one section covering the full length L1.
                         Dim sec As New Lsection(L1, 0)
                         MySupportElement.MyPile.Pile.Lfree = 2.0#  'value in feet  (6.56168 feet = 2meters)
-                        If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
+                        If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
                         ' Lfix is whatever length remains after Lfree, e.g. L1 = 10 ft gives Lfix
                         ' = 8 ft, and L1 = 5 m gives Lfix = 4.5 m. Lfix goes negative when L1 is
                         ' shorter than Lfree.
@@ -95,7 +95,7 @@ Partial Module MOD_DeepCommandCenter
 
                         ' The default spacing of 8 is replaced by 2 for unit systems after
                         ' English.
-                        If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.S = 2.0#
+                        If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.S = 2.0#
 
                         ' Runs once geometry, lengths and stages are all set, just before the
                         ' element joins MySP.
@@ -159,7 +159,7 @@ Partial Module MOD_DeepCommandCenter
 
                                 Dim sec As New Lsection(L1, 0)
                                 MySupportElement.MyPile.Pile.Lfree = 2.0#  'value in feet  (6.56168 feet = 2meters)
-                                If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
+                                If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
                                 MySupportElement.MyPile.Pile.Lfix = L1 - MySupportElement.MyPile.Pile.Lfree
                                 MySupportElement.Lfree = MySupportElement.MyPile.Pile.Lfree
                                 MySupportElement.Lfix = MySupportElement.MyPile.Pile.Lfix
@@ -170,7 +170,7 @@ Partial Module MOD_DeepCommandCenter
                                 MySupportElement.SetStages(DS.GetNumberOfStages)
                                 MySupportElement.SetActive(MyN, DS.GetNumberOfStages, True)
 
-                                If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.S = 2.0#
+                                If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.S = 2.0#
 
                                 MySupportElement.SetSupport()
                                 MySP.Add(MySupportElement)
@@ -229,7 +229,7 @@ Partial Module MOD_DeepCommandCenter
 
                             Dim sec As New Lsection(L1, 0)
                             MySupportElement.MyPile.Pile.Lfree = 2.0#  'value in feet  (6.56168 feet = 2meters)
-                            If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
+                            If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
                             MySupportElement.MyPile.Pile.Lfix = L1 - MySupportElement.MyPile.Pile.Lfree
                             MySupportElement.Lfree = MySupportElement.MyPile.Pile.Lfree
                             MySupportElement.Lfix = MySupportElement.MyPile.Pile.Lfix
@@ -239,7 +239,7 @@ Partial Module MOD_DeepCommandCenter
 
                             MySupportElement.SetStages(DS.GetNumberOfStages)
                             MySupportElement.SetActive(MyN, DS.GetNumberOfStages, True)
-                            If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.S = 2.0#
+                            If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.S = 2.0#
                             MySupportElement.SetSupport()
                             MySP.Add(MySupportElement)
                         End If
@@ -289,7 +289,7 @@ Partial Module MOD_DeepCommandCenter
 
                         Dim sec As New Lsection(L1, 0)
                         MySupportElement.MyPile.Pile.Lfree = 2.0#  'value in feet  (6.56168 feet = 2meters)
-                        If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
+                        If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.MyPile.Pile.Lfree = 0.5   '0.5 m
                         MySupportElement.MyPile.Pile.Lfix = L1 - MySupportElement.MyPile.Pile.Lfree
                         MySupportElement.Lfree = MySupportElement.MyPile.Pile.Lfree
                         MySupportElement.Lfix = MySupportElement.MyPile.Pile.Lfix
@@ -299,7 +299,7 @@ Partial Module MOD_DeepCommandCenter
 
                         MySupportElement.SetStages(DS.GetNumberOfStages)
                         MySupportElement.SetActive(MyN, DS.GetNumberOfStages, True)
-                        If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.S = 2.0#
+                        If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.S = 2.0#
                         MySupportElement.SetSupport()
                         MySP.Add(MySupportElement)
                 End Select
@@ -379,7 +379,7 @@ Partial Module MOD_DeepCommandCenter
 
             MySupportElement.SetStages(DS.GetNumberOfStages)
             MySupportElement.SetActive(MyN, DS.GetNumberOfStages, True)
-            If DS.ProjectInfo.UnitSystem > UnitsE.English Then MySupportElement.S = 2.0#
+            If DS.ProjectInfo.UnitSystem > eUNIT_SYSTEM.US Then MySupportElement.S = 2.0#
             MySupportElement.SetSupport()
             MySP.Add(MySupportElement)
 

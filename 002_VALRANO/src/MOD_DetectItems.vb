@@ -158,7 +158,7 @@ Module MOD_DetectItems
         N = DS.Supports.Count - 1
 
         ' ds2 is the divisor for the anchor band width: 100 in SI, otherwise 12.
-        If DS.MyInfo.UnitSystem = UnitSystemType.SI Then
+        If DS.MyInfo.UnitSystem = eUNIT_SYSTEM.SI Then
             DX = 0.15
             ds2 = 100.0# 'Kpa
         Else
@@ -422,7 +422,7 @@ Module MOD_DetectItems
         Dim RangeY1 As Double
         Dim RangeY0 As Double
         Dim DX As Double
-        If DS.MyInfo.UnitSystem = UnitSystemType.US Then
+        If DS.MyInfo.UnitSystem = eUNIT_SYSTEM.US Then
             DX = 1
         Else
             DX = 0.5#
@@ -617,7 +617,7 @@ jumpout:
         MINDY = 1.0#
 
         'Default tolerance
-        If DS.MyInfo.UnitSystem = UnitSystemType.SI Then
+        If DS.MyInfo.UnitSystem = eUNIT_SYSTEM.SI Then
             MINDY = 0.3
         End If
 
@@ -676,7 +676,7 @@ jumpout:
         MINDX = 1.0#
 
         'default tolerances
-        If DS.MyInfo.UnitSystem = UnitSystemType.SI Then
+        If DS.MyInfo.UnitSystem = eUNIT_SYSTEM.SI Then
             MINDX = 0.3
         End If
 

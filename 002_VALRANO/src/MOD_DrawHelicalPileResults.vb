@@ -719,12 +719,12 @@ Module MOD_DrawHelicalPileResults
             MyG.MinorGridX = 5
 
             Select Case MyInfo.UnitSystem
-                Case Is = UnitSystemEnum.SI
+                Case Is = eUNIT_SYSTEM.SI
                     Xmin = 0
                     MyG.MajorGridX = 10
                     MyG.MinorGridX = 5
 
-                Case Is >= UnitSystemEnum.US
+                Case Is >= eUNIT_SYSTEM.US
                     Xmin = 0
                     MyG.MajorGridX = 50
                     MyG.MinorGridX = 10
@@ -942,18 +942,18 @@ L0:
             MyG.MinorGridX = 5
 
             Select Case MyInfo.UnitSystem
-                Case Is = UnitSystemEnum.SI
+                Case Is = eUNIT_SYSTEM.SI
                     Xmin = 0
                     MyG.MajorGridX = 10
                     MyG.MinorGridX = 5
                     MyG.MinorGridY = 0.25
                     MyG.MajorGridY = 1
 
-                Case Is >= UnitSystemEnum.US
+                Case Is >= eUNIT_SYSTEM.US
                     Xmin = 0
                     MyG.MajorGridX = 50
                     MyG.MinorGridX = 10
-                    Dim unitDiv As Double = UnitConvert(UnitSystemEnum.US - 1).Dx / UnitConvert(MyInfo.UnitSystem - 1).Dx
+                    Dim unitDiv As Double = UnitConvert(eUNIT_SYSTEM.US - 1).Dx / UnitConvert(MyInfo.UnitSystem - 1).Dx
                     MyG.MajorGridY = 2.5 * unitDiv
                     MyG.UseMinorGridY = IIf(0.5 * unitDiv = 0, False, True)
                     MyG.MinorGridY = 0.5
@@ -1137,18 +1137,18 @@ L0:
             MyG.MinorGridX = 5
 
             Select Case MyInfo.UnitSystem
-                Case Is = UnitSystemEnum.SI
+                Case Is = eUNIT_SYSTEM.SI
                     Xmin = 0
                     MyG.MajorGridX = 10
                     MyG.MinorGridX = 5
                     MyG.MinorGridY = 0.25
                     MyG.MajorGridY = 1
 
-                Case Is >= UnitSystemEnum.US
+                Case Is >= eUNIT_SYSTEM.US
                     Xmin = 0
                     MyG.MajorGridX = 50
                     MyG.MinorGridX = 10
-                    Dim unitDiv As Double = UnitConvert(UnitSystemEnum.US - 1).Dx / UnitConvert(MyInfo.UnitSystem - 1).Dx
+                    Dim unitDiv As Double = UnitConvert(eUNIT_SYSTEM.US - 1).Dx / UnitConvert(MyInfo.UnitSystem - 1).Dx
                     MyG.MajorGridY = 2.5 * unitDiv
                     MyG.UseMinorGridY = IIf(0.5 * unitDiv = 0, False, True)
             End Select

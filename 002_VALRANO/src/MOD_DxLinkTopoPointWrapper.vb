@@ -1,5 +1,5 @@
 Imports DxLink
-Imports CalnotoCadMark2
+Imports VALRANO.calnotoCad
 
 ''' <summary>
 ''' Thin pass-throughs to DeepExLink.Utilities.XML for TopoPointCollection.

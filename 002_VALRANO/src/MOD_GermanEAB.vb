@@ -165,7 +165,7 @@ Module MOD_GermanEAB
             Dim S_LIMIT_E As Double = 1.2
             ' The length limit on the top support depends on the unit system: 1.2 by default, 4.0
             ' for SI.
-            If DS.ProjectInfo.UnitSystem = UnitSystemConst.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
             Dim Z1 As Double = DS.Supports(LSUP(0)).Z
             Dim Z2 As Double = DS.Supports(LSUP(1)).Z
             Dim r1 As Double = (EL_SUR - Z1) / T_SUR
@@ -226,7 +226,7 @@ Module MOD_GermanEAB
             Dim EL_SUR As Double = MyW.EL(iSur)
             Dim T_SUR As Double = EL_SUR - T1
             Dim S_LIMIT_E As Double = 1.2
-            If DS.ProjectInfo.UnitSystem = UnitSystemConst.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
 
             'Find the first support (Physically Higher) that is lower than surcharge. This is the first support that will be subjected to trapezoidal pressures.
             Dim iFirstSupportToMeasure As Integer = -1
@@ -267,7 +267,7 @@ Module MOD_GermanEAB
             Dim EL_SUR As Double = MyW.EL(iSur)
             Dim T_SUR As Double = EL_SUR - T1
             Dim S_LIMIT_E As Double = 1.2
-            If DS.ProjectInfo.UnitSystem = UnitSystemConst.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
 
             'Find the first support (Physically Higher) that is lower than surcharge. This is the first support that will be subjected to trapezoidal pressures.
             Dim iFirstSupportToMeasure As Integer = -1
@@ -434,7 +434,7 @@ Module MOD_GermanEAB
             Dim iSP1 As Integer = Find_iAtEL(MyW, DS.Supports(LSUP(0)).Z)
             Dim iSP2 As Integer = Find_iAtEL(MyW, DS.Supports(LSUP(1)).Z)
             Dim S_LIMIT_E As Double = 1.2
-            If DS.ProjectInfo.UnitSystem = UnitSystemConst.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
             Dim Z1 As Double = DS.Supports(LSUP(0)).Z
             Dim Z2 As Double = DS.Supports(LSUP(1)).Z
             Dim r1 As Double = (EL_SUR - Z1) / T_SUR
@@ -526,7 +526,7 @@ Module MOD_GermanEAB
             Dim EL_SUR As Double = MyW.EL(iSur)
             Dim T_SUR As Double = EL_SUR - T1
             Dim S_LIMIT_E As Double = 1.2
-            If DS.ProjectInfo.UnitSystem = UnitSystemConst.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
 
             'Find the first support (Physically Higher) that is lower than surcharge. This is the first support that will be subjected to trapezoidal pressures.
             Dim iFirstSupportToMeasure As Integer = -1
@@ -562,7 +562,7 @@ Module MOD_GermanEAB
             Dim EL_SUR As Double = MyW.EL(iSur)
             Dim T_SUR As Double = EL_SUR - T1
             Dim S_LIMIT_E As Double = 1.2
-            If DS.ProjectInfo.UnitSystem = UnitSystemConst.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
 
             'Find the first support (Physically Higher) that is lower than surcharge. This is the first support that will be subjected to trapezoidal pressures.
             Dim iFirstSupportToMeasure As Integer = -1

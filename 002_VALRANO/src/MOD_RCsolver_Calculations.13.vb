@@ -26,9 +26,9 @@ Partial Module MOD_RCsolver_Calculations
 
             ' ConvS is the spacing rounding step: 1 in m_MN, 5 in cm_kN. Any other system scales 5
             ' by the ratio of the Dx entries, with UnitConvert indexed by UnitSystem - 1.
-            If MyI.UnitSystem = eUnits.m_MN Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.m_MN Then
                 ConvS = 1
-            ElseIf MyI.UnitSystem = eUnits.cm_kN Then
+            ElseIf MyI.UnitSystem = eUNIT_SYSTEM.cm_kN Then
                 ConvS = 5
             Else
                 ConvS = 5 * UnitConvert(1).Dx / UnitConvert(MyI.UnitSystem - 1).Dx

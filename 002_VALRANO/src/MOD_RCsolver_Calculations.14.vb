@@ -167,7 +167,7 @@ Partial Module MOD_RCsolver_Calculations
             TempD = 45
             ' Converts the fixed 45 from SI into the project unit system using the ratio of the
             ' two Dx factors. The unit table is indexed by enum value minus 1.
-            If MyI.UnitSystem <> eUnitSystem.enuSI Then TempD = TempD * UnitConvert(eUnitSystem.enuSI - 1).Dx / UnitConvert(MyI.UnitSystem - 1).Dx
+            If MyI.UnitSystem <> eUNIT_SYSTEM.SI Then TempD = TempD * UnitConvert(eUNIT_SYSTEM.SI - 1).Dx / UnitConvert(MyI.UnitSystem - 1).Dx
             S_bot_From_Main_Reinf = 5 * S_y
             ' Shown values are rounded to RoundDX, but the unrounded values are compared.
             MyXML.Add_TwoParameterMultiply("Max. secondary reinf. spacing S", "2max.1", "5", "", "main reinf. spacing", "", Math.Round(S_bot_From_Main_Reinf, MyI.RoundDX), MyI.UnitD)
@@ -264,8 +264,8 @@ Partial Module MOD_RCsolver_Calculations
                 'Second option (A's,min,2) 
                 'Definition of additional minimum reinforcement
                 Dim As_min_2_2 As Double = 3.08
-                If MyI.UnitSystem <> eUnitSystem.enuSI Then
-                    As_min_2_2 = As_min_2_2 * UnitConvert(eUnitSystem.enuSI - 1).A / UnitConvert(MyI.UnitSystem - 1).A
+                If MyI.UnitSystem <> eUNIT_SYSTEM.SI Then
+                    As_min_2_2 = As_min_2_2 * UnitConvert(eUNIT_SYSTEM.SI - 1).A / UnitConvert(MyI.UnitSystem - 1).A
                     ' Rounding applies only after conversion, so the SI value stays 3.08 exactly.
                     As_min_2_2 = Math.Round(As_min_2_2, MyI.RoundA)
                 End If

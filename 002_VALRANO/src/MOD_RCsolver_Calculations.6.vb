@@ -365,7 +365,7 @@ Partial Module MOD_RCsolver_Calculations
             TempFck = MyCE.Fc
             ' SI inputs are taken as already in MPa, while other systems are converted so the
             ' MPa-based formula applies.
-            If MyI.UnitSystem <> UnitSystems.SI Then
+            If MyI.UnitSystem <> eUNIT_SYSTEM.SI Then
                 Dim ConvFc_Local As Double = UnitConvert(MyI.UnitSystem - 1).fc / UnitConvert(1).fc
                 TempFyk = TempFyk * ConvFc_Local
                 TempFck = TempFck * ConvFc_Local

@@ -172,7 +172,7 @@ Partial Module MOD_RT_WALL
                 Dim dz As Double = 30.0#
                 ' This relies on the enum order: English gives a length of 30, and any unit system
                 ' ordered after English gives 10.
-                If P3.GeneralInfo.UnitSystem > UnitType.English Then dz = 10
+                If P3.GeneralInfo.UnitSystem > eUNIT_SYSTEM.US Then dz = 10
                 ' The default pile is a single section of length dz, and its fixed length equals
                 ' that full length.
                 Dim li As New Lsection(dz, 0)

@@ -149,7 +149,7 @@ Partial Module MOD_SteelConnectionInstance
             Dim closedI As New List(Of Integer)
             Dim closedE As New List(Of Integer)
             Dim t As Double = 0.75
-            If MyI.UnitSystem = UNIT_SYSTEM.SI Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.SI Then
                 ' Rounds t up to the next 0.125 step, and always one step above: 0.75 is already a
                 ' multiple, yet Int(6) * 0.125 + 0.125 gives 0.875. This is the default stiffener
                 ' thickness for new corners.

@@ -97,7 +97,7 @@ Partial Module MOD_SteelConnectionInstance
             MyRoundingInterVal = 1.0# 'CMath (of default Units) 'CMath (SI) : *0.25
             ' Unit systems ranked above the metric one are treated as US customary; the gap
             ' becomes 0.05 of ConvLD and the interval, tolerance and excess scale with it.
-            If MyI.UnitSystem > ProjectUnitSystem.Metric_MT_M_TC_KPa Then
+            If MyI.UnitSystem > eUNIT_SYSTEM.US Then
                 RoundingGap = 0.05 * MyI.ConvLD 'US Customary
             End If
             'Provide 2" (or 5cm) more than Width
@@ -191,7 +191,7 @@ Partial Module MOD_SteelConnectionInstance
             Dim RoundingGap As Double = 4.0#
             Dim MyRoundingInterVal As Double   '[IN] All values will be rounded up to multiple of this, ie. 1
             MyRoundingInterVal = 1.0# 'CMath (of default Units) 'CMath (SI) : *0.25
-            If MyI.UnitSystem > ProjectUnitSystem.Metric_MT_M_TC_KPa Then
+            If MyI.UnitSystem > eUNIT_SYSTEM.US Then
                 RoundingGap = 0.05 * MyI.ConvLD 'US Customary
             End If
             'Provide 2" (or 5cm) more than Width

@@ -469,7 +469,7 @@ Partial Module MOD_SteelConnectionInstance
 
             ' Imperial sizes are written in sixteenths. For example, t = 0.3125 gives "5/16",
             ' and t = 0.3 gives "4.8/16" because the value is rounded to one decimal.
-            If MyI.UnitSystem = UNITtype.ENG Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 Dim X1 = Math.Round(w.t / 0.0625, 1)
                 e.SIZE = CStr(X1) & "/16"
             Else

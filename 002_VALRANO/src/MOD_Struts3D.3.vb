@@ -498,7 +498,7 @@ L0:
             FREE1 = 1 * 1
             ' Pen width is at least 1 pixel. It is 0.4*SCLP in FPS units and 0.25*SCLP otherwise,
             ' so SCLP=10 gives 4 or 2.5.
-            If MyI.UnitSystem = enumUnitSystem.FPS_SYSTEM Then FREE1 = Math.Max(FREE1, 0.4 * SCLP) Else FREE1 = Math.Max(FREE1, 0.25 * SCLP)
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then FREE1 = Math.Max(FREE1, 0.4 * SCLP) Else FREE1 = Math.Max(FREE1, 0.25 * SCLP)
             ' Hspace is converted to pixels with the same scale used for the pen width.
             Hspace = S3.Hspace * SCLP
 

@@ -527,7 +527,7 @@ L0:
 
         Public Function Return_Weight(ByRef MyI As ProjectInformation, ByRef STR1 As Strut, ByRef Ltot As Double) As Double
             Dim gamma1 As Double = 7.85 '7.85 TN/M3
-            If MyI.UnitSystem = eUnitSystem.US_ Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 gamma1 = 0.245
             End If
             ' ConvDX is squared because it scales a section area. Example with ConvDX 1: L 10 and

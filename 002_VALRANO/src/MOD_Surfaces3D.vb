@@ -1,7 +1,7 @@
 Imports System.Xml
 
 Imports DeepExLink.Utilities.XML
-Imports CalnotoCadMark2.Dtm
+Imports VALRANO.calnotoCad.Dtm
 Module MOD_Surfaces3D
 
 
@@ -876,7 +876,7 @@ jump2:
             wn.WriteElementString("RefAngle", RefAngle)
 
             If TopoPoints IsNot Nothing Then
-                wn.WriteElementString("TopoPointCollection", DxLinkTopoPointWrapper.ExportToXmlString(TopoPoints, True))
+                wn.WriteElementString("TopoPointCollection", MOD_DxLinkTopoPointWrapper.ExportToXmlString(TopoPoints, True))
             End If
 
             If StageTopo IsNot Nothing Then
@@ -995,7 +995,7 @@ jump2:
 
                     Case "TopoPointCollection"
 
-                        TopoPoints = DxLinkTopoPointWrapper.ImportFromXml(xObj.InnerText)
+                        TopoPoints = MOD_DxLinkTopoPointWrapper.ImportFromXml(xObj.InnerText)
 
                     Case "StageTopo"
 
@@ -1122,7 +1122,7 @@ jump2:
 
             wn.WriteElementString("MyStage", MyStage)
             If TopoPoints IsNot Nothing Then
-                wn.WriteElementString("TopoPointCollection", DxLinkTopoPointWrapper.ExportToXmlString(TopoPoints, True))
+                wn.WriteElementString("TopoPointCollection", MOD_DxLinkTopoPointWrapper.ExportToXmlString(TopoPoints, True))
             End If
             wn.WriteEndElement()
         End Sub
@@ -1133,7 +1133,7 @@ jump2:
                     Case "MyStage"
                         MyStage = CInt(xObj.InnerText)
                     Case "TopoPointCollection"
-                        TopoPoints = DxLinkTopoPointWrapper.ImportFromXml(xObj.InnerText)
+                        TopoPoints = MOD_DxLinkTopoPointWrapper.ImportFromXml(xObj.InnerText)
                 End Select
             Next
         End Sub

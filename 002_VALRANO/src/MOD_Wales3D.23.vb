@@ -11,7 +11,7 @@ Imports VALRANO.MOD_piano
 Imports System.Windows.Forms
 Imports System.Runtime.InteropServices
 Imports VALRANO.MOD_Triangle
-Imports CalnotoCadMark2.Dtm
+Imports VALRANO.calnotoCad.Dtm
 Imports VALRANO.MOD_grid
 Imports VALRANO.MOD_mesh3d
 Imports VALRANO.MOD_DXFLib
@@ -220,8 +220,7 @@ Partial Module MOD_Wales3D
                                                    ByRef dtm As sDtm, ByRef isPointInsideSurface As Boolean) As Double
             ' SEARCH IN WHICH TRIANGLE THE POINT IS LOCATED
             Dim t As sDtmVertexL = New sDtmVertexL() With {.x = pX, .y = pY}
-            dtm.FindTriangleContainingPointInRange(t, True, dtm.VertexSearchRange)
-            Dim trianglesInside As List(Of calnotoCad.sDtmTriangleL)
+            Dim trianglesInside As List(Of sDtmTriangleL) = dtm.FindTriangleContainingPointInRange(t, True, dtm.VertexSearchRange)
             If trianglesInside.Count > 0 Then
                 ' EVALUATE SUBSOIDE ELEVATION IN THE TRIANGLE USING LINEAR INTERPOLATION
                 Dim e As Double = dtm.InterpolatePointElevationInTriangle(pX, pY, trianglesInside(0).id)

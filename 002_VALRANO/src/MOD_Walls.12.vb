@@ -278,10 +278,10 @@ Partial Module MOD_Walls
             Select Case P3.GeneralInfo.UnitSystem
                 ' Defaults apply only to USCS and SI. Any other unit system leaves gConc and
                 ' gSteel unchanged.
-                Case UnitsSystem.USCS
+                Case eUNIT_SYSTEM.US
                     W.gConc = 0.15
                     W.gSteel = 0.49
-                Case UnitsSystem.SI
+                Case eUNIT_SYSTEM.SI
                     W.gConc = 25
                     W.gSteel = 76.9
             End Select

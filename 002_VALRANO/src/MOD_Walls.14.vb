@@ -382,7 +382,7 @@ Partial Module MOD_Walls
         Dim I As Double
         I = 1 / 12 * T ^ 3
 
-        If MyI.UnitSystem = US_SYSTEM.US Then
+        If MyI.UnitSystem = eUNIT_SYSTEM.US Then
             E *= 144
         Else
             E *= MyI.ConvE
@@ -443,7 +443,7 @@ Partial Module MOD_Walls
 
             Dim unFAC As Double = 1
 
-            If P3.GeneralInfo.UnitSystem = US_SYSTEM.US Then
+            If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then
                 unFAC = 1 / (P3.GeneralInfo.ConvLD) ^ 2 'we multiply by this to go perm2 to ksf
             Else
                 unFAC = 1 / P3.GeneralInfo.ConvE

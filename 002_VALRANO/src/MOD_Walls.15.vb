@@ -34,7 +34,7 @@ Partial Module MOD_Walls
             ' FcTP is a percentage of Fc: Fc = 30 with FcTP = 10 gives 3 before factors.
             myTension = Wsec.Fc * Wsec.FcTP / 100
             Unit2unit = 1
-            If MyI.UnitSystem = UnitSystemENUM.imperial Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 Unit2unit = 144 'convert square feet to square inch
             Else
                 Unit2unit = MyI.ConvE

@@ -337,11 +337,11 @@ Partial Module MOD_Walls
             ' Unit weights are defaulted only for US and SI. Any other unit system leaves gConc
             ' and gSteel as they were.
             Select Case MyI.UnitSystem
-                Case UnitOptions.US
+                Case eUNIT_SYSTEM.US
                     W.gConc = 0.15
                     W.gSteel = 0.49
 
-                Case UnitOptions.SI
+                Case eUNIT_SYSTEM.SI
 
                     W.gConc = 25 '[kN/m3]
                     W.gSteel = 76.9 '[kN/m3]

@@ -78,7 +78,7 @@ Friend Class classDrawingUI
                     If (IO.File.Exists(fname)) Then
                         Dim dxfDef As netDxf.DxfDocument = netDxf.DxfDocument.Load(fname)
                         If (dxfDef IsNot Nothing) Then
-                            Dim dxfImporter = New netDXF_IO_DX
+                            Dim dxfImporter = New netDXF_IO
                             Dim entities = New classEntitiesCollection
                             ' Only entities in the "Model" layout are read.
                             dxfImporter.importEntities(entities, dxfDef, "Model")
@@ -128,7 +128,7 @@ Friend Class classDrawingUI
         ' The file name comes from the dialog, so the fname argument is replaced on OK.
         If sfd.ShowDialog(picBoxRef) = Windows.Forms.DialogResult.OK Then
             fname = sfd.FileName
-            Dim dxfExporter As New netDXF_IO_DX
+            Dim dxfExporter As New netDXF_IO
             ' baseTxtHt from the project settings is passed to the exporter as its text height.
             dxfExporter.export(getProject, fname, getProject.settings.baseTxtHt)
             If MsgBox("Do you want to open the exported file?", MsgBoxStyle.YesNo, "Open DXF") = MsgBoxResult.Yes Then

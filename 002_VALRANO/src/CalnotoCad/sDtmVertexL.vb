@@ -1,4 +1,4 @@
-Namespace calnotoCad
+Namespace calnotoCad.Dtm
 Public Class sDtmVertexL
     Inherits sVertexType
     Public Property id As Integer
