@@ -89,10 +89,6 @@ Namespace DeepExLink
         Public Shared Operator +(a As Vertex, b As Vertex) As Vertex
             Return New Vertex(a.x + b.x, a.y + b.y, a.z + b.z)
         End Operator
-
-        Public Shared Operator -(a As Vertex, b As Vertex) As Vertex
-            Return New Vertex(a.x - b.x, a.y - b.y, a.z - b.z)
-        End Operator
     End Class
 
     ''' <summary>Placement of a segment or item: Position, and Rotation angles in radians (z about the vertical).</summary>
@@ -254,7 +250,7 @@ Namespace DeepExLink
         Private Sub AddItem(sectionTag As String, x As Double, template As Integer, last As Boolean)
             Dim it As New WallItemDx With {.SectionTag = sectionTag, .SingleTemplateIndex = template, .isLast = last, .Index = ItemList.Count, .LocalIndex = ItemList.Count}
             it.Tag = Tag & "_" & ItemList.Count
-            it.Name = If(template = 0, itemKeyManager, itemSecondaryKeyManager).getNameForIndex(ItemList.Count + 1)
+            it.Name = If(template = 0, itemKeyManager, itemSecondaryKeyManager).getNameForIndex(ItemList.Where(Function(i) i.SingleTemplateIndex = template).Count() + 1)
             it.Transform.Position.x = x
             ItemList.Add(it)
         End Sub

@@ -46,12 +46,6 @@ Namespace netDxf
             End Get
         End Property
 
-        Public Shared ReadOnly Property ByBlock As AciColor
-            Get
-                Return New AciColor(0)
-            End Get
-        End Property
-
         Public Overrides Function ToString() As String
             If Index = 256 Then Return "ByLayer"
             If Index = 0 Then Return "ByBlock"
@@ -156,16 +150,6 @@ Namespace netDxf
         Public ReadOnly Property Arcs As IEnumerable(Of Arc)
             Get
                 Return entityList.OfType(Of Arc)().ToList()
-            End Get
-        End Property
-        Public ReadOnly Property Hatches As IEnumerable(Of Hatch)
-            Get
-                Return entityList.OfType(Of Hatch)().ToList()
-            End Get
-        End Property
-        Public ReadOnly Property Dimensions As IEnumerable(Of Dimension)
-            Get
-                Return entityList.OfType(Of Dimension)().ToList()
             End Get
         End Property
         Public ReadOnly Property Inserts As IEnumerable(Of Insert)

@@ -23,7 +23,7 @@ Public Class Spring1DOF
         nodesId(0) = nodei.nodeId
         NumNodes = 1
         NumDofs = Math.Min(nodei.numDof, 3)
-        elementType = Spring1DOF
+        elementType = Element.Spring1DOF
         IsSoilElement = False
         k(0) = k1
         k(1) = k2

@@ -35,7 +35,7 @@ Partial Public Class FRM_Wizard
 
 
             ' The first stage's wall is copied into MyW1 before any control is filled.
-            Project3D.DesignSections(nSectionCur).Staging(0).MyWall.Copy(MyW1, True, True, True)
+            Project3D.DesignSections(nSectionCur).Staging(0).MyWall.Copy(MyW1, True, True, True, True, True)
 
             MyUnitSystem0 = Project3D.DesignSections(nSectionCur).ProjectInfo.UnitSystem
 
@@ -270,7 +270,7 @@ Partial Public Class FRM_Wizard
             GRB_StrutOpt.Dock = System.Windows.Forms.DockStyle.Fill
             GRB_2.Dock = System.Windows.Forms.DockStyle.Fill
 
-            Project3D.DesignSections(nSectionCur).Staging(0).MyWall.Copy(MyW1, True, True, True)
+            Project3D.DesignSections(nSectionCur).Staging(0).MyWall.Copy(MyW1, True, True, True, True, True)
 
             MyUnitSystem0 = Project3D.DesignSections(nSectionCur).ProjectInfo.UnitSystem
 

@@ -17,3 +17,28 @@ Public Enum eModelTreeItem
     None = 0
     pAreaSurchargeStaging = 1
 End Enum
+
+''' <summary>Basal stability methods of a stage (BasalFSmethod.BasalFS_equation).</summary>
+Public Enum BASAL_FS_equation
+    VarAa = 0           ' standard (Bjerrum-Eide), the default method
+    PrandtlCN = 1
+    Circular = 2
+    Prandtl = 3
+End Enum
+
+''' <summary>Driving side of a wall (DR_Side): ground retained on the left or on the right.</summary>
+Public Enum eDR
+    DR_Left = -1
+    DR_Right = 1
+End Enum
+
+''' <summary>Side of the wall that a desktop command applies to (sectorAll: every setting).</summary>
+Public Enum _Global
+    sectorAll = 0
+    sectorBoth = 3
+End Enum
+
+''' <summary>Mouse tracking mode of the plan view (TrackCommand): plain clicks, or the zoom buttons (1, 2).</summary>
+Public Enum TrackingType
+    OnClick = 0
+End Enum

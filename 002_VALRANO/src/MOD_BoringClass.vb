@@ -37,7 +37,7 @@ Module MOD_BoringClass
         ''' IsEmpty True leaves MyLayers empty; False gives the unused layer 0 and one layer of
         ''' soil 1 from elevation 0.
         ''' </summary>
-        Public Sub New(ByVal IsEmpty As Boolean)
+        Public Sub New(Optional ByVal IsEmpty As Boolean = False)
             If Not IsEmpty Then
                 MyLayers.Add(New SoilLayer)
                 MyLayers.Add(New SoilLayer With {.EL = 0, .LayerIndx = 1})

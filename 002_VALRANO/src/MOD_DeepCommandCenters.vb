@@ -53,7 +53,7 @@ Partial Module MOD_DeepCommandCenter
                 ' count and indices.
                 For i = 0 To W
                     STR.Add(New Stage)
-                    ST(i).Copy(STR(i))
+                    ST(i).Copy(STR(i), True, True, True, True)
                     k = ST(i).SurfaceR.GetUpperBound(0)
                     ' The new left surface is resized to the source's right surface and then
                     ' filled from it. The ground between the two walls is therefore the same line
@@ -241,7 +241,7 @@ Partial Module MOD_DeepCommandCenter
 
                 For o = 0 To i
                     STR.Add(New Stage)
-                    ST(o).Copy(STR(o))
+                    ST(o).Copy(STR(o), True, True, True, True)
                     m = ST(o).SurfaceR.GetUpperBound(0)
                     ReDim Preserve STR(o).SurfaceL(m)
 

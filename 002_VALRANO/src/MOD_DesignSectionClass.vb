@@ -378,13 +378,10 @@ Module MOD_DesignSectionClass
                     Next
                 End If
             Next
-            For Each LL As MOD_LineLoads.LineLoad In LineLoads
-                ReDim Preserve LL.IsActive(NS)
-                ReDim Preserve LL.Z(NS)
-                If NS > 0 Then
-                    LL.IsActive(NS) = LL.IsActive(NS - 1)
-                    LL.Z(NS) = LL.Z(NS - 1)
-                End If
+            For i As Integer = 0 To LineLoads.Count - 1
+                Dim LL As MOD_LineLoads.LineLoad = LineLoads(i)
+                RedimLineLoad(LL, NS)
+                LineLoads(i) = LL
             Next
             For Each WE As MOD_WallElements.WallElement In WallElements
                 ReDim Preserve WE.IsActive(NS)
@@ -438,21 +435,27 @@ Module MOD_DesignSectionClass
                 If LineLoads(i).IsOnWall AndAlso LineLoads(i).WallIndex = Windex Then
                     LineLoads.RemoveAt(i)
                 ElseIf LineLoads(i).WallIndex > Windex Then
-                    LineLoads(i).WallIndex -= 1
+                    Dim LL As MOD_LineLoads.LineLoad = LineLoads(i)
+                    LL.WallIndex -= 1
+                    LineLoads(i) = LL
                 End If
             Next
             For i As Integer = PrescribedLoads.Count - 1 To 0 Step -1
                 If PrescribedLoads(i).WallIndex = Windex Then
                     PrescribedLoads.RemoveAt(i)
                 ElseIf PrescribedLoads(i).WallIndex > Windex Then
-                    PrescribedLoads(i).WallIndex -= 1
+                    Dim PL As MOD_PrescribedConditions.PrescribedLoad = PrescribedLoads(i)
+                    PL.WallIndex -= 1
+                    PrescribedLoads(i) = PL
                 End If
             Next
             For i As Integer = MomentLoads.Count - 1 To 0 Step -1
                 If MomentLoads(i).WallIndex = Windex Then
                     MomentLoads.RemoveAt(i)
                 ElseIf MomentLoads(i).WallIndex > Windex Then
-                    MomentLoads(i).WallIndex -= 1
+                    Dim ML As MOD_PARATIE.MomentLoad = MomentLoads(i)
+                    ML.WallIndex -= 1
+                    MomentLoads(i) = ML
                 End If
             Next
             For Each SU As Surcharge In Surcharges
@@ -557,7 +560,8 @@ Module MOD_DesignSectionClass
         ''' <summary>
         ''' A copy of O with every field copied in turn, so the copy shares no list, array or item
         ''' with O. Objects met twice are copied once (Map). Framework objects other than arrays and
-        ''' generic collections (strings, pens, forms, bitmaps) and the project itself are shared.
+        ''' collections are cloned when they can be (paths, pens, bitmaps) and shared otherwise
+        ''' (strings, forms); the project itself is shared.
         ''' </summary>
         Private Shared Function DeepCopy(ByVal O As Object, ByVal Map As Dictionary(Of Object, Object)) As Object
             If O Is Nothing Then Return Nothing
@@ -591,18 +595,28 @@ Module MOD_DesignSectionClass
             End If
             Dim Ns As String = If(T.Namespace, "")
             Dim IsFramework As Boolean = Ns = "System" OrElse Ns.StartsWith("System.") OrElse Ns.StartsWith("Microsoft.")
-            If IsFramework AndAlso Not Ns.StartsWith("System.Collections") Then Return O
+            If IsFramework AndAlso Not Ns.StartsWith("System.Collections") Then
+                If TypeOf O Is ICloneable AndAlso Not T.IsValueType Then Return DirectCast(O, ICloneable).Clone()
+                Return O
+            End If
             Dim C As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(T)
             If Not T.IsValueType Then Map(O) = C
+            ' The fields are set through PopulateObjectMembers, whose result is used: a boxed
+            ' structure passed as Object is copied on the way in, so setting its fields one by one
+            ' would change a copy.
+            Dim Members As New List(Of MemberInfo)
+            Dim Values As New List(Of Object)
             Dim TT As Type = T
-            While TT IsNot Nothing AndAlso TT IsNot GetType(Object)
+            While TT IsNot Nothing AndAlso TT IsNot GetType(Object) AndAlso TT IsNot GetType(ValueType)
                 For Each F As FieldInfo In TT.GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
+                    If F.FieldType.IsPointer OrElse F.IsLiteral Then Continue For
                     Dim V As Object = F.GetValue(O)
-                    If F.FieldType.IsPointer Then Continue For
-                    F.SetValue(C, If(Ns.StartsWith("System.Collections") AndAlso (F.Name = "_syncRoot" OrElse F.Name = "comparer" OrElse F.Name = "_comparer"), V, DeepCopy(V, Map)))
+                    Members.Add(F)
+                    Values.Add(If(Ns.StartsWith("System.Collections") AndAlso (F.Name = "_syncRoot" OrElse F.Name = "comparer" OrElse F.Name = "_comparer"), V, DeepCopy(V, Map)))
                 Next
                 TT = TT.BaseType
             End While
+            C = System.Runtime.Serialization.FormatterServices.PopulateObjectMembers(C, Members.ToArray(), Values.ToArray())
             Return C
         End Function
 
@@ -624,8 +638,10 @@ Module MOD_DesignSectionClass
                     Next
                 End If
             Next
-            For Each LL As MOD_LineLoads.LineLoad In LineLoads
+            For i As Integer = 0 To LineLoads.Count - 1
+                Dim LL As MOD_LineLoads.LineLoad = LineLoads(i)
                 LL.X += DX
+                LineLoads(i) = LL
             Next
             For Each WE As MOD_WallElements.WallElement In WallElements
                 WE.X += DX
@@ -633,8 +649,10 @@ Module MOD_DesignSectionClass
             For Each L As ModBorings.SurfaceLine In LayerLines
                 L.Move(DX, 0.0#)
             Next
-            For Each TI As MOD_Tunnels.TunnelInstance In TunnelInstances
+            For i As Integer = 0 To TunnelInstances.Count - 1
+                Dim TI As MOD_Tunnels.TunnelInstance = TunnelInstances(i)
                 TI.X += DX
+                TunnelInstances(i) = TI
             Next
             ProjectInfo.Left += DX
             ProjectInfo.Right += DX
@@ -861,12 +879,20 @@ Module MOD_DesignSectionClass
             GlobalXY.Xmin = ProjectInfo.Left : GlobalXY.Xmax = ProjectInfo.Right
             GlobalXY.Ymin = ProjectInfo.Bottom : GlobalXY.Ymax = ProjectInfo.Top
         End Sub
-        ''' <summary>True when stage 0 of wall Windex has the same ground surfaces as stage 0 of wall 0.</summary>
-        Public Function ExamineSameSurfaceZeroStage(ByVal Windex As Integer) As Boolean
-            If Windex < 0 OrElse Windex > GetNumberOfWalls() Then Return False
-            Dim A As MOD_StageClass.Stage = Staging(0).S(0)
-            Dim B As MOD_StageClass.Stage = Staging(Windex).S(0)
-            Return SamePoints(A.SurfaceL, B.SurfaceL) AndAlso SamePoints(A.SurfaceR, B.SurfaceR)
+        ''' <summary>
+        ''' In stage 0 the ground between two walls must be one line seen from both: the right
+        ''' surface of each wall the same as the left surface of the next. True (with a line per
+        ''' pair in Msg) when it is not.
+        ''' </summary>
+        Public Function ExamineSameSurfaceZeroStage(ByRef Msg As String) As Boolean
+            Dim Found As Boolean = False
+            For w As Integer = 1 To GetNumberOfWalls()
+                If Not SamePoints(Staging(w - 1).S(0).SurfaceR, Staging(w).S(0).SurfaceL) Then
+                    Msg &= "Stage 0: the ground between wall " & (w - 1) & " and wall " & w & " differs between the two walls." & vbCrLf
+                    Found = True
+                End If
+            Next
+            Return Found
         End Function
         Private Shared Function SamePoints(ByRef P1() As Dpoint, ByRef P2() As Dpoint) As Boolean
             If P1 Is Nothing OrElse P2 Is Nothing Then Return P1 Is P2
@@ -1083,6 +1109,10 @@ Module MOD_DesignSectionClass
                 tempUserCode.S(0) = MOD_SoilCodes.SoilCodes(0).S(0)
             End If
         End Sub
+        ''' <summary>Return_TempUserCode for the user code in use (Return_CurrentUserSoilCode).</summary>
+        Public Sub Return_TempUserCode(ByVal MyN As Integer, ByRef tempUserCode As MOD_SoilCodes.General_SoilCode)
+            Return_TempUserCode(MyN, Return_CurrentUserSoilCode(), tempUserCode)
+        End Sub
         ''' <summary>The user code in use: the first code selected for multiple codes in stage 0, else 0.</summary>
         Public Function Return_CurrentUserSoilCode() As Integer
             Dim ST As MOD_StageClass.Stage = Staging(0).S(0)
@@ -1145,19 +1175,20 @@ Module MOD_DesignSectionClass
             Return CodeIndex
         End Function
         ''' <summary>
-        ''' True when the section stays within the limits of the demo version: one soil layer, at
-        ''' most two supports, one wall, no codes. NZS returns the number of soil layers.
+        ''' True when the section goes beyond what the limited version analyses: one wall with the
+        ''' limit-equilibrium (conventional) analysis, no soil-spring or finite element analysis and
+        ''' no automatic redesign. NZS receives one line per reason.
         ''' </summary>
-        Public Function ExamineLimitedVersion(ByRef NZS As Integer) As Boolean
-            Dim B As MOD_BoringClass.Boring = MOD_3D_Project.Project3D.Borings(Math.Max(0, Math.Min(BoringIndex, MOD_3D_Project.Project3D.Borings.Count - 1)))
-            NZS = B.Nlayers()
-            If NZS > 1 Then Return False
-            If Supports.Count > 2 Then Return False
-            If GetNumberOfWalls() > 0 Then Return False
-            For Each S As MOD_StageClass.Stage In Staging(0).S
-                If S.SoilCode_Use OrElse S.UseMultipleCodes Then Return False
+        Public Function ExamineLimitedVersion(ByRef NZS As String) As Boolean
+            Dim Reasons As New List(Of String)
+            If GetNumberOfWalls() > 0 Then Reasons.Add("Limited version does not allow more than one wall.")
+            If UseSprings Then Reasons.Add("Limited version does not allow soil-spring analysis.")
+            If UseFE Then Reasons.Add("Limited version does not allow finite element analysis.")
+            If Auto_Redesign_Wall OrElse Auto_Redesign_Supports OrElse DEEP_RED.Use_Toe_FS Then Reasons.Add("Limited version does not allow automatic redesign.")
+            For Each R As String In Reasons
+                NZS &= R & vbCrLf
             Next
-            Return True
+            Return Reasons.Count > 0
         End Function
 
         '================ supports
@@ -1173,7 +1204,7 @@ Module MOD_DesignSectionClass
                 If OptOnlyActive AndAlso Not SupportActive(SP, MyN) Then Continue For
                 L.Add(i)
             Next
-            If OptSortByElevation Then L.Sort(Function(a As Integer, b As Integer) CDbl(Supports(b).Z).CompareTo(CDbl(Supports(a).Z)))
+            If OptSortByElevation Then L.Sort(New Comparison(Of Integer)(Function(a As Integer, b As Integer) CDbl(Supports(b).Z).CompareTo(CDbl(Supports(a).Z))))
             Return L
         End Function
         Public Function ListOfSupportsAtWallWithoutStages(ByVal Windex As Integer, ByVal OptSortByElevation As Boolean) As List(Of Integer)
@@ -1212,12 +1243,11 @@ Module MOD_DesignSectionClass
             Dim E As Double = RebarSteel(TB.RebarMatIndex).E
             Return PerSpacing(TB.Afree * E * ProjectInfo.ConvFY, SP.S, OptPerUnitLength)
         End Function
-        ''' <summary>Axial stiffness of the grout body of the bond length (diameter Dfix) and the bond length.</summary>
-        Public Sub GetTiebackEAgrout(ByRef SP As MOD_Supports.Support, ByRef EAgrout As Double, ByRef Lbond As Double, ByVal OptPerUnitLength As Boolean, ByRef Tiebacks() As Tieback, ByRef Concrete() As StructuralMaterial)
+        ''' <summary>Grout diameter (Dfix) and axial stiffness of the grout body of the tieback's bond length.</summary>
+        Public Sub GetTiebackEAgrout(ByRef SP As MOD_Supports.Support, ByRef GroutD As Double, ByRef EAgrout As Double, ByVal OptPerUnitLength As Boolean, ByRef Tiebacks() As Tieback, ByRef Concrete() As StructuralMaterial)
             Dim TB As Tieback = Tiebacks(Math.Min(SP.Index, Tiebacks.GetUpperBound(0)))
-            Dim D As Double = TB.Dfix * ProjectInfo.ConvDX
-            EAgrout = PerSpacing(Math.PI * D * D / 4 * Concrete(0).E * ProjectInfo.ConvFY, SP.S, OptPerUnitLength)
-            Lbond = SP.Lfix
+            GroutD = TB.Dfix * ProjectInfo.ConvDX
+            EAgrout = PerSpacing(Math.PI * GroutD * GroutD / 4 * Concrete(0).E * ProjectInfo.ConvFY, SP.S, OptPerUnitLength)
         End Sub
         ''' <summary>Axial stiffness E·A of a strut or raker section (two members when doubled).</summary>
         Public Function GetStrutRakerEA(ByRef SP As MOD_Supports.Support, ByVal OptPerUnitLength As Boolean, ByRef Struts() As Strut, ByRef Steel() As StructuralMaterial) As Double
@@ -1313,22 +1343,22 @@ Module MOD_DesignSectionClass
 
         '================ loads
         ''' <summary>
-        ''' Adds a line load on wall Windex at (X, Z) with horizontal load Px, active from stage MyN
-        ''' on.
+        ''' Adds a line load on the wall at (X, Z), with vertical load Pz and horizontal load Px,
+        ''' active from stage MyN on (inactive and unloaded before).
         ''' </summary>
-        Public Sub AddNewWallLineLoad(ByVal X As Double, ByVal Z As Double, ByVal Px As Double, ByVal MyN As Integer, ByVal Windex As Integer)
+        Public Sub AddNewWallLineLoad(ByVal X As Double, ByVal Z As Double, ByVal Pz As Double, ByVal Px As Double, ByVal MyN As Integer)
             Dim NS As Integer = GetNumberOfStages()
             Dim LL As New MOD_LineLoads.LineLoad
             LL.X = X
-            LL.Px = Px
-            LL.WallIndex = Windex
+            Dim Walls As List(Of Integer) = ListOfWallsAtX(X, -1)
+            If Walls.Count > 0 Then LL.WallIndex = Walls(0) Else LL.WallIndex = WallIndexForX(X, 0)
             LL.IsOnWall = True
             LL.IsSurface = False
-            ReDim LL.IsActive(NS)
-            ReDim LL.Z(NS)
+            RedimLineLoad(LL, NS)
             For n As Integer = 0 To NS
                 LL.IsActive(n) = (n >= MyN)
                 LL.Z(n) = Z
+                If n >= MyN Then LL.Px(n) = Px : LL.Pz(n) = Pz Else LL.Px(n) = 0 : LL.Pz(n) = 0
             Next
             LL.Name = "Line load " & (LineLoads.Count + 1)
             LineLoads.Add(LL)
@@ -1434,6 +1464,166 @@ Module MOD_DesignSectionClass
             SI.RunAnalysis(DSindex, Root, ModelDir, ResultDir, DS, ModMain.ParentDirectory, 0, 0)
             SI.ImportData(ResultDir, DSindex, DS)
         End Sub
+
+        ''' <summary>
+        ''' Places section D in plan along the line (X1, Y1) to (X2, Y2) with wall 0 at plan point
+        ''' (Xw, Yw): the section heads from the first point to the second, its extents reach both
+        ''' points, and its stage-0 ground follows the project's topography where there is one.
+        ''' </summary>
+        Private Shared Sub PlaceSectionInPlan(ByRef D As DesignSection, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double,
+                                              ByVal Xw As Double, ByVal Yw As Double, ByRef P3 As MOD_3D_Project.Project3D_Deep)
+            D.AngleFromY = Math.Atan2(Y2 - Y1, X2 - X1) * 180 / Math.PI
+            D.MoveDX(Xw - D.Staging(0).MyWall.X)
+            For Each H As MOD_StageHolders.StageHolder In D.Staging
+                H.MyWall.Y = Yw
+            Next
+            Dim dL As Double = Math.Sqrt((Xw - X1) ^ 2 + (Yw - Y1) ^ 2)
+            Dim dR As Double = Math.Sqrt((X2 - Xw) ^ 2 + (Y2 - Yw) ^ 2)
+            D.ProjectInfo.Left = Xw - dL : D.ProjectInfo.Right = Xw + dR
+            For Each H As MOD_StageHolders.StageHolder In D.Staging
+                For Each S As MOD_StageClass.Stage In H.S
+                    If S.SurfaceL IsNot Nothing AndAlso S.SurfaceL.Length > 0 Then S.SurfaceL(0).X = Math.Min(S.SurfaceL(0).X, D.ProjectInfo.Left)
+                    If S.SurfaceR IsNot Nothing AndAlso S.SurfaceR.Length > 0 Then S.SurfaceR(S.SurfaceR.GetUpperBound(0)).X = Math.Max(S.SurfaceR(S.SurfaceR.GetUpperBound(0)).X, D.ProjectInfo.Right)
+                Next
+            Next
+            If P3.Surfaces3D IsNot Nothing AndAlso P3.Surfaces3D.Count > 0 Then
+                MOD_3D_Project.Project3D_Deep.GenerateSurfacePointsDSfromTopoLeft(D, P3, -1)
+                MOD_3D_Project.Project3D_Deep.GenerateSurfacePointsDSfromTopoRight(D, P3, 0)
+            End If
+            D.ExamineWallBottomAndModelDimensions(P3)
+        End Sub
+
+        ''' <summary>A new section in the project's units with no standing wall, for sections through tunnels and embankments.</summary>
+        Private Shared Function NewSectionWithoutWall(ByRef P3 As MOD_3D_Project.Project3D_Deep) As DesignSection
+            Dim D As New DesignSection
+            D.ProjectInfo = P3.GeneralInfo
+            D.MyInfo = P3.GeneralInfo
+            For Each S As MOD_StageClass.Stage In D.Staging(0).S
+                S.BaseWallIsActive = False
+                S.AnyWallIsActive = False
+            Next
+            Return D
+        End Function
+
+        ''' <summary>
+        ''' A section along the plan line L (its first to its last point) through the project's
+        ''' wall perimeters: wall 0 stands where the line first crosses a wall segment, and the
+        ''' section starts as a copy of the segment's design section when it has one (else a new
+        ''' section with the segment's wall section). Without OptAddStages only stage 0 is kept.
+        ''' Nothing when the line crosses no wall.
+        ''' </summary>
+        Public Shared Function GenerateFrom3DPlanAndSection(ByRef L As ModBorings.SurfaceLine, ByRef WallPerimeters As List(Of WallPerimeter), ByRef P3 As MOD_3D_Project.Project3D_Deep, ByVal OptAddStages As Boolean) As DesignSection
+            If L Is Nothing OrElse L.PT Is Nothing OrElse L.PT.Length < 2 OrElse WallPerimeters Is Nothing Then Return Nothing
+            Dim A As Dpoint = L.PT(0), B As Dpoint = L.PT(L.PT.GetUpperBound(0))
+            Dim BestT As Double = Double.MaxValue
+            Dim BestSeg As WallSegment = Nothing
+            Dim Xc, Yc As Double
+            For Each WP As WallPerimeter In WallPerimeters
+                If WP.SEGS Is Nothing Then Continue For
+                For Each SG As WallSegment In WP.SEGS
+                    Dim N1 As NODE = SG.GetStartVertexDX(P3.NODES, P3.NODES_VAR)
+                    Dim N2 As NODE = SG.GetEndVertexDX(P3.NODES, P3.NODES_VAR)
+                    Dim den As Double = (B.X - A.X) * (N2.Y - N1.Y) - (B.Y - A.Y) * (N2.X - N1.X)
+                    If Math.Abs(den) < 0.000000001 Then Continue For
+                    Dim t As Double = ((N1.X - A.X) * (N2.Y - N1.Y) - (N1.Y - A.Y) * (N2.X - N1.X)) / den
+                    Dim u As Double = ((N1.X - A.X) * (B.Y - A.Y) - (N1.Y - A.Y) * (B.X - A.X)) / den
+                    If t >= 0 AndAlso t <= 1 AndAlso u >= 0 AndAlso u <= 1 AndAlso t < BestT Then
+                        BestT = t : BestSeg = SG
+                        Xc = A.X + t * (B.X - A.X) : Yc = A.Y + t * (B.Y - A.Y)
+                    End If
+                Next
+            Next
+            If BestSeg Is Nothing Then Return Nothing
+            Dim D As New DesignSection
+            If BestSeg.DSindex >= 0 AndAlso P3.DesignSections IsNot Nothing AndAlso BestSeg.DSindex <= P3.DesignSections.GetUpperBound(0) Then
+                P3.DesignSections(BestSeg.DSindex).Copy_DesignSection(D, True, True, True, True, True, True, True, False, False, False, False, True, True, P3)
+            Else
+                D.ProjectInfo = P3.GeneralInfo
+                D.MyInfo = P3.GeneralInfo
+                D.Staging(0).MyWall.MyWallIndex = Math.Max(0, BestSeg.WallIndex)
+            End If
+            If Not OptAddStages Then
+                For Each H As MOD_StageHolders.StageHolder In D.Staging
+                    While H.S.Count > 1
+                        H.S.RemoveAt(H.S.Count - 1)
+                    End While
+                Next
+                D.Nstages = 0
+            End If
+            PlaceSectionInPlan(D, A.X, A.Y, B.X, B.Y, Xc, Yc, P3)
+            D.Name = "Section at " & Math.Round(Xc, 2) & ", " & Math.Round(Yc, 2)
+            Return D
+        End Function
+
+        ''' <summary>
+        ''' A section across the plan line SP1 to SP2 (no standing wall, its origin at the middle)
+        ''' with a tunnel instance wherever the line crosses a segment of the project's utility
+        ''' networks. The crossings are listed in U (network index, segment index and plan point).
+        ''' With UseWizardTunnel each instance is a copy of TIwiz placed at the crossing.
+        ''' </summary>
+        Public Shared Function GenerateFrom3DPlanAndSectionWithTunnelInstances(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef SP1 As NODE, ByRef SP2 As NODE, ByRef U As List(Of MOD_UtilityLines.UtilityIntersectionTemp),
+                                                                               ByVal UseWizardTunnel As Boolean, ByRef TIwiz As MOD_Tunnels.TunnelInstance) As DesignSection
+            Dim D As DesignSection = NewSectionWithoutWall(P3)
+            PlaceSectionInPlan(D, SP1.X, SP1.Y, SP2.X, SP2.Y, (SP1.X + SP2.X) / 2, (SP1.Y + SP2.Y) / 2, P3)
+            If U Is Nothing Then U = New List(Of MOD_UtilityLines.UtilityIntersectionTemp)
+            If P3.UtilityNetworks Is Nothing Then Return D
+            For iU As Integer = 0 To P3.UtilityNetworks.Count - 1
+                Dim Hit As MOD_UtilityLines.UtilityIntersectionTemp = Nothing
+                Dim Items As List(Of MOD_UtilityLines.ItemLineSegment) = P3.UtilityNetworks(iU).Items
+                For k As Integer = 0 To Items.Count - 1
+                    Dim Pts As List(Of MOD_UtilityLines.ItemLinePoint) = Items(k).Items
+                    For m As Integer = 0 To Pts.Count - 2
+                        Dim x3 As Double = Pts(m).N1.x, y3 As Double = Pts(m).N1.y, x4 As Double = Pts(m + 1).N1.x, y4 As Double = Pts(m + 1).N1.y
+                        Dim dd As Double = (SP2.X - SP1.X) * (y4 - y3) - (SP2.Y - SP1.Y) * (x4 - x3)
+                        If Math.Abs(dd) < 0.000000001 Then Continue For
+                        Dim t As Double = ((x3 - SP1.X) * (y4 - y3) - (y3 - SP1.Y) * (x4 - x3)) / dd
+                        Dim s As Double = ((x3 - SP1.X) * (SP2.Y - SP1.Y) - (y3 - SP1.Y) * (SP2.X - SP1.X)) / dd
+                        If t < 0 OrElse t > 1 OrElse s < 0 OrElse s > 1 Then Continue For
+                        Dim N As New NODE
+                        N.X = SP1.X + t * (SP2.X - SP1.X)
+                        N.Y = SP1.Y + t * (SP2.Y - SP1.Y)
+                        N.Z = Pts(m).N1.z + s * (Pts(m + 1).N1.z - Pts(m).N1.z)
+                        If Hit Is Nothing Then Hit = New MOD_UtilityLines.UtilityIntersectionTemp With {.ItemIndex = iU}
+                        Dim SI As New MOD_UtilityLines.UtilityItemSegInter With {.ItemIndex = k}
+                        SI.N.Add(N)
+                        SI.Itms.Add(m)
+                        Hit.Itms.Add(SI)
+                        If UseWizardTunnel AndAlso TIwiz IsNot Nothing Then
+                            Dim TI As MOD_Tunnels.TunnelInstance = TIwiz.Clone(False)
+                            TI.X = D.GetProjectedXCoordinateToDSlocalXaxis(N.X, N.Y)
+                            TI.Z = N.Z
+                            TI.Tag = DesignSectionTagManager.TunnelPrefix & (D.TunnelInstances.Count + 1)
+                            D.TunnelInstances.Add(TI)
+                        End If
+                    Next
+                Next
+                If Hit IsNot Nothing Then U.Add(Hit)
+            Next
+            Return D
+        End Function
+
+        ''' <summary>
+        ''' A section across the plan line SP1 to SP2 (no standing wall, its origin at the middle)
+        ''' with its ground from the topography, embankments included. It has one stage, the ground
+        ''' as it stands (OptAddStages and OptCondensedModel change nothing in it). With
+        ''' OptSetCustomWater the water stands at ELwaterLeft on the left and ELwaterRight on the
+        ''' right.
+        ''' </summary>
+        Public Shared Function GenerateFrom3DPlanAndSectionWithEmbankmentIntersection(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef SP1 As NODE, ByRef SP2 As NODE, ByVal OptAddStages As Boolean,
+                                                                                      ByVal OptSetCustomWater As Boolean, ByVal ELwaterLeft As Double, ByVal ELwaterRight As Double, ByVal OptCondensedModel As Boolean) As DesignSection
+            Dim D As DesignSection = NewSectionWithoutWall(P3)
+            PlaceSectionInPlan(D, SP1.X, SP1.Y, SP2.X, SP2.Y, (SP1.X + SP2.X) / 2, (SP1.Y + SP2.Y) / 2, P3)
+            If OptSetCustomWater Then
+                For Each H As MOD_StageHolders.StageHolder In D.Staging
+                    For Each S As MOD_StageClass.Stage In H.S
+                        S.Water.UseCustomSurface = False
+                        S.Water.Z = ELwaterLeft
+                        S.Water.Zexc = ELwaterRight
+                    Next
+                Next
+            End If
+            Return D
+        End Function
 
         '================ shared helpers over all sections
         ''' <summary>Indexes of the sections linked to section ParentIndex.</summary>

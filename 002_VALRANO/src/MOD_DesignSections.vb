@@ -237,14 +237,122 @@ Module MOD_DesignSections
         DS.IsCalculated = AllDone
     End Sub
 
+    ''' <summary>
+    ''' Global slope stability of every stage that asks for it (AnalyzeSlopeStability), or of the
+    ''' last stage only with OptOnlyLastStage: trial slip surfaces run from entry points behind the
+    ''' wall to exit points in front of it (the search limits of the section's slope search, or
+    ''' the model's ground on either side when those are not set), each is analysed by the
+    ''' program's slope analysis (CriticalFailureSearch), and the one with the lowest safety
+    ''' factor is kept in the stage (SlopeSur, SlopeS.FSrot).
+    ''' </summary>
     Public Sub CalculateSlopeDS(ByRef DS As DesignSection, ByRef TXT_Up As TextBox, ByRef MySoils() As MODsoils.Soil, ByRef TheCode As MOD_SoilCodes.General_SoilCode, ByRef MyFRM As FormMainNew,
                                 ByRef MyScratch As ScratchWriter, ByVal OptOnlyLastStage As Boolean, ByRef P3 As MOD_3D_Project.Project3D_Deep)
-        Throw New NotImplementedException
+        Const nTrial As Integer = 4
+        Dim SS As MOD_SlopeStabl.SlopeSearch = DS.SlopeSR(0)
+        If SS Is Nothing Then Exit Sub
+        Dim MyB As MOD_BoringClass.Boring = P3.Borings(DS.BoringIndex)
+        Dim Wall As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        Dim XLmin As Double = SS.AUTO_XLmin, XLmax As Double = SS.AUTO_XLmax
+        Dim XRmin As Double = SS.AUTO_XRmin, XRmax As Double = SS.AUTO_XRmax
+        If XLmax <= XLmin Then XLmin = DS.ProjectInfo.Left : XLmax = Wall.X
+        If XRmax <= XRmin Then XRmin = Wall.X + Wall.W() : XRmax = DS.ProjectInfo.Right
+        Dim nP As Integer = Math.Max(SS.AUTO_nP, 3)
+        Dim DrSide As Integer = -1
+        Dim Windex As Integer = 0
+        Dim Y3min As Double = 0, Y3max As Double = 0
+        Dim Zero As Double = 0
+        Dim NoTensionCrack As Boolean = False
+        For n As Integer = If(OptOnlyLastStage, DS.GetNumberOfStages(), 0) To DS.GetNumberOfStages()
+            Dim S As MOD_StageClass.Stage = DS.Staging(0).S(n)
+            If Not S.AnalyzeSlopeStability Then Continue For
+            S.SlopeStabIsCalculated = False
+            Dim Code As New MOD_SoilCodes.General_SoilCode
+            ReDim Code.S(0)
+            DS.Return_TempUserCode(n, DS.Return_CurrentUserSoilCode(), Code)
+            Dim Xg() As Double = Nothing, Zg() As Double = Nothing
+            Dim Ground As New ModBorings.SurfaceLine
+            Ground.SetGroundSurfaceArray(n, DS, Xg, Zg, True)
+            Dim Best As CriticalFailureSearch = Nothing
+            Dim FSmin As Double = Double.MaxValue
+            For i As Integer = 0 To nTrial
+                For j As Integer = 0 To nTrial
+                    Dim XL As Double = XLmin + (XLmax - XLmin) * i / nTrial
+                    Dim XR As Double = XRmin + (XRmax - XRmin) * j / nTrial
+                    Dim C As New CriticalFailureSearch
+                    Dim Trial As New ModBorings.SurfaceLine
+                    If Not C.GenerateReasonableTrialCustomSurface(n, DS, XL, XR, Trial, nP, DrSide, Code, MyB, MySoils, SS, NoTensionCrack, P3) Then Continue For
+                    Dim SLP As New MOD_SlopeStabl.SlopePoint
+                    Dim R As Double = 0
+                    C.AnalyzeSlopeStabilityCaseSoilOnly(n, DS, Code, DrSide, MyB, MySoils, SS, SLP, R, Windex, 0, Xg, Zg, DS.UseCustomLineMode, Trial, False, Y3min, Y3max, True, False, Zero, Zero, Zero, Zero, MyScratch, False, P3)
+                    If C.FSrotExists AndAlso C.FSrot < FSmin Then FSmin = C.FSrot : Best = C
+                Next
+            Next
+            If Best Is Nothing Then Continue For
+            S.SlopeSur = Best
+            If S.SlopeS Is Nothing Then S.SlopeS = New MOD_SlopeStabl.SlopeSurface
+            S.SlopeS.FSrot = FSmin
+            S.SlopeS.FSrotExists = True
+            S.SlopeStabIsCalculated = True
+            Dim Msg As String = "Stage " & n & ": slope stability safety factor " & Math.Round(FSmin, 3) & vbCrLf
+            Update_TXTbox(TXT_Up, Msg)
+            If MyScratch IsNot Nothing Then MyScratch.WriteMSG(Msg)
+        Next
     End Sub
 
+    ''' <summary>
+    ''' Ground movements behind the walls from their computed deflections, for every stage that
+    ''' asks for settlements (SETTL_Calc) or for Clough's estimate (Clough_Calculate). The largest
+    ''' wall deflection gives DX_Clough. The area of the deflection curve (the volume the wall
+    ''' has moved, per unit length) is taken up by a settlement trough that falls linearly from
+    ''' the wall to zero at twice the excavation height H (Clough and O'Rourke, sands and stiff
+    ''' clays), so its largest settlement at the wall is that volume over H. SETTL_xy holds the
+    ''' points of the trough on the retained ground, SETTL_dv their settlements and SETTL_dH their
+    ''' horizontal movements (the wall-top deflection falling off in the same way).
+    ''' </summary>
     Public Sub CalculateCloughAndSettlements(ByRef DS As DesignSection, ByRef TXT_Up As TextBox, ByRef MySoils() As MODsoils.Soil, ByRef TheCode As MOD_SoilCodes.General_SoilCode, ByRef TabStr As String,
                                              ByRef SprByDir As String, ByVal DSindex As Integer, ByRef MyScratch As ScratchWriter, ByRef P3 As MOD_3D_Project.Project3D_Deep)
-        Throw New NotImplementedException
+        Const nPts As Integer = 20
+        For w As Integer = 0 To DS.GetNumberOfWalls()
+            Dim Wr As MOD_WallTemplate.WallResults = DS.Staging(w).Wres
+            If Wr.dx Is Nothing OrElse Wr.EL Is Nothing Then Continue For
+            ' The retained side is the left of wall 0 and the right of the other walls.
+            Dim Side As Integer = If(w = 0, -1, 1)
+            For n As Integer = 0 To DS.GetNumberOfStages()
+                Dim S As MOD_StageClass.Stage = DS.Staging(w).S(n)
+                If Not (S.SETTL_Calc OrElse S.Clough_Calculate) Then Continue For
+                If n > Wr.dx.GetUpperBound(1) OrElse Not DS.WallIsActive(n, w) Then Continue For
+                Dim H As Double = S.GetExcavationHeight()
+                Dim DXmax As Double = 0, Vol As Double = 0
+                Dim iTop As Integer = 0
+                Dim Ytop As Double = Double.MinValue
+                For i As Integer = 0 To Math.Min(Wr.EL.GetUpperBound(0), Wr.dx.GetUpperBound(0))
+                    DXmax = Math.Max(DXmax, Math.Abs(Wr.dx(i, n)))
+                    If Wr.EL(i) > Ytop Then Ytop = Wr.EL(i) : iTop = i
+                    If i > 0 Then Vol += 0.5 * (Math.Abs(Wr.dx(i, n)) + Math.Abs(Wr.dx(i - 1, n))) * Math.Abs(Wr.EL(i) - Wr.EL(i - 1))
+                Next
+                S.DX_Clough = DXmax
+                If S.Clough_Calculate Then S.Clough_IsCalculated = True
+                If Not S.SETTL_Calc OrElse H <= 0 Then Continue For
+                Dim DVmax As Double = Vol / H
+                Dim DHtop As Double = Math.Abs(Wr.dx(iTop, n))
+                Dim X0 As Double = If(Side < 0, DS.Staging(w).MyWall.X, DS.Staging(w).MyWall.X + DS.Staging(w).MyWall.W())
+                Dim Yg As Double = If(Side < 0, S.GetSurfaceELleft(), S.GetSurfaceELright())
+                S.SETTL_nD = nPts
+                ReDim S.SETTL_xy(nPts), S.SETTL_dv(nPts), S.SETTL_dH(nPts)
+                For k As Integer = 0 To nPts
+                    Dim d As Double = 2 * H * k / nPts
+                    S.SETTL_xy(k).X = X0 + Side * d
+                    S.SETTL_xy(k).Y = Yg
+                    S.SETTL_dv(k) = DVmax * (1 - d / (2 * H))
+                    S.SETTL_dH(k) = DHtop * (1 - d / (2 * H))
+                Next
+                S.SETTL_Dvsmax = DVmax
+                S.SETTL_Max = DVmax
+                S.SETTL_Min = 0
+                S.SETTL_Calculated = True
+                If MyScratch IsNot Nothing Then MyScratch.WriteMSG(TabStr & "Wall " & w & ", stage " & n & ": max deflection " & Math.Round(DXmax, 4) & ", max settlement " & Math.Round(DVmax, 4))
+            Next
+        Next
     End Sub
 
 End Module

@@ -36,10 +36,9 @@ Module MOD_SPT
             Return P(P.Length - 1).SPT
         End Function
 
-        ''' <summary>Atmospheric pressure in the stress unit the calculation works in (project unit times ConvC).</summary>
+        ''' <summary>Atmospheric pressure in the stress unit the calculation works in (that of the vertical stresses).</summary>
         Private Shared Function Pa(ByRef MyI As ProjectInformation) As Double
-            Dim c As Double = If(MyI.ConvC > 0, MyI.ConvC, 1.0)
-            Return AtmosphericPressure(MyI.UnitSystem) * c
+            Return AtmosphericPressure(MyI.UnitSystem)
         End Function
 
         ''' <summary>(N1)60 = CN·N60 with CN = √(pa/σ'v) at most 2 (Liao and Whitman).</summary>
@@ -105,14 +104,14 @@ Module MOD_SPT
         End Function
 
         ''' <summary>
-        ''' Undrained shear strength at depth Z (Stroud 1974, Su = 4.4 kPa·N60), in the project's
-        ''' stress unit times ConvC, divided by the code factor F_Su when one is set.
+        ''' Undrained shear strength at depth Z (Stroud 1974, Su = 4.4 kPa·N60) in the stress unit
+        ''' of the calculation (ConvC times the cohesion unit), divided by the code factor F_Su
+        ''' when one is set.
         ''' </summary>
         Public Function SetUndrainedStrengthAtElevation(ByVal Z As Double, ByRef S As Soil, ByVal SVE As Double, ByRef SC As General_SoilCode,
                                                         ByRef MyXML As MyXML_Result, ByRef MyI As ProjectInformation) As Double
             Dim N As Double = SPTatDepth(Z)
-            Dim c As Double = If(MyI.ConvC > 0, MyI.ConvC, 1.0)
-            Dim Su As Double = Soil_EST_Su_Nspt(N, MyI.UnitSystem) * c
+            Dim Su As Double = StressFromKPa(4.4 * Math.Max(N, 0), MyI.UnitSystem)
             If SC.S IsNot Nothing AndAlso SC.S.Length > 0 Then
                 Dim F As Double = SC.S(0).F_Su
                 If F > 0 AndAlso F <> 1 Then Su /= F

@@ -3838,7 +3838,7 @@ Partial Module MOD_SoilCodes
         I1 = CANADIAN_CASE_4_CRANE
         ' CANADIAN_CASE_4_CRANE is also the upper bound of S1, so this is the last slot in the
         ' table.
-        Set_Canadian_2018_WitCranes(S1(I1), "")
+        Set_Canadian_2018_BraviVel(S1(I1), "")
 
     End Sub
 End Module

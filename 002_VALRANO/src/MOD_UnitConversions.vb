@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Unit systems of a project (eUNIT_SYSTEM, 1-based) and the factors of each one. UnitConvert is
-''' 0-based (UnitConvert(UnitSystem - 1)) and holds, for every unit kind, how many units of that
-''' system make one unit of the US system, so UnitConvert(0) is all ones.
+''' 0-based (UnitConvert(UnitSystem - 1)) and holds, for every unit kind, the size of that
+''' system's unit in units of the US system (1 cm = 0.3937 in), so UnitConvert(0) is all ones and
+''' a value goes from system a to system b times UnitConvert(a - 1).X / UnitConvert(b - 1).X.
 '''   1 US        ft, in, kip/ft, kip-ft/ft, ksf, ksi, in2, pcf
 '''   2 SI        m, cm, kN/m, kN-m/m, kPa, MPa, cm2, kN/m3
 '''   3 tonnes    m, cm, t/m, t-m/m, t/m2, kg/cm2, cm2, t/m3
@@ -16,9 +17,10 @@ Module MOD_UnitConversions
                              W As Double, G As Double, E As Double, Sx As Double, I As Double,
                              rL As Integer, rDx As Integer, rF As Integer, rM As Integer, rS As Integer, rFC As Integer, rA As Integer,
                              rW As Integer, rG As Integer, rE As Integer, rSx As Integer) As UnitConversion
+        ' the arguments are units of the system per US unit; the table keeps the unit sizes
         Dim U As UnitConversion
-        U.L = L : U.Dx = Dx : U.D = Dx : U.F = F : U.M = M : U.S = S : U.FC = FC : U.A = A
-        U.W = W : U.G = G : U.E = E : U.Sx = Sx : U.I = I
+        U.L = 1 / L : U.Dx = 1 / Dx : U.D = 1 / Dx : U.F = 1 / F : U.M = 1 / M : U.S = 1 / S : U.FC = 1 / FC : U.A = 1 / A
+        U.W = 1 / W : U.G = 1 / G : U.E = 1 / E : U.Sx = 1 / Sx : U.I = 1 / I
         U.rL = rL : U.rDx = rDx : U.rD = rDx : U.rF = rF : U.rM = rM : U.rS = rS : U.rFC = rFC : U.rA = rA
         U.rW = rW : U.rG = rG : U.rE = rE : U.rSx = rSx
         Return U
@@ -58,19 +60,19 @@ Module MOD_UnitConversions
     ''' </summary>
     Public Function DetermineUnitConvertor(ByVal From As UnitConversion, ByVal ToU As UnitConversion) As UnitConversion
         Dim U As UnitConversion = ToU
-        U.L = ToU.L / From.L
-        U.Dx = ToU.Dx / From.Dx
-        U.D = ToU.D / From.D
-        U.F = ToU.F / From.F
-        U.M = ToU.M / From.M
-        U.S = ToU.S / From.S
-        U.FC = ToU.FC / From.FC
-        U.A = ToU.A / From.A
-        U.W = ToU.W / From.W
-        U.G = ToU.G / From.G
-        U.E = ToU.E / From.E
-        U.Sx = ToU.Sx / From.Sx
-        U.I = ToU.I / From.I
+        U.L = From.L / ToU.L
+        U.Dx = From.Dx / ToU.Dx
+        U.D = From.D / ToU.D
+        U.F = From.F / ToU.F
+        U.M = From.M / ToU.M
+        U.S = From.S / ToU.S
+        U.FC = From.FC / ToU.FC
+        U.A = From.A / ToU.A
+        U.W = From.W / ToU.W
+        U.G = From.G / ToU.G
+        U.E = From.E / ToU.E
+        U.Sx = From.Sx / ToU.Sx
+        U.I = From.I / ToU.I
         Return U
     End Function
 
@@ -81,7 +83,7 @@ Module MOD_UnitConversions
 
     ''' <summary>Stress factor from unit system U1 to unit system U2 (both 1-based).</summary>
     Public Function DetermineUnitConvertorStress(ByVal U1 As Integer, ByVal U2 As Integer) As Double
-        Return UnitConvert(U2 - 1).S / UnitConvert(U1 - 1).S
+        Return UnitConvert(U1 - 1).S / UnitConvert(U2 - 1).S
     End Function
 
 End Module

@@ -19,7 +19,7 @@ Module MODsoils
     Public SoilStatPlanView As New SoilStatPlanMap
 
     Public Class Soil
-        ' soil type: 0 sand/gravel, 1 clay, 2 silt, 3 mixed, 5 rock
+        ' soil type: 0 sand, 1 clay, 2 intermediate, 3 gravel, 5 rock
         Public SoilType As Integer
         Public Name As String = ""
         Public Description As String = ""
@@ -203,6 +203,17 @@ Module MODsoils
     ''' <summary>A unit weight given in kN/m3 in the unit-weight unit of the unit system.</summary>
     Friend Function UnitWeightFromKNm3(ByVal kNm3 As Double, ByVal UnitSystem As Integer) As Double
         Return kNm3 / UnitConvert(1).G * UnitConvert(UnitSystemIndex(UnitSystem)).G
+    End Function
+
+    ''' <summary>
+    ''' A strength given in kPa in the cohesion unit of the unit system (the unit of Soil.C and
+    ''' Soil.Su: the stress unit divided by the system's ConvC, e.g. psf in the US system).
+    ''' </summary>
+    Friend Function CohesionFromKPa(ByVal kPa As Double, ByVal UnitSystem As Integer) As Double
+        Dim I As ProjectInformation
+        ResetProjectInfo(I, UnitSystemIndex(UnitSystem) + 1)
+        Dim c As Double = If(I.ConvC > 0, I.ConvC, 1.0)
+        Return StressFromKPa(kPa, UnitSystem) / c
     End Function
 
     ''' <summary>Atmospheric pressure (101.325 kPa) in the stress unit of the unit system.</summary>
@@ -408,9 +419,9 @@ Module MODsoils
         Return UnitWeightFromKNm3(g, UnitSystem)
     End Function
 
-    ''' <summary>Undrained shear strength from an SPT blow count (Stroud 1974): Su = 4.4 kPa·N.</summary>
+    ''' <summary>Undrained shear strength from an SPT blow count (Stroud 1974): Su = 4.4 kPa·N, in the cohesion unit.</summary>
     Public Function Soil_EST_Su_Nspt(ByVal N As Double, ByVal UnitSystem As Integer) As Double
-        Return StressFromKPa(4.4 * Math.Max(N, 0), UnitSystem)
+        Return CohesionFromKPa(4.4 * Math.Max(N, 0), UnitSystem)
     End Function
 
     ''' <summary>Critical-state friction of a clay from its plasticity index (degrees): sin φcv = 0.8 − 0.094·ln PI.</summary>
@@ -507,43 +518,157 @@ Module MODsoils
         Next
     End Sub
 
+    ''' <summary>The soil at (X, Y) of stage MyN (a copy, code factors applied with ApplyCode), without slab effects.</summary>
     Public Function SoilAt_XYZ_BASE(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByRef DS As DesignSection, ByRef MyB As Boring,
                                     ByRef MySoils() As Soil, ByRef tempUserCode As General_SoilCode, ByVal ApplyCode As Boolean,
                                     ByVal UseCustomLineMode As Boolean, ByVal UseUniqueID As Boolean, ByRef P3 As Project3D_Deep) As Soil
-        Throw New NotImplementedException
+        Return SoilAt_XYZ(MyN, X, Y, DS, MyB, MySoils, tempUserCode, ApplyCode, UseCustomLineMode, UseUniqueID, False, Nothing, P3)
     End Function
 
-    ''' <summary>Horizontal soil force on one side of a wall between nodes i1 and i2 of stage MyN.</summary>
+    ''' <summary>
+    ''' Horizontal soil force on one side of the wall (R_Side −1 left, 1 right) of stage MyN from
+    ''' node i1 down to node i2: the spring pressures R integrated by trapezoids, the pressure
+    ''' below node j − 1 (J spring) with the one above node j (I spring). OnlyActive leaves out
+    ''' inactive springs; ELcut other than 0 counts only what lies below ELcut.
+    ''' </summary>
     Public Function SoilForceOnWallSide(ByRef MyW As WallResults, ByVal MyN As Integer, ByVal i1 As Integer, ByVal i2 As Integer, ByVal UseTotal As Boolean,
                                         ByVal R_Side As Integer, ByVal OnlyActive As Boolean, ByVal ELcut As Double) As Double
-        Throw New NotImplementedException
+        Dim SI() As ModMain.SoilSpring, SJ() As ModMain.SoilSpring
+        If R_Side = 1 Then
+            SI = MyW.SpRI : SJ = MyW.SpRJ
+        Else
+            SI = MyW.SpLI : SJ = MyW.SpLJ
+        End If
+        Dim F As Double = 0
+        For j As Integer = Math.Max(i1, 0) + 1 To Math.Min(i2, MyW.EL.GetUpperBound(0))
+            Dim top As Double = MyW.EL(j - 1), bot As Double = MyW.EL(j)
+            If ELcut <> 0 AndAlso bot >= ELcut Then Continue For
+            Dim pTop As Double = SJ(j - 1).R(MyN), pBot As Double = SI(j).R(MyN)
+            If OnlyActive Then
+                If Not SJ(j - 1).IsActive(MyN) Then pTop = 0
+                If Not SI(j).IsActive(MyN) Then pBot = 0
+            End If
+            If ELcut <> 0 AndAlso top > ELcut AndAlso top > bot Then
+                pTop = pTop + (pBot - pTop) * (top - ELcut) / (top - bot)
+                top = ELcut
+            End If
+            F += (top - bot) * (pTop + pBot) / 2
+        Next
+        Return F
     End Function
 
-    Public Sub GenerateAllSoilCodeCases(ByRef DS As DesignSection, ByVal MyN As Integer, ByVal CodeIndex As Integer, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub GenerateSoilCodeTableAllDesignSections(ByRef DS() As DesignSection, ByRef Table As Object, ByVal OnlyUsed As Boolean,
-                                                      ByRef RowSoilCodeIndex() As Integer, ByRef RowSoilCaseIndex() As Integer,
-                                                      ByRef RowDSindex() As Integer, ByRef RowStageIndex() As Integer)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub SoilNails_SetElementsAll(ByRef DS As DesignSection)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub SoilNailsFacing_ResetResults(ByRef DS As DesignSection)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub SoilNailFacings_CalculateCapacities(ByRef DS As DesignSection, ByVal DSindex As Integer, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' One design section per case of soil code CodeIndex: section DSindex takes case 0 and a
+    ''' copy of it (named after the case) is appended for every further case. DS is the project's
+    ''' design-section array.
+    ''' </summary>
+    Public Sub GenerateAllSoilCodeCases(ByRef DS() As DesignSection, ByVal DSindex As Integer, ByVal CodeIndex As Integer, ByRef P3 As Project3D_Deep)
+        If DS Is Nothing OrElse DSindex < 0 OrElse DSindex > DS.GetUpperBound(0) Then Exit Sub
+        If CodeIndex < 0 OrElse CodeIndex > SoilCodes.GetUpperBound(0) OrElse SoilCodes(CodeIndex).S Is Nothing Then Exit Sub
+        Dim Src As DesignSection = DS(DSindex)
+        Dim BaseName As String = Src.Name
+        Dim nCases As Integer = SoilCodes(CodeIndex).S.GetUpperBound(0)
+        For c As Integer = 0 To nCases
+            Dim D As DesignSection
+            If c = 0 Then
+                D = Src
+            Else
+                D = Nothing
+                Src.Copy_DesignSection(D, True, True, True, True, True, True, True, True, True, False, False, True, True, P3)
+                Dim n As Integer = DS.GetUpperBound(0) + 1
+                ReDim Preserve DS(n)
+                DS(n) = D
+            End If
+            D.Name = BaseName & " - " & SoilCodes(CodeIndex).S(c).Name
+            For w As Integer = 0 To D.GetNumberOfWalls
+                For Each ST In D.Staging(w).S
+                    ST.SoilCode_Use = True
+                    ST.UseMultipleCodes = False
+                    ST.SoilCode_Index = CodeIndex
+                    ST.SoilCode_Case = c
+                Next
+            Next
+        Next
+        If P3 IsNot Nothing Then P3.DesignSections = DS
     End Sub
 
     ''' <summary>
-    ''' Map of an estimated soil property over the project plan: the values of the soil points
-    ''' triangulated, drawn as a colour gradient between MinVal and MaxVal in steps of DIV.
+    ''' The soil-code table of all design sections: Table(column, row) with the columns design
+    ''' section, stage, code and case. A section whose stages all use the same code and case gets
+    ''' one row (stage −1) when Compact, else one row per stage. The Row* arrays give, per row,
+    ''' the code index (−1 service, −2 user-defined multiple), the case, the section and the stage.
+    ''' </summary>
+    Public Sub GenerateSoilCodeTableAllDesignSections(ByRef DS() As DesignSection, ByRef Table As Object, ByVal Compact As Boolean,
+                                                      ByRef RowSoilCodeIndex() As Integer, ByRef RowSoilCaseIndex() As Integer,
+                                                      ByRef RowDSindex() As Integer, ByRef RowStageIndex() As Integer)
+        Dim rows As New List(Of Integer())
+        For d As Integer = 0 To DS.GetUpperBound(0)
+            If DS(d) Is Nothing Then Continue For
+            Dim S = DS(d).Staging(0).S
+            Dim codes As New List(Of Integer()), same As Boolean = True
+            For k As Integer = 0 To S.Count - 1
+                Dim ci As Integer = If(S(k).UseMultipleCodes, -2, If(S(k).SoilCode_Use, CInt(S(k).SoilCode_Index), -1))
+                codes.Add(New Integer() {ci, CInt(S(k).SoilCode_Case), d, k})
+                If k > 0 AndAlso (ci <> codes(0)(0) OrElse codes(k)(1) <> codes(0)(1)) Then same = False
+            Next
+            If codes.Count = 0 Then Continue For
+            If Compact AndAlso same Then
+                rows.Add(New Integer() {codes(0)(0), codes(0)(1), d, -1})
+            Else
+                rows.AddRange(codes)
+            End If
+        Next
+        Dim n As Integer = rows.Count - 1
+        Dim T(3, Math.Max(n, 0)) As String
+        ReDim RowSoilCodeIndex(Math.Max(n, 0)), RowSoilCaseIndex(Math.Max(n, 0)), RowDSindex(Math.Max(n, 0)), RowStageIndex(Math.Max(n, 0))
+        For r As Integer = 0 To n
+            Dim R1 = rows(r)
+            RowSoilCodeIndex(r) = R1(0) : RowSoilCaseIndex(r) = R1(1) : RowDSindex(r) = R1(2) : RowStageIndex(r) = R1(3)
+            T(0, r) = DS(R1(2)).Name
+            T(1, r) = If(R1(3) < 0, "All stages", DS(R1(2)).Staging(0).S(R1(3)).Name)
+            Select Case R1(0)
+                Case -1
+                    T(2, r) = "Service" : T(3, r) = ""
+                Case -2
+                    T(2, r) = "User defined (multiple)" : T(3, r) = ""
+                Case Else
+                    If R1(0) <= SoilCodes.GetUpperBound(0) Then
+                        T(2, r) = SoilCodes(R1(0)).Name
+                        If SoilCodes(R1(0)).S IsNot Nothing AndAlso R1(1) >= 0 AndAlso R1(1) <= SoilCodes(R1(0)).S.GetUpperBound(0) Then T(3, r) = SoilCodes(R1(0)).S(R1(1)).Name
+                    End If
+            End Select
+        Next
+        Table = T
+    End Sub
+
+    ''' <summary>Lays out every soil nail of the section again (its nodes from its divisions and spacing).</summary>
+    Public Sub SoilNails_SetElementsAll(ByRef DS As DesignSection)
+        If DS.SoilNails Is Nothing Then Exit Sub
+        For Each N In DS.SoilNails
+            N.ResetNailXZ(N.nDIV, N.DL)
+        Next
+    End Sub
+
+    ''' <summary>Clears the results of every soil-nail facing of the section.</summary>
+    Public Sub SoilNailsFacing_ResetResults(ByRef DS As DesignSection)
+        If DS.SoilNailFacings Is Nothing Then Exit Sub
+        For Each F As Object In DS.SoilNailFacings
+            F.ResetResults()
+        Next
+    End Sub
+
+    ''' <summary>Works out the capacities of every soil-nail facing of the section.</summary>
+    Public Sub SoilNailFacings_CalculateCapacities(ByRef DS As DesignSection, ByVal DSindex As Integer, ByRef P3 As Project3D_Deep)
+        If DS.SoilNailFacings Is Nothing Then Exit Sub
+        For Each F As Object In DS.SoilNailFacings
+            F.CalculateCapacities(DS, DSindex, P3)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Map of an estimated soil property over the project plan: the values (VAL) of the soil
+    ''' points triangulated at their plan positions, drawn as a colour gradient between MinVal and
+    ''' MaxVal in steps of DIV.
     ''' </summary>
     Public Class SoilStatPlanMap
         Public IsVisible As Boolean
@@ -551,29 +676,126 @@ Module MODsoils
         Public MinVal As Double
         Public MaxVal As Double
         Public Points As New List(Of SoilStatPoint)
+        Private Lite As calnotoCad.Dtm.sDtmLite
 
-        Public Function GetDtm(ByVal Rebuild As Boolean) As Object
-            Throw New NotImplementedException
+        ''' <summary>The triangulated points (rebuilt when Rebuild or not yet built); Nothing with fewer than three points. Sets MinVal and MaxVal when they are equal.</summary>
+        Public Function GetDtm(ByVal Rebuild As Boolean) As calnotoCad.Dtm.sDtmLite
+            If Points Is Nothing OrElse Points.Count < 3 Then Lite = Nothing : Return Nothing
+            If Lite Is Nothing OrElse Rebuild Then
+                Dim D As New calnotoCad.Dtm.sDtm
+                D.Initialize()
+                For Each p In Points
+                    D.vertexList.Add(New calnotoCad.Dtm.sDtmVertexL With {.x = p.x, .y = p.y, .z = p.VAL, .id = D.vertexList.Count})
+                Next
+                D.Triangulate()
+                Lite = D.generateDTMlite()
+            End If
+            If MaxVal <= MinVal Then
+                MinVal = SoilStatPoint.FindMin(Points)
+                MaxVal = SoilStatPoint.FindMax(Points)
+                If MaxVal > MinVal AndAlso DIV <= 0 Then DIV = (MaxVal - MinVal) / 10
+            End If
+            Return Lite
         End Function
 
+        Private Shared Function GradColor(ByRef Grad As Object, ByVal V As Double) As Color
+            Dim c0 As Color = Grad.MinColor, c1 As Color = Grad.MaxColor
+            Dim v0 As Double = Grad.MinValue, v1 As Double = Grad.MaxValue
+            Dim t As Double = If(v1 > v0, (V - v0) / (v1 - v0), 0)
+            t = Math.Max(0, Math.Min(1, t))
+            Return Color.FromArgb(CInt(c0.A + (CInt(c1.A) - c0.A) * t), CInt(c0.R + (CInt(c1.R) - c0.R) * t),
+                                  CInt(c0.G + (CInt(c1.G) - c0.G) * t), CInt(c0.B + (CInt(c1.B) - c0.B) * t))
+        End Function
+
+        ''' <summary>A vertical bar Length pixels high and R wide at (XP, YP), coloured from the maximum (top) to the minimum, with nSteps + 1 value labels.</summary>
         Public Sub DrawGradientBarPixel(ByRef g As Graphics, ByVal Length As Integer, ByRef Grad As Object, ByVal R As Double, ByVal nSteps As Object,
                                         ByVal XP As Double, ByVal YP As Double)
-            Throw New NotImplementedException
+            Dim n As Integer = Math.Max(CInt(nSteps), 1)
+            Dim v0 As Double = Grad.MinValue, v1 As Double = Grad.MaxValue
+            For k As Integer = 0 To Length - 1
+                Dim V As Double = v1 - (v1 - v0) * k / Math.Max(Length - 1, 1)
+                Using p As New Pen(GradColor(Grad, V))
+                    g.DrawLine(p, CSng(XP), CSng(YP + k), CSng(XP + R), CSng(YP + k))
+                End Using
+            Next
+            g.DrawRectangle(Pens.Black, CSng(XP), CSng(YP), CSng(R), CSng(Length))
+            Using f As New Font("Arial", 8)
+                For k As Integer = 0 To n
+                    Dim V As Double = v1 - (v1 - v0) * k / n
+                    g.DrawString(CStr(Math.Round(V, 3)), f, Brushes.Black, CSng(XP + R + 3), CSng(YP + Length * k / n - 6))
+                Next
+            End Using
         End Sub
 
+        ''' <summary>Draws each soil point with its value.</summary>
         Public Sub DrawPTpoint(ByRef g As Graphics, ByRef F As Font, ByVal MyXo As Integer, ByVal MyYo As Integer, ByRef MyG As GraphSetting)
-            Throw New NotImplementedException
+            If Points Is Nothing Then Exit Sub
+            For Each p In Points
+                Dim xp As Single = CSng(MyXo + (p.x - MyG.Xmin) * MyG.ScaleX)
+                Dim yp As Single = CSng(MyYo + (MyG.Ymax - p.y) * MyG.ScaleY)
+                g.FillEllipse(Brushes.DarkBlue, xp - 3, yp - 3, 6, 6)
+                g.DrawString(CStr(Math.Round(p.VAL, 2)), F, Brushes.DarkBlue, xp + 4, yp - 4)
+            Next
         End Sub
 
-        Public Shared Sub DrawTriangle(ByRef g As Graphics, ByRef MyG As GraphSetting, ByRef DTM As Object, ByVal i As Integer, ByRef Grad As Object,
+        ''' <summary>
+        ''' Fills triangle i of DTM with the colour of its mean value; ShowTriangles outlines it,
+        ''' DrawContours draws the contour lines at multiples of Grad.ValueStep across it and
+        ''' DrawContourPoints marks their ends.
+        ''' </summary>
+        Public Shared Sub DrawTriangle(ByRef g As Graphics, ByRef MyG As GraphSetting, ByRef DTM As calnotoCad.Dtm.sDtmLite, ByVal i As Integer, ByRef Grad As Object,
                                        ByVal ShowTriangles As Boolean, ByVal DrawContours As Boolean, ByVal DrawContourPoints As Boolean,
                                        ByVal MyXo As Integer, ByVal MyYo As Integer)
-            Throw New NotImplementedException
+            If DTM Is Nothing OrElse i < 0 OrElse i >= DTM.triangleList.Count Then Exit Sub
+            Dim Tri = DTM.triangleList(i)
+            Dim V() As calnotoCad.Dtm.sDtmVertexL = {DTM.vertexList(Tri.v0), DTM.vertexList(Tri.v1), DTM.vertexList(Tri.v2)}
+            Dim P(2) As PointF
+            For k As Integer = 0 To 2
+                P(k) = New PointF(CSng(MyXo + (V(k).x - MyG.Xmin) * MyG.ScaleX), CSng(MyYo + (MyG.Ymax - V(k).y) * MyG.ScaleY))
+            Next
+            Using b As New SolidBrush(GradColor(Grad, (V(0).z + V(1).z + V(2).z) / 3))
+                g.FillPolygon(b, P)
+            End Using
+            If ShowTriangles Then
+                Using pn As New Pen(CType(Grad.PerimeterColor, Color))
+                    g.DrawPolygon(pn, P)
+                End Using
+            End If
+            Dim stp As Double = Grad.ValueStep
+            If Not (DrawContours OrElse DrawContourPoints) OrElse stp <= 0 Then Exit Sub
+            Dim zmin As Double = Math.Min(V(0).z, Math.Min(V(1).z, V(2).z)), zmax As Double = Math.Max(V(0).z, Math.Max(V(1).z, V(2).z))
+            Using pn As New Pen(CType(Grad.ContourColor, Color))
+                For lev As Double = Math.Ceiling(zmin / stp) * stp To zmax Step stp
+                    Dim ends As New List(Of PointF)
+                    For k As Integer = 0 To 2
+                        Dim a = V(k), c = V((k + 1) Mod 3)
+                        If (a.z - lev) * (c.z - lev) < 0 OrElse (a.z = lev AndAlso c.z <> lev) Then
+                            Dim t As Double = (lev - a.z) / (c.z - a.z)
+                            ends.Add(New PointF(CSng(P(k).X + t * (P((k + 1) Mod 3).X - P(k).X)), CSng(P(k).Y + t * (P((k + 1) Mod 3).Y - P(k).Y))))
+                        End If
+                    Next
+                    If ends.Count >= 2 Then
+                        If DrawContours Then g.DrawLine(pn, ends(0), ends(1))
+                        If DrawContourPoints Then
+                            For Each e In ends
+                                g.FillEllipse(Brushes.Black, e.X - 1.5F, e.Y - 1.5F, 3, 3)
+                            Next
+                        End If
+                    End If
+                Next
+            End Using
         End Sub
 
+        ''' <summary>Draws each vertex with Prefix and its value.</summary>
         Public Shared Sub DrawPointList(ByRef g As Graphics, ByRef F As Font, ByVal MyXo As Integer, ByVal MyYo As Integer, ByRef MyG As GraphSetting,
-                                        ByVal Prefix As String, ByRef Vertices As Object)
-            Throw New NotImplementedException
+                                        ByVal Prefix As String, ByRef Vertices As List(Of calnotoCad.Dtm.sDtmVertexL))
+            If Vertices Is Nothing Then Exit Sub
+            For Each v In Vertices
+                Dim xp As Single = CSng(MyXo + (v.x - MyG.Xmin) * MyG.ScaleX)
+                Dim yp As Single = CSng(MyYo + (MyG.Ymax - v.y) * MyG.ScaleY)
+                g.FillEllipse(Brushes.Black, xp - 2, yp - 2, 4, 4)
+                g.DrawString(Prefix & Math.Round(v.z, 2), F, Brushes.Black, xp + 3, yp - 3)
+            Next
         End Sub
     End Class
 

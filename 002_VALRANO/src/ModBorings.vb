@@ -265,7 +265,8 @@ Module ModBorings
             Dim L As New List(Of Dpoint)(PT)
             Dim ins As New List(Of Integer)
             ' insert from the last segment backwards so earlier indexes stay valid
-            Dim order = Enumerable.Range(0, PTX.Count).OrderByDescending(Function(k) IL(k)).ThenByDescending(Function(k) PTX(k).X * RS_Side).ToList()
+            Dim segs As List(Of Integer) = IL, pts As List(Of Dpoint) = PTX
+            Dim order = Enumerable.Range(0, pts.Count).OrderByDescending(Function(k) segs(k)).ThenByDescending(Function(k) pts(k).X * RS_Side).ToList()
             For Each k In order
                 L.Insert(IL(k) + 1, PTX(k))
             Next

@@ -13,7 +13,6 @@ Partial Module ModMain
     Public TemporaryFilesDirectory As String = "TempFiles\"
     Public WriteTemporaryFilesInMyDocuments As Boolean = False
     Public RunInSilentMode As Boolean = False
-    Public MyMainForm As FormMainNew
     Public LangNumber As Integer = 0          ' 0 = English, 1 = Italian, others = further tables
     Public Calc_Message As String = ""        ' last progress message of the calculation
     Public nDesignSection As Integer = 0      ' design section shown in the main window
@@ -49,6 +48,11 @@ Partial Module ModMain
     Public IsFixedLanguageCN As Boolean = False
 
     ' ---------------------------------------------------------------- enums qualified as ModMain.X
+    ''' <summary>Wall section types (Wall.WallType) that the calculation tests by name.</summary>
+    Public Enum WallGlobals
+        BoredPile = 3       ' concrete (bored, cast-in-place) piles
+    End Enum
+
     Public Enum DeltaConstants
         NoAngle = 0
         ProportionOfPhi = 1
@@ -276,86 +280,6 @@ Partial Module ModMain
         End If
     End Sub
 
-    ''' <summary>
-    ''' Converts a support with U: position, lengths and spacing as lengths, the rod radius as a
-    ''' section dimension, the per-stage prestress and accidental loads as forces (force per length
-    ''' times length). With ConvertTemp the per-stage temperatures go to Celsius (ConvertToC) or
-    ''' to Fahrenheit.
-    ''' </summary>
-    Public Sub ModifyUnits_Supports(ByRef MySupport As MOD_Supports.Support, ByRef U As UnitConversion, ByVal DoRound As Boolean, ByVal nStages As Integer, ByVal ConvertTemp As Boolean, ByVal ConvertToC As Boolean)
-        Dim FL As Double = U.F * U.L
-        With MySupport
-            .X *= U.L : .Z *= U.L : .Lfree *= U.L : .Lfix *= U.L : .S *= U.L
-            .LuV *= U.L : .LuH *= U.L
-            .Rfix *= U.Dx
-            If DoRound Then
-                .X = Math.Round(.X, U.rL) : .Z = Math.Round(.Z, U.rL) : .Lfree = Math.Round(.Lfree, U.rL)
-                .Lfix = Math.Round(.Lfix, U.rL) : .S = Math.Round(.S, U.rL)
-                .LuV = Math.Round(.LuV, U.rL) : .LuH = Math.Round(.LuH, U.rL)
-                .Rfix = Math.Round(.Rfix, U.rDx)
-            End If
-            For i As Integer = 0 To nStages
-                If .Prestress IsNot Nothing AndAlso i <= .Prestress.GetUpperBound(0) Then
-                    .Prestress(i) *= FL
-                    If DoRound Then .Prestress(i) = Math.Round(.Prestress(i), U.rF)
-                End If
-                If .PaccidentH IsNot Nothing AndAlso i <= .PaccidentH.GetUpperBound(0) Then .PaccidentH(i) *= FL
-                If .PaccidentY IsNot Nothing AndAlso i <= .PaccidentY.GetUpperBound(0) Then .PaccidentY(i) *= FL
-                If ConvertTemp AndAlso .Temperature IsNot Nothing AndAlso i <= .Temperature.GetUpperBound(0) Then
-                    If ConvertToC Then
-                        .Temperature(i) = (.Temperature(i) - 32.0#) * 5.0# / 9.0#
-                    Else
-                        .Temperature(i) = .Temperature(i) * 9.0# / 5.0# + 32.0#
-                    End If
-                End If
-            Next
-        End With
-    End Sub
-
-    Public Sub SetDefaultMaterials(ByVal MyU As Integer, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
-    End Sub
-
-    ''' <summary>
-    ''' Default report options: every report section (0..32 of the report form) in order, every
-    ''' result detail (0..8), each graph printed with all its result curves (0..7), and the slope
-    ''' forces of the critical surface only.
-    ''' </summary>
-    Public Sub SetDefaultPrintReports(ByRef REP() As PrintReport)
-        If REP Is Nothing Then Exit Sub
-        For i As Integer = 0 To REP.GetUpperBound(0)
-            ReDim REP(i).Sections(32)
-            For j As Integer = 0 To 32
-                REP(i).Sections(j) = j
-            Next
-            ReDim REP(i).Detail(8)
-            For j As Integer = 0 To 8
-                REP(i).Detail(j) = j
-            Next
-            If REP(i).graph IsNot Nothing Then
-                Dim ng As Integer = REP(i).graph.GetUpperBound(0)
-                ReDim Preserve REP(i).printGraph(ng)
-                For j As Integer = 0 To ng
-                    REP(i).printGraph(j) = True
-                    ReDim REP(i).graph(j).IncludedGR(7)
-                    For k As Integer = 0 To 7
-                        REP(i).graph(j).IncludedGR(k) = k
-                    Next
-                Next
-            End If
-            REP(i).PrintSlopeDetail = 1
-        Next
-    End Sub
-
-    ''' <summary>Copies material M1 into M2 (a new material when M2 is Nothing).</summary>
-    Public Sub Copy_Material(ByRef M1 As StructuralMaterial, ByRef M2 As StructuralMaterial)
-        If CObj(M1) Is Nothing Then Exit Sub
-        If CObj(M2) Is Nothing Then M2 = New StructuralMaterial
-        Dim Box As Object = M2
-        CopyPublicFields(M1, Box)
-        M2 = CType(Box, StructuralMaterial)
-    End Sub
-
     ''' <summary>Copies every public field of A into B (same type); arrays are copied, not shared.</summary>
     Friend Sub CopyPublicFields(ByVal A As Object, ByVal B As Object)
         For Each Fi As Reflection.FieldInfo In A.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
@@ -367,39 +291,6 @@ Partial Module ModMain
         Next
     End Sub
 
-
-    Public Function copyReinforcmentLayer(ByRef rb As ReinforcementLayer) As ReinforcementLayer
-        If CObj(rb) Is Nothing Then Return Nothing
-        Dim Box As Object = New ReinforcementLayer
-        CopyPublicFields(rb, Box)
-        Return CType(Box, ReinforcementLayer)
-    End Function
-
-    ''' <summary>Reads one user beam (Ztop, Zbot, E, UserMatIndex, t, I, ERC1, ERC2) from its XML node, attributes or child elements.</summary>
-    Public Sub ReadUserBeamXML(ByRef node As Xml.XmlNode, ByRef UB As UserBeam)
-        If node Is Nothing Then Exit Sub
-        Dim Nd As Xml.XmlNode = node
-        Dim Val = Function(Nm As String, Def As Double) As Double
-                      Dim s As String = Nothing
-                      If Nd.Attributes IsNot Nothing AndAlso Nd.Attributes(Nm) IsNot Nothing Then s = Nd.Attributes(Nm).Value
-                      If s Is Nothing AndAlso Nd(Nm) IsNot Nothing Then s = Nd(Nm).InnerText
-                      Dim d As Double
-                      If s IsNot Nothing AndAlso Double.TryParse(s, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d) Then Return d
-                      Return Def
-                  End Function
-        UB.Ztop = Val("Ztop", UB.Ztop)
-        UB.Zbot = Val("Zbot", UB.Zbot)
-        UB.E = Val("E", UB.E)
-        UB.UserMatIndex = CInt(Val("UserMatIndex", UB.UserMatIndex))
-        UB.t = Val("t", UB.t)
-        UB.I = Val("I", UB.I)
-        UB.ERC1 = Val("ERC1", UB.ERC1)
-        UB.ERC2 = Val("ERC2", UB.ERC2)
-    End Sub
-
-    Public Sub SetOnlyMagnum(ByRef Htemp As Object, ByRef MyI As ProjectInformation)
-        Throw New NotImplementedException
-    End Sub
 
     ''' <summary>Fills CBX with the pipe sections of the section table (first field of each line, fields split by MySep).</summary>
     Public Sub UpdatePipeListFromDB(ByVal MySep As String, ByRef CBX As Object, ByVal SizeStandard As Integer)
@@ -440,55 +331,90 @@ Partial Module ModMain
     End Sub
 
     ' ---------------------------------------------------------------- soil / layer lookup
+    ''' <summary>
+    ''' The soil at point (X, Y) of stage MyN (see SoilIndexAt_XYZ), as a copy of MySoils. With
+    ''' ApplyCode the code factors of TempUserCode (case 0) are applied to the strengths of a soil
+    ''' that takes part in variation: c / F_C, Su / F_Su and tan(FR) / F_Fr.
+    ''' </summary>
     Public Function SoilAt_XYZ(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByRef ST As Object, ByRef MyB As Object, ByRef MyW As Object,
-                               ByRef MySoils() As Soil, ByRef TempUserCode As Object, ByVal UseUniqueId As Boolean, ByRef DS As DesignSection,
-                               ByRef A1 As Object, ByRef A2 As Object, ByRef A3 As Object, ByRef Slabs As Object, ByRef P3 As Project3D_Deep) As Soil
-        Throw New NotImplementedException
+                               ByRef MySoils() As Soil, ByRef TempUserCode As Object, ByVal ApplyCode As Boolean, ByRef DS As DesignSection,
+                               ByRef UseCustomLine As Object, ByRef UseSlopeCode As Object, ByRef A3 As Object, ByRef Slabs As Object, ByRef P3 As Project3D_Deep) As Soil
+        Dim Custom As Boolean = If(TypeOf UseCustomLine Is Boolean, CBool(UseCustomLine), DS IsNot Nothing AndAlso DS.UseCustomLineMode)
+        Return SoilCopyAt(MyN, X, Y, TryCast(MyB, Boring), DS, Custom, MySoils, TempUserCode, ApplyCode, P3)
     End Function
 
     Public Function SoilAt_XYZ(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByRef DS As DesignSection, ByRef MyB As Object,
-                               ByRef MySoils() As Soil, ByRef TempUserCode As Object, ByVal UseUniqueId As Boolean, ByVal UseCustomLineMode As Boolean,
+                               ByRef MySoils() As Soil, ByRef TempUserCode As Object, ByVal ApplyCode As Boolean, ByVal UseCustomLineMode As Boolean,
                                Optional ByVal B1 As Boolean = False, Optional ByVal B2 As Boolean = False, Optional ByRef Slabs As Object = Nothing, Optional ByRef P3 As Project3D_Deep = Nothing) As Soil
-        Throw New NotImplementedException
+        Return SoilCopyAt(MyN, X, Y, TryCast(MyB, Boring), DS, UseCustomLineMode, MySoils, TempUserCode, ApplyCode, P3)
+    End Function
+
+    Private Function SoilCopyAt(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByVal MyB As Boring, ByVal DS As DesignSection, ByVal UseCustomLineMode As Boolean,
+                                ByVal MySoils() As Soil, ByVal TempUserCode As Object, ByVal ApplyCode As Boolean, ByVal P3 As Project3D_Deep) As Soil
+        Dim i As Integer = SoilIndexAtPoint(MyN, X, Y, MyB, DS, UseCustomLineMode, MySoils, P3)
+        If MySoils Is Nothing OrElse MySoils.Length = 0 Then Return Nothing
+        i = Math.Max(0, Math.Min(i, MySoils.GetUpperBound(0)))
+        Dim S As New Soil
+        MySoils(i).CopyTo(S)
+        If ApplyCode AndAlso TempUserCode IsNot Nothing AndAlso S.UseInVariation Then
+            Dim K As Object = TempUserCode.S(0)
+            If K.F_C > 0 Then S.C /= K.F_C
+            If K.F_Su > 0 Then S.Su /= K.F_Su
+            If K.F_Fr > 0 Then S.FR = Math.Atan(Math.Tan(S.FR * Math.PI / 180.0#) / K.F_Fr) * 180.0# / Math.PI
+        End If
+        Return S
+    End Function
+
+    ''' <summary>
+    ''' Index (in the soil list) of the soil at point (X, Y) of stage MyN: the layer of the boring
+    ''' (or, in custom line mode, of the boring that the layer lines of DS make at X) that holds
+    ''' elevation Y, after the soil zones of DS active at that stage are spliced in. Points above
+    ''' the first layer take its soil.
+    ''' </summary>
+    Friend Function SoilIndexAtPoint(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByVal MyB As Boring, ByVal DS As DesignSection, ByVal UseCustomLineMode As Boolean,
+                                     ByVal MySoils() As Soil, ByVal P3 As Project3D_Deep) As Integer
+        Dim B As Boring = BoringAtX(MyN, X, MyB, DS, UseCustomLineMode, MySoils, P3)
+        If B.MyLayers.Count < 2 Then Return 1
+        Dim k As Integer = Math.Max(1, B.LayerIndexAtEL(Y))
+        Return B.MyLayers(k).LayerIndx
+    End Function
+
+    ''' <summary>The boring at X for stage MyN (a new boring: MyB or the layer-line boring, with the active soil zones spliced in).</summary>
+    Friend Function BoringAtX(ByVal MyN As Integer, ByVal X As Double, ByVal MyB As Boring, ByVal DS As DesignSection, ByVal UseCustomLineMode As Boolean,
+                              ByVal MySoils() As Soil, ByVal P3 As Project3D_Deep) As Boring
+        Dim B As New Boring(True)
+        If UseCustomLineMode AndAlso DS IsNot Nothing AndAlso DS.LayerLines.Count > 0 Then
+            DS.LayerLines(0).GenerateEquivalentBoringAtX(MyN, X, DS, B, MySoils, P3)
+        Else
+            If MyB Is Nothing AndAlso DS IsNot Nothing AndAlso P3 IsNot Nothing AndAlso DS.BoringIndex >= 0 AndAlso DS.BoringIndex < P3.Borings.Count Then MyB = P3.Borings(DS.BoringIndex)
+            If MyB IsNot Nothing Then MyB.CopyTo(B)
+        End If
+        If DS IsNot Nothing AndAlso DS.SoilZones IsNot Nothing Then
+            For Each Z As MOD_SoilZone.SoilZone In DS.SoilZones
+                Z.ModifyBoring(B, MyN, X, MySoils)
+            Next
+        End If
+        Return B
     End Function
 
     Public Function SoilIndexAt_XYZ(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByRef ST As Object, ByRef MyB As Object, ByRef MyW As Object,
                                     ByRef DS As DesignSection, ByVal UseCustomLineMode As Boolean, ByRef MySoils() As Soil, ByRef P3 As Project3D_Deep) As Integer
-        Throw New NotImplementedException
+        Return SoilIndexAtPoint(MyN, X, Y, TryCast(MyB, Boring), DS, UseCustomLineMode, MySoils, P3)
     End Function
 
     Public Function SoilIndexAt_XYZ(ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByRef MyB As Object,
                                     ByRef DS As DesignSection, ByVal UseCustomLineMode As Boolean, ByRef MySoils() As Soil, ByRef P3 As Project3D_Deep) As Integer
-        Throw New NotImplementedException
+        Return SoilIndexAtPoint(MyN, X, Y, TryCast(MyB, Boring), DS, UseCustomLineMode, MySoils, P3)
     End Function
 
+    ''' <summary>Layer (1..N) of the boring of the section at X (see BoringAtX) that holds elevation Y; 1 above the first layer.</summary>
     Public Function LayerAt_XYZ(ByVal X As Double, ByVal X2 As Double, ByVal Y As Double, ByRef ST As Object, ByRef ZeroSurface As Object, ByRef Winst As Object,
                                 ByRef DS As DesignSection, ByVal UseCustomLineMode As Boolean, ByRef MySoils() As Soil, ByRef P3 As Project3D_Deep) As Integer
-        Throw New NotImplementedException
+        Dim B As Boring = BoringAtX(0, X, Nothing, DS, UseCustomLineMode, MySoils, P3)
+        Return Math.Max(1, B.LayerIndexAtEL(Y))
     End Function
 
     ' ---------------------------------------------------------------- stages, supports, loads
-    ''' <summary>Sets the support active (Activate) from stage StageCur on; OnlyThis limits it to StageCur. N1 is the last stage.</summary>
-    Public Sub ActivateSupportForStages(ByRef MySupport As MOD_Supports.Support, ByVal Activate As Boolean, ByVal OnlyThis As Boolean, ByVal StageCur As Integer, ByVal N1 As Integer, ByVal N2 As Integer)
-        Dim Last As Integer = Math.Min(N1, MySupport.IsActive.GetUpperBound(0))
-        For i As Integer = 0 To Last
-            If i < StageCur Then
-                MySupport.IsActive(i) = False
-            ElseIf i = StageCur OrElse Not OnlyThis Then
-                MySupport.IsActive(i) = Activate
-            End If
-        Next
-    End Sub
-
-    ''' <summary>Sets the fixity of both support ends at the wall (FixStart) and at the far end (FixEnd) for stages FromStage..N1.</summary>
-    Public Sub SetSupportEndFix(ByRef MySupport As MOD_Supports.Support, ByVal FixStart As Boolean, ByVal FixEnd As Boolean, ByVal FromStage As Integer, ByVal N1 As Integer, ByVal N2 As Integer)
-        Dim Last As Integer = Math.Min(N1, MySupport.IsFixedatWall.GetUpperBound(0))
-        For i As Integer = Math.Max(0, FromStage) To Last
-            MySupport.IsFixedatWall(i) = FixStart
-            MySupport.IsFixedatEnd(i) = FixEnd
-        Next
-    End Sub
-
     ''' <summary>Sets the surcharge active (Activate) for stages StageCur..nStages.</summary>
     Public Sub ActivateSurcharge(ByRef MySur As Surcharge, ByVal Activate As Boolean, ByVal StageCur As Integer, ByVal nStages As Integer)
         Dim Last As Integer = Math.Min(nStages, MySur.IsActive.GetUpperBound(0))
@@ -506,6 +432,11 @@ Partial Module ModMain
             MySur.Z(0, i) = GroundELatX(S(i), MySur.X(0))
             MySur.Z(1, i) = GroundELatX(S(i), MySur.X(1))
         Next
+    End Sub
+
+    ''' <summary>As above; the surfaces are those of the section's own stages (Staging is DS.Staging).</summary>
+    Public Sub AdjustSurfaceSurcharge(ByRef MySur As Surcharge, ByRef Staging As List(Of MOD_StageHolders.StageHolder), ByRef DS As DesignSection)
+        AdjustSurfaceSurcharge(MySur, DS)
     End Sub
 
     ''' <summary>Ground elevation of a stage at X: the left surface up to the wall, the right surface after it.</summary>
@@ -528,21 +459,6 @@ Partial Module ModMain
         Return P(P.GetUpperBound(0)).Y
     End Function
 
-    ''' <summary>Puts every surface surcharge and surface line load of the section on the ground surface of each stage.</summary>
-    Public Sub AdjustSurfaceLoads(ByRef DS As DesignSection, ByRef P3 As Project3D_Deep)
-        For Each Sur As Surcharge In DS.Surcharges
-            AdjustSurfaceSurcharge(Sur, DS)
-        Next
-        Dim S As List(Of Stage) = DS.Staging(0).S
-        For Each L As MOD_LineLoads.LineLoad In DS.LineLoads
-            If Not L.IsSurface Then Continue For
-            Dim Last As Integer = Math.Min(S.Count - 1, L.Z.GetUpperBound(0))
-            For i As Integer = 0 To Last
-                L.Z(i) = GroundELatX(S(i), L.X)
-            Next
-        Next
-    End Sub
-
     Public Sub Erase_Surcharge(ByVal n As Integer, ByRef MySur As List(Of Surcharge))
         If MySur Is Nothing OrElse n < 0 OrElse n >= MySur.Count Then Exit Sub
         MySur.RemoveAt(n)
@@ -555,11 +471,6 @@ Partial Module ModMain
         Dim L As New List(Of Dpoint)(P)
         L.RemoveAt(j)
         If IsLeft Then ST.SurfaceL = L.ToArray() Else ST.SurfaceR = L.ToArray()
-    End Sub
-
-    Public Sub EraseFooting(ByRef Footings As List(Of MOD_Footings.Footing), ByVal n As Integer)
-        If Footings Is Nothing OrElse n < 0 OrElse n >= Footings.Count Then Exit Sub
-        Footings.RemoveAt(n)
     End Sub
 
     ''' <summary>Sizes the stage arrays of a surcharge to stages 0..nStages; new stages take the values of the last old one.</summary>
@@ -579,13 +490,6 @@ Partial Module ModMain
                 MyS.Z(k, i) = MyS.Z(k, i - 1) : MyS.qZ(k, i) = MyS.qZ(k, i - 1) : MyS.qX(k, i) = MyS.qX(k, i - 1)
             Next
         Next
-    End Sub
-
-    ''' <summary>Sizes the stage arrays of a line load to stages 0..nStages; new stages take the values of the last old one.</summary>
-    Public Sub RedimLineLoad(ByRef MyL As MOD_LineLoads.LineLoad, ByVal nStages As Integer)
-        Dim Box As Object = MyL
-        RedimStageArrays(Box, nStages, {"Z", "Pz", "Px", "IsActive"})
-        MyL = CType(Box, MOD_LineLoads.LineLoad)
     End Sub
 
     ''' <summary>
@@ -615,42 +519,9 @@ Partial Module ModMain
     End Sub
 
 
-    ''' <summary>Sizes the per-stage input arrays of a support to stages 0..nStages and sets its wall (when MyWallIndex >= 0).</summary>
-    Public Sub Redim_Support_Nstages(ByRef MySupport As MOD_Supports.Support, ByVal nStages As Integer, ByVal MyWallIndex As Integer)
-        REDIM_Support_Parameters(nStages, MySupport)
-        If MyWallIndex >= 0 Then MySupport.WallIndex = MyWallIndex
-    End Sub
-
     Private ReadOnly SupportStageParameters() As String = {"IsActive", "Prestress", "IsPrestressed", "IsFixedatWall", "IsFixedatEnd", "Temperature", "ThermalE", "PaccidentH", "PaccidentY", "wL"}
     Private ReadOnly SupportStageResults() As String = {"Fx", "FxST", "FxEND", "StressCheck", "StressCheckSTR", "StressCheckGEO", "PultSTR", "PultGEO", "PallSTR", "PallGEO", "Pult", "Pall", "M", "RStop", "RSbot", "MyXML", "FEMres"}
 
-
-    ''' <summary>Sizes the per-stage input arrays of a support (activity, prestress, fixity, temperature ...) to stages 0..nStages.</summary>
-    Public Sub REDIM_Support_Parameters(ByVal nStages As Integer, ByRef MySupport As MOD_Supports.Support)
-        Dim Box As Object = MySupport
-        RedimStageArrays(Box, nStages, SupportStageParameters, True)
-        MySupport = CType(Box, MOD_Supports.Support)
-    End Sub
-
-    ''' <summary>
-    ''' Sizes the per-stage result arrays (forces, capacity checks) of one support or of each support
-    ''' of a list to stages 0..nStages; OptPreserve keeps the results of the stages that stay, else
-    ''' they are cleared.
-    ''' </summary>
-    Public Sub REDIM_Support_Results(ByVal nStages As Integer, ByRef MySupport As Object, ByVal OptPreserve As Boolean, ByRef Slabs() As ConcreteSection, ByRef MyI As ProjectInformation)
-        If MySupport Is Nothing Then Exit Sub
-        Dim L As IList = TryCast(MySupport, IList)
-        If L Is Nothing Then
-            RedimSupportResults(MySupport, nStages, OptPreserve)
-        Else
-            For i As Integer = 0 To L.Count - 1
-                Dim Box As Object = L(i)
-                If Box Is Nothing Then Continue For
-                RedimSupportResults(Box, nStages, OptPreserve)
-                L(i) = Box
-            Next
-        End If
-    End Sub
 
     Private Sub RedimSupportResults(ByVal S As Object, ByVal nStages As Integer, ByVal OptPreserve As Boolean)
         If OptPreserve Then
@@ -664,119 +535,279 @@ Partial Module ModMain
         Next
     End Sub
 
-    Public Sub CopySupport(ByRef S1 As Object, ByRef S2 As Object, ByVal B1 As Boolean, ByVal B2 As Boolean, Optional ByVal B3 As Boolean = True)
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' The ground between two walls is the left surface of the right wall (S) and the right surface
+    ''' of the left wall (Sprev). For every stage the right surface of Sprev is rebuilt from the left
+    ''' surface of S: it keeps its first point (at the face of the left wall) and takes the points of
+    ''' S beyond it.
+    ''' </summary>
+    Public Sub CopyStageSurfaceLeftSideToRight(ByRef S As List(Of Stage), ByRef Sprev As List(Of Stage))
+        Dim n As Integer = Math.Min(S.Count, Sprev.Count) - 1
+        For k As Integer = 0 To n
+            Dim L() As Dpoint = S(k).SurfaceL
+            Dim R() As Dpoint = Sprev(k).SurfaceR
+            If L Is Nothing OrElse L.Length = 0 OrElse R Is Nothing OrElse R.Length = 0 Then Continue For
+            Dim P As New List(Of Dpoint)
+            Dim P0 As Dpoint = R(0)
+            P0.Y = GroundELatX(S(k), P0.X)
+            P.Add(P0)
+            For Each Q As Dpoint In L
+                If Q.X > P0.X Then P.Add(Q)
+            Next
+            If P.Count = 1 Then P.Add(L(L.GetUpperBound(0)))
+            Sprev(k).SurfaceR = P.ToArray()
+        Next
     End Sub
 
-    Public Sub CopySlopeSearch(ByRef S1 As Object, ByRef S2 As Object, ByVal CopyResults As Boolean)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub CopyStageSurfaceLeftSideToRight(ByRef S As Object, ByRef Sprev As Object)
-        Throw New NotImplementedException
-    End Sub
-
+    ''' <summary>
+    ''' Rechecks the ground surfaces of every wall of the section against its wall and its
+    ''' neighbours, and keeps the outer ends of the model at the project limits (MyI.Left/Right).
+    ''' </summary>
     Public Sub Recheck_Stages(ByRef MyI As ProjectInformation, ByRef DS As DesignSection, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
+        Dim nW As Integer = DS.Staging.Count - 1
+        For w As Integer = 0 To nW
+            Dim LeftW As WallInstance = If(w > 0, DS.Staging(w - 1).MyWall, Nothing)
+            Dim RightW As WallInstance = If(w < nW, DS.Staging(w + 1).MyWall, Nothing)
+            Recheck_StagePoints_OneWall(DS.Staging(w).S, DS.Staging(w).MyWall, LeftW, RightW, P3.WallSections)
+        Next
+        If nW < 0 Then Exit Sub
+        For Each ST As Stage In DS.Staging(0).S
+            If MyI.Left < ST.SurfaceL(0).X Then ST.SurfaceL(0).X = MyI.Left
+        Next
+        For Each ST As Stage In DS.Staging(nW).S
+            Dim u As Integer = ST.SurfaceR.GetUpperBound(0)
+            If MyI.Right > ST.SurfaceR(u).X Then ST.SurfaceR(u).X = MyI.Right
+        Next
     End Sub
 
-    Public Sub Recheck_StagesAndItems(ByRef DS As DesignSection, ByVal NofWalls As Integer, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
+    ''' <summary>Puts the ground surfaces of every stage on the faces of the wall (see Recheck_StagePoints_OneWall).</summary>
+    Public Sub Recheck_StagePoints(ByRef S As List(Of Stage), ByRef MyWall As WallInstance, ByRef WallSections() As Wall)
+        Recheck_StagePoints_OneWall(S, MyWall, Nothing, Nothing, WallSections)
     End Sub
 
-    Public Sub Recheck_StagePoints(ByRef S As Object, ByRef MyWall As Object, ByRef WallSections() As Wall)
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' For every stage: the left surface ends at the wall (X), the right surface starts at the
+    ''' other face (X + W); with a neighbouring wall on the left (LeftWall) the left surface starts
+    ''' at its right face, and with one on the right (RightWall) the right surface ends at its left
+    ''' face. Points that fall on the wrong side of these limits are removed, and each surface keeps
+    ''' at least two points.
+    ''' </summary>
+    Public Sub Recheck_StagePoints_OneWall(ByRef S As List(Of Stage), ByRef MyWall As WallInstance, ByRef LeftWall As WallInstance, ByRef RightWall As WallInstance, ByRef WallSections() As Wall)
+        If S Is Nothing OrElse MyWall Is Nothing Then Exit Sub
+        Dim Xl As Double = MyWall.X
+        Dim Xr As Double = MyWall.X + MyWall.W()
+        For Each ST As Stage In S
+            If ST.SurfaceL Is Nothing OrElse ST.SurfaceL.Length = 0 Then ReDim ST.SurfaceL(1) : ST.SurfaceL(0).X = Xl - MyWall.L : ST.SurfaceL(0).Y = MyWall.Top : ST.SurfaceL(1).Y = MyWall.Top
+            If ST.SurfaceR Is Nothing OrElse ST.SurfaceR.Length = 0 Then ReDim ST.SurfaceR(1) : ST.SurfaceR(1).X = Xr + MyWall.L : ST.SurfaceR(0).Y = MyWall.Top : ST.SurfaceR(1).Y = MyWall.Top
+            ' left surface: ... -> wall
+            Dim L As New List(Of Dpoint)(ST.SurfaceL)
+            Dim Lend As Dpoint = L(L.Count - 1) : Lend.X = Xl
+            L.RemoveAt(L.Count - 1)
+            L.RemoveAll(Function(P) P.X >= Xl)
+            If LeftWall IsNot Nothing Then
+                Dim X0 As Double = LeftWall.X + LeftWall.W()
+                L.RemoveAll(Function(P) P.X <= X0)
+                Dim P0 As Dpoint : P0.X = X0 : P0.Y = If(L.Count > 0, L(0).Y, Lend.Y)
+                L.Insert(0, P0)
+            End If
+            L.Add(Lend)
+            If L.Count < 2 Then Dim Pa As Dpoint = Lend : Pa.X = Xl - MyWall.L : L.Insert(0, Pa)
+            ST.SurfaceL = L.ToArray()
+            ' right surface: wall -> ...
+            Dim R As New List(Of Dpoint)(ST.SurfaceR)
+            Dim Rst As Dpoint = R(0) : Rst.X = Xr
+            R.RemoveAt(0)
+            R.RemoveAll(Function(P) P.X <= Xr)
+            If RightWall IsNot Nothing Then
+                Dim X1 As Double = RightWall.X
+                R.RemoveAll(Function(P) P.X >= X1)
+                Dim P1 As Dpoint : P1.X = X1 : P1.Y = If(R.Count > 0, R(R.Count - 1).Y, Rst.Y)
+                R.Add(P1)
+            End If
+            R.Insert(0, Rst)
+            If R.Count < 2 Then Dim Pb As Dpoint = Rst : Pb.X = Xr + MyWall.L : R.Add(Pb)
+            ST.SurfaceR = R.ToArray()
+        Next
     End Sub
 
-    Public Sub Recheck_StagePoints_OneWall(ByRef S As Object, ByRef MyWall As Object, ByRef OtherWall As Object, ByRef A4 As Object, ByRef WallSections() As Wall)
-        Throw New NotImplementedException
+    ''' <summary>Puts every support (a list of supports or one support) on the excavation face of its wall.</summary>
+    Public Sub Recheck_SupportCoord(ByRef MySupports As Object, ByRef S As List(Of Stage), ByRef DS As DesignSection, ByRef P3 As Project3D_Deep)
+        Dim L As IList = TryCast(MySupports, IList)
+        If L Is Nothing Then L = New List(Of Object) From {MySupports}
+        For Each Sp As Object In L
+            If Sp Is Nothing Then Continue For
+            Dim w As Integer = Sp.WallIndex
+            If w < 0 OrElse w >= DS.Staging.Count Then w = 0
+            Dim Sw As List(Of Stage) = If(w = 0 AndAlso S IsNot Nothing, S, DS.Staging(w).S)
+            If Sw.Count > 0 AndAlso Sw(0).SurfaceR IsNot Nothing Then Sp.X = Sw(0).SurfaceR(0).X
+        Next
     End Sub
 
-    Public Sub Recheck_SupportCoord(ByRef MySupports As Object, ByRef S As Object, ByRef DS As DesignSection, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' A support that runs from its wall to another wall of the section (a strut) gets the clear
+    ''' distance between the two walls as free length and no fixed length.
+    ''' </summary>
+    Public Sub Recheck_SupportLengths(ByRef MySupports As Object, ByRef S As List(Of Stage), ByRef MyI As ProjectInformation, ByRef DS As DesignSection, ByRef P3 As Project3D_Deep)
+        Dim L As IList = TryCast(MySupports, IList)
+        If L Is Nothing Then L = New List(Of Object) From {MySupports}
+        For Each Sp As Object In L
+            If Sp Is Nothing Then Continue For
+            Dim w1 As Integer = Sp.WallIndex, w2 As Integer = Sp.WallIndexEnd
+            If w2 < 0 OrElse w2 = w1 OrElse w1 < 0 OrElse w1 >= DS.Staging.Count OrElse w2 >= DS.Staging.Count Then Continue For
+            Dim Wa As WallInstance = DS.Staging(Math.Min(w1, w2)).MyWall
+            Dim Wb As WallInstance = DS.Staging(Math.Max(w1, w2)).MyWall
+            Sp.Lfree = Math.Round(Math.Abs(Wb.X - (Wa.X + Wa.W())), 3)
+            Sp.Lfix = 0
+        Next
     End Sub
 
-    Public Sub Recheck_SupportLengths(ByRef MySupports As Object, ByRef S As Object, ByRef MyI As ProjectInformation, ByRef DS As DesignSection, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
-    End Sub
-
+    ''' <summary>Marks the slope stability results of every stage of the section as not calculated.</summary>
     Public Sub ResetCalculatedDesignSectionSlope(ByRef DS As DesignSection)
-        Throw New NotImplementedException
+        If DS Is Nothing Then Exit Sub
+        For Each H As MOD_StageHolders.StageHolder In DS.Staging
+            For Each ST As Stage In H.S
+                ST.SlopeStabIsCalculated = False
+            Next
+        Next
+        DS.UpdateBitmapsNow = True
     End Sub
 
+    ''' <summary>Stage i: every wall takes the lined-excavation water setting of the first wall.</summary>
     Public Sub Pass_LiningBooleansOnModel(ByRef DS As DesignSection, ByVal i As Integer)
-        Throw New NotImplementedException
+        If DS.Staging.Count = 0 OrElse i < 0 OrElse i >= DS.Staging(0).S.Count Then Exit Sub
+        Dim W0 As GroundWaterStageData = DS.Staging(0).S(i).Water
+        For w As Integer = 1 To DS.Staging.Count - 1
+            If i >= DS.Staging(w).S.Count Then Continue For
+            With DS.Staging(w).S(i).Water
+                .UseLining = W0.UseLining
+                If W0.UseLining Then .Type = W0.Type : .Z = Math.Max(.Z, .Zexc) : .Zexc = .Z
+            End With
+        Next
     End Sub
 
-    Public Sub Set_Canadian_2018_WitCranes(ByRef S As Object, ByVal MyName As String)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub SetMaxMomentShearStage(ByRef RES As Object)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Function GetFS_Structural(ByVal MyStage As Integer, ByRef DS As DesignSection) As Double
-        Throw New NotImplementedException
-    End Function
-
+    ''' <summary>
+    ''' Capacity checks of the supports active at stage MyN (see UpdateSingleSupportDesign).
+    ''' </summary>
     Public Sub Update_SupportDesign(ByVal MyN As Integer, ByRef MySupports As Object, ByRef MyWall As Object, ByRef MyB As Object, ByVal MyU As Integer, ByRef MySoils() As Soil,
                                     ByRef TempUserCode As Object, ByRef DS As DesignSection, ByVal DSindex As Integer, ByVal UseCustomLineMode As Boolean,
                                     ByVal ActA As Boolean, ByRef EchoS As String, ByVal MySpaceS As String, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
+        Dim L As IList = TryCast(MySupports, IList)
+        If L Is Nothing Then L = New List(Of Object) From {MySupports}
+        For Each Sp As Object In L
+            If Sp Is Nothing Then Continue For
+            UpdateSingleSupportDesign(Sp, MyN, MyWall, MyB, MyU, MySoils, TempUserCode, DS, DSindex, UseCustomLineMode, ActA, EchoS, MySpaceS, P3)
+        Next
     End Sub
 
+    ''' <summary>
+    ''' Capacity checks of one support at stage MyN from its force and its allowable capacities:
+    ''' StressCheckSTR = |Fx| / PallSTR (structural), StressCheckGEO = |Fx| / PallGEO (ground), and
+    ''' StressCheck the larger of the two. A support that is not active, or has no capacity of a
+    ''' kind, gets 0 for that check. One line per support is added to EchoS.
+    ''' </summary>
     Public Sub UpdateSingleSupportDesign(ByRef MySupport As Object, ByVal MyN As Integer, ByRef MyWall As Object, ByRef MyB As Object, ByVal MyU As Integer, ByRef MySoils() As Soil,
                                          ByRef TempUserCode As Object, ByRef DS As DesignSection, ByVal DSindex As Integer, ByVal UseCustomLineMode As Boolean,
                                          ByVal UseSlopeCodeB As Boolean, ByRef EchoS As String, ByVal MySpaceS As String, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
-    End Sub
-
-    ' ---------------------------------------------------------------- 3D support arrays
-    Public Sub PositionStrutArrays(ByRef Struts As List(Of Strut3DD), ByVal MyN As Integer, ByRef A1 As Object, ByRef A2 As Object, ByRef A3 As Object, ByVal MyIndex As Integer, ByRef A4 As Object,
-                                   ByRef NODES() As NODE, ByRef NODES_VAR() As NODE_VAR, ByRef WallPerimeters As List(Of WallPerimeter))
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub PositionAnchorArrays(ByRef Anchors As List(Of Anchor3D), ByVal MyN As Integer, ByRef A1 As Object, ByRef A2 As Object, ByRef A3 As Object, ByVal MyIndex As Integer, ByRef A4 As Object, ByRef A5 As Object,
-                                    ByRef NODES() As NODE, ByRef NODES_VAR() As NODE_VAR, ByRef WallPerimeters As List(Of WallPerimeter))
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub PassLoadToSupports(ByVal MyN As Integer, ByRef A1 As Object, ByRef A2 As Object, ByRef A3 As Object, ByRef A4 As Object, ByRef A5 As Object, ByRef A6 As Object, ByRef A7 As Object,
-                                  ByRef Struts As List(Of Strut3DD), ByRef Reactions As Object, ByRef Anchors As List(Of Anchor3D), ByRef P3 As Project3D_Deep, ByVal AddToExistingLoads As Boolean)
-        Throw New NotImplementedException
-    End Sub
-
-    Public Sub SetOutOfPlane3Dlimits(ByVal MyN As Integer, ByRef MyWall As Object, ByRef DS As DesignSection, ByRef SL As Object, ByRef P3 As Project3D_Deep)
-        Throw New NotImplementedException
+        Dim Sp As Object = MySupport
+        If Sp Is Nothing Then Exit Sub
+        Dim Active As Boolean = False
+        Try
+            Active = CBool(Sp.IsActive(MyN))
+        Catch ex As Exception
+            Exit Sub
+        End Try
+        Dim F As Double = 0, Cs As Double = 0, Cg As Double = 0
+        If Active Then
+            F = Math.Abs(CDbl(Sp.Fx(MyN)))
+            Dim Ps As Double = CDbl(Sp.PallSTR(MyN)), Pg As Double = CDbl(Sp.PallGEO(MyN))
+            If Ps > 0 Then Cs = F / Ps
+            If Pg > 0 Then Cg = F / Pg
+        End If
+        Sp.StressCheckSTR(MyN) = Math.Round(Cs, 3)
+        Sp.StressCheckGEO(MyN) = Math.Round(Cg, 3)
+        Sp.StressCheck(MyN) = Math.Round(Math.Max(Cs, Cg), 3)
+        If Active Then
+            EchoS &= MySpaceS & "Support " & CStr(Sp.Index) & ": F= " & Math.Round(F, 2) & ", structural check= " & Math.Round(Cs, 3) & ", geotechnical check= " & Math.Round(Cg, 3) & vbCrLf
+        End If
     End Sub
 
     ' ---------------------------------------------------------------- surcharge load factors
+    ''' <summary>
+    ''' Load factor of a surface load at X for stage ST (see SurchargeLoadFactor). The line, strip,
+    ''' point, area and vehicle loads are variable loads.
+    ''' </summary>
     Public Function LoadFactor_LineLoad(ByVal MyN As Integer, ByRef MyL As Object, ByVal iL As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                         ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double, ByVal MySpaceS As String) As Double
-        Throw New NotImplementedException
+        Return SurchargeLoadFactor(CDbl(MyL.X), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, MySpaceS, "Line load " & iL)
+    End Function
+
+    ''' <summary>
+    ''' UseStandardFactorB gives StandardFactor. Otherwise, when the stage applies a soil code, the
+    ''' variable-load factor of the code case in use (TempUserCode case 0): F_LV for a load on the
+    ''' driving side (DR_Side -1 = left of the wall, 1 = right), F_LVfavor on the other side; 1
+    ''' without a code.
+    ''' The reason is added to EchoString.
+    ''' </summary>
+    Friend Function SurchargeLoadFactor(ByVal X As Double, ByVal ST As Object, ByVal TempUserCode As Object, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean,
+                                        ByVal StandardFactor As Double, ByRef EchoString As String, ByVal MySpaceS As String, ByVal LoadName As String) As Double
+        If UseStandardFactorB Then
+            EchoString &= MySpaceS & LoadName & ": standard load factor " & StandardFactor & vbCrLf
+            Return StandardFactor
+        End If
+        Dim UsesCode As Boolean = False
+        Try
+            UsesCode = TempUserCode IsNot Nothing AndAlso ST IsNot Nothing AndAlso CBool(ST.SoilCode_Use) AndAlso TempUserCode.S IsNot Nothing
+        Catch ex As Exception
+            UsesCode = False
+        End Try
+        If Not UsesCode Then
+            EchoString &= MySpaceS & LoadName & ": no code factor, LF = 1" & vbCrLf
+            Return 1.0#
+        End If
+        Dim Xwall As Double = X
+        Try
+            Xwall = ST.SurfaceL(ST.SurfaceL.GetUpperBound(0)).X
+        Catch ex As Exception
+        End Try
+        ' DR_Side -1 (or 0): the ground is retained on the left of the wall; 1: on the right
+        Dim OnDrivingSide As Boolean = If(X <= Xwall, DR_Side <= 0, DR_Side > 0)
+        Dim K As Object = TempUserCode.S(0)
+        Dim LF As Double
+        If OnDrivingSide Then
+            LF = K.F_LV
+            EchoString &= MySpaceS & LoadName & ": variable load on the driving side, LF = F_LV = " & LF & vbCrLf
+        Else
+            LF = K.F_LVfavor
+            EchoString &= MySpaceS & LoadName & ": variable load on the resisting side, LF = F_LVfavor = " & LF & vbCrLf
+        End If
+        If LF <= 0 Then LF = 1.0#
+        Return LF
     End Function
 
     Public Function LoadFactor_StripSurcharge(ByVal MyN As Integer, ByRef MyS As Object, ByVal iSur As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                               ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double,
                                               ByVal MySpaceS As String, ByVal OptRecordXML As Boolean, ByRef MyXML As Object) As Double
-        Throw New NotImplementedException
+        Dim Xm As Double = 0.5 * (CDbl(MyS.X(0)) + CDbl(MyS.X(1)))
+        Dim Echo As String = ""
+        Dim LF As Double = SurchargeLoadFactor(Xm, ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, Echo, MySpaceS, "Strip surcharge " & iSur)
+        EchoString &= Echo
+        If OptRecordXML AndAlso MyXML IsNot Nothing Then MyXML.Add_SimpleText(Echo.Trim)
+        Return LF
     End Function
 
     Public Function LoadFactor_PointLoad(ByVal MyN As Integer, ByRef U As Object, ByVal MyIndex As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                          ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double) As Double
-        Throw New NotImplementedException
+        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X, U.Y), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Point load " & MyIndex)
     End Function
 
     Public Function LoadFactor_UniformAreaSurcharge(ByVal MyN As Integer, ByRef U As Object, ByVal MyIndex As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                                     ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double) As Double
-        Throw New NotImplementedException
+        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X, U.Y), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Area surcharge " & MyIndex)
     End Function
 
     Public Function LoadFactor_Vehicle(ByVal MyN As Integer, ByRef U As Object, ByVal MyIndex As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                        ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double) As Double
-        Throw New NotImplementedException
+        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X, U.Y), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Vehicle " & MyIndex)
     End Function
 
 End Module

@@ -381,8 +381,7 @@ Module Mod_Math
     ''' point, in radians from 0 to π.
     ''' </summary>
     Public Function FindAngle_From3Points(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal X3 As Double, ByVal Y3 As Double) As Double
-        Dim A As Double = FindAnglefromX(X1, Y1, X2, Y2) - FindAnglefromX(X1, Y1, X3, Y3)
-        A = Math.Abs(A) Mod (2.0# * Math.PI)
+        Dim A As Double = Math.Abs(FindAnglefromX(X1, Y1, X2, Y2) - FindAnglefromX(X1, Y1, X3, Y3))
         If A > Math.PI Then A = 2.0# * Math.PI - A
         Return A
     End Function
@@ -411,13 +410,18 @@ Module Mod_Math
         Return Math.Sqrt((N2.X - N1.X) ^ 2 + (N2.Y - N1.Y) ^ 2 + (N2.Z - N1.Z) ^ 2)
     End Function
 
-    ''' <summary>True when the two nodes stand at the same place in plan (to 1E-4, or exactly when Exact).</summary>
-    Public Function NodesMatchPlan(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, Optional ByVal Exact As Boolean = False) As Boolean
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' True when the two nodes stand at the same place in plan: X and Y equal after rounding to 3
+    ''' decimals when Rounded, else within 1E-6.
+    ''' </summary>
+    Public Function NodesMatchPlan(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, Optional ByVal Rounded As Boolean = False) As Boolean
+        If Rounded Then Return Math.Round(N1.X, 3) = Math.Round(N2.X, 3) AndAlso Math.Round(N1.Y, 3) = Math.Round(N2.Y, 3)
+        Return Math.Abs(N1.X - N2.X) <= 0.000001 AndAlso Math.Abs(N1.Y - N2.Y) <= 0.000001
     End Function
 
-    Public Function PointsMatch(ByRef P1 As Dpoint, ByRef P2 As Dpoint, ByVal Tolerance As Double) As Boolean
-        Throw New NotImplementedException
+    ''' <summary>True when X and Y of the two points are equal after rounding to Decimals digits.</summary>
+    Public Function PointsMatch(ByRef P1 As Dpoint, ByRef P2 As Dpoint, ByVal Decimals As Integer) As Boolean
+        Return Math.Round(P1.X, Decimals) = Math.Round(P2.X, Decimals) AndAlso Math.Round(P1.Y, Decimals) = Math.Round(P2.Y, Decimals)
     End Function
 
     ''' <summary>Moves N by D along the plan direction AngleDeg (degrees from +X) and raises it by DZ.</summary>
@@ -491,246 +495,990 @@ Module Mod_Math
     End Sub
 
     ''' <summary>
-    ''' Expresses the points in axes whose origin is (X0, Y0) and whose x axis points at ThetaDeg
-    ''' (degrees from +X); with Inverse, turns such local coordinates back into global ones.
+    ''' Expresses the points in axes whose x axis points at ThetaDeg (degrees from +X) through
+    ''' (X0, Y0): x' = (X - X0)·cosθ + (Y - Y0)·sinθ, y' = -(X - X0)·sinθ + (Y - Y0)·cosθ. With
+    ''' MoveOrigin the results are these local values; otherwise (X0, Y0) is added back, so the
+    ''' points are only turned about (X0, Y0) and keep its coordinates as reference.
     ''' </summary>
-    Public Sub TransformCoordinatesXref(ByRef X() As Double, ByRef Y() As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal ThetaDeg As Double, ByVal Inverse As Boolean)
-        Throw New NotImplementedException
+    Public Sub TransformCoordinatesXref(ByRef X() As Double, ByRef Y() As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal ThetaDeg As Double, ByVal MoveOrigin As Boolean)
+        If X Is Nothing OrElse Y Is Nothing Then Exit Sub
+        For i As Integer = 0 To Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+            TransformPoint(X(i), Y(i), X0, Y0, ThetaDeg, MoveOrigin)
+        Next
     End Sub
-    Public Sub TransformCoordinatesXrefNodes(ByRef L As List(Of MOD_RC_Slab.Node3D), ByVal X0 As Double, ByVal Y0 As Double, ByVal ThetaDeg As Double, ByVal Inverse As Boolean)
-        Throw New NotImplementedException
+    Public Sub TransformCoordinatesXrefNodes(ByRef L As List(Of MOD_RC_Slab.Node3D), ByVal X0 As Double, ByVal Y0 As Double, ByVal ThetaDeg As Double, ByVal MoveOrigin As Boolean)
+        If L Is Nothing Then Exit Sub
+        For Each N As MOD_RC_Slab.Node3D In L
+            TransformPoint(N.X, N.Y, X0, Y0, ThetaDeg, MoveOrigin)
+        Next
+    End Sub
+    Private Sub TransformPoint(ByRef X As Double, ByRef Y As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal ThetaDeg As Double, ByVal MoveOrigin As Boolean)
+        Dim C As Double = Math.Cos(RAD(ThetaDeg)), S As Double = Math.Sin(RAD(ThetaDeg))
+        Dim DX As Double = X - X0, DY As Double = Y - Y0
+        X = DX * C + DY * S
+        Y = -DX * S + DY * C
+        If Not MoveOrigin Then X += X0 : Y += Y0
     End Sub
 
-    ''' <summary>The node reached from N by length L along plan angle A0 and vertical angle AZ (radians).</summary>
-    Public Function Return_NodeFromPolarRotation(ByRef N As MOD_Draw2DPlan.NODE, ByVal L As Double, ByVal A0 As Double, ByVal AZ As Double, ByVal Flag As Boolean) As MOD_Draw2DPlan.NODE
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' The node reached from N by length L in plan direction A0 (radians from +X), sloping down by
+    ''' AZ (radians below horizontal). With AlongMember, L is measured along the sloping member;
+    ''' otherwise L is its plan length.
+    ''' </summary>
+    Public Function Return_NodeFromPolarRotation(ByRef N As MOD_Draw2DPlan.NODE, ByVal L As Double, ByVal A0 As Double, ByVal AZ As Double, ByVal AlongMember As Boolean) As MOD_Draw2DPlan.NODE
+        Dim R As MOD_Draw2DPlan.NODE = N
+        Dim LP As Double, DZ As Double
+        If AlongMember Then
+            LP = L * Math.Cos(AZ) : DZ = L * Math.Sin(AZ)
+        Else
+            LP = L : DZ = L * Math.Tan(AZ)
+        End If
+        R.X = N.X + LP * Math.Cos(A0)
+        R.Y = N.Y + LP * Math.Sin(A0)
+        R.Z = N.Z - DZ
+        Return R
     End Function
 
-    ''' <summary>Unit normal of the plane through the three points (right-hand order).</summary>
+    ''' <summary>Unit normal (N2 - N1) × (N3 - N1) of the plane through the three points; zero for a degenerate triangle.</summary>
     Public Function CalculateNormalFromTriangle(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByRef N3 As MOD_Draw2DPlan.NODE) As MOD_Draw2DPlan.NODE
-        Throw New NotImplementedException
+        Dim ax As Double = N2.X - N1.X, ay As Double = N2.Y - N1.Y, az As Double = N2.Z - N1.Z
+        Dim bx As Double = N3.X - N1.X, by As Double = N3.Y - N1.Y, bz As Double = N3.Z - N1.Z
+        Dim R As New MOD_Draw2DPlan.NODE
+        R.X = ay * bz - az * by
+        R.Y = az * bx - ax * bz
+        R.Z = ax * by - ay * bx
+        Dim L As Double = Math.Sqrt(R.X ^ 2 + R.Y ^ 2 + R.Z ^ 2)
+        If L > 0.0# Then R.X /= L : R.Y /= L : R.Z /= L
+        Return R
     End Function
 
-    ''' <summary>The point at plan distance L from N1 towards N2 (elevation interpolated) in NR.</summary>
-    Public Function Find_NodeBetweenNodes(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByVal L As Double, ByRef NR As MOD_Draw2DPlan.NODE, ByVal LimitToSegment As Boolean) As Boolean
-        Throw New NotImplementedException
+    ''' <summary>
+    ''' NR becomes the point at plan distance L from N1 towards N2, its elevation interpolated.
+    ''' With WithinSegment, False is returned (NR unchanged) when L lies outside 0 to the N1-N2
+    ''' length; False too when N1 and N2 coincide in plan.
+    ''' </summary>
+    Public Function Find_NodeBetweenNodes(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByVal L As Double, ByRef NR As MOD_Draw2DPlan.NODE, ByVal WithinSegment As Boolean) As Boolean
+        Dim D As Double = Node_DistancePlan(N1, N2)
+        If D = 0.0# Then Return False
+        If WithinSegment AndAlso (L < 0.0# OrElse L > D) Then Return False
+        Dim t As Double = L / D
+        NR.X = N1.X + t * (N2.X - N1.X)
+        NR.Y = N1.Y + t * (N2.Y - N1.Y)
+        NR.Z = N1.Z + t * (N2.Z - N1.Z)
+        Return True
     End Function
-    Public Function Find_NodeBetweenNodes3D(ByRef N1 As MOD_RC_Slab.Node3D, ByRef N2 As MOD_RC_Slab.Node3D, ByVal L As Double, ByRef NR As MOD_RC_Slab.Node3D, ByVal LimitToSegment As Boolean) As Boolean
-        Throw New NotImplementedException
+    ''' <summary>As Find_NodeBetweenNodes, with L measured in space along N1-N2; NR becomes a new node.</summary>
+    Public Function Find_NodeBetweenNodes3D(ByRef N1 As MOD_RC_Slab.Node3D, ByRef N2 As MOD_RC_Slab.Node3D, ByVal L As Double, ByRef NR As MOD_RC_Slab.Node3D, ByVal WithinSegment As Boolean) As Boolean
+        Dim D As Double = Node_Distance(N1, N2)
+        If D = 0.0# Then Return False
+        If WithinSegment AndAlso (L < 0.0# OrElse L > D) Then Return False
+        Dim t As Double = L / D
+        NR = New MOD_RC_Slab.Node3D With {.X = N1.X + t * (N2.X - N1.X), .Y = N1.Y + t * (N2.Y - N1.Y), .Z = N1.Z + t * (N2.Z - N1.Z)}
+        Return True
     End Function
 
     ''' <summary>Perpendicular distance of (Xp, Yp) from the line through (X0, Y0) at plan angle Theta.</summary>
     Public Function PointDistanceToLine(ByVal X0 As Double, ByVal Y0 As Double, ByVal Theta As Double, ByVal Xp As Double, ByVal Yp As Double) As Double
-        Throw New NotImplementedException
+        Return Math.Abs(-(Xp - X0) * Math.Sin(Theta) + (Yp - Y0) * Math.Cos(Theta))
     End Function
 
     ''' <summary>True when P lies to the left of the line through N directed at plan angle Theta.</summary>
     Public Function PointIsLeft(ByRef N As MOD_Draw2DPlan.NODE, ByVal Theta As Double, ByRef P As MOD_Draw2DPlan.NODE) As Boolean
-        Throw New NotImplementedException
+        Return Math.Cos(Theta) * (P.Y - N.Y) - Math.Sin(Theta) * (P.X - N.X) > 0.0#
     End Function
 
+    ''' <summary>
+    ''' True when P lies in the strip between the two parallel lines through N0 and M0 with plan
+    ''' direction Theta (boundaries included).
+    ''' </summary>
     Public Function PointIsWithinStrip(ByRef N0 As MOD_RC_Slab.Node3D, ByRef M0 As MOD_RC_Slab.Node3D, ByVal Theta As Double, ByRef P As MOD_RC_Slab.Node3D) As Boolean
-        Throw New NotImplementedException
+        Dim S As Double = Math.Sin(Theta), C As Double = Math.Cos(Theta)
+        Dim D1 As Double = -(P.X - N0.X) * S + (P.Y - N0.Y) * C
+        Dim D2 As Double = -(P.X - M0.X) * S + (P.Y - M0.Y) * C
+        Return D1 * D2 <= 0.0#
     End Function
 
+    ''' <summary>
+    ''' When the projection of P on the line N1-N2 falls within the segment, the plan distance from
+    ''' P to the segment; otherwise -1.
+    ''' </summary>
     Public Function PointIntersectionWithinLineDistanceProjection(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByRef P As MOD_Draw2DPlan.NODE) As Double
-        Throw New NotImplementedException
+        Dim DX As Double = N2.X - N1.X, DY As Double = N2.Y - N1.Y
+        Dim L2 As Double = DX * DX + DY * DY
+        If L2 = 0.0# Then Return -1.0#
+        Dim t As Double = ((P.X - N1.X) * DX + (P.Y - N1.Y) * DY) / L2
+        If t < 0.0# OrElse t > 1.0# Then Return -1.0#
+        Return Math.Sqrt((P.X - (N1.X + t * DX)) ^ 2 + (P.Y - (N1.Y + t * DY)) ^ 2)
     End Function
 
-    ''' <summary>Projection (Xr, Yr) of (Xp, Yp) on the line through (X0, Y0) at plan angle Theta. Note: Y0 comes first.</summary>
+    ''' <summary>
+    ''' Projection (Xr, Yr) of (Xp, Yp) on the line through (X0, Y0) at plan angle Theta. The base
+    ''' point is given Y first (Y0, X0), as all callers pass it. Always True.
+    ''' </summary>
     Public Function FindProjectionPointToLine(ByVal Y0 As Double, ByVal X0 As Double, ByVal Theta As Double, ByVal Xp As Double, ByVal Yp As Double, ByRef Xr As Double, ByRef Yr As Double) As Boolean
-        Throw New NotImplementedException
+        Projection_PointToLine(X0, Y0, Theta, Xp, Yp, Xr, Yr)
+        Return True
     End Function
 
     ''' <summary>Projection (Xr, Yr) of (Xp, Yp) on the line through (X0, Y0) at plan angle Theta.</summary>
     Public Sub Projection_PointToLine(ByVal X0 As Double, ByVal Y0 As Double, ByVal Theta As Double, ByVal Xp As Double, ByVal Yp As Double, ByRef Xr As Double, ByRef Yr As Double)
-        Throw New NotImplementedException
+        Dim C As Double = Math.Cos(Theta), S As Double = Math.Sin(Theta)
+        Dim t As Double = (Xp - X0) * C + (Yp - Y0) * S
+        Xr = X0 + t * C
+        Yr = Y0 + t * S
     End Sub
-    ''' <summary>Projection (Xr, Yr) of (Xp, Yp) on the line through (X1, Y1) and (X2, Y2).</summary>
+    ''' <summary>Projection (Xr, Yr) of (Xp, Yp) on the line through (X1, Y1) and (X2, Y2); (X1, Y1) when they coincide.</summary>
     Public Sub Projection_PointToLine(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal Xp As Double, ByVal Yp As Double, ByRef Xr As Double, ByRef Yr As Double)
-        Throw New NotImplementedException
+        If X1 = X2 AndAlso Y1 = Y2 Then Xr = X1 : Yr = Y1 : Exit Sub
+        Projection_PointToLine(X1, Y1, FindAnglefromX(X1, Y1, X2, Y2), Xp, Yp, Xr, Yr)
     End Sub
 #End Region
 
 #Region "Lines and paths"
-    Public Function LineSegmentsIntesect(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByRef N3 As MOD_Draw2DPlan.NODE, ByRef N4 As MOD_Draw2DPlan.NODE, ByRef NI As MOD_Draw2DPlan.NODE) As Boolean
-        Throw New NotImplementedException
+    Private Const GEOM_EPS As Double = 0.000000001
+
+    ''' <summary>
+    ''' Parameters of the crossing of the lines P1 + t·(P2 - P1) and P3 + u·(P4 - P3); False when
+    ''' they are parallel.
+    ''' </summary>
+    Private Function LineParams(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal X3 As Double, ByVal Y3 As Double, ByVal X4 As Double, ByVal Y4 As Double, ByRef t As Double, ByRef u As Double) As Boolean
+        Dim DX1 As Double = X2 - X1, DY1 As Double = Y2 - Y1
+        Dim DX2 As Double = X4 - X3, DY2 As Double = Y4 - Y3
+        Dim Den As Double = DX1 * DY2 - DY1 * DX2
+        Dim Scale As Double = Math.Sqrt(DX1 * DX1 + DY1 * DY1) * Math.Sqrt(DX2 * DX2 + DY2 * DY2)
+        If Scale = 0.0# OrElse Math.Abs(Den) <= GEOM_EPS * Scale Then Return False
+        t = ((X3 - X1) * DY2 - (Y3 - Y1) * DX2) / Den
+        u = ((X3 - X1) * DY1 - (Y3 - Y1) * DX1) / Den
+        Return True
     End Function
+
+    Private Function InUnit(ByVal t As Double) As Boolean
+        Return t >= -GEOM_EPS AndAlso t <= 1.0# + GEOM_EPS
+    End Function
+
+    ''' <summary>
+    ''' True when the segments (X1, Y1)-(X2, Y2) and (X3, Y3)-(X4, Y4) meet (ends included); the
+    ''' meeting point goes to (Xi, Yi). Parallel segments give False.
+    ''' </summary>
     Public Function LineSegmentsIntesect(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal X3 As Double, ByVal Y3 As Double, ByVal X4 As Double, ByVal Y4 As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
-        Throw New NotImplementedException
+        Dim t, u As Double
+        If Not LineParams(X1, Y1, X2, Y2, X3, Y3, X4, Y4, t, u) Then Return False
+        If Not (InUnit(t) AndAlso InUnit(u)) Then Return False
+        Xi = X1 + t * (X2 - X1)
+        Yi = Y1 + t * (Y2 - Y1)
+        Return True
     End Function
+    ''' <summary>As above in plan for N1-N2 and N3-N4; NI gets the point, its Z interpolated along N1-N2.</summary>
+    Public Function LineSegmentsIntesect(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByRef N3 As MOD_Draw2DPlan.NODE, ByRef N4 As MOD_Draw2DPlan.NODE, ByRef NI As MOD_Draw2DPlan.NODE) As Boolean
+        Dim t, u As Double
+        If Not LineParams(N1.X, N1.Y, N2.X, N2.Y, N3.X, N3.Y, N4.X, N4.Y, t, u) Then Return False
+        If Not (InUnit(t) AndAlso InUnit(u)) Then Return False
+        NI.X = N1.X + t * (N2.X - N1.X)
+        NI.Y = N1.Y + t * (N2.Y - N1.Y)
+        NI.Z = N1.Z + t * (N2.Z - N1.Z)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' True when the two segments meet at a point that, rounded to Decimals digits, is neither end
+    ''' of the first segment.
+    ''' </summary>
     Public Function LineSegmentsIntersectLine1InMiddle(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal X3 As Double, ByVal Y3 As Double, ByVal X4 As Double, ByVal Y4 As Double, ByVal Decimals As Integer) As Boolean
-        Throw New NotImplementedException
+        Dim Xi, Yi As Double
+        If Not LineSegmentsIntesect(X1, Y1, X2, Y2, X3, Y3, X4, Y4, Xi, Yi) Then Return False
+        Dim xr As Double = Math.Round(Xi, Decimals), yr As Double = Math.Round(Yi, Decimals)
+        If xr = Math.Round(X1, Decimals) AndAlso yr = Math.Round(Y1, Decimals) Then Return False
+        If xr = Math.Round(X2, Decimals) AndAlso yr = Math.Round(Y2, Decimals) Then Return False
+        Return True
     End Function
-    Public Function LinesIntersect(ByVal A1 As Double, ByVal A2 As Double, ByVal A3 As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' True when the line through (X0, Y0) with slope M (dy/dx; an infinite M is a vertical line)
+    ''' crosses the segment (X1, Y1)-(X2, Y2); the crossing goes to (Xi, Yi).
+    ''' </summary>
+    Public Function LinesIntersect(ByVal X0 As Double, ByVal Y0 As Double, ByVal M As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
+        Dim XB As Double, YB As Double
+        If Double.IsInfinity(M) OrElse Double.IsNaN(M) Then
+            XB = X0 : YB = Y0 + 1.0#
+        Else
+            XB = X0 + 1.0# : YB = Y0 + M
+        End If
+        Dim t, u As Double
+        If Not LineParams(X1, Y1, X2, Y2, X0, Y0, XB, YB, t, u) Then Return False
+        If Not InUnit(t) Then Return False
+        Xi = X1 + t * (X2 - X1)
+        Yi = Y1 + t * (Y2 - Y1)
+        Return True
     End Function
+
+    ''' <summary>
+    ''' Crossing (Xi, Yi) of the line through (X1, Y1) with slope M1 and the line through (X2, Y2)
+    ''' with slope M2. A non-zero M1_INF (M2_INF) makes that line vertical. False when parallel.
+    ''' </summary>
     Public Function LinesInfiniteIntersect(ByVal X1 As Double, ByVal Y1 As Double, ByVal M1 As Double, ByVal M1_INF As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal M2 As Double, ByVal M2_INF As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
-        Throw New NotImplementedException
+        Dim V1 As Boolean = M1_INF <> 0.0#, V2 As Boolean = M2_INF <> 0.0#
+        If V1 AndAlso V2 Then Return False
+        If V1 Then Xi = X1 : Yi = Y2 + M2 * (X1 - X2) : Return True
+        If V2 Then Xi = X2 : Yi = Y1 + M1 * (X2 - X1) : Return True
+        If M1 = M2 Then Return False
+        Xi = (Y2 - Y1 + M1 * X1 - M2 * X2) / (M1 - M2)
+        Yi = Y1 + M1 * (Xi - X1)
+        Return True
     End Function
-    Public Function LinesInfiniteIntersect(ByVal X1 As Double, ByVal Y1 As Double, ByVal M1 As Double, ByVal M1_INF As Boolean, ByVal X2 As Double, ByVal Y2 As Double, ByVal M2 As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
-        Throw New NotImplementedException
+    ''' <summary>As above, the first line vertical when M1Vertical, the second always of slope M2.</summary>
+    Public Function LinesInfiniteIntersect(ByVal X1 As Double, ByVal Y1 As Double, ByVal M1 As Double, ByVal M1Vertical As Boolean, ByVal X2 As Double, ByVal Y2 As Double, ByVal M2 As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
+        Return LinesInfiniteIntersect(X1, Y1, M1, If(M1Vertical, -1.0#, 0.0#), X2, Y2, M2, 0.0#, Xi, Yi)
     End Function
+
+    ''' <summary>
+    ''' True when the line through (X0, Y0) at plan angle Theta meets the circle of centre
+    ''' (Xc, Yc) and radius R; (Xi, Yi) gets the middle of the chord (the foot of the
+    ''' perpendicular from the centre).
+    ''' </summary>
     Public Function LineCircleIntersect(ByVal X0 As Double, ByVal Y0 As Double, ByVal Theta As Double, ByVal Xc As Double, ByVal Yc As Double, ByVal R As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
-        Throw New NotImplementedException
+        Dim Px, Py As Double
+        Projection_PointToLine(X0, Y0, Theta, Xc, Yc, Px, Py)
+        If Math.Sqrt((Px - Xc) ^ 2 + (Py - Yc) ^ 2) > R Then Return False
+        Xi = Px : Yi = Py
+        Return True
     End Function
-    Public Function VectorLineSegmentIntersect(ByRef P As MOD_Draw2DPlan.NODE, ByVal Theta As Double, ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByRef NI As MOD_Draw2DPlan.NODE, ByVal LimitToSegment As Boolean) As Boolean
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' True when the line through P at plan angle Theta meets the segment N1-N2 (ends included);
+    ''' with ForwardOnly only the half-line from P towards Theta counts. NI gets the point, its Z
+    ''' interpolated along N1-N2.
+    ''' </summary>
+    Public Function VectorLineSegmentIntersect(ByRef P As MOD_Draw2DPlan.NODE, ByVal Theta As Double, ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE, ByRef NI As MOD_Draw2DPlan.NODE, ByVal ForwardOnly As Boolean) As Boolean
+        Dim t, u As Double
+        If Not LineParams(N1.X, N1.Y, N2.X, N2.Y, P.X, P.Y, P.X + Math.Cos(Theta), P.Y + Math.Sin(Theta), t, u) Then Return False
+        If Not InUnit(t) Then Return False
+        If ForwardOnly AndAlso u < -GEOM_EPS Then Return False
+        NI.X = N1.X + t * (N2.X - N1.X)
+        NI.Y = N1.Y + t * (N2.Y - N1.Y)
+        NI.Z = N1.Z + t * (N2.Z - N1.Z)
+        Return True
     End Function
-    Public Function VectorSurfaceLineIntersect(ByRef P As MOD_Draw2DPlan.NODE, ByVal Theta As Double, ByRef S() As Dpoint, ByVal Flag As Boolean) As Object
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' Points where the half-line from P (X, Y) at angle Theta meets the polyline S, in the order
+    ''' its segments are scanned: from the first point, or from the last when FromEnd. Empty when
+    ''' none.
+    ''' </summary>
+    Public Function VectorSurfaceLineIntersect(ByRef P As MOD_Draw2DPlan.NODE, ByVal Theta As Double, ByRef S() As Dpoint, ByVal FromEnd As Boolean) As List(Of MOD_Draw2DPlan.NODE)
+        Dim R As New List(Of MOD_Draw2DPlan.NODE)
+        If S Is Nothing OrElse S.Length < 2 Then Return R
+        Dim n As Integer = S.GetUpperBound(0)
+        For k As Integer = 0 To n - 1
+            Dim i As Integer = If(FromEnd, n - 1 - k, k)
+            Dim t, u As Double
+            If Not LineParams(S(i).X, S(i).Y, S(i + 1).X, S(i + 1).Y, P.X, P.Y, P.X + Math.Cos(Theta), P.Y + Math.Sin(Theta), t, u) Then Continue For
+            If Not InUnit(t) OrElse u < -GEOM_EPS Then Continue For
+            Dim NI As New MOD_Draw2DPlan.NODE
+            NI.X = S(i).X + t * (S(i + 1).X - S(i).X)
+            NI.Y = S(i).Y + t * (S(i + 1).Y - S(i).Y)
+            If R.Count > 0 AndAlso NodesMatchPlan(R(R.Count - 1), NI) Then Continue For
+            R.Add(NI)
+        Next
+        Return R
     End Function
+
+    ''' <summary>
+    ''' Where the line through (X0, Y0) at angle Theta crosses the box [Xmin, Xmax] × [Ymin, Ymax]:
+    ''' (X1, Y1) the crossing lying furthest back along Theta, (X2, Y2) the one furthest forward.
+    ''' Returns True when the line meets the box; Found2 and OKtoDraw are True when it crosses it
+    ''' at two distinct points.
+    ''' </summary>
     Public Function ArrowBoxIntersect(ByVal X0 As Double, ByVal Y0 As Double, ByVal Theta As Double, ByVal Xmin As Double, ByVal Xmax As Double, ByVal Ymax As Double, ByVal Ymin As Double, ByRef X1 As Double, ByRef Y1 As Double, ByRef Found2 As Boolean, ByRef X2 As Double, ByRef Y2 As Double, ByRef OKtoDraw As Boolean) As Boolean
-        Throw New NotImplementedException
+        Dim XA As Double = Math.Min(Xmin, Xmax), XB As Double = Math.Max(Xmin, Xmax)
+        Dim YA As Double = Math.Min(Ymin, Ymax), YB As Double = Math.Max(Ymin, Ymax)
+        Dim BX() As Double = {XA, XB, XB, XA, XA}
+        Dim BY() As Double = {YA, YA, YB, YB, YA}
+        Dim T As New List(Of Double)
+        For i As Integer = 0 To 3
+            Dim te, u As Double
+            If Not LineParams(BX(i), BY(i), BX(i + 1), BY(i + 1), X0, Y0, X0 + Math.Cos(Theta), Y0 + Math.Sin(Theta), te, u) Then Continue For
+            If InUnit(te) Then T.Add(u)
+        Next
+        Found2 = False : OKtoDraw = False
+        If T.Count = 0 Then Return False
+        Dim tMin As Double = T.Min, tMax As Double = T.Max
+        X1 = X0 + tMin * Math.Cos(Theta) : Y1 = Y0 + tMin * Math.Sin(Theta)
+        If tMax - tMin > GEOM_EPS Then
+            X2 = X0 + tMax * Math.Cos(Theta) : Y2 = Y0 + tMax * Math.Sin(Theta)
+            Found2 = True : OKtoDraw = True
+        End If
+        Return True
     End Function
+
+    ''' <summary>
+    ''' True when the segment (X1, Y1)-(X2, Y2) crosses the path (X, Y) at a point other than its
+    ''' own two ends (a segment that only touches the path with an end does not count); the first
+    ''' crossing along the path goes to (Xi, Yi).
+    ''' </summary>
     Public Function Path_Segment_Intersect_Array(ByRef X() As Double, ByRef Y() As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByRef Xi As Double, ByRef Yi As Double) As Boolean
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Return False
+        For i As Integer = 0 To Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0)) - 1
+            Dim t, u As Double
+            If Not LineParams(X1, Y1, X2, Y2, X(i), Y(i), X(i + 1), Y(i + 1), t, u) Then Continue For
+            If t <= 0.000001 OrElse t >= 1.0# - 0.000001 OrElse Not InUnit(u) Then Continue For
+            Xi = X1 + t * (X2 - X1)
+            Yi = Y1 + t * (Y2 - Y1)
+            Return True
+        Next
+        Return False
     End Function
+
+    ''' <summary>
+    ''' True when the half-line from (X0, Y0) at angle Theta meets the path (X, Y); the meeting
+    ''' point nearest to (X0, Y0) goes to (Xi, Yi).
+    ''' </summary>
     Public Function Path_Vector_Intesect(ByRef X() As Double, ByRef Y() As Double, ByRef Xi As Double, ByRef Yi As Double, ByVal Theta As Double, ByVal X0 As Double, ByVal Y0 As Double) As Boolean
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Return False
+        Dim Best As Double = Double.MaxValue
+        For i As Integer = 0 To Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0)) - 1
+            Dim t, u As Double
+            If Not LineParams(X(i), Y(i), X(i + 1), Y(i + 1), X0, Y0, X0 + Math.Cos(Theta), Y0 + Math.Sin(Theta), t, u) Then Continue For
+            If Not InUnit(t) OrElse u < -GEOM_EPS OrElse u >= Best Then Continue For
+            Best = u
+            Xi = X(i) + t * (X(i + 1) - X(i))
+            Yi = Y(i) + t * (Y(i + 1) - Y(i))
+        Next
+        Return Best < Double.MaxValue
     End Function
+
+    ''' <summary>
+    ''' Inserts Xv into the ascending X at its place, with Y interpolated there (the end value of Y
+    ''' beyond either end); nothing when X already holds Xv.
+    ''' </summary>
     Public Sub Path_Insert_Xintersect(ByRef X() As Double, ByRef Y() As Double, ByVal Xv As Double)
-        Throw New NotImplementedException
+        If X Is Nothing Then
+            ReDim X(0) : X(0) = Xv
+            ReDim Y(0)
+            Exit Sub
+        End If
+        Dim n As Integer = X.GetUpperBound(0)
+        Dim i As Integer
+        For i = 0 To n
+            If X(i) = Xv Then Exit Sub
+            If X(i) > Xv Then Exit For
+        Next
+        Dim Yv As Double
+        If Y Is Nothing Then ReDim Y(n)
+        If i = 0 Then
+            Yv = Y(0)
+        ElseIf i > n Then
+            Yv = Y(n)
+        Else
+            Yv = Find_VALinBetweenX(Xv, X(i - 1), Y(i - 1), X(i), Y(i))
+        End If
+        Array_InsertPoint(X, Xv, i)
+        Array_InsertPoint(Y, Yv, i)
     End Sub
+
+    ''' <summary>
+    ''' A new path: L with the plan crossings of the segment N1-N2 inserted between the nodes they
+    ''' fall between (Z interpolated along L). Crossings that fall on a node of L are not repeated.
+    ''' Every crossing is also added to Intersections.
+    ''' </summary>
     Public Function Path3D_Segment_Intersect_ListNewPath(ByRef L As List(Of MOD_RC_Slab.Node3D), ByRef N1 As MOD_RC_Slab.Node3D, ByRef N2 As MOD_RC_Slab.Node3D, ByRef Intersections As List(Of MOD_RC_Slab.Node3D)) As List(Of MOD_RC_Slab.Node3D)
-        Throw New NotImplementedException
+        Dim R As New List(Of MOD_RC_Slab.Node3D)
+        If L Is Nothing Then Return R
+        If Intersections Is Nothing Then Intersections = New List(Of MOD_RC_Slab.Node3D)
+        For i As Integer = 0 To L.Count - 1
+            R.Add(L(i))
+            If i = L.Count - 1 OrElse N1 Is Nothing OrElse N2 Is Nothing Then Continue For
+            Dim A As MOD_RC_Slab.Node3D = L(i), B As MOD_RC_Slab.Node3D = L(i + 1)
+            Dim t, u As Double
+            If Not LineParams(A.X, A.Y, B.X, B.Y, N1.X, N1.Y, N2.X, N2.Y, t, u) Then Continue For
+            If Not (InUnit(t) AndAlso InUnit(u)) Then Continue For
+            Dim NI As New MOD_RC_Slab.Node3D With {.X = A.X + t * (B.X - A.X), .Y = A.Y + t * (B.Y - A.Y), .Z = A.Z + t * (B.Z - A.Z)}
+            Intersections.Add(NI.Clone)
+            If Node_DistancePlan(NI, A) <= 0.000001 OrElse Node_DistancePlan(NI, B) <= 0.000001 Then Continue For
+            R.Add(NI)
+        Next
+        Return R
     End Function
+
+    ''' <summary>
+    ''' The point of the path L nearest in plan to (X, Y), Z interpolated; Index gets the segment it
+    ''' lies on. Nothing for an empty path.
+    ''' </summary>
     Public Function ProjectionPointAtPath(ByRef L As List(Of MOD_RC_Slab.Node3D), ByVal X As Double, ByVal Y As Double, ByRef Index As Integer) As MOD_RC_Slab.Node3D
-        Throw New NotImplementedException
+        If L Is Nothing OrElse L.Count = 0 Then Return Nothing
+        If L.Count = 1 Then Index = 0 : Return L(0).Clone
+        Dim Best As MOD_RC_Slab.Node3D = Nothing
+        Dim BestD As Double = Double.MaxValue
+        For i As Integer = 0 To L.Count - 2
+            Dim A As MOD_RC_Slab.Node3D = L(i), B As MOD_RC_Slab.Node3D = L(i + 1)
+            Dim DX As Double = B.X - A.X, DY As Double = B.Y - A.Y
+            Dim L2 As Double = DX * DX + DY * DY
+            Dim t As Double = 0.0#
+            If L2 > 0.0# Then t = Math.Max(0.0#, Math.Min(1.0#, ((X - A.X) * DX + (Y - A.Y) * DY) / L2))
+            Dim P As New MOD_RC_Slab.Node3D With {.X = A.X + t * DX, .Y = A.Y + t * DY, .Z = A.Z + t * (B.Z - A.Z)}
+            Dim D As Double = (P.X - X) ^ 2 + (P.Y - Y) ^ 2
+            If D < BestD Then BestD = D : Best = P : Index = i
+        Next
+        Return Best
     End Function
+
+    ''' <summary>The path L moved sideways in plan by Offset (positive to the right of its direction); Z kept.</summary>
     Public Function Offset_NodePathXYplane(ByRef L As List(Of MOD_RC_Slab.Node3D), ByVal Offset As Double, ByVal IsOpen As Boolean) As List(Of MOD_RC_Slab.Node3D)
-        Throw New NotImplementedException
+        Dim R As New List(Of MOD_RC_Slab.Node3D)
+        If L Is Nothing OrElse L.Count = 0 Then Return R
+        Dim X(L.Count - 1), Y(L.Count - 1) As Double
+        For i As Integer = 0 To L.Count - 1
+            X(i) = L(i).X : Y(i) = L(i).Y
+        Next
+        Dim XO() As Double = Nothing, YO() As Double = Nothing
+        Offset_Path(X, Y, XO, YO, Offset, IsOpen)
+        For i As Integer = 0 To L.Count - 1
+            R.Add(New MOD_RC_Slab.Node3D With {.Name = L(i).Name, .X = XO(i), .Y = YO(i), .Z = L(i).Z})
+        Next
+        Return R
     End Function
+
+    ''' <summary>
+    ''' (XO, YO) becomes the path (X, Y) moved sideways by Offset, positive to the right of its
+    ''' direction. Each vertex goes to the meeting point of its two offset sides; the ends of an
+    ''' open path move square to their side. A closed path (IsOpen False) also joins its last
+    ''' point to its first. XO, YO may be the same arrays as X, Y.
+    ''' </summary>
     Public Sub Offset_Path(ByRef X() As Double, ByRef Y() As Double, ByRef XO() As Double, ByRef YO() As Double, ByVal Offset As Double, ByVal IsOpen As Boolean)
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then XO = Nothing : YO = Nothing : Exit Sub
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        Dim RX(n), RY(n) As Double
+        ' A closed path stored with its first point repeated at the end is offset as a ring of the
+        ' distinct points, and the repeat follows its first point.
+        Dim m As Integer = n
+        Dim Repeated As Boolean = Not IsOpen AndAlso n > 0 AndAlso X(n) = X(0) AndAlso Y(n) = Y(0)
+        If Repeated Then m = n - 1
+        For i As Integer = 0 To m
+            Dim HasPrev As Boolean = IsOpen = False OrElse i > 0
+            Dim HasNext As Boolean = IsOpen = False OrElse i < m
+            Dim NX1, NY1, NX2, NY2 As Double
+            Dim G1 As Boolean = HasPrev AndAlso SideNormal(X(If(i = 0, m, i - 1)), Y(If(i = 0, m, i - 1)), X(i), Y(i), NX1, NY1)
+            Dim G2 As Boolean = HasNext AndAlso SideNormal(X(i), Y(i), X(If(i = m, 0, i + 1)), Y(If(i = m, 0, i + 1)), NX2, NY2)
+            If G1 AndAlso G2 Then
+                Dim Den As Double = 1.0# + NX1 * NX2 + NY1 * NY2
+                If Den > 0.000001 Then
+                    RX(i) = X(i) + Offset * (NX1 + NX2) / Den
+                    RY(i) = Y(i) + Offset * (NY1 + NY2) / Den
+                Else
+                    RX(i) = X(i) + Offset * NX1 : RY(i) = Y(i) + Offset * NY1
+                End If
+            ElseIf G1 Then
+                RX(i) = X(i) + Offset * NX1 : RY(i) = Y(i) + Offset * NY1
+            ElseIf G2 Then
+                RX(i) = X(i) + Offset * NX2 : RY(i) = Y(i) + Offset * NY2
+            Else
+                RX(i) = X(i) : RY(i) = Y(i)
+            End If
+        Next
+        If Repeated Then RX(n) = RX(0) : RY(n) = RY(0)
+        XO = RX
+        YO = RY
     End Sub
-    Public Function Find_PathIntervalPoints(ByRef X() As Double, ByRef Y() As Double, ByVal Xoff As Double, ByVal Spacing As Double, ByRef XR() As Double, ByRef YR() As Double, ByRef RES() As Double, ByVal Flag As Boolean) As Boolean
-        Throw New NotImplementedException
+
+    ''' <summary>Unit normal pointing to the right of the direction A→B; False for a zero-length side.</summary>
+    Private Function SideNormal(ByVal XA As Double, ByVal YA As Double, ByVal XB As Double, ByVal YB As Double, ByRef NX As Double, ByRef NY As Double) As Boolean
+        Dim L As Double = Math.Sqrt((XB - XA) ^ 2 + (YB - YA) ^ 2)
+        If L = 0.0# Then Return False
+        NX = (YB - YA) / L
+        NY = -(XB - XA) / L
+        Return True
     End Function
+
+    ''' <summary>
+    ''' Points along the path (X, Y) at the distances Xoff, Xoff + S, Xoff + 2S ... up to its end,
+    ''' measured from its first point (from its last point when FromEnd): XR, YR their coordinates
+    ''' and ANG the plan direction (radians from +X) of the path there, in the direction walked.
+    ''' False when no point fits.
+    ''' </summary>
+    Public Function Find_PathIntervalPoints(ByRef X() As Double, ByRef Y() As Double, ByVal Xoff As Double, ByVal S As Double, ByRef XR() As Double, ByRef YR() As Double, ByRef ANG() As Double, ByVal FromEnd As Boolean) As Boolean
+        XR = Nothing : YR = Nothing : ANG = Nothing
+        If X Is Nothing OrElse Y Is Nothing Then Return False
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        If n < 1 Then Return False
+        Dim PX(n), PY(n) As Double
+        For i As Integer = 0 To n
+            Dim k As Integer = If(FromEnd, n - i, i)
+            PX(i) = X(k) : PY(i) = Y(k)
+        Next
+        Dim LX As New List(Of Double), LY As New List(Of Double), LA As New List(Of Double)
+        Dim Start As Double = 0.0#
+        Dim Station As Double = Xoff
+        For i As Integer = 0 To n - 1
+            Dim Ls As Double = Math.Sqrt((PX(i + 1) - PX(i)) ^ 2 + (PY(i + 1) - PY(i)) ^ 2)
+            If Ls = 0.0# Then Continue For
+            Dim A As Double = FindAnglefromX(PX(i), PY(i), PX(i + 1), PY(i + 1))
+            While Station >= Start - GEOM_EPS AndAlso Station <= Start + Ls + GEOM_EPS
+                Dim t As Double = Math.Max(0.0#, Math.Min(1.0#, (Station - Start) / Ls))
+                LX.Add(PX(i) + t * (PX(i + 1) - PX(i)))
+                LY.Add(PY(i) + t * (PY(i + 1) - PY(i)))
+                LA.Add(A)
+                If S <= 0.0# Then Exit For
+                Station += S
+            End While
+            If S <= 0.0# AndAlso LX.Count > 0 Then Exit For
+            Start += Ls
+        Next
+        If LX.Count = 0 Then Return False
+        XR = LX.ToArray : YR = LY.ToArray : ANG = LA.ToArray
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Yv becomes the Y of the path (X, Y) at Xv and Index the segment holding Xv; both are left
+    ''' unchanged when Xv lies outside the path.
+    ''' </summary>
     Public Sub Find_Path_surfaceY_at_x(ByRef X() As Double, ByRef Y() As Double, ByVal Xv As Double, ByRef Yv As Double, ByRef Index As Integer)
-        Throw New NotImplementedException
+        Dim i As Integer = 0
+        If Find_VALatX(X, Y, Xv, Yv, i) Then Index = i
     End Sub
-    Public Function Find_Line_SurfaceIntersectionFromPoint(ByVal A1 As Double, ByVal A2 As Double, ByVal Direction As Double, ByVal X0 As Double, ByVal Y0 As Double, ByRef GX() As Double, ByRef GY() As Double, ByVal Flag As Boolean, ByVal CodeIndex As Integer, ByRef Xmin As Integer) As Boolean
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' From (X0, Y0) along the line of slope M (dy/dx), the nearest crossing with the ground path
+    ''' (GX, GY) that lies below the point (above it when Downward is False) goes to (Xi, Yi).
+    ''' Crossings gets the number of such crossings and SegIndex the ground segment of the one
+    ''' taken. False (outputs unchanged) when there is none.
+    ''' </summary>
+    Public Function Find_Line_SurfaceIntersectionFromPoint(ByVal X0 As Double, ByVal Y0 As Double, ByVal M As Double, ByRef Xi As Double, ByRef Yi As Double, ByRef GX() As Double, ByRef GY() As Double, ByVal Downward As Boolean, ByRef Crossings As Integer, ByRef SegIndex As Integer) As Boolean
+        If GX Is Nothing OrElse GY Is Nothing Then Return False
+        Dim Best As Double = Double.MaxValue, Count As Integer = 0
+        Dim BX, BY As Double, BI As Integer
+        For i As Integer = 0 To Math.Min(GX.GetUpperBound(0), GY.GetUpperBound(0)) - 1
+            Dim t, u As Double
+            If Not LineParams(GX(i), GY(i), GX(i + 1), GY(i + 1), X0, Y0, X0 + 1.0#, Y0 + M, t, u) Then Continue For
+            If Not InUnit(t) Then Continue For
+            Dim cx As Double = GX(i) + t * (GX(i + 1) - GX(i)), cy As Double = GY(i) + t * (GY(i + 1) - GY(i))
+            If Downward AndAlso cy >= Y0 Then Continue For
+            If Not Downward AndAlso cy <= Y0 Then Continue For
+            Count += 1
+            Dim D As Double = (cx - X0) ^ 2 + (cy - Y0) ^ 2
+            If D < Best Then Best = D : BX = cx : BY = cy : BI = i
+        Next
+        If Count = 0 Then Return False
+        Xi = BX : Yi = BY : SegIndex = BI : Crossings = Count
+        Return True
     End Function
-    Public Function PointsBelongToLine(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByRef X() As Double, ByRef Y() As Double, ByVal N As Integer) As Boolean
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' True when every point (X(i), Y(i)) lies on the straight line through (X1, Y1) and (X2, Y2),
+    ''' comparing after rounding to Decimals digits.
+    ''' </summary>
+    Public Function PointsBelongToLine(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByRef X() As Double, ByRef Y() As Double, ByVal Decimals As Integer) As Boolean
+        If X Is Nothing OrElse Y Is Nothing Then Return True
+        For i As Integer = 0 To Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+            If X1 = X2 Then
+                If Math.Round(X(i), Decimals) <> Math.Round(X1, Decimals) Then Return False
+            ElseIf Math.Round(Find_VALinBetweenX(X(i), X1, Y1, X2, Y2), Decimals) <> Math.Round(Y(i), Decimals) Then
+                Return False
+            End If
+        Next
+        Return True
     End Function
+
+    ''' <summary>Moves every point of the surface S by DY vertically.</summary>
     Public Sub MoveSurfaceEL(ByRef S() As Dpoint, ByVal DY As Double)
-        Throw New NotImplementedException
+        If S Is Nothing Then Exit Sub
+        For i As Integer = 0 To S.GetUpperBound(0)
+            S(i).Y += DY
+        Next
     End Sub
+
+    ''' <summary>Removes each point equal to the one before it.</summary>
     Public Sub PointListRemoveSequentialDuplicates(ByRef L As List(Of Dpoint))
-        Throw New NotImplementedException
+        If L Is Nothing Then Exit Sub
+        For i As Integer = L.Count - 1 To 1 Step -1
+            If Math.Abs(L(i).X - L(i - 1).X) <= GEOM_EPS AndAlso Math.Abs(L(i).Y - L(i - 1).Y) <= GEOM_EPS Then L.RemoveAt(i)
+        Next
     End Sub
+
+    ''' <summary>True when a segment of the trial surface S crosses the ground path (GX, GZ) away from its own ends.</summary>
     Public Function SlidingSurfaceIntersectedByGround(ByRef S As SurfaceLine, ByRef GX() As Double, ByRef GZ() As Double) As Boolean
-        Throw New NotImplementedException
+        If S Is Nothing OrElse S.PT Is Nothing Then Return False
+        Dim Xi, Yi As Double
+        For i As Integer = 0 To S.PT.GetUpperBound(0) - 1
+            If Path_Segment_Intersect_Array(GX, GZ, S.PT(i).X, S.PT(i).Y, S.PT(i + 1).X, S.PT(i + 1).Y, Xi, Yi) Then Return True
+        Next
+        Return False
     End Function
+
+    ''' <summary>P becomes the screen points of (X, Y): Xo + (x - Xmin)·ScaleX, Yo + (Ymax - y)·ScaleY.</summary>
     Public Sub GenPointsF(ByRef P() As PointF, ByRef X() As Double, ByRef Y() As Double, ByVal Xo As Integer, ByVal Yo As Integer, ByRef MyG As MODgraphs.GraphSetting)
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Exit Sub
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        If P Is Nothing OrElse P.GetUpperBound(0) < n Then ReDim Preserve P(n)
+        For i As Integer = 0 To n
+            P(i) = New PointF(CSng(Xo + (X(i) - MyG.Xmin) * MyG.ScaleX), CSng(Yo + (MyG.Ymax - Y(i)) * MyG.ScaleY))
+        Next
     End Sub
 #End Region
 
 #Region "Interpolation"
+    ''' <summary>
+    ''' Yv becomes the value of the table (X, Y) at Xv, interpolated on the segment holding Xv (X
+    ''' ascending or descending). The search starts at segment Index and, failing that, at 0;
+    ''' Index gets the segment found. False (Yv unchanged) when Xv lies outside the table.
+    ''' </summary>
     Public Function Find_VALatX(ByRef X() As Double, ByRef Y() As Double, ByVal Xv As Double, ByRef Yv As Double, ByRef Index As Integer) As Boolean
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Return False
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        If n < 0 Then Return False
+        If n = 0 Then
+            If X(0) <> Xv Then Return False
+            Yv = Y(0) : Index = 0 : Return True
+        End If
+        Dim First As Integer = Math.Max(0, Math.Min(Index, n - 1))
+        For Pass As Integer = 0 To 1
+            Dim i0 As Integer = If(Pass = 0, First, 0)
+            Dim i1 As Integer = If(Pass = 0, n - 1, First - 1)
+            For i As Integer = i0 To i1
+                If Xv >= Math.Min(X(i), X(i + 1)) AndAlso Xv <= Math.Max(X(i), X(i + 1)) Then
+                    Yv = Find_VALinBetweenX(Xv, X(i), Y(i), X(i + 1), Y(i + 1))
+                    Index = i
+                    Return True
+                End If
+            Next
+        Next
+        Return False
     End Function
-    ''' <summary>Y at Xv on the straight line through (X1, Y1) and (X2, Y2).</summary>
+
+    ''' <summary>Y at Xv on the straight line through (X1, Y1) and (X2, Y2); Y1 when X1 = X2.</summary>
     Public Function Find_VALinBetweenX(ByVal Xv As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double
-        Throw New NotImplementedException
+        If X2 = X1 Then Return Y1
+        Return Y1 + (Xv - X1) * (Y2 - Y1) / (X2 - X1)
     End Function
     Public Function Find_VALinBetweenX(ByVal Xv As Double, ByRef P1 As Dpoint, ByRef P2 As Dpoint) As Double
         Return Find_VALinBetweenX(Xv, P1.X, P1.Y, P2.X, P2.Y)
     End Function
+    ''' <summary>X at which the straight line through P1 and P2 has the value Yv; P1.X when the line is level.</summary>
     Public Function Find_xVALinBetweenY(ByVal Yv As Double, ByRef P1 As Dpoint, ByRef P2 As Dpoint) As Double
-        Throw New NotImplementedException
+        Return Find_VALinBetweenX(Yv, P1.Y, P1.X, P2.Y, P2.X)
     End Function
+
+    ''' <summary>
+    ''' Distance from the first end to the centroid of a trapezoid of length L whose heights are
+    ''' q1 at the first end and q2 at the second: L·(q1 + 2·q2) / (3·(q1 + q2)); L/2 when
+    ''' q1 + q2 = 0.
+    ''' </summary>
     Public Function TrapezoidRight_Center(ByVal L As Double, ByVal q1 As Double, ByVal q2 As Double) As Double
-        Throw New NotImplementedException
+        If q1 + q2 = 0.0# Then Return 0.5 * L
+        Return L * (q1 + 2.0# * q2) / (3.0# * (q1 + q2))
     End Function
-    Public Sub Find_Centroid_TrapezoidVals(ByVal A1 As Double, ByVal A2 As Double, ByVal A3 As Double, ByVal A4 As Double, ByVal A5 As Double, ByVal A6 As Double, ByVal A7 As Double, ByRef A8 As Double)
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' Yc becomes the point along the line from (X1, Y1) to (X2, Y2) (its Y) through which the
+    ''' resultant of a pressure varying linearly from q1 at the first end to q2 at the second acts.
+    ''' Factor scales both pressures alike and so does not move the point.
+    ''' </summary>
+    Public Sub Find_Centroid_TrapezoidVals(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal q1 As Double, ByVal Y2 As Double, ByVal q2 As Double, ByVal Factor As Double, ByRef Yc As Double)
+        Yc = Y1 + (Y2 - Y1) * TrapezoidRight_Center(1.0#, q1, q2)
     End Sub
+
+    ''' <summary>
+    ''' Ratio of the wedge areas behind a vertical wall when the sliding plane rises at FR + Alpha
+    ''' instead of FR from the horizontal (Alpha the ground slope): tan(FR) / tan(FR + Alpha).
+    ''' 0 when FR + Alpha reaches 90°; 1 when it is not above 0.
+    ''' </summary>
     Public Function TriangleAreaRatioWithBhorizontal(ByVal FR As Double, ByVal Alpha As Double) As Double
-        Throw New NotImplementedException
+        Dim B As Double = FR + Alpha
+        If B >= Math.PI / 2.0# Then Return 0.0#
+        If B <= 0.0# Then Return 1.0#
+        Return Math.Tan(FR) / Math.Tan(B)
     End Function
 #End Region
 
 #Region "Regions and closed paths"
+    ''' <summary>True when (X, Y) lies inside the closed polygon (crossing-number rule).</summary>
+    Private Function PointInRing(ByRef PX() As Double, ByRef PY() As Double, ByVal X As Double, ByVal Y As Double) As Boolean
+        If PX Is Nothing OrElse PX.Length < 3 Then Return False
+        Dim Inside As Boolean = False
+        Dim n As Integer = PX.Length
+        Dim j As Integer = n - 1
+        For i As Integer = 0 To n - 1
+            If (PY(i) > Y) <> (PY(j) > Y) Then
+                Dim xc As Double = PX(i) + (Y - PY(i)) * (PX(j) - PX(i)) / (PY(j) - PY(i))
+                If X < xc Then Inside = Not Inside
+            End If
+            j = i
+        Next
+        Return Inside
+    End Function
     Public Function PointInPolygon(ByRef L As List(Of MOD_Draw2DPlan.NODE), ByVal X As Double, ByVal Y As Double) As Boolean
-        Throw New NotImplementedException
+        If L Is Nothing Then Return False
+        Return PointInRing(L.Select(Function(p) p.X).ToArray, L.Select(Function(p) p.Y).ToArray, X, Y)
     End Function
     Public Function PointInPolygon(ByRef L As List(Of MOD_RC_Slab.Node3D), ByVal X As Double, ByVal Y As Double) As Boolean
-        Throw New NotImplementedException
+        If L Is Nothing Then Return False
+        Return PointInRing(L.Select(Function(p) p.X).ToArray, L.Select(Function(p) p.Y).ToArray, X, Y)
     End Function
     Public Function PointInPolygon(ByRef L As List(Of Dpoint), ByVal X As Double, ByVal Y As Double) As Boolean
-        Throw New NotImplementedException
+        If L Is Nothing Then Return False
+        Return PointInRing(L.Select(Function(p) p.X).ToArray, L.Select(Function(p) p.Y).ToArray, X, Y)
     End Function
+
+    ''' <summary>
+    ''' Area of the polygon (X, Y), closed from its last point back to its first: positive when its
+    ''' points run counter-clockwise, negative otherwise; the size only when Absolute.
+    ''' </summary>
     Public Function Region_Area(ByRef X() As Double, ByRef Y() As Double, Optional ByVal Absolute As Boolean = False) As Double
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Return 0.0#
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        Dim A As Double = 0.0#
+        For i As Integer = 0 To n
+            Dim j As Integer = If(i = n, 0, i + 1)
+            A += X(i) * Y(j) - X(j) * Y(i)
+        Next
+        A *= 0.5
+        If Absolute Then Return Math.Abs(A)
+        Return A
     End Function
+
+    ''' <summary>A becomes the signed area of the polygon (as Region_Area) and (Xc, Yc) its centroid; (Xc, Yc) unchanged for a zero area.</summary>
     Public Sub Region_Area_Centroid(ByRef X() As Double, ByRef Y() As Double, ByRef A As Double, ByRef Xc As Double, ByRef Yc As Double)
-        Throw New NotImplementedException
+        A = Region_Area(X, Y)
+        If A = 0.0# Then Exit Sub
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        Dim Sx As Double = 0.0#, Sy As Double = 0.0#
+        For i As Integer = 0 To n
+            Dim j As Integer = If(i = n, 0, i + 1)
+            Dim c As Double = X(i) * Y(j) - X(j) * Y(i)
+            Sx += (X(i) + X(j)) * c
+            Sy += (Y(i) + Y(j)) * c
+        Next
+        Xc = Sx / (6.0# * A)
+        Yc = Sy / (6.0# * A)
     End Sub
+
+    ''' <summary>
+    ''' Length of the sides of the path (X, Y): side i runs from point i to i + 1, and with Closed
+    ''' side n runs from the last point back to the first. With UseSide only the sides marked True
+    ''' are counted.
+    ''' </summary>
     Public Function Region_Perimeter(ByRef X() As Double, ByRef Y() As Double, ByVal Closed As Boolean, Optional ByRef UseSide() As Boolean = Nothing) As Double
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Return 0.0#
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        Dim P As Double = 0.0#
+        Dim Last As Integer = If(Closed, n, n - 1)
+        For i As Integer = 0 To Last
+            If UseSide IsNot Nothing AndAlso i <= UseSide.GetUpperBound(0) AndAlso Not UseSide(i) Then Continue For
+            Dim j As Integer = If(i = n, 0, i + 1)
+            P += Math.Sqrt((X(j) - X(i)) ^ 2 + (Y(j) - Y(i)) ^ 2)
+        Next
+        Return P
     End Function
+    ''' <summary>Length of the path through the nodes (in space), closed back to the first node when Closed.</summary>
     Public Function Region_Perimeter(ByRef L As List(Of MOD_Draw2DPlan.NODE), ByVal Closed As Boolean) As Double
-        Throw New NotImplementedException
+        If L Is Nothing OrElse L.Count < 2 Then Return 0.0#
+        Dim P As Double = 0.0#
+        For i As Integer = 0 To L.Count - 2
+            P += Node_Distance(L(i), L(i + 1))
+        Next
+        If Closed Then P += Node_Distance(L(L.Count - 1), L(0))
+        Return P
     End Function
+    Public Function Region_Perimeter(ByRef L As List(Of MOD_RC_Slab.Node3D), ByVal Closed As Boolean) As Double
+        If L Is Nothing OrElse L.Count < 2 Then Return 0.0#
+        Dim P As Double = 0.0#
+        For i As Integer = 0 To L.Count - 2
+            P += Node_Distance(L(i), L(i + 1))
+        Next
+        If Closed Then P += Node_Distance(L(L.Count - 1), L(0))
+        Return P
+    End Function
+    Public Function Region_Perimeter(ByRef L As List(Of Dpoint), ByVal Closed As Boolean) As Double
+        If L Is Nothing Then Return 0.0#
+        Return Region_Perimeter(L.Select(Function(p) p.X).ToArray, L.Select(Function(p) p.Y).ToArray, Closed)
+    End Function
+
+    ''' <summary>Signed area between the segment (X1, Y1)-(X2, Y2) and the X axis (trapezoid rule).</summary>
     Public Function AreaUnderLineSegment(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double
         Return 0.5 * (X2 - X1) * (Y1 + Y2)
     End Function
-    Public Function Inter_ClosedPath_MultiYatX(ByRef X() As Double, ByRef Y() As Double, ByRef YatX() As Double, ByVal Xv As Double, ByVal Flag As Boolean, Optional ByVal Flag2 As Boolean = False) As Boolean
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' The Y values at which the vertical line at Xv crosses the closed path (X, Y) (its last point
+    ''' joined back to its first), in ascending order. With IncludeVertices every side whose X range
+    ''' holds Xv counts, ends included, so a crossing at a vertex appears once for each of its two
+    ''' sides and a side lying on the line gives both its ends; without it each side counts from its
+    ''' start up to but not including its end and sides on the line are skipped, so the crossings
+    ''' pair up as entry and exit. With RemoveDuplicates equal values are kept once. Passing the
+    ''' arrays swapped gives the X values at which the level Xv crosses the path. YatX becomes
+    ''' Nothing and False is returned when there is no crossing.
+    ''' </summary>
+    Public Function Inter_ClosedPath_MultiYatX(ByRef X() As Double, ByRef Y() As Double, ByRef YatX() As Double, ByVal Xv As Double, ByVal IncludeVertices As Boolean, Optional ByVal RemoveDuplicates As Boolean = False) As Boolean
+        YatX = Nothing
+        If X Is Nothing OrElse Y Is Nothing Then Return False
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        If n < 1 Then Return False
+        Dim R As New List(Of Double)
+        For i As Integer = 0 To n
+            Dim j As Integer = If(i = n, 0, i + 1)
+            If i = n AndAlso X(n) = X(0) AndAlso Y(n) = Y(0) Then Exit For
+            Dim xa As Double = X(i), xb As Double = X(j)
+            If IncludeVertices Then
+                If xa = xb Then
+                    If xa = Xv Then R.Add(Y(i)) : R.Add(Y(j))
+                ElseIf Xv >= Math.Min(xa, xb) AndAlso Xv <= Math.Max(xa, xb) Then
+                    R.Add(Find_VALinBetweenX(Xv, xa, Y(i), xb, Y(j)))
+                End If
+            Else
+                If (xa <= Xv AndAlso Xv < xb) OrElse (xb < Xv AndAlso Xv <= xa) Then
+                    R.Add(Find_VALinBetweenX(Xv, xa, Y(i), xb, Y(j)))
+                End If
+            End If
+        Next
+        If R.Count = 0 Then Return False
+        R.Sort()
+        If RemoveDuplicates Then R = R.Distinct.ToList
+        YatX = R.ToArray
+        Return True
     End Function
+    ''' <summary>As above for a closed path of points (IncludeVertices False).</summary>
     Public Function Inter_ClosedPath_MultiYatX(ByRef L As List(Of Dpoint), ByRef YatX() As Double, ByVal Xv As Double) As Boolean
-        Throw New NotImplementedException
+        If L Is Nothing Then YatX = Nothing : Return False
+        Return Inter_ClosedPath_MultiYatX(L.Select(Function(p) p.X).ToArray, L.Select(Function(p) p.Y).ToArray, YatX, Xv, False)
     End Function
+
+    ''' <summary>Ytop and Ybot become the highest and lowest Y of the closed path at Xv; False when the vertical misses it.</summary>
     Public Function Inter_ClosedPath_X(ByRef X() As Double, ByRef Y() As Double, ByRef Ytop As Double, ByRef Ybot As Double, ByVal Xv As Double) As Boolean
-        Throw New NotImplementedException
+        Dim V() As Double = Nothing
+        If Not Inter_ClosedPath_MultiYatX(X, Y, V, Xv, True) Then Return False
+        Ytop = V(V.GetUpperBound(0))
+        Ybot = V(0)
+        Return True
     End Function
+
+    ''' <summary>Xleft and Xright become the smallest and largest X of the closed path at level Yv; False when the level misses it.</summary>
     Public Function Inter_ClosedPath_Y(ByRef X() As Double, ByRef Y() As Double, ByRef Xleft As Double, ByRef Xright As Double, ByVal Yv As Double) As Boolean
-        Throw New NotImplementedException
+        Dim V() As Double = Nothing
+        If Not Inter_ClosedPath_MultiYatX(Y, X, V, Yv, True) Then Return False
+        Xleft = V(0)
+        Xright = V(V.GetUpperBound(0))
+        Return True
     End Function
+
+    ''' <summary>Position code of a point at a re-entrant (inward) corner, following the edge and corner codes 1 to 8 of Detect_RT_Wall_POS.</summary>
+    Public Const POS_REENTRANT_CORNER As Integer = 9
+
+    ''' <summary>
+    ''' POS_REENTRANT_CORNER when (Xv, Yv) is a vertex of the closed path at which the outline turns
+    ''' inward (a re-entrant corner), else 0.
+    ''' </summary>
     Public Function Inter_ClosePath_ReEntrant(ByRef X() As Double, ByRef Y() As Double, ByVal Xv As Double, ByVal Yv As Double) As Integer
-        Throw New NotImplementedException
+        If X Is Nothing OrElse Y Is Nothing Then Return 0
+        Dim n As Integer = Math.Min(X.GetUpperBound(0), Y.GetUpperBound(0))
+        If n > 0 AndAlso X(n) = X(0) AndAlso Y(n) = Y(0) Then n -= 1
+        If n < 2 Then Return 0
+        Dim Orientation As Double = Math.Sign(Region_Area(X.Take(n + 1).ToArray, Y.Take(n + 1).ToArray))
+        If Orientation = 0 Then Return 0
+        For i As Integer = 0 To n
+            If X(i) <> Xv OrElse Y(i) <> Yv Then Continue For
+            Dim p As Integer = If(i = 0, n, i - 1), q As Integer = If(i = n, 0, i + 1)
+            Dim Turn As Double = (X(i) - X(p)) * (Y(q) - Y(i)) - (Y(i) - Y(p)) * (X(q) - X(i))
+            If Turn * Orientation < 0.0# Then Return POS_REENTRANT_CORNER
+        Next
+        Return 0
     End Function
+
+    ''' <summary>
+    ''' Radius R and centre (Xc, Yc) of the circle through the three points; R = 0 (centre
+    ''' unchanged) when they lie on a line.
+    ''' </summary>
     Public Sub Circle_FindRadiusAndCenterFrom3Points(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal X3 As Double, ByVal Y3 As Double, ByRef R As Double, ByRef Xc As Double, ByRef Yc As Double)
-        Throw New NotImplementedException
+        Dim D As Double = 2.0# * (X1 * (Y2 - Y3) + X2 * (Y3 - Y1) + X3 * (Y1 - Y2))
+        If D = 0.0# Then R = 0.0# : Exit Sub
+        Dim S1 As Double = X1 * X1 + Y1 * Y1, S2 As Double = X2 * X2 + Y2 * Y2, S3 As Double = X3 * X3 + Y3 * Y3
+        Xc = (S1 * (Y2 - Y3) + S2 * (Y3 - Y1) + S3 * (Y1 - Y2)) / D
+        Yc = (S1 * (X3 - X2) + S2 * (X1 - X3) + S3 * (X2 - X1)) / D
+        R = Math.Sqrt((X1 - Xc) ^ 2 + (Y1 - Yc) ^ 2)
     End Sub
+
+    ''' <summary>Area common to two circles of diameters D1 and D2 whose centres are D apart.</summary>
     Public Function Area_InteresectionCircles(ByVal D1 As Double, ByVal D2 As Double, ByVal D As Double) As Double
-        Throw New NotImplementedException
+        Dim r1 As Double = 0.5 * D1, r2 As Double = 0.5 * D2
+        D = Math.Abs(D)
+        If D >= r1 + r2 Then Return 0.0#
+        If D <= Math.Abs(r1 - r2) Then Return Math.PI * Math.Min(r1, r2) ^ 2
+        Dim a1 As Double = Math.Acos(Math.Max(-1.0#, Math.Min(1.0#, (D * D + r1 * r1 - r2 * r2) / (2.0# * D * r1))))
+        Dim a2 As Double = Math.Acos(Math.Max(-1.0#, Math.Min(1.0#, (D * D + r2 * r2 - r1 * r1) / (2.0# * D * r2))))
+        Return r1 * r1 * (a1 - Math.Sin(2.0# * a1) / 2.0#) + r2 * r2 * (a2 - Math.Sin(2.0# * a2) / 2.0#)
     End Function
+
+    ''' <summary>X0 becomes the A-weighted mean of X (the centroid of a group of areas A at X); False when the areas add up to 0.</summary>
     Public Function AverageXA(ByRef A() As Double, ByRef X() As Double, ByRef X0 As Double) As Boolean
-        Throw New NotImplementedException
+        If A Is Nothing OrElse X Is Nothing Then Return False
+        Dim SA As Double = 0.0#, SAX As Double = 0.0#
+        For i As Integer = 0 To Math.Min(A.GetUpperBound(0), X.GetUpperBound(0))
+            SA += A(i)
+            SAX += A(i) * X(i)
+        Next
+        If SA = 0.0# Then Return False
+        X0 = SAX / SA
+        Return True
     End Function
+
+    ''' <summary>Second moment of the areas A at X about X0: Σ A·(X - X0)².</summary>
     Public Function MomentInertia_Agroup(ByRef A() As Double, ByRef X() As Double, ByVal X0 As Double) As Double
-        Throw New NotImplementedException
+        If A Is Nothing OrElse X Is Nothing Then Return 0.0#
+        Dim S As Double = 0.0#
+        For i As Integer = 0 To Math.Min(A.GetUpperBound(0), X.GetUpperBound(0))
+            S += A(i) * (X(i) - X0) ^ 2
+        Next
+        Return S
     End Function
 #End Region
 
 #Region "Sections and loads"
+    ''' <summary>Area of a pipe of outside diameter D and wall thickness t, rounded to Decimals.</summary>
     Public Function PipeA(ByVal D As Double, ByVal t As Double, ByVal Decimals As Integer) As Double
-        Throw New NotImplementedException
+        Return Math.Round(Math.PI / 4.0# * (D ^ 2 - (D - 2.0# * t) ^ 2), Decimals)
     End Function
+    ''' <summary>Moment of inertia of the pipe, rounded to Decimals.</summary>
     Public Function PipeI(ByVal D As Double, ByVal t As Double, ByVal Decimals As Integer) As Double
-        Throw New NotImplementedException
+        Return Math.Round(Math.PI / 64.0# * (D ^ 4 - (D - 2.0# * t) ^ 4), Decimals)
     End Function
+    ''' <summary>Elastic section modulus I / (D/2) of the pipe, rounded to Decimals.</summary>
     Public Function PipeSxx(ByVal D As Double, ByVal t As Double, ByVal Decimals As Integer) As Double
-        Throw New NotImplementedException
+        If D = 0.0# Then Return 0.0#
+        Return Math.Round(Math.PI / 32.0# * (D ^ 4 - (D - 2.0# * t) ^ 4) / D, Decimals)
     End Function
+    ''' <summary>Plastic section modulus (D³ - (D - 2t)³) / 6 of the pipe, rounded to Decimals.</summary>
     Public Function PipeZ(ByVal D As Double, ByVal t As Double, ByVal Decimals As Integer) As Double
-        Throw New NotImplementedException
+        Return Math.Round((D ^ 3 - (D - 2.0# * t) ^ 3) / 6.0#, Decimals)
     End Function
-    Public Function Point_Load_Boussinesq_Sz_3D(ByVal P As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal Z0 As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal v As Double, ByVal A9 As Double) As Double
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' Vertical stress (Boussinesq, elastic half-space) at the point (X, Y) of elevation Z under a
+    ''' point load P acting at (X0, Y0) at elevation Z0: 3·P·z³ / (2·π·R⁵), z = Z0 - Z. 0 at or
+    ''' above the load level. v (Poisson's ratio) and Theta do not enter the vertical stress.
+    ''' </summary>
+    Public Function Point_Load_Boussinesq_Sz_3D(ByVal P As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal Z0 As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal v As Double, ByVal Theta As Double) As Double
+        Dim zz As Double = Z0 - Z
+        If zz <= 0.0# Then Return 0.0#
+        Dim R As Double = Math.Sqrt((X - X0) ^ 2 + (Y - Y0) ^ 2 + zz ^ 2)
+        Return 3.0# * P * zz ^ 3 / (2.0# * Math.PI * R ^ 5)
     End Function
-    Public Function Point_Load_Boussinesq_Sx_3D(ByVal P As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal Z0 As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal v As Double, ByVal A9 As Double) As Double
-        Throw New NotImplementedException
+
+    ''' <summary>
+    ''' Horizontal normal stress (Boussinesq) in the direction at plan angle Theta (radians from
+    ''' +X) at (X, Y, Z) under a point load P at (X0, Y0, Z0), Poisson's ratio v:
+    ''' P/(2π)·[3·x²·z/R⁵ - (1 - 2v)·((x² - y²)/(R·r²·(R + z)) + y²·z/(R³·r²))], with x along
+    ''' Theta, y across it, r the plan distance and z = Z0 - Z. 0 at or above the load level.
+    ''' </summary>
+    Public Function Point_Load_Boussinesq_Sx_3D(ByVal P As Double, ByVal X0 As Double, ByVal Y0 As Double, ByVal Z0 As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal v As Double, ByVal Theta As Double) As Double
+        Dim zz As Double = Z0 - Z
+        If zz <= 0.0# Then Return 0.0#
+        Dim DX As Double = X - X0, DY As Double = Y - Y0
+        Dim xl As Double = DX * Math.Cos(Theta) + DY * Math.Sin(Theta)
+        Dim yl As Double = -DX * Math.Sin(Theta) + DY * Math.Cos(Theta)
+        Dim r2 As Double = xl * xl + yl * yl
+        Dim R As Double = Math.Sqrt(r2 + zz * zz)
+        Dim S As Double = 3.0# * xl * xl * zz / R ^ 5
+        If r2 > 0.0# Then S -= (1.0# - 2.0# * v) * ((xl * xl - yl * yl) / (R * r2 * (R + zz)) + yl * yl * zz / (R ^ 3 * r2))
+        Return P / (2.0# * Math.PI) * S
     End Function
-    Public Sub Move_All(ByVal A1 As Integer, ByVal D As Double, ByRef DS As MOD_DesignSectionClass.DesignSection, ByVal B1 As Boolean, ByVal B2 As Boolean, ByVal B3 As Boolean, ByVal B4 As Boolean, ByVal B5 As Boolean, ByVal B6 As Boolean, ByVal B7 As Boolean, ByVal B8 As Boolean, ByRef P3 As MOD_3D_Project.Project3D_Deep)
-        Throw New NotImplementedException
-    End Sub
 #End Region
 
 End Module

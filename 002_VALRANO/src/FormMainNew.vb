@@ -1,0 +1,71 @@
+''' <summary>
+''' The main window: the project plan (FRM_DrawPlanNew) on the left, the current design section and the
+''' analysis log on the right, and a menu that reaches the program's screens and calculations. Each
+''' entry acts on the global Project3D and the current design section nDesignSection.
+''' </summary>
+Public Class FormMainNew
+
+    Public PlanView As FRM_DrawPlanNew
+    ''' <summary>The trial surface of a running wedge search, drawn over the section view.</summary>
+    Public TemporarySurface As MOD_SlopeActivePassive.CriticalFailureSearch
+
+    Public Sub New()
+        InitializeComponent()
+        PlanView = New FRM_DrawPlanNew(nDesignSection, True)
+        PlanView.Dock = DockStyle.Fill
+        SPLIT_Main.Panel1.Controls.Add(PlanView)
+        BuildMenu()
+        LBL_Status.Text = GeneralLicStatus
+    End Sub
+
+    Public Sub SetTemporarySurfaceForAutoIteration(ByRef CFS As MOD_SlopeActivePassive.CriticalFailureSearch)
+        TemporarySurface = CFS
+        PIC_Section.Invalidate()
+    End Sub
+
+    Private Function Entry(ByVal Parent As ToolStripMenuItem, ByVal Text As String, ByVal Action As Action) As ToolStripMenuItem
+        Dim Item As New ToolStripMenuItem(Text)
+        AddHandler Item.Click, Sub(s, e)
+                                   Action()
+                                   PlanView.Refresh()
+                                   PIC_Section.Invalidate()
+                               End Sub
+        Parent.DropDownItems.Add(Item)
+        Return Item
+    End Function
+
+    Private Sub BuildMenu()
+        Dim MenuFile As New ToolStripMenuItem("File")
+        Dim MenuSection As New ToolStripMenuItem("Design section")
+        Dim MenuProject As New ToolStripMenuItem("Project")
+        Dim MenuCalc As New ToolStripMenuItem("Calculate")
+        Dim MenuHelp As New ToolStripMenuItem("Licence")
+        MenuMain.Items.AddRange(New ToolStripItem() {MenuFile, MenuSection, MenuProject, MenuCalc, MenuHelp})
+
+        Entry(MenuFile, "Exit", Sub() Close())
+
+        Entry(MenuSection, "Wizard...", Sub()
+                                            Dim F As New FRM_Wizard(nDesignSection)
+                                        End Sub)
+        Entry(MenuSection, "Surcharges...", Sub()
+                                                Dim F As New FRM_Surcharges_Man(0, nDesignSection)
+                                            End Sub)
+
+        Entry(MenuCalc, "Analyze current design section", Sub() CalculateCurrentSection())
+
+        Entry(MenuHelp, "Licence status...", Sub()
+                                                 Dim F As New FRM_Marks()
+                                             End Sub)
+    End Sub
+
+    Private Sub CalculateCurrentSection()
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim Scratch As New MOD_ScratchWriter.ScratchWriter
+        Dim Me1 As FormMainNew = Me
+        TXT_Anal_PRG.Text = ""
+        Scratch.StartFile(nDesignSection)
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(Project3D, Scratch, DS, TXT_Anal_PRG, TXT_Anal_PRG, nDesignSection, PBAR, 0, Me1, True, False)
+        Scratch.CloseFile()
+    End Sub
+
+End Class

@@ -1,0 +1,136 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+Public Class DesignSectionTests
+
+    ' A small SI project: one wall section, one tieback and one strut section, one sand (soil 1)
+    ' and boring 1 made of it from elevation 100, three soil codes, and one design section.
+    Private Shared Function NewProject() As MOD_3D_Project.Project3D_Deep
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.nDesignSection = 0
+        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        ModMain.SetDefaultMaterials(2, P3)
+        ReDim P3.WallSections(0)
+        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        ReDim P3.Struts(0)
+        P3.Struts(0) = New MOD_Struts.Strut
+        ReDim P3.Soils(1)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
+        Dim B As New MOD_BoringClass.Boring(False)
+        B.MyLayers(1).EL = 100
+        P3.Borings.Add(B)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
+        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Return P3
+    End Function
+
+    ' Job: build a design section with FRM_Wizard without its dialog. Ground at 100, excavation
+    ' to 88, water at 95, tiebacks at 97 and 93, 6 of embedment: the wall stands from 100 to 82;
+    ' stage 0 is the untouched ground, each support has a dig stage and an install stage, and the
+    ' last stage digs to 88; the water is at 95 behind the wall and at the dig level in front.
+    <Fact>
+    Public Sub WizardWithoutDialogBuildsStagesSupportsAndSoilsFromTheNumbers()
+        Dim P3 = NewProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+
+        Assert.Equal(100.0, DS.Staging(0).MyWall.Top, 6)
+        Assert.Equal(18.0, DS.Staging(0).MyWall.L, 6)
+        Assert.Equal(0, DS.GetNumberOfWalls())
+
+        Assert.Equal(2, DS.Supports.Count)
+        Assert.Equal(New Double() {97.0, 93.0}, DS.Supports.Select(Function(s) CDbl(s.Z)).ToArray())
+        Assert.Equal(New Integer() {2, 4}, DS.Supports.Select(Function(s) DS.GetSupportFirstStage(s)).ToArray())
+
+        Assert.Equal(5, DS.GetNumberOfStages())
+        Assert.Equal(100.0, DS.GetExcavationLevel(0, 0), 6)
+        Assert.Equal(96.5, DS.GetExcavationLevel(0, 1), 6)
+        Assert.Equal(92.5, DS.GetExcavationLevel(0, 3), 6)
+        Assert.Equal(88.0, DS.GetExcavationLevel(0, 5), 6)
+        Assert.Equal(95.0, DS.Water(0, 5).Z, 6)
+        Assert.Equal(88.0, DS.Water(0, 5).Zexc, 6)
+
+        Assert.Equal(1, DS.BoringIndex)
+        Dim Layer = P3.Borings(DS.BoringIndex).MyLayers(1)
+        Assert.Equal("Sand", P3.Soils(Layer.LayerIndx).Name)
+    End Sub
+
+    ' Job: edit the model through DeepCommandCenters. A stage added to a section with a tieback
+    ' and a surcharge gives both a new stage entry; a right wall is added and deleted again.
+    <Fact>
+    Public Sub CommandCentreAddsStageSupportSurchargeAndWall()
+        Dim P3 = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim CC = MOD_DeepCommandCenter.DeepCommandCenter
+        Dim Stage0 As Integer = 0
+        Dim Wall0 As Integer = 0
+
+        CC.AddTieback(P3, DS, Stage0, Stage0, Wall0, 3.0, True)
+        Assert.Equal(1, DS.Supports.Count)
+        CC.AddNewSurfaceSurcharge(DS.Surcharges, DS.MyWall(0).X - 10, 0, DS.MyWall(0).X - 2, 0, 10, 0, DS, Stage0)
+        Assert.Equal(1, DS.Surcharges.Count)
+
+        CC.AddStageDS(DS, P3)
+        Assert.Equal(1, DS.GetNumberOfStages())
+        Assert.Equal(1, DS.StageCur)
+        Assert.True(DS.Supports(0).IsActive(1))
+        Assert.True(DS.Surcharges(0).IsActive(1))
+        Assert.Equal(DS.Surcharges(0).qZ(0, 0), DS.Surcharges(0).qZ(0, 1), 9)
+
+        CC.ADD_RIGHTWALL(DS, P3)
+        Assert.Equal(1, DS.GetNumberOfWalls())
+        Assert.True(DS.UseRightWall)
+        Assert.Equal(2, DS.Staging(1).S.Count)
+        Dim W1 As Integer = 1
+        CC.DELETE_WALL(W1, DS, Stage0, P3)
+        Assert.Equal(0, DS.GetNumberOfWalls())
+        Assert.False(DS.UseRightWall)
+        Assert.Equal(1, DS.Supports.Count)
+    End Sub
+
+    ' A copy shares no item with its source: changing the copy's support, stage surface or name
+    ' leaves the source as it was, and a linked copy keeps its own name.
+    <Fact>
+    Public Sub CopyDesignSectionCopiesItemsNotReferences()
+        Dim P3 = NewProject()
+        Dim A As DesignSection = P3.DesignSections(0)
+        A.Name = "A"
+        A.AddStage(P3)
+        Dim B As New DesignSection
+        A.Copy_DesignSection(B, True, True, True, True, True, True, True, True, True, True, False, True, True, P3)
+        Assert.Equal("A", B.Name)
+        Assert.Equal(A.GetNumberOfStages(), B.GetNumberOfStages())
+        B.Staging(0).S(1).SurfaceR(0).Y -= 5
+        Assert.NotEqual(A.Staging(0).S(1).SurfaceR(0).Y, B.Staging(0).S(1).SurfaceR(0).Y)
+
+        Dim C As New DesignSection With {.Name = "C"}
+        A.Copy_DesignSection(C, True, True, True, True, True, True, False, False, False, False, False, True, True, P3)
+        Assert.Equal("C", C.Name)
+        Assert.Equal(A.GetNumberOfStages(), C.GetNumberOfStages())
+    End Sub
+
+    ' A linked section follows its parent: GetMyDSparent finds the parent and ExamineAllLinks
+    ' copies the parent's stages into it.
+    <Fact>
+    Public Sub LinkedSectionFollowsItsParent()
+        Dim P3 = NewProject()
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        P3.DesignSections(1).LinkToDesignSection = True
+        P3.DesignSections(1).LinkIndex = 0
+        Assert.Equal(0, MOD_DesignSections.GetMyDSparent(P3.DesignSections, 1))
+        Assert.Equal(0, MOD_DesignSections.GetMyDSparent(P3.DesignSections, 0))
+        P3.DesignSections(0).AddStage(P3)
+        MOD_DesignSections.ExamineAllLinks(1, P3.DesignSections)
+        Assert.Equal(1, P3.DesignSections(1).GetNumberOfStages())
+        Assert.Equal("Design Section 2", P3.DesignSections(1).Name)
+    End Sub
+
+End Class

@@ -1,0 +1,122 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+Public Class SoilTests
+
+    ' A small SI project (as in DesignSectionTests): one sand (soil 1, phi 32, gt 20, gd 19) and
+    ' boring 1 of it from elevation 100, and one design section built by the wizard without its
+    ' dialog: ground at 100, dig to 88, water at 95, tiebacks at 97 and 93, 6 of embedment.
+    Private Shared Function NewSection(ByRef P3 As MOD_3D_Project.Project3D_Deep) As DesignSection
+        P3 = New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.nDesignSection = 0
+        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        ModMain.SetDefaultMaterials(2, P3)
+        ReDim P3.WallSections(0)
+        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        ReDim P3.Struts(0)
+        P3.Struts(0) = New MOD_Struts.Strut
+        ReDim P3.Soils(1)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
+        Dim B As New MOD_BoringClass.Boring(False)
+        B.MyLayers(1).EL = 100
+        P3.Borings.Add(B)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
+        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+        Return P3.DesignSections(0)
+    End Function
+
+    ' Job: earth-pressure coefficients of a soil. For a soil of 30 degrees the program's formulas
+    ' give the textbook values: Rankine Ka = 1/3 and Kp = 3; Coulomb, EC7 Annex C and Lancellotta
+    ' fall back to Rankine on a smooth vertical wall and level ground; Coulomb with 20 degrees of
+    ' wall friction gives Ka = 0.297 (textbook Coulomb tables); the
+    ' at-rest coefficient of a normally consolidated sand is 1 - sin 30 = 0.5.
+    <Fact>
+    Public Sub EarthPressureCoefficientsMatchTextbookValues()
+        Dim S As New MODsoils.Soil With {.FR = 30}
+        Dim phi As Double = S.FR * Math.PI / 180
+        Assert.Equal(1 / 3, MODsoils.Rankine_Ka(S.FR, False), 9)
+        Assert.Equal(3.0, MODsoils.Rankine_Kp(phi, True), 9)
+        Assert.Equal(1 / 3, MODsoils.Coulomb_Ka(phi, Math.PI / 2, 0, 0, True, True), 9)
+        Assert.Equal(3.0, MODsoils.Coulomb_Kp(phi, 0, Math.PI / 2, 0, True, True, 0, 0), 9)
+        Assert.Equal(3.0, MODsoils.EC7_Kp(phi, 0, Math.PI / 2, 0, True, True), 9)
+        Assert.Equal(3.0, MODsoils.Lancellota_Kp(phi, 0, 0, True, True, 0, 0), 9)
+        Assert.Equal(0.297, MODsoils.Coulomb_Ka(30, 90, 0, 20, False, False), 3)
+        Assert.Equal(0.5, MODsoils.Ko_MayneKullhawy_1982_Sands(1.0, S.FR), 9)
+    End Sub
+
+    ' Job: soil layers estimated from an SPT log (MOD_DeepCommandCenter.8 with Soil_Equations).
+    ' Four tests of N = 20 in the top layer (100 to 90) give a layer whose modulus and unit weight
+    ' are the SPT correlations for N = 20, and whose friction (Kulhawy and Mayne, with the 50 %
+    ' value of the spread) is the mean of the estimates at the four test depths.
+    <Fact>
+    Public Sub LayerFromSptLogTakesTheSoilEquationValues()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS = NewSection(P3)
+        Dim B = P3.Borings(DS.BoringIndex)
+        Dim SPT As New MOD_SPT.SPT_Record With {.TopEL = 100}
+        ReDim SPT.DP(3)
+        For k As Integer = 0 To 3
+            SPT.DP(k).Z = 2 + 2 * k
+            SPT.DP(k).SPT = 20
+        Next
+        Dim EQ As New MOD_Soil_Equations.Soil_Equations With {
+            .SoilFrictionSPT_Equation = MOD_Soil_Equations.Soil_Equations.SoilFrictionSPT_Kullhawy_Mayne1990,
+            .EstimateE_FromSPT = True, .RANGE_PERCENT = 50}
+        Dim CC As New MOD_DeepCommandCenter.DeepCommandCenters
+        Dim EL1 As Double = 100, EL2 As Double = 90, SandType As Integer = 0
+
+        Dim L = CC.EstimateSoilLayerFromSPT(P3.Soils(1), EL1, EL2, SPT, DS, B, SandType, EQ, P3.Soils, P3.Slabs, P3)
+
+        Assert.Equal(MODsoils.Soil_EST_E_RandolphNSPT(20, 0.4, 2), L.E, 6)
+        Assert.Equal(MODsoils.Soil_EST_GT_Nspt(20, 0, 2), L.Gt, 6)
+        Dim FRsum As Double = 0
+        For k As Integer = 0 To 3
+            Dim N As Double = 20, EL As Double = 100 - SPT.DP(k).Z
+            FRsum += CC.EstimateSoilFromSPT(DS, B, SandType, EQ, N, EL, P3.Soils(1), P3.Soils, P3.Slabs, P3).FR
+        Next
+        Assert.Equal(FRsum / 4, L.FR, 6)
+        Assert.InRange(L.FR, 30.0, 50.0)
+    End Sub
+
+    ' Job: the water pressures of a stage. In the last stage (water 95 behind the wall, dig level
+    ' 88 in front) the hydrostatic mode gives gw * head on each side; the one-dimensional flow
+    ' mode loses the 7 of head evenly along the 19 of path around the toe at 82, so both sides
+    ' carry the same pressure there: (95 - 7 * 13 / 19 - 82) gw.
+    <Fact>
+    Public Sub StageWaterPressuresHydrostaticAndAroundTheToe()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS = NewSection(P3)
+        Dim n As Integer = DS.GetNumberOfStages()
+        Dim ST = DS.Staging(0).S(n)
+        Dim gw As Double = DS.Staging(0).Water.g * DS.ProjectInfo.ConvG
+        Dim W As New MOD_WallTemplate.WallResults
+        W.x = DS.Staging(0).MyWall.X
+        W.EL = New Double() {100, 95, 90, 88, 85, 82}
+        ReDim W.WpresL(5, n), W.WpresR(5, n)
+
+        ST.Water.Mode = 1
+        MODwater.Calculate_WaterPressures(n, W, ST, ST.Water, Nothing, DS.ProjectInfo, P3.Soils, Nothing, DS, False, DS.Staging(0).MyWall, False, Nothing, P3)
+        Assert.Equal(0.0, W.WpresL(1, n), 9)
+        Assert.Equal(5 * gw, W.WpresL(2, n), 9)
+        Assert.Equal(0.0, W.WpresR(2, n), 9)
+        Assert.Equal(3 * gw, W.WpresR(4, n), 9)
+        Assert.Equal(5 * gw, MODwater.Water_UatXYZ(n, DS, W.x - 1, 0, 90, DS.ProjectInfo), 9)
+
+        ST.Water.Mode = 2
+        MODwater.Calculate_WaterPressures(n, W, ST, ST.Water, Nothing, DS.ProjectInfo, P3.Soils, Nothing, DS, False, DS.Staging(0).MyWall, False, Nothing, P3)
+        Dim uToe As Double = (95 - 7.0 * 13 / 19 - 82) * gw
+        Assert.Equal(uToe, W.WpresL(5, n), 9)
+        Assert.Equal(uToe, W.WpresR(5, n), 9)
+        Assert.True(W.WpresL(2, n) < 5 * gw)
+    End Sub
+
+End Class
