@@ -124,7 +124,7 @@ Public Class Main
         ' through the worker.
         AnalysisResults = e.ProgressPercentage
         ' Every ReportProgress call must pass a non-null user state, or this line throws.
-        Me.RichTextBox1.Text = RichTextBox1.Text + vbNewLine + e.UserState.ToString
+        Me.RichTextBox1.AppendText(vbNewLine + e.UserState.ToString)
 
         ' Moving the caret to the end before scrolling keeps the newest line in view.
         RichTextBox1.SelectionStart = RichTextBox1.Text.Length

@@ -7,7 +7,7 @@ Public Class FormMainNew
 
     Public PlanView As FRM_DrawPlanNew
     ''' <summary>The trial surface of a running wedge search, drawn over the section view.</summary>
-    Public TemporarySurface As MOD_SlopeActivePassive.CriticalFailureSearch
+    Friend TemporarySurface As MOD_SlopeActivePassive.CriticalFailureSearch
 
     Public Sub New()
         InitializeComponent()
@@ -18,10 +18,17 @@ Public Class FormMainNew
         LBL_Status.Text = GeneralLicStatus
     End Sub
 
-    Public Sub SetTemporarySurfaceForAutoIteration(ByRef CFS As MOD_SlopeActivePassive.CriticalFailureSearch)
+    Friend Sub SetTemporarySurfaceForAutoIteration(ByRef CFS As MOD_SlopeActivePassive.CriticalFailureSearch)
         TemporarySurface = CFS
         PIC_Section.Invalidate()
     End Sub
+
+    Private Shared ReadOnly PlanCommands() As String = {"PushMovePlan", "PushErase", "PushDrawPerimeter3D", "PushDrawWallSegment3D",
+        "PushSplit3D", "PushAddStrut3D", "PushAddAnchor3D", "PushAddWaleStrutConfig3D", "PushDrawWalerFull3D", "PushDesignSupport",
+        "PushAddFooting", "PushAddUniformAreaLoad", "PushAddTunnel3D", "PushDraw2DDesignsSection", "PushDraw2DDesignSectionsAtTunnels",
+        "PushDraw2DDesignSectionsAtEmbankment", "PushDrawCrossSection", "PushDrawEmbankmentAlignment", "PushDrawMapRegion",
+        "PushDrawSubwayAllignment", "PushDrawSubwayStationAtLine", "PushDrawUtilityAllignment", "PushPositionBoringOnMap",
+        "PushPositionAddBoringOnMap"}
 
     Private Function Entry(ByVal Parent As ToolStripMenuItem, ByVal Text As String, ByVal Action As Action) As ToolStripMenuItem
         Dim Item As New ToolStripMenuItem(Text)
@@ -39,8 +46,16 @@ Public Class FormMainNew
         Dim MenuSection As New ToolStripMenuItem("Design section")
         Dim MenuProject As New ToolStripMenuItem("Project")
         Dim MenuCalc As New ToolStripMenuItem("Calculate")
+        Dim MenuPlan As New ToolStripMenuItem("Plan commands")
         Dim MenuHelp As New ToolStripMenuItem("Licence")
-        MenuMain.Items.AddRange(New ToolStripItem() {MenuFile, MenuSection, MenuProject, MenuCalc, MenuHelp})
+        MenuMain.Items.AddRange(New ToolStripItem() {MenuFile, MenuSection, MenuProject, MenuPlan, MenuCalc, MenuHelp})
+
+        ' The plan view acts on a mouse click according to the command that is active.
+        For Each Cmd As String In PlanCommands
+            Dim Name As String = Cmd
+            Entry(MenuPlan, System.Text.RegularExpressions.Regex.Replace(Name.Substring(4), "([a-z0-9])([A-Z])", "$1 $2"), Sub() DeepCommandManager.Activate(Name))
+        Next
+        Entry(MenuPlan, "End command", Sub() DeepCommandManager.ResetAllCommand())
 
         Entry(MenuFile, "Exit", Sub() Close())
 

@@ -93,7 +93,7 @@ Partial Module MOD_DeepCalculator
         Return Qs
     End Function
     '
-    Public Function SVE(ByRef Slabs() As ConcreteSection, ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByVal ELW As Double, ByVal u As Double, ByRef MyB As Boring, ByVal AddWaterAboveY As Boolean, ByVal MyU As Integer, ByRef MySoils() As Soil, ByRef DS As DesignSection, ByRef IncludeFieldSurchargesB As Boolean, ByRef UseCustomLineMode As Boolean, ByRef tempUserCode As General_SoilCode, ByRef IncludeSlabsB As Boolean, ByRef P3 As Project3D_Deep) As Double
+    Public Function SVE(ByRef Slabs() As ConcreteSection, ByVal MyN As Integer, ByVal X As Double, ByVal Y As Double, ByVal ELW As Double, ByVal u As Double, ByRef MyB As Boring, ByVal AddWaterAboveY As Boolean, ByVal MyU As Integer, ByRef MySoils() As Soil, ByRef DS As DesignSection, ByRef IncludeFieldSurchargesB As Boolean, ByRef UseCustomLineMode As Boolean, ByRef tempUserCode As General_SoilCode, Optional ByRef IncludeSlabsB As Boolean = False, Optional ByRef P3 As Project3D_Deep = Nothing) As Double
         Dim Qs As Double
         Dim Qslab As Double
         Dim T As Integer

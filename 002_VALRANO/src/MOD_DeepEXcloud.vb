@@ -23,7 +23,7 @@ Module MOD_DeepEXcloud
 
         Public CheckAtIntervals As Boolean
         Public IntervalSeconds As Integer = 10 * 60.0
-        Public dcloud As DeepExCloud.CloudServiceWrapper
+        Public dcloud As New DeepExCloud.CloudServiceWrapper
         'user name
         Public UserName As String
         'Password

@@ -188,7 +188,7 @@ Module MOD_DesignSectionClass
         Public UseCNmethodForSupportStiffness As Boolean
         Public UseCustomResultAxisElevation As Boolean
         Public CustomAxisElevationDifference As Double
-        Public SlopeSR(0) As MOD_SlopeStabl.SlopeSearch
+        Public SlopeSR() As MOD_SlopeStabl.SlopeSearch = {New MOD_SlopeStabl.SlopeSearch}
         Public FE_HardeningSoil_Solution As Integer
         Public FE_TensionCutoffMode As Integer
         Public FE_RefineMeshSurfaces As Boolean
@@ -802,10 +802,10 @@ Module MOD_DesignSectionClass
             If Staging(1).MyWall.UseRT_Wall Then Return False
             Return BaseWallIsActive(1, GetNumberOfStages())
         End Function
-        ''' <summary>Marks each wall inclined when its inclination angle is not zero.</summary>
+        ''' <summary>A wall that is not inclined stands vertical: its inclination angle is set to zero.</summary>
         Public Sub SetInclinedWallAngles()
             For Each H As MOD_StageHolders.StageHolder In Staging
-                H.MyWall.WallIsInclined = (Math.Abs(H.MyWall.BetaWall) > 0.000001)
+                If Not H.MyWall.WallIsInclined Then H.MyWall.BetaWall = 0
             Next
         End Sub
         ''' <summary>
@@ -1401,24 +1401,56 @@ Module MOD_DesignSectionClass
                 Next
             Next
         End Sub
-        ''' <summary>A wall that uses a gravity (RT) wall takes that wall's data from the project's RT wall sections.</summary>
+        ''' <summary>A wall that uses a gravity (RT) wall takes the type of its gravity wall section.</summary>
         Public Sub PassRTwallTypeFromSections(ByRef P3 As MOD_3D_Project.Project3D_Deep)
             For Each H As MOD_StageHolders.StageHolder In Staging
                 If H.MyWall.UseRT_Wall AndAlso H.MyWall.MyRT_WallIndex >= 0 AndAlso H.MyWall.MyRT_WallIndex < P3.RT_WallSections.Count Then
-                    Copy_RT_Wall(P3.RT_WallSections(H.MyWall.MyRT_WallIndex), H.RT_Wal)
+                    H.RT_Wal.Type = P3.RT_WallSections(H.MyWall.MyRT_WallIndex).Type
+                    H.RT_Wal.GeneralType = P3.RT_WallSections(H.MyWall.MyRT_WallIndex).GeneralType
                 End If
             Next
         End Sub
-        ''' <summary>Wall section and material indexes that point past the project's tables fall back to the first entry.</summary>
+        ''' <summary>
+        ''' The wall sections used by the section's walls and wall elements take the properties of
+        ''' their materials: concrete strength, tensile strength, modulus and unit weight from
+        ''' Concrete(ConcMatIndex), rebar yield from RebarSteel(ConcSteelIndex), steel yield, modulus
+        ''' and unit weight from Steel(SteelMatIndex). Indexes past the tables fall back to the
+        ''' first entry.
+        ''' </summary>
         Public Sub PassToDS_WallSec_Mat(ByRef Steel() As StructuralMaterial, ByRef RebarSteel() As StructuralMaterial, ByRef Concrete() As StructuralMaterial, ByRef P3 As MOD_3D_Project.Project3D_Deep)
+            Dim Used As New List(Of Integer)
             For Each H As MOD_StageHolders.StageHolder In Staging
                 H.MyWall.MyWallIndex = InRange(H.MyWall.MyWallIndex, P3.WallSections)
+                If Not Used.Contains(H.MyWall.MyWallIndex) Then Used.Add(H.MyWall.MyWallIndex)
             Next
             For Each WE As MOD_WallElements.WallElement In WallElements
                 If WE.WallProperty Is Nothing Then Continue For
                 For k As Integer = 0 To WE.WallProperty.GetUpperBound(0)
                     WE.WallProperty(k) = InRange(WE.WallProperty(k), P3.WallSections)
+                    If Not Used.Contains(WE.WallProperty(k)) Then Used.Add(WE.WallProperty(k))
                 Next
+            Next
+            For Each i As Integer In Used
+                Dim WS As MOD_Walls.Wall = P3.WallSections(i)
+                If Concrete IsNot Nothing AndAlso Concrete.Length > 0 Then
+                    WS.ConcMatIndex = InRange(WS.ConcMatIndex, Concrete)
+                    Dim C As StructuralMaterial = Concrete(WS.ConcMatIndex)
+                    WS.Fc = C.Fc
+                    WS.FcTP = C.Fctp
+                    WS.Econc = C.E
+                    WS.gConc = C.g
+                End If
+                If RebarSteel IsNot Nothing AndAlso RebarSteel.Length > 0 Then
+                    WS.ConcSteelIndex = InRange(WS.ConcSteelIndex, RebarSteel)
+                    WS.FyRebar = RebarSteel(WS.ConcSteelIndex).Ft(0)
+                End If
+                If Steel IsNot Nothing AndAlso Steel.Length > 0 Then
+                    WS.SteelMatIndex = InRange(WS.SteelMatIndex, Steel)
+                    Dim S As StructuralMaterial = Steel(WS.SteelMatIndex)
+                    WS.FySteel = S.Ft(0)
+                    WS.Esteel = S.E
+                    WS.gSteel = S.g
+                End If
             Next
         End Sub
         ''' <summary>

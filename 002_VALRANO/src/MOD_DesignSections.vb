@@ -162,7 +162,8 @@ Module MOD_DesignSections
     ''' <summary>
     ''' Applies the earth-thrust settings to the section: every stage gets its active and passive
     ''' thrust calculators, and in user mode (ThrustModeAuto False) the driving pressure method
-    ''' ThrustUserMode. With OptOnlyStage only stage MyN is changed.
+    ''' ThrustUserMode. With OptOnlyStage only stage MyN is changed. KaMethod and KpMethod are not
+    ''' applied to the stages.
     ''' </summary>
     Public Sub ThrustMode_ApplySettingsToDS(ByRef DS As DesignSection, ByVal ThrustModeAuto As Boolean, ByVal ThrustUserMode As Integer, ByVal KaMethod As Integer, ByVal KpMethod As Integer, ByVal OptOnlyStage As Boolean, ByVal MyN As Integer)
         For w As Integer = 0 To DS.GetNumberOfWalls()

@@ -2767,7 +2767,7 @@ JPOINT:
         Implements CalnotoCadMark2.VertexProvider
         Public PT As List(Of CalnotoCadMark2.sVector3)
 
-        Public Function GetPointByIndex(index As Integer) As CalnotoCadMark2.sVector3 Implements CalnotoCadMark2.VertexProvider.GetPointByIndex
+        Public Function GetPointByIndex(index As Integer) As CalnotoCadMark2.searchableByPosition Implements CalnotoCadMark2.VertexProvider.GetPointByIndex
 
             Return PT(index)
         End Function

@@ -16,9 +16,6 @@ Partial Module MOD_Struts3D
         Public AngleXY#
         Public Luser#
         Public Tag$
-        Public AttachedStartPlateTag$
-        Public AttachedEndPlateTag$
-        Public EndConnectionItemTag$
 
 
         Public Function fixTransitions(ByRef segList As List(Of HYDstrutComponent), ByRef refStrut As HydraulicStrut) As Boolean

@@ -125,7 +125,7 @@ SkipWallCheck1a:
         Next
         'Right Wall Warnings
         If DS.UseRightWall = True Then
-            Select Case DS.MyWall(10).DFrictionType
+            Select Case DS.MyWall(1).DFrictionType
                 Case 0
                 Case 1
                     If DS.Staging(1).MyWall.DFRP = 0.0 Then Exit Select

@@ -216,6 +216,7 @@ Partial Class systematicInteractor
         Dim proc = System.Diagnostics.Process.Start(runProcess)
         proc.WaitForExit()
         Dim exitCode As Integer = proc.ExitCode
+        If exitCode = 255 Then exitCode = -1 ' -1 reads back as 255 where exit codes are one byte
         ' An exit code of -1 means every stage converged. Any other code is read as the 1-based
         ' number of the stage that failed. For example, exit code 3 marks stages 0 and 1 as
         ' calculated and stage 2 as failed. Stages after the failed one are left untouched.

@@ -271,7 +271,7 @@ Nextstep:
     ''' </summary>
     Public Sub GMSHgenerateMesh(ByRef meshDir As String)
         Dim startGMSh As New System.Diagnostics.ProcessStartInfo
-        startGMSh.FileName = meshDir & "\gmsh.exe"
+        startGMSh.FileName = If(IO.File.Exists(meshDir & "\gmsh.exe"), meshDir & "\gmsh.exe", "gmsh")
         startGMSh.Arguments = "MeshInput.geo -2 -o MeshOutput.msh -2"
         startGMSh.WorkingDirectory = meshDir
         startGMSh.WindowStyle = ProcessWindowStyle.Normal

@@ -124,6 +124,48 @@ Public Class FemEngineRunTests
         Assert.Equal(9.4117647, heads(3)(0), 6)
     End Sub
 
+    ''' <summary>
+    ''' Unconfined flow with a level water table at y = 0.3: the seepage node (2, 0) below it takes
+    ''' the table's level as head; the seepage node (2, 0.5) above it stays free:
+    ''' (2e-6 * 10 + 1.25e-7 * 0.3) / 2.125e-6 = 9.42941.
+    ''' </summary>
+    <Fact>
+    Public Sub FlowOnlyUnconfined_SeepageBelowWaterTableTakesItsLevel()
+        Dim model = NewReportDir()
+        For Each f In Directory.GetFiles(FemEngineRunTests.Model("flow"))
+            IO.File.Copy(f, Path.Combine(model, Path.GetFileName(f)))
+        Next
+        IO.File.WriteAllText(Path.Combine(model, "flowstages.txt"),
+            "stage 0" & vbLf & "SteadyStateFlowAuto" & vbLf & "waterRo*g 10" & vbLf & "ImposedHead 1 10" & vbLf & "ImposedHead 3 10" & vbLf &
+            "InitialWatertable 0 0.3 2 0.3" & vbLf & "Seepage 2" & vbLf & "Seepage 4" & vbLf)
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(model, report, "0", "0", "runOnlyFlow"))
+
+        Dim heads = ReadNumbers(Path.Combine(report, "OUThead0.txt"))
+        Assert.Equal(0.3, heads(1)(0), 9)
+        Assert.Equal(9.4294118, heads(3)(0), 6)
+    End Sub
+
+    ''' <summary>
+    ''' An unconfined von Mises column (c = 10): stage 0 takes 10 (plane strain elastic, uy = -10
+    ''' (1 - v^2) / E), stage 1 adds 100, beyond the strength 2c. The Krylov run falls back to the
+    ''' other algorithms, fails, and the exit code is the failing stage.
+    ''' </summary>
+    <Fact>
+    Public Sub FailingStage_ExitCodeIsItsIndex()
+        Dim report = NewReportDir()
+        Dim code = RunExe(Model("failing"), report, "2", "1")
+
+        Assert.Equal(1, code)
+        Assert.True(IO.File.Exists(Path.Combine(report, "FailToConverge.txt")))
+        Dim text = IO.File.ReadAllText(Path.Combine(report, "AnalysisReport.txt"))
+        Assert.Contains("Try newton with linesearch algorithm.", text)
+        Assert.Contains("Try modified newton algorithm.", text)
+        Dim disp = ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))
+        Assert.Equal(-10 * 0.91 / 20000, disp(2)(1), 9)
+        Assert.Equal(0.3 * 1.3 * 10 / 20000, disp(2)(0), 9)
+    End Sub
+
     <Fact>
     Public Sub TooFewArguments_WritesMessageBesideExe()
         Dim reportFile = Path.Combine(BaseDir, "AnalysisReport.txt")

@@ -242,7 +242,7 @@ Friend Class netDXF_IO
                 pr.addBlockDefinition(ByDoc.Name, theBlockEnts)
             Next
             For Each InDoc As Insert In dxfDoc.Inserts
-                If InDoc.Owner.Name = curLayout Then
+                If InDoc.Owner.Record.Layout.Name = curLayout Then
                     Dim outBlockRef As New sBlockReference
                     outBlockRef.position.x = InDoc.Position.X
                     outBlockRef.position.y = InDoc.Position.Y

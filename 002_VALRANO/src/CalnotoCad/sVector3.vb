@@ -4,6 +4,7 @@ Namespace calnotoCad
     ''' A plain 3D point or vector.
     ''' </summary>
     Public Class sVector3
+        Implements searchableByPosition
         Public x As Double
         Public y As Double
         Public z As Double
@@ -17,13 +18,17 @@ Namespace calnotoCad
             Me.y = y
             Me.z = z
         End Sub
+
+        Public Function getPosition() As sVertexType Implements searchableByPosition.getPosition
+            Return New sVertexType(x, y, z)
+        End Function
     End Class
 
     ''' <summary>
     ''' Hands out points by index.
     ''' </summary>
     Public Interface VertexProvider
-        Function GetPointByIndex(index As Integer) As sVector3
+        Function GetPointByIndex(index As Integer) As searchableByPosition
         Function GetPointIndicesList() As List(Of Integer)
     End Interface
 
