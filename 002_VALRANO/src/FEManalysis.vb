@@ -53,15 +53,15 @@ Public Class FEManalysis
             If el.releaseJ Then el.dofJ(2) = nd : nd += 1
         Next
         Dim K(nd - 1, nd - 1) As Double
-        Dim F(nd - 1) As Double
+        Dim Fv(nd - 1) As Double
         For Each el In elementlist
             Dim kg(,) As Double = el.GlobalStiffness()
             Dim fg() As Double = el.GlobalLoads()
             Dim d() As Integer = el.Dofs()
-            For a = 0 To 5
-                F(d(a)) += fg(a)
-                For b = 0 To 5
-                    K(d(a), d(b)) += kg(a, b)
+            For ia = 0 To 5
+                Fv(d(ia)) += fg(ia)
+                For ib = 0 To 5
+                    K(d(ia), d(ib)) += kg(ia, ib)
                 Next
             Next
         Next
@@ -69,11 +69,11 @@ Public Class FEManalysis
         Array.Copy(K, Korig, K.Length)
         ' a node whose rotation nothing resists (all ends hinged) gets a tiny spring
         Dim kmax As Double = 0
-        For a = 0 To nd - 1
-            kmax = Math.Max(kmax, Math.Abs(K(a, a)))
+        For ia = 0 To nd - 1
+            kmax = Math.Max(kmax, Math.Abs(K(ia, ia)))
         Next
-        For a = 0 To nd - 1
-            If Math.Abs(K(a, a)) < kmax * 0.000000000001 Then K(a, a) += kmax * 0.000000001
+        For ia = 0 To nd - 1
+            If Math.Abs(K(ia, ia)) < kmax * 0.000000000001 Then K(ia, ia) += kmax * 0.000000001
         Next
         Dim isFixed(nd - 1) As Boolean
         For n = 0 To nN - 1
@@ -83,53 +83,53 @@ Public Class FEManalysis
         Next
         ' solve the free dofs (fixed ones are zero)
         Dim free As New List(Of Integer)
-        For a = 0 To nd - 1
-            If Not isFixed(a) Then free.Add(a)
+        For ia = 0 To nd - 1
+            If Not isFixed(ia) Then free.Add(ia)
         Next
         Dim m As Integer = free.Count
-        Dim A(m - 1, m) As Double
+        Dim Mx(m - 1, m) As Double
         For i = 0 To m - 1
             For j = 0 To m - 1
-                A(i, j) = K(free(i), free(j))
+                Mx(i, j) = K(free(i), free(j))
             Next
-            A(i, m) = F(free(i))
+            Mx(i, m) = Fv(free(i))
         Next
         For c = 0 To m - 1
             Dim p As Integer = c
-            For r = c + 1 To m - 1
-                If Math.Abs(A(r, c)) > Math.Abs(A(p, c)) Then p = r
+            For ir = c + 1 To m - 1
+                If Math.Abs(Mx(ir, c)) > Math.Abs(Mx(p, c)) Then p = ir
             Next
-            If Math.Abs(A(p, c)) < kmax * 0.00000000000001 Or kmax = 0 Then solved = False : Return False
+            If Math.Abs(Mx(p, c)) < kmax * 0.00000000000001 Or kmax = 0 Then solved = False : Return False
             If p <> c Then
                 For j = 0 To m
-                    Dim t As Double = A(c, j) : A(c, j) = A(p, j) : A(p, j) = t
+                    Dim t As Double = Mx(c, j) : Mx(c, j) = Mx(p, j) : Mx(p, j) = t
                 Next
             End If
-            For r = c + 1 To m - 1
-                Dim f As Double = A(r, c) / A(c, c)
-                If f = 0 Then Continue For
+            For ir = c + 1 To m - 1
+                Dim fr As Double = Mx(ir, c) / Mx(c, c)
+                If fr = 0 Then Continue For
                 For j = c To m
-                    A(r, j) -= f * A(c, j)
+                    Mx(ir, j) -= fr * Mx(c, j)
                 Next
             Next
         Next
         ReDim U(nd - 1)
         For c = m - 1 To 0 Step -1
-            Dim s As Double = A(c, m)
+            Dim s As Double = Mx(c, m)
             For j = c + 1 To m - 1
-                s -= A(c, j) * U(free(j))
+                s -= Mx(c, j) * U(free(j))
             Next
-            U(free(c)) = s / A(c, c)
+            U(free(c)) = s / Mx(c, c)
         Next
         ' reactions: what the supports give to the structure
         ReDim R(nd - 1)
-        For a = 0 To nd - 1
-            If isFixed(a) Then
+        For ia = 0 To nd - 1
+            If isFixed(ia) Then
                 Dim s As Double = 0
-                For b = 0 To nd - 1
-                    s += Korig(a, b) * U(b)
+                For ib = 0 To nd - 1
+                    s += Korig(ia, ib) * U(ib)
                 Next
-                R(a) = s - F(a)
+                R(ia) = s - Fv(ia)
             End If
         Next
         For Each el In elementlist
@@ -215,9 +215,9 @@ Public Class FEMbeamElement
         Dim a1 As Double = 12 * ei / L ^ 3, a2 As Double = 6 * ei / L ^ 2, a3 As Double = 4 * ei / L, a4 As Double = 2 * ei / L
         Dim idx() As Integer = {1, 2, 4, 5}
         Dim kb(,) As Double = {{a1, a2, -a1, a2}, {a2, a3, -a2, a4}, {-a1, -a2, a1, -a2}, {a2, a4, -a2, a3}}
-        For p = 0 To 3
-            For q = 0 To 3
-                k(idx(p), idx(q)) = kb(p, q)
+        For ip = 0 To 3
+            For iq = 0 To 3
+                k(idx(ip), idx(iq)) = kb(ip, iq)
             Next
         Next
         Return k
@@ -225,8 +225,8 @@ Public Class FEMbeamElement
 
     Private Function T() As Double(,)
         Dim tm(5, 5) As Double
-        For b = 0 To 1
-            Dim o As Integer = 3 * b
+        For ib = 0 To 1
+            Dim o As Integer = 3 * ib
             tm(o, o) = c : tm(o, o + 1) = s
             tm(o + 1, o) = -s : tm(o + 1, o + 1) = c
             tm(o + 2, o + 2) = 1
@@ -237,15 +237,15 @@ Public Class FEMbeamElement
     Public Function GlobalStiffness() As Double(,)
         Dim k = LocalStiffness(), tm = T()
         Dim g(5, 5) As Double
-        For a = 0 To 5
-            For b = 0 To 5
+        For ia = 0 To 5
+            For ib = 0 To 5
                 Dim sum As Double = 0
-                For p = 0 To 5
-                    For q = 0 To 5
-                        sum += tm(p, a) * k(p, q) * tm(q, b)
+                For ip = 0 To 5
+                    For iq = 0 To 5
+                        sum += tm(ip, ia) * k(ip, iq) * tm(iq, ib)
                     Next
                 Next
-                g(a, b) = sum
+                g(ia, ib) = sum
             Next
         Next
         Return g
@@ -279,9 +279,9 @@ Public Class FEMbeamElement
         Next
         Dim tm = T()
         Dim g(5) As Double
-        For a = 0 To 5
-            For p = 0 To 5
-                g(a) += tm(p, a) * fl(p)
+        For ia = 0 To 5
+            For ip = 0 To 5
+                g(ia) += tm(ip, ia) * fl(ip)
             Next
         Next
         Return g
@@ -298,10 +298,10 @@ Public Class FEMbeamElement
     Public Sub SetDisplacements(ByVal Ug() As Double)
         Dim d() As Integer = Dofs()
         Dim tm = T()
-        For a = 0 To 5
-            uL(a) = 0
-            For b = 0 To 5
-                uL(a) += tm(a, b) * Ug(d(b))
+        For ia = 0 To 5
+            uL(ia) = 0
+            For ib = 0 To 5
+                uL(ia) += tm(ia, ib) * Ug(d(ib))
             Next
         Next
         Dim k = LocalStiffness()
@@ -314,10 +314,10 @@ Public Class FEMbeamElement
         For Each p In pointLoads
             AddShape(fl, Math.Max(0, Math.Min(L, p(0))), p(1))
         Next
-        For a = 0 To 5
-            fEnd(a) = -fl(a)
-            For b = 0 To 5
-                fEnd(a) += k(a, b) * uL(b)
+        For ia = 0 To 5
+            fEnd(ia) = -fl(ia)
+            For ib = 0 To 5
+                fEnd(ia) += k(ia, ib) * uL(ib)
             Next
         Next
     End Sub

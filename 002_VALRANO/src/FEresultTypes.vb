@@ -187,9 +187,9 @@ Public Class supportElement_FEMresults
     Public M() As Double = {}
     Public Ryb() As Double = {}
     Public Ryt() As Double = {}
-    Public MyInfo As MODprojectInfo.ProjectInformation
+    Friend MyInfo As MODprojectInfo.ProjectInformation
 
-    Public Sub New(ByRef MyInfo As MODprojectInfo.ProjectInformation)
+    Friend Sub New(ByRef MyInfo As MODprojectInfo.ProjectInformation)
         Me.MyInfo = MyInfo
     End Sub
 

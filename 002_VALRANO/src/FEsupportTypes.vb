@@ -697,10 +697,10 @@ End Class
 ''' </summary>
 Public Class FEsoilzone
     Public active As Boolean = False
-    Public zone As MOD_SoilZone.SoilZone
+    Friend zone As MOD_SoilZone.SoilZone
     Public elements As New List(Of FEquadTriangle)
 
-    Public Sub New(ByVal zone As MOD_SoilZone.SoilZone)
+    Friend Sub New(ByVal zone As MOD_SoilZone.SoilZone)
         Me.zone = zone
     End Sub
 

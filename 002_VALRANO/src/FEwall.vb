@@ -389,7 +389,7 @@ Public Class FEwall
     ''' </summary>
     Public Overrides Sub AddComplementaryNodes(x, z)
 
-        For io = 0 To ComWallNodes.Count - 1
+        For io As Integer = 0 To ComWallNodes.Count - 1
             If Math.Round(ComWallNodes(io).x, 7) = Math.Round(x, 7) Then
                 If Math.Round(ComWallNodes(io).y, 7) = Math.Round(z, 7) Then
                     Exit Sub
@@ -892,7 +892,7 @@ Public Class FEwall
                     Dim i_co0 As Integer = -1, i_co1 As Integer = -1
                     ' Precondition: each wall node below the water table has a contact node at the
                     ' same level to 6 decimals. If several match, the last one wins.
-                    For io = 0 To ContactLeft.Count - 1
+                    For io As Integer = 0 To ContactLeft.Count - 1
                         If Math.Round(BaseWallNodes(k - 1).y, 6) = Math.Round(ContactLeft(io).y, 6) Then i_co0 = io
                         If Math.Round(BaseWallNodes(k).y, 6) = Math.Round(ContactLeft(io).y, 6) Then i_co1 = io
                     Next
@@ -905,7 +905,7 @@ Public Class FEwall
                     If CType(wallelements(j), FEWallElement).wallNodes(k - 1).y <= WT_y Then 'both nodes pre aquifer level
                         'find node indexes
                         Dim i_co0 As Integer = -1, i_co1 As Integer = -1
-                        For io = 0 To ContactLeft.Count - 1
+                        For io As Integer = 0 To ContactLeft.Count - 1
                             If Math.Round(CType(wallelements(j), FEWallElement).wallNodes(k - 1).y, 6) = Math.Round(ContactLeft(io).y, 6) Then i_co0 = io
                             If Math.Round(CType(wallelements(j), FEWallElement).wallNodes(k).y, 6) = Math.Round(ContactLeft(io).y, 6) Then i_co1 = io
                         Next
@@ -920,7 +920,7 @@ Public Class FEwall
                 If BaseWallNodes(k - 1).y <= WT_y Then 'both nodes pre aquifer level
                     'find node indexes
                     Dim i_co0 As Integer = -1, i_co1 As Integer = -1
-                    For io = 0 To ContactRight.Count - 1
+                    For io As Integer = 0 To ContactRight.Count - 1
                         If Math.Round(BaseWallNodes(k - 1).y, 6) = Math.Round(ContactRight(io).y, 6) Then i_co0 = io
                         If Math.Round(BaseWallNodes(k).y, 6) = Math.Round(ContactRight(io).y, 6) Then i_co1 = io
                     Next
@@ -933,7 +933,7 @@ Public Class FEwall
                     If CType(wallelements(j), FEWallElement).wallNodes(k - 1).y <= WT_y Then 'both nodes pre aquifer level
                         'find node indexes
                         Dim i_co0 As Integer = -1, i_co1 As Integer = -1
-                        For io = 0 To ContactRight.Count - 1
+                        For io As Integer = 0 To ContactRight.Count - 1
                             If Math.Round(CType(wallelements(j), FEWallElement).wallNodes(k - 1).y, 6) = Math.Round(ContactRight(io).y, 6) Then i_co0 = io
                             If Math.Round(CType(wallelements(j), FEWallElement).wallNodes(k).y, 6) = Math.Round(ContactRight(io).y, 6) Then i_co1 = io
                         Next

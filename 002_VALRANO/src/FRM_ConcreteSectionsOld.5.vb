@@ -310,7 +310,7 @@ L0:
 
 
         ' T_V_SHAPED sections hide the leg count control.
-        If MyC.Type = ConcreteSection.ConcreteSectionType.T_V_SHAPED Then kk = False
+        If MyC.Type = ConcreteSectionType.Tsection Then kk = False
         CBX_N_of_stirrup_legs.Visible = kk
         Label1.Visible = kk
 

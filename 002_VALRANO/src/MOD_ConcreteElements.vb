@@ -11,6 +11,8 @@ Module MOD_ConcreteElements
     End Class
 
     Public Class ConcreteElement
+        Public Const Member_type_beam As Integer = 0
+        Public Const Member_type_column As Integer = 1
         Public Name_Elem As String = ""
         ''' <summary>0 beam, 1 column.</summary>
         Public Type As Integer

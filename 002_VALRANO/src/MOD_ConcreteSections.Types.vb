@@ -9,7 +9,6 @@ Module MOD_ConcreteSections
     Public Enum ConcreteSectionType
         Rectangle = 0
         Tsection = 1
-        T_V_SHAPED = 1
         ReversedT = 2
         General = 3
         Circular = 4
@@ -89,10 +88,13 @@ Module MOD_ConcreteSections
         Public Sv_crit As Double
         Public Sh_crit As Double
         Public Shear_Spacing As Double
+        Public Shear_Spacing_Critical As Double
+        Public NbarsColumnRequired As Integer
         Public VcapX As Double
         Public N_stirrup_legs As Integer = 2
         Public IsSpiral As Boolean
         Public IsColumn As Boolean
+        Public IsBeam As Boolean
         Public TreatAsSlab As Boolean
         Public UseMultipleLayers As Boolean
         Public nLtop As Integer
@@ -173,6 +175,11 @@ Module MOD_ConcreteSections
         End Function
 
         Public Function ReturnMaxBar() As Rebar
+            Throw New NotImplementedException
+        End Function
+
+        ''' <summary>Number of longitudinal bars of all top, bottom and side sets.</summary>
+        Public Function ReturnNumberOfBars() As Integer
             Throw New NotImplementedException
         End Function
 

@@ -12,16 +12,16 @@ Partial Public Class RCsolver
                                                 ByRef MyXML As MOD_XmlResults.MyXML_Result, ByRef MyI As ProjectInformation) As Double
         Dim Av As Double
         Select Case C.Type
-            Case Is = ConcreteSectionCatalog.Circular
+            Case Is = ConcreteSectionType.Circular
                 'JULY-16-2013: for circular and hollow round section the area for shear is the area of a circle
                 Av = PI * (C.H ^ 2) / 4
                 MyXML.Add_TwoParameterLastParenthesesPower("Area for shear A", "vc", "0.25 " & GREEK_PI, "", "Diam", "", "2", Math.Round(Av, MyI.RoundA), MyI.UnitA)
-            Case Is = ConcreteSectionCatalog.Round
+            Case Is = ConcreteSectionType.Round
                 ' The void diameter used is H − Dinside. With H = 20 and Dinside = 8, this gives
                 ' π(400 − 144)/4 ≈ 201.1.
                 Av = PI * (C.H ^ 2 - (C.H - C.Dinside) ^ 2) / 4
                 MyXML.Add_TwoParameterLastParenthesesPower("Area for shear A", "vc", "0.25 " & GREEK_PI, "", "(Diam-Di)", "", "2", Math.Round(Av, MyI.RoundA), MyI.UnitA)
-            Case Is = ConcreteSectionCatalog.pole
+            Case Is = ConcreteSectionType.Octagon
                 ' Equals 4·H²·sin(π/8); H = 10 gives about 153.1.
                 Av = 8 * (1 * C.H * Math.Cos(PI / 16) * C.H * Math.Sin(PI / 16))
             Case Else
@@ -239,9 +239,9 @@ Partial Public Class RCsolver
 
         ' Circular sections use H alone; every other type uses the smaller of H and Tw.
         Select Case S.Type
-            Case ConcreteSectionCatalog.Circular
+            Case ConcreteSectionType.Circular
                 dH = S.H
-            Case ConcreteSectionCatalog.Tshape
+            Case ConcreteSectionType.Tsection
                 dH = Math.Min(S.H, S.Tw)
             Case Else
                 dH = Math.Min(S.H, S.Tw)

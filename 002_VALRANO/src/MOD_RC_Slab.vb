@@ -23,6 +23,11 @@ Partial Module MOD_RC_Slab
     Public Slab_Free_All_Str As String = "4 sides free"
     Public SlabReinforcementDescritions() As String
 
+    Public Enum Slab_Type
+        One_Way = 0
+        Two_Way = 1
+    End Enum
+
     ''' <summary>A slab section: thickness h, cover C, effective depths Dx and Dy, materials and the
     ''' bars and spacings in x and y.</summary>
     Public Class Slab_Section
@@ -56,8 +61,10 @@ Partial Module MOD_RC_Slab
 
     Public Class Slab_RC
         Public Name As String = ""
-        ''' <summary>Edge-condition case (0 to 15, SL1 to SL16).</summary>
+        ''' <summary>Slab_Type: one-way or two-way.</summary>
         Public Type As Integer
+        ''' <summary>Edge-condition case (0 to 15, SL1 to SL16).</summary>
+        Public SupportCase As Integer
         Public MainDirection As Integer
         Public Sec_Index As Integer
         Public Lx As Double

@@ -19,7 +19,6 @@ Partial Module MOD_RCsolver_Calculations
 
     Partial Public Class RCsolver
 
-        Public Const Code_EC2_Danish As Integer = 11
 
 
 

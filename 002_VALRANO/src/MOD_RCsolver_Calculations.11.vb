@@ -46,7 +46,7 @@ Partial Module MOD_RCsolver_Calculations
             SCP = return_SCP(MyCE, TempS, MyI, MyXML, Naxial)
             D = Return_D(MyCE)
             ' For circular and pipe sections, the web width is taken as half of H.
-            If MyCE.Type = enumConcreteSectionType.Circular_AND_PIPE Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 Tw = MyCE.H / 2
             Else
                 Tw = MyCE.Tw
@@ -199,7 +199,7 @@ Partial Module MOD_RCsolver_Calculations
             pl = Return_pl(MyCE, TempS, MyI, MyXML, IsTopSideB)
             SCP = return_SCP(MyCE, TempS, MyI, MyXML, Naxial)
             D = Return_D(MyCE)
-            If MyCE.Type = enumConcreteSectionType.Circular_AND_PIPE Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 Tw = MyCE.H / 2
             Else
                 Tw = MyCE.Tw
@@ -292,7 +292,7 @@ Partial Module MOD_RCsolver_Calculations
             SCP = return_SCP(MyCE, String_Temp_place, MyI, MyXML, Naxial)
             D = Return_D(MyCE)
 
-            If MyCE.Type = enumConcreteSectionType.Circular_AND_PIPE Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 Tw = MyCE.H / 2
                 MyXML.Add_SimpleEqual("Diameter OD", "", Math.Round(MyCE.H, MyI.RoundDX), MyI.UnitD)
                 MyXML.Add_TwoParameterMultiply("b",

@@ -7,7 +7,6 @@ Imports VALRANO.MOD_RC_Column
 Partial Module MOD_RCsolver_Calculations
     Partial Public Class RCsolver
 
-        Public Const Code_EC2_Danish As Integer = 11
 
         ''' <summary>
         ''' Runs two passes over one section. Plain text is appended to TempS and rows go to MyXML,

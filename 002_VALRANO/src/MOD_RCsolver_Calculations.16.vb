@@ -251,7 +251,7 @@ Partial Module MOD_RCsolver_Calculations
             ' none match, the offset stays 0.
             For B = 0 To N_cols
                 If MyCols(B).Node_index2 = MyBeam.Node_index1 Then
-                    If MyCols(B).Sections(0).Type = SectionTypes.Octagon Then
+                    If MyCols(B).Sections(0).Type = ConcreteSectionType.Octagon Then
                         Hc1 = MyCols(B).Sections(0).H
                     Else
                         ' A column rotated like the beam presents Tw along the beam axis,
@@ -265,7 +265,7 @@ Partial Module MOD_RCsolver_Calculations
                     End If
                 End If
                 If MyCols(B).Node_index2 = MyBeam.Node_index2 Then
-                    If MyCols(B).Sections(0).Type = SectionTypes.Octagon Then
+                    If MyCols(B).Sections(0).Type = ConcreteSectionType.Octagon Then
                         Hc2 = MyCols(B).Sections(0).H
                     Else
                         If Math.Round(MyCols(B).Rotation, 4) = P1 Then

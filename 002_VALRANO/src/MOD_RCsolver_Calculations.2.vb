@@ -68,7 +68,7 @@ Partial Module MOD_RCsolver_Calculations
         Function Return_Fcd_with_string(ByRef MyCE As MOD_ConcreteElements.ConcreteElement, ByRef Section_index As Integer, ByRef tempCode_g As Double, ByRef tempCode_acc As Double, ByRef tempCode_kt As Double, ByRef MyXML As MOD_XmlResults.MyXML_Result) As Double
             'Fcd, Concrete design strength
             Dim tmp As Double
-            tmp = (tempCode_kt * tempCode_acc * MyCE.Sections.Item(Section_index).Fc) / (tempCode_g)
+            tmp = (tempCode_kt * tempCode_acc * MyCE.Sections(Section_index).Fc) / (tempCode_g)
             Return_Fcd_with_string = Math.Round(tmp, 3)
             If Version_Show_Equations Then
                 ' The unit in this row is fixed as MPa, whatever the project units are.
@@ -180,7 +180,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim tmp As Double
             Dim tmp2 As Double
             tmp = MyCE.Sections(Section_index).H
-            tmp2 = MyCE.Sections(Section_index).RStop.Item(0).C
+            tmp2 = MyCE.Sections(Section_index).RStop(0).C
             Return_D = tmp - tmp2
         End Function
 
@@ -192,7 +192,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim tmp As Double
             Dim tmp2 As Double
             tmp = MyCE.H
-            tmp2 = MyCE.RStop.Item(0).C
+            tmp2 = MyCE.RStop(0).C
             Return_D = tmp - tmp2
         End Function
 
@@ -216,7 +216,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim K, b, d, Fyd, Fcd As Double
             ' For round columns Calc_As_col_req writes into K, and that value is taken as the area
             ' itself, skipping the b·d·Fcd/Fyd step.
-            If MyCE.Type <> MOD_ConcreteSections.SectionType.Round_Col Then
+            If MyCE.Type <> ConcreteSectionType.Circular Then
                 Call Temp_Beam_longit_reinforcement_calc(MyCE, K, TempS, MyCode, Calcs_resulted, MyXML, M, IsTopReinforcement, MyI)
             Else
                 Call Calc_As_col_req(MyCE, K, TempS, MyI, MyCode, Calcs_resulted, MyXML, 0.0, 0.0, M, 1)
@@ -234,7 +234,7 @@ Partial Module MOD_RCsolver_Calculations
             d = Return_D(MyCE)
             Fyd = Return_Fyd(MyCode, MyCE, MyCode.gSteel, MyI)
 
-            If MyCE.Type <> MOD_ConcreteSections.SectionType.Round_Col Then
+            If MyCE.Type <> ConcreteSectionType.Circular Then
                 Return_As_calc = K * b * d * Fcd / Fyd
             Else
                 Return_As_calc = K

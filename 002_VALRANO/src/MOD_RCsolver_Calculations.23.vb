@@ -94,15 +94,15 @@ Partial Module MOD_RCsolver_Calculations
             Dim OUTtext As String
             Dim IsSpiral As Boolean
             Select Case C.Type
-                Case SectionTypes.SquareRC
+                Case ConcreteSectionType.Rectangle
                     If OptTreatAsSlab Then
                         AS_BeamShearCapacity = AS_Vcap_Rect(C, CC, MyL.P, MyL.Mx, MyXML, IsSpiral, MyI)
                     Else
                         AS_BeamShearCapacity = AS_Vcap_Rect(C, CC, MyL.P, MyL.Mx, MyXML, IsSpiral, MyI)
                     End If
-                Case SectionTypes.RectangleRC, SectionTypes.Channel
+                Case ConcreteSectionType.Tsection, ConcreteSectionType.ReversedT, ConcreteSectionType.General
                     AS_BeamShearCapacity = AS_Vcap_Rect(C, CC, MyL.P, MyL.Mx, MyXML, IsSpiral, MyI)
-                Case SectionTypes.ConcreteCircle
+                Case ConcreteSectionType.Circular
                     AS_BeamShearCapacity = AS_Vu_CIRCOL(C, MyL.Mx, MyL.Vx, C.IsSpiral, V_RebarIsGood, OUTtext, MyI.UnitSystem, Smax, MeetsSmax, CC, MyL.P, OptIncludeAxial, MyXML, MyI)
                 Case Else
             End Select
@@ -114,7 +114,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim OUTtext As String
             Dim IsSpiral As Boolean
             Select Case C.Type
-                Case SectionTypes.SquareRC
+                Case ConcreteSectionType.Rectangle
                     If OptTreatAsSlab Then
                         ' Code index 25 routes to the ACI 318-19 routines, for both slab and beam
                         ' treatment.
@@ -130,13 +130,13 @@ Partial Module MOD_RCsolver_Calculations
                             ACI_BeamShearCapacity = ACI_Vcap_Rect(C, CC, MyXML, IsSpiral, MyI, MyL)
                         End If
                     End If
-                Case SectionTypes.RectangleRC, SectionTypes.Channel
+                Case ConcreteSectionType.Tsection, ConcreteSectionType.ReversedT, ConcreteSectionType.General
                     If CC.Index = Code_ACI_318_2019 Then
                         ACI_BeamShearCapacity = ACI_Vcap_Rect_19(C, CC, MyXML, IsSpiral, MyI, MyL)
                     Else
                         ACI_BeamShearCapacity = ACI_Vcap_Rect(C, CC, MyXML, IsSpiral, MyI, MyL)
                     End If
-                Case SectionTypes.ConcreteCircle
+                Case ConcreteSectionType.Circular
                     If CC.Index = Code_ACI_318_2019 Then
                         ACI_BeamShearCapacity = ACI_Vu_CIRCOL_19(C, MyL.Mx, MyL.Vx, C.IsSpiral, V_RebarIsGood, OUTtext, MyI.UnitSystem, Smax, MeetsSmax, CC, MyL.P, OptIncludeAxial, MyXML, MyI)
                     Else

@@ -4,7 +4,6 @@ Imports VALRANO.Reports
 Partial Module MOD_RCsolver_Calculations
     Partial Public Class RCsolver
 
-        Public Const Code_EC2_Danish = 11, Code_EC2_Finish = 12, Code_EC2_Swedish = 13, Code_EC8_Greek = 14, Code_EC8_Italian = 15
 
         ''' <summary>
         ''' Writes the input-data part of the beam report. For an element that belongs to a frame,

@@ -185,7 +185,7 @@ Partial Module MOD_RCsolver_Calculations
             'STORE SECTIONS THAT NEED REINFORCEMENT
             'SEARCH IN ORDER TO SELECT THE MINIMUM QUANTITY OF REINFORCEMENT
 
-            If MyS.Type = eConcreteSectionType.CircularSection Then
+            If MyS.Type = ConcreteSectionType.Circular Then
 
                 SeakOK = True
 
@@ -594,7 +594,7 @@ L0:
             D = Return_D(MyCE)
 
 
-            If MyCE.Type = eConcreteSectionType.CircularSection Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 ' For a circular section bw holds the radius, H/2, so Ac = r·r·π. For example, H =
                 ' 0.8 gives r = 0.4 and Ac ≈ 0.503.
                 bw = MyCE.H / 2
@@ -605,7 +605,7 @@ L0:
 
 
             'sCP=NEd/Ac
-            If MyCE.Type = eConcreteSectionType.CircularSection Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 sCP = N / MyI.ConvE / (bw * bw * Math.PI * MyI.ConvAE)
                 TempS = TempS & "Scp = N/Ac = N/(r*r*π)= " & Math.Round(sCP, 3) & " " & MyI.UnitE & vbCrLf
 
@@ -678,7 +678,7 @@ L0:
             Dim bw As Double
 
             D = Return_D(MyCE)
-            If MyCE.Type = eConcreteSectionType.CircularSection Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 bw = MyCE.H / 2
             Else
                 bw = MyCE.Tw
@@ -688,7 +688,7 @@ L0:
 
             Dim pl As Double
 
-            If MyCE.Type = eConcreteSectionType.CircularSection Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 'pl = Asl/(r*r*π) less than 2%
                 pl = Aslongitudinal_main / (bw * bw * Math.PI)
                 pl = Math.Min(pl, 2 / 100)
@@ -702,7 +702,7 @@ L0:
             End If
 
 
-            If MyCE.Type = eConcreteSectionType.CircularSection Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 TempS = TempS & "Pl = Asl/(r*r*π)= " & Math.Round(pl, 3) & vbCrLf
                 If Version_Show_Equations Then
 

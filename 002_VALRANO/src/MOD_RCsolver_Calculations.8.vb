@@ -330,7 +330,7 @@ Partial Module MOD_RCsolver_Calculations
         ''' </summary>
         Public Function Return_B_st(ByRef MyCE As ConcreteSection) As Double
             Dim h As Double
-            If MyCE.Type <> sConcreteShape.Circle Then
+            If MyCE.Type <> ConcreteSectionType.Circular Then
                 h = MyCE.Tw
             Else
                 h = MyCE.H
@@ -348,7 +348,7 @@ Partial Module MOD_RCsolver_Calculations
             ' A zero h gives Infinity or NaN instead of an exception. For circles, h is labelled
             ' as the radius r.
             d_div_h = d1 / h
-            If MyCE.Type <> sConcreteShape.Circle Then
+            If MyCE.Type <> ConcreteSectionType.Circular Then
                 tempS &= "d1/h = h'/h = " & Math.Round(d_div_h, 3) & vbNewLine
                 If Show_Equations Then
                     MyXML.MyRow.Add("<row><f v='0'><n><x v='d'/><s v='1'/></n><d><x v='h'/></d></f><c><x v=' = " & Math.Round(d_div_h, 3) & "'/></c></row>")
@@ -418,7 +418,7 @@ Partial Module MOD_RCsolver_Calculations
 
         Public Function Return_v_col(ByRef MyCE As ConcreteSection, ByRef Ned As Double, ByRef b As Double, ByRef h As Double, ByRef fcd As Double, ByRef tempS As String, ByRef Show_Equations As Boolean, ByRef MyXML As MyXML_Result, ByRef MyI As ProjectInformation) As Double
             Dim v As Double
-            If MyCE.Type <> sConcreteShape.Circle Then
+            If MyCE.Type <> ConcreteSectionType.Circular Then
                 ' The circular branch uses h·h·π, so h must be the radius there. With ConvFY of 1,
                 ' Ned = 1,000,000, b = 300, h = 400 and fcd = 20 give v = 0.417.
                 v = Ned / (b * h * fcd * MyI.ConvFY)
@@ -429,7 +429,7 @@ Partial Module MOD_RCsolver_Calculations
             tempS &= "v = Ned / (b * h * fcd)= " & Math.Round(v, 3) & vbNewLine
             If Show_Equations Then
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(200) & "'/></c></row>")
-                If MyCE.Type <> sConcreteShape.Circle Then
+                If MyCE.Type <> ConcreteSectionType.Circular Then
                     MyXML.MyRow.Add("<row><c><x v=' v = '/></c><f v='0'><n><x v='N'/><s v='ED'/></n><d><x v='b · h · f'/><s v='cd'/></d></f><c><x v=' = " & Math.Round(v, 3) & "'/></c></row>")
                 Else
                     MyXML.MyRow.Add("<row><c><x v=' v = '/></c><f v='0'><n><x v='N'/><s v='ED'/></n><d><x v='r · r · π · f'/><s v='cd'/></d></f><c><x v=' = " & Math.Round(v, 3) & "'/></c></row>")

@@ -186,7 +186,7 @@ Partial Module MOD_Walls
 
                 ' A circular section has one diameter, so width and thickness are both set to the
                 ' larger of the two. For example, Tw 0.8 and Bf 0.6 both become 0.8.
-                If W.Diaphragm(i).Type = ConcSectionType.Circular Then
+                If W.Diaphragm(i).Type = ConcreteSectionType.Circular Then
                     W.Diaphragm(i).Bf = Math.Max(W.Diaphragm(i).Tw, W.Diaphragm(i).Bf)
                     W.Diaphragm(i).Tw = W.Diaphragm(i).Bf
                 End If

@@ -1,0 +1,108 @@
+Partial Module MOD_RT_WALL
+    ''' <summary>
+    ''' Results of a gravity / retaining / quay wall (RT_Wall.MyResults), one entry per stage (sized by
+    ''' Redim_RT_Wall_Results): resisting and driving forces and moments by source, base pressures and
+    ''' the sliding, overturning, passive and bearing safety factors, the back-edge pressure lines and
+    ''' the pile results of a wall on piles.
+    ''' </summary>
+    Public Structure RT_Wall_Results
+        Public Wwall() As Double
+        Public Nres_Soil() As Double
+        Public Nres_SUP() As Double
+        Public Nres_water() As Double
+        Public Fuplift_water() As Double
+        Public Nres_Loads() As Double
+        Public Ndr_Loads() As Double
+        Public FZdown_LL() As Double
+        Public FZup_LL() As Double
+        Public FZdown_LP() As Double
+        Public FZup_LP() As Double
+        Public FY_EQwall() As Double
+        Public FY_EQsoil() As Double
+        Public FZdown_FL() As Double
+        Public FZup_FL() As Double
+        Public FY_SoilXY() As Double
+        Public FZdfr_Edge() As Double
+        Public Nbase() As Double
+        Public FZdown_LL_U() As Double
+        Public FZup_LL_U() As Double
+        Public FZdown_LP_U() As Double
+        Public FZup_LP_U() As Double
+        Public FZdown_FL_U() As Double
+        Public FZup_FL_U() As Double
+        Public FXres_SoilX() As Double
+        Public FXres_Sup() As Double
+        Public FXres_LP() As Double
+        Public FXres_LL() As Double
+        Public FXres_LP_U() As Double
+        Public FXres_LL_U() As Double
+        Public FXresKey() As Double
+        Public FXres() As Double
+        Public FXdr_SoilX() As Double
+        Public FDR_Edge() As Double
+        Public FXdr_Water() As Double
+        Public FXres_Water() As Double
+        Public FXdr_EQwall() As Double
+        Public FXdr_EQbackface() As Double
+        Public FxDR_FL() As Double
+        Public FxDR_LP() As Double
+        Public FxDR_LL() As Double
+        Public FxDR_FL_U() As Double
+        Public FxDR_LP_U() As Double
+        Public FxDR_LL_U() As Double
+        Public FXdr_SUP() As Double
+        Public FxDR() As Double
+        Public MresW() As Double
+        Public Mres_SoilY() As Double
+        Public Mres_SoilXY() As Double
+        Public Mres_LoadsX() As Double
+        Public Mres_LoadsY() As Double
+        Public Mres_FL() As Double
+        Public Mres_LL() As Double
+        Public Mres_LP() As Double
+        Public Mres_FL_U() As Double
+        Public Mres_LL_U() As Double
+        Public Mres_LP_U() As Double
+        Public MRes_Zfriction() As Double
+        Public MresTotal() As Double
+        Public Mdr_SoilX() As Double
+        Public Mdrive_WaterX() As Double
+        Public Mdrive_WaterY() As Double
+        Public Mres_WaterX() As Double
+        Public Mres_WaterY() As Double
+        Public M_EQsoil() As Double
+        Public M_EQwall() As Double
+        Public M_EQbackface() As Double
+        Public Mdr_FL() As Double
+        Public Mdr_LL() As Double
+        Public Mdr_LP() As Double
+        Public Mdr_FL_U() As Double
+        Public Mdr_LL_U() As Double
+        Public Mdr_LP_U() As Double
+        Public Mdrive_LoadsX() As Double
+        Public Mdrive_LoadsY() As Double
+        Public MDR_Edge() As Double
+        Public Mdr() As Double
+        Public Mnet() As Double
+        Public qMax() As Double
+        Public qMin() As Double
+        Public FSrot() As Double
+        Public FSpas() As Double
+        Public Nbase_BC() As Double
+        Public MresTotal_BC() As Double
+        Public Mdr_BC() As Double
+        Public B_BC() As Double
+        Public eXX_BC() As Double
+        Public qMax_BC() As Double
+        Public Qu_BC() As Double
+        Public FSbear_BC() As Double
+        Public Qu() As Double
+        Public FSbear() As Double
+        ''' <summary>Pressure line at the back edge of the wall, per stage.</summary>
+        Public BackRT() As RT_Line
+        ''' <summary>Results of each pile under the wall.</summary>
+        Public PileRES() As MOD_HelicalPileResults.HelicalPileResults
+        ''' <summary>P-y push-over response of each pile.</summary>
+        Public PYresp() As PYresponse
+    End Structure
+End Module
