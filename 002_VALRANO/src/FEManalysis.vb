@@ -365,11 +365,17 @@ Public Class FEMbeamElement
     End Function
 
     ''' <summary>
-    ''' Transverse displacement at local x: v1 + r1 x plus the double integral of M / EI.
+    ''' Transverse displacement at local x: v1 + r1 x plus the double integral of M / EI, with the
+    ''' integration error at the far end spread linearly so both end displacements are met.
     ''' </summary>
     Public Function GetU(ByVal x As Double) As Double
+        If E * I = 0 Or L = 0 Then Return uL(1) + (uL(4) - uL(1)) * x / L
+        Dim vEnd As Double = Integrated(L)
+        Return Integrated(x) + (uL(4) - vEnd) * x / L
+    End Function
+
+    Private Function Integrated(ByVal x As Double) As Double
         Dim v As Double = uL(1) + uL(2) * x
-        If E * I = 0 Then Return v
         Dim n As Integer = 100
         Dim h As Double = x / n
         Dim slope As Double = 0

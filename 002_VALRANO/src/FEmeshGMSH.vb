@@ -250,10 +250,12 @@ Public Class meshGMSH
             If meshEdgeFields.Count > 0 Then
                 Dim fieldIds As New List(Of String)
                 Dim fid As Integer = 1
+                Dim innerIds As New HashSet(Of Integer)(inner.Select(Function(s) s.id))
                 For Each fe In meshEdgeFields
-                    If fe.edges.Count = 0 Then Continue For
+                    Dim edges = fe.edges.Where(Function(e) innerIds.Contains(e)).ToList()
+                    If edges.Count = 0 Then Continue For
                     w.WriteLine("Field[" & fid & "] = Distance;")
-                    w.WriteLine("Field[" & fid & "].EdgesList = {" & String.Join(", ", fe.edges) & "};")
+                    w.WriteLine("Field[" & fid & "].EdgesList = {" & String.Join(", ", edges) & "};")
                     w.WriteLine("Field[" & fid + 1 & "] = Threshold;")
                     w.WriteLine("Field[" & fid + 1 & "].IField = " & fid & ";")
                     w.WriteLine("Field[" & fid + 1 & "].LcMin = " & f(fe.sizeMin) & ";")

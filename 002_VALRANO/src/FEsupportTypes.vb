@@ -367,12 +367,13 @@ Public Class FE_Support
     ''' </summary>
     Public Overridable Sub import(ByVal stg As Integer, ByRef item As Object, ByRef sr As IO.StreamReader)
         Dim sp As Double = If(S > 0, S, 1)
-        Dim sign As Double = If(compressionPositive, -1, 1)
+        ' the first field is the axial force at the member's first end, positive in compression
+        Dim sign As Double = If(compressionPositive, 1, -1)
         Dim Ns As New List(Of Double), Vs As New List(Of Double), Ms As New List(Of Double)
         For k = 0 To members.Count - 1
             Dim str() As String = sr.ReadLine.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
             If memberType = MemberBeam Then
-                Ns.Add(-sign * Field(str, 1) * sp) : Vs.Add(Field(str, 2) * sp) : Ms.Add(Field(str, 3) * sp)
+                Ns.Add(sign * Field(str, 1) * sp) : Vs.Add(Field(str, 2) * sp) : Ms.Add(Field(str, 3) * sp)
             ElseIf memberType = MemberSpring Then
                 Ns.Add(Field(str, 1) * sp) : Vs.Add(0) : Ms.Add(0)
             Else

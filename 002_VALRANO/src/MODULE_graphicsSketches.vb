@@ -1,4 +1,4 @@
-Module MODULE_graphicsSketches
+Public Module MODULE_graphicsSketches
 
     ''' <summary>
     ''' A sketch drawn in model units on a bitmap the size of a picture box, then shown with
@@ -104,7 +104,7 @@ Module MODULE_graphicsSketches
             G.DrawString(Text, SketchFont, Brushes.Black, (SX(x1, Scale) + SX(x2, Scale)) / 2 - SZ.Width / 2, SY(yd, Scale) - SZ.Height)
         End Sub
 
-        ''' <summary>A vertical dimension of the span y1..y2, drawn Offset model units right of x1 (left when negative).</summary>
+        ''' <summary>A vertical dimension of the span y1..y2, drawn Offset model units right of x1 (left when negative), its text on the outer side.</summary>
         Public Sub drawVertDim(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal Text As String, ByVal Offset As Double, ByVal Scale As Double)
             Dim xd As Double = x1 + Offset
             Using P As New Pen(Color.Black, 1)
@@ -112,7 +112,9 @@ Module MODULE_graphicsSketches
                 G.DrawLine(P, SX(x2, Scale), SY(y2, Scale), SX(xd, Scale), SY(y2, Scale))
                 DimensionLine(P, SX(xd, Scale), SY(y1, Scale), SX(xd, Scale), SY(y2, Scale))
             End Using
-            G.DrawString(Text, SketchFont, Brushes.Black, SX(xd, Scale) + 2, (SY(y1, Scale) + SY(y2, Scale)) / 2)
+            Dim SZ As SizeF = G.MeasureString(Text, SketchFont)
+            Dim tx As Single = If(Offset < 0, SX(xd, Scale) - SZ.Width - 2, SX(xd, Scale) + 2)
+            G.DrawString(Text, SketchFont, Brushes.Black, tx, (SY(y1, Scale) + SY(y2, Scale)) / 2 - SZ.Height / 2)
         End Sub
 
         ''' <summary>Shows the sketch at the upper left corner of the picture's graphics.</summary>

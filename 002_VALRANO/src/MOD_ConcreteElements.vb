@@ -29,8 +29,8 @@ Module MOD_ConcreteElements
         Public DetailSec() As MOD_ConcreteDetailSection.ConcreteDetailedSection
         Public Frame_Res() As Frame_Result
         ''' <summary>Design loads at start (0), middle (1) and end (2).</summary>
-        Public Load_Max As New List(Of PointLoading)
-        Public Load_Min As New List(Of PointLoading)
+        Public Load_Max(2) As PointLoading
+        Public Load_Min(2) As PointLoading
         Public StartLoad_Min As PointLoading
         Public StartLoad_Max As PointLoading
         Public MiddleLoad_Min As PointLoading
@@ -65,44 +65,150 @@ Module MOD_ConcreteElements
 
         ''' <summary>MyU: unit system of the default sections.</summary>
         Public Sub New(ByVal MyU As Integer)
-            Throw New NotImplementedException
+            ReDim Sections(1)
+            Sections(0) = New MOD_ConcreteSections.ConcreteSection(MyU)
+            Sections(1) = New MOD_ConcreteSections.ConcreteSection(MyU)
+            ReDim LocalAxes(0, 0)
         End Sub
 
         Public Sub ModifyUnits(ByRef U As UnitConversion, ByVal DoRound As Boolean)
-            Throw New NotImplementedException
+            If Sections IsNot Nothing Then
+                For Each S As MOD_ConcreteSections.ConcreteSection In Sections
+                    If S IsNot Nothing Then S.ModifyUnits(U, DoRound)
+                Next
+            End If
+            L *= U.L : Lcrit_Start *= U.L : Lcrit_End *= U.L
+            L_first_bar_Start *= U.L : L_first_bar_End *= U.L : L_offser_Start *= U.L : L_offset_End *= U.L
+            For Each P As Node3D In {P0, P1}
+                If P IsNot Nothing Then P.X *= U.L : P.Y *= U.L : P.Z *= U.L
+            Next
+            As_required_start *= U.A : As_required_middle *= U.A : As_required_End *= U.A
         End Sub
 
         Public Sub SetBarsFromAutoDesign(ByVal OptIsArea As Boolean, ByVal Value As Double, ByRef S As MOD_ConcreteSections.ConcreteSection, ByRef RC As MOD_RCsolver_Calculations.RCsolver, ByRef MyI As ProjectInformation)
-            Throw New NotImplementedException
+            ' Value is the required area (OptIsArea) or a bar diameter. The bars keep the section's
+            ' bar size: a column gets half the bars top and half bottom (at least 2 each); a beam gets
+            ' them on its tension face (top where the start moment is negative), at least 2.
+            If S Is Nothing OrElse S.RStop Is Nothing OrElse S.RSbot Is Nothing Then Exit Sub
+            Dim TopFace As Boolean = IsTopReinforcement IsNot Nothing AndAlso IsTopReinforcement.Length > 0 AndAlso IsTopReinforcement(0)
+            Dim R As Rebar = If(TopFace, S.RStop(0).R, S.RSbot(0).R)
+            If Not OptIsArea Then
+                R = RebarFromDiameter(Rebars, Value)
+                Value = R.Ast * If(Type = Member_type_column, 4, 2)
+            End If
+            If R.Ast <= 0 Then Exit Sub
+            Dim n As Integer = CInt(Math.Ceiling(Value / R.Ast - 0.000001))
+            If Type = Member_type_column Then
+                Dim nf As Integer = Math.Max(2, CInt(Math.Ceiling(n / 2.0#)))
+                S.RStop(0).R = R : S.RStop(0).N = nf : S.RStop(0).Ast = nf * R.Ast
+                S.RSbot(0).R = R : S.RSbot(0).N = nf : S.RSbot(0).Ast = nf * R.Ast
+            ElseIf TopFace Then
+                n = Math.Max(2, n)
+                S.RStop(0).R = R : S.RStop(0).N = n : S.RStop(0).Ast = n * R.Ast
+            Else
+                n = Math.Max(2, n)
+                S.RSbot(0).R = R : S.RSbot(0).N = n : S.RSbot(0).Ast = n * R.Ast
+            End If
+            ReiforcementIsDefined = True
         End Sub
 
         Public Sub PassConcreteSectionDimensions(ByRef S As MOD_ConcreteSections.ConcreteSection)
-            Throw New NotImplementedException
+            ' Shape, dimensions and materials of S go to every section of the element; bars stay.
+            If S Is Nothing OrElse Sections Is Nothing Then Exit Sub
+            For Each T As MOD_ConcreteSections.ConcreteSection In Sections
+                If T Is Nothing Then Continue For
+                T.Type = S.Type : T.H = S.H : T.Tw = S.Tw : T.Bf = S.Bf : T.Tf = S.Tf : T.Dinside = S.Dinside
+                T.A = S.A : T.Ixx = S.Ixx : T.Iyy = S.Iyy
+                T.Fc = S.Fc : T.Fy = S.Fy : T.E = S.E : T.ConcMatIndex = S.ConcMatIndex : T.RebarMatIndex = S.RebarMatIndex
+            Next
         End Sub
 
         Public Sub PassNodeElevationsToBeams(ByRef Beams() As ConcreteElement, ByRef J() As MOD_Frame.Joint)
-            Throw New NotImplementedException
+            ' Each beam's ends take the coordinates of its joints, and its length follows.
+            If Beams Is Nothing OrElse J Is Nothing Then Exit Sub
+            For Each B As ConcreteElement In Beams
+                If B Is Nothing Then Continue For
+                If B.Node_index1 >= 0 AndAlso B.Node_index1 <= J.GetUpperBound(0) AndAlso J(B.Node_index1) IsNot Nothing Then B.P0 = J(B.Node_index1).Joint_node.Clone
+                If B.Node_index2 >= 0 AndAlso B.Node_index2 <= J.GetUpperBound(0) AndAlso J(B.Node_index2) IsNot Nothing Then B.P1 = J(B.Node_index2).Joint_node.Clone
+                Dim Lb As Double = Math.Sqrt((B.P1.X - B.P0.X) ^ 2 + (B.P1.Y - B.P0.Y) ^ 2 + (B.P1.Z - B.P0.Z) ^ 2)
+                If Lb > 0 Then B.L = Lb
+            Next
         End Sub
 
         Public Sub Generate_DetailedSections(ByRef SecList() As MOD_ConcreteSections.ConcreteSection, ByVal StartIndex As Integer, ByVal IsColumn As Boolean, ByVal OptResclice As Boolean,
                                              ByVal OptEnvelope As Boolean, ByRef RC As MOD_RCsolver_Calculations.RCsolver, ByVal GeneralMode As Integer, ByVal CodeIndex As Integer,
                                              ByRef MCONC() As StructuralMaterial, ByRef MREB() As StructuralMaterial, ByRef MyI As ProjectInformation)
-            Throw New NotImplementedException
+            ' Without sections of its own, the element takes its listed section Sec_Index.
+            If (Sections Is Nothing OrElse Sections.Length = 0) AndAlso SecList IsNot Nothing AndAlso SecList.Length > 0 Then
+                Dim k As Integer = Math.Max(0, Math.Min(Sec_Index, SecList.GetUpperBound(0)))
+                ReDim Sections(1)
+                For i As Integer = 0 To 1
+                    Sections(i) = New MOD_ConcreteSections.ConcreteSection(0)
+                    SecList(k).Copy(Sections(i))
+                Next
+            End If
+            BuildDetails(IsColumn, OptEnvelope, GeneralMode, CodeIndex, MCONC, MREB, MyI)
+        End Sub
+
+        Private Sub BuildDetails(ByVal IsColumn As Boolean, ByVal OptEnvelope As Boolean, ByVal GeneralMode As Integer, ByVal CodeIndex As Integer,
+                                 ByRef MCONC() As StructuralMaterial, ByRef MREB() As StructuralMaterial, ByRef MyI As ProjectInformation)
+            If Sections Is Nothing Then Exit Sub
+            ReDim DetailSec(Sections.GetUpperBound(0))
+            For i As Integer = 0 To Sections.GetUpperBound(0)
+                DetailSec(i) = New MOD_ConcreteDetailSection.ConcreteDetailedSection
+                If Sections(i) Is Nothing Then Continue For
+                DetailSec(i).SetFromConcreteSection(Sections(i), 0, True, IsColumn, True, 0, Not IsColumn, GeneralMode, MCONC, MREB, MyI)
+                If OptEnvelope AndAlso ConcreteCodes IsNot Nothing AndAlso CodeIndex >= 0 AndAlso CodeIndex <= ConcreteCodes.GetUpperBound(0) Then
+                    DetailSec(i).GenerateEnvelope(MREB, MCONC, Sections(i), ConcreteCodes(CodeIndex), 1.0#, MyI)
+                End If
+            Next
         End Sub
 
         Public Sub Generate_DetailedSectionsSimple(ByVal SecType As Integer, ByVal IsColumn As Boolean, ByVal OptResclice As Boolean,
                                                    ByVal OptEnvelope As Boolean, ByRef RC As MOD_RCsolver_Calculations.RCsolver, ByVal GeneralMode As Integer, ByVal CodeIndex As Integer,
                                                    ByRef MCONC() As StructuralMaterial, ByRef MREB() As StructuralMaterial, ByRef MyI As ProjectInformation)
-            Throw New NotImplementedException
+            ' The element's own sections, set to the given shape.
+            If Sections IsNot Nothing Then
+                For Each S As MOD_ConcreteSections.ConcreteSection In Sections
+                    If S IsNot Nothing Then S.Type = SecType
+                Next
+            End If
+            BuildDetails(IsColumn, OptEnvelope, GeneralMode, CodeIndex, MCONC, MREB, MyI)
         End Sub
 
         Public Sub ReturnBendingCapacity_XX_YY(ByRef S As MOD_ConcreteSections.ConcreteSection, ByVal N As Double, ByVal OptTension As Boolean,
                                                ByRef Mxx_pos As Double, ByRef Mxx_neg As Double, ByRef Myy_pos As Double, ByRef Myy_neg As Double,
                                                ByVal GeneralMode As Integer, ByVal CodeIndex As Integer,
                                                ByRef MCONC() As StructuralMaterial, ByRef MREB() As StructuralMaterial, ByRef MyI As ProjectInformation)
-            Throw New NotImplementedException
+            ' Design moments at axial load N about x (top / bottom faces) and about y (the section
+            ' turned a quarter: the right and left faces become top and bottom). Positive values
+            ' compress the top (right) face; the negative capacities are returned as magnitudes.
+            If S Is Nothing OrElse ConcreteCodes Is Nothing Then Exit Sub
+            Dim CC As ConcreteCode = ConcreteCodes(Math.Max(0, Math.Min(CodeIndex, ConcreteCodes.GetUpperBound(0))))
+            Dim D As New MOD_ConcreteDetailSection.ConcreteDetailedSection
+            D.SetFromConcreteSection(S, 0, True, True, True, 0, False, GeneralMode, MCONC, MREB, MyI)
+            D.GenerateEnvelope(MREB, MCONC, S, CC, 1.0#, MyI)
+            Dim Mp As Double, Mn As Double
+            D.DetermineAllowableMomentsFromEnvelope(Mp, Mn, N, True)
+            Mxx_pos = Mp : Mxx_neg = Math.Abs(Mn)
+            Dim T As New MOD_ConcreteSections.ConcreteSection(0)
+            S.Copy(T)
+            If T.Type <> ConcreteSectionType.Circular AndAlso T.Type <> ConcreteSectionType.Round AndAlso T.Type <> ConcreteSectionType.Octagon Then
+                T.Type = ConcreteSectionType.Rectangle
+                T.H = If(S.Bf > 0, S.Bf, S.Tw) : T.Bf = S.H : T.Tw = S.H
+                T.RStop = If(S.RSright, S.RStop) : T.RSbot = If(S.RSleft, S.RSbot)
+                T.RSleft = S.RStop : T.RSright = S.RSbot
+            End If
+            D = New MOD_ConcreteDetailSection.ConcreteDetailedSection
+            D.SetFromConcreteSection(T, 0, True, True, True, 0, False, GeneralMode, MCONC, MREB, MyI)
+            D.GenerateEnvelope(MREB, MCONC, T, CC, 1.0#, MyI)
+            D.DetermineAllowableMomentsFromEnvelope(Mp, Mn, N, True)
+            Myy_pos = Mp : Myy_neg = Math.Abs(Mn)
         End Sub
     End Class
+
+    ''' <summary>Frame analysis: 0 with capacity design, 1 pushover.</summary>
+    Public Frame_Analysis_Type As Integer
 
     Public Elements_Columns() As ConcreteElement
     Public Elements_Beams() As ConcreteElement

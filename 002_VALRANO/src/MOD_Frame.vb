@@ -19,7 +19,9 @@ Module MOD_Frame
         Public Max_bar_diameter As Double
 
         Public Sub ModifyUnits(ByRef U As UnitConversion, ByVal DoRound As Boolean)
-            Throw New NotImplementedException
+            If Joint_node IsNot Nothing Then
+                Joint_node.X *= U.L : Joint_node.Y *= U.L : Joint_node.Z *= U.L
+            End If
         End Sub
     End Class
 

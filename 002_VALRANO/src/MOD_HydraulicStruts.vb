@@ -31,7 +31,36 @@ Module MOD_HydraulicStruts
         Public Sub DrawStrut2D_PLAN(ByRef g As Graphics, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal OptFill As Boolean,
                                     ByVal AngN1 As Double, ByVal AngN2 As Double, ByVal Xo As Double, ByVal Yo As Double, ByRef MyG As GraphSetting, ByRef MyI As ProjectInformation,
                                     ByVal FillColor As Color, ByRef GRP As Drawing2D.GraphicsPath, ByRef S3 As Strut3DD)
-            Throw New NotImplementedException
+            Dim P1 As New PointF(CSng(Xo + (X1 - MyG.Xmin) * MyG.ScaleX), CSng(Yo + (MyG.Ymax - Y1) * MyG.ScaleY))
+            Dim P2 As New PointF(CSng(Xo + (X2 - MyG.Xmin) * MyG.ScaleX), CSng(Yo + (MyG.Ymax - Y2) * MyG.ScaleY))
+            Dim dx As Double = P2.X - P1.X, dy As Double = P2.Y - P1.Y
+            Dim Lpx As Double = Math.Sqrt(dx * dx + dy * dy)
+            If Lpx <= 0 Then Exit Sub
+            Dim ux As Double = dx / Lpx, uy As Double = dy / Lpx
+            ' the main section as a band of its depth, the jack unit as a wider band at mid length
+            Dim Half As Double = Math.Max(1.0#, MainStrutSection.BM.D * MyI.ConvDX * MyG.ScaleX / 2)
+            Dim HalfJ As Double = Math.Max(Half, Dhydraulic * MyI.ConvDX * MyG.ScaleX / 2)
+            Dim Lj As Double = Math.Min(Lpx, LHydraulicUnit * MyG.ScaleX)
+            Dim Band = Function(A As Double, B As Double, H As Double) As PointF()
+                           Return {New PointF(CSng(P1.X + ux * A - uy * H), CSng(P1.Y + uy * A + ux * H)), New PointF(CSng(P1.X + ux * B - uy * H), CSng(P1.Y + uy * B + ux * H)),
+                                   New PointF(CSng(P1.X + ux * B + uy * H), CSng(P1.Y + uy * B - ux * H)), New PointF(CSng(P1.X + ux * A + uy * H), CSng(P1.Y + uy * A - ux * H))}
+                       End Function
+            Dim Main() As PointF = Band(0, Lpx, Half)
+            Dim Jack() As PointF = Band((Lpx - Lj) / 2, (Lpx + Lj) / 2, HalfJ)
+            Using Br As New SolidBrush(FillColor), Pn As New Pen(Color.Black, 1)
+                If OptFill Then g.FillPolygon(Br, Main)
+                g.DrawPolygon(Pn, Main)
+                If Lj > 0 Then
+                    Using BrJ As New SolidBrush(Color.DarkGray)
+                        If OptFill Then g.FillPolygon(BrJ, Jack)
+                    End Using
+                    g.DrawPolygon(Pn, Jack)
+                End If
+            End Using
+            If GRP IsNot Nothing Then
+                GRP.AddPolygon(Main)
+                GRP.CloseFigure()
+            End If
         End Sub
     End Class
 
@@ -69,6 +98,8 @@ Module MOD_HydraulicStruts
         Public LstTop As Double
         Public LstBot As Double
         Public Dstiff1 As Double
+        Public UsePlate As Boolean = True
+        Public HasStiffeners As Boolean
     End Class
 
 End Module

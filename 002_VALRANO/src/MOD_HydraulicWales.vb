@@ -1,6 +1,14 @@
 ''' <summary>Hydraulic waler systems (modular steel walers with hydraulic jacks).</summary>
 Module MOD_HydraulicWales
 
+    ''' <summary>Pieces of a hydraulic waler line (HYDwaleSEG.Type): main beam, outer and inner jack beams, transition.</summary>
+    Public Enum HYDwalesegmentTypes
+        MAIN = 0
+        OUT = 1
+        [IN] = 2
+        Trans = 3
+    End Enum
+
     ''' <summary>
     ''' One hydraulic waler system: the main beam MainSection, the outer and inner beams of the
     ''' hydraulic unit (HYDout, HYDinn) and its transition TRANS, the joints, the standard beam
@@ -38,16 +46,16 @@ Module MOD_HydraulicWales
 
         ''' <summary>Modulus of the main beam as a stress (UnitE · ConvE).</summary>
         Public Function ReturnE(ByRef MyI As ProjectInformation) As Double
-            Throw New NotImplementedException
+            Return MainSection.E * MyI.ConvFY / MyI.ConvDX ^ 2
         End Function
 
         ''' <summary>Inertia of the waler (all beams) in length^4.</summary>
         Public Function ReturnI(ByRef MyI As ProjectInformation) As Double
-            Throw New NotImplementedException
+            Return MainSection.Ixx * If(UseMultipleBeams, Math.Max(1, nBeams), 1) * MyI.ConvDX ^ 4
         End Function
 
         Public Function ReturnEI(ByRef MyI As ProjectInformation) As Double
-            Throw New NotImplementedException
+            Return ReturnE(MyI) * ReturnI(MyI)
         End Function
     End Class
 

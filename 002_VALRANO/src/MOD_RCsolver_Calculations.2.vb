@@ -166,11 +166,11 @@ Partial Module MOD_RCsolver_Calculations
         Function Return_Beam_M(ByRef MyCE As MOD_ConcreteElements.ConcreteElement, ByRef Section_Index As Integer) As Double
             Select Case Section_Index
                 Case 0
-                    Return_Beam_M = MyCE.Load_Max.Item(0).Mxx
+                    Return_Beam_M = MyCE.Load_Max(0).Mxx
                 Case 1
-                    Return_Beam_M = MyCE.Load_Max.Item(1).Mxx
+                    Return_Beam_M = MyCE.Load_Max(1).Mxx
                 Case 2
-                    Return_Beam_M = MyCE.Load_Max.Item(2).Mxx
+                    Return_Beam_M = MyCE.Load_Max(2).Mxx
             End Select
         End Function
         ''' <summary>

@@ -27,7 +27,7 @@ Partial Module MOD_RCsolver_Calculations
             ' other value does nothing.
             Select Case Problem_Type
                 Case 0
-                    nB = Elements_Beams.GetUpperBound(index:=0)
+                    nB = Elements_Beams.GetUpperBound(0)
                     For I = 0 To nB
 
                         'AUTOTOUCH SPAN-PIER HEIGHT-CAP THICKNESS FOR EC7 AND FOR EC8 UNIFRONTALLY
@@ -54,7 +54,7 @@ Partial Module MOD_RCsolver_Calculations
                     Next I
 
                 Case 2
-                    nC = Elements_Columns.GetUpperBound(index:=0)
+                    nC = Elements_Columns.GetUpperBound(0)
                     For I = 0 To nC
 
                         'AUTOTOUCH SPAN-PIER HEIGHT-CAP THICKNESS FOR EC7 AND FOR EC8 UNIFRONTALLY
@@ -76,7 +76,7 @@ Partial Module MOD_RCsolver_Calculations
                     Next I
 
                 Case 1
-                    nB = Elements_Slabs.GetUpperBound(index:=0)
+                    nB = Elements_Slabs.GetUpperBound(0)
                     For I = 0 To nB
                         Pass_Sections_used_to_Slabs(Elements_Slabs(I), MyXML)
 
@@ -91,7 +91,7 @@ Partial Module MOD_RCsolver_Calculations
 
                 Case 7 'frame calibration
 
-                    nB = Elements_Beams.GetUpperBound(index:=0)
+                    nB = Elements_Beams.GetUpperBound(0)
                     nC = Elements_Columns.GetUpperBound(0)
 
                     'GENERATE THE SIMPLE SECTIONS FIRST!

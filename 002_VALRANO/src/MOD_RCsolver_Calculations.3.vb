@@ -50,16 +50,16 @@ Partial Module MOD_RCsolver_Calculations
             MyXML.MyRow.Add("<row><c><x v='" & lstr(110) & "L = " & MyCe.L & " " & MyI.UnitL & "'/></c></row>")
             ' Only the shape of Sections(0) is reported. The rectangular case writes two rows.
             Select Case MyCe.Sections(0).Type
-                Case Beton.Enums.Concrete_Section_type.Square_or_Rect
+                Case ConcreteSectionType.Rectangle
                     MyXML.MyRow.Add("<row><c><x v='Column Section: Rectangular section, b'/><s v='w'/><x v=' = " & MyCe.Sections(0).Bf & " " & MyI.UnitL & " , h = " & MyCe.Sections(0).H & " " & MyI.UnitL & "'/></c></row>")
                     MyXML.MyRow.Add("<row><c><x v='" & lstr(111) & "b'/><s v='w'/><x v=' = " & MyCe.Sections(0).Bf & " " & MyI.UnitL & " , h = " & MyCe.Sections(0).H & " " & MyI.UnitL & "'/></c></row>")
-                Case Beton.Enums.Concrete_Section_type.L_shape
+                Case ConcreteSectionType.General
                     MyXML.MyRow.Add("<row><c><x v='" & lstr(112) & "b'/><s v='eff'/><x v=' = " & MyCe.Sections(0).Bf & " " & MyI.UnitL & " , b'/><s v='w'/><x v=' =" & MyCe.Sections(0).Tw & " " & MyI.UnitL & " , h = " & MyCe.Sections(0).H & " " & MyI.UnitL & "'/></c></row>")
-                Case Beton.Enums.Concrete_Section_type.T_shape
+                Case ConcreteSectionType.Tsection
                     MyXML.MyRow.Add("<row><c><x v='" & lstr(113) & "b'/><s v='eff'/><x v=' = " & MyCe.Sections(0).Bf & " " & MyI.UnitL & " , b'/><s v='w'/><x v=' =" & MyCe.Sections(0).Tw & " " & MyI.UnitL & " , h = " & MyCe.Sections(0).H & " " & MyI.UnitL & "'/></c></row>")
-                Case Beton.Enums.Concrete_Section_type.U_shape
+                Case ConcreteSectionType.Ushape
                     MyXML.MyRow.Add("<row><c><x v='" & lstr(114) & "b'/><s v='eff'/><x v=' = " & MyCe.Sections(0).Bf & " " & MyI.UnitL & " , b'/><s v='w'/><x v=' =" & MyCe.Sections(0).Tw & " " & MyI.UnitL & " , h = " & MyCe.Sections(0).H & " " & MyI.UnitL & "'/></c></row>")
-                Case Beton.Enums.Concrete_Section_type.Circle_shape
+                Case ConcreteSectionType.Circular
                     MyXML.MyRow.Add("<row><c><x v='" & lstr(115) & "b'/><s v='eff'/><x v=' = " & MyCe.Sections(0).Bf & " " & MyI.UnitL & " , b'/><s v='w'/><x v=' =" & MyCe.Sections(0).Tw & " " & MyI.UnitL & " , h = " & MyCe.Sections(0).H & " " & MyI.UnitL & "'/></c></row>")
             End Select
             MyXML.MyRow.Add("<row><c><x v='" & lstr(116) & "'/></c></row>")

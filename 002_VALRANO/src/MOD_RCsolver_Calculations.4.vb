@@ -681,7 +681,7 @@ Partial Module MOD_RCsolver_Calculations
                     'Eurocode
 
 
-                    If Not MySEC.Type = RCsectionType.MyRectCircularOrSquare Then
+                    If Not MySEC.Type = ConcreteSectionType.Circular Then
 
                         As_max = EC2_Return_As_max(MySEC, TempS, MyI, MyXML, IsTopB)
 
@@ -696,7 +696,7 @@ Partial Module MOD_RCsolver_Calculations
 
             End Select
 
-            If Not MySEC.Type = RCsectionType.MyRectCircularOrSquare Then
+            If Not MySEC.Type = ConcreteSectionType.Circular Then
                 If As_min_tension > As_max Then
 
                     Calc_resulted = False

@@ -10,7 +10,7 @@ Partial Module MOD_RCsolver_Calculations
 
             TempFck = fck * ConvFc_Local
             TempSigmaCp = SCP
-            If MyCE.Type = CES_Type.Circular Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 ' fck is taken into MPa because the cube-root term is empirical in MPa. Dividing
                 ' by ConvFc_Local returns it to the user's stress unit before k1·σcp, which stays
                 ' in user units, is added. For circular sections Bw is used as the radius, giving
@@ -55,7 +55,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim Vmin As Double = Return_Vmin(k, fck, TempS, MyI, MyXML)
             Dim Temp As Double
 
-            If MyCE.Type = CES_Type.Circular Then
+            If MyCE.Type = ConcreteSectionType.Circular Then
                 ' Circular sections use bw as the radius, so the area is π·bw² and d is not used.
                 Temp = (Vmin + k1 * SCP) * bw * bw * PI * MyI.ConvFY
                 TempS += "VRD2 = (Vmin + k1 * Scp) * r * r * π = " & Round(Temp, 3) & " " & MyI.UnitF & vbCrLf
@@ -104,7 +104,7 @@ Partial Module MOD_RCsolver_Calculations
                     Temp = Max(MyCE.Load_Max(1).Vxx, MyCE.Load_Max(1).Vyy)
                     ' Circular surface sections replace the larger component with the resultant.
                     ' Example: Vxx = 30 and Vyy = 40 give 50 instead of 40.
-                    If MyCE.Sections(0).Type = CES_Type.Circular Then
+                    If MyCE.Sections(0).Type = ConcreteSectionType.Circular Then
                         Temp = Sqrt(MyCE.Load_Max(1).Vxx ^ 2 + MyCE.Load_Max(1).Vyy ^ 2)
                     End If
             End Select
@@ -270,7 +270,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim Temp As Double
             ' A circular hoop crosses the section twice, so two legs are always used and
             ' N_stirrup_legs is ignored.
-            If MyCE.Type = CES_Type.Circular Then N1 = 2
+            If MyCE.Type = ConcreteSectionType.Circular Then N1 = 2
             Temp = N1 * A1
             TempS += "Area of stirrup " & MyCE.Rv.Name & vbCrLf
             TempS += "Asw= " & Round(Temp, 3) & " " & MyI.UnitA & vbCrLf

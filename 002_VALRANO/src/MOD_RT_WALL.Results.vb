@@ -105,4 +105,42 @@ Partial Module MOD_RT_WALL
         ''' <summary>P-y push-over response of each pile.</summary>
         Public PYresp() As PYresponse
     End Structure
+
+    ''' <summary>RT_Wall.GeneralType of a wall without / with piles under it (0 gravity wall, 2 abutment on piles).</summary>
+    Public Enum enumGeneralRtPileType
+        NoFooting = 0
+        DeepFoundationUpward = 2
+    End Enum
+
+    Partial Public Class RT_Wall
+        ''' <summary>How the wall is solved: as a gravity wall, a segmental block wall, or as a strutted model (the wall acts as a strut between the soil sides).</summary>
+        Public Enum wall_solution_type
+            GRAVITY = 0
+            BLOCK_WALL = 14
+            STRUTTED_MODEL = 30
+        End Enum
+
+        ''' <summary>
+        ''' Builds the block list of a block quay wall of height H from block BL: blocks of BL's size
+        ''' stacked to H, each block set back so the top block is BlockTop narrower than the base.
+        ''' </summary>
+        Public Sub AutoGenBlockListRenvovio(ByRef BL As MOD_SegmentalBlock.SegmentalBlock, ByRef MyI As ProjectInformation, ByVal BlockTop As Double)
+            Throw New NotImplementedException
+        End Sub
+
+        ''' <summary>The infill zones as an XML string (element InfillZones).</summary>
+        Public Function WriteInfillZonesXMLstring() As String
+            Throw New NotImplementedException
+        End Function
+
+        ''' <summary>Reads the infill zones from an XML string written by WriteInfillZonesXMLstring.</summary>
+        Public Sub readXMLStringInfillZones(ByVal s As String)
+            Throw New NotImplementedException
+        End Sub
+
+        ''' <summary>Reads the footing piles from an XML string (element FootingPiles).</summary>
+        Public Sub readXMLString(ByVal s As String)
+            Throw New NotImplementedException
+        End Sub
+    End Class
 End Module

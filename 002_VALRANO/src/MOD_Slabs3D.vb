@@ -29,27 +29,69 @@ Module MOD_Slabs3D
 
         ''' <summary>OptSetActive: start with one stage flag set active.</summary>
         Public Sub New(ByVal OptSetActive As Boolean, ByRef P3 As MOD_3D_Project.Project3D_Deep)
-            Throw New NotImplementedException
+            ReDim IsActive(0)
+            IsActive(0) = OptSetActive
         End Sub
 
         Public Sub StringToSlab3D(ByRef e As String, ByRef n As Integer, ByVal DIVS As String, ByVal MyVER As Double)
-            Throw New NotImplementedException
+            ' The lines written by D3_Slab3DToString.
+            Name = GetTextToCharNew(e, n, DIVS)
+            DS_Index = CInt(GetTextToCharNew(e, n, DIVS))
+            SL_Index = CInt(GetTextToCharNew(e, n, DIVS))
+            PER_Index = CInt(GetTextToCharNew(e, n, DIVS))
+            ACT_SUR = CBool(GetTextToCharNew(e, n, DIVS))
+            Allign = CInt(GetTextToCharNew(e, n, DIVS))
+            AutoSupZ = CBool(GetTextToCharNew(e, n, DIVS))
+            RelateToDS = CBool(GetTextToCharNew(e, n, DIVS))
+            SUR_Index = CInt(GetTextToCharNew(e, n, DIVS))
+            Type = CInt(GetTextToCharNew(e, n, DIVS))
+            UserZ = CBool(GetTextToCharNew(e, n, DIVS))
+            Z = CDbl(GetTextToCharNew(e, n, DIVS))
+            Zoff = CDbl(GetTextToCharNew(e, n))
+            SP_Index = CInt(GetTextToCharNew(e, n, DIVS))
+            UserActive = CBool(GetTextToCharNew(e, n))
+            Dim j As Integer = CInt(GetTextToCharNew(e, n))
+            If j >= 0 Then
+                ReDim IsActive(j)
+                For i As Integer = 0 To j
+                    IsActive(i) = CBool(GetTextToCharNew(e, n))
+                Next
+            Else
+                IsActive = Nothing
+            End If
+            If MyVER >= 18.12 Then Tag = GetTextToCharNew(e, n)
         End Sub
 
         Public Sub DrawPlan(ByRef g As Graphics, ByRef NN() As MOD_Draw2DPlan.NODE, ByRef NV() As MOD_Draw2DPlan.NODE_VAR, ByRef PER As List(Of MOD_Perimeters3D.Perimeter3D),
                             ByRef SUR3D As List(Of MOD_Surfaces3D.Surface3D), ByVal Xo As Integer, ByVal Yo As Integer, ByRef MyG As MODgraphs.GraphSetting,
                             ByRef MyI As ProjectInformation, ByVal SCLP As Double)
-            Throw New NotImplementedException
+            ' A perimeter slab fills its perimeter, a surface slab its surface.
+            If PER IsNot Nothing AndAlso PER_Index >= 0 AndAlso PER_Index < PER.Count Then
+                PER(PER_Index).DrawPlan(g, NN, NV, MyG, MyI, Xo, Yo, SCLP, Color.FromArgb(90, Color.Gray), 0.0#)
+            ElseIf SUR3D IsNot Nothing AndAlso SUR_Index >= 0 AndAlso SUR_Index < SUR3D.Count Then
+                SUR3D(SUR_Index).DrawPlan(g, NN, NV, PER, Xo, Yo, MyG, MyI, SCLP)
+            End If
         End Sub
 
         ''' <summary>After design section DSindx is deleted: slabs related to it are removed, those
         ''' of later design sections move down one index.</summary>
         Public Shared Sub RemoveOrMatchDSitemsForDeletedDS(ByVal DSindx As Integer, ByRef SL3 As List(Of Slab3D), ByRef DSs() As DesignSection)
-            Throw New NotImplementedException
+            If SL3 Is Nothing Then Exit Sub
+            For i As Integer = SL3.Count - 1 To 0 Step -1
+                If SL3(i).DS_Index = DSindx Then
+                    If SL3(i).RelateToDS Then
+                        SL3.RemoveAt(i)
+                    Else
+                        SL3(i).DS_Index = -1
+                    End If
+                ElseIf SL3(i).DS_Index > DSindx Then
+                    SL3(i).DS_Index -= 1
+                End If
+            Next
         End Sub
     End Class
 
     Public Sub Delete_Slab3D(ByRef SL3 As List(Of Slab3D), ByVal n As Integer)
-        Throw New NotImplementedException
+        If SL3 IsNot Nothing AndAlso n >= 0 AndAlso n < SL3.Count Then SL3.RemoveAt(n)
     End Sub
 End Module

@@ -13,11 +13,13 @@ Module MOD_SteelCodes
         ''' <summary>Allowable-stress (service) code.</summary>
         Public IsService As Boolean
         Public IsEC3code As Boolean
-        ''' <summary>Factors on compression, bending, shear and tension (yield).</summary>
+        ''' <summary>Factors on compression, bending and tension (yield).</summary>
         Public Rc As Double
         Public Rb As Double
-        Public Rv As Double
         Public Rt As Double
+        ''' <summary>Shear strength as a fraction of Fy (0.4 allowable, 0.6 nominal, 1/√3 EC3) and the factor on it.</summary>
+        Public Rv As Double
+        Public PhiV As Double = 1.0#
         ''' <summary>Factor on the tendon yield strength of tiebacks.</summary>
         Public Rtb As Double
         ''' <summary>Factor on the tendon ultimate strength of tiebacks (strands).</summary>
@@ -49,14 +51,15 @@ Module MOD_SteelCodes
     Public SteelCodes As List(Of Steel_Code) = SetUpSteelCodes()
 
     ''' <summary>
-    ''' AISC ASD (Ω = 1.67 compression and bending, 1.5 shear, tendons 0.6·Fpu), AISC 360-16 LRFD
-    ''' (φ = 0.9, shear 1.0, tendons 0.8·Fpu) and EC3 (γM0 = γM1 = 1.0, tendons 0.9·fp0.1).
+    ''' AISC ASD (Ω = 1.67 compression and bending, allowable shear 0.4·Fy, tendons 0.6·Fpu), AISC
+    ''' 360-16 LRFD (φ = 0.9, shear 0.6·Fy with φv = 1.0, tendons 0.8·Fpu) and EC3 (γM0 = γM1 = 1.0,
+    ''' shear fy/√3, tendons 0.9·fp0.1).
     ''' </summary>
     Public Function SetUpSteelCodes() As List(Of Steel_Code)
         Dim L As New List(Of Steel_Code)
-        L.Add(New Steel_Code("AISC 2005 ASD", True, False, 1 / 1.67, 1 / 1.67, 1 / 1.5, 1 / 1.67, 0.6, 0.6))
-        L.Add(New Steel_Code("AISC 360-16 LRFD", False, False, 0.9, 0.9, 1.0, 0.9, 0.8, 0.8))
-        L.Add(New Steel_Code("EN 1993 (EC3)", False, True, 1.0, 1.0, 1.0, 1.0, 0.9, 0.8) With {.GammaM0 = 1.0#, .GammaM1 = 1.0#})
+        L.Add(New Steel_Code("AISC 2005 ASD", True, False, 1 / 1.67, 1 / 1.67, 0.4, 1 / 1.67, 0.6, 0.6))
+        L.Add(New Steel_Code("AISC 360-16 LRFD", False, False, 0.9, 0.9, 0.6, 0.9, 0.8, 0.8))
+        L.Add(New Steel_Code("EN 1993 (EC3)", False, True, 1.0, 1.0, 1 / Math.Sqrt(3.0#), 1.0, 0.9, 0.8) With {.GammaM0 = 1.0#, .GammaM1 = 1.0#})
         Return L
     End Function
 

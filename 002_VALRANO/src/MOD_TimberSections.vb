@@ -17,20 +17,24 @@ Module MOD_TimberSections
 
         ''' <summary>Moment of inertia about the strong axis (UnitI).</summary>
         Public Function ReturnIxx() As Double
-            Throw New NotImplementedException
+            If SectionType = 1 Then Return Math.PI * D ^ 4 / 64.0#
+            Return b * D ^ 3 / 12.0#
         End Function
 
         Public Function ReturnE(ByRef MyI As ProjectInformation, ByRef Timber() As StructuralMaterial) As Double
-            Throw New NotImplementedException
+            If Timber Is Nothing OrElse TimbMatIndex < 0 OrElse TimbMatIndex > Timber.GetUpperBound(0) Then Return 0
+            Return Timber(TimbMatIndex).E * MyI.ConvFY / MyI.ConvDX ^ 2
         End Function
 
         Public Function ReturnEI(ByRef MyI As ProjectInformation, ByRef Timber() As StructuralMaterial) As Double
-            Throw New NotImplementedException
+            Return ReturnE(MyI, Timber) * ReturnIxx() * MyI.ConvDX ^ 4
         End Function
 
         ''' <summary>Weight per length of the member (UnitWDL).</summary>
         Public Function GetWeight(ByRef Timber() As StructuralMaterial, ByRef MyI As ProjectInformation) As Double
-            Throw New NotImplementedException
+            If Timber Is Nothing OrElse TimbMatIndex < 0 OrElse TimbMatIndex > Timber.GetUpperBound(0) Then Return 0
+            Dim Area As Double = If(A > 0, A, If(SectionType = 1, Math.PI * D * D / 4.0#, b * D))
+            Return Area * MyI.ConvDX ^ 2 * Timber(TimbMatIndex).g
         End Function
 
         ''' <summary>The edited sections (the editor's list of objects) become the section list L.</summary>

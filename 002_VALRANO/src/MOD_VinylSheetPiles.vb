@@ -18,19 +18,26 @@ Module MOD_VinylSheetPiles
         Public Vallow As Double
 
         Public Sub ModifyUnits(ByRef U As UnitConversion, ByVal DoRound As Boolean)
-            Throw New NotImplementedException
+            E *= U.E : Fy *= U.FC : Fcreep *= U.FC
+            Mallow *= U.M : Mult *= U.M : Vallow *= U.F
+            If DoRound Then
+                E = Math.Round(E, U.rE) : Fy = Math.Round(Fy, U.rFC) : Fcreep = Math.Round(Fcreep, U.rFC)
+                Mallow = Math.Round(Mallow, U.rM) : Mult = Math.Round(Mult, U.rM) : Vallow = Math.Round(Vallow, U.rF)
+            End If
         End Sub
 
         Public Function Clone() As VinylSheetPile
-            Throw New NotImplementedException
+            Return DirectCast(MemberwiseClone(), VinylSheetPile)
         End Function
 
         Public Sub WriteToXML(ByRef w As XmlWriter, ByVal GENNAME As String)
-            Throw New NotImplementedException
+            w.WriteStartElement(GENNAME)
+            XmlWriteFields(w, Me)
+            w.WriteEndElement()
         End Sub
 
         Public Sub ReadXML(ByRef nodes As XmlNodeList)
-            Throw New NotImplementedException
+            XmlReadFields(nodes, Me)
         End Sub
     End Class
 

@@ -127,7 +127,7 @@ Partial Module MOD_Walls
         MyW.Diaphragm(0).Fc = P3.Concrete(0).Fc
         MyW.Diaphragm(0).Fmax = 0.0#
         MyW.Diaphragm(0).Fy = P3.RebarSteel(0).Ft(0)
-        MyW.Diaphragm(0).Type = ConcreteTypes.RectType
+        MyW.Diaphragm(0).Type = ConcreteSectionType.Rectangle
         MyW.Diaphragm(0).Ixx = Math.Round(I_rect(MyW.Diaphragm(0).Bf, MyW.Diaphragm(0).H), 0)
         MyW.Diaphragm(0).Iyy = Math.Round(I_rect(24.0#, 12.0#), 0)
         MyW.Diaphragm(0).Mmax = 0.0#
@@ -637,7 +637,7 @@ Partial Module MOD_Walls
             W.SecondaryPile = New ConcreteSection(0)
             W.SecondaryPile.Name = "Secondary pile reinforcement"
         End If
-        W.SecondaryPile.Type = ConcreteTypes.SteelPile
+        W.SecondaryPile.Type = ConcreteSectionType.Circular
 
         'SET THE SECTION PROPERTIES TO THE PILE DIAMETER
         W.SecondaryPile.H = W.Diaphragm(0).H

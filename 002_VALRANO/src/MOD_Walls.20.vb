@@ -218,7 +218,7 @@ Partial Module MOD_Walls
 
                 ' A solid slab keeps one thickness. Both widths take the larger value, e.g. Tw =
                 ' 0.6 and Bf = 0.8 give 0.8 for both.
-                If W.Diaphragm(j).Type = DiaphragmType.solidSlab Then
+                If W.Diaphragm(j).Type = ConcreteSectionType.Rectangle Then
                     W.Diaphragm(j).Bf = Math.Max(W.Diaphragm(j).Tw, W.Diaphragm(j).Bf)
                     W.Diaphragm(j).Tw = W.Diaphragm(j).Bf
                 End If

@@ -178,17 +178,50 @@ Module MOD_XmlResults
         Public Sub Add_ParameterParenthesesParamMergeParameterFractionExponent(ByVal N As String, ByVal S As String, ByVal A As String, ByVal AS1 As String, ByVal Op1 As String, ByVal B As String, ByVal BS As String, ByVal BE As String, ByVal Op2 As String, ByVal D As String, ByVal DS As String, ByVal DE As String, ByVal G As String, ByVal GS As String, ByVal Exponent As String, ByVal Value As Object, ByVal Unit As String)
             AddTwo(N, S, C(Sym(A, AS1) & X(" " & Op1 & " (") & Sym(B, BS, BE) & X(" " & Op2 & " ")) & Frac(Sym(D, DS, DE), Sym(G, GS)) & C(X(")") & Sym("", "", Exponent)), Value, Unit)
         End Sub
-        ''' <summary>A table: a caption row, then one row a table line, cells side by side.</summary>
+        ''' <summary>
+        ''' A table: a caption row, then one row a table line, cells side by side. Cells are
+        ''' (column, row), as the program's Generate*Table routines fill them.
+        ''' </summary>
         Public Sub Add_Table(ByVal Cells(,) As String, ByVal Caption As String)
             Add_SimpleText(Caption)
             If Cells Is Nothing Then Exit Sub
-            For i As Integer = 0 To Cells.GetUpperBound(0)
+            For r As Integer = 0 To Cells.GetUpperBound(1)
                 Dim T As String = ""
-                For j As Integer = 0 To Cells.GetUpperBound(1)
-                    T &= X(If(j = 0, "", " | ") & Cells(i, j))
+                For c1 As Integer = 0 To Cells.GetUpperBound(0)
+                    T &= X(If(c1 = 0, "", " | ") & Cells(c1, r))
                 Next
                 AddRow(C(T))
             Next
+        End Sub
+
+        ''' <summary>Writes the reports Items as element Name holding one ItemName element each, with the report's rows inside.</summary>
+        Public Shared Sub WriteXMLArray(ByRef wn As Xml.XmlWriter, ByVal Items As IEnumerable(Of MyXML_Result), ByVal ItemName As String, ByVal Name As String)
+            If Items Is Nothing Then Exit Sub
+            wn.WriteStartElement(Name)
+            For Each R As MyXML_Result In Items
+                wn.WriteStartElement(ItemName)
+                If R IsNot Nothing Then
+                    For Each Row As String In R.MyRow
+                        wn.WriteRaw(Row)
+                    Next
+                End If
+                wn.WriteEndElement()
+            Next
+            wn.WriteEndElement()
+        End Sub
+
+        ''' <summary>Reads reports written by WriteXMLArray: one report per element of Nodes, its child elements as rows.</summary>
+        Public Shared Sub ReadXMLArray(ByVal Nodes As Xml.XmlNodeList, ByRef Items() As MyXML_Result)
+            Dim L As New List(Of MyXML_Result)
+            For Each N As Xml.XmlNode In Nodes
+                If N.NodeType <> Xml.XmlNodeType.Element Then Continue For
+                Dim R As New MyXML_Result
+                For Each Row As Xml.XmlNode In N.ChildNodes
+                    If Row.NodeType = Xml.XmlNodeType.Element Then R.MyRow.Add(Row.OuterXml)
+                Next
+                L.Add(R)
+            Next
+            Items = L.ToArray
         End Sub
 
     End Class

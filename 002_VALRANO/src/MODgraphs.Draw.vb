@@ -13,6 +13,15 @@ Partial Module MODgraphs
         world = 1
     End Enum
 
+    ''' <summary>The kind of values on a result graph's axis: 0 pressures, 1 moments, 2 shears, 3 lateral displacements, 4 axial / pile group forces.</summary>
+    Public Enum AxisTypes
+        Pressure = 0
+        Moment = 1
+        Shear = 2
+        DispX = 3
+        Pgroup = 4
+    End Enum
+
     ''' <summary>
     ''' Report and print options of a design section (ReportForm edits them): the report sections
     ''' in print order, the result details, each result graph with its titles and curves, and how

@@ -70,9 +70,11 @@ Public Class CadTests
         Using pb As New PictureBox With {.Width = 800, .Height = 600}
             Dim ui = SideView(P3, pr, pb)
             Dim ents = pr.entities
-            Assert.True(ents.hatches.Any(Function(h) h.layer = "WALL") Or ents.polylines.Any(Function(p) p.layer = "WALL"))
-            Assert.True(ents.polylines.Count(Function(p) p.layer = "SURFACES") >= 2)
-            Assert.Equal(2, ents.blockRefs.Count)
+            Dim drawn = ents.hatches.Cast(Of sEntityGeneric).Concat(ents.polylines).Concat(ents.lines).
+                Concat(ents.simpleBlocks.SelectMany(Function(b) b.entities)).ToList()
+            Assert.Contains(drawn, Function(e) e.layer = "WALL")
+            Assert.True(ents.polylines.Where(Function(p) p.layer = "SURFACES").Count() >= 2)
+            Assert.Equal(2, ents.blockRefs.Where(Function(r) r.blockName.StartsWith("Support_")).Count())
             Assert.All(ents.blockRefs, Sub(r) Assert.True(pr.blockDefinitions.ContainsKey(r.blockName)))
 
             Dim box = pr.getDrawingBoundBox()
@@ -170,6 +172,23 @@ Public Class CadTests
         Assert.Equal(2, pieces.Count)
         Assert.Equal(New Double() {-30, -10}, pieces(0).vertex.Select(Function(v) v.x).ToArray())
         Assert.Equal(New Double() {-10, -5, 0}, pieces(1).vertex.Select(Function(v) v.x).ToArray())
+    End Sub
+
+    ' The soil of the side view is cut at each layer top: the closed ground outline split by a
+    ' line drawn left to right gives the part below first (still to be cut by deeper layers) and
+    ' the part above after it.
+    <Fact>
+    Public Sub SplittingTheGroundAtALayerTopGivesThePartBelowFirst()
+        Dim ground As New sHatchType("SOIL", "ByLayer")
+        For Each p In {New Double() {-30, 80}, New Double() {-30, 100}, New Double() {0, 100}, New Double() {0, 82}, New Double() {1, 82}, New Double() {1, 88}, New Double() {30, 88}, New Double() {30, 80}}
+            ground.addVertex(p(0), p(1))
+        Next
+        ground.closed = True
+        Dim pieces = ground.splitByLine(New slineType(-100, 95, 100, 95, "0", "ByLayer"))
+        Assert.Equal(2, pieces.Count)
+        Assert.All(pieces(0).vertex, Sub(v) Assert.True(v.y <= 95))
+        Assert.All(pieces(1).vertex, Sub(v) Assert.True(v.y >= 95))
+        Assert.Equal(New Double() {-30, 0}, {pieces(1).vertex.Min(Function(v) v.x), pieces(1).vertex.Max(Function(v) v.x)})
     End Sub
 
 End Class

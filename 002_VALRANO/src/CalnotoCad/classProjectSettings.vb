@@ -127,8 +127,9 @@ Namespace calnotoCad
     End Class
 
     ''' <summary>
-    ''' The context menu of a drawing view, from a table of rows {text, command, "ON"/"OFF" (shown),
-    ''' "ENABLED"/"DISABLED"}. A click keeps the command and calls the handler, which reads it with getMenuCommand.
+    ''' The context menu of a drawing view, from a table of rows {text, command, "ON"/"OFF" (a
+    ''' separator after the entry), "ENABLED"/"DISABLED"}. A click keeps the command and calls the
+    ''' handler, which reads it with getMenuCommand.
     ''' </summary>
     Public Class classContextMenuManager
         Private menu As New ContextMenuStrip
@@ -141,10 +142,11 @@ Namespace calnotoCad
             For i = 0 To definition.GetUpperBound(0)
                 Dim item As New ToolStripMenuItem(definition(i, 0))
                 item.Tag = definition(i, 1)
-                item.Visible = definition.GetUpperBound(1) < 2 OrElse definition(i, 2).ToUpper <> "OFF"
                 item.Enabled = definition.GetUpperBound(1) < 3 OrElse definition(i, 3).ToUpper <> "DISABLED"
                 AddHandler item.Click, AddressOf itemClicked
                 menu.Items.Add(item)
+                ' "ON" closes a group: a separator follows the entry (not after the last one)
+                If definition.GetUpperBound(1) >= 2 AndAlso definition(i, 2).ToUpper = "ON" AndAlso i < definition.GetUpperBound(0) Then menu.Items.Add(New ToolStripSeparator)
             Next
         End Sub
 

@@ -38,7 +38,7 @@ Public Class CadDimension
 End Class
 
 ''' <summary>A polyline the user drew in a tunnel section: a name and its segments.</summary>
-Public Class UserPolyline
+Friend Class UserPolyline
     Public name As String
     Public pointlist As New List(Of userSegment)
 

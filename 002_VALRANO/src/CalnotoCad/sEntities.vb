@@ -531,7 +531,7 @@ Namespace calnotoCad
 
         ''' <summary>
         ''' Splits by the (infinite) line. An open polyline gives its pieces in order; a closed one
-        ''' gives the closed parts on either side.
+        ''' gives the closed part right of the line's direction first, then the part left of it.
         ''' </summary>
         Public Function splitByLine(ByVal line As slineType) As List(Of sPolylineType)
             Dim res As New List(Of sPolylineType)
@@ -574,7 +574,8 @@ Namespace calnotoCad
                 Dim target = If(side > 0, sideA, sideB)
                 target.addVertexArray(pc.vertex)
             Next
-            For Each s In {sideA, sideB}
+            ' the part right of the line's direction comes first (below a line drawn left to right)
+            For Each s In {sideB, sideA}
                 ' drop consecutive duplicates
                 For i = s.vertex.Count - 1 To 1 Step -1
                     If s.vertex(i).checkCoincidence(s.vertex(i - 1), 0.000000001) Then s.vertex.RemoveAt(i)
@@ -834,12 +835,7 @@ Namespace calnotoCad
         Public Overrides Sub draw(ByVal surf As Graphics, ByVal st As classDisplayState, ByVal ents As classEntitiesCollection)
             If String.IsNullOrEmpty(text) Or ht <= 0 Then Exit Sub
             Dim famName As String = If(fontFamily, If(ents IsNot Nothing, ents.defaultFontFamily, Nothing))
-            Dim fam As System.Drawing.FontFamily
-            Try
-                fam = If(ents IsNot Nothing AndAlso ents.privateFontFamily IsNot Nothing, ents.privateFontFamily, If(String.IsNullOrEmpty(famName), System.Drawing.FontFamily.GenericSansSerif, New System.Drawing.FontFamily(famName)))
-            Catch ex As Exception
-                fam = System.Drawing.FontFamily.GenericSansSerif
-            End Try
+            Dim fam As System.Drawing.FontFamily = If(ents IsNot Nothing AndAlso ents.privateFontFamily IsNot Nothing, ents.privateFontFamily, getFamily(famName))
             ' the em size is chosen so that the capital height equals ht; the outline is made at a
             ' large size and scaled down, as glyph outlines of tiny fonts lose their shape
             Const BASE_EM As Single = 100.0F
@@ -875,6 +871,23 @@ Namespace calnotoCad
                 End Using
             End Using
         End Sub
+        Private Shared families As New Dictionary(Of String, System.Drawing.FontFamily)
+        ''' <summary>The installed family of that name, else the generic sans serif one (looked up once a name).</summary>
+        Private Shared Function getFamily(ByVal famName As String) As System.Drawing.FontFamily
+            If String.IsNullOrEmpty(famName) Then Return System.Drawing.FontFamily.GenericSansSerif
+            SyncLock families
+                Dim f As System.Drawing.FontFamily = Nothing
+                If families.TryGetValue(famName, f) Then Return f
+                Try
+                    f = New System.Drawing.FontFamily(famName)
+                Catch ex As Exception
+                    f = System.Drawing.FontFamily.GenericSansSerif
+                End Try
+                families(famName) = f
+                Return f
+            End SyncLock
+        End Function
+
         Public Overrides Sub move(ByVal dx As Double, ByVal dy As Double, Optional ByVal dz As Double = 0)
             insertP.move(dx, dy, dz)
         End Sub
@@ -1042,8 +1055,9 @@ Namespace calnotoCad
 
     ''' <summary>
     ''' A dimension between vertex(0) and vertex(1). orientation: 1 vertical, 2 horizontal, any
-    ''' other aligned. dimOffset is the distance of the dimension line from the measured points (to
-    ''' the left of the direction p1 to p2 for an aligned one, +X / +Y for vertical / horizontal).
+    ''' other aligned. dimOffset places the dimension line from the middle of the measured points
+    ''' as the DXF export writes it: +X for a vertical one, -Y for a horizontal one, to the right of
+    ''' the direction p1 to p2 for an aligned one.
     ''' </summary>
     Public Class sLinearDimension
         Inherits sEntityGeneric
@@ -1083,39 +1097,29 @@ Namespace calnotoCad
         Friend Sub dimLinePoints(ByRef d1 As sVertexType, ByRef d2 As sVertexType)
             Select Case orientation
                 Case 1
-                    Dim xx = Math.Max(vertex(0).x, vertex(1).x) + dimOffset
-                    If dimOffset < 0 Then xx = Math.Min(vertex(0).x, vertex(1).x) + dimOffset
+                    Dim xx = (vertex(0).x + vertex(1).x) / 2 + dimOffset
                     d1 = New sVertexType(xx, vertex(0).y) : d2 = New sVertexType(xx, vertex(1).y)
                 Case 2
-                    Dim yy = Math.Max(vertex(0).y, vertex(1).y) + dimOffset
-                    If dimOffset < 0 Then yy = Math.Min(vertex(0).y, vertex(1).y) + dimOffset
+                    Dim yy = (vertex(0).y + vertex(1).y) / 2 - dimOffset
                     d1 = New sVertexType(vertex(0).x, yy) : d2 = New sVertexType(vertex(1).x, yy)
                 Case Else
-                    Dim l = New slineType(vertex(0), vertex(1)).calcOffset(dimOffset)
+                    Dim l = New slineType(vertex(0), vertex(1)).calcOffset(-dimOffset)
                     d1 = l.vertex(0) : d2 = l.vertex(1)
             End Select
         End Sub
 
-        ''' <summary>Builds the parts (extension lines, dimension line, arrows, text) into a collection; also makes the jag line.</summary>
+        ''' <summary>Makes the jag line (a break mark in the middle of the dimension line) when useJagLine is set.</summary>
         Public Sub render(ByVal ents As classEntitiesCollection)
+            If Not useJagLine Then Exit Sub
             Dim d1 As sVertexType = Nothing, d2 As sVertexType = Nothing
             dimLinePoints(d1, d2)
-            If useJagLine Then
-                ' a zig-zag break mark in the middle of the dimension line
-                Dim m = New slineType(d1, d2).getMidPoint
-                Dim az = d1.ThemBproper(d2).angle
-                jagLine = New sPolylineType(layer, color)
-                jagLine.addVertex(m.themA_deg(az, -textHeight))
-                jagLine.addVertex(m.themA_deg(az, -textHeight * 0.3).themA_deg(az + 90, textHeight * 0.5))
-                jagLine.addVertex(m.themA_deg(az, textHeight * 0.3).themA_deg(az - 90, textHeight * 0.5))
-                jagLine.addVertex(m.themA_deg(az, textHeight))
-            End If
-            If ents Is Nothing Then Exit Sub
-            If useExtLines Then
-                ents.entities.Add(New slineType(vertex(0), d1, layer, color))
-                ents.entities.Add(New slineType(vertex(1), d2, layer, color))
-            End If
-            ents.entities.Add(New slineType(d1, d2, layer, color))
+            Dim m = New slineType(d1, d2).getMidPoint
+            Dim az = d1.ThemBproper(d2).angle
+            jagLine = New sPolylineType(layer, color)
+            jagLine.addVertex(m.themA_deg(az, -textHeight))
+            jagLine.addVertex(m.themA_deg(az, -textHeight * 0.3).themA_deg(az + 90, textHeight * 0.5))
+            jagLine.addVertex(m.themA_deg(az, textHeight * 0.3).themA_deg(az - 90, textHeight * 0.5))
+            jagLine.addVertex(m.themA_deg(az, textHeight))
         End Sub
 
         Public Overrides Sub draw(ByVal surf As Graphics, ByVal st As classDisplayState, ByVal ents As classEntitiesCollection)
@@ -1134,7 +1138,7 @@ Namespace calnotoCad
                 parts.Add(dl.getArrowHead(ah, 30, False))
             End If
             If useJagLine Then
-                render(Nothing)
+                If jagLine Is Nothing Then render(ents)
                 If jagLine IsNot Nothing Then parts.Add(jagLine)
             End If
             ' text above the middle of the dimension line, along it

@@ -1,0 +1,76 @@
+Imports VALRANO.MOD_ConcreteSections
+
+Public Class ConcreteTests
+
+    ' A 12 x 24 in beam in US units: f'c 4 ksi, fy 60 ksi, 3 #8 bars (2.37 in2) at 2.5 in from the
+    ' face to their centre (d = 21.5 in), #4 two-leg stirrups (Av = 0.40 in2) at 10 in.
+    Private Shared Function Beam() As ConcreteSection
+        Dim S As New ConcreteSection(1)
+        S.Sh = 10
+        S.Sv = 10
+        Return S
+    End Function
+
+    Private Shared Function US() As ProjectInformation
+        Dim MyI As New ProjectInformation
+        ModMain.ResetProjectInfo(MyI, 1)
+        Return MyI
+    End Function
+
+    <Fact>
+    Public Sub RectangularShearCapacityThroughRCsolverMatchesACI318()
+        MOD_Concrete.SetDefaultConcreteCodes()
+        Dim CC As MOD_Concrete.ConcreteCode = MOD_Concrete.ConcreteCodes(MOD_RCsolver_Calculations.RCsolver.Code_ACI_318)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        Dim MyXML As New MOD_XmlResults.MyXML_Result
+        Dim MyL As New MOD_Loads.BeamLoad
+        Dim S As ConcreteSection = Beam()
+
+        Dim phiVn As Double = RC.ACI_Vcap_Rect(S, CC, MyXML, False, US(), MyL)
+
+        ' ACI 318-11: phiVc = 0.75 * 2 sqrt(4000 psi) * 12 * 21.5 = 24.48 kip;
+        ' phiVs = 0.75 * 0.40 * 60 * 21.5 / 10 = 38.70 kip (below the 4 phiVc limit).
+        Dim phiVc As Double = 0.75 * 2 * Math.Sqrt(4000.0) / 1000.0 * 12 * 21.5
+        Dim phiVs As Double = 0.75 * 0.4 * 60 * 21.5 / 10
+        Assert.Equal(phiVc + phiVs, CDbl(phiVn), 3)
+        Assert.Equal(63.18, CDbl(phiVn), 2)
+    End Sub
+
+    <Fact>
+    Public Sub RectangularMomentCapacityMatchesACI318StressBlock()
+        MOD_Concrete.SetDefaultConcreteCodes()
+        Dim phiB As Double = MOD_Concrete.ConcreteCodes(MOD_RCsolver_Calculations.RCsolver.Code_ACI_318).Fb
+        Dim S As ConcreteSection = Beam()
+
+        Dim phiMn As Double = MOD_Concrete.Mn_Conc_Rect(S, False, phiB, 1)
+
+        ' a = 2.37 * 60 / (0.85 * 4 * 12) = 3.485 in; Mn = 2.37 * 60 * (21.5 - a/2) = 2809.5 kip-in;
+        ' phiMn = 0.9 * 2809.5 / 12 = 210.7 kip-ft.
+        Dim a As Double = 2.37 * 60 / (0.85 * 4 * 12)
+        Dim expected As Double = 0.9 * 2.37 * 60 * (21.5 - a / 2) / 12
+        Assert.Equal(expected, phiMn, 3)
+        Assert.Equal(210.71, phiMn, 2)
+    End Sub
+
+    <Fact>
+    Public Sub InteractionEnvelopeGivesTheStressBlockMomentAtZeroAxialLoad()
+        ' The same beam with the bottom bars only: the envelope RCsolver designs with must give the
+        ' tension-controlled phiMn = 210.7 kip-ft at N = 0 (strain 0.0127 > 0.005, phi 0.9), and only
+        ' a small capacity of the other sign (no top bars).
+        MOD_Concrete.SetDefaultConcreteCodes()
+        Dim CC As MOD_Concrete.ConcreteCode = MOD_Concrete.ConcreteCodes(MOD_RCsolver_Calculations.RCsolver.Code_ACI_318)
+        Dim S As ConcreteSection = Beam()
+        S.RStop(0).N = 0
+        S.RStop(0).Ast = 0
+        Dim MyI As ProjectInformation = US()
+        Dim D As New MOD_ConcreteDetailSection.ConcreteDetailedSection
+        D.SetFromConcreteSection(S, 0, True, True, True, 0, True, 1, Nothing, Nothing, MyI)
+        D.GenerateEnvelope(Nothing, Nothing, S, CC, 1.0, MyI)
+
+        Dim Mpos As Double, Mneg As Double
+        D.DetermineAllowableMomentsFromEnvelope(Mpos, Mneg, 0, True)
+
+        Assert.InRange(Mpos, 210.71 * 0.99, 210.71 * 1.01)
+        Assert.True(Math.Abs(Mneg) < 0.05 * Mpos)
+    End Sub
+End Class
