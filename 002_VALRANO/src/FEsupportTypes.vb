@@ -37,6 +37,17 @@ Public Class FE_Support
     ''' </summary>
     Public compressionPositive As Boolean = True
     Public springK() As Double = {0, 0, 0}
+    ''' <summary>
+    ''' A truss that takes no tension (a strut not allowed to), a gravity line load on beams per
+    ''' stage (per unit length of wall), and the sections of a pile from its head down: EA and EI
+    ''' of each part down to depth segDepth.
+    ''' </summary>
+    Public noTension As Boolean
+    Public lineLoad() As Double
+    Public segDepth() As Double
+    Public segEA() As Double
+    Public segEI() As Double
+    Public memberEI As New List(Of Double)
     Public aboveSoilStart As Boolean
     Public aboveSoilEnd As Boolean
     ''' <summary>
@@ -54,6 +65,14 @@ Public Class FE_Support
     Public memberEA As New List(Of Double)
     Public memberIds As New List(Of Integer)
     Public ties As New List(Of Integer())
+
+    ''' <summary>
+    ''' The slab's stage loads times its width per spacing.
+    ''' </summary>
+    Protected Shared Function ScaledLoads(ByVal w() As Double, ByVal factor As Double) As Double()
+        If w Is Nothing Then Return Nothing
+        Return w.Select(Function(v) v * factor).ToArray()
+    End Function
 
     Public Sub addTAG(ByVal tag As String)
         Me.tag = If(tag, "")
@@ -257,9 +276,23 @@ Public Class FE_Support
             End If
             Exit Sub
         End If
+        memberEI.Clear()
         For k = 0 To memberNodes.Count - 2
             members.Add(New Integer() {memberNodes(k).id, memberNodes(k + 1).id})
-            memberEA.Add(If(InBondedPart(memberNodes(k), memberNodes(k + 1)) And EAbond > 0, EAbond, EA))
+            Dim mEA As Double = If(InBondedPart(memberNodes(k), memberNodes(k + 1)) And EAbond > 0, EAbond, EA)
+            Dim mEI As Double = EI
+            If segDepth IsNot Nothing AndAlso segDepth.Length > 0 Then
+                ' the section of the pile part that holds the member's middle
+                Dim d As Double = Math.Sqrt(((memberNodes(k).x + memberNodes(k + 1).x) / 2 - px(0)) ^ 2 + ((memberNodes(k).y + memberNodes(k + 1).y) / 2 - py(0)) ^ 2)
+                Dim j As Integer = 0
+                While j < segDepth.GetUpperBound(0) AndAlso d > segDepth(j)
+                    j += 1
+                End While
+                If segEA IsNot Nothing AndAlso j <= segEA.GetUpperBound(0) Then mEA = segEA(j)
+                If segEI IsNot Nothing AndAlso j <= segEI.GetUpperBound(0) Then mEI = segEI(j)
+            End If
+            memberEA.Add(mEA)
+            memberEI.Add(mEI)
             memberIds.Add(CInt(eleid))
             eleid = eleid + 1
         Next
@@ -283,9 +316,9 @@ Public Class FE_Support
                 Case MemberSpring
                     outputFile.WriteLine("ElastoplasticSpring2D " & members(k)(0) & " " & springK(0) / sp & " " & springK(1) / sp & " " & springK(2) / sp & " False False False")
                 Case MemberBeam
-                    outputFile.WriteLine("Beam2D " & members(k)(0) & " " & members(k)(1) & " 1 " & memberEA(k) / sp & " " & EI / sp)
+                    outputFile.WriteLine("Beam2D " & members(k)(0) & " " & members(k)(1) & " 1 " & memberEA(k) / sp & " " & memberEI(k) / sp)
                 Case Else
-                    outputFile.WriteLine("Truss2D " & members(k)(0) & " " & members(k)(1) & " " & memberEA(k) / sp & " 1")
+                    outputFile.WriteLine("Truss2D " & members(k)(0) & " " & members(k)(1) & " " & memberEA(k) / sp & " 1" & If(noTension, " True", ""))
             End Select
         Next
     End Sub
@@ -311,6 +344,19 @@ Public Class FE_Support
                 outputFile.WriteLine("NodeDeactivate " & t(1))
             End If
         Next
+        If memberType = MemberBeam AndAlso lineLoad IsNot Nothing AndAlso lineLoad.Length > 0 Then
+            Dim q As Double = lineLoad(Math.Min(stg, lineLoad.GetUpperBound(0)))
+            If q <> 0 Then
+                ' the load acts downwards: its parts across (local y) and along the member
+                For k = 0 To members.Count - 1
+                    Dim a = memberNodes(k), b = memberNodes(k + 1)
+                    Dim L As Double = Math.Sqrt((b.x - a.x) ^ 2 + (b.y - a.y) ^ 2)
+                    If L = 0 Then Continue For
+                    Dim qt As Double = -q * (b.x - a.x) / L, qa As Double = -q * (b.y - a.y) / L
+                    outputFile.WriteLine("trapezoidload " & memberIds(k) & " " & qt & " " & qt & " " & qa & " " & qa)
+                Next
+            End If
+        End If
         If isPrestressed IsNot Nothing AndAlso prestress IsNot Nothing AndAlso memberIds.Count > 0 Then
             If stg <= isPrestressed.GetUpperBound(0) AndAlso stg <= prestress.GetUpperBound(0) AndAlso isPrestressed(stg) Then
                 outputFile.WriteLine("DefinePrestress " & memberIds(0) & " " & prestress(stg) / If(S > 0, S, 1))
@@ -456,6 +502,7 @@ Public Class FEstrut
         wallStart = wallIndex : wallEnd = wallIndexEnd
         Me.isPrestressed = isPrestressed : Me.prestress = prestress
         Me.allowTension = allowTension
+        noTension = Not allowTension
     End Sub
 End Class
 
@@ -474,6 +521,7 @@ Public Class FEstrutMoment
         Me.isPrestressed = isPrestressed : Me.prestress = prestress
         Me.allowTension = allowTension
         Me.loadsW = loadsW
+        lineLoad = loadsW
     End Sub
 End Class
 
@@ -490,6 +538,7 @@ Public Class FEslab
         EA = E * A : EI = E * I
         wallStart = wallIndex : wallEnd = wallIndexEnd
         Me.wL = wL : Me.spacing = spacing
+        lineLoad = ScaledLoads(wL, spacing)
     End Sub
 End Class
 
@@ -509,6 +558,7 @@ Public Class FEbaseslab
         EA = E * A : EI = E * I
         wallStart = wallIndex : wallEnd = wallIndexEnd
         Me.wL = wL : Me.spacing = spacing
+        lineLoad = ScaledLoads(wL, spacing)
     End Sub
 End Class
 
@@ -528,8 +578,8 @@ Public Class FEspring
 End Class
 
 ''' <summary>
-''' A pile row from a wall: a beam along the pile, bonded to the soil, with the section of its
-''' first segment.
+''' A pile row from a wall: a beam along the pile, bonded to the soil, each part with the
+''' section of its depth.
 ''' </summary>
 Public Class FEPile
     Inherits FE_Support
@@ -542,6 +592,7 @@ Public Class FEPile
         If EAs IsNot Nothing AndAlso EAs.Length > 0 Then EA = EAs(0)
         If EIs IsNot Nothing AndAlso EIs.Length > 0 Then EI = EIs(0)
         EAbond = EA
+        segDepth = depths : segEA = EAs : segEI = EIs
         wallStart = wallIndex
         Me.PileIsFixed = PileIsFixed
     End Sub
@@ -623,6 +674,7 @@ Public Class FEsupportslab
         Me.EA = E * EA : Me.EI = E * EI
         Me.startTag = If(startTag, "") : Me.endTag = If(endTag, "")
         Me.wL = wL : Me.spacing = spacing
+        lineLoad = ScaledLoads(wL, spacing)
     End Sub
 End Class
 
@@ -638,7 +690,8 @@ Public Class FEsupportbaseslab
 End Class
 
 ''' <summary>
-''' An embedded pile row: a beam bonded to the soil along it, with the section of its top segment.
+''' An embedded pile row: a beam bonded to the soil along it, each part with the section of its
+''' depth.
 ''' </summary>
 Public Class FEembededpilerow
     Inherits FE_support_element
@@ -651,6 +704,7 @@ Public Class FEembededpilerow
         If EAs IsNot Nothing AndAlso EAs.Length > 0 Then EA = EAs(0)
         If EIs IsNot Nothing AndAlso EIs.Length > 0 Then EI = EIs(0)
         EAbond = EA
+        segDepth = depths : segEA = EAs : segEI = EIs
         Me.PileIsFixed = PileIsFixed
         Me.startTag = If(startTag, "")
     End Sub

@@ -197,7 +197,7 @@ Module MOD_BuildingDamage
             Dim nS As Integer = DS.GetNumberOfStages
             For iST = 0 To RES.Count - 1
                 Dim R As BuildingWallStageResult = RES(iST)
-                Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(Math.Min(iST, nS))
+                Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(Math.Max(0, Math.Min(iST, Math.Min(nS, DS.Staging(0).S.Count - 1))))
                 Dim xs() As Double = Nothing, dv() As Double = Nothing, dh() As Double = Nothing
                 If ST.SETTL_xy IsNot Nothing AndAlso ST.SETTL_dv IsNot Nothing AndAlso ST.SETTL_xy.Length > 1 Then
                     Dim n As Integer = Math.Min(ST.SETTL_xy.GetUpperBound(0), ST.SETTL_dv.GetUpperBound(0))

@@ -100,19 +100,26 @@ Module MOD_Concrete
         DCH = 2
     End Enum
 
-    Public ConcreteCodes() As ConcreteCode
-    Public Rebars() As Rebar
+    ''' <summary>The codes by RCsolver index and the bar list (in the section units of the starting
+    ''' SI system); a change of units rebuilds the bars (ModifyAllRCsolverUnits).</summary>
+    Public ConcreteCodes() As ConcreteCode = NewDefaultConcreteCodes()
+    Public Rebars() As Rebar = NewDefaultRebars(2)
 
     ''' <summary>The default codes, indexed as RCsolver numbers them (Code_ACI_318 = 0 ... 
     ''' Code_ACI_318_2019 = 25). ACI and AS 3600 codes use strength reduction factors; the
     ''' Eurocodes use partial factors on the materials (their phi factors are 1/gamma_s for steel
     ''' and acc/gamma_c for plain concrete).</summary>
     Public Sub SetDefaultConcreteCodes()
+        ConcreteCodes = NewDefaultConcreteCodes()
+    End Sub
+
+    Private Function NewDefaultConcreteCodes() As ConcreteCode()
+        Dim Codes() As ConcreteCode
         Dim Names() As String = {"ACI 318-11", "EC2 General", "EC2 German", "EC2 Cyprus", "EC2 French", "EC2 Austrian", "EC2 Italian",
                                  "EC2 Netherlands", "EC2 Czech", "EC2 Belgium", "EC2 Slovakian", "EC2 Danish", "EC2 Finnish", "EC2 Swedish",
                                  "EC8 Greek", "EC8 Italian", "EC8 Austrian", "EC8 Bulgarian", "EC8 Cyprus", "EC8 Slovenian", "EC8 French",
                                  "EC2 Greek", "EC2 UK", "AS 3600", "CN", "ACI 318-19"}
-        ReDim ConcreteCodes(Names.GetUpperBound(0))
+        ReDim Codes(Names.GetUpperBound(0))
         For i As Integer = 0 To Names.GetUpperBound(0)
             Dim C As New ConcreteCode With {.Name = Names(i), .Index = i}
             Select Case i
@@ -150,13 +157,19 @@ Module MOD_Concrete
                 C.Fc_Plain = C.acc / C.gConc
                 C.eTension = 0.002
             End If
-            ConcreteCodes(i) = C
+            Codes(i) = C
         Next
-    End Sub
+        Return Codes
+    End Function
 
     ''' <summary>US bars #3 to #18 (standard 1) then metric bars 6 to 40 mm (standard 2), with
     ''' diameters and areas in the section units of unit system n (in, in2 for US).</summary>
     Public Sub SetUpAllDefaultRebars(ByRef R() As Rebar, ByRef n As Integer)
+        R = NewDefaultRebars(n)
+    End Sub
+
+    Private Function NewDefaultRebars(ByVal n As Integer) As Rebar()
+        Dim R() As Rebar
         Dim L As New List(Of Rebar)
         Dim USd() As Double = {0.375, 0.5, 0.625, 0.75, 0.875, 1.0, 1.128, 1.27, 1.41, 1.693, 2.257}
         Dim USa() As Double = {0.11, 0.2, 0.31, 0.44, 0.6, 0.79, 1.0, 1.27, 1.56, 2.25, 4.0}
@@ -169,7 +182,8 @@ Module MOD_Concrete
         Next
         R = L.ToArray
         If n >= 2 Then ConvertBars(R, DetermineUnitConvertor(UnitConvert(0), UnitConvert(n - 1)))
-    End Sub
+        Return R
+    End Function
 
     ''' <summary>Only the metric bars (standard 2), in the section units of unit system MyU.</summary>
     Public Sub SetUpMETRICrebars(ByRef R() As Rebar, ByVal MyU As Integer)
@@ -355,31 +369,42 @@ Module MOD_Concrete
         Return Vconc_Cap_Rect(T, Ash, T.Sv, 0, Vu, 0, False, False) * FromUS(MyI.UnitSystem).F
     End Function
 
-    ''' <summary>Design concrete shear stress phi 2 sqrt(f'c) (ACI 318, psi), Mode 0; returned in
-    ''' the stress units of Fc (ksi US).</summary>
+    ''' <summary>Design shear strength of concrete per unit area (ACI 318, psi): Mode 0 plain
+    ''' concrete phi 4/3 sqrt(f'c) (14.5.5.1), otherwise phi 2 sqrt(f'c). Returned as force per
+    ''' section area (ksi US, kN/cm2 SI: the stress of Fc times ConvFY).</summary>
     Public Function VFrFvc_ACI318(ByVal Mode As Integer, ByVal Fc As Double, ByVal Phi As Double, ByVal MyU As Integer, ByRef MyI As ProjectInformation) As Double
         Dim fcUS As Double = Fc
         If MyU >= 2 Then fcUS *= UnitConvert(MyU - 1).FC / UnitConvert(0).FC
-        Dim vc As Double = Phi * 2.0# * Math.Sqrt(fcUS * 1000.0#) / 1000.0#
+        Dim k As Double = If(Mode = 0, 4.0# / 3.0#, 2.0#)
+        Dim vc As Double = Phi * k * Math.Sqrt(Math.Max(fcUS, 0) * 1000.0#) / 1000.0#
         If MyU >= 2 Then vc *= UnitConvert(0).FC / UnitConvert(MyU - 1).FC
-        Return vc
+        Return vc * If(MyI.ConvFY > 0, MyI.ConvFY, 1.0#)
     End Function
 
-    ''' <summary>Moment a plain section carries before the extreme fibre reaches the allowed
-    ''' tension ftd under compression P: M = (ftd + P / A) Ixx / (H/2), with H = sqrt(12 Ixx / A)
-    ''' for a rectangle; in the units of the arguments.</summary>
-    Public Function PlainConcrete_Mcap(ByVal Ixx As Double, ByVal A As Double, ByVal P As Double, ByVal ftd As Double, ByVal Fc As Double, ByVal MyU As Integer, ByRef MyI As ProjectInformation) As Double
-        If A <= 0 OrElse Ixx <= 0 Then Return 0
-        Dim y As Double = Math.Sqrt(12.0# * Ixx / A) / 2.0#
-        Return Math.Max(0, (ftd + P / A) * Ixx / y)
+    ''' <summary>Moment capacity of a plain section of section modulus Sx (= Ixx / (H/2)) and
+    ''' area A under compression P (compression positive): the extreme fibre reaches the tension
+    ''' strength ftd, M = (ftd + P/A) Sx, or the compressive strength Fc, M = (Fc - P/A) Sx,
+    ''' whichever is smaller. Stresses in the units of Fc (ConvFY turns them into force per
+    ''' section area), the moment in moment units (ConvDX).</summary>
+    Public Function PlainConcrete_Mcap(ByVal Sx As Double, ByVal A As Double, ByVal P As Double, ByVal ftd As Double, ByVal Fc As Double, ByVal MyU As Integer, ByRef MyI As ProjectInformation) As Double
+        If A <= 0 OrElse Sx <= 0 Then Return 0
+        Dim k As Double = If(MyI.ConvFY > 0, MyI.ConvFY, 1.0#)
+        Dim Mt As Double = (ftd * k + P / A) * Sx
+        Dim Mc As Double = (Fc * k - P / A) * Sx
+        Return Math.Max(0, Math.Min(Mt, Mc)) * If(MyI.ConvDX > 0, MyI.ConvDX, 1.0#)
     End Function
 
-    ''' <summary>Smallest compressive strength a plain section needs for moment M and compression
-    ''' P with safety factor FS: the extreme fibre stress P/A + M y / I times FS.</summary>
-    Public Function PlainConcrete_McapMinFc(ByVal Ixx As Double, ByVal A As Double, ByVal P As Double, ByVal M As Double, ByVal FcTP As Double, ByVal MyU As Integer, ByVal FS As Double, ByRef MyI As ProjectInformation) As Double
-        If A <= 0 OrElse Ixx <= 0 Then Return 0
-        Dim y As Double = Math.Sqrt(12.0# * Ixx / A) / 2.0#
-        Return FS * (Math.Abs(P) / A + Math.Abs(M) * y / Ixx)
+    ''' <summary>Smallest compressive strength a plain section needs for moment M and compression P
+    ''' with safety factor FS, its tension strength being FcTP percent of it (see
+    ''' PlainConcrete_Mcap).</summary>
+    Public Function PlainConcrete_McapMinFc(ByVal Sx As Double, ByVal A As Double, ByVal P As Double, ByVal M As Double, ByVal FcTP As Double, ByVal MyU As Integer, ByVal FS As Double, ByRef MyI As ProjectInformation) As Double
+        If A <= 0 OrElse Sx <= 0 Then Return 0
+        Dim k As Double = If(MyI.ConvFY > 0, MyI.ConvFY, 1.0#)
+        Dim fM As Double = FS * Math.Abs(M) / (Sx * If(MyI.ConvDX > 0, MyI.ConvDX, 1.0#))
+        Dim FcComp As Double = (fM + P / A) / k
+        Dim FcTens As Double = 0
+        If FcTP > 0 Then FcTens = (fM - P / A) / k * 100.0# / FcTP
+        Return Math.Max(0, Math.Max(FcComp, FcTens))
     End Function
 
     ''' <summary>Bar positions (BV vertical, BH horizontal from the centre) of Nr bars evenly on a

@@ -219,7 +219,7 @@ Module MOD_ConcreteSections
             Sv *= U.Dx : Sh *= U.Dx : Sv_crit *= U.Dx : Sh_crit *= U.Dx
             Shear_Spacing *= U.Dx : Shear_Spacing_Critical *= U.Dx : Tsection_RBspace *= U.Dx
             A *= U.A : Ixx *= U.I : Iyy *= U.I
-            Fc *= U.FC : Fy *= U.FC : Fcd *= U.FC : Fyd *= U.FC : Fall *= U.FC : Fmax *= U.FC : E *= U.FC
+            Fc *= U.FC : Fy *= U.FC : Fcd *= U.FC : Fyd *= U.FC : Fall *= U.FC : Fmax *= U.FC : E *= U.E
             Mmax *= U.M : VcapX *= U.F : W *= U.W
             Rv = ConvertBar(Rv, U)
             Tsection_RBside = ConvertBar(Tsection_RBside, U)

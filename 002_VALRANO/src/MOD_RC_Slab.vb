@@ -172,7 +172,7 @@ Partial Module MOD_RC_Slab
 
         Public Sub Generate_DetailedSections_Slabs(ByRef SecList() As Slab_Section, ByVal Problem_Type As Integer, ByVal OptEnvelope As Boolean, ByRef RC As MOD_RCsolver_Calculations.RCsolver,
                                                    ByVal CodeIndex As Integer, ByRef MCONC() As StructuralMaterial, ByRef MREB() As StructuralMaterial, ByRef MyI As ProjectInformation)
-            ' One detailed strip per section, one unit of length wide (100 cm metric, 12 in US): the
+            ' One detailed strip per section, one unit of length wide (ConvLD: 100 cm for m, 12 in for ft): the
             ' bottom bars are the x bars at S_x(0), the top bars the x bars at S_x(1).
             If Sections Is Nothing Then Exit Sub
             ReDim DetailSec(Sections.GetUpperBound(0))
@@ -180,7 +180,7 @@ Partial Module MOD_RC_Slab
                 DetailSec(k) = New MOD_ConcreteDetailSection.ConcreteDetailedSection
                 Dim S As Slab_Section = Sections(k)
                 If S Is Nothing Then Continue For
-                Dim CS As MOD_ConcreteSections.ConcreteSection = S.ToConcreteSection(If(MyI.UnitSystem >= 2, 100.0#, 12.0#))
+                Dim CS As MOD_ConcreteSections.ConcreteSection = S.ToConcreteSection(If(MyI.ConvLD > 0, MyI.ConvLD, 1.0#))
                 DetailSec(k).SetFromConcreteSection(CS, 0, True, False, True, 0, True, 1, MCONC, MREB, MyI)
                 If OptEnvelope AndAlso ConcreteCodes IsNot Nothing AndAlso CodeIndex >= 0 AndAlso CodeIndex <= ConcreteCodes.GetUpperBound(0) Then
                     DetailSec(k).GenerateEnvelope(MREB, MCONC, CS, ConcreteCodes(CodeIndex), 1.0#, MyI)

@@ -125,22 +125,50 @@ Partial Module MOD_RT_WALL
         ''' stacked to H, each block set back so the top block is BlockTop narrower than the base.
         ''' </summary>
         Public Sub AutoGenBlockListRenvovio(ByRef BL As MOD_SegmentalBlock.SegmentalBlock, ByRef MyI As ProjectInformation, ByVal BlockTop As Double)
-            Throw New NotImplementedException
+            ' Blocks of BL's height stacked to H (the top one shortened to fit); the width falls
+            ' linearly from BL.b at the base to BL.b - BlockTop at the top, each block set back by
+            ' the change of width (Offset in section units).
+            Blocks.Clear()
+            If BL Is Nothing OrElse BL.h <= 0 OrElse H <= 0 Then Exit Sub
+            Dim N As Integer = CInt(Math.Ceiling(H / BL.h - 0.000001))
+            Dim cv As Double = If(MyI.ConvLD > 0, MyI.ConvLD, 1)
+            Dim bPrev As Double = BL.b
+            Dim z As Double = 0
+            For i As Integer = 0 To N - 1
+                Dim B As MOD_SegmentalBlock.SegmentalBlock = BL.Clone
+                B.h = Math.Min(BL.h, H - z)
+                Dim bNew As Double = If(N > 1, BL.b - BlockTop * i / (N - 1), BL.b)
+                B.b = Math.Round(bNew, 4)
+                B.Btop = B.b
+                B.Offset = If(i = 0, 0, Math.Round((bPrev - B.b) * cv, MyI.RoundDX + 1))
+                bPrev = B.b
+                Blocks.Add(B)
+                z += B.h
+            Next
+            B = Blocks(0).b
         End Sub
 
         ''' <summary>The infill zones as an XML string (element InfillZones).</summary>
         Public Function WriteInfillZonesXMLstring() As String
-            Throw New NotImplementedException
+            Dim sb As New Text.StringBuilder
+            Using w As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(sb, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True})
+                InfillZone.WriteXMLlist(w, InfillZones, "InfillZones")
+            End Using
+            Return sb.ToString()
         End Function
 
         ''' <summary>Reads the infill zones from an XML string written by WriteInfillZonesXMLstring.</summary>
         Public Sub readXMLStringInfillZones(ByVal s As String)
-            Throw New NotImplementedException
+            Dim D As New System.Xml.XmlDocument
+            D.LoadXml(s.Trim())
+            InfillZone.ReadXMLlist(D.DocumentElement, InfillZones)
         End Sub
 
         ''' <summary>Reads the footing piles from an XML string (element FootingPiles).</summary>
         Public Sub readXMLString(ByVal s As String)
-            Throw New NotImplementedException
+            Dim D As New System.Xml.XmlDocument
+            D.LoadXml(s.Trim())
+            FootingPile.ReadXMLlist(D.DocumentElement, Piles)
         End Sub
     End Class
 End Module

@@ -6,7 +6,8 @@
 Module MOD_SteelBeams
 
     ''' <summary>
-    ''' One steel section. Type: 0 wide flange (I), 1 pipe, 2 rectangular tube, 3 channel, 4 angle.
+    ''' One steel section. Type: 0 wide flange (I), 1 pipe, 2 rectangular tube, 3 channel, 4 angle,
+    ''' 5 tee, 6 double W (BeamType).
     ''' D depth (or outside diameter), bf flange width, tf flange, tw web, tP pipe or plate wall
     ''' thickness, T clear web depth, k distance to the web toe of the fillet, W weight per length
     ''' (UnitWDL). Rotation: 0 strong axis vertical, 90 turned.
@@ -43,6 +44,22 @@ Module MOD_SteelBeams
         Public E As Double
         Public Fy As Double
     End Structure
+
+    ''' <summary>
+    ''' SteelBeam.Type codes by name: 0 wide flange (AISC W shape, also a steel wale beam), 1 round
+    ''' pipe, 2 rectangular tube, 3 channel, 4 angle, 5 tee, 6 double W section.
+    ''' </summary>
+    Public Enum BeamType
+        WSection = 0
+        AISC = 0
+        Beam = 0
+        CircularPipe = 1
+        RectangularTube = 2
+        UChannel = 3
+        Angle = 4
+        Tee = 5
+        DWSection = 6
+    End Enum
 
     Public Const SteelType_WideFlange As Integer = 0
     Public Const SteelType_Pipe As Integer = 1

@@ -79,6 +79,14 @@ Module MOD_SubwayAlignment
         Public RelationToTunnelingWorks As Integer
         Public MyDetect As New DetectionPath
 
+        Public Sub New()
+        End Sub
+        ''' <summary>A station with its reference point at N.</summary>
+        Public Sub New(ByVal N As Node3D)
+            PointOfRef = N.Clone
+            EL_BASE = N.Z
+        End Sub
+
         Public Sub AddPoint(ByVal N As Node3D, ByVal Shape As Integer)
             Points.Add(New AlignmentNode With {.Point = N.Clone, .Shape = Shape})
         End Sub
@@ -122,7 +130,8 @@ Module MOD_SubwayAlignment
             Return c
         End Function
         ''' <summary>The outline with pen P; its path becomes the detection path.</summary>
-        Public Sub Draw(ByRef g As Graphics, ByRef MyG As Object, ByRef P As Pen, ByVal Xo As Double, ByVal Yo As Double)
+        Public Sub Draw(ByRef g As Graphics, ByRef MyG As Object, Optional ByVal P As Pen = Nothing, Optional ByVal Xo As Double = 0, Optional ByVal Yo As Double = 0)
+            If P Is Nothing Then P = Pens.DarkBlue
             Dim L As List(Of Node3D) = GenerateNodes()
             If L Is Nothing OrElse L.Count < 2 Then Exit Sub
             Dim xmin As Double = MyG.Xmin, ymax As Double = MyG.Ymax, sx As Double = MyG.ScaleX, sy As Double = MyG.ScaleY
@@ -147,6 +156,12 @@ Module MOD_SubwayAlignment
         Public MyColor As Color = Color.DarkBlue
         Public MyDetect As New DetectionPath
         Public ExamineDisplacements As Boolean = True
+
+        Public Sub New()
+        End Sub
+        Public Sub New(ByVal TAG As String)
+            Me.TAG = TAG
+        End Sub
 
         Public Sub AddPoint(ByVal N As Node3D, ByVal Shape As Integer)
             Points.Add(New AlignmentNode With {.Point = N.Clone, .Shape = Shape})

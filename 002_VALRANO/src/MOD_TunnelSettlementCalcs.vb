@@ -116,7 +116,7 @@ Module MOD_TunnelSettlementCalcs
             Dim DX As Double = Perimeter / nP
             Dim rPTsurf As New List(Of Double)
             For n As Integer = 0 To CUT.pt.Count - 2
-                If CUT.pt(n).X <> CUT.pt(n + 1).X And CUT.pt(n).Y <> CUT.pt(n + 1).Y Then
+                If CUT.pt(n).X <> CUT.pt(n + 1).X Or CUT.pt(n).Y <> CUT.pt(n + 1).Y Then
                     '3.1) calculate the number of points to fit in the 
                     Dim Length As Double = Math.Sqrt((CUT.pt(n).X - CUT.pt(n + 1).X) ^ 2 + (CUT.pt(n).Y - CUT.pt(n + 1).Y) ^ 2)
                     Dim ex As Integer = CInt(Length / DX)
@@ -145,7 +145,7 @@ Module MOD_TunnelSettlementCalcs
                 Dim tempSoil As New Soil
                 ' Soil is looked up at each element position.
                 tempSoil = SoilAt_XYZ(MyN, P.X, P.Z, DS, MyB, MySoils, tempUserCode, True, DS.UseCustomLineMode, False, False, P3.Slabs, P3)
-                phiSurf.Add(tempSoil.FR)
+                phiSurf.Add(RAD(tempSoil.FR))
                 ' Zero here makes Settlement_atX centre each trough on its element.
                 cSurf.Add(0.0#)
             Next

@@ -223,7 +223,8 @@ Module MOD_Tunnels
         ''' Builds the model regions at (x, z) from the section: region 0 the excavated outline
         ''' (DescriptionType 0), then each heading area of a subdivided section (DescriptionType 1),
         ''' then one region per lining of each controllable segment (DescriptionType 2, material the
-        ''' lining section index). Stage activity of regions kept from before is reset to active.
+        ''' lining section index; exterior segments Lining, interior ones CutAndBraceBlock). The
+        ''' new regions are active at every stage.
         ''' </summary>
         Public Sub GenerateRegions(ByRef S As TunnelSection, ByRef MyI As ProjectInformation, ByRef Linings As List(Of LiningSection))
             Models.Clear()
@@ -248,7 +249,8 @@ Module MOD_Tunnels
             For Each L In {G.ControlableSegmentsEx, G.ControlableSegmentsIn}
                 For Each cs In L
                     For Each ln In cs.linings
-                        Dim r As New TunnelModelRegion With {.Name = ln.name, .Type = MODEL_REGION_TYPE.Lining, .DescriptionType = 2, .MatIndex = ln.SectionId}
+                        ' linings of interior segments are the temporary supports between headings
+                        Dim r As New TunnelModelRegion With {.Name = ln.name, .Type = If(L Is G.ControlableSegmentsIn, MODEL_REGION_TYPE.CutAndBraceBlock, MODEL_REGION_TYPE.Lining), .DescriptionType = 2, .MatIndex = ln.SectionId}
                         r.outer = PolyToPerimeter(cs.actualsegment)
                         Models.Add(r)
                     Next
@@ -611,11 +613,26 @@ Module MOD_Tunnels
         End Function
 
         ''' <summary>
-        ''' Splits the exterior area into horizontal bands at the mean level of each interior
-        ''' polyline (the excavation stages of the heading), top band first.
+        ''' After the interior polylines (stage cuts) are drawn: rebuilds the interior polylines and
+        ''' their controllable segments, splits the exterior outline into one controllable segment
+        ''' between each pair of cut ends lying on it, and splits the exterior area into horizontal
+        ''' bands at the mean level of each interior polyline (the excavation stages of the heading),
+        ''' top band first. Linings of segments already there are dropped.
         ''' </summary>
         Public Sub SubdivideAreas()
             If polysegmentEx.n.Count < 3 Then CreateExternalInternalPolys()
+            polysegmentIn.Clear()
+            ControlableSegmentsIn = New List(Of controlSegment)
+            Dim cutEnds As New List(Of MeshNode)
+            For Each U In IntPolUser
+                Dim pl As MeshPolySegment = UserPolylineToPoly(U)
+                If pl.n.Count < 2 Then Continue For
+                polysegmentIn.Add(pl)
+                ControlableSegmentsIn.Add(New controlSegment With {.actualsegment = CopyPolySegment(pl)})
+                cutEnds.Add(pl.n(0))
+                cutEnds.Add(pl.n(pl.n.Count - 1))
+            Next
+            ControlableSegmentsEx = SplitClosedPolyAt(polysegmentEx, cutEnds)
             Dim P As New List(Of MeshNode)(polysegmentEx.n)
             If P.Count > 1 AndAlso P(0).x = P(P.Count - 1).x AndAlso P(0).y = P(P.Count - 1).y Then P.RemoveAt(P.Count - 1)
             Dim ymin As Double = P.Min(Function(q) q.y), ymax As Double = P.Max(Function(q) q.y)
@@ -643,6 +660,55 @@ Module MOD_Tunnels
                 top = yl
             Next
         End Sub
+
+        ''' <summary>
+        ''' The closed polyline P cut at the points of Q lying on it (within 1e-6 of the length),
+        ''' as open pieces from cut to cut; the whole outline as one piece when none lies on it.
+        ''' </summary>
+        Private Shared Function SplitClosedPolyAt(ByVal P As MeshPolySegment, ByVal Q As List(Of MeshNode)) As List(Of controlSegment)
+            Dim R As New List(Of controlSegment)
+            Dim pts As New List(Of MeshNode)
+            Dim isCut As New List(Of Boolean)
+            Dim n As Integer = P.n.Count
+            If n > 1 AndAlso Math.Abs(P.n(0).x - P.n(n - 1).x) < 0.000001 AndAlso Math.Abs(P.n(0).y - P.n(n - 1).y) < 0.000001 Then n -= 1
+            For i = 0 To n - 1
+                Dim a As MeshNode = P.n(i), b As MeshNode = P.n((i + 1) Mod n)
+                pts.Add(a.copyme)
+                isCut.Add(Q.Any(Function(q) Math.Abs(q.x - a.x) < 0.000001 AndAlso Math.Abs(q.y - a.y) < 0.000001))
+                Dim dx As Double = b.x - a.x, dy As Double = b.y - a.y, L2 As Double = dx * dx + dy * dy
+                If L2 <= 0 Then Continue For
+                Dim onSeg = Q.Select(Function(q) New With {.q = q, .t = ((q.x - a.x) * dx + (q.y - a.y) * dy) / L2}).
+                    Where(Function(o) o.t > 0.000001 AndAlso o.t < 1 - 0.000001 AndAlso Math.Abs((o.q.x - a.x) * dy - (o.q.y - a.y) * dx) / Math.Sqrt(L2) < 0.000001).
+                    OrderBy(Function(o) o.t)
+                For Each o In onSeg
+                    pts.Add(New MeshNode(0, o.q.x, o.q.y, 0))
+                    isCut.Add(True)
+                Next
+            Next
+            Dim first As Integer = isCut.IndexOf(True)
+            If first < 0 Then
+                R.Add(New controlSegment With {.actualsegment = CopyPolySegment(P)})
+                Return R
+            End If
+            Dim m As Integer = pts.Count
+            Dim cur As New controlSegment
+            cur.actualsegment.n.Add(pts(first).copyme)
+            For k = 1 To m
+                Dim j As Integer = (first + k) Mod m
+                cur.actualsegment.n.Add(pts(j).copyme)
+                If isCut(j) Then
+                    R.Add(cur)
+                    cur = New controlSegment
+                    cur.actualsegment.n.Add(pts(j).copyme)
+                End If
+            Next
+            For Each c In R
+                For i = 0 To c.actualsegment.n.Count - 1
+                    c.actualsegment.n(i).id = i
+                Next
+            Next
+            Return R
+        End Function
 
         ''' <summary>The crossing points of polylines p1 and p2 in the order along p2.</summary>
         Public Function getInterfaces(ByRef p1 As MeshPolySegment, ByRef p2 As MeshPolySegment) As List(Of MeshNode)
@@ -726,9 +792,9 @@ Module MOD_Tunnels
         Public theta As Double
         Public Ixx As Double
         Public Iyy As Double
-        ''' <summary>Bar diameters (top bars d1, d2, bottom bar d3).</summary>
-        Public d1 As Double
-        Public d2 As Double
+        ''' <summary>Bars of the girder (d1, d2 rebars of the database) and the diameter d3 of the third bar (section dimension units).</summary>
+        Public d1 As MOD_Concrete.Rebar
+        Public d2 As MOD_Concrete.Rebar
         Public d3 As Double
     End Class
 
@@ -858,6 +924,10 @@ Module MOD_Tunnels
             If Reinforcement.Count = 0 Then Return Nothing
             Return Reinforcement
         End Function
+        Private Shared Function BarArea(ByVal R As MOD_Concrete.Rebar) As Double
+            If R.Ast > 0 Then Return R.Ast
+            Return Math.PI / 4 * R.D ^ 2
+        End Function
         ''' <summary>Section kind from the flags: 0 concrete only, 1 lattice girders, 2 lattice girders in shotcrete, 3 ribs, 4 ribs in shotcrete.</summary>
         Public Sub calculateStyp()
             If hasLatticebeam Then
@@ -890,7 +960,7 @@ Module MOD_Tunnels
             ElseIf hasLatticebeam Then
                 Dim Es As Double = MaterialE(MOD_3D_Project.Project3D.RebarSteel, steellatticeid)
                 Dim n As Double = If(Ec > 0, Es / Ec, 1)
-                Dim Ab As Double = Math.PI / 4 * (LatticeBeam.d1 ^ 2 + LatticeBeam.d2 ^ 2 + LatticeBeam.d3 ^ 2) * c ^ 2
+                Dim Ab As Double = (BarArea(LatticeBeam.d1) + BarArea(LatticeBeam.d2) + Math.PI / 4 * LatticeBeam.d3 ^ 2) * c ^ 2
                 Dim S As Double = If(LatticeBeam.S > 0, LatticeBeam.S, sp)
                 Aeq += n * Ab / S
                 Ieq += n * LatticeBeam.Ixx * c ^ 4 / S

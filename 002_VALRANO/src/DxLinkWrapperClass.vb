@@ -1,0 +1,2 @@
+Public Class DxLinkWrapperClass
+End Class

@@ -1,0 +1,4 @@
+Module MOD_BasementWall
+    Public Class BasementWall
+    End Class
+End Module

@@ -1,0 +1,4 @@
+Module MOD_Compaction_Pressures
+    Public Class RollerLoad
+    End Class
+End Module

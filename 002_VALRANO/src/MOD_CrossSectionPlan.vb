@@ -1,0 +1,4 @@
+Module MOD_CrossSectionPlan
+    Public Class CrossSectionPlan
+    End Class
+End Module

@@ -1,0 +1,4 @@
+Module MOD_DRAW_TOP_VIEW
+    Public Class DrawTopViewDeepEX
+    End Class
+End Module

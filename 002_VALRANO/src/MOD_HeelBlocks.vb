@@ -1,0 +1,4 @@
+Module MOD_HeelBlocks
+    Public Class HeelBlock
+    End Class
+End Module

@@ -1,0 +1,4 @@
+Module MOD_SheetSlurryClass
+    Public Class SheetSlurry
+    End Class
+End Module

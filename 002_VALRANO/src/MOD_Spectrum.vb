@@ -1,0 +1,4 @@
+Module MOD_Spectrum
+    Public Class Spectrum
+    End Class
+End Module

@@ -1,0 +1,4 @@
+Module MOD_StrutLengthPoint
+    Public Class StrutLengthPoint
+    End Class
+End Module

@@ -1,0 +1,6 @@
+Class PointLoadWall
+End Class
+Class PointLoadSoil
+End Class
+Class MomentonWall
+End Class

@@ -1,0 +1,4 @@
+Public Class SteelConnection
+End Class
+Public Class SteelConnectionCalculator
+End Class

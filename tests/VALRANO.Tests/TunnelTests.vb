@@ -1,0 +1,125 @@
+Imports VALRANO.MOD_DesignSectionClass
+Imports VALRANO.MOD_Tunnels
+
+Public Class TunnelTests
+
+    ' A small SI project: sand (phi 32) from elevation 100 down, one design section of one stage
+    ' (wall 0 of the default section, section axis along plan X), and a circular tunnel of
+    ' radius 3 with its axis at x = 60, elevation 80 (20 below the ground), made as the TBM
+    ' wizard makes it: a tunnel section, its generic outline, the regions, active from stage 0,
+    ' with a contraction (volume loss VL, a fraction) at stage 0.
+    Private Shared Function NewProject(ByRef P3 As MOD_3D_Project.Project3D_Deep) As DesignSection
+        P3 = New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        ReDim P3.Soils(1)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
+        Dim B As New MOD_BoringClass.Boring(False)
+        B.MyLayers(1).EL = 100
+        P3.Borings.Add(B)
+        Dim DS As New DesignSection
+        ModMain.ResetProjectInfo(DS.ProjectInfo, 2)
+        DS.BoringIndex = 1
+        P3.DesignSections = New DesignSection() {DS}
+        Return DS
+    End Function
+
+    Private Shared Function NewTunnel(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef DS As DesignSection, ByVal VL As Double) As TunnelInstance
+        Dim S As New TunnelSection(True)
+        S.SetDefault(P3.GeneralInfo)
+        S.r = 3
+        UpdateCircularAnalysisSection(S)
+        P3.TunnelSections.Add(S)
+        Dim T As New TunnelInstance With {.Name = "Tunnel 1", .Tag = "TUN_1", .x = 60, .z = 80}
+        T.SectionTag = S.Tag
+        T.GenerateRegions(S, DS.ProjectInfo, P3.Linings)
+        T.ActivateFromStage(0, DS.GetNumberOfStages)
+        T.StageParam.Add(New TunnelInstanceStageProperties With {.MyN = 0, .ModelArea = 1, .hasActivateContraction = True, .SoilLossPercent = VL})
+        DS.TunnelInstances.Add(T)
+        Return T
+    End Function
+
+    ' The surface settlement (displacement units, cm) of the tunnel at x = 0 .. 120, through the
+    ' program's 2D volume-loss routine, with the volume loss of stage 0 as the program reads it.
+    Private Shared Function Trough(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef DS As DesignSection, ByVal T As TunnelInstance) As List(Of MOD_Draw2DPlan.NODE)
+        Dim PT As New List(Of MOD_Draw2DPlan.NODE)
+        Dim DXPT As New List(Of Double)
+        For x As Integer = 0 To 120
+            PT.Add(New MOD_Draw2DPlan.NODE With {.X = x, .Z = 100})
+            DXPT.Add(0)
+        Next
+        Dim Code As MOD_SoilCodes.General_SoilCode
+        MOD_SoilCodes.Reset_SoilCode(Code)
+        Dim vLossPercent As Double = T.ReturnApplicableVolumeLossStageProp(0).SoilLossPercent * 100
+        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.SetSettlementOnArrayPointsFromTunnelInstance2D(0, T, vLossPercent, PT, DS.ProjectInfo, 24, DS, P3.Borings(1), P3.Soils, Code, P3, DXPT)
+        Return PT
+    End Function
+
+    ' Job: tunnel settlements. The trough at the surface is the Gaussian trough of the volume
+    ' loss: V = VL pi r^2 = 0.2827 m2 for 1 %, width i = K z with K = 1 / (sqrt(2 pi) tan(45 - phi/2))
+    ' = 0.7197 for phi 32 and z = 20, so i = 14.39 and Smax = V / (sqrt(2 pi) i) = 0.784 cm; every
+    ' point within 2 % of Smax of Smax exp(-x^2 / 2 i^2), and the trough holds the volume lost.
+    <Fact>
+    Public Sub SurfaceTroughIsTheGaussianTroughOfTheVolumeLoss()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS As DesignSection = NewProject(P3)
+        Dim T As TunnelInstance = NewTunnel(P3, DS, 0.01)
+        Dim PT As List(Of MOD_Draw2DPlan.NODE) = Trough(P3, DS, T)
+
+        Dim V As Double = 0.01 * Math.PI * 3 ^ 2
+        Dim i As Double = 20 / (Math.Sqrt(2 * Math.PI) * Math.Tan(Math.PI / 4 - 16 * Math.PI / 180))
+        Dim Smax As Double = V / (Math.Sqrt(2 * Math.PI) * i) * DS.ProjectInfo.ConvLD
+        Assert.Equal(0.784, Smax, 3)
+        Dim area As Double = 0
+        For Each P In PT
+            Dim G As Double = Smax * Math.Exp(-(P.X - 60) ^ 2 / (2 * i ^ 2))
+            Assert.InRange(P.Y, G - 0.02 * Smax, G + 0.02 * Smax)
+            area += P.Y / DS.ProjectInfo.ConvLD
+        Next
+        Assert.InRange(area, 0.98 * V, 1.02 * V)
+    End Sub
+
+    ' Job: building damage. A building 20 by 10 over the tunnel axis (continuous exterior walls 6
+    ' high), assessed from the settlements of the design section (the tunnel trough superimposed
+    ' on the stage settlements) by the program's damage calculator: at 1 % volume loss the walls
+    ' along the section bend by a deflection ratio of 8e-5 (critical strain 1.1e-4, category 0,
+    ' negligible); at 8 % by 6.5e-4 (critical strain 9.2e-4, category 2, slight).
+    <Fact>
+    Public Sub BuildingOverTheTunnelGetsADamageCategory()
+        For Each c In {New With {.VL = 0.01, .Cat = 0}, New With {.VL = 0.08, .Cat = 2}}
+            Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+            Dim DS As DesignSection = NewProject(P3)
+            Dim T As TunnelInstance = NewTunnel(P3, DS, c.VL)
+            Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(0)
+            ReDim ST.SETTL_xy(120), ST.SETTL_dv(120), ST.SETTL_dH(120)
+            For x As Integer = 0 To 120
+                ST.SETTL_xy(x).X = x
+                ST.SETTL_xy(x).Y = 100
+            Next
+            Dim TR As New MOD_TunnelSettlementCalcs.TunnelSettlementResults2D With {.StageNumber = 0}
+            TR.P.AddRange(Trough(P3, DS, T))
+            MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.SuperImposeOnStageSettlements(ST, TR)
+            DS.IsCalculated = True
+
+            Dim Bd As New MOD_Buildings.Building With {.Name = "B1", .H = 6, .GradeEL = 100, .DamageAnalysisMode = 1, .DSindex = 0}
+            Bd.Foot = New MOD_Buildings.BuildingFooting(1, 1) {}
+            For fi = 0 To 1
+                For fj = 0 To 1
+                    Bd.Foot(fi, fj) = New MOD_Buildings.BuildingFooting With {.x = 50 + 20 * fi, .y = -5 + 10 * fj, .z = New Double() {100}}
+                Next
+            Next
+            Dim RES As New List(Of MOD_BuildingDamage.BuildingWallSettlementResults)
+            Dim Calc As New MOD_BuildingDamageCalculator.BuildingDamageCalculator
+            Calc.CalculateBuildingDamageAllStages(Bd, RES, P3.DesignSections, Nothing, Nothing, P3, Nothing)
+
+            Assert.Equal(4, RES.Count)
+            Assert.Equal(c.Cat, Bd.WallDamageSummary.DamageIndexMax)
+            Assert.Equal(c.Cat, MOD_BuildingDamage.BuildingDamageAssessmentMethods.CategoryFromStrain(Bd.WallDamageSummary.eT))
+            ' the wall settles as the trough: its largest settlement is the trough's peak
+            Assert.InRange(Bd.WallDamageSummary.DZmax, 0.98 * TR.GetMaxDY, 1.0 * TR.GetMaxDY + 0.000001)
+        Next
+    End Sub
+
+End Class
