@@ -51,8 +51,8 @@ Partial Public Class FRM_DrawPlanNew
     Private WithEvents MyTimer As New System.Windows.Forms.Timer
     Public TimeMousePressed As Double = 0
     Public TimeMousePressedDragLimit As Double = 300
-    Public SensorGraphController As New MOD_SensorConnectorDS.SensorConnectorDS
-    Public InclinoGraphController As New MOD_InclinoGraphController.InclinoGraphContainerList
+    Friend SensorGraphController As New MOD_SensorConnectorDS.SensorConnectorDS
+    Friend InclinoGraphController As New MOD_InclinoGraphController.InclinoGraphContainerList
     Dim StationTemplate As New List(Of MOD_SubwayAlignment.StationTemplate)
     Dim tempStation As New MOD_SubwayAlignment.StationTemplate
     Dim coordinatesSelection As Integer = 0

@@ -73,7 +73,7 @@ Partial Module MOD_3D_Project
             ' carries the current stage's active set over to the target stage. Without it, every
             ' element at the elevation is changed.
             If ConsiderIsActive Then
-                For Each STR In Me.Struts3D
+                For Each STR As Strut3DD In Me.Struts3D
                     If STR.IsActive(MyN) Then
                         Dim EL1 As Double = STR.ReturnMyElevation(NODES, WaleSegments)
                         If VAL_IsWithinTolerance(EL1, EL, TOL) Then
@@ -113,7 +113,7 @@ Partial Module MOD_3D_Project
                     End If
                 Next
             Else
-                For Each STR In Me.Struts3D
+                For Each STR As Strut3DD In Me.Struts3D
                     Dim EL1 As Double = STR.ReturnMyElevation(NODES, WaleSegments)
                     If VAL_IsWithinTolerance(EL1, EL, TOL) Then
                         Dim UBS As Integer = STR.IsActive.GetUpperBound(0)

@@ -3,8 +3,8 @@ Module MOD_BoringClass
 
     ''' <summary>One layer of a boring: top elevation EL, soil index LayerIndx, OCR and Ko.</summary>
     Public Class SoilLayer
-        Public EL As Double
-        Public LayerIndx As Integer
+        Public Property EL As Double
+        Public Property LayerIndx As Integer
         Public OCR As Double = 1
         Public Ko As Double = 0.5
 

@@ -43,9 +43,9 @@ Partial Module MOD_DeepCalculator
             ' The sign of DR_Side decides the third argument. The returned UseInverted and the
             ' Main_SkSe_Mat filled here are passed on to the Peck, FHWA, AASHTO, adaptive,
             ' Schnabel and EAB methods.
-            UseInverted = MOD_StageClass.SingleStageSurfaceAlpha(Main_SkSe_Mat, MyST, False)
+            UseInverted = SingleStageSurfaceAlpha(Main_SkSe_Mat, MyST, False)
         Else
-            UseInverted = MOD_StageClass.SingleStageSurfaceAlpha(Main_SkSe_Mat, MyST, True)
+            UseInverted = SingleStageSurfaceAlpha(Main_SkSe_Mat, MyST, True)
         End If
         Select Case MyST.Drive_PressureMethod
 

@@ -496,13 +496,13 @@ Rescan:
 
             ' Deflections are shifted so that they are zero at the supports, working upward from
             ' the base.
-            Reallign_DX(MyN, MyW, iVirtualBase, FirstSupportNodeARRAY(0), Dx)
-            Reallign_DX(MyN, MyW, iVirtualBase, FirstSupportNodeARRAY(iLastSupportARRAY), Dx)
+            Reallign_DX_AtTwoPoints(MyN, MyW, iVirtualBase, FirstSupportNodeARRAY(0), Dx)
+            Reallign_DX_AtTwoPoints(MyN, MyW, iVirtualBase, FirstSupportNodeARRAY(iLastSupportARRAY), Dx)
 
 
             'subsequent fixed points
             For I6 = iLastSupportARRAY To 1 Step -1
-                Reallign_DX(MyN, MyW, FirstSupportNodeARRAY(I6), FirstSupportNodeARRAY(I6 - 1), Dx)
+                Reallign_DX_AtTwoPoints(MyN, MyW, FirstSupportNodeARRAY(I6), FirstSupportNodeARRAY(I6 - 1), Dx)
             Next I6
 
 
@@ -552,7 +552,7 @@ Rescan:
                     'simple span with an embedded overlap from
                     'creating 3 contra flexures.
                     Try
-                        Reallign_DX(MyN, MyW, FirstSupportNodeARRAY(I6), FirstSupportNodeARRAY(I6 - 1), Dx)
+                        Reallign_DX_AtTwoPoints(MyN, MyW, FirstSupportNodeARRAY(I6), FirstSupportNodeARRAY(I6 - 1), Dx)
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try

@@ -164,7 +164,7 @@ Partial Module MOD_DeepCalculator
 
 
             ' Runs before any surcharge block below, so placement starts from the reset state.
-            Dim Reset_Temp As Double = Reset_Surcharges(MyN, MyW)
+            Reset_Surcharges(MyN, MyW)
 
 
             Dim UseGlobalMultiplierInLEM As Boolean

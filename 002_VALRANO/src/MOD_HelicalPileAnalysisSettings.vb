@@ -25,7 +25,11 @@ Module MOD_HelicalPileAnalysisSettings
 
         ''' <summary>The default push-over displacement steps: 0 to 1.5 in (4 cm) in 30 steps, in the project's section units converted to length.</summary>
         Public Sub SetDefaultDX(ByRef MyI As ProjectInformation)
-            Throw New NotImplementedException
+            Dim Dmax As Double = If(MyI.UnitSystem = 1, 1.5, If(MyI.UnitSystem = 4, 40, 4)) * If(MyI.ConvDX > 0, MyI.ConvDX, 1)
+            ReDim DX(30)
+            For j As Integer = 0 To 30
+                DX(j) = Dmax * j / 30
+            Next
         End Sub
     End Class
 

@@ -22,7 +22,28 @@ Module MOD_PIleAnalysisProfile
         ''' default profile for that method.
         ''' </summary>
         Public Shared Function ReturnApplicableAnalysisProfile(ByVal InstallMethod As Integer, ByRef List As List(Of PileAnalysisProfile), ByRef MyI As ProjectInformation) As PileAnalysisProfile
-            Throw New NotImplementedException
+            Dim R As New PileAnalysisProfile With {.InstallMethod = InstallMethod}
+            Dim Src As PileAnalysisProfile = Nothing
+            If List IsNot Nothing Then
+                For Each P As PileAnalysisProfile In List
+                    If P IsNot Nothing AndAlso P.InstallMethod = InstallMethod Then Src = P : Exit For
+                Next
+            End If
+            If Src IsNot Nothing Then
+                R.Name = Src.Name
+                R.H.PerformSettlementAnalysis = Src.H.PerformSettlementAnalysis
+                R.H.PerformDepthAnalysis = Src.H.PerformDepthAnalysis
+                R.H.nPoints = Src.H.nPoints
+                R.H.LateralAssume.AnalysisType = Src.H.LateralAssume.AnalysisType
+                R.H.LateralAssume.HeadIsFixedForRotation = Src.H.LateralAssume.HeadIsFixedForRotation
+                R.H.LateralAssume.UsePYmultipliers = Src.H.LateralAssume.UsePYmultipliers
+                R.H.LateralAssume.DX = CType(Src.H.LateralAssume.DX.Clone(), Double())
+                R.H.LateralAssume.PYmult = CType(Src.H.LateralAssume.PYmult.Clone(), MOD_HelicalPileAnalysisSettings.PYmultiplier())
+            Else
+                R.Name = [Enum].GetName(GetType(PileInstallationMethods), InstallMethod)
+                R.H.LateralAssume.SetDefaultDX(MyI)
+            End If
+            Return R
         End Function
     End Class
 

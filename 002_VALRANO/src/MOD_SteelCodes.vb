@@ -50,6 +50,12 @@ Module MOD_SteelCodes
     ''' <summary>The steel codes of the program, filled by SetUpSteelCodes (positions as in SteelCodesListSelectable).</summary>
     Public SteelCodes As List(Of Steel_Code) = SetUpSteelCodes()
 
+    ''' <summary>Steel code i, or the first code when i is outside the table.</summary>
+    Public Function SteelCodeAt(ByVal i As Integer) As Steel_Code
+        If i < 0 OrElse i >= SteelCodes.Count Then i = 0
+        Return SteelCodes(i)
+    End Function
+
     ''' <summary>
     ''' AISC ASD (Ω = 1.67 compression and bending, allowable shear 0.4·Fy, tendons 0.6·Fpu), AISC
     ''' 360-16 LRFD (φ = 0.9, shear 0.6·Fy with φv = 1.0, tendons 0.8·Fpu) and EC3 (γM0 = γM1 = 1.0,

@@ -278,8 +278,8 @@ Module MOD_Supports
             Dim PaU As Double = Double.MaxValue, PaA As Double = Double.MaxValue, ChkU As Double = 0, ChkA As Double = 0
             For k As Integer = 0 To Math.Min(BeamChecks.Count, MyLoads.Count) - 1
                 Dim BU As Beam_Check = BeamChecks(k), BA As Beam_Check = BeamChecks(k)
-                CheckStrutSection(MySupport, MyN, BU, MyLoads(k), SteelCodes(DS.MySupportSteelCodeULT), FS, DS, XML, P3)
-                CheckStrutSection(MySupport, MyN, BA, MyLoads(k), SteelCodes(DS.MySupportSteelCodeALL), 1.0#, DS, Nothing, P3)
+                CheckStrutSection(MySupport, MyN, BU, MyLoads(k), SteelCodeAt(DS.MySupportSteelCodeULT), FS, DS, XML, P3)
+                CheckStrutSection(MySupport, MyN, BA, MyLoads(k), SteelCodeAt(DS.MySupportSteelCodeALL), 1.0#, DS, Nothing, P3)
                 BeamChecks(k) = BU
                 PaU = Math.Min(PaU, BU.Pa) : PaA = Math.Min(PaA, BA.Pa)
                 ChkU = Math.Max(ChkU, BU.StressCheck) : ChkA = Math.Max(ChkA, BA.StressCheck)
@@ -302,8 +302,8 @@ Module MOD_Supports
             Dim iSt As Integer = Math.Max(0, Math.Min(MyN, DS.GetNumberOfStages))
             ' structural: tendon capacity with the ultimate code factor over the soil-code steel
             ' factor, and the allowable capacity with the tieback's allowable fraction
-            Dim Fult As Double = MOD_Tiebacks.TiebackFmax(TB, MyI, SteelCodes(DS.MySupportSteelCodeULT).Rtb) / If(RstR > 0, RstR, 1.0#)
-            Dim Fall As Double = MOD_Tiebacks.TiebackFmax(TB, MyI, If(TB.AllSTR > 0, TB.AllSTR, SteelCodes(DS.MySupportSteelCodeALL).Rtb))
+            Dim Fult As Double = MOD_Tiebacks.TiebackFmax(TB, MyI, SteelCodeAt(DS.MySupportSteelCodeULT).Rtb) / If(RstR > 0, RstR, 1.0#)
+            Dim Fall As Double = MOD_Tiebacks.TiebackFmax(TB, MyI, If(TB.AllSTR > 0, TB.AllSTR, SteelCodeAt(DS.MySupportSteelCodeALL).Rtb))
             ' geotechnical: the user capacities, else the pull-out resistance over the fixed length
             ' divided by the skin and soil-code factors (ultimate) and by FSgeo (allowable)
             Dim Gult As Double, Gall As Double

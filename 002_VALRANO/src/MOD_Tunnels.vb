@@ -674,10 +674,10 @@ Module MOD_Tunnels
             For i = 0 To n - 1
                 Dim a As MeshNode = P.n(i), b As MeshNode = P.n((i + 1) Mod n)
                 pts.Add(a.copyme)
-                isCut.Add(Q.Any(Function(q) Math.Abs(q.x - a.x) < 0.000001 AndAlso Math.Abs(q.y - a.y) < 0.000001))
+                isCut.Add(Q.Any(Function(c) Math.Abs(c.x - a.x) < 0.000001 AndAlso Math.Abs(c.y - a.y) < 0.000001))
                 Dim dx As Double = b.x - a.x, dy As Double = b.y - a.y, L2 As Double = dx * dx + dy * dy
                 If L2 <= 0 Then Continue For
-                Dim onSeg = Q.Select(Function(q) New With {.q = q, .t = ((q.x - a.x) * dx + (q.y - a.y) * dy) / L2}).
+                Dim onSeg = Q.Select(Function(c) New With {.q = c, .t = ((c.x - a.x) * dx + (c.y - a.y) * dy) / L2}).
                     Where(Function(o) o.t > 0.000001 AndAlso o.t < 1 - 0.000001 AndAlso Math.Abs((o.q.x - a.x) * dy - (o.q.y - a.y) * dx) / Math.Sqrt(L2) < 0.000001).
                     OrderBy(Function(o) o.t)
                 For Each o In onSeg
@@ -1273,7 +1273,7 @@ Module MOD_Tunnels
     ''' its concrete, 0.6 of the steel strength for steel linings), and the stress check
     ''' |N|/Pcap + |M|/Mcap (also split in StressCheckP, StressCheckM; shear 1.5|Q|/Aeq over 0.4 f).
     ''' </summary>
-    Public Sub Update_TunnelDesign(ByVal i As Integer, ByRef T As List(Of TunnelInstance), ByRef MyWall As Wall, ByRef MyB As Boring, ByVal UnitSystem As Integer, ByRef MySoils() As Soil, ByRef tempCode As General_SoilCode, ByRef DS As DesignSection, ByVal DSindex As Integer, ByVal UseCustomLineMode As Boolean, ByRef ActA As Boolean, ByRef tempECHO As String, ByRef MySpaceS As String, ByRef P3 As Project3D_Deep)
+    Public Sub Update_TunnelDesign(ByVal i As Integer, ByRef T As List(Of TunnelInstance), ByRef MyWall As WallInstance, ByRef MyB As Boring, ByVal UnitSystem As Integer, ByRef MySoils() As Soil, ByRef tempCode As General_SoilCode, ByRef DS As DesignSection, ByVal DSindex As Integer, ByVal UseCustomLineMode As Boolean, ByRef ActA As Boolean, ByRef tempECHO As String, ByRef MySpaceS As String, ByRef P3 As Project3D_Deep)
         If T Is Nothing OrElse P3 Is Nothing Then Exit Sub
         For Each TI In T
             If TI.TunnelResults Is Nothing Then Continue For

@@ -296,7 +296,7 @@ Module MOD_UtilityLines
         Public Sub Regenerate(ByRef MyI As ProjectInformation, ByRef Linings As List(Of LiningSection), ByRef TunnelSections As List(Of TunnelSection))
 
             '29-03-2021
-            For Each pv In Me.Items
+            For Each pv As ItemLineSegment In Me.Items
                 Dim MyT As TunnelSection = TunnelSection.ReturnBasedOnTag(pv.SECTION_TAG, TunnelSections)
                 If MyT Is Nothing = False Then Call pv.SetFromTunnelSection(MyT, MyI, Linings)
             Next
@@ -304,14 +304,14 @@ Module MOD_UtilityLines
         Public Shared Sub Regenerate(ByRef MyI As ProjectInformation, ByRef Linings As List(Of LiningSection), ByRef TunnelSections As List(Of TunnelSection), ByRef o As UtilityNetwork)
 
             '29-03-2021
-            For Each pv In o.Items
+            For Each pv As ItemLineSegment In o.Items
 
                 Dim MyT As TunnelSection = TunnelSection.ReturnBasedOnTag(pv.SECTION_TAG, TunnelSections)
                 If MyT Is Nothing = False Then Call pv.SetFromTunnelSection(MyT, MyI, Linings)
             Next
         End Sub
         Public Shared Sub Regenerate(ByRef MyI As ProjectInformation, ByRef EMB As List(Of EmbankmentTemplate), ByRef o As UtilityNetwork)
-            For Each pv In o.Items
+            For Each pv As ItemLineSegment In o.Items
 
                 Dim MyT As EmbankmentTemplate = EmbankmentTemplate.ReturnBasedOnTag(pv.SECTION_TAG, EMB)
                 If MyT Is Nothing = False Then Call pv.SetFromEmbankmentSection(MyT, MyI)

@@ -150,7 +150,7 @@ Partial Module ModMain
         Dim q As Double = StageValue(Ft.P, MyN) * LF
         Dim s As Double = Math.Sign(CDbl(Ft.X) - Xw)
         If s = 0 Then s = 1
-        Return 2 * FootingSh(q, CDbl(Ft.X), CDbl(Ft.Y), CDbl(Ft.Z), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), Xw, Yw, EL, 0.5, s, 0)
+        Return 2 * FootingSh(q, CDbl(Ft.X), CDbl(Ft.Y), StageValue(Ft.Z, MyN), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), Xw, Yw, EL, 0.5, s, 0)
     End Function
 
     ' ---------------------------------------------------------------- loads on the wall
@@ -218,7 +218,7 @@ Partial Module ModMain
                 Dim dx As Double = CDbl(x) - CDbl(Ft.X), dy As Double = CDbl(y) - CDbl(Ft.Y)
                 Dim u As Double = dx * c + dy * s, w As Double = -dx * s + dy * c
                 Dim bx As Double = CDbl(Ft.Bx) / 2, by As Double = CDbl(Ft.By) / 2
-                Sz += RectangleSz(q, -bx - u, bx - u, -by - w, by - w, CDbl(Ft.Z) - CDbl(z))
+                Sz += RectangleSz(q, -bx - u, bx - u, -by - w, by - w, StageValue(Ft.Z, N) - CDbl(z))
             Next
         Next
         Return Sz
@@ -247,7 +247,7 @@ Partial Module ModMain
         For Each Ft As Object In AllFootings
             If Not IsActiveAt(Ft, N) Then Continue For
             Dim LF As Double = SurchargeLoadFactor(CDbl(Ft.X), ST, tempUserCode, CInt(DR_Side), CBool(UseStandardFactorB), CDbl(StandardFactor), Echo, "", "Footing")
-            Sx += FootingSh(StageValue(Ft.P, N) * LF, CDbl(Ft.X), CDbl(Ft.Y), CDbl(Ft.Z), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), xs, ys, zs, v, cosTh, sinTh)
+            Sx += FootingSh(StageValue(Ft.P, N) * LF, CDbl(Ft.X), CDbl(Ft.Y), StageValue(Ft.Z, N), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), xs, ys, zs, v, cosTh, sinTh)
         Next
         If LineLoads IsNot Nothing Then
             For Each L As Object In CType(LineLoads, IEnumerable)

@@ -200,8 +200,23 @@ Namespace calnotoCad
             Return aciToColor(idx)
         End Function
 
-        Friend Function makePen(ByVal st As classDisplayState, ByVal ents As classEntitiesCollection) As Pen
-            Dim sc As Double = If(st Is Nothing OrElse st.textscale <= 0, 1, st.textscale)
+        ''' <summary>
+        ''' Pixels per drawing unit of the surface (from its transform, so images exported at
+        ''' another scale than the view get the same line widths), else the view's scale.
+        ''' </summary>
+        Friend Shared Function pixelScale(ByVal surf As Graphics, ByVal st As classDisplayState) As Double
+            If surf IsNot Nothing Then
+                Using m = surf.Transform
+                    Dim el = m.Elements
+                    Dim s As Double = Math.Sqrt(CDbl(el(0)) * el(0) + CDbl(el(1)) * el(1))
+                    If s > 0 Then Return s
+                End Using
+            End If
+            Return If(st Is Nothing OrElse st.textscale <= 0, 1, st.textscale)
+        End Function
+
+        Friend Function makePen(ByVal st As classDisplayState, ByVal ents As classEntitiesCollection, Optional ByVal surf As Graphics = Nothing) As Pen
+            Dim sc As Double = pixelScale(surf, st)
             Dim lw As Integer = lineWeight
             If lw < 0 And ents IsNot Nothing Then
                 Dim l = ents.getLayer(layer)
@@ -397,7 +412,7 @@ Namespace calnotoCad
         End Function
 
         Public Overrides Sub draw(ByVal surf As Graphics, ByVal st As classDisplayState, ByVal ents As classEntitiesCollection)
-            Using p = makePen(st, ents)
+            Using p = makePen(st, ents, surf)
                 surf.DrawLine(p, vertex(0).toPointF, vertex(1).toPointF)
             End Using
         End Sub
@@ -737,7 +752,7 @@ Namespace calnotoCad
 
         Public Overrides Sub draw(ByVal surf As Graphics, ByVal st As classDisplayState, ByVal ents As classEntitiesCollection)
             If vertex.Count < 2 Then Exit Sub
-            Using p = makePen(st, ents), gp = getDrawPath()
+            Using p = makePen(st, ents, surf), gp = getDrawPath()
                 surf.DrawPath(p, gp)
             End Using
         End Sub
@@ -790,7 +805,7 @@ Namespace calnotoCad
                     Using b As New HatchBrush(HatchStyle.Percent20, fc, System.Drawing.Color.Transparent) : surf.FillPath(b, gp) : End Using
                 End If
                 If drawBoundary Then
-                    Using p = makePen(st, ents) : surf.DrawPath(p, gp) : End Using
+                    Using p = makePen(st, ents, surf) : surf.DrawPath(p, gp) : End Using
                 End If
             End Using
         End Sub
@@ -939,7 +954,7 @@ Namespace calnotoCad
                     surf.FillEllipse(b, CSng(center.x) - fr, CSng(-center.y) - fr, 2 * fr, 2 * fr)
                 End Using
             End If
-            Using p = makePen(st, ents)
+            Using p = makePen(st, ents, surf)
                 surf.DrawEllipse(p, CSng(center.x) - r, CSng(-center.y) - r, 2 * r, 2 * r)
             End Using
         End Sub
@@ -987,7 +1002,7 @@ Namespace calnotoCad
             dxfAngles(sa, sw)
             Dim r = CSng(radius)
             ' drawing space has y flipped: a counter-clockwise world angle a is -a there
-            Using p = makePen(st, ents)
+            Using p = makePen(st, ents, surf)
                 surf.DrawArc(p, CSng(center.x) - r, CSng(-center.y) - r, 2 * r, 2 * r, CSng(-sa), CSng(-sw))
             End Using
         End Sub
@@ -1013,7 +1028,7 @@ Namespace calnotoCad
             position = p.clone : layer = _layer
         End Sub
         Public Overrides Sub draw(ByVal surf As Graphics, ByVal st As classDisplayState, ByVal ents As classEntitiesCollection)
-            Dim sc As Double = If(st Is Nothing OrElse st.textscale <= 0, 1, st.textscale)
+            Dim sc As Double = pixelScale(surf, st)
             Dim r = CSng(2 / sc)
             Using b As New SolidBrush(resolveColor(ents))
                 surf.FillEllipse(b, CSng(position.x) - r, CSng(-position.y) - r, 2 * r, 2 * r)
@@ -1271,10 +1286,10 @@ Namespace calnotoCad
             setLayerAndColor(_layer, _color)
         End Sub
 
-        ''' <summary>Adds an entity; with useBlockLayer it is put on the block's layer.</summary>
-        Public Function addEntity(Of T As sEntityGeneric)(ByVal ent As T, Optional ByVal useBlockLayer As Boolean = False) As T
+        ''' <summary>Adds an entity; unless keepOwnLayer it is put on the block's layer.</summary>
+        Public Function addEntity(Of T As sEntityGeneric)(ByVal ent As T, Optional ByVal keepOwnLayer As Boolean = True) As T
             If ent Is Nothing Then Return ent
-            If useBlockLayer Then ent.layer = layer
+            If Not keepOwnLayer Then ent.layer = layer
             entities.Add(ent)
             Return ent
         End Function
@@ -1286,11 +1301,11 @@ Namespace calnotoCad
             Return pl
         End Function
 
-        ''' <summary>Copies the entities of another block into this one.</summary>
-        Public Sub importFromSimpleBlock(ByVal other As sSimpleBlock, Optional ByVal useBlockLayer As Boolean = False)
+        ''' <summary>Copies the entities of another block into this one (onto this block's layer unless keepOwnLayer).</summary>
+        Public Sub importFromSimpleBlock(ByVal other As sSimpleBlock, Optional ByVal keepOwnLayer As Boolean = True)
             If other Is Nothing Then Exit Sub
             For Each e In other.entities
-                addEntity(e, useBlockLayer)
+                addEntity(e, keepOwnLayer)
             Next
         End Sub
 

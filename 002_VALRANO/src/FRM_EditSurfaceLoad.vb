@@ -1,0 +1,32 @@
+''' <summary>
+''' Edits surcharge Index of design section nDS at stage MyN. Opens itself; GetValues is True on OK.
+''' </summary>
+Friend Class FRM_EditSurfaceLoad
+
+    Public GetValues As Boolean
+    Private O As Object
+    Private Stage As Integer = -1
+
+    Public Sub New(ByVal Index As Integer, ByVal MyN As Integer, ByVal nDS As Integer)
+        InitializeComponent()
+        Dim DS As MOD_DesignSectionClass.DesignSection = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.DesignSections, nDS)
+        If DS IsNot Nothing Then O = FormFieldRows.ItemAt(DS.Surcharges, Index)
+        Stage = MyN
+        If O Is Nothing Then Exit Sub
+        FormFieldRows.ShowObject(DGV, O, Stage)
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
+        FormFieldRows.WriteObject(DGV, O, Stage)
+        GetValues = True
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class

@@ -1,0 +1,32 @@
+''' <summary>
+''' Edits footing Index of the project, or building BuildingIndex when IsBuilding, at stage MyN.
+''' Opens itself; GetVals is True on OK.
+''' </summary>
+Friend Class FRM_Footing
+
+    Public GetVals As Boolean
+    Private O As Object
+    Private Stage As Integer = -1
+
+    Public Sub New(ByVal Mode As Integer, ByVal Index As Integer, ByVal UnitSystem As Integer, ByVal MyN As Integer, ByVal IsBuilding As Boolean, ByVal BuildingIndex As Integer, ByVal i As Integer, ByVal j As Integer, ByVal nDS As Integer)
+        InitializeComponent()
+        If IsBuilding Then O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.Buildings, BuildingIndex) Else O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.Footings, Index)
+        Stage = MyN
+        If O Is Nothing Then Exit Sub
+        FormFieldRows.ShowObject(DGV, O, Stage)
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
+        FormFieldRows.WriteObject(DGV, O, Stage)
+        GetVals = True
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class

@@ -1,0 +1,30 @@
+''' <summary>
+''' Edits the settings of a graph placed on the plan. Opens itself; GetVals is True on OK.
+''' </summary>
+Friend Class FRM_GraphContainer
+
+    Public GetVals As Boolean
+    Private O As Object
+    Private Stage As Integer = -1
+
+    Public Sub New(ByVal G As GraphContainer, ByVal Info As MODprojectInfo.ProjectInformation)
+        InitializeComponent()
+        O = G
+        If O Is Nothing Then Exit Sub
+        FormFieldRows.ShowObject(DGV, O, Stage)
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
+        FormFieldRows.WriteObject(DGV, O, Stage)
+        GetVals = True
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class

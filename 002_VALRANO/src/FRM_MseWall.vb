@@ -1,0 +1,36 @@
+''' <summary>
+''' Edits MSE wall Index of the current design section. Opens itself; GetValues is True on OK.
+''' </summary>
+Friend Class FRM_MseWall
+
+    Public GetValues As Boolean
+    Private O As Object
+    Private Stage As Integer = -1
+    Private L As Object
+    Private MyIndex As Integer
+
+    Public Sub New(ByVal Index As Integer)
+        InitializeComponent()
+        Dim nDS As Integer = ModMain.nDesignSection
+        Dim DS As MOD_DesignSectionClass.DesignSection = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.DesignSections, nDS)
+        If DS IsNot Nothing Then O = FormFieldRows.ItemAt(DS.MSEwalls, Index) : L = DS.MSEwalls
+        MyIndex = Index
+        If O Is Nothing Then Exit Sub
+        FormFieldRows.ShowObject(DGV, O, Stage)
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
+        FormFieldRows.WriteObject(DGV, O, Stage)
+        FormFieldRows.SetItemAt(L, MyIndex, O)
+        GetValues = True
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class

@@ -1,0 +1,33 @@
+''' <summary>
+''' Edits tieback section Index of the project. Opens itself; GetVals is True on OK.
+''' </summary>
+Friend Class FRM_Tiebacks
+
+    Public GetVals As Boolean
+    Private O As Object
+    Private Stage As Integer = -1
+    Private MyIndex As Integer
+
+    Public Sub New(ByVal Mode As Integer, ByVal nDS As Integer, ByVal Index As Integer)
+        InitializeComponent()
+        O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.Tiebacks, Index)
+        MyIndex = Index
+        If O Is Nothing Then Exit Sub
+        FormFieldRows.ShowObject(DGV, O, Stage)
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
+        FormFieldRows.WriteObject(DGV, O, Stage)
+        FormFieldRows.SetItemAt(MOD_3D_Project.Project3D.Tiebacks, MyIndex, O)
+        GetVals = True
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class
