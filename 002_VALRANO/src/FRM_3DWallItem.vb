@@ -14,14 +14,14 @@ Friend Class FRM_3DWallItem
         Dim k As Integer = Tag.IndexOf(" "c)
         Tag = If(k > 0, Tag.Substring(k + 1).Trim, "")
         For Each WP In MOD_3D_Project.Project3D.WallPerimeters
-        If WP.SEGS Is Nothing Then Continue For
-        For Each WS In WP.SEGS
-        If Tag <> "" AndAlso CStr(WS.Tag) = Tag Then O = WS
-        Next
+            If WP.SEGS Is Nothing Then Continue For
+            For Each WS In WP.SEGS
+                If Tag <> "" AndAlso CStr(WS.Tag) = Tag Then O = WS
+            Next
         Next
         If O Is Nothing Then
-        Dim WP0 As Object = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.WallPerimeters, WPindex)
-        If WP0 IsNot Nothing Then O = FormFieldRows.ItemAt(WP0.SEGS, SegIndex)
+            Dim WP0 As Object = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.WallPerimeters, WPindex)
+            If WP0 IsNot Nothing Then O = FormFieldRows.ItemAt(WP0.SEGS, SegIndex)
         End If
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)

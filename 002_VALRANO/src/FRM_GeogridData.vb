@@ -10,7 +10,7 @@ Friend Class FRM_GeogridData
 
     Public Sub New()
         InitializeComponent()
-        O = New Geotextile
+        O = New GeoGrid
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)
         Me.ShowDialog()
@@ -29,7 +29,7 @@ Friend Class FRM_GeogridData
     End Sub
 
     ''' <summary>Copies the values entered into G.</summary>
-    Public Sub PassToGeotextile(ByRef G As Geotextile)
+    Public Sub PassToGeotextile(ByRef G As GeoGrid)
         FormFieldRows.CopyFields(O, G)
     End Sub
 

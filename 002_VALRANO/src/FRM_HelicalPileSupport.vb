@@ -18,8 +18,8 @@ Friend Class FRM_HelicalPileSupport
         FormFieldRows.AddRow(DGV, "Pile is fixed", PileIsFixed)
         Me.ShowDialog()
         If GetValues Then
-        S = FormFieldRows.RowDouble(DGV, "Spacing S", S)
-        PileIsFixed = FormFieldRows.RowBoolean(DGV, "Pile is fixed", PileIsFixed)
+            S = FormFieldRows.RowDouble(DGV, "Spacing S", S)
+            PileIsFixed = FormFieldRows.RowBoolean(DGV, "Pile is fixed", PileIsFixed)
         End If
     End Sub
 

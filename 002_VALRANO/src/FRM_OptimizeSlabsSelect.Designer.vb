@@ -6,7 +6,7 @@ Partial Class FRM_OptimizeSlabsSelect
     Friend WithEvents LBL_Caption As System.Windows.Forms.Label
     Friend WithEvents LBL_List As System.Windows.Forms.Label
     Friend WithEvents LST_List As System.Windows.Forms.ListBox
-    Friend WithEvents LBL_List2 As System.Windows.Forms.Label
+    Friend WithEvents LBL_Caption2 As System.Windows.Forms.Label
     Friend WithEvents LBL_List2 As System.Windows.Forms.Label
     Friend WithEvents LST_List2 As System.Windows.Forms.ListBox
     Friend WithEvents BTN_OK As System.Windows.Forms.Button
@@ -23,7 +23,7 @@ Partial Class FRM_OptimizeSlabsSelect
         Me.LBL_Caption = New System.Windows.Forms.Label()
         Me.LBL_List = New System.Windows.Forms.Label()
         Me.LST_List = New System.Windows.Forms.ListBox()
-        Me.LBL_List2 = New System.Windows.Forms.Label()
+        Me.LBL_Caption2 = New System.Windows.Forms.Label()
         Me.LBL_List2 = New System.Windows.Forms.Label()
         Me.LST_List2 = New System.Windows.Forms.ListBox()
         Me.BTN_OK = New System.Windows.Forms.Button()
@@ -35,12 +35,12 @@ Partial Class FRM_OptimizeSlabsSelect
         Me.LBL_List.Text = "Sections" : Me.LBL_List.Location = New System.Drawing.Point(12, 35) : Me.LBL_List.Size = New System.Drawing.Size(200, 20)
         Me.LST_List.Name = "LST_List" : Me.LST_List.Location = New System.Drawing.Point(220, 32) : Me.LST_List.Size = New System.Drawing.Size(352, 200)
         Me.LST_List.IntegralHeight = False
-        Me.LBL_List2.Name = "LBL_List2" : Me.LBL_List2.Text = "" : Me.LBL_List2.Location = New System.Drawing.Point(12, 241) : Me.LBL_List2.Size = New System.Drawing.Size(560, 20)
+        Me.LBL_Caption2.Name = "LBL_Caption2" : Me.LBL_Caption2.Text = "" : Me.LBL_Caption2.Location = New System.Drawing.Point(12, 241) : Me.LBL_Caption2.Size = New System.Drawing.Size(560, 20)
         Me.LBL_List2.Text = "" : Me.LBL_List2.Location = New System.Drawing.Point(12, 267) : Me.LBL_List2.Size = New System.Drawing.Size(200, 20)
         Me.LST_List2.Name = "LST_List2" : Me.LST_List2.Location = New System.Drawing.Point(220, 264) : Me.LST_List2.Size = New System.Drawing.Size(352, 120)
         Me.LST_List2.IntegralHeight = False
         Me.PNL_Top.Dock = System.Windows.Forms.DockStyle.Top : Me.PNL_Top.Height = 390
-        Me.PNL_Top.Controls.AddRange(New System.Windows.Forms.Control() {Me.LBL_Caption, Me.LBL_List, Me.LST_List, Me.LBL_List2, Me.LBL_List2, Me.LST_List2})
+        Me.PNL_Top.Controls.AddRange(New System.Windows.Forms.Control() {Me.LBL_Caption, Me.LBL_List, Me.LST_List, Me.LBL_Caption2, Me.LBL_List2, Me.LST_List2})
         Me.BTN_OK.Name = "BTN_OK" : Me.BTN_OK.Text = "OK" : Me.BTN_OK.Location = New System.Drawing.Point(416, 396) : Me.BTN_OK.Size = New System.Drawing.Size(75, 25)
         Me.BTN_OK.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
         Me.BTN_Cancel.Name = "BTN_Cancel" : Me.BTN_Cancel.Text = "Cancel" : Me.BTN_Cancel.Location = New System.Drawing.Point(497, 396) : Me.BTN_Cancel.Size = New System.Drawing.Size(75, 25)

@@ -37,7 +37,7 @@ Public Class FRM_OptimizeSlabsSelect
         InitializeComponent()
         Me.Text = Title
         LBL_Caption.Text = Subtitle
-        LBL_List2.Text = Caption2
+        LBL_Caption2.Text = Caption2
         If DesList IsNot Nothing Then LST_List.Items.AddRange(DesList)
         If DesListP IsNot Nothing Then LST_List2.Items.AddRange(DesListP)
         If Selected >= 0 AndAlso Selected < LST_List.Items.Count Then LST_List.SelectedIndex = Selected
@@ -46,7 +46,7 @@ Public Class FRM_OptimizeSlabsSelect
     End Sub
 
     Private Sub HideSecondList()
-        LBL_List2.Visible = False
+        LBL_Caption2.Visible = False
         LST_List2.Visible = False
     End Sub
 

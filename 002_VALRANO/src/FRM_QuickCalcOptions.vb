@@ -14,10 +14,10 @@ Friend Class FRM_QuickCalcOptions
         Dim DS As MOD_DesignSectionClass.DesignSection = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.DesignSections, nDS)
         If DS Is Nothing Then Exit Sub
         If LaunchR AndAlso Not LaunchBoth AndAlso DS.UseRightWall Then
-        O = FormFieldRows.ItemAt(DS.StagesR, MyN)
+            O = FormFieldRows.ItemAt(DS.StagesR, MyN)
         Else
-        O = FormFieldRows.ItemAt(DS.Stages, MyN)
-        If LaunchBoth AndAlso DS.UseRightWall Then O2 = FormFieldRows.ItemAt(DS.StagesR, MyN)
+            O = FormFieldRows.ItemAt(DS.Stages, MyN)
+            If LaunchBoth AndAlso DS.UseRightWall Then O2 = FormFieldRows.ItemAt(DS.StagesR, MyN)
         End If
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)

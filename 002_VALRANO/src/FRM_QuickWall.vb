@@ -12,12 +12,12 @@ Friend Class FRM_QuickWall
         InitializeComponent()
         Dim DS As MOD_DesignSectionClass.DesignSection = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.DesignSections, nDS)
         If DS IsNot Nothing Then
-        If EditWallElement Then
-        O = FormFieldRows.ItemAt(DS.WallElements, Windex)
-        Else
-        Dim SH As Object = FormFieldRows.ItemAt(DS.Staging, Windex)
-        If SH IsNot Nothing Then O = SH.MyWall
-        End If
+            If EditWallElement Then
+                O = FormFieldRows.ItemAt(DS.WallElements, Windex)
+            Else
+                Dim SH As Object = FormFieldRows.ItemAt(DS.Staging, Windex)
+                If SH IsNot Nothing Then O = SH.MyWall
+            End If
         End If
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)

@@ -13,9 +13,9 @@ Friend Class FRM_StructuralMaterials
     Public Sub New(ByRef MatID As Integer, ByVal MatType As Integer, ByVal B1 As Boolean, ByVal B2 As Boolean)
         InitializeComponent()
         Select Case MatType
-        Case 1 : L = MOD_3D_Project.Project3D.Concrete
-        Case 2 : L = MOD_3D_Project.Project3D.RebarSteel
-        Case Else : L = MOD_3D_Project.Project3D.Steel
+            Case 1 : L = MOD_3D_Project.Project3D.Concrete
+            Case 2 : L = MOD_3D_Project.Project3D.RebarSteel
+            Case Else : L = MOD_3D_Project.Project3D.Steel
         End Select
         MyIndex = Math.Max(0, MatID)
         O = FormFieldRows.ItemAt(L, MyIndex)

@@ -543,7 +543,7 @@ Rescan:
 
             Place_CantDeflections(MyN, MyW, Dx, MoveAtotal, CantSlope, M, Xtotal, Xsolid, MoveXtotal, MoveYtotal, MoveLine, DS.ProjectInfo, MyWinst)
 
-            Reallign_DX(MyN, MyW, FirstSupportNodeARRAY(Y0), FirstSupportNodeARRAY(iLastSupportARRAY - 1), Dx, , , , , True)
+            Reallign_DX(MyN, MyW, FirstSupportNodeARRAY(Y0), FirstSupportNodeARRAY(iLastSupportARRAY - 1), Dx, 0, 0, False, True, True)
 
             If iLastSupportARRAY - 1 > 1 Then
                 'subsequent fixed points

@@ -25,7 +25,7 @@ Partial Module MOD_DeepCommandCenter
                     Copy_RT_Wall(DS.Staging(0).RT_Wal, DS.Staging(1).RT_Wal)
                     ' Wall 0 is copied into slot 1. Position, length, name and Nd are then set
                     ' again for the new wall.
-                    DS.Staging(W).MyWall.Copy(DS.MyWall(W + 1))
+                    DS.Staging(W).MyWall.Copy(DS.MyWall(W + 1), True)
                     J = ST(0).SurfaceR.GetUpperBound(0)
                     ' The new wall stands at the far end of wall 0's first-stage right surface.
                     DS.MyWall(W + 1).X = ST(0).SurfaceR(J).X
@@ -216,7 +216,7 @@ Partial Module MOD_DeepCommandCenter
 
                 If i >= 0 Then
                     Copy_RT_Wall(DS.Staging(j).RT_Wal, DS.Staging(k).RT_Wal)
-                    DS.Staging(i).MyWall.Copy(DS.MyWall(i + 1))
+                    DS.Staging(i).MyWall.Copy(DS.MyWall(i + 1), True)
                     m = ST(0).SurfaceR.GetUpperBound(0)
                     DS.MyWall(i + 1).X = ST(0).SurfaceR(m).X
                     DS.MyWall(i + 1).L = DS.Staging(i).MyWall.L

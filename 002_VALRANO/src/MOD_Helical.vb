@@ -109,7 +109,32 @@ Module MOD_Helical
     ''' units of the program) converted to unit system MyU. No file gives no sections.
     ''' </summary>
     Public Sub Import_Magnum(ByRef H() As Helical_Anchor, ByVal MyU As Integer)
-        Throw New NotImplementedException
+        Dim L As New List(Of Helical_Anchor)
+        Dim F As String = IO.Path.Combine(ModMain.ParentDirectory, "HelicalCatalogue.csv")
+        If IO.File.Exists(F) Then
+            Dim Inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+            ' Section sizes in in (or in2, in4, in3), Fy in ksi, torque in kip-ft; the other unit
+            ' systems take cm and MPa-like values through the project's conversions.
+            Dim U As ModMain.UnitConversion = MOD_UnitConversions.DetermineUnitConvertor(1, Math.Max(MyU, 1))
+            For Each Ln As String In IO.File.ReadAllLines(F)
+                Dim T() As String = Ln.Split(","c)
+                If T.Length < 10 OrElse Ln.TrimStart().StartsWith("#") Then Continue For
+                Dim v(8) As Double
+                Dim Ok As Boolean = True
+                For k As Integer = 1 To 9
+                    If Not Double.TryParse(T(k).Trim(), Globalization.NumberStyles.Float, Inv, v(k - 1)) Then Ok = False
+                Next
+                If Not Ok Then Continue For
+                Dim A As New Helical_Anchor With {.Name = T(0).Trim(), .MAN = "Magnum Piering"}
+                A.Dp = v(0) * U.Dx : A.Tp = v(1) * U.Dx : A.A = v(2) * U.A : A.I = v(3) * U.I : A.Sxx = v(4) * U.Sx
+                A.Fy = v(5) * U.FC
+                A.MyPlates(0).Dh = v(6) * U.Dx
+                A.MyPlates(0).Th = v(7) * U.Dx
+                A.TorqueRating = v(8) * U.M
+                L.Add(A)
+            Next
+        End If
+        H = L.ToArray()
     End Sub
 
 End Module

@@ -44,6 +44,7 @@ Module MOD_PileAnalysisCalculator
         Private Shared Function StageFactor(ByVal P As PYred, ByVal iST As Integer) As Double
             If P Is Nothing OrElse P.Pred Is Nothing OrElse P.Pred.Count = 0 Then Return 1
             Return P.Pred(Math.Max(0, Math.Min(iST, P.Pred.Count - 1)))
+        End Function
     End Class
 
     ''' <summary>Analysis types of a single pile in layered soil (values of LateralAssumptions.AnalysisType).</summary>

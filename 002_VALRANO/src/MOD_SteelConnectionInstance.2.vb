@@ -53,108 +53,110 @@ Partial Module MOD_SteelConnectionInstance
                   ' counted joint. Example: 3 joints at this level give rows 0 to 4. The fill loop
                   ' below must use the same level test as the count above, or rows overrun the
                   ' array.
-                  PrepareSummaryTableReport = New String(10, Cnt + 1) {}
-                  PrepareSummaryTableReport(0, I) = "Name"
-                  PrepareSummaryTableReport(1, I) = "Waler"
-                  PrepareSummaryTableReport(2, I) = "S: Strut"
-                  PrepareSummaryTableReport(3, I) = "EL."
-                  PrepareSummaryTableReport(4, I) = "Weld"
-                  PrepareSummaryTableReport(5, I) = "Weld L"
-                  PrepareSummaryTableReport(6, I) = "Stiffeners"
-                  PrepareSummaryTableReport(7, I) = "STR RAT."
-                  PrepareSummaryTableReport(8, I) = "STR RAT."
-                  PrepareSummaryTableReport(9, I) = "STR RAT"
-                  PrepareSummaryTableReport(10, I) = "Stub"
+                  Dim SummaryTable As String(,) = New String(10, Cnt + 1) {}
+                  SummaryTable(0, I) = "Name"
+                  SummaryTable(1, I) = "Waler"
+                  SummaryTable(2, I) = "S: Strut"
+                  SummaryTable(3, I) = "EL."
+                  SummaryTable(4, I) = "Weld"
+                  SummaryTable(5, I) = "Weld L"
+                  SummaryTable(6, I) = "Stiffeners"
+                  SummaryTable(7, I) = "STR RAT."
+                  SummaryTable(8, I) = "STR RAT."
+                  SummaryTable(9, I) = "STR RAT"
+                  SummaryTable(10, I) = "Stub"
                   I += 1
-                  PrepareSummaryTableReport(0, I) = " "
-                  PrepareSummaryTableReport(1, I) = "Name"
-                  PrepareSummaryTableReport(2, I) = "W: Waler"
-                  PrepareSummaryTableReport(3, I) = "(" & MyI.UnitL & ")"
-                  PrepareSummaryTableReport(4, I) = "(" & MyI.UnitD & ")"
-                  PrepareSummaryTableReport(5, I) = "(" & MyI.UnitD & ")"
-                  PrepareSummaryTableReport(6, I) = "Describe"
-                  PrepareSummaryTableReport(7, I) = "Welds"
-                  PrepareSummaryTableReport(8, I) = "Stiffeners"
-                  PrepareSummaryTableReport(9, I) = "Stub"
-                  PrepareSummaryTableReport(10, I) = "Descr."
+                  SummaryTable(0, I) = " "
+                  SummaryTable(1, I) = "Name"
+                  SummaryTable(2, I) = "W: Waler"
+                  SummaryTable(3, I) = "(" & MyI.UnitL & ")"
+                  SummaryTable(4, I) = "(" & MyI.UnitD & ")"
+                  SummaryTable(5, I) = "(" & MyI.UnitD & ")"
+                  SummaryTable(6, I) = "Describe"
+                  SummaryTable(7, I) = "Welds"
+                  SummaryTable(8, I) = "Stiffeners"
+                  SummaryTable(9, I) = "Stub"
+                  SummaryTable(10, I) = "Descr."
                   ' With ShowAll set, the strut column carries an "S: " or "W: " prefix; the
                   ' level-filtered rows below show the name alone.
                   If ShowAll = True Then
                         For Each i11 In L
                               I += 1
-                              PrepareSummaryTableReport(0, I) = i11.NAME
-                              PrepareSummaryTableReport(1, I) = WaleSegment.ReturnFromTag(P3.WaleSegments, i11.WALER_TAG).Name
+                              SummaryTable(0, I) = i11.NAME
+                              SummaryTable(1, I) = WaleSegment.ReturnFromTag(P3.WaleSegments, i11.WALER_TAG).Name
                               ' With STRUT_TAG_TYPE 0 the tag names a strut, with 1 a second
                               ' waler. Any other value leaves this cell empty.
                               Select Case i11.STRUT_TAG_TYPE
                                     Case 0
-                                          PrepareSummaryTableReport(2, I) = "S: " & Strut3DD.ReturnFromTag(P3.Struts3D, i11.STRUT_TAG).Name
+                                          SummaryTable(2, I) = "S: " & Strut3DD.ReturnFromTag(P3.Struts3D, i11.STRUT_TAG).Name
                                     Case 1
-                                          PrepareSummaryTableReport(2, I) = "W: " & WaleSegment.ReturnFromTag(P3.WaleSegments, i11.STRUT_TAG).Name
+                                          SummaryTable(2, I) = "W: " & WaleSegment.ReturnFromTag(P3.WaleSegments, i11.STRUT_TAG).Name
                               End Select
-                              PrepareSummaryTableReport(3, I) = Math.Round(i11.Z, 3)
+                              SummaryTable(3, I) = Math.Round(i11.Z, 3)
                               ' Weld size is shown with one more decimal than the other lengths.
-                              PrepareSummaryTableReport(4, I) = Math.Round(i11.BaseWeld, MyI.RoundDX + 1)
-                              PrepareSummaryTableReport(5, I) = Math.Round(i11.ReturnWeldLength, MyI.RoundDX)
-                              PrepareSummaryTableReport(6, I) = i11.ReturnStiffenerDescribe(MyI)
-                              PrepareSummaryTableReport(7, I) = Math.Round(i11.WeldStressRatioMax, 3)
-                              PrepareSummaryTableReport(8, I) = Math.Round(i11.StiffenerCheckMax, 3)
+                              SummaryTable(4, I) = Math.Round(i11.BaseWeld, MyI.RoundDX + 1)
+                              SummaryTable(5, I) = Math.Round(i11.ReturnWeldLength, MyI.RoundDX)
+                              SummaryTable(6, I) = i11.ReturnStiffenerDescribe(MyI)
+                              SummaryTable(7, I) = Math.Round(i11.WeldStressRatioMax, 3)
+                              SummaryTable(8, I) = Math.Round(i11.StiffenerCheckMax, 3)
                               ' The stub column shows the worse of the member and shear checks.
-                              PrepareSummaryTableReport(9, I) = Math.Round(Max(i11.ConnectorAxialMemberStressCheckMax, i11.ConnectorAxialShearStressCheckMax), 3)
+                              SummaryTable(9, I) = Math.Round(Max(i11.ConnectorAxialMemberStressCheckMax, i11.ConnectorAxialShearStressCheckMax), 3)
 
 
-                              PrepareSummaryTableReport(10, I) = i11.ReturnStubConnectorDescription(Project3D.GeneralInfo)
+                              SummaryTable(10, I) = i11.ReturnStubConnectorDescription(Project3D.GeneralInfo)
                         Next
                   Else
                         For Each ii In L
                               If Mod_Math.VAL_IsWithinTolerance(ii.Z, z, 0.5) = True Then
                                     I += 1
-                                    PrepareSummaryTableReport(0, I) = ii.NAME
-                                    PrepareSummaryTableReport(1, I) = WaleSegment.ReturnFromTag(P3.WaleSegments, ii.WALER_TAG).Name
+                                    SummaryTable(0, I) = ii.NAME
+                                    SummaryTable(1, I) = WaleSegment.ReturnFromTag(P3.WaleSegments, ii.WALER_TAG).Name
                                     Select Case ii.STRUT_TAG_TYPE
                                           Case 0
-                                                PrepareSummaryTableReport(2, I) = Strut3DD.ReturnFromTag(P3.Struts3D, ii.STRUT_TAG).Name
+                                                SummaryTable(2, I) = Strut3DD.ReturnFromTag(P3.Struts3D, ii.STRUT_TAG).Name
                                           Case 1
-                                                PrepareSummaryTableReport(2, I) = WaleSegment.ReturnFromTag(P3.WaleSegments, ii.STRUT_TAG).Name
+                                                SummaryTable(2, I) = WaleSegment.ReturnFromTag(P3.WaleSegments, ii.STRUT_TAG).Name
                                     End Select
-                                    PrepareSummaryTableReport(3, I) = Math.Round(ii.Z, 3)
-                                    PrepareSummaryTableReport(4, I) = Math.Round(ii.BaseWeld, MyI.RoundDX + 1)
-                                    PrepareSummaryTableReport(5, I) = Math.Round(ii.ReturnWeldLength, MyI.RoundDX)
-                                    PrepareSummaryTableReport(6, I) = ii.ReturnStiffenerDescribe(MyI)
-                                    PrepareSummaryTableReport(7, I) = Math.Round(ii.WeldStressRatioMax, 3)
-                                    PrepareSummaryTableReport(8, I) = Math.Round(ii.StiffenerCheckMax, 3)
-                                    PrepareSummaryTableReport(9, I) = Math.Round(Max(ii.ConnectorAxialMemberStressCheckMax, ii.ConnectorAxialShearStressCheckMax), 3)
-                                    PrepareSummaryTableReport(10, I) = ii.ReturnStubConnectorDescription(Project3D.GeneralInfo)
+                                    SummaryTable(3, I) = Math.Round(ii.Z, 3)
+                                    SummaryTable(4, I) = Math.Round(ii.BaseWeld, MyI.RoundDX + 1)
+                                    SummaryTable(5, I) = Math.Round(ii.ReturnWeldLength, MyI.RoundDX)
+                                    SummaryTable(6, I) = ii.ReturnStiffenerDescribe(MyI)
+                                    SummaryTable(7, I) = Math.Round(ii.WeldStressRatioMax, 3)
+                                    SummaryTable(8, I) = Math.Round(ii.StiffenerCheckMax, 3)
+                                    SummaryTable(9, I) = Math.Round(Max(ii.ConnectorAxialMemberStressCheckMax, ii.ConnectorAxialShearStressCheckMax), 3)
+                                    SummaryTable(10, I) = ii.ReturnStubConnectorDescription(Project3D.GeneralInfo)
                               End If
                         Next
                   End If
+                  Return SummaryTable
             End Function
             ''' <summary>
             ''' Four by four: a header row, then rows for the member, shear and weld checks, each
             ''' with units, value and ratio.
             ''' </summary>
             Public Function PrepareStubResultsTable(ByRef MyI As ProjectInformation, ByRef RS As SteelConnectionDeepResults) As String(,)
-                  PrepareStubResultsTable = New String(3, 3) {}
+                  Dim StubResultsTable As String(,) = New String(3, 3) {}
                   Dim I As Integer
-                  PrepareStubResultsTable(0, I) = " "
-                  PrepareStubResultsTable(1, I) = "Units"
-                  PrepareStubResultsTable(2, I) = "Value"
-                  PrepareStubResultsTable(3, I) = "Stress Check"
+                  StubResultsTable(0, I) = " "
+                  StubResultsTable(1, I) = "Units"
+                  StubResultsTable(2, I) = "Value"
+                  StubResultsTable(3, I) = "Stress Check"
                   I += 1
-                  PrepareStubResultsTable(0, I) = "Axial Strength"
-                  PrepareStubResultsTable(1, I) = "(" & MyI.UnitF & ")"
-                  PrepareStubResultsTable(2, I) = Math.Round(RS.RES.Stub_AxialMemberStrength, MyI.RoundF)
-                  PrepareStubResultsTable(3, I) = Math.Round(RS.RES.Stub_AxialMemberStressCheck, 3)
+                  StubResultsTable(0, I) = "Axial Strength"
+                  StubResultsTable(1, I) = "(" & MyI.UnitF & ")"
+                  StubResultsTable(2, I) = Math.Round(RS.RES.Stub_AxialMemberStrength, MyI.RoundF)
+                  StubResultsTable(3, I) = Math.Round(RS.RES.Stub_AxialMemberStressCheck, 3)
                   I += 1
-                  PrepareStubResultsTable(0, I) = "Shear strength (along welds)"
-                  PrepareStubResultsTable(1, I) = "(" & MyI.UnitF & ")"
-                  PrepareStubResultsTable(2, I) = Math.Round(RS.RES.Stub_AxialShearStrength, MyI.RoundF)
-                  PrepareStubResultsTable(3, I) = Math.Round(RS.RES.Stub_AxialShearStrengthCheck, 3)
+                  StubResultsTable(0, I) = "Shear strength (along welds)"
+                  StubResultsTable(1, I) = "(" & MyI.UnitF & ")"
+                  StubResultsTable(2, I) = Math.Round(RS.RES.Stub_AxialShearStrength, MyI.RoundF)
+                  StubResultsTable(3, I) = Math.Round(RS.RES.Stub_AxialShearStrengthCheck, 3)
                   I += 1
-                  PrepareStubResultsTable(0, I) = "Weld strength strength"
-                  PrepareStubResultsTable(1, I) = "(" & MyI.UnitF & ")"
-                  PrepareStubResultsTable(2, I) = Math.Round(RS.RES.Stub_WeldResistanceProvided, MyI.RoundF)
-                  PrepareStubResultsTable(3, I) = Math.Round(RS.RES.Stub_WeldResistanceStressCheck, 3)
+                  StubResultsTable(0, I) = "Weld strength strength"
+                  StubResultsTable(1, I) = "(" & MyI.UnitF & ")"
+                  StubResultsTable(2, I) = Math.Round(RS.RES.Stub_WeldResistanceProvided, MyI.RoundF)
+                  StubResultsTable(3, I) = Math.Round(RS.RES.Stub_WeldResistanceStressCheck, 3)
+                  Return StubResultsTable
             End Function
 
             ''' <summary>
@@ -163,17 +165,18 @@ Partial Module MOD_SteelConnectionInstance
             ''' </summary>
             Public Function PrepareWeldTable(ByRef MyI As ProjectInformation) As String(,)
                   Dim Q As Integer = StrutWelds.Count - 1
-                  PrepareWeldTable = New String(2, Q + 1) {}
-                  PrepareWeldTable(0, 0) = "Weld Number"
-                  PrepareWeldTable(1, 0) = "Length (" & MyI.UnitD & ")"
-                  PrepareWeldTable(2, 0) = "Location"
+                  Dim WeldTable As String(,) = New String(2, Q + 1) {}
+                  WeldTable(0, 0) = "Weld Number"
+                  WeldTable(1, 0) = "Length (" & MyI.UnitD & ")"
+                  WeldTable(2, 0) = "Location"
                   Dim I As Integer
                   For Each Wi In StrutWelds
                         I += 1
-                        PrepareWeldTable(0, I) = I
-                        PrepareWeldTable(1, I) = Math.Round(Wi.L, MyI.RoundDX)
-                        PrepareWeldTable(2, I) = Weld.LocationDescription(Wi.SideIndex)
+                        WeldTable(0, I) = I
+                        WeldTable(1, I) = Math.Round(Wi.L, MyI.RoundDX)
+                        WeldTable(2, I) = Weld.LocationDescription(Wi.SideIndex)
                   Next
+                  Return WeldTable
             End Function
 
             ''' <summary>
@@ -182,40 +185,41 @@ Partial Module MOD_SteelConnectionInstance
             ''' </summary>
             Public Function PrepareStiffenerResultTable(v As SteelConnectionDeepResults) As String(,)
                   Dim Q As Integer = v.RES.STIFFEQ.Count
-                  PrepareStiffenerResultTable = New String(4, Q + 1) {}
+                  Dim StiffenerResultTable As String(,) = New String(4, Q + 1) {}
                   Dim I As Integer
-                  PrepareStiffenerResultTable(0, 0) = "Equation"
-                  PrepareStiffenerResultTable(1, 0) = "Provided"
-                  PrepareStiffenerResultTable(2, 0) = "Req. Tension"
-                  PrepareStiffenerResultTable(3, 0) = "Req. Compression"
-                  PrepareStiffenerResultTable(4, 0) = "Stiffeners"
+                  StiffenerResultTable(0, 0) = "Equation"
+                  StiffenerResultTable(1, 0) = "Provided"
+                  StiffenerResultTable(2, 0) = "Req. Tension"
+                  StiffenerResultTable(3, 0) = "Req. Compression"
+                  StiffenerResultTable(4, 0) = "Stiffeners"
                   I += 1
-                  PrepareStiffenerResultTable(0, I) = "Name"
-                  PrepareStiffenerResultTable(1, I) = "Resistance (" & Project3D.GeneralInfo.UnitF & ")"
-                  PrepareStiffenerResultTable(2, I) = "Force (" & Project3D.GeneralInfo.UnitF & ")"
-                  PrepareStiffenerResultTable(3, I) = "Force (" & Project3D.GeneralInfo.UnitF & ")"
-                  PrepareStiffenerResultTable(4, I) = "Required"
+                  StiffenerResultTable(0, I) = "Name"
+                  StiffenerResultTable(1, I) = "Resistance (" & Project3D.GeneralInfo.UnitF & ")"
+                  StiffenerResultTable(2, I) = "Force (" & Project3D.GeneralInfo.UnitF & ")"
+                  StiffenerResultTable(3, I) = "Force (" & Project3D.GeneralInfo.UnitF & ")"
+                  StiffenerResultTable(4, I) = "Required"
                   For Each St In v.RES.STIFFEQ
                         I += 1
-                        PrepareStiffenerResultTable(0, I) = St.EquationName
-                        PrepareStiffenerResultTable(1, I) = Math.Round(St.ResistanceProvided, Project3D.GeneralInfo.RoundF)
-                        PrepareStiffenerResultTable(2, I) = Math.Round(St.StiffenerForceReqT, Project3D.GeneralInfo.RoundF)
-                        PrepareStiffenerResultTable(3, I) = Math.Round(St.StiffenerForceReqC, Project3D.GeneralInfo.RoundF)
+                        StiffenerResultTable(0, I) = St.EquationName
+                        StiffenerResultTable(1, I) = Math.Round(St.ResistanceProvided, Project3D.GeneralInfo.RoundF)
+                        StiffenerResultTable(2, I) = Math.Round(St.StiffenerForceReqT, Project3D.GeneralInfo.RoundF)
+                        StiffenerResultTable(3, I) = Math.Round(St.StiffenerForceReqC, Project3D.GeneralInfo.RoundF)
 
                         ' A StiffenersRequired of -1 overwrites the numbers just written with N/A.
                         ' Values other than -1, 0 and 1 leave the last column empty.
                         Select Case St.StiffenersRequired
                               Case = -1
-                                    PrepareStiffenerResultTable(1, I) = "N/A"
-                                    PrepareStiffenerResultTable(2, I) = "N/A"
-                                    PrepareStiffenerResultTable(3, I) = "N/A"
-                                    PrepareStiffenerResultTable(4, I) = "N/A"
+                                    StiffenerResultTable(1, I) = "N/A"
+                                    StiffenerResultTable(2, I) = "N/A"
+                                    StiffenerResultTable(3, I) = "N/A"
+                                    StiffenerResultTable(4, I) = "N/A"
                               Case 0
-                                    PrepareStiffenerResultTable(4, I) = "No"
+                                    StiffenerResultTable(4, I) = "No"
                               Case 1
-                                    PrepareStiffenerResultTable(4, I) = "Yes"
+                                    StiffenerResultTable(4, I) = "Yes"
                         End Select
                   Next
+                  Return StiffenerResultTable
             End Function
 
             ''' <summary>

@@ -342,11 +342,11 @@ RightWallChecked:
                 WarningIndex = 95
                 ValueRec = "Wall type cannot resist axisymmetric compression (Sheet pile or soldier pile)"
                 STW(WarningIndex).AddFromStandardWarning(W, STW(WarningIndex), DS_Index,
-                                                                                Windex:=0, iST:=-1,
-                                                                                iSC:=WallIndex,
-                                                                                Name:=ValueRec,
-                                                                                ValueA:=Value,
-                                                                                ValueR:=ValueRec)
+                                                                                nWall:=0, nST:=-1,
+                                                                                Index:=WallIndex,
+                                                                                AdditionalDescription:=ValueRec,
+                                                                                CurrentVal:=Value,
+                                                                                AdditionalTitle:="")
                 W(W.Count - 1).ValueRec = "Change wall type, or inspect if tension is acceptable for base wall"
             End If
         Else
@@ -355,12 +355,12 @@ RightWallChecked:
             If Value > 0 Then
                 ValueRec = "Wall experiences axisymmetric hoop tension (may be acceptable). Please inspect."
                 STW(WarningIndex).AddFromStandardWarning(W, STW(WarningIndex), DS_Index,
-                                                           Windex:=0,
-                                                           iST:=-1,
-                                                           iSC:=WallIndex,
-                                                           Name:=ValueRec,
-                                                           ValueA:=Value,
-                                                           ValueR:=ValueRec)
+                                                           nWall:=0,
+                                                           nST:=-1,
+                                                           Index:=WallIndex,
+                                                           AdditionalDescription:=ValueRec,
+                                                           CurrentVal:=Value,
+                                                           AdditionalTitle:="")
                 W(W.Count - 1).ValueRec = "Change wall type, or inspect if compression is acceptable for base wall"
             End If
         End If
@@ -374,10 +374,10 @@ RightWallChecked:
                     If STW(WarningIndex).ValueRec > Value Then
                         ValueRec = "Wall safety factor against axisymmetric buckling hoop is smaller than 6 (may be acceptable) on stage " & i & ". Please inspect."
                         STW(WarningIndex).AddFromStandardWarning(W, STW(WarningIndex), DS_Index,
-                                                           Windex:=0,
-                                                           iST:=i,
-                                                           iSC:=i,
-                                                           Name:=ValueRec, ValueA:=Math.Round(Value, 3), ValueR:=ValueRec)
+                                                           nWall:=0,
+                                                           nST:=i,
+                                                           Index:=i,
+                                                           AdditionalDescription:=ValueRec, CurrentVal:=Math.Round(Value, 3), AdditionalTitle:="")
                         W(W.Count - 1).ValueRec = "Change wall type, increase wall thickness. Please inspect."
                     End If
                 End If

@@ -14,10 +14,10 @@ Friend Class WaterData
         Dim DS As MOD_DesignSectionClass.DesignSection = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.DesignSections, nDS)
         If DS Is Nothing Then Exit Sub
         For w As Integer = 0 To DS.Staging.Count - 1
-        If WLindex < 0 OrElse w = WLindex Then
-        Dim SD As Object = FormFieldRows.ItemAt(DS.Staging(w).S, MyN)
-        If SD IsNot Nothing Then Waters.Add(SD.Water)
-        End If
+            If WLindex < 0 OrElse w = WLindex Then
+                Dim SD As Object = FormFieldRows.ItemAt(DS.Staging(w).S, MyN)
+                If SD IsNot Nothing Then Waters.Add(SD.Water)
+            End If
         Next
         If Waters.Count > 0 Then O = Waters(0)
         If O Is Nothing Then Exit Sub

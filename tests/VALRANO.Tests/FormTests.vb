@@ -1,0 +1,149 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+' The dialogs that the program's code opens (issue 18): each is opened as its caller opens it, the
+' test acts on it while it shows (a timer in its message loop), and then reads what came back.
+Public Class FormTests
+
+    ' A design section made by the wizard without its dialog (as in DesignSectionTests): ground at
+    ' 100, excavation to 88, water at 95, tiebacks at 97 and 93, 6 of embedment; three soil codes.
+    Private Shared Function NewSection() As MOD_3D_Project.Project3D_Deep
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.nDesignSection = 0
+        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        ModMain.SetDefaultMaterials(2, P3)
+        ReDim P3.WallSections(0)
+        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        ReDim P3.Struts(0)
+        P3.Struts(0) = New MOD_Struts.Strut
+        ReDim P3.Soils(1)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
+        Dim B As New MOD_BoringClass.Boring(False)
+        B.MyLayers(1).EL = 100
+        P3.Borings.Add(B)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
+        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+        Return P3
+    End Function
+
+    ' Runs Open; when a form of type T shows, Act is done on it once (Act closes it).
+    Private Shared Sub OnDialog(Of T As Form)(ByVal Act As Action(Of T), ByVal Open As Action)
+        Dim Done As Boolean = False
+        Dim Tm As New Timer With {.Interval = 50}
+        AddHandler Tm.Tick, Sub()
+                                If Done Then Exit Sub
+                                For Each F As Form In Application.OpenForms
+                                    Dim D As T = TryCast(F, T)
+                                    If D IsNot Nothing AndAlso D.Visible Then
+                                        Done = True
+                                        Tm.Stop()
+                                        Act(D)
+                                        Exit For
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+        Try
+            Open()
+        Finally
+            Tm.Stop()
+            Tm.Dispose()
+        End Try
+        Assert.True(Done, GetType(T).Name & " did not show")
+    End Sub
+
+    Private Shared Function Row(ByVal G As DataGridView, ByVal Name As String) As DataGridViewRow
+        Return G.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = Name)
+    End Function
+
+    ' Job: the support editor that the command center and the warnings open. It shows the support's
+    ' values and the prestress of the stage handed in; OK writes the edits back and flags the change,
+    ' Cancel leaves the support as it was.
+    <Fact>
+    Public Sub SupportEditorShowsTheSupportAndWritesBackOnOkOnly()
+        Dim P3 = NewSection()
+        Dim Sp = P3.DesignSections(0).Supports(0)
+        Dim N As Integer = Sp.Prestress.GetUpperBound(0)
+        Dim L0 As Double = Sp.Lfree
+        Dim Shown As String = Nothing, Changed As Boolean = False
+        OnDialog(Of FRM_ModSupport)(Sub(F)
+                                        Shown = CStr(Row(F.DGV, "Lfree").Cells(1).Value)
+                                        Row(F.DGV, "Lfree").Cells(1).Value = "7.5"
+                                        Row(F.DGV, "Prestress(" & N & ")").Cells(1).Value = "123"
+                                        F.BTN_OK.PerformClick()
+                                    End Sub, Sub() Dim M As New FRM_ModSupport(0, N, 0, Changed))
+        Assert.Equal(CStr(L0), Shown)
+        Assert.Equal(7.5, Sp.Lfree)
+        Assert.Equal(123.0, CDbl(Sp.Prestress(N)))
+        Assert.True(Changed)
+
+        Changed = False
+        OnDialog(Of FRM_ModSupport)(Sub(F)
+                                        Row(F.DGV, "Lfree").Cells(1).Value = "1"
+                                        F.BTN_Cancel.PerformClick()
+                                    End Sub, Sub() Dim M As New FRM_ModSupport(0, N, 0, Changed))
+        Assert.Equal(7.5, Sp.Lfree)
+        Assert.False(Changed)
+    End Sub
+
+    ' Job: the soil code summary. DGV1 lists section, stage, code and case; Apply gives the rows
+    ' selected the code and case picked, and OK writes them into the stages of the section.
+    <Fact>
+    Public Sub SoilCodeSummaryAppliesTheCodePickedToTheSelectedRows()
+        Dim P3 = NewSection()
+        MOD_SoilCodes.SoilCodes(1).Name = "Second code"
+        OnDialog(Of FRM_SoilCodeSummary)(Sub(F)
+                                             Assert.Equal(4, F.DGV1.ColumnCount)
+                                             Assert.Equal(P3.DesignSections(0).Name, CStr(F.DGV1(0, 0).Value))
+                                             F.DGV1.ClearSelection()
+                                             F.DGV1.Rows(0).Selected = True
+                                             F.CBX_SoilCode.SelectedIndex = 1
+                                             F.CBX_SoilCodeCase.SelectedIndex = 0
+                                             F.BTN_Apply.PerformClick()
+                                             Assert.Equal("Second code", CStr(F.DGV1(2, 0).Value))
+                                             F.BTNok.PerformClick()
+                                         End Sub, Sub() Dim S As New FRM_SoilCodeSummary(0, False))
+        Dim St = P3.DesignSections(0).Staging(0).S(0)
+        Assert.True(St.SoilCode_Use)
+        Assert.Equal(1, CInt(St.SoilCode_Index))
+    End Sub
+
+    ' Job: picking one of the sections an optimization found. MyVAL is the position picked; a
+    ' cancelled pick keeps the position handed in.
+    <Fact>
+    Public Sub OptimizationPickReturnsThePositionPickedOrTheOneHandedIn()
+        Dim Ix() As Integer = {4, 7, 9}, V() As Double = {1.0, 2.0, 3.0}, D() As String = {"A", "B", "C"}
+        Dim Picked As FRM_OptimizeSlabsSelect = Nothing
+        OnDialog(Of FRM_OptimizeSlabsSelect)(Sub(F)
+                                                 Assert.Equal(1, F.LST_List.SelectedIndex)
+                                                 F.LST_List.SelectedIndex = 2
+                                                 F.BTN_OK.PerformClick()
+                                             End Sub, Sub() Picked = New FRM_OptimizeSlabsSelect(Ix, V, D, 1, "Pick"))
+        Assert.Equal(9, Ix(Picked.MyVAL))
+        OnDialog(Of FRM_OptimizeSlabsSelect)(Sub(F) F.BTN_Cancel.PerformClick(),
+                                             Sub() Picked = New FRM_OptimizeSlabsSelect(Ix, V, D, 1, "Pick"))
+        Assert.Equal(1, Picked.MyVAL)
+    End Sub
+
+    ' Job: software activation. The code entered goes to the activation library and the program's
+    ' own check is asked again; with no library the program stays unlicensed.
+    <Fact>
+    Public Sub ActivationWithoutTheLibraryLeavesTheProgramUnlicensed()
+        Dim A As FRM_ActivatePC_Guard = Nothing
+        OnDialog(Of FRM_ActivatePC_Guard)(Sub(F)
+                                              F.TXT_Code.Text = "1234-5678"
+                                              F.BTN_OK.PerformClick()
+                                          End Sub, Sub() A = New FRM_ActivatePC_Guard)
+        Assert.False(A.VALlicensed)
+    End Sub
+
+End Class
