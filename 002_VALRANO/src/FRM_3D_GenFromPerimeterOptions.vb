@@ -53,7 +53,7 @@ Public Class FRM_3D_GenFromPerimeterOptions
                         CBX_StartPT.Items.Add(CStr(np + 1) + ": " + Project3D.NODES_VAR(PER.N1(np)).Name)
                         CBX_EndPT.Items.Add(CStr(np + 1) + ": " + Project3D.NODES_VAR(PER.N1(np)).Name)
                         ' Rounded to three decimals, so 12.34567 becomes 12.346.
-                        ELv.Add(Math.Round(Project3D.NODES_VAR(PER.N1(np)).Z(), 3))
+                        ELv.Add(Math.Round(Project3D.NODES_VAR(PER.N1(np)).Z(0), 3))
                     Else
                         CBX_StartPT.Items.Add(CStr(np + 1) + ": " + Project3D.NODES(PER.N1(np)).Name)
                         CBX_EndPT.Items.Add(CStr(np + 1) + ": " + Project3D.NODES(PER.N1(np)).Name)
@@ -67,7 +67,7 @@ Public Class FRM_3D_GenFromPerimeterOptions
 
                 np = 0
                 If PER.IsVAR(np) = True Then
-                    LAB_EL1.Text = CStr(Math.Round(Project3D.NODES_VAR(PER.N1(np)).Z(), 3))
+                    LAB_EL1.Text = CStr(Math.Round(Project3D.NODES_VAR(PER.N1(np)).Z(0), 3))
                 Else
                     LAB_EL1.Text = CStr(Math.Round(Project3D.NODES(PER.N1(np)).Z, 3))
                 End If

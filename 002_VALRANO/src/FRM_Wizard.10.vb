@@ -168,7 +168,7 @@ Partial Public Class FRM_Wizard
                     For i = nDeep_CB To sup_count
                         ' Raker stages need four right-side points: wall face, berm end, slope toe
                         ' and boundary.
-                        If DS.Supports(0).Type = SupportNames.FAKE_RAKER Then
+                        If DS.Supports(0).Type = SupportType.Raker Then
                             ReDim Preserve ST.S(i).SurfaceR(3)
                         Else
                             ReDim Preserve ST.S(i).SurfaceR(1)
@@ -182,7 +182,7 @@ Partial Public Class FRM_Wizard
                     ST.S(nDeep_CB).SurfaceL(1).Y = Wtop
 
                     SL = Z1
-                    If DS.Supports(0).Type <> SupportNames.FAKE_RAKER Then
+                    If DS.Supports(0).Type <> SupportType.Raker Then
                         ST.S(nDeep_CB).SurfaceR(0).X = WBX2
                         ST.S(nDeep_CB).SurfaceR(0).Y = Wtop - SL
                         ST.S(nDeep_CB).SurfaceR(1).X = SR
@@ -191,7 +191,7 @@ Partial Public Class FRM_Wizard
 
 
                     i = nDeep_CB
-                    If DS.Supports(0).Type = SupportNames.FAKE_RAKER Then
+                    If DS.Supports(0).Type = SupportType.Raker Then
 
                         ST.S(i).SurfaceR(0).X = WBX2
                         ST.S(i).SurfaceR(0).Y = Wtop - SL
@@ -274,7 +274,7 @@ Partial Public Class FRM_Wizard
 
                         End If
 
-                        If DS.Supports(0).Type <> SupportNames.FAKE_RAKER Then
+                        If DS.Supports(0).Type <> SupportType.Raker Then
                             ST.S(Iacts).SurfaceR(0).X = WBX2
                             If FRM.RB_SUP_EL1.Checked Then
                                 SL = CDbl(FRM.TXT_h2.Text) : ST.S(Iacts).SurfaceR(0).Y = DS.Supports(supIndex).Z - SL
@@ -295,7 +295,7 @@ Partial Public Class FRM_Wizard
                         End If
 
 
-                        If DS.Supports(0).Type = SupportNames.FAKE_RAKER Then
+                        If DS.Supports(0).Type = SupportType.Raker Then
 
                             ST.S(Iacts).SurfaceR(0).X = WBX2
                             SL = CDbl(FRM.TXT_h2.Text)
@@ -531,7 +531,7 @@ skip_update:
             ' at sup_count + 1.
             If Iacts < 0 Then Exit Try
 
-            If DS.Supports(0).Type <> SupportNames.FAKE_RAKER Then
+            If DS.Supports(0).Type <> SupportType.Raker Then
                 For i = 0 To sup_count
 
                     ST.S(i).Water.Zexc = Math.Min(ST.S(i).SurfaceR(0).Y, ST.S(i).Water.Z)

@@ -557,6 +557,16 @@ Module MOD_Footings
         End Sub
     End Class
 
+    ''' <summary>A pile cap on piles under a gravity wall (its piles are the wall's footing piles).</summary>
+    Public Class PalificationPileCap
+        Inherits Footing
+    End Class
+
+    ''' <summary>A strip footing on piles under a gravity wall.</summary>
+    Public Class PalificationStripFooting
+        Inherits Footing
+    End Class
+
     ''' <summary>Analyses the piles of a footing (group and soil-structure effects).</summary>
     Public Class FootingCalculator
         ''' <summary>Index of the last stress point of pile MyNpile's results in stage 0 (the pile tip).</summary>

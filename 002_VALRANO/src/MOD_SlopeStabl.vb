@@ -563,13 +563,19 @@ Partial Module MOD_SlopeStabl
             Return T
         End Function
 
-        ''' <summary>Out-of-plane limits of the mass: the wall's Y plus and minus half the excavation length (both 0 without a length).</summary>
+        ''' <summary>
+        ''' Out-of-plane limits of the mass of a 3D search: the wall's Y plus and minus half its
+        ''' width (the excavation length); both 0 for a 2D search or without a length.
+        ''' </summary>
         Public Sub SetOutOfPlane3Dlimits(ByRef MyN As Integer, ByRef MyW As WallInstance, ByRef DS As DesignSection, ByRef SS As SlopeSearch, ByRef P3 As Project3D_Deep)
             YlimMIN = 0 : YlimMax = 0
             If DS Is Nothing OrElse MyW Is Nothing Then Exit Sub
-            If DS.ExcavationLength > 0 Then
-                YlimMIN = MyW.Y - DS.ExcavationLength / 2
-                YlimMax = MyW.Y + DS.ExcavationLength / 2
+            Dim C As MOD_SlopeActivePassive.CriticalFailureSearch = TryCast(Me, MOD_SlopeActivePassive.CriticalFailureSearch)
+            If C Is Nothing OrElse Not C.Is3D Then Exit Sub
+            Dim Wd As Double = If(C.Width3D > 0, C.Width3D, DS.ExcavationLength)
+            If Wd > 0 Then
+                YlimMIN = MyW.Y - Wd / 2
+                YlimMax = MyW.Y + Wd / 2
             End If
         End Sub
 
@@ -1068,28 +1074,32 @@ Partial Module MOD_SlopeStabl
                 Prev = x
             Next
 
+            ' Column stresses at the slice sides (each side shared by two slices).
+            Dim nX As Integer = Xs.Count - 1
+            Dim Zb(nX) As Double, Zt(nX) As Double, Col(nX) As Double
+            For i As Integer = 0 To nX
+                Zb(i) = SlopeInterpY(Pts, Xs(i))
+                Zt(i) = Math.Max(GroundAt(Xs(i), Zb(i)), Zb(i))
+                Col(i) = ColumnStress(MyN, Xs(i), Zb(i), Zt(i), DS, MyB, MySoils, tempUserCode, UseCustomLineMode, P3)
+            Next
             Dim L As New List(Of SlopeSlice)
-            For i As Integer = 0 To Xs.Count - 2
+            For i As Integer = 0 To nX - 1
                 Dim xa As Double = Xs(i), xb As Double = Xs(i + 1)
                 If xb - xa < 0.0000001 Then Continue For
                 Dim Sl As New SlopeSlice(L.Count)
                 Sl.Xs1 = xa : Sl.Xs2 = xb
-                Sl.Zs1 = SlopeInterpY(Pts, xa) : Sl.Zs2 = SlopeInterpY(Pts, xb)
-                Sl.ZT1 = Math.Max(GroundAt(xa, Sl.Zs1), Sl.Zs1)
-                Sl.ZT2 = Math.Max(GroundAt(xb, Sl.Zs2), Sl.Zs2)
+                Sl.Zs1 = Zb(i) : Sl.Zs2 = Zb(i + 1)
+                Sl.ZT1 = Zt(i) : Sl.ZT2 = Zt(i + 1)
+                ' Base and top are straight within a slice, so the weight is the mean of the side columns.
+                Sl.W = 0.5 * (Col(i) + Col(i + 1)) * (xb - xa)
                 Dim xm As Double = 0.5 * (xa + xb)
-                Dim zb As Double = 0.5 * (Sl.Zs1 + Sl.Zs2), zt As Double = 0.5 * (Sl.ZT1 + Sl.ZT2)
-                Sl.W = ColumnStress(MyN, xm, zb, zt, DS, MyB, MySoils, tempUserCode, UseCustomLineMode, P3) * (xb - xa)
-                Dim So As Soil = SoilAt(MyN, xm, zb + 0.001, DS, MyB, MySoils, tempUserCode, ApplyCode, UseCustomLineMode, P3)
+                Dim zb0 As Double = 0.5 * (Sl.Zs1 + Sl.Zs2)
+                Dim So As Soil = SoilAt(MyN, xm, zb0 + 0.001, DS, MyB, MySoils, tempUserCode, ApplyCode, UseCustomLineMode, P3)
                 If So IsNot Nothing Then Strength(So, DS, Sl.FRb, Sl.Cb)
-                Sl.Ub = PorePressure(MyN, DS, xm, zb)
-                Dim S1 As Soil = SoilAt(MyN, xa, Sl.Zs1 + 0.001, DS, MyB, MySoils, tempUserCode, ApplyCode, UseCustomLineMode, P3)
-                Dim S2 As Soil = SoilAt(MyN, xb, Sl.Zs2 + 0.001, DS, MyB, MySoils, tempUserCode, ApplyCode, UseCustomLineMode, P3)
-                Dim c As Double
-                If S1 IsNot Nothing Then Strength(S1, DS, Sl.FR1, c)
-                If S2 IsNot Nothing Then Strength(S2, DS, Sl.FR2, c)
-                Sl.sveL = ColumnStress(MyN, xa, Sl.Zs1, Sl.ZT1, DS, MyB, MySoils, tempUserCode, UseCustomLineMode, P3) - PorePressure(MyN, DS, xa, Sl.Zs1)
-                Sl.sveR = ColumnStress(MyN, xb, Sl.Zs2, Sl.ZT2, DS, MyB, MySoils, tempUserCode, UseCustomLineMode, P3) - PorePressure(MyN, DS, xb, Sl.Zs2)
+                Sl.FR1 = Sl.FRb : Sl.FR2 = Sl.FRb
+                Sl.Ub = PorePressure(MyN, DS, xm, zb0)
+                Sl.sveL = Col(i) - PorePressure(MyN, DS, xa, Sl.Zs1)
+                Sl.sveR = Col(i + 1) - PorePressure(MyN, DS, xb, Sl.Zs2)
                 L.Add(Sl)
             Next
             ' Slices wholly above the ground carry nothing; keep the surface from the first to the last slice with soil above it.
@@ -1121,7 +1131,7 @@ Partial Module MOD_SlopeStabl
             Dim S As Double = 0
             For j As Integer = 0 To Lev.Count - 2
                 Dim a As Double = Lev(j), b As Double = Lev(j + 1)
-                Const nz As Integer = 8
+                Const nz As Integer = 4
                 Dim dz As Double = (b - a) / nz
                 For k As Integer = 0 To nz - 1
                     Dim z As Double = a + (k + 0.5) * dz

@@ -58,7 +58,7 @@ Partial Module MOD_SteelConnectionInstance
                 Dim BM As SteelBeam
                 ' Any connection beam other than a standard strut is always treated as flat, so
                 ' only the flat branches below apply to it.
-                If v.ConnectionBeamType = SteelConnectionInstance.enum_ConnectionBeamType.StandardStrut Then
+                If v.ConnectionBeamType = SteelConnectionInstance.ConnectionBeamType_None Then
                     BM = P33.Struts(S3.SP_Index).BM
                 Else
                     BM = v.ConnectorBeam
@@ -67,7 +67,7 @@ Partial Module MOD_SteelConnectionInstance
                 ' IPE and CHS share one outline. A beam type not listed here gets no strut weld
                 ' outlines.
                 Select Case BM.Type
-                    Case SBTYP.IPE, SBTYP.CHS
+                    Case BeamType.WSection, BeamType.CircularPipe
                         If BM.IsFlat Then
 
                             ' The section is cut at an angle to the waler face, so its depth along
@@ -218,7 +218,7 @@ Partial Module MOD_SteelConnectionInstance
 
                         End If
                     ' Channels get only the TfTop outline, whether flat or upright.
-                    Case SBTYP.USER_CHANNEL
+                    Case BeamType.UChannel
                         Dim D As Double = BM.D / Math.Abs(Math.Cos(AngDIF)) * MyI.ConvDX
 
                         For Each W In v.StrutWelds
@@ -237,7 +237,7 @@ Partial Module MOD_SteelConnectionInstance
                         Next
 
                     ' Flat HSS uses the depth D like IPE but has no web-to-wall welds.
-                    Case SBTYP.HSS
+                    Case BeamType.RectangularTube
                         If BM.IsFlat Then
                             Dim D As Double = BM.D / Math.Abs(Math.Cos(AngDIF)) * MyI.ConvDX
 

@@ -80,7 +80,7 @@ Partial Module MOD_SteelConnectionInstance
             For Each weld In v.BasePlateWelds
                 weld.t = v.BasePlateWeld
                 Select Case weld.SideIndex
-                    Case BGeoSide.Bot
+                    Case enum_Connector_Pos.Bot
                         Dim nodes As New List(Of Node3D)
                         ' The outer width adds one weld size on each side of the plate top. Bot
                         ' builds a triangle at the -X edge and Top one at the +X edge.
@@ -89,14 +89,14 @@ Partial Module MOD_SteelConnectionInstance
                         nodes.Add(New Node3D() With {.X = -0.5 * WTTop, .Y = 0})
                         nodes.Add(New Node3D() With {.X = -0.5 * BPLtopx, .Y = -weld.t * MyI.ConvDX})
                         weld.Path.AddRange(nodes)
-                    Case BGeoSide.Top
+                    Case enum_Connector_Pos.Top
                         Dim nodes As New List(Of Node3D)
                         Dim WTTop As Double = BPLtopx + 2 * weld.t * MyI.ConvDX
                         nodes.Add(New Node3D() With {.X = 0.5 * BPLtopx, .Y = 0})
                         nodes.Add(New Node3D() With {.X = 0.5 * WTTop, .Y = 0})
                         nodes.Add(New Node3D() With {.X = 0.5 * BPLtopx, .Y = -weld.t * MyI.ConvDX})
                         weld.Path.AddRange(nodes)
-                    Case BGeoSide.Left
+                    Case enum_Connector_Pos.Left
                         Dim nodes As New List(Of Node3D)
                         Dim YT As Double = -weld.t * MyI.ConvDX * sgn
                         nodes.Add(New Node3D() With {.X = -0.5 * BPLtopx, .Y = 0})
@@ -104,7 +104,7 @@ Partial Module MOD_SteelConnectionInstance
                         nodes.Add(New Node3D() With {.X = 0.5 * BPLtopx, .Y = YT})
                         nodes.Add(New Node3D() With {.X = -0.5 * BPLtopx, .Y = YT})
                         weld.Path.AddRange(nodes)
-                    Case BGeoSide.Right
+                    Case enum_Connector_Pos.Right
                         Dim nodes As New List(Of Node3D)
                         Dim YT As Double = -weld.t * MyI.ConvDX * sgn
                         nodes.Add(New Node3D() With {.X = -0.5 * BPLtopx, .Y = 0})
@@ -345,7 +345,7 @@ Partial Module MOD_SteelConnectionInstance
             v.Z = W1.Z
             v.WALER_TAG = W1.Tag
             v.STRUT_TAG = W2.Tag
-            v.STRUT_TAG_TYPE = SteelConnectionInstance.WALE_TYPE.PLAN
+            v.STRUT_TAG_TYPE = SteelConnectionInstance.MyConnectionTypes.PLAN
             v.AngHOR = theta * 180 / PI
             'take guide beam info
 

@@ -80,7 +80,7 @@ Partial Module MOD_SteelConnectionInstance
             ' connector beam are left to GenerateOrMatchStubCoverPlate.
             If v.STRUT_TAG_TYPE <> 0 Then Exit Sub
             Dim strt1 As Strut3DD = Strut3DD.ReturnFromTag(P3.Struts3D, v.STRUT_TAG)
-            If strt1.GENERALTYPE <> ZSTR_TYPE.SP_Type Then Exit Sub
+            If strt1.GENERALTYPE <> SteelConnectionInstance.MyConnectionTypes.SP_Type Then Exit Sub
             If v.ConnectionBeamType > 0 Then Exit Sub
 
 
@@ -282,7 +282,7 @@ Partial Module MOD_SteelConnectionInstance
                 ' Connections are told apart by NAME, so any connection sharing the prototype's
                 ' name is skipped, not only the prototype itself.
                 If Not v.NAME = PROTOTYPE.NAME Then
-                    If v.STRUT_TAG_TYPE = ZSTR_TYPE.SP_Type Then
+                    If v.STRUT_TAG_TYPE = SteelConnectionInstance.MyConnectionTypes.SP_Type Then
                         Dim strt As Strut3DD = Strut3DD.ReturnFromTag(P3.Struts3D, v.STRUT_TAG)
                         If Not strt Is Nothing Then
                             If strt.StrutSectionType = 0 Then
@@ -302,7 +302,7 @@ Partial Module MOD_SteelConnectionInstance
 
                                         Dim Continue_CoverPlates As Boolean = True
                                         Dim UseWaleList As New List(Of String)
-                                        If strt.GENERALTYPE = ZSTR_TYPE.SP_Type Then
+                                        If strt.GENERALTYPE = SteelConnectionInstance.MyConnectionTypes.SP_Type Then
 
                                             ' A connection on the strut's second wale gets its
                                             ' stiffeners without cover plates.
@@ -378,7 +378,7 @@ Partial Module MOD_SteelConnectionInstance
 
             Select Case CI.STRUT_TAG_TYPE
 
-                Case ZSTR_TYPE.SP_Type
+                Case SteelConnectionInstance.MyConnectionTypes.SP_Type
                     'Draw STRUT----------------------------------------------
                     pt_1_Wale.X = -O1
                     pt_2_Wale.X = -O1
@@ -505,7 +505,7 @@ Partial Module MOD_SteelConnectionInstance
                         vw.Draw(g, MyG, Xo, Yo, Pens.Black)
                     Next
 
-                Case ZSTR_TYPE.WP_Type
+                Case SteelConnectionInstance.MyConnectionTypes.WP_Type
                     Dim WF2 As WaleSegment = WaleSegment.ReturnFromTag(P3.WaleSegments, CI.STRUT_TAG)
                     ' When WF1 ends where WF2 starts, the upper end of WF1 is cut at the angle;
                     ' otherwise the lower end is.

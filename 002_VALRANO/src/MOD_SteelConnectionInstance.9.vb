@@ -68,7 +68,7 @@ Partial Module MOD_SteelConnectionInstance
             ' T connections rebuild the hit-test path on every draw. Other types keep theirs
             ' and start over only once it exceeds 12 points. Stiffeners and welds are appended
             ' on every call below, so without a reset the path keeps growing.
-            If C.ConnectionBeamType = SteelConnectionType.T Then
+            If C.ConnectionBeamType = SteelConnectionInstance.ConnectionBeamType_None Then
                 C.DetectPath.GRP = New GraphicsPath
             Else
                 If C.DetectPath.GRP Is Nothing Then

@@ -291,7 +291,7 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
             'start drawing
             'select here what mode to draw
             Dim Hm1, Hm2 As Double
-            If WalerSectionType = gWalerType.Hydraulic Then
+            If WalerSectionType = WaleSectionType.Hydraulic Then
 
                 ' The plan is drawn from a separate object, so assigning its plan-view segment
                 ' list replaces the copy's HYDsegs field, not this one's.
@@ -501,7 +501,7 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
             ' Section types other than I/H beam and concrete return Nothing. Hydraulic and timber
             ' read their names from separate lists, both indexed by WL_Index.
             Select Case WalerSectionType
-                Case gWalerType.SteelSection
+                Case WaleSectionType.SteelSection
                     Select Case WSEC.Type
                         Case gSectionTypes.I_H_Beam
                             ' The beam count is written as a prefix, for example "2x", before the
@@ -520,9 +520,9 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
                                 ReturnWaleDescription = ReturnWaleDescription & " (Section: " & WSEC.Name & ")"
                             End If
                     End Select
-                Case gWalerType.Hydraulic
+                Case WaleSectionType.Hydraulic
                     ReturnWaleDescription = "Hydraulic waler: " & P3.HydraulicWalers(WL_Index).Name & " by " & P3.HydraulicWalers(WL_Index).Manufacturer
-                Case gWalerType.Timber
+                Case WaleSectionType.Timber
                     ReturnWaleDescription = "Timber waler: " & P3.TimberWalerSections(WL_Index).Name
             End Select
 Err_:

@@ -190,9 +190,9 @@ Partial Module MOD_Wales3D
                 Dim txt As String = GetTextToCharNew(e, n, vbCrLf)
 
                 If txt.ToUpper = "TRUE" Then
-                    WalerSectionType = enumWaleSectionType.HYD
+                    WalerSectionType = WaleSectionType.HYD
                 ElseIf txt.ToUpper = "FALSE" Then
-                    WalerSectionType = enumWaleSectionType.SingleSection
+                    WalerSectionType = WaleSectionType.SingleSection
                 Else
                     WalerSectionType = CInt(txt)
                 End If
@@ -212,7 +212,7 @@ Partial Module MOD_Wales3D
 
 
             Else
-                WalerSectionType = enumWaleSectionType.SingleSection
+                WalerSectionType = WaleSectionType.SingleSection
             End If
 
             ' End is stored before Start. With no Else, older files keep whatever offsets the
@@ -376,7 +376,7 @@ Partial Module MOD_Wales3D
 
             Dim nn As Integer = iUsed.GetUpperBound(0)
             For i = 0 To W.Count - 1
-                If W.Item(i).WalerSectionType = enumWaleSectionType.SingleSection Then
+                If W.Item(i).WalerSectionType = WaleSectionType.SingleSection Then
 
                     nn += 1
                     ReDim Preserve iUsed(nn)
@@ -410,7 +410,7 @@ Partial Module MOD_Wales3D
             Dim nn As Integer = -1
             If iUsed IsNot Nothing Then nn = iUsed.GetUpperBound(0)
             For i = 0 To W.Count - 1
-                If W.Item(i).WalerSectionType = enumWaleSectionType.HYD Then
+                If W.Item(i).WalerSectionType = WaleSectionType.HYD Then
 
                     nn += 1
                     ReDim Preserve iUsed(nn)
@@ -446,7 +446,7 @@ Partial Module MOD_Wales3D
 
             Dim nn As Integer = iUsed.GetUpperBound(0)
             For i = 0 To W.Count - 1
-                If W.Item(i).WalerSectionType = enumWaleSectionType.Timber Then
+                If W.Item(i).WalerSectionType = WaleSectionType.Timber Then
 
                     nn += 1
                     ReDim Preserve iUsed(nn)

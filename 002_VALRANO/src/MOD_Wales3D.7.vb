@@ -35,7 +35,7 @@ Partial Module MOD_Wales3D
 
         Select Case WalerSectionType
 
-          Case WalerSectionsTypes.Hydraulic
+          Case WaleSectionType.Hydraulic
             ' Hydraulic sub-segments are generated only while the list is empty. After that, the
             ' cached list is reused on every redraw.
             If (HYDsegs.Count = 0) Then HYDsegs = generateHydWaleSegList(P3)
@@ -88,7 +88,7 @@ Partial Module MOD_Wales3D
 
             Next
 
-          Case WalerSectionsTypes.Default
+          Case WaleSectionType.Default
             Select Case WSG(MyWALE_INDEX).Type
               Case WaleTypes.Steel_Beam
 
@@ -508,7 +508,7 @@ Partial Module MOD_Wales3D
 
 
             End Select
-          Case WalerSectionsTypes.Timber
+          Case WaleSectionType.Timber
 
             ' Timber is drawn through a temporary SteelBeam built from the timber depth and
             ' breadth. It is not trimmed against neighbours.
@@ -588,7 +588,7 @@ Partial Module MOD_Wales3D
         If connectionsToDraw.Count > 0 Then
           For Each connection In connectionsToDraw
             ' Only panel-type connections are drawn here, always with the waler extended.
-            If connection.STRUT_TAG_TYPE = STEELCONNECTIONFordrawing.Panel Then
+            If connection.STRUT_TAG_TYPE = MOD_SteelConnectionInstance.SteelConnectionInstance.MyConnectionTypes.Panel Then
               Dim extendWaler As Boolean = True
 
               MOD_SteelConnectionInstance.SteelConnectionDraw.DrawConnectionPlan(connection, extendWaler, g, MyG, Xo, Yo, MyN, drawConnections, P3.Frame3DisCalculated)

@@ -103,9 +103,14 @@ Module MOD_WallElements
 
         ''' <summary>Every stage takes the section of the base wall MyW when the element uses the same section.</summary>
         Public Sub PassSameWallSectionIndex(ByRef MyW As WallInstance, ByRef WSEC() As Wall)
+            PassSameWallSectionIndex(MyW.MyWallIndex, WSEC)
+        End Sub
+
+        ''' <summary>Every stage takes the wall section WallSectionIndex (an index into WSEC).</summary>
+        Public Sub PassSameWallSectionIndex(ByVal WallSectionIndex As Integer, ByRef WSEC() As Wall)
             If WallProperty Is Nothing Then ReDim WallProperty(0)
             For i As Integer = 0 To WallProperty.GetUpperBound(0)
-                WallProperty(i) = MyW.MyWallIndex
+                WallProperty(i) = WallSectionIndex
             Next
             UseDifferentWallSections = False
         End Sub

@@ -80,7 +80,9 @@ Public Class FormTests
                                         Row(F.DGV, "Lfree").Cells(1).Value = "7.5"
                                         Row(F.DGV, "Prestress(" & N & ")").Cells(1).Value = "123"
                                         F.BTN_OK.PerformClick()
-                                    End Sub, Sub() Dim M As New FRM_ModSupport(0, N, 0, Changed))
+                                    End Sub, Sub()
+                                            Dim M As New FRM_ModSupport(0, N, 0, Changed)
+                                        End Sub)
         Assert.Equal(CStr(L0), Shown)
         Assert.Equal(7.5, Sp.Lfree)
         Assert.Equal(123.0, CDbl(Sp.Prestress(N)))
@@ -90,7 +92,9 @@ Public Class FormTests
         OnDialog(Of FRM_ModSupport)(Sub(F)
                                         Row(F.DGV, "Lfree").Cells(1).Value = "1"
                                         F.BTN_Cancel.PerformClick()
-                                    End Sub, Sub() Dim M As New FRM_ModSupport(0, N, 0, Changed))
+                                    End Sub, Sub()
+                                            Dim M As New FRM_ModSupport(0, N, 0, Changed)
+                                        End Sub)
         Assert.Equal(7.5, Sp.Lfree)
         Assert.False(Changed)
     End Sub
@@ -111,7 +115,9 @@ Public Class FormTests
                                              F.BTN_Apply.PerformClick()
                                              Assert.Equal("Second code", CStr(F.DGV1(2, 0).Value))
                                              F.BTNok.PerformClick()
-                                         End Sub, Sub() Dim S As New FRM_SoilCodeSummary(0, False))
+                                         End Sub, Sub()
+                                                 Dim S As New FRM_SoilCodeSummary(0, False)
+                                             End Sub)
         Dim St = P3.DesignSections(0).Staging(0).S(0)
         Assert.True(St.SoilCode_Use)
         Assert.Equal(1, CInt(St.SoilCode_Index))

@@ -1,0 +1,114 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+Public Class WedgeTests
+
+    ' A small SI project: one wall section, one tieback and one strut section, one dry sand (soil 1:
+    ' phi 32, unit weight 19 above and below the water) and boring 1 made of it from elevation
+    ' 100, three soil codes, and one design section built by the wizard (ground 100, excavation
+    ' ELexc, water at 80 far below, no supports).
+    Private Shared Function NewProject(ByVal ELexc As Double) As MOD_3D_Project.Project3D_Deep
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.nDesignSection = 0
+        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        ModMain.SetDefaultMaterials(2, P3)
+        ReDim P3.WallSections(0)
+        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        ReDim P3.Struts(0)
+        P3.Struts(0) = New MOD_Struts.Strut
+        ReDim P3.Soils(1)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19}
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
+        Dim B As New MOD_BoringClass.Boring(False)
+        B.MyLayers(1).EL = 100
+        P3.Borings.Add(B)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
+        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Dim Wiz As New FRM_Wizard(0, 100.0, ELexc, 80.0, New List(Of Double), 2.5, 6.0)
+        Return P3
+    End Function
+
+    ' Job: active wedge search (CriticalFailureSearch on its SlidingSurface base). Behind a
+    ' vertical wall retaining 6 m of dry level sand (phi 32, gamma 19) the search over sliding
+    ' surfaces from the wall at the excavation level up to the ground gives Coulomb's active
+    ' thrust with no wall friction: 0.5 gamma H^2 tan^2(45 - phi/2) = 105.1 kN/m.
+    <Fact>
+    Public Sub ActiveWedgeSearchOnDrySandGivesTheCoulombThrust()
+        Dim P3 = NewProject(94.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim MyN As Integer = DS.GetNumberOfStages()
+        Dim ST = DS.Staging(0).S(MyN)
+        Dim Xw As Double = ST.SurfaceL(ST.SurfaceL.GetUpperBound(0)).X
+
+        Dim CFS As New MOD_SlopeActivePassive.CriticalFailureSearch
+        CFS.DR_Side = -1
+        CFS.PTbase = New ModMain.Dpoint With {.X = Xw, .Y = 94.0}
+        CFS.XlimitMIN = Xw - 18.0
+        CFS.XlimitMAX = Xw - 0.5
+        CFS.nPoints = 4
+        CFS.MyDXstart = 0.5
+        CFS.MyDXtol = 0.02
+        CFS.DXslice = 0.25
+        Dim SF As New MOD_SlopeStabl.SlidingSurface
+        CFS.AnalyzeActiveSurfaceAutoIteration(MyN, DS, P3.Borings(DS.BoringIndex), P3.Soils, SF, Nothing, Nothing, False, False, False, False, Nothing, False, P3, 0)
+
+        Dim Ka As Double = Math.Tan((45.0 - 16.0) * Math.PI / 180) ^ 2
+        Dim Coulomb As Double = 0.5 * 19.0 * 6.0 ^ 2 * Ka
+        Assert.True(CFS.ThrustIsCalculated)
+        Assert.InRange(CFS.FX, 0.98 * Coulomb, 1.05 * Coulomb)
+    End Sub
+
+    ' Job: gravity wall checks (MOD_RT_WALL). A concrete block 2 m wide and 4 m high (unit weight
+    ' of the project's concrete) retains 4 m of dry sand on its left, the ground in front at its
+    ' base; the thrust is taken on the vertical through the back edge (Rankine, no wall friction).
+    ' Hand calculation about the front toe: overturning FS = W (B/2) / (Pa H/3); sliding FS =
+    ' W tan(delta) / Pa with delta the base friction the wall instance gives (BaseDeltaPercent of
+    ' phi) and no passive resistance.
+    <Fact>
+    Public Sub GravityWallSlidingAndOverturningMatchHandCalculation()
+        Dim P3 = NewProject(96.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim MyN As Integer = DS.GetNumberOfStages()
+        Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        Dim ST = DS.Staging(0).S(MyN)
+        W.UseRT_Wall = True
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        R.H = 4.0 : R.B = 2.0
+        R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
+        R.Xs = 0 : R.Th = 4.0 : R.Ts = 2.0 : R.Tt = 4.0 : R.Xt = 0
+        R.UseDriveAtBackEdge = True
+        R.GeneralType = MOD_RT_WALL.enumGeneralRtPileType.NoFooting
+        MOD_RT_WALL.Set_RT_WallPath(R, W, DS.ProjectInfo, P3)
+        Dim nSt As Integer = DS.GetNumberOfStages()
+        MOD_RT_WALL.Redim_RT_Wall_Param(R, nSt, True)
+
+        Dim Code As MOD_SoilCodes.General_SoilCode
+        MOD_SoilCodes.Reset_SoilCode(Code)
+        DS.Return_TempUserCode(MyN, DS.Return_CurrentUserSoilCode(), Code)
+        Dim DR As Integer = -1, Windex As Integer = 0, Case1 As Integer = 0, DSi As Integer = 0, Impact As Integer = -1
+        Dim MyU As Integer = DS.ProjectInfo.UnitSystem
+        Dim Custom As Boolean = False, UseStd As Boolean = False
+        Dim Std As Double = 1.0
+        MOD_RT_WALL.Calculate_RT_WallStress(R, W, MyN, ST, DR, P3.Borings(DS.BoringIndex), DS.Water(0, MyN), MyU, P3.Soils, DS, Windex, Code, Case1, UseStd, Std,
+                                            MOD_Concrete.ConcreteCodes(0), Custom, DSi, Impact, DS.Staging(0).Wres, Nothing, P3)
+
+        Dim Gc As Double = P3.Concrete(R.ConcMatIndex).g * DS.ProjectInfo.ConvG
+        Dim Wwall As Double = Gc * 2.0 * 4.0
+        Dim Ka As Double = Math.Tan((45.0 - 16.0) * Math.PI / 180) ^ 2
+        Dim Pa As Double = 0.5 * 19.0 * 4.0 ^ 2 * Ka
+        Dim FSrot As Double = Wwall * 1.0 / (Pa * 4.0 / 3)
+        Dim Delta As Double = W.BaseDeltaPercent / 100 * 32.0 * Math.PI / 180
+        Dim FSslide As Double = Wwall * Math.Tan(Delta) / Pa
+
+        Assert.Equal(FSrot, R.MyResults.FSrot(MyN), 2)
+        Assert.Equal(FSslide, R.MyResults.FSpas(MyN), 2)
+    End Sub
+
+End Class
