@@ -287,7 +287,7 @@ Partial Module MOD_DeepCalculator
                 For i = 0 To DS.GetNumberOfStages
                     ' Only wall 0's water mode for the stage decides whether the grid calculation
                     ' runs.
-                    If DS.Staging(0).S(i).Water.Mode = waterSimulationMode.FiniteElementGrid Then
+                    If DS.Staging(0).S(i).Water.Mode = enumWaterMode.Flownet Then
 
                         DS.Return_TempUserCode(i, SoilCodeIndex1, tempUserCode)
                         Try

@@ -9,7 +9,7 @@ Friend Class FRM_3DStrutEdit
     Public Sub New(ByVal S As MOD_Struts3D.Strut3DD, ByVal HS As HydraulicStrut)
         InitializeComponent()
         If S IsNot Nothing Then S.CopyTo(refSTRU3D, True)
-        If HS IsNot Nothing Then Me.Text &= " (" & CStr(HS.Name) & ")"
+        If HS IsNot Nothing Then Me.Text &= " (" & HS.Name & ")"
         FormFieldRows.ShowObject(DGV, refSTRU3D)
     End Sub
 

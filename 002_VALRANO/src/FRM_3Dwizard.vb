@@ -12,9 +12,9 @@ Public Class FRM_3Dwizard
         InitializeComponent()
         Dim P3 As MOD_3D_Project.Project3D_Deep = MOD_3D_Project.Project3D
         If P3.DesignSections Is Nothing OrElse PerimeterIndex < 0 OrElse PerimeterIndex >= P3.Perimeters3D.Count Then Exit Sub
-        For Each D In P3.DesignSections : CBX_DS.Items.Add(CStr(D.Name)) : Next
+        For Each D In P3.DesignSections : CBX_DS.Items.Add(D.Name & "") : Next
         If P3.WallSections IsNot Nothing Then
-            For Each W In P3.WallSections : CBX_Wall.Items.Add(CStr(W.Name)) : Next
+            For Each W In P3.WallSections : CBX_Wall.Items.Add(W.Name & "") : Next
         End If
         If CBX_DS.Items.Count = 0 OrElse CBX_Wall.Items.Count = 0 Then Exit Sub
         CBX_DS.SelectedIndex = Math.Max(0, Math.Min(DSindex, CBX_DS.Items.Count - 1))

@@ -345,7 +345,7 @@ Partial Public Class FRM_DrawPlanNew
                 ' Shifts every layer by the same amount, so layer 1 meets the ground surface at
                 ' the new point and thicknesses stay the same. Example: template top 10.000,
                 ' surface 12.500, so every EL rises by 2.500.
-                Dim ddelt As Double = Round(elev - bo.MyLayers(1).EL, 3)
+                Dim ddelt As Double = Math.Round(elev - bo.MyLayers(1).EL, 3)
                 For Each lay In bo.MyLayers
                     lay.EL += ddelt
                 Next
@@ -404,7 +404,7 @@ Partial Public Class FRM_DrawPlanNew
                     ' Priority on right click: utility lines, then subway lines, then stations,
                     ' then cross sections, then the support menu. Each Exit Sub stops lower
                     ' entries from replacing the selection.
-                    Dim detectIndex As Integer = Project3D_Deep.UpdateDetectedItems(tStage, myG, MouseCur, Dtions, tf, nj, False)
+                    Dim detectIndex As Integer = Project3D.UpdateDetectedItems(tStage, myG, MouseCur, Dtions, tf, nj, False)
 
                     If detectIndex >= 0 Then
 
@@ -469,7 +469,7 @@ Partial Public Class FRM_DrawPlanNew
 
                     Dim Dtions As New DetectionCollection
                     Dim tStage As Integer = TBC_Stages.SelectedIndex
-                    Dim detectIndex As Integer = Project3D_Deep.UpdateDetectedItems(tStage, myG, MouseCur, Dtions, tfChnPath, nj, False)
+                    Dim detectIndex As Integer = Project3D.UpdateDetectedItems(tStage, myG, MouseCur, Dtions, tfChnPath, nj, False)
 
                     ' Monitoring items are handled only when a site is loaded.
                     If MOD_InclinoViewer.MySite IsNot Nothing Then

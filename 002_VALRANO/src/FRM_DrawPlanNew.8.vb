@@ -4,7 +4,6 @@ Imports System.Math
 Imports System.Drawing
 Imports System.Drawing.Color
 Imports System.Drawing.Drawing2D
-Imports System.Drawing.Pen
 
 Imports GMap.NET
 Imports GMap.NET.MapProviders

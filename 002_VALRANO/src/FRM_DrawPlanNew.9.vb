@@ -70,7 +70,7 @@ Partial Public Class FRM_DrawPlanNew
                     ' regenerates hydraulic walers over the whole segment list, not just the
                     ' edited one.
                     If myFrm.RegenAllHYD Then
-                        Dim dummy As New MOD_Wales3D.WaleSegment(False)
+                        Dim dummy As New MOD_Wales3D.WaleSegment(False, Nothing)
                         dummy.AutoGenerateHYDwale(P3.WaleSegments, P3)
                     End If
                     Me.Invalidate()
@@ -91,7 +91,7 @@ Partial Public Class FRM_DrawPlanNew
 
                         MOD_SteelConnectionInstance.SteelConnectionGenerator.RegenAll(False, P3)
 
-                        Dim dummy As New MOD_Wales3D.WaleSegment(False)
+                        Dim dummy As New MOD_Wales3D.WaleSegment(False, Nothing)
                         dummy.RemoveInadequateItemsWalersConnectedToNode(inode, P3.WaleSegments, False, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, Project3D)
                         ' The waler question is asked only when the coordinates really changed.
                         ' The strut question below is asked whenever hydraulic struts exist.
@@ -241,7 +241,7 @@ Partial Public Class FRM_DrawPlanNew
                         If myFrmnd.GetValues Then
                             P3.Frame3DisCalculated = False
                             Project3D_Utilities.BracingLinesForWallPerimeters.ResetBracingLines(P3.WallPerimeters, P3)
-                            Dim dummy As New MOD_Wales3D.WaleSegment(False)
+                            Dim dummy As New MOD_Wales3D.WaleSegment(False, Nothing)
                             dummy.RemoveInadequateItemsWalersConnectedToNode(inode, P3.WaleSegments, False, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, Project3D)
                             If dummy.HYDwalersExist(P3.WaleSegments) Then
                                 Dim msg = "Coordinates changed and hydraulic walers exist. Should we regenerate the hydraulic walers?"

@@ -11,7 +11,7 @@ Friend Class FRM_HydraulicWaler
 
     Public Sub New(ByRef Index As Integer)
         InitializeComponent()
-        For Each H In MOD_3D_Project.Project3D.HydraulicWalers : CBX_Waler.Items.Add(CStr(H.Name)) : Next
+        For Each H In MOD_3D_Project.Project3D.HydraulicWalers : CBX_Waler.Items.Add(H.Name & "") : Next
             nSelected = Math.Max(0, Math.Min(Index, CBX_Waler.Items.Count - 1))
             O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.HydraulicWalers, nSelected)
             If O IsNot Nothing Then CBX_Waler.SelectedIndex = nSelected

@@ -277,11 +277,11 @@ Partial Class FRM_SoilCodeSummary
         Me.BTN_CancelStand.Name = "BTN_CancelStand" : Me.BTN_CancelStand.Text = "Cancel" : Me.BTN_CancelStand.Location = New System.Drawing.Point(444, 62) : Me.BTN_CancelStand.Size = New System.Drawing.Size(80, 25)
         Me.GRB_Codes2.Controls.AddRange(New System.Windows.Forms.Control() {Me.Label1, Me.CBX_SoilCode2, Me.Label2, Me.CBX_SoilCodeCase2, Me.BTN_Okstandard, Me.BTN_CancelStand})
         Me.TabPage2.Name = "TabPage2" : Me.TabPage2.Text = "User combinations"
-        Me.TabPage2.Controls.AddRange(New System.Windows.Forms.Control() {Me.GRB_Codes2, Me.DGR, Me.Panel7, Me.DGV_DSuserNew})
+        Me.TabPage2.Controls.AddRange(New System.Windows.Forms.Control() {Me.GRB_Codes2, Me.DGR, Me.DGV_DSuserNew, Me.Panel7})
         Me.TabControl1.Name = "TabControl1" : Me.TabControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TabControl1.Controls.AddRange(New System.Windows.Forms.Control() {Me.TabPage1, Me.TabPage2})
         ' OK and Exit
-        Me.Panel1.Name = "Panel1" : Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom : Me.Panel1.Height = 38
+        Me.Panel1.Name = "Panel1" : Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom : Me.Panel1.Size = New System.Drawing.Size(1000, 38)
         Me.BTNok.Name = "BTNok" : Me.BTNok.Text = "OK" : Me.BTNok.Location = New System.Drawing.Point(790, 6) : Me.BTNok.Size = New System.Drawing.Size(90, 25)
         Me.BTN_Exit.Name = "BTN_Exit" : Me.BTN_Exit.Text = "Exit" : Me.BTN_Exit.Location = New System.Drawing.Point(890, 6) : Me.BTN_Exit.Size = New System.Drawing.Size(90, 25)
         Me.BTNok.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right

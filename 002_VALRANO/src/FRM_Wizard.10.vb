@@ -563,7 +563,7 @@ skip_update:
         ST.Water.OptionDewaterOnBothSides = False
 
 
-        If P3.WallSections(ST.MyWall.MyWallIndex).WallType = WallTypes.SecantPileWall Then
+        If P3.WallSections(ST.MyWall.MyWallIndex).WallType = E_WallType.SecantPileWall Then
 
             ST.Water.OptionDewaterOnBothSides = True
             If DS.GetNumberOfStages > 0 Then

@@ -15,11 +15,11 @@ Module MOD_3DCalculator
         Dim MyWallindex As Integer = DS.MyWallIndex(Windex)
         Dim Mywslength As Double, WallSectionSultable As Boolean
         Select Case P3.WallSections(MyWallindex).WallType
-            Case WallSectionType.Sheetpile
+            Case E_WallType.Sheetpile
                 ' A sheet pile section contributes b * 2 of wall length, scaled by ConvDX.
                 Mywslength = P3.WallSections(MyWallindex).Sheet.b * 2 * P3.GeneralInfo.ConvDX
                 WallSectionSultable = True
-            Case WallSectionType.SteelTube
+            Case E_WallType.SteelTube
                 Mywslength = P3.WallSections(MyWallindex).S
                 WallSectionSultable = True
         End Select
@@ -432,14 +432,14 @@ Module MOD_3DCalculator
                     ' Section names are recorded before and after optimization for the report.
                     ' Multi-beam walers show as count, "x", then the section.
                     For i = 0 To W.Count - 1
-                        If W(i).WalerSectionType = WalerSectionTypeEnum.UseRegularWaler Then
+                        If W(i).WalerSectionType = WaleSectionType.Normal Then
                             ListOS(i) = WLS(W(i).WL_Index).BM.Section
                             If WLS(W(i).WL_Index).UseMultipleBeams Then ListOS(i) = WLS(W(i).WL_Index).nBeams & "x" & WLS(W(i).WL_Index).BM.Section
                         End If
                     Next
                     w2.OptimizeWalers(W, WLS, P3.DesignSections(0).DEEP_RED, DS, P3)
                     For i = 0 To W.Count - 1
-                        If W(i).WalerSectionType = WalerSectionTypeEnum.UseRegularWaler Then
+                        If W(i).WalerSectionType = WaleSectionType.Normal Then
                             LIST12(i) = WLS(W(i).WL_Index).BM.Section
                             If WLS(W(i).WL_Index).UseMultipleBeams Then LIST12(i) = WLS(W(i).WL_Index).nBeams & "x" & WLS(W(i).WL_Index).BM.Section
                         End If
@@ -447,7 +447,7 @@ Module MOD_3DCalculator
                     Dim MyList(W.Count - 1) As String
                     Dim MyMsg As String
                     For i = 0 To W.Count - 1
-                        If W(i).WalerSectionType = WalerSectionTypeEnum.UseRegularWaler Then
+                        If W(i).WalerSectionType = WaleSectionType.Normal Then
                             MyList(i) = "Waler: " & W(i).Name & " original section: " & ListOS(i) & ", optimized section: " & LIST12(i)
                             MyMsg = MyMsg & MyList(i) + vbNewLine
                         Else

@@ -89,7 +89,7 @@ Partial Module MOD_3D_Project
             ' Unit-dependent defaults are set before the loop so that values stored in the file
             ' override them. Files without these elements keep 10 and 3 when UnitSystem is above
             ' 1.
-            If UnitSystem > 1 Then
+            If GeneralInfo.UnitSystem > 1 Then
                 TunnelOffsetDL = 10
                 TunnelOffsetDX = 3
             End If

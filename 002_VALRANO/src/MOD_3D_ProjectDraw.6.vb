@@ -34,7 +34,7 @@ Partial Module MOD_3D_ProjectDraw
                 CONVDX = P3.GeneralInfo.ConvDX
             End If
             Select Case MyW.WallType
-                Case walltype.DiaphragmWall_Modular_with_CustomSection 'diaframma
+                Case E_WallType.DiaphragmWall_Modular_with_CustomSection 'diaframma
                     Dim DraWcls As Boolean = True
                     ' When bounds apply, the element is kept only if its centre lies inside
                     ' CuttingPath and outside InnerCuttingPath. The circle is drawn whole or
@@ -106,7 +106,7 @@ Partial Module MOD_3D_ProjectDraw
                     End If
                 Case 1, 11
                     Draw_SheetPileSection(g, MyW.Sheet, SCL, x1, y1, UpperSection, Fcolor3, FcolorIn, THETA)
-                Case walltype.SecantWall_Modular_with_CustomSection 'diaframma
+                Case E_WallType.SecantWall_Modular_with_CustomSection 'diaframma
                     Dim dreal As Double = MyW.W
                     ' Only the lower section of a pile that has a different empty-pile size uses
                     ' that size.
@@ -147,7 +147,7 @@ Partial Module MOD_3D_ProjectDraw
                             End If
                         End If
                     End If
-                Case walltype.ContiguousBoredPileWall_Modular_with_CustomSection 'diaframma
+                Case E_WallType.ContiguousBoredPileWall_Modular_with_CustomSection 'diaframma
                     WW = MyW.W * SCLP
                     ' Unlike the other circle cases, the geometry is computed before the bounds
                     ' test.
@@ -183,7 +183,7 @@ Partial Module MOD_3D_ProjectDraw
                             End Try
                         End If
                     End If
-                Case walltype.User_Solid_Section_Plain_or_Reinforced
+                Case E_WallType.User_Solid_Section_Plain_or_Reinforced
                     Select Case MyW.WallTypeClassIndex
                         Case ConcreteSectionIndex.MassiceSlab_Horizontal 'diaframma
                             ' Slab routines take -THETA, the opposite sign to the beam routines.
@@ -230,7 +230,7 @@ Partial Module MOD_3D_ProjectDraw
                             End If
                         End If
                     End If
-                Case walltype.CustomSection
+                Case E_WallType.CustomSection
                     DrawTopViewDeepEX.Draw_CustomSection(g, MyW, THETA, x1, y1, SCLP, Color.LightCoral, P3.GeneralInfo)
                 'appagavento
                 Case 8
@@ -305,7 +305,7 @@ Partial Module MOD_3D_ProjectDraw
                         Draw_SteelBeamSection(MyW.Beam, THETA, g, SCL, x1, y1, Color.Black, Color.White, MyW.UseDoubleChannel, MyW.ChannelOffset, False, Color.Black)
                     End If
                 'case 9 per la boxsheet => PBS.draw
-                Case walltype.boxSheet
+                Case E_WallType.boxSheet
                     MyW.MyBoxSheet.Draw(g, x1, y1, Fcolor3, FcolorIn, THETA, SCL)
                 Case 10 'controparete
                     ' This is the same rectangle as case 5, but it is never clipped, is filled

@@ -273,7 +273,7 @@ NextRname:
         End If
 
         C0.Path = New PointPerimeter
-        C0.Path.Type = ePerimeterType.SECTION_GEOTECH_PATHLINE
+        C0.Path.Type = enumPerimeterType.GeoSectionPath
         C0.Name = "Long. Section " & BaseDescribe
 
         For Each v1 In V

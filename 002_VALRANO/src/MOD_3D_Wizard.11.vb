@@ -298,7 +298,7 @@ Partial Module MOD_3D_Wizard
 
                     ' This check runs only when no thickness was passed in and the section has
                     ' wall elements.
-                    If DS.GetWallSection(0, P3).WallType = eWallTypes.ANCHORED_TANGENT_PILE_WALL Then Return
+                    If DS.GetWallSection(0, P3).WallType = E_WallType.ANCHORED_TANGENT_PILE_WALL Then Return
 
                 End If
             Else

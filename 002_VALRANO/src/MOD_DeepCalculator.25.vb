@@ -34,7 +34,7 @@ Partial Module MOD_DeepCalculator
         If H = 0 Then Exit Function
 
         ' Only soils other than STR_SALINITE get a Peck pressure; for those, the method returns 0.
-        If Soils(MyS.SoilIndex(MyN)).SoilType <> eST.STR_SALINITE Then
+        If Soils(MyS.SoilIndex(MyN)).SoilType <> SoilType.ROCK Then
             'Pressure from soft clay, Fr = 0 and Su > 0
             If MyS.c(MyN) > 0 And MyS.Fr(MyN) = 0 Then
                 tempECHO = tempECHO & MySpaceS & "* Peck solution with c' or Su = " & System.Math.Round(MyS.c(MyN), 3) & ", Friction= " & System.Math.Round(MyS.Fr(MyN) * 180 / 3.141592653589793, 3) & " deg" & vbCrLf

@@ -29,7 +29,7 @@ Partial Module MOD_DeepCalculator
                     ' At or above Ix, the clay floor applies only when CheckAboveSubgrade is True.
                     ' Below Ix it always applies, through the ElseIf.
                     If MyW.EL(i) >= Ix And CheckAboveSubgrade Then
-                        If MySoils(MyW.SpLI(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpLI(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             ' The two Math.Max steps give R = max(R, MinSh, Sv * MinK). Their
                             ' order does not change the result, and R is never lowered.
                             MyW.SpLI(i).R(MyN) = Math.Max(MyW.SpLI(i).R(MyN), MySoils(MyW.SpLI(i).SoilIndex(MyN)).MinSh)
@@ -64,7 +64,7 @@ Partial Module MOD_DeepCalculator
                             End If
                         End If
                     ElseIf MyW.EL(i) < Ix Then
-                        If MySoils(MyW.SpLI(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpLI(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpLI(i).R(MyN) = Math.Max(MyW.SpLI(i).R(MyN), MySoils(MyW.SpLI(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvL(i, MyN) * MySoils(MyW.SpLI(i).SoilIndex(MyN)).MinK
                             MyW.SpLI(i).R(MyN) = Math.Max(MyW.SpLI(i).R(MyN), sh)
@@ -87,7 +87,7 @@ Partial Module MOD_DeepCalculator
                 End If 'I IS ACTIVE
                 If MyW.SpLJ(i).IsActive(MyN) Then
                     If MyW.EL(i) >= Ix And CheckAboveSubgrade Then
-                        If MySoils(MyW.SpLJ(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpLJ(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvL(i, MyN) * MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinK
                             MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), sh)
@@ -107,7 +107,7 @@ Partial Module MOD_DeepCalculator
                             End If
                         End If
                     ElseIf MyW.EL(i) < Ix Then
-                        If MySoils(MyW.SpLJ(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpLJ(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvL(i, MyN) * MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinK
                             MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), sh)
@@ -145,7 +145,7 @@ Partial Module MOD_DeepCalculator
                             ' Nodes that merely lie near a boundary are handled only by the spring
                             ' checks above.
                             If MyW.EL(i) = MyB.MyLayers(j).EL() Then
-                                If MySoils(MyB.MyLayers(j).LayerIndx()).SoilType = dSoil.Clay Then
+                                If MySoils(MyB.MyLayers(j).LayerIndx()).SoilType = SoilType.CLAY Then
                                     MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), MySoils(MyB.MyLayers(j).LayerIndx()).MinSh)
                                     sh = MyW.SvL(i, MyN) * MySoils(MyB.MyLayers(j).LayerIndx()).MinK
                                     MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), sh)
@@ -184,7 +184,7 @@ Partial Module MOD_DeepCalculator
                     ' The same rule applies on the right side: at or above Ix only when
                     ' CheckAboveSubgrade is True, and below Ix always.
                     If MyW.EL(i) >= Ix And CheckAboveSubgrade Then
-                        If MySoils(MyW.SpRI(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpRI(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpRI(i).R(MyN) = Math.Max(MyW.SpRI(i).R(MyN), MySoils(MyW.SpRI(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvR(i, MyN) * MySoils(MyW.SpRI(i).SoilIndex(MyN)).MinK
                             MyW.SpRI(i).R(MyN) = Math.Max(MyW.SpRI(i).R(MyN), sh)
@@ -204,7 +204,7 @@ Partial Module MOD_DeepCalculator
                             End If
                         End If
                     ElseIf MyW.EL(i) < Ix Then
-                        If MySoils(MyW.SpRI(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpRI(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpRI(i).R(MyN) = Math.Max(MyW.SpRI(i).R(MyN), MySoils(MyW.SpRI(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvR(i, MyN) * MySoils(MyW.SpRI(i).SoilIndex(MyN)).MinK
                             MyW.SpRI(i).R(MyN) = Math.Max(MyW.SpRI(i).R(MyN), sh)
@@ -227,7 +227,7 @@ Partial Module MOD_DeepCalculator
                 End If 'I IS ACTIVE
                 If MyW.SpRJ(i).IsActive(MyN) Then
                     If MyW.EL(i) >= Ix And CheckAboveSubgrade Then
-                        If MySoils(MyW.SpRJ(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpRJ(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvR(i, MyN) * MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinK
                             MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), sh)
@@ -247,7 +247,7 @@ Partial Module MOD_DeepCalculator
                             End If
                         End If
                     ElseIf MyW.EL(i) < Ix Then
-                        If MySoils(MyW.SpRJ(i).SoilIndex(MyN)).SoilType = dSoil.Clay Then
+                        If MySoils(MyW.SpRJ(i).SoilIndex(MyN)).SoilType = SoilType.CLAY Then
                             MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinSh)
                             sh = MyW.SvR(i, MyN) * MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinK
                             MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), sh)
@@ -277,7 +277,7 @@ Partial Module MOD_DeepCalculator
                         ' without an IsActive check.
                         For j = 2 To MyB.Nlayers
                             If MyW.EL(i) = MyB.MyLayers(j).EL() Then
-                                If MySoils(MyB.MyLayers(j).LayerIndx()).SoilType = dSoil.Clay Then
+                                If MySoils(MyB.MyLayers(j).LayerIndx()).SoilType = SoilType.CLAY Then
                                     MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), MySoils(MyB.MyLayers(j).LayerIndx()).MinSh)
                                     sh = MyW.SvR(i, MyN) * MySoils(MyB.MyLayers(j).LayerIndx()).MinK
                                     MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), sh)

@@ -290,7 +290,7 @@ Partial Module MOD_DeepCalculator
         'default.
 
         Dim sh As Double = 1.0#
-        If Soils(S.SoilIndex(MyN)).SoilType = SoilOptions.CLAY Then
+        If Soils(S.SoilIndex(MyN)).SoilType = SoilType.CLAY Then
             If S.Fr(MyN) = 0.0# Then
                 ' Cohesion counts at half for clay with a zero friction angle.
                 sh = 0.5

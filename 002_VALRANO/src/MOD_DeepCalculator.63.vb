@@ -124,7 +124,7 @@ Partial Module MOD_DeepCalculator
 
                 ' In the J passes InitialUndrained is only written for cohesionless soil; for
                 ' other soil the existing value is left unchanged.
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
 
                     MyW.SpLJ(i).InitialUndrained(j) = MySoils(SearchLayer).IsUndrained
 
@@ -169,8 +169,8 @@ Partial Module MOD_DeepCalculator
                     c = MySoils(SearchLayer).c / ConvC 'tonf/kcf  1000 lb/ton 144 sqin/sqft
                 End If
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
-                    MyW.SpLJ(i).SoilType(j) = SoilTypes.cohesionless
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
+                    MyW.SpLJ(i).SoilType(j) = SoilType.cohesionless
 
                     ' The undrained option is applied only to cohesionless soil. Case 1 makes
                     ' every such soil phi = 0 with c = Su / F_Su. Case 2 does this only for soils
@@ -259,7 +259,7 @@ Partial Module MOD_DeepCalculator
                 MyW.SpLI(i).SoilIndex(j) = SearchLayer
                 MyW.SpLI(i).LayerIndex(j) = LayerP
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
                     MyW.SpLI(i).InitialUndrained(j) = MySoils(SearchLayer).IsUndrained
                 Else
                     MyW.SpLI(i).InitialUndrained(j) = False
@@ -294,9 +294,9 @@ Partial Module MOD_DeepCalculator
 
                 End If
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
 
-                    MyW.SpLI(i).SoilType(j) = SoilTypes.cohesionless
+                    MyW.SpLI(i).SoilType(j) = SoilType.cohesionless
 
                     Select Case MyST(j).UndrainedAnalysis
 
@@ -397,7 +397,7 @@ Partial Module MOD_DeepCalculator
                 End If
 
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
 
                     MyW.SpRJ(i).InitialUndrained(j) = MySoils(SearchLayer).IsUndrained
 
@@ -436,9 +436,9 @@ Partial Module MOD_DeepCalculator
 
                 End If
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
 
-                    MyW.SpRJ(i).SoilType(j) = SoilTypes.cohesionless
+                    MyW.SpRJ(i).SoilType(j) = SoilType.cohesionless
 
                     Select Case MyST(j).UndrainedAnalysis
 
@@ -520,7 +520,7 @@ Partial Module MOD_DeepCalculator
                 MyW.SpRI(i).LayerIndex(j) = LayerP
 
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
                     MyW.SpRI(i).InitialUndrained(j) = MySoils(SearchLayer).IsUndrained
                 Else
                     MyW.SpRI(i).InitialUndrained(j) = False
@@ -556,10 +556,10 @@ Partial Module MOD_DeepCalculator
                 End If
 
 
-                If (MySoils(SearchLayer).SoilType = SoilTypes.cohesionless) Then
+                If (MySoils(SearchLayer).SoilType = SoilType.cohesionless) Then
 
-                    MyW.SpLI(i).SoilType(j) = SoilTypes.cohesionless
-                    MyW.SpRI(i).SoilType(j) = SoilTypes.cohesionless
+                    MyW.SpLI(i).SoilType(j) = SoilType.cohesionless
+                    MyW.SpRI(i).SoilType(j) = SoilType.cohesionless
 
                     Select Case MyST(j).UndrainedAnalysis
 

@@ -134,7 +134,7 @@ Partial Module MOD_DeepCalculator
 
                         ' Only undrained clay writes InitialUndrained for J springs. Other soils
                         ' leave whatever value the array already held.
-                        If MySoils(MyB.MyLayers(cl).LayerIndx).SoilType = EARTHMATERIAL_TYPE.ClayUndrained Then
+                        If MySoils(MyB.MyLayers(cl).LayerIndx).SoilType = SoilType.CLAY Then
                             MyW.SpLJ(j).InitialUndrained(L) = MySoils(MyB.MyLayers(cl).LayerIndx).IsUndrained
                             MyW.SpRJ(j).InitialUndrained(L) = MySoils(MyB.MyLayers(cl).LayerIndx).IsUndrained
                         Else
@@ -194,7 +194,7 @@ Partial Module MOD_DeepCalculator
                         MyW.SpRI(j).LayerIndex(L) = cl
 
                         ' Unlike the J pass, every non-undrained-clay node is set to False here.
-                        If MySoils(MyB.MyLayers(cl).LayerIndx).SoilType <> EARTHMATERIAL_TYPE.ClayUndrained Then
+                        If MySoils(MyB.MyLayers(cl).LayerIndx).SoilType <> SoilType.CLAY Then
                             MyW.SpLI(j).InitialUndrained(L) = False
                             MyW.SpRI(j).InitialUndrained(L) = False
                         Else

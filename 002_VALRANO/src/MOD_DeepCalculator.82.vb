@@ -501,7 +501,7 @@ Partial Module MOD_DeepCalculator
             Else
                 ' Arching is checked only for secant walls without reinforcement when no RT wall
                 ' is used.
-                If Wsec.WallType = WALL_TYPE.SECANT_STC_WALL And Wsec.UseReinforcement = False Then SecantPile_Wall_CheckArching(Wsec, DS, MyW, MyScratch, P3)
+                If Wsec.WallType = E_WallType.SECANT_STC_WALL And Wsec.UseReinforcement = False Then SecantPile_Wall_CheckArching(Wsec, DS, MyW, MyScratch, P3)
             End If
 
             'Localize Max STRESS w.r.t. shear

@@ -179,13 +179,13 @@ Partial Module MOD_DeepCalculator
                         ' Min/max lagging checks are cleared for each wall before the stage's
                         ' design writes new values.
                         Call MOD_Walls.ResetConcLaggingMinMaxRchecks(DS.Staging(iwall).Wres.ConcreteLaggingMinMaxR)
-                        If DS.Staging(iwall).MyWall.WallType = WallConstructionType.CastInPlace Then
+                        If DS.Staging(iwall).MyWall.WallType = E_WallType.CastInPlace Then
                             Call Lagging_Design(DS.Staging(iwall).Wres, i, DS.Staging(iwall).S(i), P3.TimberLaggingSections, P3.ConcreteLaggingSections, DS.ProjectInfo, UseWflag1, DriveEarthFactorMax, DS.GetWallSection(iwall, P3), P3)
                         End If
                     Next iwall
                 Next i
             End If
-            If DS.Staging(Windex).MyWall.WallType = WallConstructionType.PlainConcretePile And RT_WallB Then
+            If DS.Staging(Windex).MyWall.WallType = E_WallType.PlainConcretePile And RT_WallB Then
                 For i = 0 To DS.GetNumberOfStages
                     F_factor1 = 1.0                          'Initialize Factor of safety
                     UseWflag1 = False                        'Initialize Use Factor of safety to be applied to the wall capacity

@@ -31,7 +31,7 @@ Module MOD_GermanEAB
             ST.MinPressureOpts.SetSpringMinR(MyW, MyN, MySide, ST, DS, Windex)
 
             'Analyze based on Wall Type
-            If DS.GetWallSection(Windex, P3).WallType = WallType.SoldierPile Then
+            If DS.GetWallSection(Windex, P3).WallType = E_WallType.SoldierPile Then
                 Analyze_SoldierPileWall(MyW, Windex, MySide, MyN, DS, ST, tempECHO, UseSingleAlpha, AlphaSurDR, MyXML, Soils)
             Else
                 Analyze_SheetPileWall(MyW, Windex, MySide, MyN, DS, ST, tempECHO, UseSingleAlpha, AlphaSurDR, MyXML, Soils)

@@ -513,8 +513,8 @@ Partial Module MOD_RT_WALL
                 End If
 
                 If DS.Staging(0).S(MyN).UseWallAxial Then
-                    If MyWsec.Diaphragm(0).Type = WallDiaphragm.diaphragmTypes.Flange Then MyW.MultR(i, MyN) = Mu_RectConc(MySL, MyP(i), True, MyU, ConcreteCodes(DS.ConcCodeIndex).Fb)
-                    If MyWsec.Diaphragm(0).Type = WallDiaphragm.diaphragmTypes.Flange Then MyW.MultL(i, MyN) = Mu_RectConc(MySL, MyP(i), False, MyU, ConcreteCodes(DS.ConcCodeIndex).Fb)
+                    If MyWsec.Diaphragm(0).Type = ConcreteSectionType.Tsection Then MyW.MultR(i, MyN) = Mu_RectConc(MySL, MyP(i), True, MyU, ConcreteCodes(DS.ConcCodeIndex).Fb)
+                    If MyWsec.Diaphragm(0).Type = ConcreteSectionType.Tsection Then MyW.MultL(i, MyN) = Mu_RectConc(MySL, MyP(i), False, MyU, ConcreteCodes(DS.ConcCodeIndex).Fb)
 
                 End If
             Next i
@@ -629,7 +629,7 @@ Partial Module MOD_RT_WALL
         MySL.Tw = AF_Smear
 
         MySL.H = Wh
-        MySL.Type = WallProperty.TypeChoices.Flat
+        MySL.Type = ConcreteSectionType.Rectangle
         MySL.IsSpiral = False
         MySL.E = Econc
         MySL.Fc = Fc

@@ -85,7 +85,7 @@ Partial Module MOD_RT_WALL
             ' The impact surcharge comes only from a different wall, and only when that wall
             ' is itself an RT_WALL. A negative ImpactWindex turns it off.
             If ImpactWindex >= 0 And Windex <> ImpactWindex Then
-                If DS.MyWall(ImpactWindex).WallType = WallCode.RT_WALL Then
+                If DS.MyWall(ImpactWindex).WallType = E_WallType.RT_WALL Then
                     Call CALC_RT_Wall_ImpactSurchargeBearing(MyN, DS.Staging(ImpactWindex).RT_Wal, Wres, ST, Windex, DS, R, MyW, P3)
                 End If
             End If

@@ -112,6 +112,31 @@ Partial Module MOD_RT_WALL
         DeepFoundationUpward = 2
     End Enum
 
+    ''' <summary>RT_Wall.GeneralType: 0 gravity wall, 1 wall over piers (header blocks in a sheet array), 2 abutment, 3 quay wall, 4 segmental blocks.</summary>
+    Public Enum RT_WALLTYPE
+        RT_GRAVITY = 0
+        RT_PIER = 1
+        RT_ABUTMENT = 2
+        RT_QUAYWALL = 3
+        RT_SEGMENTAL = 4
+    End Enum
+
+    Public Enum WallGeneralGeometryTypes
+        Gravity = 0
+        OverPier = 1
+        Abutment = 2
+        Quay = 3
+        Segmental = 4
+    End Enum
+
+    Public Enum RT_GeneralTypes
+        Gravity = 0
+        SheetArray = 1
+        Abutment = 2
+        Quay = 3
+        Segmental = 4
+    End Enum
+
     Partial Public Class RT_Wall
         ''' <summary>How the wall is solved: as a gravity wall, a segmental block wall, or as a strutted model (the wall acts as a strut between the soil sides).</summary>
         Public Enum wall_solution_type

@@ -394,7 +394,7 @@ RecheckRight:
 
         '******************************************
         Dim MyFs As Double
-        If R.Type = WallType.RW Then
+        If R.Type = E_WallType.RW Then
             If R.Blocks.Count > 0 Then
                 R.MyBlockResults(0).PassFromStage(ST, R, n)
                 Calc_RT_Wall_AllBlocks(n, R, W, W.X, W.Top, ST, GWT, MyB, MyU, MySoils, DS, DR_Side, Windex, TempUserCode, SoilCase1, UseStandardFactorB, StandardFactor, CC, UseCustomLineMode, ImpactWindex, Wres, MyScratch, P3)

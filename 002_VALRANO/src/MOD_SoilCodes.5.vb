@@ -14,7 +14,7 @@ Partial Module MOD_SoilCodes
         ' above index 5 are dropped.
         ReDim Preserve S1.S(5)
         S1.HasGeneralCodeMode = True
-        S1.GeneralCodeMode = SeismicBridgeCode.AASHTO_2019_PENDOT
+        S1.GeneralCodeMode = eGeneralCodeMode.AASHTO_2019_PENDOT
         S1.Name = "PEN DOT AASHTO (2019)"
         ' Unlike S1.S, PileR is resized without Preserve, so any earlier pile resistance factors
         ' are discarded. Index 0 to 2 gives three entries.

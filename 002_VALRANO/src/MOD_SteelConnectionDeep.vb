@@ -91,7 +91,7 @@ Module MOD_SteelConnectionDeep
             Dim nStageST As Integer = S3.IsActive.GetUpperBound(0)
             Dim nStageMax As Integer = Math.Min(nStageWL, nStageST)
             Dim UseWaleN1 As Boolean = True
-            If S3.GENERALTYPE = GeneralConnectionType.Type1 Then
+            If S3.GENERALTYPE = GT_.Type1 Then
                 If S3.UseWaleN2 = True Then
                     ' A Type1 strut using its second wale connects at its end when this
                     ' connection's waler is that second wale. UseWaleN1 is passed on as IsAtStart,
@@ -297,7 +297,7 @@ Module MOD_SteelConnectionDeep
             Dim UseWaleN1 As Boolean = True
             Dim outList As New List(Of String)
             'strut connects ONLY to wale N2
-            If S3.GENERALTYPE = GeneralConnectionType.Type1 Then
+            If S3.GENERALTYPE = GT_.Type1 Then
                 If S3.UseWaleN2 = True Then
                     If CI.WALER_TAG = P3.WaleSegments(S3.WL2_Index).Tag Then
                         UseWaleN1 = False

@@ -304,7 +304,7 @@ Partial Module MOD_Struts3D
                             ' The flange width is the default. Angles with the short leg
                             ' horizontal, and flat members, use D instead.
                             out = .BM.bf
-                            If .BM.Type = SteelMemberType.UnequalLegs_Section_ShortLeg_Horizontal Then
+                            If .BM.Type = BeamType.Angle Then
                                 out = .BM.D
                             ElseIf .BM.IsFlat = True Then
                                 out = .BM.D
@@ -316,7 +316,7 @@ Partial Module MOD_Struts3D
                         End With
                     Case 1
                         With P3.HydraulicStruts(SP_Index).MainStrutSection
-                            If .BM.Type = SteelMemberType.UnequalLegs_Section_ShortLeg_Horizontal Then
+                            If .BM.Type = BeamType.Angle Then
                                 out = .BM.D
                             ElseIf .BM.IsFlat = True Then
                                 out = .BM.D

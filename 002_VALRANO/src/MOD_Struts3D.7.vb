@@ -268,7 +268,7 @@ Partial Module MOD_Struts3D
             ' The axial load is scaled by the safety factor of the critical stage.
             STR_FS = Return_STR_SafetyFactor(CriticalStage, DS, MyC)
             Select Case StrutSectionType
-                Case MOD_3D_Project.Member_Type.STEEL
+                Case STStrutSectionType.Strut
 
                     Return OptimizeStrut3D(CriticalStage,
                                     MySTRS, MyResult,
@@ -279,7 +279,7 @@ Partial Module MOD_Struts3D
                                     RED_P.STR_Dminus,
                                     RED_P.STR_DPmin, RED_P.STR_DPmax, RED_P.STR_DPs, RED_P.STR_Tpmin, RED_P.STR_Tpmax, RED_P.STR_TP_DT, MySizeStandard,
                                     STR_FS, P3)
-                Case MOD_3D_Project.Member_Type.TIMBER
+                Case STStrutSectionType.Wood
 
                     ' Returns True only on timber success. Other types, and a failed timber run,
                     ' return False.
@@ -833,18 +833,18 @@ L0:
             On Error GoTo L0
 
             Select Case StrutSectionType
-                Case Member_Type.Hydraulic
+                Case STStrutSectionType.Hyrdualic
                     ReturnQuickDescription = P3.HydraulicStruts(Me.SP_Index).Name
-                Case Member_Type.STEEL
+                Case STStrutSectionType.Strut
                     ReturnQuickDescription = P3.Struts(Me.SP_Index).Name
 
                     'if double strut
                     If P3.Struts(Me.SP_Index).IsDoubleMember Then
                         ReturnQuickDescription = "2x(" & ReturnQuickDescription & ")"
                     End If
-                Case Member_Type.TIMBER
+                Case STStrutSectionType.Wood
                     ReturnQuickDescription = P3.TimberStrutSections(Me.SP_Index).Name
-                Case Member_Type.SLAB
+                Case STStrutSectionType.Slab
                     ReturnQuickDescription = P3.Slabs(Me.SP_Index).Name
             End Select
 

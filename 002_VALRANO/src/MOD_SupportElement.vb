@@ -341,7 +341,7 @@ Module MOD_SupportElement
             ' The label shows prestress per unit spacing. Example: Prestress 100 and S 2 give "p
             ' 50". For circular shapes it is scaled by cos(AnglePlane), so AnglePlane 60 gives 25.
             If MySP.IsPrestressed(MyStage) = True Then
-                If DS.ShapeType <> ShapeTypes.Circular Then
+                If DS.ShapeType <> MOD_DesignSectionClass.ShapeType.Axisymmetric Then
                     myString = "p " & Math.Round(MySP.Prestress(MyStage) / MySP.S, 2) & MyI.UnitF & "/" & MyI.UnitL
                 Else
                     myString = "p " & Math.Round(Math.Cos(MySP.AnglePlane * PI / 180) * MySP.Prestress(MyStage) / MySP.S, 2) & MyI.UnitF & "/" & MyI.UnitL

@@ -103,7 +103,7 @@ Module MOD_SupportElementCalculator
             nn = F.StageInput.Count - 1
 
             myloads.AddLoad(nn)
-            myloads.MyLoads(0).Type = LoadTypes.Support
+            myloads.MyLoads(0).Type = MyLoadTypes.EarthPressure
 
 
             For i As Integer = 0 To nn
@@ -130,7 +130,7 @@ Module MOD_SupportElementCalculator
             nn = F.IsActive.GetUpperBound(0)
 
             myloads.AddLoad(nn)
-            myloads.MyLoads(0).Type = LoadTypes.Support
+            myloads.MyLoads(0).Type = MyLoadTypes.EarthPressure
 
 
             For i As Integer = 0 To nn

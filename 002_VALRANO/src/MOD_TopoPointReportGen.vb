@@ -40,8 +40,8 @@ Module MOD_TopoPointReportGen
         ''' <summary>Draws the visible topographic graphs on the plan.</summary>
         Public Shared Sub DrawTopoGraphContainersOnProjectPlan(ByRef g As Graphics, ByRef L As List(Of GraphContainer), ByRef MyI As MODprojectInfo.ProjectInformation, ByRef MyG As MODgraphs.GraphSetting, ByVal Xo As Integer, ByVal Yo As Integer)
             If L Is Nothing Then Exit Sub
-            For Each G In L
-                MOD_InclinoViewer.DrawGraphContainer(g, G, MyG, Xo, Yo, Nothing, Nothing, False)
+            For Each C In L
+                MOD_InclinoViewer.DrawGraphContainer(g, C, MyG, Xo, Yo, Nothing, Nothing, False)
             Next
         End Sub
     End Class

@@ -503,7 +503,7 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
             Select Case WalerSectionType
                 Case WaleSectionType.SteelSection
                     Select Case WSEC.Type
-                        Case gSectionTypes.I_H_Beam
+                        Case WaleTypes.Steel_Beam
                             ' The beam count is written as a prefix, for example "2x", before the
                             ' section designation.
                             If WSEC.UseMultipleBeams Then ReturnWaleDescription = WSEC.nBeams & "x"
@@ -512,7 +512,7 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
                                 ReturnWaleDescription = ReturnWaleDescription & "/Fy= " & Math.Round(P3.Steel(WSEC.SteelMatIndex).Ft(0), 3) & P3.GeneralInfo.UnitFy
                                 ReturnWaleDescription = ReturnWaleDescription & " (Section: " & WSEC.Name & ")"
                             End If
-                        Case gSectionTypes.Concrete_Section
+                        Case WaleTypes.Concrete_Beam
                             ReturnWaleDescription = ReturnWaleDescription & WSEC.SL.Bf & WSEC.SL.H
                             If optFull Then
                                 ReturnWaleDescription = ReturnWaleDescription & "/Fc= " & Math.Round(P3.Concrete(WSEC.ConcMatIndex).Fb, 3) & P3.GeneralInfo.UnitFy

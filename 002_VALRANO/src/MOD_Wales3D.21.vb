@@ -504,9 +504,9 @@ NextW:
 
             For j = 0 To SUR3D.Count - 1
                 ' If several shear surfaces exist, the last one in the list is used.
-                If SUR3D(j).Type = SurfTypes.ShearSurface Then SurfShearIndex = j
+                If SUR3D(j).Type = Surface3D.Type_Natural Then SurfShearIndex = j
 
-                If SUR3D(j).UsePerimeter = True And SUR3D(j).Type = SurfTypes.SectionTriangulation Then
+                If SUR3D(j).UsePerimeter = True And SUR3D(j).Type = Surface3D.Type_Excavation Then
                     ' The perimeter surface must belong to this wall's perimeter. The last
                     ' matching one is used.
                     If SUR3D(j).iPER = iPER Then SurfPerimIndex = j

@@ -93,7 +93,7 @@ Partial Module MOD_Wales3D
         ''' list them and they share the reaction equally. A strut takes it at the end on the waler
         ''' (FxST or FxEND), an anchor as its force; AddToExisting adds it to what is there.
         ''' </summary>
-        Public Sub PassLoadToSupports(ByVal MyN As Integer, ByRef C() As Integer, ByRef II() As Integer, ByRef A() As Integer, ByRef iSection() As Integer, ByRef pC(,) As Integer, ByRef pII(,) As Integer, ByRef pA(,) As Integer,
+        Public Sub PassLoadToSupports(ByVal MyN As Integer, ByRef C() As Integer, ByRef II() As Integer, ByRef A() As Integer, ByRef iSection() As Integer, ByRef pC(,) As Double, ByRef pII(,) As Integer, ByRef pA(,) As Integer,
                                       ByRef S3 As List(Of Strut3DD), ByRef Rf() As Double, ByRef A3 As List(Of Anchor3D), ByRef P3 As Project3D_Deep, ByVal AddToExisting As Boolean)
             If Rf Is Nothing OrElse C Is Nothing Then Exit Sub
             Dim n As Integer = Math.Min(Rf.GetUpperBound(0), C.GetUpperBound(0))
@@ -104,7 +104,7 @@ Partial Module MOD_Wales3D
                     PassLoadToItem(MyN, C(i), II(i), A(i), Rf(i), S3, A3, AddToExisting)
                 Else
                     For t As Integer = 0 To nShare
-                        PassLoadToItem(MyN, pC(i, t), pII(i, t), pA(i, t), Rf(i) / (nShare + 1), S3, A3, AddToExisting)
+                        PassLoadToItem(MyN, CInt(pC(i, t)), pII(i, t), pA(i, t), Rf(i) / (nShare + 1), S3, A3, AddToExisting)
                     Next
                 End If
             Next

@@ -166,7 +166,7 @@ Partial Module MOD_Wales3D
                             L3(c) = S3(i).DistanceFromStartWaleNode(Me, True, NN, NV, WP)
                         End If
                     End If
-                    If S3(i).GENERALTYPE = StructuralItem.TYPE.Strut Then
+                    If S3(i).GENERALTYPE = GT_.Strut Then
                         If S3(i).UseWaleN2 Then
                             If S3(i).WL2_Index = MyIndex Then
                                 c = c + 1

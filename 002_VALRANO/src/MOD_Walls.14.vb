@@ -189,7 +189,7 @@ Partial Module MOD_Walls
 
         ' This runs after rounding, so the equality test compares rounded spacings. Equal micro
         ' pile spacings, including water, are reset to 1.
-        If MyW.WallType = WallTypes.MicroPile Then
+        If MyW.WallType = E_WallType.MicroPile Then
             If MyW.S = MyW.Sact And MyW.S = MyW.Spass Then
                 MyW.S = 1
                 MyW.Sact = 1
@@ -273,7 +273,7 @@ Partial Module MOD_Walls
     ''' </summary>
     Sub CalculateBucklingHoop_DesignSection(ByRef DS As DesignSection, ByRef S As ScratchWriter, ByRef P3 As Project3D_Deep)
 
-        If DS.ShapeType = DesignSectionTypes.CylindricalType And DS.UseSprings = True Then
+        If DS.ShapeType = ShapeType.Axisymmetric And DS.UseSprings = True Then
 
             With DS
                 For i = 0 To .GetNumberOfStages()
@@ -425,7 +425,7 @@ Partial Module MOD_Walls
 
         ' Micro piles leave after PCR is computed. No FS is set here and the hoop stresses keep
         ' their reset values.
-        If W.WallType = WallTypes.MicroPile Then ST.HasFS_Buckling_Hoop = False : Exit Sub
+        If W.WallType = E_WallType.MicroPile Then ST.HasFS_Buckling_Hoop = False : Exit Sub
 
         ' Only a negative HoopMin is checked. Zero or positive leaves FS at 100 with no buckling
         ' result.

@@ -9,7 +9,7 @@ Partial Module MOD_Walls
     ''' </summary>
     Public Sub HoopCheck_PassStressToCombinedRatios(ByRef W As MOD_WallTemplate.WallResults, ByRef MyN As Integer, ByRef C As ConcreteCode, ByRef FS As Double, ByRef MyI As ProjectInformation, ByRef MyL As Double, ByRef Wsec As Wall, ByRef Wi As WallInstance)
         ' Driven concrete walls keep their bending ratio with no hoop check.
-        If Wsec.WallType = WallTypeEnum.DrivenConcrete Then Exit Sub
+        If Wsec.WallType = E_WallType.DrivenConcrete Then Exit Sub
 
         Dim ExtraM As Double
         Dim Arev As Double = MOD_PARATIE.ReturnEffectiveWallAxisymThick(Wsec, ExtraM, True, MyL, Nothing, Wi, MyI)

@@ -612,14 +612,14 @@ Partial Module MOD_Walls
 
         ' This relies on enum order: every type below ConcreteDiaphragm takes the general
         ' thickness. Concrete diaphragm and wood sheet walls leave TW at 0, so their EI is 0.
-        If MyW.WallType < WallTypes.ConcreteDiaphragm Or MyW.WallType = WallTypes.HP_1 Then
+        If MyW.WallType < E_WallType.ConcreteDiaphragm Or MyW.WallType = E_WallType.HP_1 Then
             TW = PAR_GEN_WALL_TH(MyW, Bn, DS.ProjectInfo.UnitSystem, DS.ProjectInfo, sOut, sHW, False, DS.ShapeType, DS.Staging(Windex).MyWall, P3)
 
-        ElseIf MyW.WallType = WallTypes.ConcreteDiaphragm Then
+        ElseIf MyW.WallType = E_WallType.ConcreteDiaphragm Then
 
-        ElseIf MyW.WallType = WallTypes.WoodSheets Then
+        ElseIf MyW.WallType = E_WallType.WoodSheets Then
 
-        ElseIf MyW.WallType = WallTypes.Sheetpile Then
+        ElseIf MyW.WallType = E_WallType.Sheetpile Then
             TW = PAR_GEN_WALL_TH(MyW, Bn, DS.ProjectInfo.UnitSystem, DS.ProjectInfo, sOut, sHW, UseKingPile, DS.ShapeType, DS.Staging(Windex).MyWall, P3)
 
         End If

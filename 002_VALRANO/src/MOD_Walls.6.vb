@@ -23,7 +23,7 @@ Partial Module MOD_Walls
         Select Case MyWsec.WallType
             Case 0, 1, 2, 3
                 If MyWsec.UseReinforcement = False Then LxBelowExcavation = MyWsec.W * MyWsec.LxUnbraced_Subgrade
-            Case wallType.Insitu
+            Case E_WallType.Insitu
                 LxBelowExcavation = MyWsec.W * MyWsec.LxUnbraced_Subgrade
         End Select
         If LxBelowExcavation > 0.0 Then

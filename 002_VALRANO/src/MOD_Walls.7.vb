@@ -38,7 +38,7 @@ Partial Module MOD_Walls
                 TEMP_HighSeismicRegion = Concretecodes(ConcCodeIndex1).ExamineIfHighSeismicApplies(DS, DS.Staging(1).S(MyN))
             End If
             Select Case MyW.WallType
-                Case WallTypes.CombinedSheetPile
+                Case E_WallType.CombinedSheetPile
                     VCombinedSheetPile_Wall(MyW, MyN, MyU, DS, Wres, DS.Staging(Windex).MyWall)
                     If UseWallFS Then
                         ' For steel sections the factor is divided out only when the steel code is
@@ -50,7 +50,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.BoxSheetPile
+                Case E_WallType.BoxSheetPile
                     VBoxSheetPile_Wall(MyW, MyN, MyU, DS, Wres)
                     If UseWallFS Then
                         If Not SteelCodes(DS.MySteelCode).IsService Then
@@ -59,7 +59,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.SteelSheetPile
+                Case E_WallType.SteelSheetPile
                     VSheetPile_Wall(MyW, MyN, MyU, DS, Wres)
                     If UseWallFS Then
                         If Not SteelCodes(DS.MySteelCode).IsService Then
@@ -68,7 +68,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.VinylSheetPile
+                Case E_WallType.VinylSheetPile
                     ' Vinyl passes the factor into its own routine instead of dividing afterwards.
                     ' It is 1 when the factor is off or the steel code is a service code.
                     FS_USE = 1.0#
@@ -76,7 +76,7 @@ Partial Module MOD_Walls
                         If Not SteelCodes(DS.MySteelCode).IsService Then FS_USE = FSwall
                     End If
                     VvinylSheetPile_Wall(MyW, MyN, MyU, DS, Wres, True, FS_USE)
-                Case WallTypes.ContiguousPile
+                Case E_WallType.ContiguousPile
                     If Not MyW.UseReinforcement Then
                         VSP_Wall(Wres, MyN, MyU, DS, False, MyW)
                         If MyW.HasReinforcedSecondaryPile Then
@@ -127,7 +127,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.SoldierPile
+                Case E_WallType.SoldierPile
                     If Not MyW.UseReinforcement Then
                         VSP_Wall(Wres, MyN, MyU, DS, False, MyW)
                         If UseWallFS Then
@@ -152,7 +152,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.ColumnPile
+                Case E_WallType.ColumnPile
                     FS_USE = FSwall
                     FS_USE = FS_Wall_Shear_GFRP(MyW, FS_USE, IsService)
                     VSP_DIAPHRAGM_RECT(MyW, MyN, DS.ProjectInfo, Concretecodes(DS.ConcCodeIndex), DS.Staging(0).S(MyN).UseWallAxial, Wres, IsService)
@@ -162,7 +162,7 @@ Partial Module MOD_Walls
                         End If
                     End If
                     TEMP_HighSeismicRegion = True
-                Case WallTypes.PlainPile
+                Case E_WallType.PlainPile
                     ' Class index 33 goes through the timber routine with a circular section (last
                     ' argument False). The Timber wall type passes True for a rectangular one.
                     If MyW.WallTypeClassIndex = 33 Then
@@ -200,7 +200,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.SteelPile
+                Case E_WallType.SteelPile
                     VSP_Wall(Wres, MyN, MyU, DS, False, MyW)
                     If UseWallFS Then
                         If Not SteelCodes(DS.MySteelCode).IsService Then
@@ -209,7 +209,7 @@ Partial Module MOD_Walls
                             End If
                         End If
                     End If
-                Case WallTypes.RetainingWall
+                Case E_WallType.RetainingWall
                     FS_USE = FSwall
                     FS_USE = FS_Wall_Shear_GFRP(MyW, FS_USE, IsService)
                     MOD_RT_WALL.Vcapacity_RetainingWall(Wres, MyP, MyN, MyU, DS, DS.Staging(Windex).RT_Wal, Concretecodes(DS.ConcCodeIndex), P3)
@@ -218,7 +218,7 @@ Partial Module MOD_Walls
                             Vcap_DIVIDE(MyN, Wres, FS_USE, True, P3.GeneralInfo)
                         End If
                     End If
-                Case WallTypes.Timber
+                Case E_WallType.Timber
                     VSPtimber_Wall(P3, Wres, MyN, MyU, DS, False, MyW, True)
                     If UseWallFS Then
                         If Not TimberCodes(DS.TimberCodeIndex).IsService Then

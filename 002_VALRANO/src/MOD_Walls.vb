@@ -174,7 +174,7 @@ Partial Module MOD_Walls
         For i = 0 To MyST.S.Count - 1
             ' Put a node at the depth below the lower surface where the passive slope calculation
             ' starts.
-            If MyST.S(i).Resist_PressureMethod = enumPressureSoil.PassiveSlope Then
+            If MyST.S(i).Resist_PressureMethod = _ResistanceMethod.PassiveSlope Then
                 If MyST.S(i).RES_PassiveSlopeSettings.DepthToStart > 0.0# Then
                     H = Min(MyST.S(i).SurfaceL(MyST.S(i).SurfaceL.GetUpperBound(0)).Y, MyST.S(i).SurfaceR(0).Y)
                     H -= MyST.S(i).RES_PassiveSlopeSettings.DepthToStart
@@ -186,7 +186,7 @@ Partial Module MOD_Walls
         For i = 0 To MyST.S.Count - 1
             ' Put a node at the depth below the lower surface down to which passive resistance is
             ' ignored.
-            If MyST.S(i).Resist_PressureMethod <> enumPressureSoil.PassiveSlope And MyST.S(i).Resist_IgnorePassiveForEmbedmentDepth Then
+            If MyST.S(i).Resist_PressureMethod <> _ResistanceMethod.PassiveSlope And MyST.S(i).Resist_IgnorePassiveForEmbedmentDepth Then
                 If MyST.S(i).Resist_IgnorePasssiveDepth > 0.0# Then
                     H = Min(MyST.S(i).SurfaceL(MyST.S(i).SurfaceL.GetUpperBound(0)).Y, MyST.S(i).SurfaceR(0).Y)
                     H -= MyST.S(i).Resist_IgnorePasssiveDepth

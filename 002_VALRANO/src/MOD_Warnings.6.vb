@@ -124,7 +124,7 @@ Partial Module MOD_Warnings
                 FS_GW = 1000
                 ' Only the first wall's staging is read for the water mode and the seepage
                 ' results.
-                If DS.Staging(0).S(ICASE).Water.Mode = InputWaterMode.Flownet Then
+                If DS.Staging(0).S(ICASE).Water.Mode = enumWaterMode.Flownet Then
                     Try
                         For iR = 0 To DS.Staging(0).S(ICASE).Pwp.GetUpperBound(0)
                             For ia = 0 To DS.Staging(0).S(ICASE).Pwp.GetUpperBound(1)

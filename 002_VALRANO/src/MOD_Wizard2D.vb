@@ -31,7 +31,7 @@ Module MOD_Wizard2D
             End If
 
             ' Secant soldier pile walls get no basement wall elements.
-            If (DS.GetWallSection(0, P3).WallType = SECTION_CONCRETE.TYPE_WALL.SOLDIER_PILES_SECANT_EL) Then OptAddBasementWalls = False
+            If (DS.GetWallSection(0, P3).WallType = E_WallType.SOLDIER_PILES_SECANT_EL) Then OptAddBasementWalls = False
             Call GenerateStationSlabsWalls(DS, DS_Index, P3, tBase, tINTER, tTOP, HclearBOT, DepthToTop, Hfloors, OptAddBasementWalls, tWalls, OptAdjustStrutELS)
 
         End Sub
@@ -353,7 +353,7 @@ Module MOD_Wizard2D
             Dim tLocal As Double = tSLAB * P3.GeneralInfo.ConvLD
             For i = 0 To upper
                 ' Only basement-wall sections whose first diaphragm thickness matches are reused.
-                If P3.WallSections(i).WallType = SECTION_CONCRETE.TYPE_WALL.BASEMENT_WALLS Then
+                If P3.WallSections(i).WallType = E_WallType.BASEMENT_WALLS Then
                     If Math.Round(P3.WallSections(i).Diaphragm(0).H, P3.GeneralInfo.RoundDX) =
                         Math.Round(tLocal, P3.GeneralInfo.RoundDX) Then
                         iWall = i : Return i

@@ -147,7 +147,7 @@ Partial Module ModMain
     ''' <summary>Lateral pressure on the wall (x = Xw) at elevation EL from a footing (rigid wall: twice the free-field stress).</summary>
     Private Function FootingPressureOnWall(ByVal Ft As Object, ByVal MyN As Integer, ByVal Xw As Double, ByVal Yw As Double, ByVal EL As Double, ByVal LF As Double) As Double
         If Not IsActiveAt(Ft, MyN) Then Return 0.0#
-        Dim q As Double = StageValue(Ft.P, MyN) * LF
+        Dim q As Double = StageValue(Ft.P, MyN) / (CDbl(Ft.Bx) * CDbl(Ft.By)) * LF
         Dim s As Double = Math.Sign(CDbl(Ft.X) - Xw)
         If s = 0 Then s = 1
         Return 2 * FootingSh(q, CDbl(Ft.X), CDbl(Ft.Y), StageValue(Ft.Z, MyN), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), Xw, Yw, EL, 0.5, s, 0)
@@ -202,7 +202,7 @@ Partial Module ModMain
 
     ''' <summary>
     ''' Vertical stress at (x, y, z) of stage MyN from the footings of the buildings (Boussinesq
-    ''' rectangles; footing pressure P at its base elevation Z).
+    ''' rectangles; footing load P spread over Bx By at its base elevation Z).
     ''' </summary>
     Public Function Calculate_SZ_BuildingFootings_AtPoint(ByRef MyN As Object, ByRef BLD As Object, ByRef x As Object, ByRef y As Object, ByRef z As Object, ByRef v As Object, ByRef ST As Object,
                                                           ByRef MyWall As Object, ByRef DS As Object, ByRef tempUserCode As Object, ByRef P3 As Object) As Double
@@ -212,7 +212,7 @@ Partial Module ModMain
             If Not IsActiveAt(B, N) Then Continue For
             For Each Ft As Object In FootingsOf(B)
                 If Not IsActiveAt(Ft, N) Then Continue For
-                Dim q As Double = StageValue(Ft.P, N)
+                Dim q As Double = StageValue(Ft.P, N) / (CDbl(Ft.Bx) * CDbl(Ft.By))
                 Dim c As Double = Math.Cos(CDbl(Ft.Theta) * Math.PI / 180), s As Double = Math.Sin(CDbl(Ft.Theta) * Math.PI / 180)
                 ' the point in the footing's own axes
                 Dim dx As Double = CDbl(x) - CDbl(Ft.X), dy As Double = CDbl(y) - CDbl(Ft.Y)
@@ -247,7 +247,7 @@ Partial Module ModMain
         For Each Ft As Object In AllFootings
             If Not IsActiveAt(Ft, N) Then Continue For
             Dim LF As Double = SurchargeLoadFactor(CDbl(Ft.X), ST, tempUserCode, CInt(DR_Side), CBool(UseStandardFactorB), CDbl(StandardFactor), Echo, "", "Footing")
-            Sx += FootingSh(StageValue(Ft.P, N) * LF, CDbl(Ft.X), CDbl(Ft.Y), StageValue(Ft.Z, N), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), xs, ys, zs, v, cosTh, sinTh)
+            Sx += FootingSh(StageValue(Ft.P, N) / (CDbl(Ft.Bx) * CDbl(Ft.By)) * LF, CDbl(Ft.X), CDbl(Ft.Y), StageValue(Ft.Z, N), CDbl(Ft.Bx), CDbl(Ft.By), CDbl(Ft.Theta), xs, ys, zs, v, cosTh, sinTh)
         Next
         If LineLoads IsNot Nothing Then
             For Each L As Object In CType(LineLoads, IEnumerable)

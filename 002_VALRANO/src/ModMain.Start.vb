@@ -2,8 +2,8 @@ Partial Module ModMain
 
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
-    ''' an unlicensed copy under the demo limits), the global project with one design section, then the
-    ''' main window.
+    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports,
+    ''' soil, boring, soil codes and one design section, then the main window.
     ''' </summary>
     <STAThread>
     Public Sub Main()
@@ -13,12 +13,24 @@ Partial Module ModMain
         Exdmvrbychkfil()
         Exbtvrbychkfil()
         Exextdmvrbychkfil()
+        MOD_DeepEXcloud.DXremoteCheck.GeneralDirectory = ParentDirectory
         If Not MOD_ecense.CheckSoilSpecial() Then VersionDemo = True
 
-        ResetProjectInfo(Project3D.GeneralInfo, eUNIT_SYSTEM.SI)
-        ReDim Project3D.DesignSections(0)
-        Project3D.DesignSections(0) = New MOD_DesignSectionClass.DesignSection
-        ResetProjectInfo(Project3D.DesignSections(0).ProjectInfo, eUNIT_SYSTEM.SI)
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Project3D
+        ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        SetDefaultMaterials(eUNIT_SYSTEM.SI, P3)
+        ReDim P3.WallSections(0)
+        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        ReDim P3.Struts(0)
+        P3.Struts(0) = New MOD_Struts.Strut
+        ReDim P3.Soils(0)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Borings.Add(New MOD_BoringClass.Boring())
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
         nDesignSection = 0
 
         MyMainForm = New FormMainNew

@@ -167,7 +167,7 @@ Partial Module MOD_RT_WALL
         Next i
 
         'Nullify vertical stresses in slurry walls at the buttom interface with the wall below it    
-        If R.Type = WallTypes.RetainingWallBlockType.V1BLOCK2 Then
+        If R.Type = E_WallType.V1BLOCK2 Then
             Dim contactX As Double = R.Return_RightSideXminBlocks
             Dim contactY As Double = ST.SurfaceR(0).Y
             With R
@@ -409,7 +409,7 @@ Nextj1:
     Public Sub Calc_RT_Wall_SelfW(ByRef R As RT_Wall, ByRef W As Double, ByRef Xc As Double, ByRef Yc As Double, ByRef gWall As Double, ByRef MyI As ProjectInformation)
         ' Any exception leaves W, Xc and Yc as passed in or partly set.
         Try
-            If R.Type = WallTypes.RetainingWallBlockType.V1BLOCK2 Then
+            If R.Type = E_WallType.V1BLOCK2 Then
                 W = SegmentalBlock.WeightAndCentroid(R.Blocks, Xc, Yc, MyI)
             Else
                 Dim A As Double

@@ -41,7 +41,7 @@ Partial Friend Class systematicInteractor
                         If soil = -1 Then soil = 1
                         ' Pressure is fixed at zero unless the soil is both undrained and clay.
                         ' Undrained clay nodes get no line, so their pore pressure stays free.
-                        If Mysoils(soil).IsUndrained = False Or Mysoils(soil).SoilType <> SoilGroups.Cohesive_Soil_Clay Then  'cohesionless soils only with consolidation
+                        If Mysoils(soil).IsUndrained = False Or Mysoils(soil).SoilType <> SoilType.CLAY Then  'cohesionless soils only with consolidation
                             outputFile.WriteLine("ImposedPressure " & Nodes(I).id & " " & 0)
                         End If
                     End If
@@ -64,7 +64,7 @@ Partial Friend Class systematicInteractor
                         If boring.MyLayers(ii).LayerIndx = soil Then boringLay = ii : Exit For
                     Next
                     If soil = -1 Then soil = 1
-                    If Mysoils(soil).IsUndrained = False Or Mysoils(soil).SoilType <> SoilGroups.Cohesive_Soil_Clay Then   'cohesionless soils only with consolidation
+                    If Mysoils(soil).IsUndrained = False Or Mysoils(soil).SoilType <> SoilType.CLAY Then   'cohesionless soils only with consolidation
                         outputFile.WriteLine("ImposedPressure " & walls(J).ContactLeft(k).id & " " & 0)
                     End If
                 End If
@@ -82,7 +82,7 @@ Partial Friend Class systematicInteractor
                         If boring.MyLayers(ij).LayerIndx = soil Then boringLay = ij : Exit For
                     Next
                     If soil = -1 Then soil = 1
-                    If Mysoils(soil).IsUndrained = False Or Mysoils(soil).SoilType <> SoilGroups.Cohesive_Soil_Clay Then  'cohesionless soils only with consolidation
+                    If Mysoils(soil).IsUndrained = False Or Mysoils(soil).SoilType <> SoilType.CLAY Then  'cohesionless soils only with consolidation
                         outputFile.WriteLine("ImposedPressure " & walls(J).ContactRight(k).id & " " & 0)
                     End If
                 End If
@@ -103,19 +103,19 @@ Partial Friend Class systematicInteractor
             Dim L As Integer
             L = boring.MyLayers(I).LayerIndx
             If DS.Staging(0).S(stg).UndrainedAnalysis = 1 Then
-                If Mysoils(L).SoilType = SoilGroups.Cohesive_Soil_Clay Then
+                If Mysoils(L).SoilType = SoilType.CLAY Then
                     outputFile.WriteLine("undrained " & I)
                 End If
             ElseIf DS.Staging(0).S(stg).UndrainedAnalysis = 2 Then
-                If Mysoils(L).IsUndrained And Mysoils(L).SoilType = SoilGroups.Cohesive_Soil_Clay Then
+                If Mysoils(L).IsUndrained And Mysoils(L).SoilType = SoilType.CLAY Then
                     outputFile.WriteLine("undrained " & I)
                 End If
             ElseIf DS.Staging(0).S(stg).UndrainedAnalysis = 3 Then
-                If Mysoils(L).IsUndrained And Mysoils(L).SoilType = SoilGroups.Cohesive_Soil_Clay Then
+                If Mysoils(L).IsUndrained And Mysoils(L).SoilType = SoilType.CLAY Then
                     outputFile.WriteLine("undrained " & I)
                 End If
             ElseIf DS.Staging(0).S(stg).UndrainedAnalysis = 0 Then
-                If stg > 0 And Mysoils(L).SoilType = SoilGroups.Cohesive_Soil_Clay Then
+                If stg > 0 And Mysoils(L).SoilType = SoilType.CLAY Then
                     If DS.Staging(0).S(stg - 1).UndrainedAnalysis = 1 Then
                         outputFile.WriteLine("StrengthChange " & I & " " & Mysoils(L).c * DS.ProjectInfo.ConvC & " " & Mysoils(L).FR & " " & Mysoils(L).FR) 'change cu
                     ElseIf DS.Staging(0).S(stg - 1).UndrainedAnalysis = 2 And Mysoils(L).IsUndrained Then

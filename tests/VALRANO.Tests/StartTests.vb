@@ -1,0 +1,48 @@
+Imports System.Threading
+
+''' <summary>
+''' The program's start (ModMain.Main) as a user runs it: the licence check answers "not licensed"
+''' through the stand-ins (the cloud service refuses the stored log-in, no key is found), the program
+''' goes on as an unlicensed copy, and the main window shows the project plan and its menu.
+''' </summary>
+Public Class StartTests
+
+    <Fact>
+    Public Sub StartRunsTheLicenceCheckAndOpensTheMainWindowUnlicensed()
+        ' A stored log-in, so that the cloud check runs without asking for one.
+        MOD_DeepEXcloud.DXremote.UserName = "user"
+        MOD_DeepEXcloud.DXremote.Pass = "pass"
+        MOD_DeepEXcloud.DXremote.actCode = "code"
+        MOD_DeepEXcloud.DXremote.SaveToFile(ModMain.ParentDirectory & MOD_DeepEXcloud.DXremote.Fname)
+
+        Dim Failure As Exception = Nothing
+        Dim T As New Thread(Sub()
+                                Try
+                                    ModMain.Main()
+                                Catch ex As Exception
+                                    Failure = ex
+                                End Try
+                            End Sub)
+        T.SetApartmentState(ApartmentState.STA)
+        T.Start()
+        Dim Deadline As Date = Now.AddSeconds(60)
+        While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline And Failure Is Nothing
+            Thread.Sleep(200)
+        End While
+        Assert.Null(Failure)
+        Dim Main As FormMainNew = ModMain.MyMainForm
+        Assert.True(Main IsNot Nothing AndAlso Main.Visible, "the main window did not show")
+
+        Assert.False(ModMain.Enable_FEM)
+        Assert.True(ModMain.VersionDemo)
+        Assert.Equal("License cannot be obtained", MOD_ecense.GeneralLicStatus)
+        Dim MenuCount As Integer = CInt(Main.Invoke(Function() Main.MenuMain.Items.Count))
+        Assert.True(MenuCount >= 5)
+        Assert.NotNull(Main.PlanView)
+        Assert.Equal(1, MOD_3D_Project.Project3D.DesignSections.Length)
+
+        Main.Invoke(Sub() Main.Close())
+        Assert.True(T.Join(30000))
+    End Sub
+
+End Class
