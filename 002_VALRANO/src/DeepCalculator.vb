@@ -255,7 +255,7 @@ Partial Module MOD_DeepCalculator
                 End If
 
                 ' this is where we assign the current support index to it's first DS wall --- the end wall is to be determined from other properties such as load direction
-                If supportElement.Type = SupportElementTypes.Pile Then
+                If supportElement.Type = MOD_SupportElement.SupportElement.Type_Pile Then
                     Dim supportElementCalculator As New SupportElementCalculator()
                     Dim currentCalcIndex As Integer = 0
                     ' Pile capacities for all stages are computed only on the stage-0 call, so the

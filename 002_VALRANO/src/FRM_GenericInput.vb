@@ -4,7 +4,12 @@
 ''' </summary>
 Public Class FRM_GenericInput
 
-    Public getValue As String = ""
+    Private EnteredValue As String = ""
+    Public ReadOnly Property getValue As String
+        Get
+            Return EnteredValue
+        End Get
+    End Property
 
     Public Sub New(ByVal Title As String, ByVal Caption As String, ByVal Value As Object)
         InitializeComponent()
@@ -14,13 +19,13 @@ Public Class FRM_GenericInput
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        getValue = TXT_Value.Text
+        EnteredValue = TXT_Value.Text
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub
 
     Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
-        getValue = ""
+        EnteredValue = ""
         Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub

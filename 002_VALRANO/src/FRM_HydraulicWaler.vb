@@ -12,9 +12,9 @@ Friend Class FRM_HydraulicWaler
     Public Sub New(ByRef Index As Integer)
         InitializeComponent()
         For Each H In MOD_3D_Project.Project3D.HydraulicWalers : CBX_Waler.Items.Add(H.Name & "") : Next
-            nSelected = Math.Max(0, Math.Min(Index, CBX_Waler.Items.Count - 1))
-            O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.HydraulicWalers, nSelected)
-            If O IsNot Nothing Then CBX_Waler.SelectedIndex = nSelected
+        nSelected = Math.Max(0, Math.Min(Index, CBX_Waler.Items.Count - 1))
+        O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.HydraulicWalers, nSelected)
+        If O IsNot Nothing Then CBX_Waler.SelectedIndex = nSelected
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)
         Me.ShowDialog()

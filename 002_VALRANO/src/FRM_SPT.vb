@@ -12,9 +12,9 @@ Friend Class FRM_SPT
     Public Sub New(ByVal nDS As Integer, ByVal Index As Integer)
         InitializeComponent()
         For Each R In MOD_3D_Project.Project3D.SPT_Records : CBX_Record.Items.Add(R.Name & "") : Next
-            nSelected = Math.Max(0, Math.Min(Index, CBX_Record.Items.Count - 1))
-            O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.SPT_Records, nSelected)
-            If O IsNot Nothing Then CBX_Record.SelectedIndex = nSelected
+        nSelected = Math.Max(0, Math.Min(Index, CBX_Record.Items.Count - 1))
+        O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.SPT_Records, nSelected)
+        If O IsNot Nothing Then CBX_Record.SelectedIndex = nSelected
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)
         Me.ShowDialog()

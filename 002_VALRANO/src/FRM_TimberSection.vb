@@ -15,8 +15,8 @@ Friend Class FRM_TimberSection
         MyList = Sections
         Me.Text = Title
         For i As Integer = 0 To MyList.Count - 1 : CBX_Item.Items.Add(MyList(i).Name & "") : Next
-            O = FormFieldRows.ItemAt(MyList, 0)
-            If O IsNot Nothing Then CBX_Item.SelectedIndex = 0
+        O = FormFieldRows.ItemAt(MyList, 0)
+        If O IsNot Nothing Then CBX_Item.SelectedIndex = 0
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)
         Me.ShowDialog()

@@ -271,7 +271,7 @@ Partial Module MOD_3D_ProjectDraw
                     OKtoDraw = SUR3D(i).IsActive(WallIndex)
                     '  Draw Surfaces which run with Z orientation
                     If OKtoDraw Then
-                        If SUR3D(i).Type = surfaceType.SurfaceMember Then
+                        If SUR3D(i).Type = Surface3D.Type_Natural Then
                             SUR3D(i).DrawPlan(g, NN, NV, PER, Xo, Yo, MyG, MyI, SCLP)
                         End If
                     End If

@@ -73,7 +73,7 @@ Module MOD_3D_Project
                         ' With CheckIfSupportIsTieback set, only supports of type
                         ' GroundAnchorAxialJ2 get a row.
                         If CheckIfSupportIsTieback Then
-                            If DS.Supports(IndicesOfAllSupportsInDS(i)).Type <> SupportTypes.GroundAnchorAxialJ2 Then
+                            If DS.Supports(IndicesOfAllSupportsInDS(i)).Type <> MOD_Supports.SupportType.Tieback Then
                                 SupHasStage = False
                             End If
                         End If

@@ -18,7 +18,7 @@ Partial Module MOD_3D_Project
             WallSections(i).Tag = SetNextWallSectionTag()
 
             WallSections(i).Name = "Basement wall " & Math.Round(tSLAB, 3) & GeneralInfo.UnitL
-            WallSections(i).WallType = VALRANO.Defaults.WallTypes.BasementWall
+            WallSections(i).WallType = E_WallType.BASEMENT_WALLS
             WallSections(i).WallTypeClassIndex = 20
 
             ' Keeps only the first diaphragm entry. Its copied rebar data is what the bar counts

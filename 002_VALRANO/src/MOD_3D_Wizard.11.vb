@@ -195,7 +195,7 @@ Partial Module MOD_3D_Wizard
 
             For isp As Integer = 0 To DS.Supports.Count - 1
                 ' Only POINT_BRACING supports produce slabs, one each.
-                If DS.Supports(isp).Type = eSupportTypes3.POINT_BRACING Then
+                If DS.Supports(isp).Type = MOD_Supports.SupportType.Slab Then
                     AddSlab3D(iWP, P3, DS, DSindex, PerID, isp, -1)
                 End If
             Next

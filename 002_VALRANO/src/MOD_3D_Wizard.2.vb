@@ -235,7 +235,7 @@ Partial Module MOD_3D_Wizard
                     WLS(i).WL_Index = iWaleSection
                     WLS(i).Z = Z
                     WLS(i).SP_Index = iSP
-                    WLS(i).WalerSectionType = enumWalerSectionType.NotHydraulicGrout
+                    WLS(i).WalerSectionType = WaleSectionType.Normal
                     ' Connection types alternate 0, 1, 0, 1 from one wale to the next.
                     WLS(i).ConnectionTypeToStartWaler = b
                     WLS(i).ConnectionTypeToEndWaler = b
@@ -245,7 +245,7 @@ Partial Module MOD_3D_Wizard
                         ' WL_Index must be switched to the hydraulic waler before
                         ' autoCompleteHydWale, which looks up P3.HydraulicWalers by that index.
                         WLS(i).WL_Index = iHYDwale
-                        WLS(i).WalerSectionType = enumWalerSectionType.HydraulicGrout
+                        WLS(i).WalerSectionType = WaleSectionType.Hydraulic
                         Dim HYDsegL As Double = WLS(i).HYDwaleSegmentLength(P3)
                         WLS(i).HYDcomponents = WLS(i).autoCompleteHydWale(HYDsegL, P3.HydraulicWalers(WLS(i).WL_Index))
                         WLS(i).HYDsegs = WLS(i).generateHydWaleSegList(P3)

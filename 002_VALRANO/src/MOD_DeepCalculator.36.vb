@@ -631,14 +631,14 @@ Partial Module MOD_DeepCalculator
                     If MyW.EL(i) <= xNow And MyW.EL(i) > xNow - (Wsec.SP_ClaysM * MyW.Sact) Then
 
                         mySoil = ModMain.SoilAt_XYZ(MyN, MyW.X, MyW.EL(i), ST, tempBoring, Winst, MySoils, tempUserCode, False, DS, False, False, False, P3.Slabs, P3)
-                        If mySoil.SoilType = DeepExResults.engine.EngineClasses.SoilClass.SoilTypeConstants.UserClay Then
+                        If mySoil.SoilType = SoilType.CLAY Then
                             ' GLE_UNDRAINED clears every UserClay node in the zone.
                             ' COREC_UNDRAINED clears only those flagged undrained, and any other
                             ' mode leaves them.
-                            If ST.UndrainedAnalysis = DeepExData.ShoringAnalysis.GLE_UNDRAINED Then
+                            If ST.UndrainedAnalysis = undrained_analysis_types.ProgramUsesOnlySuAndFrEqualsZero Then
                                 MyW.SpRI(i).R(MyN) = 0
                                 MyW.SpRJ(i).R(MyN) = 0
-                            ElseIf mySoil.IsUndrained And ST.UndrainedAnalysis = DeepExData.ShoringAnalysis.COREC_UNDRAINED Then
+                            ElseIf mySoil.IsUndrained And ST.UndrainedAnalysis = undrained_analysis_types.ProgramUsesSuUnlessUndrained_Then_ModuleUsesSuAndFrEqualsZero Then
                                 MyW.SpRI(i).R(MyN) = 0
                                 MyW.SpRJ(i).R(MyN) = 0
                             End If
@@ -656,11 +656,11 @@ Partial Module MOD_DeepCalculator
                     If MyW.EL(i) <= xNow And MyW.EL(i) > xNow - (Wsec.SP_ClaysM * MyW.Sact) Then
 
                         mySoil = ModMain.SoilAt_XYZ(MyN, MyW.X, MyW.EL(i), ST, tempBoring, Winst, MySoils, tempUserCode, False, DS, False, False, False, P3.Slabs, P3)
-                        If mySoil.SoilType = DeepExResults.engine.EngineClasses.SoilClass.SoilTypeConstants.UserClay Then
-                            If ST.UndrainedAnalysis = DeepExData.ShoringAnalysis.GLE_UNDRAINED Then
+                        If mySoil.SoilType = SoilType.CLAY Then
+                            If ST.UndrainedAnalysis = undrained_analysis_types.ProgramUsesOnlySuAndFrEqualsZero Then
                                 MyW.SpRI(i).R(MyN) = 0
                                 MyW.SpRJ(i).R(MyN) = 0
-                            ElseIf mySoil.IsUndrained And ST.UndrainedAnalysis = DeepExData.ShoringAnalysis.COREC_UNDRAINED Then
+                            ElseIf mySoil.IsUndrained And ST.UndrainedAnalysis = undrained_analysis_types.ProgramUsesSuUnlessUndrained_Then_ModuleUsesSuAndFrEqualsZero Then
                                 MyW.SpRI(i).R(MyN) = 0
                                 MyW.SpRJ(i).R(MyN) = 0
                             End If

@@ -89,7 +89,7 @@ Partial Module MOD_DeepCalculator
 
         Select Case MyTB.Type
 
-            Case enumTiebackType.FreeLength
+            Case MOD_Supports.SupportType.Tieback
 
                 ' Start of the bonded length, reached by stepping back Lfree along the anchor
                 ' angle from the head. Nodes 0..nF follow at spacing dL.

@@ -952,7 +952,7 @@ Module MOD_DesignSectionClass
         ''' True when the plan polyline LnodeList crosses the section's plan line (between the
         ''' model's left and right limits); NodeOut is the first crossing point.
         ''' </summary>
-        Public Function IntersectsLinePath(ByRef LnodeList As List(Of NODE), ByRef NodeOut As NODE) As Boolean
+        Public Function IntersectsLinePath(ByRef LnodeList As List(Of MOD_RC_Slab.Node3D), ByRef NodeOut As MOD_RC_Slab.Node3D) As Boolean
             If LnodeList Is Nothing OrElse LnodeList.Count < 2 Then Return False
             Dim x1, y1, x2, y2 As Double
             PlanPointAtX(ProjectInfo.Left, x1, y1)

@@ -684,14 +684,14 @@ Module MOD_Draw2DPlan
             WPnew.AddNewSegment()
         Next
         WPnew.SEGS(0).Name = "WN1"
-        WPnew.SEGS(0).ToeType = DS_WallSegment.TipType.Straight
+        WPnew.SEGS(0).ToeType = WallTOE.Straight
         WPnew.SEGS(0).N1 = 0
         WPnew.SEGS(0).N2 = 1
         WPnew.SEGS(0).L1 = 1
         WPnew.SEGS(0).L2 = 1
 
         WPnew.SEGS(1).Name = "WN1"
-        WPnew.SEGS(1).ToeType = DS_WallSegment.TipType.Straight
+        WPnew.SEGS(1).ToeType = WallTOE.Straight
         WPnew.SEGS(1).N1 = 1
         WPnew.SEGS(1).N2 = 2
         WPnew.SEGS(1).L1 = 1
@@ -699,14 +699,14 @@ Module MOD_Draw2DPlan
 
 
         WPnew.SEGS(2).Name = "WN2"
-        WPnew.SEGS(2).ToeType = DS_WallSegment.TipType.Straight
+        WPnew.SEGS(2).ToeType = WallTOE.Straight
         WPnew.SEGS(2).N1 = 2
         WPnew.SEGS(2).N2 = 3
         WPnew.SEGS(2).L1 = 1
         WPnew.SEGS(2).L2 = 1
 
         WPnew.SEGS(3).Name = "WN4"
-        WPnew.SEGS(3).ToeType = DS_WallSegment.TipType.Straight
+        WPnew.SEGS(3).ToeType = WallTOE.Straight
         WPnew.SEGS(3).N1 = 3
         WPnew.SEGS(3).N2 = 0
         WPnew.SEGS(3).L1 = 1

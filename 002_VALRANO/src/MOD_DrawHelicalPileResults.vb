@@ -21,7 +21,7 @@ Module MOD_DrawHelicalPileResults
             Dim drawLoadScale As Boolean
 
             For i As Integer = 0 To DS.SupportElements.Count - 1
-                If DS.SupportElements(i).Type = SupportElement.TypeEnum.Pile Then
+                If DS.SupportElements(i).Type = SupportElement.Type_Pile Then
                     ' Every pile uses the first graph-setting set GR(0), so all displacement and
                     ' group-reaction ranges merge with that set's axes.
                     Draw_AnalysisResults_SupportElement(MyI, g, MyN, MyDrawResults, MyG, MyXo, MyYo, Width1, OffX, DS.SupportElements(i).MyPile.Pile, DS.SupportElements(i).MyRes, GR(0).MyGR, AxType, SCLMOMENT,

@@ -381,7 +381,7 @@ Module MOD_ExtrudedStructure
         Public Shared Sub ReadXMLlist(ByRef w1 As XmlNodeList, ByRef L As List(Of ExtrudedStructure),
                                ByRef MyI As MODprojectInfo.ProjectInformation)
             L.Clear()
-            For Each w As Xml.XmlNode In w1
+            For Each w As XmlNode In w1
                 Select Case w.LocalName
                     Case "ExtrudedStructure"
                         Dim EX As New MOD_ExtrudedStructure.ExtrudedStructure
@@ -439,7 +439,7 @@ Module MOD_ExtrudedStructure
         ''' surcharges, so that is done after the loop.
         ''' </summary>
         Public Sub ReadFromXML(ByRef ww As XmlNodeList, ByRef MyI As MODprojectInfo.ProjectInformation)
-            For Each k As Xml.XmlNode In ww
+            For Each k As XmlNode In ww
                 Select Case k.LocalName
                     Case "Name"
                         Me.Name = k.InnerText
@@ -2495,7 +2495,7 @@ JPOINT:
         End Sub
         Public Shared Sub ReadListXML(ByRef w1 As XmlNodeList, ByRef L As List(Of ExtrudedWall))
             L.Clear()
-            For Each w As Xml.XmlNode In w1
+            For Each w As XmlNode In w1
                 Select Case w.LocalName
                     Case "ExtrudedWall"
                         Dim EX As New MOD_ExtrudedStructure.ExtrudedWall
@@ -2520,7 +2520,7 @@ JPOINT:
             w.WriteEndElement()
         End Sub
         Public Sub ReadXML(ByRef w1 As XmlNodeList)
-            For Each k As Xml.XmlNode In w1
+            For Each k As XmlNode In w1
                 Select Case k.LocalName
                     Case "Name"
                         Me.Name = k.InnerText
@@ -2666,7 +2666,7 @@ JPOINT:
             Me.Foot.y = 0.5 * (Me.NN1.Y + Me.NN2.Y)
             ' The footing angle in degrees is the wall direction minus 90°.
             Me.Foot.THETA = 180.0 * Mod_Math.FindAnglefromX(Me.NN1, Me.NN2) / Math.PI - 90.0
-            Dim Pmat1 As Double = MOD_3D_Project.Project3D.Concrete.Item(0).g * Me.Foot.Bx * Me.Foot.By * Me.Foot.T
+            Dim Pmat1 As Double = MOD_3D_Project.Project3D.Concrete(0).g * Me.Foot.Bx * Me.Foot.By * Me.Foot.T
             ' Footing load = line load × wall length. Example: DL 4.5 per unit length over By 20
             ' gives P 90.
             Me.Foot.P(0) = (Me.DL + Me.LL) * Me.Foot.By

@@ -16,10 +16,10 @@ Module MOD_Lagging
         End Sub
     End Class
 
-    ''' <summary>Concrete lagging: a slab section MySlab spanning between piles, with arching angle ArchAngle (degrees).</summary>
+    ''' <summary>Concrete lagging: a concrete section MySlab spanning between piles, with arching angle ArchAngle (degrees).</summary>
     Public Class ConcreteLagging
         Public Name As String = ""
-        Public MySlab As New MOD_RC_Slab.Slab_Section
+        Public MySlab As New MOD_ConcreteSections.ConcreteSection(MOD_3D_Project.Project3D.GeneralInfo.UnitSystem)
         Public ArchAngle As Double
     End Class
 

@@ -40,7 +40,7 @@ Partial Module MOD_Struts3D
             If UseWaleN1 = True Then OFF10 = OFFset1
             If UseWaleN2 = True Then OFF20 = OFFset2
             Dim WN1 As Integer, ISPESO1 As Integer, WN2 As Integer, ISPESO2 As Integer
-            Dim PTS1() As NODE, PTS2() As NODE, SIDEP1 As Integer, SIDEP2 As Integer
+            Dim PTS1 As List(Of NODE), PTS2 As List(Of NODE), SIDEP1 As Integer, SIDEP2 As Integer
 
             If UseWaleN1 = True Then
                 WN1 = WLS(WL1_Index).GetStartNodeIndex(WP)

@@ -258,7 +258,7 @@ Partial Module MOD_Struts3D
             Dim ZGround As Double
 
             ' Ground level is taken at the origin of the design section.
-            ZGround = D.GetGroundLevel(0, 0)
+            ZGround = DesignSection.GetGroundLevel(D.Staging(0).S(0))
 
             GetDepthFromGround = ZGround - Z1
 

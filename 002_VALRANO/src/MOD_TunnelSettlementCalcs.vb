@@ -395,7 +395,7 @@ Module MOD_TunnelSettlementCalcs
                 ' Spacing restarts from the last emitted point on each segment, and every vertex
                 ' is emitted. For example, vertices at x 0, 12 and 20 with DX 5 give 0, 5, 10, 12,
                 ' 17 and 20.
-                counter = GenerateStageSurfacePointList(GenerateStageSurfacePointList.Count() - 1).X + DX
+                counter = GenerateStageSurfacePointList.Item(GenerateStageSurfacePointList.Count() - 1).X + DX
                 Do While counter < P(wN + 1).X
                     If counter <= P(wN + 1).X Then
                         tempN = New NODE

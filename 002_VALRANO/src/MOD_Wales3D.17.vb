@@ -545,7 +545,7 @@ L0:
                 Next
 
                 For j = 0 To HYDpinJointLocationsnl.Count - 1
-                    If Math.Round(HYDpinJointLocationsnl(j), 7) = Math.Round(currentX, 7) Then
+                    If Math.Round(HYDpinJointLocationsnl.Item(j), 7) = Math.Round(currentX, 7) Then
                         pinxExists = True
                     End If
                 Next

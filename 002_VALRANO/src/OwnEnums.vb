@@ -212,6 +212,15 @@ End Enum
 ''' <summary>WallSegment.ToeType: 0 the wall length of the section, 1 the same toe elevation, 2 the user's L1-L2.</summary>
 Public Enum WallTOE
     Fixed = 0
+    Straight = 0
+End Enum
+
+''' <summary>Wall.WallTypeClassIndex of the concrete wall sections drawn in plan (the WallTypeClass catalogue indexes).</summary>
+Public Enum ConcreteSectionIndex
+    CircularShaft = MOD_WallTypeClass.WallTypeClass.TYPE_SP_ReinforcedConcrete
+    MassiceSlab_Horizontal = MOD_WallTypeClass.WallTypeClass.TYPE_Diaphragm_RECT
+    TSlab = MOD_WallTypeClass.WallTypeClass.TYPE_Diaphragm_Tsection
+    TSlabReversed = MOD_WallTypeClass.WallTypeClass.TYPE_Diaphragm_TsectionInverted
 End Enum
 
 ''' <summary>DataSeriesSettings.MarkStyle: 0 a circle (see MarkPath).</summary>

@@ -68,10 +68,9 @@ Friend Class SteelConnectionCalculator
         Return ksi * DetermineUnitConvertor(1, MyI.UnitSystem).FC
     End Function
 
-    ''' <summary>Force (UnitF) of a stress (UnitFy) on an area given in UnitD².</summary>
+    ''' <summary>Force of a stress (UnitFy) on an area given in UnitD² (ConvFY: ksi·in² to kips, MPa·cm² to kN ...).</summary>
     Private Shared Function ForceOf(ByVal Stress As Double, ByVal AreaD2 As Double, ByRef MyI As ProjectInformation) As Double
-        Dim cF As Double = If(MyI.ConvFY > 0, MyI.ConvFY, 1.0#), cD As Double = If(MyI.ConvDX > 0, MyI.ConvDX, 1.0#)
-        Return Stress * AreaD2 * cF * cD * cD
+        Return Stress * AreaD2 * If(MyI.ConvFY > 0, MyI.ConvFY, 1.0#)
     End Function
 
     ''' <summary>Design (LRFD) or allowable (ASD) strength of a fillet weld of length L and size w.</summary>
@@ -108,11 +107,11 @@ Friend Class SteelConnectionCalculator
             Dim qN As Double = Math.Abs(RES.F_Normal) / Lw + If(RES.Sywelds > 0, Math.Abs(RES.Myy) / (RES.Sywelds * cD), 0)
             Dim q As Double = Math.Sqrt(qN ^ 2 + (RES.Vx / Lw) ^ 2 + (RES.Vy / Lw) ^ 2)        ' UnitF per UnitD of weld
             Dim t As Double = SC.tWelds
-            If WeldDesignMode = 1 OrElse t <= 0 Then t = Math.Max(t, q / (0.707 * FwAllow * cF * cD * cD))
-            RES.WeldsStress = If(t > 0, q / (0.707 * t * cF * cD * cD), 0)
+            If WeldDesignMode = 1 OrElse t <= 0 Then t = Math.Max(t, q / (0.707 * FwAllow * cF))
+            RES.WeldsStress = If(t > 0, q / (0.707 * t * cF), 0)
             RES.WeldsStressMax = FwAllow
             RES.WeldsStressRatio = If(FwAllow > 0, RES.WeldsStress / FwAllow, 0)
-            RES.TweldsMin = q / (0.707 * FwAllow * cF * cD * cD)
+            RES.TweldsMin = q / (0.707 * FwAllow * cF)
             If WeldDesignMode = 1 Then SC.tWelds = t
         Else
             RES.WeldsStress = 0 : RES.WeldsStressMax = FwAllow : RES.WeldsStressRatio = 0 : RES.TweldsMin = 0
@@ -124,7 +123,7 @@ Friend Class SteelConnectionCalculator
             Dim w As Double = If(SC.BasePlate.WeldSize > 0, SC.BasePlate.WeldSize, SC.BasePlate.Weld)
             If Lp > 0 AndAlso w > 0 Then
                 Dim q As Double = Math.Sqrt(RES.P_axial ^ 2 + RES.Vy ^ 2) / Lp
-                RES.BasePlateRes.WeldStress = q / (0.707 * w * cF * cD * cD)
+                RES.BasePlateRes.WeldStress = q / (0.707 * w * cF)
                 RES.BasePlateRes.WeldStressRatio = If(FwAllow > 0, RES.BasePlateRes.WeldStress / FwAllow, 0)
             End If
         End If
@@ -144,7 +143,7 @@ Friend Class SteelConnectionCalculator
             Required = Math.Max(Required, AddEquation(RES, "Web local yielding (AISC J10.2)", RY, Fnormal))
 
             If BM.D > 0 AndAlso BM.tf > 0 AndAlso BM.E > 0 Then
-                Dim E As Double = BM.E * If(MyI.ConvE > 0, MyI.ConvE, 1.0#) / cF    ' to UnitFy
+                Dim E As Double = BM.E      ' UnitE is the strength unit UnitFy in every unit system
                 Dim c As Double = If(AtEnd, 0.4, 0.8)
                 Dim RnC As Double = c * BM.tw ^ 2 * (1 + 3 * (lb / BM.D) * (BM.tw / BM.tf) ^ 1.5) * Math.Sqrt(E * BM.Fy * BM.tf / BM.tw)
                 RnC = ForceOf(RnC, 1.0#, MyI) * nB

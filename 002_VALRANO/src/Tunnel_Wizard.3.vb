@@ -263,7 +263,7 @@ Partial Public Class Tunnel_Wizard
         Dim s As New MOD_SupportElement.SupportElement
         s.ConnectStartItemTag = tunnel.Tag
         s.ConnectionTypeStart = -1
-        s.Type = SUPPORT_ELEMENT_TYPE.Rockbolt
+        s.Type = MOD_SupportElement.SupportElement.Type_Tieback
         s.x1 = xo
         s.z1 = yo
         s.Lfree = 0.2

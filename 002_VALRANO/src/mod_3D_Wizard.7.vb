@@ -100,7 +100,7 @@ Partial Module MOD_3D_Wizard
             P3.UpdateWallPerimetersInModel()
 
             For Each SS In P3.Surfaces3D
-                If SS.Type = Surfaces3D.SurfaceType.VaultExc Then
+                If SS.Type = MOD_Surfaces3D.Surface3D.Type_Excavation Then
                     If SS.UsePerimeter Then
                         Dim V1 As Integer = P3.Perimeters3D(SS.iPER).N1(0)
                         ' V1 indexes NODES only when the first perimeter point is not a VAR node.

@@ -234,7 +234,7 @@ Partial Friend Class systematicInteractor
                 For j As Integer = 0 To DS.Supports.Count - 1
 
                     If DS.Supports(j).Type = SUppType.BSL Then
-                        If DS.Supports(j).FEsimulateAsbase() Then
+                        If DS.Supports(j).FEsimulateAsbase Then
                             Dim postProcessTriangles As New List(Of ResultTriangle)
 
                             postProcessTriangles = CreatePostProcessTriangles(url, DSindex, stg, DS)

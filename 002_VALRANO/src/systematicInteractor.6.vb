@@ -254,7 +254,7 @@ Partial Friend Class systematicInteractor
                 ActivateForStage(i)
                 ' The analysis types are exclusive. A type other than these three writes no extra
                 ' line.
-                If DS.Staging(0).S(i).AnalysisType = ProjectSettings3D.AnalysisType.CONSTRUCTIONandCONSOLIDATION Then
+                If DS.Staging(0).S(i).AnalysisType = DesignSection.StageAnalysisTypes.CoupledConsolidationAnalysis Then
                     Dim Nsteps As Integer
                     Dim dt As Double
                     Nsteps = 30
@@ -265,10 +265,10 @@ Partial Friend Class systematicInteractor
 
                     Call recordConsolidationboundaries(i, outputfile)
                 Else
-                    If DS.Staging(0).S(i).AnalysisType = ProjectSettings3D.AnalysisType.CONSTRUCTIONandSRF Then
+                    If DS.Staging(0).S(i).AnalysisType = DesignSection.StageAnalysisTypes.CphiReductionAnalysis Then
                         outputfile.WriteLine("StrengthReduction")
                     Else
-                        If DS.Staging(0).S(i).AnalysisType = ProjectSettings3D.AnalysisType.DYNAMIC Then
+                        If DS.Staging(0).S(i).AnalysisType = DesignSection.StageAnalysisTypes.DynamicAnalysis Then
                             outputfile.WriteLine("Dynamic " & DS.Staging(0).S(i).dynaN & " " & DS.Staging(0).S(i).dynaDt)
                         End If
                     End If

@@ -36,12 +36,12 @@ Public Class FormTests
     End Function
 
     ' Runs Open; when a form of type T shows, Act is done on it once (Act closes it).
-    Private Shared Sub OnDialog(Of T As Form)(ByVal Act As Action(Of T), ByVal Open As Action)
+    Private Shared Sub OnDialog(Of T As System.Windows.Forms.Form)(ByVal Act As Action(Of T), ByVal Open As Action)
         Dim Done As Boolean = False
-        Dim Tm As New Timer With {.Interval = 50}
+        Dim Tm As New System.Windows.Forms.Timer With {.Interval = 50}
         AddHandler Tm.Tick, Sub()
                                 If Done Then Exit Sub
-                                For Each F As Form In Application.OpenForms
+                                For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
                                     Dim D As T = TryCast(F, T)
                                     If D IsNot Nothing AndAlso D.Visible Then
                                         Done = True
@@ -61,8 +61,8 @@ Public Class FormTests
         Assert.True(Done, GetType(T).Name & " did not show")
     End Sub
 
-    Private Shared Function Row(ByVal G As DataGridView, ByVal Name As String) As DataGridViewRow
-        Return G.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = Name)
+    Private Shared Function Row(ByVal G As System.Windows.Forms.DataGridView, ByVal Name As String) As System.Windows.Forms.DataGridViewRow
+        Return G.Rows.Cast(Of System.Windows.Forms.DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = Name)
     End Function
 
     ' Job: the support editor that the command center and the warnings open. It shows the support's

@@ -121,3 +121,22 @@ Partial Module MOD_Walls
     End Sub
 
 End Module
+
+Partial Module MOD_Walls
+
+    ''' <summary>
+    ''' A steel beam of a wall section given by the user: it acts from Ztop down to Zbot with modulus E,
+    ''' inertia I and thickness t (material UserMatIndex); ERC1 and ERC2 are its end-rotation factors.
+    ''' </summary>
+    Public Structure UserBeam
+        Public Ztop As Double
+        Public Zbot As Double
+        Public E As Double
+        Public UserMatIndex As Integer
+        Public t As Double
+        Public I As Double
+        Public ERC1 As Double
+        Public ERC2 As Double
+    End Structure
+
+End Module

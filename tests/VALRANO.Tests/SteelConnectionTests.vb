@@ -1,0 +1,29 @@
+Public Class SteelConnectionTests
+
+    ' Job: steel connections (strut stub on a waler). A stub 10 in long is welded with 0.375 in
+    ' E70XX fillet welds over 4 x 10 = 40 in; its withdrawal strength by AISC 360 LRFD is
+    ' 0.75 x 0.6 x 70 x 0.707 x 0.375 x 40 = 334.06 kips, so 167.03 kips use half of it. The base
+    ' metal (tw 0.5 in, Fy 50 ksi) shears over half that length: 0.6 x 50 x 20 x 0.5 = 300 kips.
+    ' With the service code (ASD, omega 2.00) the weld gives 445.41 / 2 = 222.71 kips.
+    <Fact>
+    Public Sub StubWeldWithdrawalFollowsAisc360FilletWeldStrength()
+        Dim MyI As MODprojectInfo.ProjectInformation
+        ModMain.ResetProjectInfo(MyI, 1)
+        Dim CI As New MOD_SteelConnectionInstance.SteelConnectionInstance
+        CI.Stub_L = 10.0
+        CI.ConnectorWeld = 0.375
+        CI.WeldDesignation = 0
+        CI.ConnectorBeam.tw = 0.5
+        CI.ConnectorBeam.Fy = 50.0
+        Dim RES As New MOD_SteelConnectionData.SteelConnectionResults
+
+        MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.CalculateStubWeldAxialResistance(CI, RES, MyI, 4, 167.03)
+        Assert.Equal(334.06, Math.Round(RES.Stub_WeldResistanceProvided, 2), 6)
+        Assert.Equal(0.5, RES.Stub_WeldResistanceStressCheck, 3)
+        Assert.Equal(300.0, RES.Stub_AxialShearStrength, 6)
+
+        MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.CalculateStubWeldAxialResistance(CI, RES, MyI, 3, 167.03)
+        Assert.Equal(222.71, Math.Round(RES.Stub_WeldResistanceProvided, 2), 6)
+    End Sub
+
+End Class
