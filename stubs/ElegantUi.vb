@@ -192,9 +192,14 @@ Namespace Elegant.Ui
         End Property
     End Class
 
+    ''' <summary>The base of the text-editing controls: here the WinForms text box that edits the text.</summary>
+    Public Class TextEditorBasedControl(Of TEditor As System.Windows.Forms.Control)
+        Inherits System.Windows.Forms.TextBox
+    End Class
+
     ''' <summary>A text box; with LabelText set, the label fills the left part and the editor the right TextEditorWidth pixels.</summary>
     Public Class TextBox
-        Inherits System.Windows.Forms.TextBox
+        Inherits TextEditorBasedControl(Of System.Windows.Forms.TextBox)
         Implements Control
 
         Private _labelText As String = ""

@@ -466,7 +466,7 @@ ContinueHere2:
         WP.Clear()
 
         For i = 0 To n
-            WP.Add(New MOD_WallPerimeters.WallPerimeter())
+            WP.Add(New MOD_WallPerimeters.WallPerimeter(False, Nothing))
 
             indexALL = WPS(i).SEGS.Count - 1
 

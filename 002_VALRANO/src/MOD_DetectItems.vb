@@ -59,7 +59,7 @@ Module MOD_DetectItems
         ' hold N + 1 entries.
         For i = 0 To N
             'skip if a parametric retaining wall - the method to detect is employed later in this sub
-            If DS.Staging(i).MyWall.WallType <> MOD_WallTemplate.WallType.ParametricRetainingWall Then
+            If DS.Staging(i).MyWall.WallType <> E_WallType.RT_Wall Then
                 'test first the wall itself
                 If Xcur >= DS.Staging(i).MyWall.X And Xcur <= DS.Staging(i).MyWall.X + Math.Max(DS.Staging(i).MyWall.W, 0.5) Then
                     If Zcur <= DS.Staging(i).MyWall.Top And Zcur >= DS.Staging(i).MyWall.Top - DS.Staging(i).MyWall.L Then
@@ -95,7 +95,7 @@ Module MOD_DetectItems
                 Catch ex As Exception
 
                 End Try
-            ElseIf DS.Staging(i).MyWall.WallType = MOD_WallTemplate.WallType.ParametricRetainingWall Then
+            ElseIf DS.Staging(i).MyWall.WallType = E_WallType.RT_Wall Then
                 ' Parametric retaining walls use their own shape test instead of the rectangle.
                 Detected = MOD_RT_WALL.Detect_RT_Wall(DS.Staging(i).RT_Wal, Xcur, Zcur)
                 If Detected Then Block = i : Exit For

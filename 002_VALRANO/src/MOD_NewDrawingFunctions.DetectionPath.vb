@@ -5,7 +5,7 @@
 Partial Module MOD_NewDrawingFunctions
     Public Class DetectionPath
         Public GRP As New Drawing2D.GraphicsPath
-        Public IsSelected As Boolean
+        Public Property IsSelected As Boolean
 
         ''' <summary>Half-width in pixels of the band around the outline that still counts as a hit.</summary>
         Public Const DetectionTolerancePixels As Single = 4.0F

@@ -42,7 +42,7 @@ Module MOD_Wizard2D
             ' Any external raker stops generation before any stage is added.
             If DS.Supports.Count > 0 Then
                 For i = 0 To DS.Supports.Count - 1
-                    If DS.Supports(i).Type = STR_RAK.TYPE_RAKER.EXTERNAL Then Exit Sub
+                    If DS.Supports(i).Type = MOD_Supports.SupportType.Raker Then Exit Sub
                 Next
             End If
 
@@ -205,7 +205,7 @@ Module MOD_Wizard2D
                     If OptAdjustStrutELS = True Then  ' adjust strut elevation
                         If iTOP1 > 0 Then ' we have struts
                             For si = 0 To iTOP1
-                                If DS.Supports(si).Type <> STR_RAK.TYPE_RAKER.STRUT Then Continue For
+                                If DS.Supports(si).Type <> MOD_Supports.SupportType.Strut Then Continue For
                                 ' Only the first strut inside the band between the slab and
                                 ' ELSTRbot is lifted. The excavation level of its installation
                                 ' stage is then reset to the slab top, on the right as well when a
@@ -423,7 +423,7 @@ Module MOD_Wizard2D
                 If (OptAdjustStrutELs = True) Then  ' adjust strut elevation
                     If iTLOCAL > 0 Then ' we have struts
                         For iSUP = 0 To iTLOCAL
-                            If DS.Supports(iSUP).Type <> STR_RAK.TYPE_RAKER.STRUT Then Continue For
+                            If DS.Supports(iSUP).Type <> MOD_Supports.SupportType.Strut Then Continue For
                             If DS.Supports(iSUP).Z < ELTOP And DS.Supports(iSUP).Z > ELL(i) Then
                                 DS.Supports(iSUP).Z = ELTOP
                                 Dim iInstStage = DS.Supports(iSUP).ReturnInstallationStage()

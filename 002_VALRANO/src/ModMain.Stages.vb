@@ -1,5 +1,5 @@
 ' ModMain.Stages: inserting and deleting a construction stage of a design section (FRM_StageCoord),
-' and the global view of the project's design sections.
+' and the global views of the project's design sections and unit settings.
 Partial Module ModMain
 
     ''' <summary>The design sections of the current project (Project3D.DesignSections).</summary>
@@ -7,6 +7,14 @@ Partial Module ModMain
         Get
             If MOD_3D_Project.Project3D Is Nothing Then Return Nothing
             Return MOD_3D_Project.Project3D.DesignSections
+        End Get
+    End Property
+
+    ''' <summary>The unit settings of the current project (Project3D.GeneralInfo).</summary>
+    Public ReadOnly Property GeneralInfo As MODprojectInfo.ProjectInformation
+        Get
+            If MOD_3D_Project.Project3D Is Nothing Then Return New MODprojectInfo.ProjectInformation
+            Return MOD_3D_Project.Project3D.GeneralInfo
         End Get
     End Property
 

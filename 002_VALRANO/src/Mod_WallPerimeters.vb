@@ -1151,7 +1151,7 @@ L0:
             Else
                 Dim i As Integer
                 For i = 0 To SUR.Count - 1
-                    If SUR(i).Type = MOD_Surfaces3D.Surface_Type.Excavation Then
+                    If SUR(i).Type = MOD_Surfaces3D.Surface3D.Type_Excavation Then
                         If SUR(i).iPER = PER_Index Then
                             iFound = i
                             Exit For

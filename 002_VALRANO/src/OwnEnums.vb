@@ -76,12 +76,14 @@ Public Enum Water_Type
 End Enum
 
 ''' <summary>
-''' Stage.Drive_PressureMethod: 0 active pressures from the vertical soil stress, 1 minimum active,
-''' 3 the trapezoid (Hazen) envelope; the commands' other methods have their own codes from 17 on.
+''' Stage.Drive_PressureMethod: 0 active pressures from the vertical soil stress (the minimum
+''' active pressures are a stage option on top of it), 1 at rest, 3 the trapezoid (Hazen)
+''' envelope. The commands' other methods have their own codes from 17 on; the calculation has
+''' no envelope of its own for them, so they keep the active pressures of method 0.
 ''' </summary>
 Public Enum _DrivingMethod
     VerticalSoilStress = 0
-    MinimumActive = 1
+    MinimumActive = 0
     StrengthReduction = 17
     CutSlopeIntersection = 18
     Caquot_in1946 = 19

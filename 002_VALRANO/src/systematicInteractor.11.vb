@@ -233,7 +233,7 @@ Partial Friend Class systematicInteractor
 
                 For j As Integer = 0 To DS.Supports.Count - 1
 
-                    If DS.Supports(j).Type = SUppType.BSL Then
+                    If DS.Supports(j).Type = MOD_Supports.SupportType.Slab Then
                         If DS.Supports(j).FEsimulateAsbase Then
                             Dim postProcessTriangles As New List(Of ResultTriangle)
 

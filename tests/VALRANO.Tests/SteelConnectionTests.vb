@@ -4,7 +4,7 @@ Public Class SteelConnectionTests
     ' E70XX fillet welds over 4 x 10 = 40 in; its withdrawal strength by AISC 360 LRFD is
     ' 0.75 x 0.6 x 70 x 0.707 x 0.375 x 40 = 334.06 kips, so 167.03 kips use half of it. The base
     ' metal (tw 0.5 in, Fy 50 ksi) shears over half that length: 0.6 x 50 x 20 x 0.5 = 300 kips.
-    ' With the service code (ASD, omega 2.00) the weld gives 445.41 / 2 = 222.71 kips.
+    ' With the service code (ASD, omega 2.00) the weld gives 445.41 / 2 = 222.705 kips.
     <Fact>
     Public Sub StubWeldWithdrawalFollowsAisc360FilletWeldStrength()
         Dim MyI As MODprojectInfo.ProjectInformation
@@ -23,7 +23,7 @@ Public Class SteelConnectionTests
         Assert.Equal(300.0, RES.Stub_AxialShearStrength, 6)
 
         MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.CalculateStubWeldAxialResistance(CI, RES, MyI, 3, 167.03)
-        Assert.Equal(222.71, Math.Round(RES.Stub_WeldResistanceProvided, 2), 6)
+        Assert.Equal(222.705, RES.Stub_WeldResistanceProvided, 6)
     End Sub
 
 End Class
