@@ -161,7 +161,7 @@ Partial Friend Class FRM_liningSections
         updateGraphics()
     End Sub
 
-    Private Sub click_GAL_Linings(sender As Object, e As GallerySelectedItemChangedEventArgs)
+    Private Sub click_GAL_Linings(sender As Object, e As GallerySelectedItemChangedEventArgs) Handles GAL_Linings.SelectedItemChanged
         Dim txt As String = sender.SelectedItem.TooltipText.ToString()
         Dim catName As String = sender.SelectedItem.CategoryName.ToString()
 

@@ -171,7 +171,7 @@ Partial Module MOD_3D_Project
 
         Public StageNumber As Int32 = -1 'Shows which stage is active
         Public D3_Levels() As Double
-        Public D3_CurrentLevel As Integer
+        Public D3_CurrentLevel As Integer = -1
         Public Frame3DisCalculated As Boolean = False
         Public FmaxSupports As Double
         Public MapRef As New MapReference

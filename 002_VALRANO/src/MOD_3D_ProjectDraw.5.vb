@@ -135,7 +135,7 @@ Partial Module MOD_3D_ProjectDraw
                 ' H and BF are the drawn outer and inner section widths. A flat W shape shows its
                 ' depth and clear web depth, while an upright W shows flange width and web
                 ' thickness with a dashed inner line. Other section types leave both at 0.
-                If MyStrut.BM.Type = eSections.W Then
+                If MyStrut.BM.Type = BeamType.WSection Then
                     If MyStrut.BM.IsFlat Then
                         H = MyStrut.BM.D
                         BF = MyStrut.BM.D - 2 * MyStrut.BM.tf
@@ -146,7 +146,7 @@ Partial Module MOD_3D_ProjectDraw
                         MyPenCJ.DashStyle = Drawing2D.DashStyle.Dash
                     End If
 
-                ElseIf MyStrut.BM.Type = eSections.C Then
+                ElseIf MyStrut.BM.Type = BeamType.UChannel Then
                     H = MyStrut.BM.D
                     BF = MyStrut.BM.D - 2 * MyStrut.BM.tP
                     MyPenCJ.DashStyle = Drawing2D.DashStyle.Dash

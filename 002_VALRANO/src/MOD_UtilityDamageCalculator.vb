@@ -22,7 +22,7 @@ Module MOD_UtilityDamageCalculator
                 If Ut.ExamineDisplacements Then
                     Dim res As New LineResults3d
                     res = UtilityDamageCalculator.GenerateResultsForUtilityItemLineAllStages(Ut, DL, nST)
-                    res.OWNER_TYPE = RESULTS_OWNER_TYPE.UTILITY_ITEM_LINE_SEGMENT
+                    res.OWNER_TYPE = LineResults3d.OWNER_TYPE_UTILITY_FULL
                     res.TAG_OWNER = Ut.TAG
                     res.MyRef.Index1 = n
                     P3.LineDisplacementResults.Add(res)

@@ -62,7 +62,7 @@ Partial Module MOD_Walls
         MyW.Beam.T = 10.0#
         MyW.Beam.tf = 1.0#
         MyW.Beam.tw = 1.0#
-        MyW.Beam.Type = WideFlangeTypes.W_Beam
+        MyW.Beam.Type = BeamType.WSection
         MyW.Beam.IsComposite = False
         MyW.Beam.IsCustom = False
         MyW.Beam.IsFlat = False

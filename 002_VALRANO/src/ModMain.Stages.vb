@@ -1,5 +1,5 @@
 ' ModMain.Stages: inserting and deleting a construction stage of a design section (FRM_StageCoord),
-' and the global views of the project's design sections and unit settings.
+' and the global views of the project's design sections, unit settings and program version.
 Partial Module ModMain
 
     ''' <summary>The design sections of the current project (Project3D.DesignSections).</summary>
@@ -15,6 +15,13 @@ Partial Module ModMain
         Get
             If MOD_3D_Project.Project3D Is Nothing Then Return New MODprojectInfo.ProjectInformation
             Return MOD_3D_Project.Project3D.GeneralInfo
+        End Get
+    End Property
+
+    ''' <summary>The version of the program as the hardware key stores it (MyVersion as text); a key of another version counts as absent.</summary>
+    Public ReadOnly Property VerDes As String
+        Get
+            Return MyVersion.ToString(Globalization.CultureInfo.InvariantCulture)
         End Get
     End Property
 

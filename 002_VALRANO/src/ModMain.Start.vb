@@ -3,7 +3,8 @@ Partial Module ModMain
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
     ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports,
-    ''' soil, boring, soil codes and one design section, then the main window.
+    ''' soil, boring, soil codes, one design section and the default plan (perimeters and surfaces), then the main
+    ''' window.
     ''' </summary>
     <STAThread>
     Public Sub Main()
@@ -31,6 +32,8 @@ Partial Module ModMain
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.UpdateAllInModel(True)
         nDesignSection = 0
 
         MyMainForm = New FormMainNew

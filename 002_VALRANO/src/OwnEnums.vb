@@ -234,3 +234,91 @@ End Enum
 Public Enum SymbolStyle
     DrawLine135 = 5
 End Enum
+
+''' <summary>SteelBeam.Type of the king piles of a combined sheet pile wall: wide flange (HEA, HEB, IPE) as BeamType, 7 narrow-flange IPN beams.</summary>
+Public Enum SteelBeamTypes
+    HEA_HEB_IPE = BeamType.WSection
+    IPN = 7
+End Enum
+
+''' <summary>ExtrudedStructure.DamageAnalysisMode: 0 not assessed, 2 assessed from the global (3D) settlements, as Building.DamageAnalysisMode.</summary>
+Public Enum CbeExtrudedStructureDamageAnalysisMode
+    IGNORE = 0
+    ASSESS_TWO_CRITERIA = 2
+End Enum
+
+''' <summary>SubwayAlignment.Type: 1 a utility line (0 a subway line).</summary>
+Public Enum ENUM_LineType
+    utility = 1
+End Enum
+
+''' <summary>The station template being placed in the plan view (tempShapeType): 2 a station along a subway line.</summary>
+Public Enum EnumTemplateShape
+    stationsubway = 2
+End Enum
+
+''' <summary>
+''' Support.Type as the finite-element model reads it (MOD_Supports.SupportType): tieback, strut,
+''' raker (axial only), slab, fixed (elastic) support, spring section, wale support (elastic
+''' incremental), 7 a row of piles (the support's own pile, MyPile).
+''' </summary>
+Public Enum stiType
+    tieBack = SupportType.Tieback
+    strut = SupportType.Strut
+    strutOnlyAxial = SupportType.Raker
+    RakerTypeBase = SupportType.Slab
+    ElasticSupport = SupportType.FixedSupport
+    springSection = SupportType.Spring
+    elasticIncremental = SupportType.WALE
+    pileRow = 7
+End Enum
+
+''' <summary>Support.Type 7: a support made of a row of piles (Support.MyPile), the older form of a support element.</summary>
+Public Enum SupportTypes
+    ISOLATED_PILES_OLD_WAY = stiType.pileRow
+End Enum
+
+''' <summary>
+''' Support.Type as the code factors on support reactions group it: temporary anchors (tiebacks),
+''' temporary braces (struts), permanent braces (slabs), permanent anchors (fixed supports),
+''' anchor groups (wale supports) and rows of piles.
+''' </summary>
+Public Enum eSupportType
+    TEMP_ANCHOR = SupportType.Tieback
+    TEMP_BRACE = SupportType.Strut
+    PERM_BRACE = SupportType.Slab
+    PERM_ANCHOR = SupportType.FixedSupport
+    ANCHOR_GROUP = SupportType.WALE
+    ROW_PILES = stiType.pileRow
+End Enum
+
+''' <summary>
+''' Support.Type of the supports of a gravity (RT) wall, in the order of the support types:
+''' plane anchorages (tiebacks), ICE anchorages (struts), SAND anchorages (rakers), soldier
+''' anchorages (slabs), helical anchors in compression and in tension.
+''' </summary>
+Public Enum support_types
+    Anchor_Plane = 0
+    Anchor_ICE = 1
+    Anchor_SAND = 2
+    Anchor_Soldier = 3
+    Anchor_Helical_P = 4
+    Anchor_Helical_T = 5
+End Enum
+
+''' <summary>RT_Wall.GeneralType of the walls on piles, beyond the types 0 to 4 of RT_GeneralTypes: 5 a pile or barrette wall.</summary>
+Public Enum RT_Type
+    PileOrBarrette = 5
+End Enum
+
+''' <summary>RT_Wall.GeneralType of the pile walls that carry supports: 6 contiguous piles, 7 a single anchored pile wall.</summary>
+Public Enum ZwType
+    ContiguousPileWall = 6
+    SingleAnchoredPileWall = 7
+End Enum
+
+''' <summary>RT_Wall.GeneralType of the quay walls: 3 a quay wall (RT_GeneralTypes.Quay), 8 a sheet-pile quay wall.</summary>
+Public Enum GeneralWalls
+    QUAY = RT_GeneralTypes.Quay
+    SHEET_PILE_QUAY = 8
+End Enum

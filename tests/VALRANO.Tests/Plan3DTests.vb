@@ -1,0 +1,39 @@
+Imports VALRANO.calnotoCad
+
+Public Class Plan3DTests
+
+    ' Job: the 3D wizard sets a design section on the ground model. The ground is flat at 100 and
+    ' the wall top at 98, so the wall, the stage surfaces and the supports rise by 2; the soil
+    ' layers and the water stay where the borings put them.
+    <Fact>
+    Public Sub SectionIsSetOnTheGroundModel()
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.nDesignSection = 0
+        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(0)
+        DS.Staging(0).MyWall.X = 50
+        DS.Staging(0).MyWall.Y = 50
+        DS.Staging(0).MyWall.Top = 98
+        DS.Supports.Add(New MOD_Supports.Support With {.Z = 95})
+        Dim S0 As MOD_StageClass.Stage = DS.Staging(0).S(0)
+        Dim SurfaceY As Double = S0.SurfaceL(0).Y
+        Dim WaterZ As Double = S0.Water.Z
+
+        Dim Ground As New MOD_Surfaces3D.Surface3D
+        Ground.TopoPoints = New TopoPointCollection
+        For Each c In {New Double() {0, 0}, New Double() {100, 0}, New Double() {100, 100}, New Double() {0, 100}, New Double() {30, 60}}
+            Ground.TopoPoints.Points.Add(New sVector3(c(0), c(1), 100))
+        Next
+        Ground.SetSurfaceDTMwithoutGrid()
+
+        MOD_3D_Wizard.WizardDeepEX3D.MoveDesignSectionForTopoGround(DS, Ground.GetDtm(), P3)
+
+        Assert.Equal(100.0, DS.Staging(0).MyWall.Top, 9)
+        Assert.Equal(SurfaceY + 2, S0.SurfaceL(0).Y, 9)
+        Assert.Equal(97.0, DS.Supports(0).Z, 9)
+        Assert.Equal(WaterZ, S0.Water.Z, 9)
+    End Sub
+
+End Class
