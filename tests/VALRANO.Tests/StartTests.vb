@@ -1,5 +1,8 @@
 Imports System.Threading
 
+' The tests share the program's global project and its windows, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The program's start (ModMain.Main) as a user runs it: the licence check answers "not licensed"
 ''' through the stand-ins (the cloud service refuses the stored log-in, no key is found), the program
@@ -15,6 +18,9 @@ Public Class StartTests
         MOD_DeepEXcloud.DXremote.actCode = "code"
         MOD_DeepEXcloud.DXremote.SaveToFile(ModMain.ParentDirectory & MOD_DeepEXcloud.DXremote.Fname)
 
+        ' A fresh process starts with an empty global project.
+        MOD_3D_Project.Project3D = New MOD_3D_Project.Project3D_Deep
+        ModMain.MyMainForm = Nothing
         Dim Failure As Exception = Nothing
         Dim T As New Thread(Sub()
                                 Try
@@ -27,7 +33,9 @@ Public Class StartTests
         T.Start()
         Dim Deadline As Date = Now.AddSeconds(60)
         While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline And Failure Is Nothing
-            Thread.Sleep(200)
+            Thread.Sleep(2000)
+            ' The refusal is shown in a message box: the user presses Enter.
+            If ModMain.MyMainForm Is Nothing Then Process.Start("xdotool", "key Return").WaitForExit()
         End While
         Assert.Null(Failure)
         Dim Main As FormMainNew = ModMain.MyMainForm
