@@ -2,7 +2,7 @@ Partial Module ModMain
 
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
-    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, tunnel lining,
+    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, concrete tunnel lining,
     ''' soil, boring, soil codes, one design section and the default plan (perimeters and surfaces), then the main
     ''' window.
     ''' </summary>
@@ -28,7 +28,7 @@ Partial Module ModMain
         P3.Struts(0) = New MOD_Struts.Strut
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
-        P3.Linings.Add(New MOD_Tunnels.LiningSection)
+        P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
         ReDim P3.Soils(0)
         P3.Soils(0) = New MODsoils.Soil
         P3.Borings.Add(New MOD_BoringClass.Boring())
