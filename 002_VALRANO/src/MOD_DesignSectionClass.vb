@@ -8,8 +8,8 @@ Module MOD_DesignSectionClass
     ''' </summary>
     Public Enum ItemTypes
         None = 0
-        Support = 1
-        SupportElement = 2
+        Support = 99
+        SupportElement = 112
         Tunnel = 3
         TunnelGrade = 4
         ExcavationAreaFace = 5
@@ -20,8 +20,8 @@ Module MOD_DesignSectionClass
     ''' <summary>Item kinds as the FE model names them; the values match ItemTypes.</summary>
     Public Enum enum_AllItems
         none = 0
-        support = 1
-        supportElement = 2
+        support = 99
+        supportElement = 112
         tunnel = 3
         heelBlock = 7
     End Enum
@@ -41,7 +41,7 @@ Module MOD_DesignSectionClass
     ''' </summary>
     Public Class DesignSectionTagManager
         Public Const SupportPrefix As String = "SUP_"
-        Public Const SupportElementPrefix As String = "SE_"
+        Public Const SupportElementPrefix As String = "SUPE_"
         Public Const TunnelPrefix As String = "TUN_"
         Public Const HeelBlockPrefix As String = "HB_"
         Public SupportCounter As Integer
