@@ -29,8 +29,10 @@ Partial Module ModMain
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
         P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
-        ReDim P3.Soils(0)
+        ' The default boring's layer uses soil 1 (soil 0 is the boring's empty top entry).
+        ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Soil 1"}
         P3.Borings.Add(New MOD_BoringClass.Boring())
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
