@@ -88,6 +88,7 @@ Public Class Main
                 modelBuilder.inputStages(filename + "/stages.txt")
                 modelBuilder.inputWaterStages(filename + "/flowstages.txt")
                 AnalysisResults = modelBuilder.RunMultistageAnalysis()
+                e.Result = AnalysisResults
                 Dim timespend As Double = Date.Now.Subtract(StartDateAndTime).TotalSeconds
                 ' The progress value carries the analysis result.
                 ' backgroundProcessWorker_ProgressChanged stores it as the exit code, so this must
@@ -120,7 +121,8 @@ Public Class Main
         End If
     End Sub
     Private Sub backgroundProcessWorker_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
-        ' Every progress report overwrites the exit code, including reports made by FemSolver
+        ' Every progress report overwrites AnalysisResults (the worker's own result replaces it at the
+        ' end), including reports made by FemSolver
         ' through the worker.
         AnalysisResults = e.ProgressPercentage
         ' Every ReportProgress call must pass a non-null user state, or this line throws.
@@ -151,6 +153,9 @@ Public Class Main
         FileClose(1)
         ' The process ends here with the analysis result as its exit code, so nothing after the
         ' worker finishes runs.
+        ' Progress messages may be handled after the worker has finished, so the analysis result
+        ' itself is the exit code.
+        If e.Error Is Nothing AndAlso Not e.Cancelled AndAlso e.Result IsNot Nothing Then AnalysisResults = e.Result
         Environment.Exit(AnalysisResults)
     End Sub
     Public Sub read()
