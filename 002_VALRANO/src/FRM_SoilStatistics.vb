@@ -35,7 +35,7 @@ Public Class FRM_SoilStatistics
         ReDim MySoils(MyNsoils)
         Dim i As Integer
         For i = 1 To MyNsoils
-            MySoils(i) = Project3D.Soils(i)
+            Project3D.Soils(i).CopyTo(MySoils(i))
         Next
 
 
@@ -81,7 +81,7 @@ Public Class FRM_SoilStatistics
         MyNsoils = Nsoils
         For i = 1 To NumSoils
             SoilsList.Items.Add(Project3D.Soils(i).Name)
-            MySoils(i) = Project3D.Soils(i)
+            Project3D.Soils(i).CopyTo(MySoils(i))
         Next
 
     End Sub
@@ -832,7 +832,8 @@ Public Class FRM_SoilStatistics
         For i = 1 To Nsoils
             Project3D.Soils(i) = MySoils(i)
         Next
-        ' Slot 0 is not filled by the loop. It gets the colour of soil 1.
+        ' Slot 0 is not filled by the loop: a new soil with the colour of soil 1.
+        Project3D.Soils(0) = New MODsoils.Soil
         Project3D.Soils(0).Color = Project3D.Soils(1).Color
 
     End Sub

@@ -232,11 +232,11 @@ Module MOD_DesignSectionClass
         ''' <summary>
         ''' A new section has one wall (the default wall instance) with one stage (Stage 0): level
         ''' ground at the wall top on both sides, reaching one wall length away, water at the wall
-        ''' toe and the base wall active.
+        ''' toe (9.81 kN/m3 of water, in the project's unit) and the base wall active.
         ''' </summary>
         Public Sub New()
             Dim H As New MOD_StageHolders.StageHolder
-            H.Water = New MODwater.GroundWater
+            H.Water = New MODwater.GroundWater With {.g = MODsoils.UnitWeightFromKNm3(9.81, MOD_3D_Project.Project3D.GeneralInfo.UnitSystem)}
             H.MyWall.SetDefault()
             Dim X As Double = H.MyWall.X, Top As Double = H.MyWall.Top, Wd As Double = H.MyWall.W()
             Dim S As New MOD_StageClass.Stage

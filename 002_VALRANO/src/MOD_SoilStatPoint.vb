@@ -102,8 +102,8 @@ Module MOD_SoilStatPoint
         End Function
 
         ''' <summary>
-        ''' AVE is the mean from FindAverage. Sqrt of a square equals the absolute difference, so
-        ''' values 2, 4 and 9 with AVE 5 give (3 + 1 + 4) / 3 = 2.67. An empty list gives 0 / 0 =
+        ''' AVE is the mean from FindAverage. The standard deviation of the points about it, so
+        ''' values 2, 4 and 9 with AVE 5 give Sqrt((9 + 1 + 16) / 3) = 2.94. An empty list gives
         ''' NaN.
         ''' </summary>
         Public Shared Function FindStandardDeviation(ByRef v As List(Of SoilStatPoint), ByRef AVE As Double) As Double
@@ -111,9 +111,9 @@ Module MOD_SoilStatPoint
             Dim w As Double
             Dim Q As Double
             For i = 0 To M
-                Q += Math.Sqrt((v.Item(i).VAL - AVE) ^ 2)
+                Q += (v.Item(i).VAL - AVE) ^ 2
             Next
-            w = Q / (M + 1)
+            w = Math.Sqrt(Q / (M + 1))
             Return w
         End Function
 

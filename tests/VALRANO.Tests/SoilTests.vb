@@ -14,9 +14,9 @@ Public Class SoilTests
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1"}
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
@@ -117,6 +117,78 @@ Public Class SoilTests
         Assert.Equal(uToe, W.WpresL(5, n), 9)
         Assert.Equal(uToe, W.WpresR(5, n), 9)
         Assert.True(W.WpresL(2, n) < 5 * gw)
+    End Sub
+
+    ' Job: the statistics of the project's soils (Project -> Soil statistics..., FRM_SoilStatistics).
+    ' Three soils, of which the sand varies in friction (STD 3 degrees, limits 2 STD below and
+    ' above) and the clay in undrained strength (STD 10): the dialog lists the three soils, shows
+    ' each soil's values with only its varying rows open for input, and OK keeps them.
+    <Fact>
+    Public Sub SoilStatisticsDialogShowsTheStatisticsOfEachSoil()
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ReDim P3.Soils(3)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .VAR_FR = True, .STD_Fr = 3, .LIMmD_Fr = 2, .LIMmU_Fr = 2}
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Gravel"}
+        P3.Soils(3) = New MODsoils.Soil With {.Name = "Clay", .SoilType = 1, .VAR_Su = True, .STD_Su = 10, .LIMmD_Su = 1.5, .LIMmU_Su = 2.5}
+        Dim Seen As New List(Of String)
+        Dim Failure As Exception = Nothing
+        Dim T As New Threading.Thread(
+            Sub()
+                Try
+                    Dim Tick As New Timer With {.Interval = 300}
+                    AddHandler Tick.Tick,
+                        Sub()
+                            Dim F = Application.OpenForms.OfType(Of FRM_SoilStatistics).FirstOrDefault()
+                            If F Is Nothing OrElse Not F.Visible Then Exit Sub
+                            Tick.Stop()
+                            Dim Txt = Function(n As String) F.Controls.Find(n, True)(0)
+                            Dim L = CType(Txt("SoilsList"), ListBox)
+                            Seen.Add(String.Join(",", L.Items.Cast(Of Object)))
+                            For Each k In {0, 2}
+                                L.SelectedIndex = k
+                                Seen.Add(String.Join(",", {"TXT_STD_fr", "TXT_LIMmD_fr", "TXT_LIMmU_fr", "TXT_STD_Su", "TXT_LIMmD_Su", "TXT_LIMmU_Su"}.Select(Function(n) Txt(n).Text)))
+                                Seen.Add(Txt("TXT_STD_fr").Enabled & "," & Txt("TXT_STD_Su").Enabled)
+                            Next
+                            CType(Txt("BTNOk"), Button).PerformClick()
+                        End Sub
+                    Tick.Start()
+                    Dim Dialog As New FRM_SoilStatistics()
+                    Tick.Dispose()
+                Catch ex As Exception
+                    Failure = ex
+                End Try
+            End Sub)
+        T.SetApartmentState(Threading.ApartmentState.STA)
+        T.Start()
+        Assert.True(T.Join(60000), "the dialog did not close")
+        Assert.Null(Failure)
+        Assert.Equal({"Sand,Gravel,Clay", "3,2,2,0,0,0", "True,False", "0,0,0,10,1.5,2.5", "False,True"}, Seen.ToArray())
+        Assert.Equal(3, MODsoils.Nsoils)
+        Assert.Equal(3.0, P3.Soils(1).STD_Fr)
+        Assert.Equal(10.0, P3.Soils(3).STD_Su)
+    End Sub
+
+    ' Job: the report of a statistical soil estimation (SoilStatisticReportGen). Three friction
+    ' estimates of 30, 32 and 37 degrees: mean 33, standard deviation Sqrt((9 + 1 + 16) / 3) = 2.944,
+    ' smallest 30, largest 37.
+    <Fact>
+    Public Sub SoilStatisticsReportGivesMeanAndStandardDeviationOfThePoints()
+        Dim MyI As New MODprojectInfo.ProjectInformation
+        ModMain.ResetProjectInfo(MyI, 2)
+        Dim D As New MOD_SoilEquationList.SoilDistributionSet With {.ItemType = MOD_SoilStatPoint.SoilStatPoint.Item_Friction}
+        For Each v In {30.0, 32.0, 37.0}
+            D.Points.Add(New MOD_SoilStatPoint.SoilStatPoint With {.VAL = v, .ItemType = MOD_SoilStatPoint.SoilStatPoint.Item_Friction})
+        Next
+        Dim EstSet As New MOD_SoilEquationList.SoilEstimationSet With {.Name = "Sands"}
+        EstSet.DistributionSets.Add(D)
+        Dim Txt = New MOD_SoilStatisticReportGen.SoilStatisticReportGen().GenerateReportDistributionSets(EstSet, New List(Of MOD_BoringClass.Boring), Nothing, MyI)
+        Assert.Contains("Number of points: 3", Txt)
+        Assert.Contains("Average: 33 deg", Txt)
+        Assert.Contains("Standard deviation: 2.944 deg", Txt)
+        Assert.Contains("Minimum: 30 deg", Txt)
+        Assert.Contains("Maximum: 37 deg", Txt)
     End Sub
 
 End Class
