@@ -119,12 +119,9 @@ Public Class SoilTests
         Assert.True(W.WpresL(2, n) < 5 * gw)
     End Sub
 
-    ' Job: the statistics of the project's soils (Project -> Soil statistics..., FRM_SoilStatistics).
     ' Three soils, of which the sand varies in friction (STD 3 degrees, limits 2 STD below and
-    ' above) and the clay in undrained strength (STD 10): the dialog lists the three soils, shows
-    ' each soil's values with only its varying rows open for input, and OK keeps them.
-    <Fact>
-    Public Sub SoilStatisticsDialogShowsTheStatisticsOfEachSoil()
+    ' above) and the clay in undrained strength (STD 10).
+    Private Shared Function ThreeSoilProject() As MOD_3D_Project.Project3D_Deep
         Dim P3 As New MOD_3D_Project.Project3D_Deep
         MOD_3D_Project.Project3D = P3
         ReDim P3.Soils(3)
@@ -132,7 +129,12 @@ Public Class SoilTests
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .VAR_FR = True, .STD_Fr = 3, .LIMmD_Fr = 2, .LIMmU_Fr = 2}
         P3.Soils(2) = New MODsoils.Soil With {.Name = "Gravel"}
         P3.Soils(3) = New MODsoils.Soil With {.Name = "Clay", .SoilType = 1, .VAR_Su = True, .STD_Su = 10, .LIMmD_Su = 1.5, .LIMmU_Su = 2.5}
-        Dim Seen As New List(Of String)
+        Return P3
+    End Function
+
+    ' Opens Project -> Soil statistics... as the main window does (the dialog shows itself) and,
+    ' once it is on screen, lets User work its controls (found by name); User closes it.
+    Private Shared Sub UseSoilStatisticsDialog(ByVal User As Action(Of Func(Of String, Control)))
         Dim Failure As Exception = Nothing
         Dim T As New Threading.Thread(
             Sub()
@@ -143,15 +145,7 @@ Public Class SoilTests
                             Dim F = Application.OpenForms.OfType(Of FRM_SoilStatistics).FirstOrDefault()
                             If F Is Nothing OrElse Not F.Visible Then Exit Sub
                             Tick.Stop()
-                            Dim Txt = Function(n As String) F.Controls.Find(n, True)(0)
-                            Dim L = CType(Txt("SoilsList"), ListBox)
-                            Seen.Add(String.Join(",", L.Items.Cast(Of Object)))
-                            For Each k In {0, 2}
-                                L.SelectedIndex = k
-                                Seen.Add(String.Join(",", {"TXT_STD_fr", "TXT_LIMmD_fr", "TXT_LIMmU_fr", "TXT_STD_Su", "TXT_LIMmD_Su", "TXT_LIMmU_Su"}.Select(Function(n) Txt(n).Text)))
-                                Seen.Add(Txt("TXT_STD_fr").Enabled & "," & Txt("TXT_STD_Su").Enabled)
-                            Next
-                            CType(Txt("BTNOk"), Button).PerformClick()
+                            User(Function(n As String) F.Controls.Find(n, True)(0))
                         End Sub
                     Tick.Start()
                     Dim Dialog As New FRM_SoilStatistics()
@@ -164,9 +158,47 @@ Public Class SoilTests
         T.Start()
         Assert.True(T.Join(60000), "the dialog did not close")
         Assert.Null(Failure)
+    End Sub
+
+    ' Job: the statistics of the project's soils (Project -> Soil statistics..., FRM_SoilStatistics).
+    ' The dialog lists the three soils, shows each soil's values with only its varying rows open
+    ' for input, and OK keeps them.
+    <Fact>
+    Public Sub SoilStatisticsDialogShowsTheStatisticsOfEachSoil()
+        Dim P3 = ThreeSoilProject()
+        Dim Seen As New List(Of String)
+        UseSoilStatisticsDialog(
+            Sub(C)
+                Dim L = CType(C("SoilsList"), ListBox)
+                Seen.Add(String.Join(",", L.Items.Cast(Of Object)))
+                For Each k In {0, 2}
+                    L.SelectedIndex = k
+                    Seen.Add(String.Join(",", {"TXT_STD_fr", "TXT_LIMmD_fr", "TXT_LIMmU_fr", "TXT_STD_Su", "TXT_LIMmD_Su", "TXT_LIMmU_Su"}.Select(Function(n) C(n).Text)))
+                    Seen.Add(C("TXT_STD_fr").Enabled & "," & C("TXT_STD_Su").Enabled)
+                Next
+                CType(C("BTNOk"), Button).PerformClick()
+            End Sub)
         Assert.Equal({"Sand,Gravel,Clay", "3,2,2,0,0,0", "True,False", "0,0,0,10,1.5,2.5", "False,True"}, Seen.ToArray())
         Assert.Equal(3, MODsoils.Nsoils)
         Assert.Equal(3.0, P3.Soils(1).STD_Fr)
+        Assert.Equal(10.0, P3.Soils(3).STD_Su)
+    End Sub
+
+    ' The dialog edits copies of the soils: the gravel's settings (friction varying, no values)
+    ' applied to all soils and then Cancel leave the project's soils as they were.
+    <Fact>
+    Public Sub SoilStatisticsDialogCancelKeepsTheProjectSoils()
+        Dim P3 = ThreeSoilProject()
+        UseSoilStatisticsDialog(
+            Sub(C)
+                CType(C("SoilsList"), ListBox).SelectedIndex = 1
+                CType(C("CHK_Fr"), CheckBox).Checked = True
+                CType(C("Button1"), Button).PerformClick()
+                CType(C("BTNCancel"), Button).PerformClick()
+            End Sub)
+        Assert.Equal(3.0, P3.Soils(1).STD_Fr)
+        Assert.False(P3.Soils(2).VAR_FR)
+        Assert.True(P3.Soils(3).VAR_Su)
         Assert.Equal(10.0, P3.Soils(3).STD_Su)
     End Sub
 
