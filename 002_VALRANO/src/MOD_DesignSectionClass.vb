@@ -1380,7 +1380,7 @@ Module MOD_DesignSectionClass
         Public Sub ApplyOnlyLEM()
             If Not UseConventional AndAlso Not UseSprings AndAlso Not UseFE Then UseConventional = True
         End Sub
-        ''' <summary>Passes each wall's position and dimensions to its results.</summary>
+        ''' <summary>Passes each wall's position, dimensions and spacings (total, active, passive, water: those of its wall section) to its results.</summary>
         Public Sub PassWallInstanceToResultsAllWalls(ByRef P3 As MOD_3D_Project.Project3D_Deep)
             For Each H As MOD_StageHolders.StageHolder In Staging
                 H.Wres.x = H.MyWall.X
@@ -1388,6 +1388,8 @@ Module MOD_DesignSectionClass
                 H.Wres.Top = H.MyWall.Top
                 H.Wres.L = H.MyWall.L
                 H.Wres.S = H.MyWall.S()
+                Dim WS As MOD_Walls.Wall = P3.WallSections(InRange(H.MyWall.MyWallIndex, P3.WallSections))
+                H.Wres.Sact = WS.Sact : H.Wres.Spass = WS.Spass : H.Wres.Swater = WS.Swater
             Next
         End Sub
         Public Sub ResetOtherResults()

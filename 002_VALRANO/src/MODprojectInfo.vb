@@ -34,7 +34,7 @@ Module MODprojectInfo
         Public ConvFY As Double     ' steel strength to stress
         Public ConvE As Double      ' modulus to stress
         Public ConvG As Double      ' water unit weight to force / length^3
-        Public ConvEA As Double     ' section area (in UnitA) to length^2
+        Public ConvEA As Double     ' UnitD^2 in a UnitL^2 (length^2 to section dimension^2)
         Public ConvC As Double      ' cohesion / stress to kPa-like base (stress of the app)
         Public ConvAE As Double     ' area for stress checks (UnitA to UnitD^2)
         Public ConvWLtoF As Double  ' member weight (UnitWDL) to force per length

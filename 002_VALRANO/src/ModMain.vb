@@ -7,7 +7,7 @@
 Partial Module ModMain
 
     ' ---------------------------------------------------------------- start-up globals
-    Public ParentDirectory As String = AppDomain.CurrentDomain.BaseDirectory   ' program folder, ends with the path separator
+    Public ParentDirectory As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar   ' program folder, ends with the path separator
     Public MyProgName As String = "VALRANO"
     Public MyVersion As Double = 1.0
     Public TemporaryFilesDirectory As String = "TempFiles\"
@@ -249,7 +249,7 @@ Partial Module ModMain
             ' derived factors
             .ConvLD = 1.0# / .ConvDX        ' length to section dimension
             .ConvDC = .ConvDX               ' bar spacing is given in the section dimension unit
-            .ConvEA = .ConvDX * .ConvDX     ' section area to length^2
+            .ConvEA = .ConvLD * .ConvLD     ' E*I in UnitE*UnitI times ConvE / ConvEA is force*UnitD^2 (kN-cm2 in SI), as the wall deflections integrate in UnitD
             .ConvAE = .ConvDX * .ConvDX     ' dimension^2 to length^2
         End With
     End Sub
