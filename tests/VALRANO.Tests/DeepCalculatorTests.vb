@@ -89,4 +89,48 @@ Public Class DeepCalculatorTests
         Assert.StartsWith("Change wall type", W(0).ValueRec)
     End Sub
 
+    ' Job: the analysis of a design section (Calculate, DeepCalculator.CalculateALLnew) on the
+    ' new section with its default sheet-pile wall, dug by text commands to 2 and then 4 below
+    ' the ground at 100 (Sand: phi 32, dry gamma 19 above the water at the wall toe, Ka =
+    ' tan^2(29) = 0.3073, Kp = 1/Ka). Free earth cantilever of stage 2: zero shear y = H sqrt(Ka) /
+    ' (sqrt(Kp) - sqrt(Ka)) = 1.774 below the dig, Mmax = gamma (Ka (H + y)^3 - Kp y^3) / 6 =
+    ' 129.8 kN-m/m; the top deflection is the
+    ' moment area about the top of the wall above the zero-moment point over EI (E 200,000 MPa x
+    ' Ixx 100 cm4/m = 200 kN-m2/m), in cm. The required wall is the lightest sheet pile of the
+    ' section table whose stress check passes: PZ 22 (107 kg/m2, 973 cm3/m).
+    <Fact>
+    Public Sub CantileverSheetPileWallStagesMatchTheFreeEarthSolution()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        DS.AddStage(P3)
+        For n As Integer = 1 To 2
+            Dim Cmd As New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (2 * n))
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, Cmd, P3.DesignSections, 0, n, False)
+        Next
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        Dim Ka As Double = Math.Tan((45 - 16) * Math.PI / 180) ^ 2, Kp As Double = 1 / Ka, H As Double = 4, g As Double = 19
+        Dim y As Double = H * Math.Sqrt(Ka) / (Math.Sqrt(Kp) - Math.Sqrt(Ka))
+        Dim Mmax As Double = g * (Ka * (H + y) ^ 3 - Kp * y ^ 3) / 6
+        Dim iMax As Integer = 0
+        For i As Integer = 0 To R.Nd
+            If Math.Abs(R.M(i, 2)) > Math.Abs(R.M(iMax, 2)) Then iMax = i
+        Next
+        Assert.Equal(Mmax, Math.Abs(R.M(iMax, 2)), Mmax * 0.01)
+        Assert.Equal(96 - y, R.EL(iMax), 0.35)
+
+        Dim z0 As Double = H + H / ((Kp / Ka) ^ (1 / 3.0) - 1), Area As Double = 0, nz As Integer = 10000
+        For k As Integer = 0 To nz - 1
+            Dim z As Double = (k + 0.5) * z0 / nz
+            Area += Math.Max(g * (Ka * z ^ 3 - Kp * Math.Max(z - H, 0) ^ 3) / 6, 0) * z * z0 / nz
+        Next
+        Assert.Equal(Area / 200 * 100, Math.Abs(R.dx(0, 2)), Area / 200 * 100 * 0.03)
+
+        Assert.True(DS.ReqWall_IsDetermined(0))
+        Assert.Equal("PZ 22", DS.ReqWall(0).Sheet.Designation)
+    End Sub
+
 End Class

@@ -117,8 +117,9 @@ Public Class ReportTests
         Next
     End Sub
 
-    ' One sand, boring 1 of it from elevation 100, and a section built by the wizard without its
-    ' dialog: ground at 100, dig to 88, water at 95, tiebacks at 97 and 93, 6 of embedment.
+    ' One sand, boring 1 of it from elevation 100, named tieback and strut sections (the wizard
+    ' lists them by name), and a section built by the wizard without its dialog: ground at 100,
+    ' dig to 88, water at 95, tiebacks at 97 and 93, 6 of embedment.
     Private Shared Function WizardSection(ByRef P3 As MOD_3D_Project.Project3D_Deep) As DesignSection
         P3 = New MOD_3D_Project.Project3D_Deep
         MOD_3D_Project.Project3D = P3
@@ -128,9 +129,9 @@ Public Class ReportTests
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1"}
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
