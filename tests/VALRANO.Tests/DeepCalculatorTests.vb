@@ -133,4 +133,30 @@ Public Class DeepCalculatorTests
         Assert.Equal("PZ 22", DS.ReqWall(0).Sheet.Designation)
     End Sub
 
+    ' The wizard's section is analysed in every stage it builds: ground at 100, one tieback at 98,
+    ' dig to 96. Its wall stands in each stage, so each dug stage has moments; the tieback holds
+    ' the wall once it is installed and carries nothing before.
+    <Fact>
+    Public Sub WizardTiebackSectionIsAnalysedInEveryStage()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        P3.Tiebacks(0).Name = "Tieback 1"
+        P3.Struts(0).Name = "Strut 1"
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 94.0, New List(Of Double) From {98.0}, 2.5, 4.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres, SP As MOD_Supports.Support = DS.Supports(0)
+        Assert.Equal(3, DS.GetNumberOfStages())
+        For n As Integer = 1 To 3
+            Assert.True(DS.Staging(0).S(n).AnyWallIsActive)
+            Dim Mmax As Double = Enumerable.Range(0, R.Nd + 1).Max(Function(i) Math.Abs(R.M(i, n)))
+            Assert.True(Mmax > 1.0, "stage " & n & " has no moments")
+        Next
+        Assert.False(SP.IsActive(1))
+        Assert.Equal(0.0, CDbl(SP.Fx(1)), 9)
+        Assert.True(SP.IsActive(3))
+        Assert.True(Math.Abs(CDbl(SP.Fx(3))) > 1.0)
+    End Sub
+
 End Class
