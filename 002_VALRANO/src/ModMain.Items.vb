@@ -3,7 +3,18 @@
 Partial Module ModMain
 
     Public MyMainForm As FormMainNew
-    Public MyReports() As PrintReport        ' report and print options of the project (ReportForm edits them)
+    Public MyReports() As PrintReport = DefaultPrintReports()        ' report and print options of the project (ReportForm edits them)
+
+    ''' <summary>The report options of a new project: one report with one graph of the wall results, given the default options (SetDefaultPrintReports).</summary>
+    Private Function DefaultPrintReports() As PrintReport()
+        Dim REP(0) As PrintReport
+        ReDim REP(0).graph(0)
+        REP(0).graph(0).Line1 = "Wall results"
+        REP(0).graph(0).Line2 = " "
+        REP(0).nSTEP = 2
+        SetDefaultPrintReports(REP)
+        Return REP
+    End Function
 
     ''' <summary>
     ''' Converts a support with U: position, lengths and spacing as lengths, the rod radius as a
