@@ -452,20 +452,23 @@ Module MOD_SteelBeams
 
     ''' <summary>Sets the fields of a boxed steel section from texts in the order of TextFields (numbers in invariant form).</summary>
     Private Sub SetFieldsFromTexts(ByRef Box As Object, ByVal T() As String)
+        ' Written through a ValueType reference: handed on as Object the boxed section would be copied first.
+        Dim Target As ValueType = CType(Box, ValueType)
         For i As Integer = 0 To Math.Min(T.Length, TextFields.Length) - 1
             Dim F As Reflection.FieldInfo = GetType(SteelBeam).GetField(TextFields(i))
             Dim S As String = T(i)
             If F.FieldType Is GetType(String) Then
-                F.SetValue(Box, S.Trim)
+                F.SetValue(Target, S.Trim)
             ElseIf F.FieldType Is GetType(Boolean) Then
                 Dim B As Boolean
-                If Boolean.TryParse(S.Trim, B) Then F.SetValue(Box, B) Else F.SetValue(Box, Val(S) <> 0)
+                If Boolean.TryParse(S.Trim, B) Then F.SetValue(Target, B) Else F.SetValue(Target, Val(S) <> 0)
             Else
                 Dim D As Double
                 If Not Double.TryParse(S, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, D) Then D = Val(S)
-                F.SetValue(Box, Convert.ChangeType(D, F.FieldType, Globalization.CultureInfo.InvariantCulture))
+                F.SetValue(Target, Convert.ChangeType(D, F.FieldType, Globalization.CultureInfo.InvariantCulture))
             End If
         Next
+        Box = Target
     End Sub
 
     ''' <summary>

@@ -281,14 +281,17 @@ Partial Module ModMain
     End Sub
 
     ''' <summary>Copies every public field of A into B (same type); arrays are copied, not shared.</summary>
-    Friend Sub CopyPublicFields(ByVal A As Object, ByVal B As Object)
+    Friend Sub CopyPublicFields(ByVal A As Object, ByRef B As Object)
+        ' A boxed structure is written through a ValueType reference: handed on as Object it would be copied first.
+        Dim Target As ValueType = TryCast(B, ValueType)
         For Each Fi As Reflection.FieldInfo In A.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
             If Fi.IsInitOnly OrElse Fi.IsLiteral Then Continue For
             Dim V As Object = Fi.GetValue(A)
             Dim Arr As Array = TryCast(V, Array)
             If Arr IsNot Nothing Then V = Arr.Clone()
-            Fi.SetValue(B, V)
+            If Target IsNot Nothing Then Fi.SetValue(Target, V) Else Fi.SetValue(B, V)
         Next
+        If Target IsNot Nothing Then B = Target
     End Sub
 
 

@@ -159,4 +159,20 @@ Public Class DeepCalculatorTests
         Assert.True(Math.Abs(CDbl(SP.Fx(3))) > 1.0)
     End Sub
 
+    ' The steel section tables that the wall and strut designs search: W14X48 of the US table
+    ' (inches) read into an SI project is the W360X72 of the metric table: Ixx 484 in4 = 484 x
+    ' 2.54^4 = 20,146 cm4, A 14.1 in2 = 91.0 cm2, d 13.8 in = 35.05 cm.
+    <Fact>
+    Public Sub SteelSectionTablesGiveTheSectionInTheProjectUnits()
+        Dim US As New MOD_SteelBeams.SteelBeam, SI As New MOD_SteelBeams.SteelBeam
+        Assert.True(MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W14X48", US, False, 2, True))
+        Assert.True(MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W360X72", SI, True, 2, True))
+        For Each BM In {US, SI}
+            Assert.Equal(484 * 2.54 ^ 4, BM.Ixx, 484 * 2.54 ^ 4 * 0.001)
+            Assert.Equal(14.1 * 2.54 ^ 2, BM.A, 0.1)
+            Assert.Equal(13.8 * 2.54, BM.D, 0.01)
+        Next
+        Assert.False(MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W99X1", SI, True, 2, True))
+    End Sub
+
 End Class
