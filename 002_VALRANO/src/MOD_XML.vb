@@ -384,9 +384,9 @@ Module MOD_XML
         Next
     End Sub
 
-    Private Sub ReadSimpleFields(Of T)(ByRef Item As T, ByRef node As XmlNode)
-        Dim O As Object = Item
-        If O Is Nothing Then O = Activator.CreateInstance(GetType(T))
+    Private Sub ReadSimpleFields(Of T As Structure)(ByRef Item As T, ByRef node As XmlNode)
+        ' The boxed structure is written through a ValueType reference: handed on as Object it would be copied first.
+        Dim O As ValueType = Item
         Dim TP As Type = O.GetType
         For Each c As XmlNode In node.ChildNodes
             If c.NodeType <> XmlNodeType.Element Then Continue For

@@ -161,7 +161,8 @@ Public Class DeepCalculatorTests
 
     ' The steel section tables that the wall and strut designs search: W14X48 of the US table
     ' (inches) read into an SI project is the W360X72 of the metric table: Ixx 484 in4 = 484 x
-    ' 2.54^4 = 20,146 cm4, A 14.1 in2 = 91.0 cm2, d 13.8 in = 35.05 cm.
+    ' 2.54^4 = 20,146 cm4, A 14.1 in2 = 91.0 cm2, d 13.8 in = 35.05 cm; the section read back from
+    ' the project file is the same.
     <Fact>
     Public Sub SteelSectionTablesGiveTheSectionInTheProjectUnits()
         Dim US As New MOD_SteelBeams.SteelBeam, SI As New MOD_SteelBeams.SteelBeam
@@ -173,6 +174,18 @@ Public Class DeepCalculatorTests
             Assert.Equal(13.8 * 2.54, BM.D, 0.01)
         Next
         Assert.False(MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W99X1", SI, True, 2, True))
+
+        ' and the section is kept in the project file
+        Dim sb As New System.Text.StringBuilder
+        Using w = System.Xml.XmlWriter.Create(sb)
+            MOD_XML.WriteSteelBeamToXML(SI, w, "Beam", "0")
+        End Using
+        Dim Doc As New System.Xml.XmlDocument
+        Doc.LoadXml(sb.ToString)
+        Dim Back As New MOD_SteelBeams.SteelBeam
+        MOD_XML.ReadSteelBeamFromXML(Back, Doc.DocumentElement)
+        Assert.Equal("W360X72", Back.DES)
+        Assert.Equal(SI.Ixx, Back.Ixx, 9)
     End Sub
 
 End Class
