@@ -7,7 +7,7 @@
 Partial Module ModMain
 
     ' ---------------------------------------------------------------- start-up globals
-    Public ParentDirectory As String = AppDomain.CurrentDomain.BaseDirectory   ' program folder, ends with the path separator
+    Public ParentDirectory As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar   ' program folder, ends with the path separator
     Public MyProgName As String = "VALRANO"
     Public MyVersion As Double = 1.0
     Public TemporaryFilesDirectory As String = "TempFiles\"
@@ -249,7 +249,7 @@ Partial Module ModMain
             ' derived factors
             .ConvLD = 1.0# / .ConvDX        ' length to section dimension
             .ConvDC = .ConvDX               ' bar spacing is given in the section dimension unit
-            .ConvEA = .ConvDX * .ConvDX     ' section area to length^2
+            .ConvEA = .ConvLD * .ConvLD     ' E*I in UnitE*UnitI times ConvE / ConvEA is force*UnitD^2 (kN-cm2 in SI), as the wall deflections integrate in UnitD
             .ConvAE = .ConvDX * .ConvDX     ' dimension^2 to length^2
         End With
     End Sub
@@ -281,14 +281,17 @@ Partial Module ModMain
     End Sub
 
     ''' <summary>Copies every public field of A into B (same type); arrays are copied, not shared.</summary>
-    Friend Sub CopyPublicFields(ByVal A As Object, ByVal B As Object)
+    Friend Sub CopyPublicFields(ByVal A As Object, ByRef B As Object)
+        ' A boxed structure is written through a ValueType reference: handed on as Object it would be copied first.
+        Dim Target As ValueType = TryCast(B, ValueType)
         For Each Fi As Reflection.FieldInfo In A.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
             If Fi.IsInitOnly OrElse Fi.IsLiteral Then Continue For
             Dim V As Object = Fi.GetValue(A)
             Dim Arr As Array = TryCast(V, Array)
             If Arr IsNot Nothing Then V = Arr.Clone()
-            Fi.SetValue(B, V)
+            If Target IsNot Nothing Then Fi.SetValue(Target, V) Else Fi.SetValue(B, V)
         Next
+        If Target IsNot Nothing Then B = Target
     End Sub
 
 
