@@ -110,7 +110,8 @@ Public Class TunnelTests
                     Bd.Foot(fi, fj) = New MOD_Buildings.BuildingFooting With {.x = 50 + 20 * fi, .y = -5 + 10 * fj, .z = New Double() {100}}
                 Next
             Next
-            Dim RES As New List(Of MOD_BuildingDamage.BuildingWallSettlementResults)
+            ' the wall results go to the building's own list, as CalculateAllBuildings hands them on
+            Dim RES As List(Of MOD_BuildingDamage.BuildingWallSettlementResults) = Bd.WallDamageResults
             Dim Calc As New MOD_BuildingDamageCalculator.BuildingDamageCalculator
             Calc.CalculateBuildingDamageAllStages(Bd, RES, P3.DesignSections, Nothing, Nothing, P3, Nothing)
 
