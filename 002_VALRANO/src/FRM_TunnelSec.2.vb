@@ -63,8 +63,9 @@ Partial Public Class FRM_TunnelSec
             RBTN_Delete1.Enabled = True
             BTN_CLONE.Enabled = True
         End If
-        ' Modal; the code below runs only after OK or Cancel hides the form, which is why those
-        ' buttons call Hide and not Close, so L can still be read.
+        ' Modal; the code below runs only after OK or Cancel ends the dialog (DialogResult, which hides
+        ' it without validating the fields or disposing it, and gives the main window back), so L can
+        ' still be read.
         Me.ShowDialog()
         If GetVals Then
             ' The caller's list is refilled with fresh clones of the working list, not the working
@@ -260,7 +261,7 @@ Partial Public Class FRM_TunnelSec
     ''' Failures, such as no section being selected, are ignored; the list box text is updated to
     ''' keep it matching the name.
     ''' </summary>
-    Private Sub TXT_Name_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_Name_Validated(sender As Object, e As EventArgs) Handles TXT_Name.Validated
         Try
             ErrorProvider1.SetError(sender, "")
             L(LST.SelectedIndex).Name = sender.Text
@@ -270,7 +271,7 @@ Partial Public Class FRM_TunnelSec
         End Try
     End Sub
 
-    Private Sub TXT_r_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_r_Validating(sender As Object, e As CancelEventArgs) Handles TXT_CirR.Validating
         Try
             ValidatePositiveNumber(sender)
             ' Any exception, from the check or the conversion, cancels validation so focus stays
@@ -309,7 +310,7 @@ Partial Public Class FRM_TunnelSec
         End Try
     End Sub
 
-    Private Sub TXT_HS_b_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_HS_b_Validating(sender As Object, e As CancelEventArgs) Handles TXT_HS_B.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
@@ -323,7 +324,7 @@ Partial Public Class FRM_TunnelSec
         End Try
     End Sub
 
-    Private Sub TXT_HS_H_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_HS_H_Validating(sender As Object, e As CancelEventArgs) Handles TXT_HS_H.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
@@ -384,7 +385,7 @@ Partial Public Class FRM_TunnelSec
         End Try
     End Sub
 
-    Private Sub CBX_SHAPE_TYPE_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_SHAPE_TYPE_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_SHAPE_TYPE.SelectedIndexChanged
         ' Runs before the IsUpdating check so the visible page follows the combo even while
         ' UpdateFRM is filling the form.
         UpdateBoxes()
@@ -398,22 +399,22 @@ Partial Public Class FRM_TunnelSec
         UpdateFRM(L(i))
     End Sub
 
-    Private Sub BTNOk_Click(sender As Object, e As EventArgs)
+    Private Sub BTNOk_Click(sender As Object, e As EventArgs) Handles BTNOk.Click
         GetVals = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
-    Private Sub LST_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub LST_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LST.SelectedIndexChanged
         Dim i As Integer = LST.SelectedIndex
         If i < 0 Then Return
         UpdateFRM(L(i))
     End Sub
 
-    Private Sub BTNCancel_Click(sender As Object, e As EventArgs)
-        Me.Hide()
+    Private Sub BTNCancel_Click(sender As Object, e As EventArgs) Handles BTNCancel.Click
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
-    Private Sub New_TunnelSection_Click(sender As Object, e As EventArgs)
+    Private Sub New_TunnelSection_Click(sender As Object, e As EventArgs) Handles RBTN_New1.Click
         PAN_MAIN.Enabled = True
 
         Dim ls As New TunnelSection(True)
@@ -430,7 +431,7 @@ Partial Public Class FRM_TunnelSec
         BTN_CLONE.Enabled = True
     End Sub
 
-    Private Sub RBTN_Delete_TunnelSection_Click(sender As Object, e As EventArgs)
+    Private Sub RBTN_Delete_TunnelSection_Click(sender As Object, e As EventArgs) Handles RBTN_Delete1.Click
         Dim i As Integer = LST.SelectedIndex
         If i < 0 Then Return
         ' Removed at the same index from both to keep L and LST in step.
@@ -443,7 +444,7 @@ Partial Public Class FRM_TunnelSec
         End If
     End Sub
 
-    Private Sub BTN_CLONE_TunnelSexction_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_CLONE_TunnelSexction_Click(sender As Object, e As EventArgs) Handles BTN_CLONE.Click
 
         Dim i As Integer = LST.SelectedIndex
 
@@ -460,7 +461,7 @@ Partial Public Class FRM_TunnelSec
 
     End Sub
 
-    Private Sub CHK_CircHasInitialLining_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub CHK_CircHasInitialLining_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CircHasInitialLining.CheckedChanged
 
         GRP_circ_InitialLining.Visible = CHK_CircHasInitialLining.Checked
         If LST.SelectedIndex > -1 Then
@@ -468,20 +469,20 @@ Partial Public Class FRM_TunnelSec
         End If
     End Sub
 
-    Private Sub CBX_cirFinalLining_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_cirFinalLining_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_cirFinalLining.SelectedIndexChanged
         If LST.SelectedIndex > -1 Then
             L(LST.SelectedIndex).LiningId_final = CBX_cirFinalLining.SelectedIndex
         End If
 
     End Sub
 
-    Private Sub CBX_cirInitialLining_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_cirInitialLining_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_cirInitialLining.SelectedIndexChanged
         If LST.SelectedIndex > -1 Then
             L(LST.SelectedIndex).LiningId_Initial = CBX_cirInitialLining.SelectedIndex
         End If
     End Sub
 
-    Private Sub BTN_editLiningSections_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_editLiningSections_Click(sender As Object, e As EventArgs) Handles BTN_Circ_edit_Final_I.Click
         ' Max(0, ...) opens the editor at the first lining when nothing is selected.
         Dim I As Integer = Max(0, CBX_cirFinalLining.SelectedIndex)
         '' controllo non dia nothing

@@ -121,7 +121,7 @@ Partial Public Class FRM_TunnelSec
 
 #Region "user defined section"
 
-    Private Sub DrawUserDefinedTunnel(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DrawUserDefinedTunnel(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click
         Dim i As Integer = LST.SelectedIndex
         If i < 0 Then
             Exit Sub
@@ -166,7 +166,7 @@ Partial Public Class FRM_TunnelSec
 
         End Try
     End Sub
-    Private Sub TXT_H_Validated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TXT_H_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_CirR.Validated, TXT_HS_B.Validated, TXT_HS_H.Validated, TXT_HS_r.Validated, TXT_Rec_B.Validated, TXT_Rec_H.Validated, TXT_OVAL_rH.Validated, TXT_OVAL_rV.Validated, TXT_Oval_H.Validated
         ' Validated only fires when Validating was not cancelled, so this clears a previous error.
         ErrorProvider1.SetError(sender, "")
     End Sub
@@ -498,7 +498,7 @@ Partial Public Class FRM_TunnelSec
     ''' Redraws the current section on every tick. This keeps the canvas current after edits and
     ''' repaints.
     ''' </summary>
-    Private Sub RenderTimer_Tick(sender As Object, e As EventArgs)
+    Private Sub RenderTimer_Tick(sender As Object, e As EventArgs) Handles RenderTimer.Tick
 
         drawCad()
 

@@ -21,7 +21,7 @@ Partial Public Class FRM_TunnelSec
 
 
     End Sub
-    Private Sub DGV_Segments_CellContentClick(sender As Object, e As System.EventArgs) 
+    Private Sub DGV_Segments_CellContentClick(sender As Object, e As System.EventArgs) Handles DGV_segments.CellContentClick
 
         If DGV_segments.SelectedRows.Count < 1 Then
             GRPB_segmentLining.Enabled = False
@@ -76,7 +76,7 @@ Partial Public Class FRM_TunnelSec
 
 
     End Sub
-    Private Sub DGV_segments_SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DGV_segments_SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DGV_segments.SelectionChanged
         If DGV_segments.SelectedRows.Count > 0 Then
             Me.Cadwindow.selectedSegment = DGV_segments.SelectedRows(0).Index
         Else
@@ -84,7 +84,7 @@ Partial Public Class FRM_TunnelSec
             Me.Cadwindow.selectedSegment = -1
         End If
     End Sub
-    Private Sub BTN_SEG_add_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_SEG_add_Click(sender As Object, e As EventArgs) Handles BTN_SEG_add.Click
         ' The new lining is named from the row count and takes the first section in the combo. It
         ' is then saved at once to the selected segment, so a segment row must be selected.
         DGV_linings.Rows.Add(New String() {"Lining" + (DGV_linings.Rows.Count + 1).ToString, DGV_USER_SECTION.Items(0), "edit"})
@@ -92,7 +92,7 @@ Partial Public Class FRM_TunnelSec
         Dim idx As Integer = DGV_segments.SelectedRows(0).Index
         FormToLinings(idx)
     End Sub
-    Private Sub BTN_SEG_delete_Click(sender As Object, e As System.EventArgs)
+    Private Sub BTN_SEG_delete_Click(sender As Object, e As System.EventArgs) Handles BTN_SEG_delete.Click
 
 
         For Each c As Object In DGV_linings.SelectedCells
@@ -104,7 +104,7 @@ Partial Public Class FRM_TunnelSec
         Dim idx As Integer = DGV_segments.SelectedRows(0).Index
         FormToLinings(idx)
     End Sub
-    Private Sub DGV_linings_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub DGV_linings_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV_linings.CellContentClick
 
         If Me.fire_linings Then
             ' Only clicks in the name column trigger a write-back of the grid.
@@ -168,7 +168,7 @@ Partial Public Class FRM_TunnelSec
 
 
     End Sub
-    Private Sub DGV_User_linings_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs)
+    Private Sub DGV_User_linings_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles DGV_linings.EditingControlShowing
         If DGV_linings.CurrentCell.ColumnIndex = 1 Then
             Dim comboBox As ComboBox = CType(e.Control, ComboBox)
             If comboBox IsNot Nothing Then
@@ -197,7 +197,7 @@ Partial Public Class FRM_TunnelSec
             End If
         End If
     End Sub
-    Private Sub DGV_linings_CellContentClick_1(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub DGV_linings_CellContentClick_1(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV_linings.CellContentClick
         Dim dgv As Object = CType(sender, DataGridView)
         If TypeOf (dgv.Columns(e.ColumnIndex)) Is DataGridViewButtonColumn Then
             Dim ffff As Integer

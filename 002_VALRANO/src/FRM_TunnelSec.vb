@@ -23,6 +23,15 @@ Partial Public Class FRM_TunnelSec
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
+    'Form overrides dispose to clean up the component list (the render timer stops with it).
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then components.Dispose()
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' WithEvents lets handlers bind through Handles clauses, so assigning another control to any
     ''' of these fields moves those handlers onto the new control and detaches them from the old

@@ -341,7 +341,7 @@ Partial Class FRM_liningSections
     ''' Writes the form back into the selected copy, then recalculates its properties, then redraws,
     ''' so the graphics show the updated values.
     ''' </summary>
-    Private Sub cbxchanges(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cbxchanges(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_ConcMat.SelectedIndexChanged, CBX_RebarMat.SelectedIndexChanged, CBX_Rbot.SelectedIndexChanged, CBX_Rtop.SelectedIndexChanged
         If RunAfterInitialization Then
             loadFormToSection()
             liningstemp(LST.SelectedIndex).CalculatePropertieS()

@@ -13,7 +13,7 @@ Partial Friend Class FRM_liningSections
     ''' All handlers index liningstemp with LST.SelectedIndex, so a list item must be selected
     ''' before any of them run.
     ''' </summary>
-    Private Sub TXT_Name_TextChanged(sender As Object, e As EventArgs)
+    Private Sub TXT_Name_TextChanged(sender As Object, e As EventArgs) Handles TXT_Name.Validated
         Dim ok As Boolean = True
 
         For i As Integer = 0 To liningstemp.Count - 1
@@ -38,7 +38,7 @@ Partial Friend Class FRM_liningSections
         LST.Items.Item(LST.SelectedIndex) = TXT_Name.Text
     End Sub
 
-    Private Sub TXT_TextChanged(sender As Object, e As EventArgs)
+    Private Sub TXT_TextChanged(sender As Object, e As EventArgs) Handles TXT_wc.Validated, TXT_Ws.Validated, TXT_Cbot.Validated, TXT_Ctop.Validated, TXT_Sbot.Validated, TXT_Stop.Validated
 
         ' Non-numeric or negative input is replaced with 0 rather than rejected. Zero itself
         ' passes, so 0 is an accepted value.
@@ -125,7 +125,7 @@ Partial Friend Class FRM_liningSections
         updateGraphics()
     End Sub
 
-    Private Sub TXT_tp_TextChanged(sender As Object, e As EventArgs)
+    Private Sub TXT_tp_TextChanged(sender As Object, e As EventArgs) Handles TXT_tp.Validated
         If Not IsNumeric(sender.text) Then
             MsgBox("Use numerical value.")
 
@@ -144,7 +144,7 @@ Partial Friend Class FRM_liningSections
     End Sub
 
 
-    Private Sub TXT_user_TextChanged(sender As Object, e As EventArgs)
+    Private Sub TXT_user_TextChanged(sender As Object, e As EventArgs) Handles TXT_user_E.Validated, TXT_user_I.Validated, TXT_user_A.Validated, TXT_user_Th.Validated
         If Not IsNumeric(sender.text) Then
             MsgBox("Use numerical value.")
 
@@ -266,7 +266,7 @@ Partial Friend Class FRM_liningSections
             TABCL_options.TabPages.RemoveAt(TABCL_options.TabPages.Count - 1)
         End While
     End Sub
-    Private Sub BTNOk_Click(sender As Object, e As EventArgs)
+    Private Sub BTNOk_Click(sender As Object, e As EventArgs) Handles BTNOk.Click
         ' Every section is recalculated, not just the edited one, before the list is stored in the
         ' project.
         For i As Integer = 0 To liningstemp.Count - 1
@@ -277,7 +277,7 @@ Partial Friend Class FRM_liningSections
         Project3D.Linings = liningstemp
         Me.Close()
     End Sub
-    Private Sub BTNCancel_Click(sender As Object, e As EventArgs)
+    Private Sub BTNCancel_Click(sender As Object, e As EventArgs) Handles BTNCancel.Click
 
         Me.Close()
 

@@ -14,7 +14,7 @@ Partial Class FRM_liningSections
     Private WithEvents TXT_user_Th As Elegant.Ui.TextBox
     Private WithEvents TXT_Luy As Elegant.Ui.TextBox
 
-    Private Sub LST_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub LST_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles LST.SelectedIndexChanged
         If LST.SelectedIndex > -1 Then
             LoadSectionToForm(liningstemp(LST.SelectedIndex))
             updateGraphics()
@@ -25,7 +25,7 @@ Partial Class FRM_liningSections
     ''' Picks the lowest free default name, e.g. with "New section 1" and "New section 2" present it
     ''' adds "New section 3".
     ''' </summary>
-    Private Sub AddSection_Click(sender As Object, e As System.EventArgs)
+    Private Sub AddSection_Click(sender As Object, e As System.EventArgs) Handles RBTN_New1.Click
         Dim cont = 1
 
         While True
@@ -56,7 +56,7 @@ Partial Class FRM_liningSections
         Me.Panel3LAG.Visible = CHK_UseLagging.Checked
     End Sub
 
-    Private Sub BTN_CLONE_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub BTN_CLONE_Click(sender As System.Object, e As System.EventArgs) Handles BTN_CLONE.Click
 
 
         If Me.LST.SelectedIndex > -1 Then
@@ -68,7 +68,7 @@ Partial Class FRM_liningSections
 
     End Sub
 
-    Private Sub DeleteSection_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub DeleteSection_Click(sender As System.Object, e As System.EventArgs) Handles RBTN_Delete1.Click
 
         ' At least one section is always kept.
         If liningstemp.Count = 1 Then
@@ -186,13 +186,13 @@ Partial Class FRM_liningSections
     End Sub
 
 
-    Private Sub DrawWindow_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs)
+    Private Sub DrawWindow_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles DrawWindow.Paint
         If LST.SelectedIndex > -1 Then
             liningstemp(LST.SelectedIndex).draw2DSection(DrawWindow, e.Graphics)
         End If
     End Sub
 
-    Private Sub BTN_GenerateEnvelope_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub BTN_GenerateEnvelope_Click(sender As System.Object, e As System.EventArgs) Handles BTN_GenerateEnvelope.Click
         ' Any failure is caught silently, leaving the chart empty after clearCurves.
         Try
 

@@ -109,7 +109,7 @@ Public Class FormMainNew
                                                Dim F As New FRM_3DStruts(0, Project3D.Struts3D, Project3D)
                                            End Sub)
         Entry(MenuProject, "Tunnel wizard...", Sub()
-                                                   Dim F As New Tunnel_Wizard(Project3D.DesignSections(nDesignSection), True)
+                                                   Dim F As New Tunnel_Wizard(Project3D.DesignSections(nDesignSection))
                                                    F.ShowDialog()
                                                End Sub)
         Entry(MenuProject, "Tunnel sections...", Sub()

@@ -826,11 +826,11 @@ Module MOD_Tunnels
         Public Overridable Function copyme() As LiningSection
             Return DirectCast(Me.MemberwiseClone, LiningSection)
         End Function
-        ''' <summary>Modulus of material Index of a material list of the project (0 when missing).</summary>
+        ''' <summary>Modulus of material Index of a material list of the project in stress units (the list's E, UnitE, times ConvE; 0 when missing).</summary>
         Protected Shared Function MaterialE(ByVal L As Object, ByVal Index As Integer) As Double
             Try
                 If L Is Nothing OrElse Index < 0 OrElse Index > L.GetUpperBound(0) Then Return 0
-                Return CDbl(L(Index).E)
+                Return CDbl(L(Index).E) * ConvE()
             Catch ex As Exception
                 Return 0
             End Try
@@ -843,6 +843,10 @@ Module MOD_Tunnels
             Catch ex As Exception
                 Return 1
             End Try
+        End Function
+        Protected Shared Function ConvE() As Double
+            Dim c As Double = MOD_3D_Project.Project3D.GeneralInfo.ConvE
+            Return If(c > 0, c, 1.0#)
         End Function
         Protected Shared Function ConvDX() As Double
             Dim c As Double = MOD_3D_Project.Project3D.GeneralInfo.ConvDX
@@ -909,13 +913,22 @@ Module MOD_Tunnels
         Public intersec As Double
         Public Styp As Integer
 
+        ''' <summary>A new lining has a two layer wire mesh (top, bottom) still to be given, as the lining editor loads and saves it.</summary>
         Public Sub New()
             type = 0
+            conventional2layer = True
+            Reinforcement.AddRange({New ReinforcementSet, New ReinforcementSet})
         End Sub
         Public Sub New(ByVal _name As String)
-            MyBase.New(_name)
-            type = 0
+            Me.New()
+            name = _name
         End Sub
+        ''' <summary>A copy with its own reinforcement list.</summary>
+        Public Overrides Function copyme() As LiningSection
+            Dim c As reinforcedConcreteLining = DirectCast(MyBase.copyme, reinforcedConcreteLining)
+            c.Reinforcement = New List(Of ReinforcementSet)(Reinforcement)
+            Return c
+        End Function
         Public Sub addReinrforcement(ByRef d As List(Of ReinforcementSet))
             Reinforcement.Clear()
             If d IsNot Nothing Then Reinforcement.AddRange(d)
@@ -953,7 +966,7 @@ Module MOD_Tunnels
             Eeq = Ec
             Dim sp As Double = If(Srib > 0, Srib, 1)
             If hasrib Then
-                Dim Es As Double = If(rib.BM.E > 0, rib.BM.E, MaterialE(MOD_3D_Project.Project3D.Steel, steelribid))
+                Dim Es As Double = If(rib.BM.E > 0, rib.BM.E * ConvE(), MaterialE(MOD_3D_Project.Project3D.Steel, steelribid))
                 Dim n As Double = If(Ec > 0, Es / Ec, 1)
                 Aeq += n * rib.BM.A * c ^ 2 / sp
                 Ieq += n * rib.BM.Ixx * c ^ 4 / sp
@@ -998,7 +1011,7 @@ Module MOD_Tunnels
             heq = rib.BM.D * c
             Aeq = rib.BM.A * c ^ 2 / sp
             Ieq = rib.BM.Ixx * c ^ 4 / sp
-            Eeq = If(rib.BM.E > 0, rib.BM.E, MaterialE(MOD_3D_Project.Project3D.Steel, steelribid))
+            Eeq = If(rib.BM.E > 0, rib.BM.E * ConvE(), MaterialE(MOD_3D_Project.Project3D.Steel, steelribid))
         End Sub
     End Class
 

@@ -23,7 +23,7 @@ Partial Module ModMain
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
         ReDim P3.Struts(0)
         P3.Struts(0) = New MOD_Struts.Strut
         ReDim P3.HelicalAnchors(0)
