@@ -123,4 +123,34 @@ Public Class TunnelTests
         Next
     End Sub
 
+    ' Job: drawdown settlements. The tunnel of 1 % volume loss is permeable (water drawn down to it),
+    ' the water table at elevation 95 in the sand: through the program's stage routine the water
+    ' level over the tunnel falls to its axis (Dupuit curve, elevation 80) and rises with distance
+    ' back towards 95, and the surface settles more than by the volume loss alone.
+    <Fact>
+    Public Sub PermeableTunnelDrawsTheWaterDownAndAddsSettlement()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS As DesignSection = NewProject(P3)
+        Dim T As TunnelInstance = NewTunnel(P3, DS, 0.01)
+        Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(0)
+        ST.TunnelOpts.PerformAnalysis = True
+        ST.Water.Z = 95
+        ST.Water.Zexc = 95
+        T.WaterBoundaries = 1
+        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateTunnelSettlementsAllStages(DS, P3.Borings(1), P3.Soils, P3)
+
+        Dim R As MOD_TunnelSettlementCalcs.TunnelSettlementResults2D = DS.TunnelSettlementResults(0)
+        Assert.Equal(R.P.Count, R.ELw.Count)
+        Dim iAxis As Integer = 0
+        For k = 0 To R.P.Count - 1
+            If Math.Abs(R.P(k).X - 60) < Math.Abs(R.P(iAxis).X - 60) Then iAxis = k
+        Next
+        Assert.InRange(R.ELw(iAxis), 79.0, 81.0)
+        For k = 0 To R.P.Count - 1
+            Assert.InRange(R.ELw(k), R.ELw(iAxis) - 0.000001, 95.000001)
+        Next
+        Dim Gauss As List(Of MOD_Draw2DPlan.NODE) = Trough(P3, DS, T)
+        Assert.True(R.GetMaxDY > Gauss.Max(Function(q) q.Y))
+    End Sub
+
 End Class
