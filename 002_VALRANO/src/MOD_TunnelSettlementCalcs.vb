@@ -1931,7 +1931,7 @@ Module MOD_TunnelSettlementCalcs
                 SPc1 = Math.Max(ELW1 - EL, 0.0#) * gw * MyI.ConvG
                 'calculate current stress w/o drawdown.
 
-                SVE1 = SVE_BASE_BORING(EL, ELBOT, SPc1, MyB, True, MySoils, MyI, gw)
+                SVE1 = SVE_BASE_BORING(EL, ELsur, SPc1, MyB, True, MySoils, MyI, gw)
                 bIndx = MyB.LayerIndexAtEL(EL)
                 bIndx = Math.Max(1, bIndx)
                 layerIndx = MyB.MyLayers(bIndx).LayerIndx

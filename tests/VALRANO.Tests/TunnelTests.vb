@@ -124,7 +124,7 @@ Public Class TunnelTests
     End Sub
 
     ' Job: drawdown settlements. The tunnel of 1 % volume loss is permeable (water drawn down to it),
-    ' the water table at elevation 95 in the sand: through the program's stage routine the water
+    ' the water table at elevation 95 in the sand (water 10 kN/m3): through the program's stage routine the water
     ' level over the tunnel falls to its axis (Dupuit curve, elevation 80) and rises with distance
     ' back towards 95, and the surface settles more than by the volume loss alone.
     <Fact>
@@ -136,6 +136,7 @@ Public Class TunnelTests
         ST.TunnelOpts.PerformAnalysis = True
         ST.Water.Z = 95
         ST.Water.Zexc = 95
+        DS.Staging(0).Water.g = 10
         T.WaterBoundaries = 1
         MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateTunnelSettlementsAllStages(DS, P3.Borings(1), P3.Soils, P3)
 
@@ -151,6 +152,22 @@ Public Class TunnelTests
         Next
         Dim Gauss As List(Of MOD_Draw2DPlan.NODE) = Trough(P3, DS, T)
         Assert.True(R.GetMaxDY > Gauss.Max(Function(q) q.Y))
+    End Sub
+
+    ' The drawdown settlement of a point: sand (gamma 20, E 20000 kPa, OCR 1) from 100 down to 60,
+    ' water lowered from 95 to 92. Below 92 the effective stress rises by 10 x 3 = 30 kPa, between
+    ' 95 and 92 by 10 (95 - z): s = (30 x 32 + 10 x 3^2 / 2) / 20000 = 0.05025 m = 5.025 cm. With
+    ' the water not lowered the point does not settle.
+    <Fact>
+    Public Sub DrawDownSettlementIsTheCompressionUnderTheRiseOfEffectiveStress()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        Dim B As MOD_BoringClass.Boring = P3.Borings(1)
+        P3.Soils(1).E = 20000
+        Dim s As Double = MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.DrawDownSettlement(B, 10.0, 100.0, 95.0, 92.0, P3.Soils, 60.0, P3.GeneralInfo, 0.5)
+        Assert.Equal(5.025, s, 6)
+        s = MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.DrawDownSettlement(B, 10.0, 100.0, 95.0, 95.0, P3.Soils, 60.0, P3.GeneralInfo, 0.5)
+        Assert.Equal(0.0, s, 9)
     End Sub
 
 End Class
