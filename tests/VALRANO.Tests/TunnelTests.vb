@@ -170,4 +170,37 @@ Public Class TunnelTests
         Assert.Equal(0.0, s, 9)
     End Sub
 
+    ' Job: utility damage. A utility line along plan X from 0 to 95 over a global settlement field
+    ' of one stage (points every 5 in plan, settlement DV = 0.5 + 0.01 x, horizontal DX = 0.002 x,
+    ' DY = 0.001 y), through the program's damage run of buildings, structures and utilities: the
+    ' line is sampled every 3 and each sample moves as the field (linear in its triangle).
+    <Fact>
+    Public Sub UtilityLineMovesWithTheGlobalSettlements()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        Dim U As New MOD_SubwayAlignment.SubwayAlignment("UT_1")
+        U.AddPoint(0, 0)
+        U.AddPoint(95, 0)
+        P3.UtilityLines.Add(U)
+        Dim G As New MOD_BuildingDamage.GlobalSettlements
+        Dim S As New MOD_BuildingDamage.StageGlobalSettlement
+        For x As Integer = -10 To 110 Step 5
+            For y As Integer = -10 To 10 Step 5
+                S.pointList.Add(New MOD_SettlementSegment.SettlementPoint With {.x = x, .y = y, .DV = 0.5 + 0.01 * x, .DX = 0.002 * x, .DY = 0.001 * y})
+            Next
+        Next
+        G.StageSettl.Add(S)
+        Dim Calc As New MOD_BuildingDamageCalculator.BuildingDamageCalculator
+        Calc.CalculateAllBuildingsAndStructures(New List(Of MOD_Buildings.Building), P3.DesignSections, G, Nothing, New List(Of MOD_ExtrudedStructure.ExtrudedStructure), P3)
+
+        Assert.Equal(1, P3.LineDisplacementResults.Count)
+        Dim R As List(Of MOD_LineResults3d.NodeResult3d) = P3.LineDisplacementResults(0).RES(0).RES
+        Assert.Equal(32, R.Count)
+        For Each P In R
+            Assert.Equal(0.5 + 0.01 * P.POS.X, P.Displacement.Z, 9)
+            Assert.Equal(0.002 * P.POS.X, P.Displacement.X, 9)
+            Assert.Equal(0.002 * P.POS.X, P.Dxy, 9)
+        Next
+    End Sub
+
 End Class
