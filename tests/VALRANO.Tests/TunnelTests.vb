@@ -203,4 +203,33 @@ Public Class TunnelTests
         Next
     End Sub
 
+    ' Job: sensor readings turned into support loads. Two load cells on a strut, read on 1 and 10
+    ' March (cell A 400 then 500, cell B 300 then 200; partial factors 1 and 3): on 5 March the
+    ' 1 March readings hold, so the load is 400 (maximum), 350 (average) or (400 + 3 x 300) / 4 =
+    ' 325 (factored); on 10 March 500, 350 and 275; before the first reading there is none (0).
+    <Fact>
+    Public Sub LoadCellReadingsGiveTheSupportLoad()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        Dim Site As New Saite
+        For Each c In {New With {.Tag = "LC_A", .V1 = 400.0, .V2 = 500.0}, New With {.Tag = "LC_B", .V1 = 300.0, .V2 = 200.0}}
+            Dim S As New MOD_TiltMeter.SensorCollection With {.TAG = c.Tag, .GeneralType = MOD_TiltMeter.ENUM_GENERAL_TYPE.LOAD_CELL}
+            For Each r In {New With {.D = #3/1/2026#, .V = c.V1}, New With {.D = #3/10/2026#, .V = c.V2}}
+                Dim R1 As New MOD_TiltMeter.SensorReading With {.DATE_READ = r.D}
+                R1.READ.Add(New MOD_TiltMeter.ChannelReading With {.VALUE = r.V})
+                S.Readings.Add(R1)
+            Next
+            Site.Sensors.Add(S)
+        Next
+        Dim Con As New SensorToSupportConnector With {.TYPE = OBJECT_TYPE.STRUT, .ITEM_TAG = "STR_1"}
+        Con.SENSOR_CONNECT.Add(New SensorLocationConnection With {.SensorTag = "LC_A", .ChannelIndex = 0, .PartialFactor = 1})
+        Con.SENSOR_CONNECT.Add(New SensorLocationConnection With {.SensorTag = "LC_B", .ChannelIndex = 0, .PartialFactor = 3})
+        For Each c In {New With {.D = #3/5/2026#, .F = {400.0, 350.0, 325.0}}, New With {.D = #3/10/2026#, .F = {500.0, 350.0, 275.0}}, New With {.D = #2/1/2026#, .F = {0.0, 0.0, 0.0}}}
+            For t = 0 To 2
+                Con.CALC_TYPE = t
+                Assert.Equal(c.F(t), MOD_SensorSupportCalculator.SensorSupportCalculator.ReturnDesignForce(Con, P3, c.D, Site), 9)
+            Next
+        Next
+    End Sub
+
 End Class
