@@ -43,7 +43,7 @@ Public Class TunnelTests
 
     ' The surface settlement (displacement units, cm) of the tunnel at x = 0 .. 120, through the
     ' program's 2D volume-loss routine, with the volume loss of stage 0 as the program reads it.
-    Private Shared Function Trough(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef DS As DesignSection, ByVal T As TunnelInstance) As List(Of MOD_Draw2DPlan.NODE)
+    Private Shared Function Trough(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef DS As DesignSection, ByVal T As TunnelInstance, Optional ByVal MyN As Integer = 0) As List(Of MOD_Draw2DPlan.NODE)
         Dim PT As New List(Of MOD_Draw2DPlan.NODE)
         Dim DXPT As New List(Of Double)
         For x As Integer = 0 To 120
@@ -52,8 +52,8 @@ Public Class TunnelTests
         Next
         Dim Code As MOD_SoilCodes.General_SoilCode
         MOD_SoilCodes.Reset_SoilCode(Code)
-        Dim vLossPercent As Double = T.ReturnApplicableVolumeLossStageProp(0).SoilLossPercent * 100
-        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.SetSettlementOnArrayPointsFromTunnelInstance2D(0, T, vLossPercent, PT, DS.ProjectInfo, 24, DS, P3.Borings(1), P3.Soils, Code, P3, DXPT)
+        Dim vLossPercent As Double = T.ReturnApplicableVolumeLossStageProp(MyN).SoilLossPercent * 100
+        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.SetSettlementOnArrayPointsFromTunnelInstance2D(MyN, T, vLossPercent, PT, DS.ProjectInfo, 24, DS, P3.Borings(1), P3.Soils, Code, P3, DXPT)
         Return PT
     End Function
 
@@ -230,6 +230,43 @@ Public Class TunnelTests
                 Assert.Equal(c.F(t), MOD_SensorSupportCalculator.SensorSupportCalculator.ReturnDesignForce(Con, P3, c.D, Site), 9)
             Next
         Next
+    End Sub
+
+    ' Job: defining a tunnel. The TBM wizard (as the main window opens it for the current design
+    ' section) with the axis at x 60, elevation 80, radius 3, 1 % soil loss from stage 0: the
+    ' section gets the stages, a circular tunnel section of radius 3 with the project's lining, and
+    ' a tunnel excavated in stage 1 with its volume loss there, whose trough is the Gaussian one.
+    <Fact>
+    Public Sub TunnelWizardDefinesATunnelOfTheGivenVolumeLoss()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS As DesignSection = NewProject(P3)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        DS.Staging(0).S(0).SetDefaultStageMethods(DS, 0)
+        P3.Linings.Add(New reinforcedConcreteLining("Lining 1"))
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0).Name = "Tieback 1"
+        Dim W As New Tunnel_Wizard(DS)
+        W.txt_tbm_xc.Text = "60"
+        W.TXT_tbm_zc.Text = "80"
+        W.TXT_TBM_radius.Text = "3"
+        W.TXT_TBM1_totalsoilloss.Text = "1"
+        W.CBX_TBM_startingstage.SelectedIndex = 0
+        W.addTunnels()
+        W.Dispose()
+
+        Assert.True(DS.GetNumberOfStages >= 1)
+        Assert.Equal(1, DS.TunnelInstances.Count)
+        Dim T As TunnelInstance = DS.TunnelInstances(0)
+        Assert.Equal(60.0, T.x)
+        Assert.Equal(80.0, T.z)
+        Dim S As TunnelSection = P3.TunnelSections.Single(Function(q) q.Tag = T.SectionTag)
+        Assert.Equal(3.0, S.r)
+        Assert.Equal(0, S.LiningId_final)
+        Assert.False(T.IsActive(0))
+        Assert.True(T.IsActive(1))
+        Assert.Equal(0.01, T.ReturnApplicableVolumeLossStageProp(1).SoilLossPercent, 9)
+        Dim PT As List(Of MOD_Draw2DPlan.NODE) = Trough(P3, DS, T, 1)
+        Assert.Equal(0.784, PT.Single(Function(q) q.X = 60).Y, 2)
     End Sub
 
 End Class
