@@ -299,7 +299,7 @@ Partial Friend Class FRM_liningSections
         section.calculateStyp()
     End Sub
 
-    Private Sub BTN_steelplatye_Edit_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_steelplatye_Edit_Click(sender As Object, e As EventArgs) Handles Button5.Click
         Dim ind As Integer = sender.tag
         Dim steelplateid As Integer = CBX_plateSteelMat.SelectedIndex
         With New FRM_StructuralMaterials(steelplateid, 0, False, True)

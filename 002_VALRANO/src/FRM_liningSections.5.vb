@@ -1,7 +1,7 @@
 Partial Class FRM_liningSections
     Inherits System.Windows.Forms.Form
 
-    Private Sub BTN_CONC_Edit_Click(sender As System.Object, e As System.EventArgs) Handles BTN_CONC_Edit.Click
+    Private Sub BTN_CONC_Edit_Click(sender As System.Object, e As System.EventArgs) Handles BTN_CONC_Edit.Click, BTN_REBARSTEEL_EDIT.Click, BTN_lattice_EDIT.Click, BTN_RibSTEEL_EDIT.Click
 
         Dim x As Integer
         Dim MatID As Integer
@@ -55,7 +55,7 @@ Partial Class FRM_liningSections
         End If
     End Sub
 
-    Private Sub CBX_latticeType_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_latticeType.SelectedIndexChanged
+    Private Sub CBX_latticeType_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
         updateLatticeGirderList(CBX_latticeDatabase, CBX_latticeType.SelectedIndex)
         ' Index 0 uses the 3-bar file and shows d2. Other types hide d2 and show d3 under the
         ' label d2.
@@ -76,7 +76,7 @@ Partial Class FRM_liningSections
         CBX_latticeDatabase.SelectedIndex = 0
     End Sub
 
-    Private Sub CBX_latticeDatabase_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_latticeDatabase.SelectedIndexChanged
+    Private Sub CBX_latticeDatabase_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
         loadDataLatticeInForm(CBX_latticeDatabase.SelectedItem)
         ' The flag only controls whether form values are written to the section. Properties are
         ' recalculated either way.
@@ -224,7 +224,7 @@ Partial Class FRM_liningSections
 
     End Sub
 
-    Private Sub CBX_SteelSection_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_SteelSection.SelectedIndexChanged
+    Private Sub CBX_SteelSection_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
 
         Dim newsection As String = " "
         Dim sectiontype As Integer
@@ -316,7 +316,7 @@ Partial Class FRM_liningSections
     End Sub
 
 
-    Private Sub CBX_BEAM_TYPE_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_BEAM_TYPE.SelectedIndexChanged
+    Private Sub CBX_BEAM_TYPE_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
         Dim BMtype As Integer = 0
 
         ' Indexes 0 to 3 map to the same beam type, and any other index gives 0.
