@@ -20,13 +20,13 @@ Public Class FRM_TunnelSettlementGeneralSpacings
     End Sub
 
     Private Sub BTNOk_Click(sender As Object, e As EventArgs) Handles BTNOk.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
         ' ShowDialog returns after this handler ends, so the flag is set in time.
         getVals = True
     End Sub
 
     Private Sub BTNCancel_Click(sender As Object, e As EventArgs) Handles BTNCancel.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
 
     End Sub
 End Class
