@@ -1,7 +1,7 @@
 Partial Class FRM_liningSections
     Inherits System.Windows.Forms.Form
 
-    Private Sub BTN_CONC_Edit_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub BTN_CONC_Edit_Click(sender As System.Object, e As System.EventArgs) Handles BTN_CONC_Edit.Click, BTN_REBARSTEEL_EDIT.Click, BTN_lattice_EDIT.Click, BTN_RibSTEEL_EDIT.Click
 
         Dim x As Integer
         Dim MatID As Integer

@@ -43,7 +43,7 @@ Public Class TunnelTests
 
     ' The surface settlement (displacement units, cm) of the tunnel at x = 0 .. 120, through the
     ' program's 2D volume-loss routine, with the volume loss of stage 0 as the program reads it.
-    Private Shared Function Trough(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef DS As DesignSection, ByVal T As TunnelInstance) As List(Of MOD_Draw2DPlan.NODE)
+    Private Shared Function Trough(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef DS As DesignSection, ByVal T As TunnelInstance, Optional ByVal MyN As Integer = 0) As List(Of MOD_Draw2DPlan.NODE)
         Dim PT As New List(Of MOD_Draw2DPlan.NODE)
         Dim DXPT As New List(Of Double)
         For x As Integer = 0 To 120
@@ -52,8 +52,8 @@ Public Class TunnelTests
         Next
         Dim Code As MOD_SoilCodes.General_SoilCode
         MOD_SoilCodes.Reset_SoilCode(Code)
-        Dim vLossPercent As Double = T.ReturnApplicableVolumeLossStageProp(0).SoilLossPercent * 100
-        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.SetSettlementOnArrayPointsFromTunnelInstance2D(0, T, vLossPercent, PT, DS.ProjectInfo, 24, DS, P3.Borings(1), P3.Soils, Code, P3, DXPT)
+        Dim vLossPercent As Double = T.ReturnApplicableVolumeLossStageProp(MyN).SoilLossPercent * 100
+        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.SetSettlementOnArrayPointsFromTunnelInstance2D(MyN, T, vLossPercent, PT, DS.ProjectInfo, 24, DS, P3.Borings(1), P3.Soils, Code, P3, DXPT)
         Return PT
     End Function
 
@@ -110,7 +110,8 @@ Public Class TunnelTests
                     Bd.Foot(fi, fj) = New MOD_Buildings.BuildingFooting With {.x = 50 + 20 * fi, .y = -5 + 10 * fj, .z = New Double() {100}}
                 Next
             Next
-            Dim RES As New List(Of MOD_BuildingDamage.BuildingWallSettlementResults)
+            ' the wall results go to the building's own list, as CalculateAllBuildings hands them on
+            Dim RES As List(Of MOD_BuildingDamage.BuildingWallSettlementResults) = Bd.WallDamageResults
             Dim Calc As New MOD_BuildingDamageCalculator.BuildingDamageCalculator
             Calc.CalculateBuildingDamageAllStages(Bd, RES, P3.DesignSections, Nothing, Nothing, P3, Nothing)
 
@@ -120,6 +121,152 @@ Public Class TunnelTests
             ' the wall settles as the trough: its largest settlement is the trough's peak
             Assert.InRange(Bd.WallDamageSummary.DZmax, 0.98 * TR.GetMaxDY, 1.0 * TR.GetMaxDY + 0.000001)
         Next
+    End Sub
+
+    ' Job: drawdown settlements. The tunnel of 1 % volume loss is permeable (water drawn down to it),
+    ' the water table at elevation 95 in the sand (water 10 kN/m3): through the program's stage routine the water
+    ' level over the tunnel falls to its axis (Dupuit curve, elevation 80) and rises with distance
+    ' back towards 95, and the surface settles more than by the volume loss alone.
+    <Fact>
+    Public Sub PermeableTunnelDrawsTheWaterDownAndAddsSettlement()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS As DesignSection = NewProject(P3)
+        Dim T As TunnelInstance = NewTunnel(P3, DS, 0.01)
+        Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(0)
+        ST.TunnelOpts.PerformAnalysis = True
+        ST.Water.Z = 95
+        ST.Water.Zexc = 95
+        DS.Staging(0).Water.g = 10
+        T.WaterBoundaries = 1
+        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateTunnelSettlementsAllStages(DS, P3.Borings(1), P3.Soils, P3)
+
+        Dim R As MOD_TunnelSettlementCalcs.TunnelSettlementResults2D = DS.TunnelSettlementResults(0)
+        Assert.Equal(R.P.Count, R.ELw.Count)
+        Dim iAxis As Integer = 0
+        For k = 0 To R.P.Count - 1
+            If Math.Abs(R.P(k).X - 60) < Math.Abs(R.P(iAxis).X - 60) Then iAxis = k
+        Next
+        Assert.InRange(R.ELw(iAxis), 79.0, 81.0)
+        For k = 0 To R.P.Count - 1
+            Assert.InRange(R.ELw(k), R.ELw(iAxis) - 0.000001, 95.000001)
+        Next
+        Dim Gauss As List(Of MOD_Draw2DPlan.NODE) = Trough(P3, DS, T)
+        Assert.True(R.GetMaxDY > Gauss.Max(Function(q) q.Y))
+    End Sub
+
+    ' The drawdown settlement of a point: sand (gamma 20, E 20000 kPa, OCR 1) from 100 down to 60,
+    ' water lowered from 95 to 92. Below 92 the effective stress rises by 10 x 3 = 30 kPa, between
+    ' 95 and 92 by 10 (95 - z): s = (30 x 32 + 10 x 3^2 / 2) / 20000 = 0.05025 m = 5.025 cm. With
+    ' the water not lowered the point does not settle.
+    <Fact>
+    Public Sub DrawDownSettlementIsTheCompressionUnderTheRiseOfEffectiveStress()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        Dim B As MOD_BoringClass.Boring = P3.Borings(1)
+        P3.Soils(1).E = 20000
+        Dim s As Double = MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.DrawDownSettlement(B, 10.0, 100.0, 95.0, 92.0, P3.Soils, 60.0, P3.GeneralInfo, 0.5)
+        Assert.Equal(5.025, s, 6)
+        s = MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.DrawDownSettlement(B, 10.0, 100.0, 95.0, 95.0, P3.Soils, 60.0, P3.GeneralInfo, 0.5)
+        Assert.Equal(0.0, s, 9)
+    End Sub
+
+    ' Job: utility damage. A utility line along plan X from 0 to 95 over a global settlement field
+    ' of one stage (points every 5 in plan, settlement DV = 0.5 + 0.01 x, horizontal DX = 0.002 x,
+    ' DY = 0.001 y), through the program's damage run of buildings, structures and utilities: the
+    ' line is sampled every 3 and each sample moves as the field (linear in its triangle).
+    <Fact>
+    Public Sub UtilityLineMovesWithTheGlobalSettlements()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        Dim U As New MOD_SubwayAlignment.SubwayAlignment("UT_1")
+        U.AddPoint(0, 0)
+        U.AddPoint(95, 0)
+        P3.UtilityLines.Add(U)
+        Dim G As New MOD_BuildingDamage.GlobalSettlements
+        Dim S As New MOD_BuildingDamage.StageGlobalSettlement
+        For x As Integer = -10 To 110 Step 5
+            For y As Integer = -10 To 10 Step 5
+                S.pointList.Add(New MOD_SettlementSegment.SettlementPoint With {.x = x, .y = y, .DV = 0.5 + 0.01 * x, .DX = 0.002 * x, .DY = 0.001 * y})
+            Next
+        Next
+        G.StageSettl.Add(S)
+        Dim Calc As New MOD_BuildingDamageCalculator.BuildingDamageCalculator
+        Calc.CalculateAllBuildingsAndStructures(New List(Of MOD_Buildings.Building), P3.DesignSections, G, Nothing, New List(Of MOD_ExtrudedStructure.ExtrudedStructure), P3)
+
+        Assert.Equal(1, P3.LineDisplacementResults.Count)
+        Dim R As List(Of MOD_LineResults3d.NodeResult3d) = P3.LineDisplacementResults(0).RES(0).RES
+        Assert.Equal(32, R.Count)
+        For Each P In R
+            Assert.Equal(0.5 + 0.01 * P.POS.X, P.Displacement.Z, 9)
+            Assert.Equal(0.002 * P.POS.X, P.Displacement.X, 9)
+            Assert.Equal(0.002 * P.POS.X, P.Dxy, 9)
+        Next
+    End Sub
+
+    ' Job: sensor readings turned into support loads. Two load cells on a strut, read on 1 and 10
+    ' March (cell A 400 then 500, cell B 300 then 200; partial factors 1 and 3): on 5 March the
+    ' 1 March readings hold, so the load is 400 (maximum), 350 (average) or (400 + 3 x 300) / 4 =
+    ' 325 (factored); on 10 March 500, 350 and 275; before the first reading there is none (0).
+    <Fact>
+    Public Sub LoadCellReadingsGiveTheSupportLoad()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        Dim Site As New Saite
+        For Each c In {New With {.Tag = "LC_A", .V1 = 400.0, .V2 = 500.0}, New With {.Tag = "LC_B", .V1 = 300.0, .V2 = 200.0}}
+            Dim S As New MOD_TiltMeter.SensorCollection With {.TAG = c.Tag, .GeneralType = MOD_TiltMeter.ENUM_GENERAL_TYPE.LOAD_CELL}
+            For Each r In {New With {.D = #3/1/2026#, .V = c.V1}, New With {.D = #3/10/2026#, .V = c.V2}}
+                Dim R1 As New MOD_TiltMeter.SensorReading With {.DATE_READ = r.D}
+                R1.READ.Add(New MOD_TiltMeter.ChannelReading With {.VALUE = r.V})
+                S.Readings.Add(R1)
+            Next
+            Site.Sensors.Add(S)
+        Next
+        Dim Con As New SensorToSupportConnector With {.TYPE = OBJECT_TYPE.STRUT, .ITEM_TAG = "STR_1"}
+        Con.SENSOR_CONNECT.Add(New SensorLocationConnection With {.SensorTag = "LC_A", .ChannelIndex = 0, .PartialFactor = 1})
+        Con.SENSOR_CONNECT.Add(New SensorLocationConnection With {.SensorTag = "LC_B", .ChannelIndex = 0, .PartialFactor = 3})
+        For Each c In {New With {.D = #3/5/2026#, .F = {400.0, 350.0, 325.0}}, New With {.D = #3/10/2026#, .F = {500.0, 350.0, 275.0}}, New With {.D = #2/1/2026#, .F = {0.0, 0.0, 0.0}}}
+            For t = 0 To 2
+                Con.CALC_TYPE = t
+                Assert.Equal(c.F(t), MOD_SensorSupportCalculator.SensorSupportCalculator.ReturnDesignForce(Con, P3, c.D, Site), 9)
+            Next
+        Next
+    End Sub
+
+    ' Job: defining a tunnel. The TBM wizard (as the main window opens it for the current design
+    ' section) with the axis at x 60, elevation 80, radius 3, 1 % soil loss from stage 0: the
+    ' section gets the stages, a circular tunnel section of radius 3 with the project's lining, and
+    ' a tunnel excavated in stage 1 with its volume loss there, whose trough is the Gaussian one.
+    <Fact>
+    Public Sub TunnelWizardDefinesATunnelOfTheGivenVolumeLoss()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        Dim DS As DesignSection = NewProject(P3)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        DS.Staging(0).S(0).SetDefaultStageMethods(DS, 0)
+        P3.Linings.Add(New reinforcedConcreteLining("Lining 1"))
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0).Name = "Tieback 1"
+        Dim W As New Tunnel_Wizard(DS)
+        W.txt_tbm_xc.Text = "60"
+        W.TXT_tbm_zc.Text = "80"
+        W.TXT_TBM_radius.Text = "3"
+        W.TXT_TBM1_totalsoilloss.Text = "1"
+        W.CBX_TBM_startingstage.SelectedIndex = 0
+        W.addTunnels()
+        W.Dispose()
+
+        Assert.True(DS.GetNumberOfStages >= 1)
+        Assert.Equal(1, DS.TunnelInstances.Count)
+        Dim T As TunnelInstance = DS.TunnelInstances(0)
+        Assert.Equal(60.0, T.x)
+        Assert.Equal(80.0, T.z)
+        Dim S As TunnelSection = P3.TunnelSections.Single(Function(q) q.Tag = T.SectionTag)
+        Assert.Equal(3.0, S.r)
+        Assert.Equal(0, S.LiningId_final)
+        Assert.False(T.IsActive(0))
+        Assert.True(T.IsActive(1))
+        Assert.Equal(0.01, T.ReturnApplicableVolumeLossStageProp(1).SoilLossPercent, 9)
+        Dim PT As List(Of MOD_Draw2DPlan.NODE) = Trough(P3, DS, T, 1)
+        Assert.Equal(0.784, PT.Single(Function(q) q.X = 60).Y, 2)
     End Sub
 
 End Class
