@@ -37,7 +37,6 @@ Partial Module ModMain
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        P3.DesignSections(0).Staging(0).S(0).SetDefaultStageMethods(P3.DesignSections(0), 0)
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         P3.UpdateAllInModel(True)
         nDesignSection = 0
