@@ -23,9 +23,9 @@ Partial Module ModMain
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 0"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 0"}
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
         P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))

@@ -15,9 +15,9 @@ Public Class FormTests
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 0"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 0"}
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}
@@ -31,22 +31,36 @@ Public Class FormTests
         MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+        OnDialog(Of System.Windows.Forms.Form)(Nothing, Sub()
+                                                            Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+                                                        End Sub)
         Return P3
     End Function
 
-    ' Runs Open; when a form of type T shows, Act is done on it once (Act closes it).
+    ' Runs Open; when a form of type T shows, Act is done on it once (Act closes it). A form or message
+    ' box still open after 30 s is closed, and the test fails instead of hanging.
     Private Shared Sub OnDialog(Of T As System.Windows.Forms.Form)(ByVal Act As Action(Of T), ByVal Open As Action)
-        Dim Done As Boolean = False
+        Dim Done As Boolean = False, Late As Boolean = False, Failure As Exception = Nothing
+        Dim Deadline As Date = Now.AddSeconds(30)
         Dim Tm As New System.Windows.Forms.Timer With {.Interval = 50}
         AddHandler Tm.Tick, Sub()
-                                If Done Then Exit Sub
+                                If Now > Deadline Then
+                                    Late = True
+                                    For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                        F.Close()
+                                    Next
+                                End If
+                                If Done Or Act Is Nothing Then Exit Sub
                                 For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
                                     Dim D As T = TryCast(F, T)
                                     If D IsNot Nothing AndAlso D.Visible Then
                                         Done = True
-                                        Tm.Stop()
-                                        Act(D)
+                                        Try
+                                            Act(D)
+                                        Catch ex As Exception
+                                            Failure = ex
+                                            D.Close()
+                                        End Try
                                         Exit For
                                     End If
                                 Next
@@ -58,7 +72,9 @@ Public Class FormTests
             Tm.Stop()
             Tm.Dispose()
         End Try
-        Assert.True(Done, GetType(T).Name & " did not show")
+        If Failure IsNot Nothing Then System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Failure).Throw()
+        Assert.False(Late, "a dialog or message box was still open after 30 s")
+        Assert.True(Done Or Act Is Nothing, GetType(T).Name & " did not show")
     End Sub
 
     Private Shared Function Row(ByVal G As System.Windows.Forms.DataGridView, ByVal Name As String) As System.Windows.Forms.DataGridViewRow
