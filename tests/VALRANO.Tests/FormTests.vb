@@ -5,7 +5,7 @@ Imports VALRANO.MOD_DesignSectionClass
 Public Class FormTests
 
     ' A design section made by the wizard without its dialog (as in DesignSectionTests): ground at
-    ' 100, excavation to 88, water at 95, tiebacks at 97 and 93, 6 of embedment; three soil codes.
+    ' 100, excavation to 88, water at 95, tiebacks at 97 and 93, 6 of embedment; the built-in soil codes.
     Private Shared Function NewSection() As MOD_3D_Project.Project3D_Deep
         Dim P3 As New MOD_3D_Project.Project3D_Deep
         MOD_3D_Project.Project3D = P3
@@ -25,10 +25,7 @@ Public Class FormTests
         Dim B As New MOD_BoringClass.Boring(False)
         B.MyLayers(1).EL = 100
         P3.Borings.Add(B)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
-        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
-        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
         OnDialog(Of System.Windows.Forms.Form)(Nothing, Sub()
