@@ -8,6 +8,8 @@ Partial Class FRM_StrutLengthPoints
     Friend WithEvents DGV As System.Windows.Forms.DataGridView
     Friend WithEvents BTN_OK As System.Windows.Forms.Button
     Friend WithEvents BTN_Cancel As System.Windows.Forms.Button
+    Friend WithEvents BTN_New As System.Windows.Forms.Button
+    Friend WithEvents BTN_Delete As System.Windows.Forms.Button
     Friend WithEvents PNL_Top As System.Windows.Forms.Panel
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -22,6 +24,8 @@ Partial Class FRM_StrutLengthPoints
         Me.DGV = New System.Windows.Forms.DataGridView()
         Me.BTN_OK = New System.Windows.Forms.Button()
         Me.BTN_Cancel = New System.Windows.Forms.Button()
+        Me.BTN_New = New System.Windows.Forms.Button()
+        Me.BTN_Delete = New System.Windows.Forms.Button()
         Me.PNL_Top = New System.Windows.Forms.Panel()
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PNL_Top.SuspendLayout()
@@ -38,9 +42,13 @@ Partial Class FRM_StrutLengthPoints
         Me.BTN_OK.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
         Me.BTN_Cancel.Name = "BTN_Cancel" : Me.BTN_Cancel.Text = "Cancel" : Me.BTN_Cancel.Location = New System.Drawing.Point(497, 306) : Me.BTN_Cancel.Size = New System.Drawing.Size(75, 25)
         Me.BTN_Cancel.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
+        Me.BTN_New.Name = "BTN_New" : Me.BTN_New.Text = "New" : Me.BTN_New.Location = New System.Drawing.Point(12, 306) : Me.BTN_New.Size = New System.Drawing.Size(75, 25)
+        Me.BTN_New.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left
+        Me.BTN_Delete.Name = "BTN_Delete" : Me.BTN_Delete.Text = "Delete" : Me.BTN_Delete.Location = New System.Drawing.Point(93, 306) : Me.BTN_Delete.Size = New System.Drawing.Size(75, 25)
+        Me.BTN_Delete.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left
         Me.CancelButton = Me.BTN_Cancel
         Me.ClientSize = New System.Drawing.Size(584, 342)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.DGV, Me.BTN_OK, Me.BTN_Cancel, Me.PNL_Top})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.DGV, Me.BTN_OK, Me.BTN_Cancel, Me.BTN_New, Me.BTN_Delete, Me.PNL_Top})
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Name = "FRM_StrutLengthPoints"
         Me.Text = "Strut length points"

@@ -136,6 +136,29 @@ Public Class FormTests
         Assert.Equal(1, CInt(St.SoilCode_Index))
     End Sub
 
+    ' Job: a library editor opened on an empty list (a new project has no SPT records): New adds
+    ' one and shows it, OK keeps it, Cancel gives the list back as it was.
+    <Fact>
+    Public Sub SptEditorOnAnEmptyListAddsARecordOnOkOnly()
+        Dim P3 = NewSection()
+        P3.SPT_Records.Clear()
+        Dim E As FRM_SPT = Nothing
+        OnDialog(Of FRM_SPT)(Sub(F)
+                                 F.BTN_New.PerformClick()
+                                 Row(F.DGV, "Name").Cells(1).Value = "B-1"
+                                 F.BTN_OK.PerformClick()
+                             End Sub, Sub() E = New FRM_SPT(0, -1))
+        Assert.True(E.GetValues)
+        Assert.Equal("B-1", P3.SPT_Records.Single().Name)
+
+        OnDialog(Of FRM_SPT)(Sub(F)
+                                 F.BTN_New.PerformClick()
+                                 F.BTN_Cancel.PerformClick()
+                             End Sub, Sub() E = New FRM_SPT(0, 0))
+        Assert.False(E.GetValues)
+        Assert.Equal(1, P3.SPT_Records.Count)
+    End Sub
+
     ' Job: picking one of the sections an optimization found. MyVAL is the position picked; a
     ' cancelled pick keeps the position handed in.
     <Fact>
