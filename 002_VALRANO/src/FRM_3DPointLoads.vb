@@ -19,7 +19,7 @@ Friend Class FRM_3DPointLoads
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         FormFieldRows.SetItemAt(MOD_3D_Project.Project3D.PointLoads, MyIndex, O)
         GetVals = True
         Me.DialogResult = DialogResult.OK

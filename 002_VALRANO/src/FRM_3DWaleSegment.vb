@@ -51,17 +51,26 @@ Friend Class ObjectFieldGrid
             DGV.Rows.Add(f.Name, Convert.ToString(f.GetValue(O)))
         Next
     End Sub
-    Public Shared Sub WriteBack(ByVal DGV As DataGridView, ByVal O As Object)
-        If O Is Nothing Then Exit Sub
+    ''' <summary>
+    ''' Writes the grid back into O and returns it. Visual Basic copies a boxed structure wherever it is
+    ''' handed on as Object, so for a structure the edits land in the copy returned (held as ValueType,
+    ''' which is not copied again); the caller stores it.
+    ''' </summary>
+    Public Shared Function WriteBack(ByVal DGV As DataGridView, ByVal O As Object) As Object
+        If O Is Nothing Then Return Nothing
+        Dim Box As ValueType = TryCast(O, ValueType)
         Dim F As List(Of Reflection.FieldInfo) = EditableFields(O.GetType)
         For Each R As DataGridViewRow In DGV.Rows
             Dim fi = F.FirstOrDefault(Function(q) q.Name = CStr(R.Cells(0).Value))
             If fi Is Nothing Then Continue For
             Try
-                fi.SetValue(O, Convert.ChangeType(If(R.Cells(1).Value, ""), fi.FieldType))
+                Dim V As Object = Convert.ChangeType(If(R.Cells(1).Value, ""), fi.FieldType)
+                If Box IsNot Nothing Then fi.SetValue(Box, V) Else fi.SetValue(O, V)
             Catch ex As Exception
                 ' a value that does not convert keeps the old one
             End Try
         Next
-    End Sub
+        If Box IsNot Nothing Then Return Box
+        Return O
+    End Function
 End Class

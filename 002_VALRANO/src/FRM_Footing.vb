@@ -18,7 +18,7 @@ Friend Class FRM_Footing
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         GetVals = True
         Me.DialogResult = DialogResult.OK
         Me.Close()

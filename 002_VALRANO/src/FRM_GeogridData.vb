@@ -17,7 +17,7 @@ Friend Class FRM_GeogridData
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         PassValues = True
         Me.DialogResult = DialogResult.OK
         Me.Close()

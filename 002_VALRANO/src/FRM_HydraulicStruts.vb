@@ -18,7 +18,7 @@ Friend Class FRM_HydraulicStruts
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         If Not MOD_3D_Project.Project3D.HydraulicStruts.Contains(O) Then MOD_3D_Project.Project3D.HydraulicStruts.Add(O)
         GetVals = True
         Me.DialogResult = DialogResult.OK

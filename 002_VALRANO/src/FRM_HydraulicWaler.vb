@@ -25,7 +25,7 @@ Friend Class FRM_HydraulicWaler
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         GetValues = True
         Me.DialogResult = DialogResult.OK
         Me.Close()
@@ -40,7 +40,7 @@ Friend Class FRM_HydraulicWaler
 
     Private Sub CBX_Waler_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Waler.SelectedIndexChanged
         If CBX_Waler.SelectedIndex = nSelected Then Exit Sub
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         nSelected = CBX_Waler.SelectedIndex
         O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.HydraulicWalers, nSelected)
         FormFieldRows.ShowObject(DGV, O)
@@ -48,7 +48,7 @@ Friend Class FRM_HydraulicWaler
 
     ''' <summary>Adds an item at the end of the list and shows it.</summary>
     Private Sub BTN_New_Click(sender As Object, e As EventArgs) Handles BTN_New.Click
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         MyList.Add(New HydraulicWale With {.Name = "Hydraulic waler " & (MyList.Count + 1)})
         Dim i As Integer = MyList.Count - 1
         CBX_Waler.Items.Add(MyList(i).Name & "")

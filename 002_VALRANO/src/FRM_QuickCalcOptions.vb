@@ -25,8 +25,8 @@ Friend Class FRM_QuickCalcOptions
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
-        If O2 IsNot Nothing Then FormFieldRows.WriteObject(DGV, O2)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
+        If O2 IsNot Nothing Then O2 = FormFieldRows.WriteObject(DGV, O2)
         GetVals = True
         Me.DialogResult = DialogResult.OK
         Me.Close()

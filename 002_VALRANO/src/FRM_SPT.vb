@@ -24,7 +24,7 @@ Friend Class FRM_SPT
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         GetValues = True
         Me.DialogResult = DialogResult.OK
         Me.Close()
@@ -39,7 +39,7 @@ Friend Class FRM_SPT
 
     Private Sub CBX_Record_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Record.SelectedIndexChanged
         If CBX_Record.SelectedIndex = nSelected Then Exit Sub
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         nSelected = CBX_Record.SelectedIndex
         O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.SPT_Records, nSelected)
         FormFieldRows.ShowObject(DGV, O)
@@ -47,7 +47,7 @@ Friend Class FRM_SPT
 
     ''' <summary>Adds an item at the end of the list and shows it.</summary>
     Private Sub BTN_New_Click(sender As Object, e As EventArgs) Handles BTN_New.Click
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         MyList.Add(New MOD_SPT.SPT_Record With {.Name = "SPT " & (MyList.Count + 1)})
         Dim i As Integer = MyList.Count - 1
         CBX_Record.Items.Add(MyList(i).Name & "")

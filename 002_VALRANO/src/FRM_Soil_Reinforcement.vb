@@ -21,7 +21,7 @@ Friend Class FRM_Soil_Reinforcement
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         FormFieldRows.SetItemAt(L, MyIndex, O)
         GetValues = True
         Me.DialogResult = DialogResult.OK

@@ -24,7 +24,7 @@ Friend Class FRM_StrutLengthPoints
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         ' The strut reads its bracing points in order of L.
         CType(MyList, List(Of MOD_StrutLengthPoint.StrutLengthPoint)).Sort(Function(a, b) a.L.CompareTo(b.L))
         GetVals = True
@@ -41,7 +41,7 @@ Friend Class FRM_StrutLengthPoints
 
     Private Sub CBX_Item_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Item.SelectedIndexChanged
         If CBX_Item.SelectedIndex = nSelected Then Exit Sub
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         nSelected = CBX_Item.SelectedIndex
         O = FormFieldRows.ItemAt(MyList, nSelected)
         FormFieldRows.ShowObject(DGV, O)
@@ -49,7 +49,7 @@ Friend Class FRM_StrutLengthPoints
 
     ''' <summary>Adds an item at the end of the list and shows it.</summary>
     Private Sub BTN_New_Click(sender As Object, e As EventArgs) Handles BTN_New.Click
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         MyList.Add(New MOD_StrutLengthPoint.StrutLengthPoint)
         Dim i As Integer = MyList.Count - 1
         CBX_Item.Items.Add("Point " & (i + 1))

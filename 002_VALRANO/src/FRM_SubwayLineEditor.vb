@@ -19,7 +19,7 @@ Friend Class FRM_SubwayLineEditor
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         RegenGeoSec = CHK_RegenGeoSec.Checked
         Gen3D = CHK_Gen3D.Checked
         GetVals = True

@@ -25,7 +25,7 @@ Friend Class FRM_TimberSection
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         GetVals = True
         Me.DialogResult = DialogResult.OK
         Me.Close()
@@ -40,7 +40,7 @@ Friend Class FRM_TimberSection
 
     Private Sub CBX_Item_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Item.SelectedIndexChanged
         If CBX_Item.SelectedIndex = nSelected Then Exit Sub
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         nSelected = CBX_Item.SelectedIndex
         O = FormFieldRows.ItemAt(MyList, nSelected)
         FormFieldRows.ShowObject(DGV, O)
@@ -48,7 +48,7 @@ Friend Class FRM_TimberSection
 
     ''' <summary>Adds an item at the end of the list and shows it.</summary>
     Private Sub BTN_New_Click(sender As Object, e As EventArgs) Handles BTN_New.Click
-        If O IsNot Nothing Then FormFieldRows.WriteObject(DGV, O)
+        If O IsNot Nothing Then O = FormFieldRows.WriteObject(DGV, O)
         MyList.Add(New TimberSection With {.Name = "Timber section " & (MyList.Count + 1)})
         Dim i As Integer = MyList.Count - 1
         CBX_Item.Items.Add(MyList(i).Name & "")

@@ -24,10 +24,13 @@ Friend Module FormFieldRows
         Next
     End Sub
 
-    ''' <summary>Writes the grid back into the object: its fields and the stage's array elements.</summary>
-    Public Sub WriteObject(ByVal DGV As DataGridView, ByVal O As Object, Optional ByVal Stage As Integer = -1)
-        ObjectFieldGrid.WriteBack(DGV, O)
-        If O Is Nothing OrElse Stage < 0 Then Exit Sub
+    ''' <summary>
+    ''' Writes the grid back into the object (its fields and the stage's array elements) and returns it:
+    ''' for a structure, the edited copy (see ObjectFieldGrid.WriteBack), which the caller stores.
+    ''' </summary>
+    Public Function WriteObject(ByVal DGV As DataGridView, ByVal O As Object, Optional ByVal Stage As Integer = -1) As Object
+        O = ObjectFieldGrid.WriteBack(DGV, O)
+        If O Is Nothing OrElse Stage < 0 Then Return O
         For Each f In StageArrays(O)
             Dim A As Array = CType(f.GetValue(O), Array)
             Dim S As String = RowText(DGV, f.Name & "(" & Stage & ")")
@@ -38,7 +41,8 @@ Friend Module FormFieldRows
                 ' a value that does not convert keeps the old one
             End Try
         Next
-    End Sub
+        Return O
+    End Function
 
     ''' <summary>Adds a row (name, value).</summary>
     Public Sub AddRow(ByVal DGV As DataGridView, ByVal Name As String, ByVal Value As Object)

@@ -26,7 +26,7 @@ Friend Class WaterData
     End Sub
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
-        FormFieldRows.WriteObject(DGV, O, Stage)
+        O = FormFieldRows.WriteObject(DGV, O, Stage)
         For Each W As Object In Waters : FormFieldRows.WriteObject(DGV, W) : Next
         GetVals = True
         Me.DialogResult = DialogResult.OK

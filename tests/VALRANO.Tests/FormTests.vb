@@ -159,6 +159,20 @@ Public Class FormTests
         Assert.Equal(1, P3.SPT_Records.Count)
     End Sub
 
+    ' Fault: a section stored as a structure (strut sections are) must keep what the editor wrote;
+    ' Visual Basic copies a boxed structure when it is handed on as Object.
+    <Fact>
+    Public Sub StrutSectionEditorKeepsTheEditsOfAStructure()
+        Dim P3 = NewSection()
+        Dim E As FRM_Struts = Nothing
+        OnDialog(Of FRM_Struts)(Sub(F)
+                                    Row(F.DGV, "Hspace").Cells(1).Value = "2.5"
+                                    F.BTN_OK.PerformClick()
+                                End Sub, Sub() E = New FRM_Struts(0))
+        Assert.True(E.GetValues)
+        Assert.Equal(2.5, P3.Struts(0).Hspace)
+    End Sub
+
     ' Job: picking one of the sections an optimization found. MyVAL is the position picked; a
     ' cancelled pick keeps the position handed in.
     <Fact>
