@@ -2,8 +2,10 @@
 ''' A support in the finite-element model (base of every support kind). It is a polyline of
 ''' points from its head: free parts are one member each, bonded parts (grout, pile in soil) run
 ''' along the soil nodes on them. Members are trusses ("Truss2D n n E A"), beams ("Beam2D n n E A
-''' I", on nodes with rotation, tied to soil nodes) or a spring at the head. Stiffnesses are per
-''' unit length of wall (divided by the spacing S).
+''' I", on nodes with rotation, tied to soil nodes) or a spring at the head. Stiffnesses are
+''' written per unit length of wall: the callers give them so (the section getters with
+''' OptPerUnitLength), except pile rows, whose stiffness is that of one pile (divided here by
+''' the spacing S). Prestress and forces are per support: divided by S, read back times S.
 ''' </summary>
 Public Class FE_Support
     Public Const MemberTruss As Integer = 0
@@ -25,6 +27,7 @@ Public Class FE_Support
     Public EAbond As Double
     Public EI As Double
     Public S As Double = 1
+    Protected StiffnessPerPile As Boolean
     ''' <summary>
     ''' Staging index of the wall at the head and at the end (-1: none).
     ''' </summary>
@@ -310,7 +313,7 @@ Public Class FE_Support
     End Sub
 
     Public Overridable Sub record(ByVal outputFile As Object)
-        Dim sp As Double = If(S > 0, S, 1)
+        Dim sp As Double = If(S > 0 And StiffnessPerPile, S, 1)
         For k = 0 To members.Count - 1
             Select Case memberType
                 Case MemberSpring
@@ -588,7 +591,7 @@ Public Class FEPile
         SetLine(Math.Round(x1, tolgeo), Math.Round(z1, tolgeo), Math.Round(x2, tolgeo), Math.Round(z2, tolgeo))
         bonded(0) = True
         memberType = MemberBeam
-        Me.S = S
+        Me.S = S : StiffnessPerPile = True
         If EAs IsNot Nothing AndAlso EAs.Length > 0 Then EA = EAs(0)
         If EIs IsNot Nothing AndAlso EIs.Length > 0 Then EI = EIs(0)
         EAbond = EA
@@ -700,7 +703,7 @@ Public Class FEembededpilerow
         SetLine(x1, z1, x2, z2)
         bonded(0) = True
         memberType = MemberBeam
-        Me.S = S
+        Me.S = S : StiffnessPerPile = True
         If EAs IsNot Nothing AndAlso EAs.Length > 0 Then EA = EAs(0)
         If EIs IsNot Nothing AndAlso EIs.Length > 0 Then EI = EIs(0)
         EAbond = EA

@@ -107,6 +107,12 @@ Partial Public Class FRM_Wizard
         End If
         WizardStagesSetActivePassiveThurstCalculators(DS)
 
+        ' The walls the wizard builds stand in every stage.
+        For Each H As StageHolder In DS.Staging
+            For Each S As Stage In H.S
+                S.BaseWallIsActive = True
+            Next
+        Next
         DS.ExamineStageNames()
         DS.SetStageWallActivations()
         DS.Nstages = DS.GetNumberOfStages()

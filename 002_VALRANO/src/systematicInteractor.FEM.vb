@@ -46,23 +46,29 @@ Partial Class systematicInteractor
     End Function
 
     ''' <summary>
-    ''' The vertices of a surface as a polyline: a vertex with a step gives two points.
+    ''' The vertices of a surface as a polyline: a vertex with a step gives two points. A surface
+    ''' that ends inside the model runs on to its sides at its end levels (as getY reads it
+    ''' there), so the mesh follows it over the whole width.
     ''' </summary>
     Private Function SurfaceXs(ByVal S As FEsurfaces) As List(Of Double)
         Dim xs As New List(Of Double)
+        If S.x.Count > 0 AndAlso left < S.x(0) Then xs.Add(left)
         For i = 0 To S.x.Count - 1
             xs.Add(S.x(i))
             If S.yR(i) <> S.yL(i) Then xs.Add(S.x(i))
         Next
+        If S.x.Count > 0 AndAlso right > S.x(S.x.Count - 1) Then xs.Add(right)
         Return xs
     End Function
 
     Private Function SurfaceYs(ByVal S As FEsurfaces) As List(Of Double)
         Dim ys As New List(Of Double)
+        If S.x.Count > 0 AndAlso left < S.x(0) Then ys.Add(S.yL(0))
         For i = 0 To S.x.Count - 1
             ys.Add(S.yL(i))
             If S.yR(i) <> S.yL(i) Then ys.Add(S.yR(i))
         Next
+        If S.x.Count > 0 AndAlso right > S.x(S.x.Count - 1) Then ys.Add(S.yR(S.x.Count - 1))
         Return ys
     End Function
 
