@@ -87,7 +87,7 @@ Namespace CalnotoCad
         End Sub
 
         Public Function getDrawingBoundBox() As RectangleF
-            Return entities.getBoundBox()
+            Return entities.getBoundBox(blockDefinitions)
         End Function
         Public Sub drawBlocks(ByRef surf As Graphics)
             For Each bl In entities.blockRefs

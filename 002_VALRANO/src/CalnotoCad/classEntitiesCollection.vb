@@ -245,7 +245,7 @@ Namespace calnotoCad
         End Sub
 
         ''' <summary>Extents of everything (Y is the lowest world Y); an empty rectangle when there is nothing.</summary>
-        Public Function getBoundBox() As RectangleF
+        Public Function getBoundBox(Optional ByVal definitions As Dictionary(Of String, classEntitiesCollection) = Nothing) As RectangleF
             Dim minX = Double.MaxValue, minY = Double.MaxValue, maxX = Double.MinValue, maxY = Double.MinValue
             For Each e In allEntities()
                 If TypeOf e Is sBlockReference Then Continue For
@@ -255,9 +255,25 @@ Namespace calnotoCad
                     minY = Math.Min(minY, p.y) : maxY = Math.Max(maxY, p.y)
                 Next
             Next
+            ' a block reference spans its definition's extent, scaled, turned and moved as it is
+            ' drawn; without the definition, its insertion point
             For Each b In blockRefs
-                minX = Math.Min(minX, b.position.x) : maxX = Math.Max(maxX, b.position.x)
-                minY = Math.Min(minY, b.position.y) : maxY = Math.Max(maxY, b.position.y)
+                Dim pts As New List(Of sVertexType) From {b.position.clone}
+                If definitions IsNot Nothing AndAlso definitions.ContainsKey(b.blockName) Then
+                    Dim d = definitions(b.blockName).getBoundBox(definitions)
+                    If d.Width > 0 Or d.Height > 0 Then
+                        pts.Clear()
+                        For Each c In {New sVertexType(d.Left, d.Top), New sVertexType(d.Right, d.Top), New sVertexType(d.Left, d.Bottom), New sVertexType(d.Right, d.Bottom)}
+                            c = New sVertexType(c.x * If(b.scale.x = 0, 1, b.scale.x), c.y * If(b.scale.y = 0, 1, b.scale.y))
+                            c.rotateDeg(b.rotation, New sVertexType(0, 0))
+                            pts.Add(New sVertexType(c.x + b.position.x, c.y + b.position.y))
+                        Next
+                    End If
+                End If
+                For Each p In pts
+                    minX = Math.Min(minX, p.x) : maxX = Math.Max(maxX, p.x)
+                    minY = Math.Min(minY, p.y) : maxY = Math.Max(maxY, p.y)
+                Next
             Next
             If minX > maxX Then Return New RectangleF(0, 0, 0, 0)
             Return New RectangleF(CSng(minX), CSng(minY), CSng(maxX - minX), CSng(maxY - minY))
