@@ -18,7 +18,7 @@ Partial Public Class FRM_Wizard
         Dim LevStep As Double           ' Level step for intermediate levels
         ' Ncap is the upper bound of SupLevels, that is, the count minus one. -1 means there are
         ' no levels.
-        Dim Ncap As Integer             ' Maximum number of levels
+        Dim Ncap As Integer = -1        ' Maximum number of levels (none until a spacing option sets them, as for a cantilever)
 
         Dim D1 As Double                ' Current depth of the next wall section
         Dim H As Double                 ' Height of the next wall section

@@ -152,6 +152,7 @@ Module MOD_DesignSections
             D.ProjectInfo.Right = D.Staging(0).S(0).SurfaceR(D.Staging(0).S(0).SurfaceR.GetUpperBound(0)).X
             D.ExamineWallBottomAndModelDimensions(P3)
             D.BoringIndex = Math.Max(0, Math.Min(D.BoringIndex, P3.Borings.Count - 1))
+            D.Staging(0).S(0).SetDefaultStageMethods(D, 0, 0)
         End If
         D.Name = "Design Section " & (n + 2)
         D.LinkToDesignSection = False

@@ -310,14 +310,14 @@ RecheckRight:
                         '@------------------------------------------
                         R.RL(j1).ci(i1) = NodeSoil.c * DS.ProjectInfo.ConvC
                         R.RL(j1).cj(i1) = NodeSoil.c * DS.ProjectInfo.ConvC
-                        R.RL(j1).fri(i1) = NodeSoil.FR
-                        R.RL(j1).frj(i1) = NodeSoil.FR
+                        R.RL(j1).fri(i1) = RAD(NodeSoil.FR)
+                        R.RL(j1).frj(i1) = RAD(NodeSoil.FR)
                         If NLayerchanged > 1 Then
                             NodeSoil = SoilAt_XYZ(MyN, R.RL(j1).xp(i1), R.RL(j1).yp(i1) - 0.01, ST, MyB, MyW, MySoils, tempUserCode, UseUniqueId1, DS, Nothing, Nothing, Nothing, P3.Slabs, P3)
                             R.RL(j1).ci(i1) = NodeSoil.c / MyConv
                             R.RL(j1).cj(i1) = NodeSoil.c / MyConv
-                            R.RL(j1).fri(i1) = NodeSoil.FR
-                            R.RL(j1).frj(i1) = NodeSoil.FR
+                            R.RL(j1).fri(i1) = RAD(NodeSoil.FR)
+                            R.RL(j1).frj(i1) = RAD(NodeSoil.FR)
                         End If
                     Else
                         '@--------------------------------------------------------
@@ -326,8 +326,8 @@ RecheckRight:
                         If NLayerchanged = -1 Then
                             R.RL(j1).ci(i1) = NodeSoil.c / MyConv
                             R.RL(j1).cj(i1) = NodeSoil.c / MyConv
-                            R.RL(j1).fri(i1) = NodeSoil.FR
-                            R.RL(j1).frj(i1) = NodeSoil.FR
+                            R.RL(j1).fri(i1) = RAD(NodeSoil.FR)
+                            R.RL(j1).frj(i1) = RAD(NodeSoil.FR)
                         End If
                         ' On a sloped or vertical line at a layer change, the i side takes the
                         ' soil 0.01 above the node and the j side the soil 0.01 below. A
@@ -335,11 +335,11 @@ RecheckRight:
                         If NLayerchanged > 1 Then
                             NodeSoil = SoilAt_XYZ(MyN, R.RL(j1).xp(i1), R.RL(j1).yp(i1) + 0.01, ST, MyB, MyW, MySoils, tempUserCode, UseUniqueId1, DS, Nothing, Nothing, Nothing, P3.Slabs, P3)
                             R.RL(j1).ci(i1) = NodeSoil.c / MyConv
-                            R.RL(j1).fri(i1) = NodeSoil.FR
+                            R.RL(j1).fri(i1) = RAD(NodeSoil.FR)
 
                             NodeSoil = SoilAt_XYZ(MyN, R.RL(j1).xp(i1), R.RL(j1).yp(i1) - 0.01, ST, MyB, MyW, MySoils, tempUserCode, UseUniqueId1, DS, Nothing, Nothing, Nothing, P3.Slabs, P3)
                             R.RL(j1).cj(i1) = NodeSoil.c / MyConv
-                            R.RL(j1).frj(i1) = NodeSoil.FR
+                            R.RL(j1).frj(i1) = RAD(NodeSoil.FR)
                         End If
                     End If
                     '@

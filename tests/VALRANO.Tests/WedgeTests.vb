@@ -4,8 +4,9 @@ Public Class WedgeTests
 
     ' A small SI project: one wall section, one tieback and one strut section, one dry sand (soil 1:
     ' phi 32, unit weight 19 above and below the water) and boring 1 made of it from elevation
-    ' 100, three soil codes, and one design section built by the wizard (ground 100, excavation
-    ' ELexc, water at 80 far below, no supports).
+    ' 100, three soil codes, and the new design section (ground at 100, its default wall 60 long,
+    ' the water far below) with a second stage dug by the text command "excavate right" to
+    ' ELexc (no surcharge, no supports).
     Private Shared Function NewProject(ByVal ELexc As Double) As MOD_3D_Project.Project3D_Deep
         Dim P3 As New MOD_3D_Project.Project3D_Deep
         MOD_3D_Project.Project3D = P3
@@ -31,7 +32,9 @@ Public Class WedgeTests
         MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        Dim Wiz As New FRM_Wizard(0, 100.0, ELexc, 80.0, New List(Of Double), 2.5, 6.0)
+        P3.DesignSections(0).AddStage(P3)
+        Dim Cmd As New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (100.0 - ELexc))
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, Cmd, P3.DesignSections, 0, 1, False)
         Return P3
     End Function
 
@@ -69,8 +72,9 @@ Public Class WedgeTests
     ' of the project's concrete) retains 4 m of dry sand on its left, the ground in front at its
     ' base; the thrust is taken on the vertical through the back edge (Rankine, no wall friction).
     ' Hand calculation about the front toe: overturning FS = W (B/2) / (Pa H/3); sliding FS =
-    ' W tan(delta) / Pa with delta the base friction the wall instance gives (BaseDeltaPercent of
-    ' phi) and no passive resistance.
+    ' W tan(delta) / Pa with delta the base friction of the wall instance, 66 % of phi (the value
+    ' the wizard and the section files give; a new section's wall has none), and no passive
+    ' resistance.
     <Fact>
     Public Sub GravityWallSlidingAndOverturningMatchHandCalculation()
         Dim P3 = NewProject(96.0)
@@ -79,6 +83,7 @@ Public Class WedgeTests
         Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
         Dim ST = DS.Staging(0).S(MyN)
         W.UseRT_Wall = True
+        W.BaseDeltaPercent = 66
         Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
         R.H = 4.0 : R.B = 2.0
         R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
@@ -96,6 +101,8 @@ Public Class WedgeTests
         Dim MyU As Integer = DS.ProjectInfo.UnitSystem
         Dim Custom As Boolean = False, UseStd As Boolean = False
         Dim Std As Double = 1.0
+        ' As the analysis does before the stages: the soil strengths along the wall's outline.
+        MOD_RT_WALL.Place_RT_Wal_SoilP(MyN, P3.Borings(DS.BoringIndex), ST, W, R, P3.Soils, Code, MyU, DS, Custom, P3)
         MOD_RT_WALL.Calculate_RT_WallStress(R, W, MyN, ST, DR, P3.Borings(DS.BoringIndex), DS.Water(0, MyN), MyU, P3.Soils, DS, Windex, Code, Case1, UseStd, Std,
                                             MOD_Concrete.ConcreteCodes(0), Custom, DSi, Impact, DS.Staging(0).Wres, Nothing, P3)
 
