@@ -118,4 +118,26 @@ Public Class WedgeTests
         Assert.Equal(FSslide, R.MyResults.FSpas(MyN), 2)
     End Sub
 
+    ' Job: surcharge effects on walls (the analysis, DeepCalculator.CalculateALLnew, with a strip
+    ' surcharge of the default elastic method). A surface load of 10 kPa from the wall (x = 0)
+    ' back to x = -60 on the section dug to 96 gives on the wall the elastic strip-load pressure
+    ' sigma_h = q / pi (beta - sin(beta) cos(beta + 2 delta)), delta = 0 at the near edge and
+    ' beta = atan(60 / z) the angle the strip subtends at depth z: 4.682 kPa at z = 3, 4.368 at 6.
+    <Fact>
+    Public Sub StripSurchargeBehindTheWallGivesTheElasticPressure()
+        Dim P3 = NewProject(96.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim One As Integer = 1
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(DS.Surcharges, -60.0, 100.0, 0.0, 100.0, 10.0, 0.0, DS, One)
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        For Each z As Double In {3.0, 6.0}
+            Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - (100 - z)) < 0.001)
+            Dim b As Double = Math.Atan(60 / z)
+            Assert.Equal(10 / Math.PI * (b - Math.Sin(b) * Math.Cos(b)), R.QpresI(i, 1), 3)
+        Next
+    End Sub
+
 End Class
