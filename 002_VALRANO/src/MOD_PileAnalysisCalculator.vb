@@ -143,7 +143,7 @@ Module MOD_PileAnalysisCalculator
             For i As Integer = 0 To n
                 Zd(i) = i * dL
                 SP.X(i) = Pile.X + Zd(i) * Math.Cos(a)
-                SP.Z(i) = Pile.Z - Zd(i) * Math.Sin(a)
+                SP.Z(i) = Pile.Z - Zd(i) * Math.Abs(Math.Sin(a))   ' down from the head: a support element's angle is negative downwards, a pile's positive
                 SP.D_Shaft(i) = Pile.GetDiameterBasic(0, MyI, HA, NHS) * MyI.ConvDX
                 SP.PER(i) = Math.PI * SP.D_Shaft(i)
                 SP.SL(i).v = dL

@@ -520,7 +520,7 @@ Partial Module ModMain
 
 
     Private ReadOnly SupportStageParameters() As String = {"IsActive", "Prestress", "IsPrestressed", "IsFixedatWall", "IsFixedatEnd", "Temperature", "ThermalE", "PaccidentH", "PaccidentY", "wL"}
-    Private ReadOnly SupportStageResults() As String = {"Fx", "FxST", "FxEND", "StressCheck", "StressCheckSTR", "StressCheckGEO", "PultSTR", "PultGEO", "PallSTR", "PallGEO", "Pult", "Pall", "M", "RStop", "RSbot", "MyXML", "FEMres"}
+    Private ReadOnly SupportStageResults() As String = {"Fx", "FxST", "FxEND", "FxBasic", "Flat", "StressCheck", "StressCheckSTR", "StressCheckGEO", "PultSTR", "PultGEO", "PallSTR", "PallGEO", "Pult", "Pall", "M", "RStop", "RSbot", "ResultsExist", "MyXML", "FEMres"}
 
 
     Private Sub RedimSupportResults(ByVal S As Object, ByVal nStages As Integer, ByVal OptPreserve As Boolean)

@@ -140,4 +140,42 @@ Public Class WedgeTests
         Next
     End Sub
 
+
+    ' Job: helical pile capacity of a support element (the analysis step
+    ' DeepCalculator.CalculateSupportElementCapacities through SupportElementCalculator and the pile
+    ' analysis). A pile hung from a strut at 99 (the command centre's AddStrut, AddSupportElementPile)
+    ' and made a helical pile of one helix, 30 cm on a 10 cm shaft, at its tip 10 m below the dig
+    ' to 96. With no shaft friction the individual bearing method gives, in the dug stage, Qu =
+    ' Ah sigma_v' Nq = pi/4 (0.3^2 - 0.1^2) x 19 x 10 x Nq(32) = 276.7 kN, with Nq =
+    ' e^(pi tan(phi)) tan^2(45 + phi/2) = 23.18.
+    <Fact>
+    Public Sub HelicalPileUnderAStrutBearsOnItsHelix()
+        Dim P3 = NewProject(96.0)
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor With {.Dp = 10}
+        P3.HelicalAnchors(0).MyPlates(0).Dh = 30
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim CC = MOD_DeepCommandCenter.DeepCommandCenter
+        Dim One As Integer = 1, Zero As Integer = 0
+        CC.AddStrut(P3, DS, Zero, One, Zero, 99.0)
+        Dim Tags As New List(Of String) From {DS.Supports(0).Tag}
+        CC.AddSupportElementPile(P3, DS.SupportElements, New Double() {3.0, 3.0}, New Double() {99.0, 86.0}, One, DS, Tags, False)
+        Dim F = DS.SupportElements(0)
+        F.MyPile.Pile.isHelical = True
+        F.MyPile.Pile.Index = 0
+
+        Dim Code As MOD_SoilCodes.General_SoilCode
+        MOD_SoilCodes.Reset_SoilCode(Code)
+        DS.Return_TempUserCode(One, DS.Return_CurrentUserSoilCode(), Code)
+        Dim E As String = "", Sp As String = ""
+        MOD_DeepCalculator.DeepCalculator.ResetSupportElementResults(DS, False, P3)
+        MOD_DeepCalculator.DeepCalculator.CalculateSupportElementCapacities(DS, Code, P3.Borings(DS.BoringIndex), P3.Soils, 0, False, False, E, Sp, Zero, False, P3)
+
+        Dim phi As Double = 32 * Math.PI / 180
+        Dim Nq As Double = Math.Exp(Math.PI * Math.Tan(phi)) * Math.Tan(Math.PI / 4 + phi / 2) ^ 2
+        Dim Qu As Double = Math.PI / 4 * (0.3 ^ 2 - 0.1 ^ 2) * 19 * 10 * Nq
+        Assert.True(F.MySupport.ResultsExist(1))
+        Assert.Equal(Qu, F.MySupport.PultGEO(1), 1)
+    End Sub
+
 End Class
