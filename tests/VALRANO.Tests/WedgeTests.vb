@@ -178,4 +178,29 @@ Public Class WedgeTests
         Assert.Equal(Qu, F.MySupport.PultGEO(1), 1)
     End Sub
 
+    ' Job: load groups (MOD_LoadGroup, the loads a pile takes). A dead load of 100 down and a live
+    ' load of 50 down and 20 to the left, under a code case with permanent factors 1.35 / 1.0
+    ' (unfavourable / favourable) and variable factors 1.5 / 0: the design compression is
+    ' 1.35 x 100 + 1.5 x 50 = 210, the least (tension side) 1.0 x 100 + 0 x 50 = 100, and the
+    ' leftward push 1.5 x -20 = -30.
+    <Fact>
+    Public Sub LoadGroupTotalsTakeThePermanentAndVariableFactors()
+        Dim G As New MOD_LoadGroup.LoadGroup
+        G.AddLoad(0)
+        G.AddLoad(0)
+        G.MyLoads(0).Type = 0
+        G.MyLoads(0).SetIsPermanent()
+        G.MyLoads(0).FY(0) = 100
+        G.MyLoads(1).FY(0) = 50
+        G.MyLoads(1).FX(0) = -20
+        ReDim G.TotalLoadZcomp(0), G.TotalLoadZtension(0), G.TotalLoadXmax(0), G.TotalLoadXmin(0), G.TotalLoadMx(0)
+        Dim S As New MOD_SoilCodes.SoilCodeCase With {.F_LP = 1.35, .F_LPfavor = 1.0, .F_LV = 1.5, .F_LVfavor = 0}
+        G.CalculateAllLoadsForStage(0, S)
+
+        Assert.True(G.MyLoads(0).IsPermanent)
+        Assert.Equal(210.0, G.TotalLoadZcomp(0), 9)
+        Assert.Equal(100.0, G.TotalLoadZtension(0), 9)
+        Assert.Equal(-30.0, G.TotalLoadXmin(0), 9)
+    End Sub
+
 End Class
