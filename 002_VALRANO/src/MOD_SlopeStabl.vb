@@ -1008,6 +1008,7 @@ Partial Module MOD_SlopeStabl
 
         ''' <summary>Unit weight of water of the last slices (force / length^3).</summary>
         Friend mGammaW As Double
+        Private mBor As Boring, mBorFrom As Boring, mBorN As Integer, mBorX As Double
         Private mGx() As Double
         Private mGz() As Double
 
@@ -1023,6 +1024,7 @@ Partial Module MOD_SlopeStabl
                                     ByVal ApplyCode As Boolean, ByVal UseCustomLineMode As Boolean, ByRef Surf As ModBorings.SurfaceLine, ByRef Xground() As Double,
                                     ByRef Zground() As Double, ByVal DXmax As Double, ByRef P3 As Project3D_Deep) As Boolean
             Slices = Nothing
+            mBor = Nothing
             If Surf Is Nothing OrElse Surf.PT Is Nothing OrElse Surf.PT.Length < 2 Then Return False
             Dim Pts As New List(Of Dpoint)(Surf.PT)
             Pts.Sort(Function(p1, p2) p1.X.CompareTo(p2.X))
@@ -1146,6 +1148,19 @@ Partial Module MOD_SlopeStabl
         Private Function SoilAt(ByVal MyN As Integer, ByVal x As Double, ByVal z As Double, ByRef DS As DesignSection, ByRef MyB As Boring, ByRef MySoils() As Soil,
                                 ByRef tempUserCode As General_SoilCode, ByVal ApplyCode As Boolean, ByVal UseCustomLineMode As Boolean, ByRef P3 As Project3D_Deep) As Soil
             Try
+                ' The slices only read the soil: without code factors the soil itself, not a copy (a search asks
+                ' for it many thousand times).
+                If Not ApplyCode AndAlso MySoils IsNot Nothing AndAlso MySoils.Length > 0 Then
+                    ' The boring (at x where layer lines or soil zones make it vary) is kept for the next points (cleared with
+                    ' each new set of slices).
+                    Dim AtX As Boolean = UseCustomLineMode OrElse (DS IsNot Nothing AndAlso DS.SoilZones IsNot Nothing AndAlso DS.SoilZones.Count > 0)
+                    If mBor Is Nothing OrElse mBorN <> MyN OrElse (AtX AndAlso mBorX <> x) OrElse mBorFrom IsNot MyB Then
+                        mBor = ModMain.BoringAtX(MyN, x, MyB, DS, UseCustomLineMode, MySoils, P3)
+                        mBorN = MyN : mBorX = x : mBorFrom = MyB
+                    End If
+                    Dim i As Integer = If(mBor.MyLayers.Count < 2, 1, mBor.MyLayers(Math.Max(1, mBor.LayerIndexAtEL(z))).LayerIndx)
+                    Return MySoils(Math.Max(0, Math.Min(i, MySoils.GetUpperBound(0))))
+                End If
                 Return ModMain.SoilAt_XYZ(MyN, x, z, DS, MyB, MySoils, tempUserCode, ApplyCode, UseCustomLineMode, False, False, Nothing, P3)
             Catch ex As Exception
                 Return Nothing
