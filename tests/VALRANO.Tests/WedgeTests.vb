@@ -130,7 +130,13 @@ Public Class WedgeTests
         Dim One As Integer = 1
         MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(DS.Surcharges, -60.0, 100.0, 0.0, 100.0, 10.0, 0.0, DS, One)
         Dim Log As New TextBox With {.Multiline = True}
-        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        ' Only the pressures are looked at: the wall's redesign (and its section tables) is skipped.
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
 
         Dim R = DS.Staging(0).Wres
         For Each z As Double In {3.0, 6.0}
