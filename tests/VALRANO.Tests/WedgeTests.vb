@@ -4,8 +4,9 @@ Public Class WedgeTests
 
     ' A small SI project: one wall section, one tieback and one strut section, one dry sand (soil 1:
     ' phi 32, unit weight 19 above and below the water) and boring 1 made of it from elevation
-    ' 100, three soil codes, and one design section built by the wizard (ground 100, excavation
-    ' ELexc, water at 80 far below, no supports).
+    ' 100, three soil codes, and the new design section (ground at 100, its default wall 60 long,
+    ' the water far below) with a second stage dug by the text command "excavate right" to
+    ' ELexc (no surcharge, no supports).
     Private Shared Function NewProject(ByVal ELexc As Double) As MOD_3D_Project.Project3D_Deep
         Dim P3 As New MOD_3D_Project.Project3D_Deep
         MOD_3D_Project.Project3D = P3
@@ -31,7 +32,9 @@ Public Class WedgeTests
         MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        Dim Wiz As New FRM_Wizard(0, 100.0, ELexc, 80.0, New List(Of Double), 2.5, 6.0)
+        P3.DesignSections(0).AddStage(P3)
+        Dim Cmd As New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (100.0 - ELexc))
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, Cmd, P3.DesignSections, 0, 1, False)
         Return P3
     End Function
 
@@ -69,8 +72,9 @@ Public Class WedgeTests
     ' of the project's concrete) retains 4 m of dry sand on its left, the ground in front at its
     ' base; the thrust is taken on the vertical through the back edge (Rankine, no wall friction).
     ' Hand calculation about the front toe: overturning FS = W (B/2) / (Pa H/3); sliding FS =
-    ' W tan(delta) / Pa with delta the base friction the wall instance gives (BaseDeltaPercent of
-    ' phi) and no passive resistance.
+    ' W tan(delta) / Pa with delta the base friction of the wall instance, 66 % of phi (the value
+    ' the wizard and the section files give; a new section's wall has none), and no passive
+    ' resistance.
     <Fact>
     Public Sub GravityWallSlidingAndOverturningMatchHandCalculation()
         Dim P3 = NewProject(96.0)
@@ -79,6 +83,7 @@ Public Class WedgeTests
         Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
         Dim ST = DS.Staging(0).S(MyN)
         W.UseRT_Wall = True
+        W.BaseDeltaPercent = 66
         Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
         R.H = 4.0 : R.B = 2.0
         R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
@@ -96,6 +101,8 @@ Public Class WedgeTests
         Dim MyU As Integer = DS.ProjectInfo.UnitSystem
         Dim Custom As Boolean = False, UseStd As Boolean = False
         Dim Std As Double = 1.0
+        ' As the analysis does before the stages: the soil strengths along the wall's outline.
+        MOD_RT_WALL.Place_RT_Wal_SoilP(MyN, P3.Borings(DS.BoringIndex), ST, W, R, P3.Soils, Code, MyU, DS, Custom, P3)
         MOD_RT_WALL.Calculate_RT_WallStress(R, W, MyN, ST, DR, P3.Borings(DS.BoringIndex), DS.Water(0, MyN), MyU, P3.Soils, DS, Windex, Code, Case1, UseStd, Std,
                                             MOD_Concrete.ConcreteCodes(0), Custom, DSi, Impact, DS.Staging(0).Wres, Nothing, P3)
 
@@ -109,6 +116,97 @@ Public Class WedgeTests
 
         Assert.Equal(FSrot, R.MyResults.FSrot(MyN), 2)
         Assert.Equal(FSslide, R.MyResults.FSpas(MyN), 2)
+    End Sub
+
+    ' Job: surcharge effects on walls (the analysis, DeepCalculator.CalculateALLnew, with a strip
+    ' surcharge of the default elastic method). A surface load of 10 kPa from the wall (x = 0)
+    ' back to x = -60 on the section dug to 96 gives on the wall the elastic strip-load pressure
+    ' sigma_h = q / pi (beta - sin(beta) cos(beta + 2 delta)), delta = 0 at the near edge and
+    ' beta = atan(60 / z) the angle the strip subtends at depth z: 4.682 kPa at z = 3, 4.368 at 6.
+    <Fact>
+    Public Sub StripSurchargeBehindTheWallGivesTheElasticPressure()
+        Dim P3 = NewProject(96.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim One As Integer = 1
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(DS.Surcharges, -60.0, 100.0, 0.0, 100.0, 10.0, 0.0, DS, One)
+        Dim Log As New TextBox With {.Multiline = True}
+        ' Only the pressures are looked at: the wall's redesign (and its section tables) is skipped.
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
+
+        Dim R = DS.Staging(0).Wres
+        For Each z As Double In {3.0, 6.0}
+            Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - (100 - z)) < 0.001)
+            Dim b As Double = Math.Atan(60 / z)
+            Assert.Equal(10 / Math.PI * (b - Math.Sin(b) * Math.Cos(b)), R.QpresI(i, 1), 3)
+        Next
+    End Sub
+
+
+    ' Job: helical pile capacity of a support element (the analysis step
+    ' DeepCalculator.CalculateSupportElementCapacities through SupportElementCalculator and the pile
+    ' analysis). A pile hung from a strut at 99 (the command centre's AddStrut, AddSupportElementPile)
+    ' and made a helical pile of one helix, 30 cm on a 10 cm shaft, at its tip 10 m below the dig
+    ' to 96. With no shaft friction the individual bearing method gives, in the dug stage, Qu =
+    ' Ah sigma_v' Nq = pi/4 (0.3^2 - 0.1^2) x 19 x 10 x Nq(32) = 276.7 kN, with Nq =
+    ' e^(pi tan(phi)) tan^2(45 + phi/2) = 23.18.
+    <Fact>
+    Public Sub HelicalPileUnderAStrutBearsOnItsHelix()
+        Dim P3 = NewProject(96.0)
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor With {.Dp = 10}
+        P3.HelicalAnchors(0).MyPlates(0).Dh = 30
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim CC = MOD_DeepCommandCenter.DeepCommandCenter
+        Dim One As Integer = 1, Zero As Integer = 0
+        CC.AddStrut(P3, DS, Zero, One, Zero, 99.0)
+        Dim Tags As New List(Of String) From {DS.Supports(0).Tag}
+        CC.AddSupportElementPile(P3, DS.SupportElements, New Double() {3.0, 3.0}, New Double() {99.0, 86.0}, One, DS, Tags, False)
+        Dim F = DS.SupportElements(0)
+        F.MyPile.Pile.isHelical = True
+        F.MyPile.Pile.Index = 0
+
+        Dim Code As MOD_SoilCodes.General_SoilCode
+        MOD_SoilCodes.Reset_SoilCode(Code)
+        DS.Return_TempUserCode(One, DS.Return_CurrentUserSoilCode(), Code)
+        Dim E As String = "", Sp As String = ""
+        MOD_DeepCalculator.DeepCalculator.ResetSupportElementResults(DS, False, P3)
+        MOD_DeepCalculator.DeepCalculator.CalculateSupportElementCapacities(DS, Code, P3.Borings(DS.BoringIndex), P3.Soils, 0, False, False, E, Sp, Zero, False, P3)
+
+        Dim phi As Double = 32 * Math.PI / 180
+        Dim Nq As Double = Math.Exp(Math.PI * Math.Tan(phi)) * Math.Tan(Math.PI / 4 + phi / 2) ^ 2
+        Dim Qu As Double = Math.PI / 4 * (0.3 ^ 2 - 0.1 ^ 2) * 19 * 10 * Nq
+        Assert.True(F.MySupport.ResultsExist(1))
+        Assert.Equal(Qu, F.MySupport.PultGEO(1), 1)
+    End Sub
+
+    ' Job: load groups (MOD_LoadGroup, the loads a pile takes). A dead load of 100 down and a live
+    ' load of 50 down and 20 to the left, under a code case with permanent factors 1.35 / 1.0
+    ' (unfavourable / favourable) and variable factors 1.5 / 0: the design compression is
+    ' 1.35 x 100 + 1.5 x 50 = 210, the least (tension side) 1.0 x 100 + 0 x 50 = 100, and the
+    ' leftward push 1.5 x -20 = -30.
+    <Fact>
+    Public Sub LoadGroupTotalsTakeThePermanentAndVariableFactors()
+        Dim G As New MOD_LoadGroup.LoadGroup
+        G.AddLoad(0)
+        G.AddLoad(0)
+        G.MyLoads(0).Type = 0
+        G.MyLoads(0).SetIsPermanent()
+        G.MyLoads(0).FY(0) = 100
+        G.MyLoads(1).FY(0) = 50
+        G.MyLoads(1).FX(0) = -20
+        ReDim G.TotalLoadZcomp(0), G.TotalLoadZtension(0), G.TotalLoadXmax(0), G.TotalLoadXmin(0), G.TotalLoadMx(0)
+        Dim S As New MOD_SoilCodes.SoilCodeCase With {.F_LP = 1.35, .F_LPfavor = 1.0, .F_LV = 1.5, .F_LVfavor = 0}
+        G.CalculateAllLoadsForStage(0, S)
+
+        Assert.True(G.MyLoads(0).IsPermanent)
+        Assert.Equal(210.0, G.TotalLoadZcomp(0), 9)
+        Assert.Equal(100.0, G.TotalLoadZtension(0), 9)
+        Assert.Equal(-30.0, G.TotalLoadXmin(0), 9)
     End Sub
 
 End Class
