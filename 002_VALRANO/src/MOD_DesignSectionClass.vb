@@ -7,7 +7,7 @@ Module MOD_DesignSectionClass
     ''' Kinds of items that a design-section tag names. The tag's prefix tells the kind.
     ''' </summary>
     Public Enum ItemTypes
-        None = 0
+        None = -1
         Support = 99
         SupportElement = 112
         Tunnel = 3
@@ -19,7 +19,7 @@ Module MOD_DesignSectionClass
 
     ''' <summary>Item kinds as the FE model names them; the values match ItemTypes.</summary>
     Public Enum enum_AllItems
-        none = 0
+        none = -1
         support = 99
         supportElement = 112
         tunnel = 3
