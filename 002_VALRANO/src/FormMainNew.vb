@@ -8,14 +8,33 @@ Public Class FormMainNew
     Public PlanView As FRM_DrawPlanNew
     ''' <summary>The trial surface of a running wedge search, drawn over the section view.</summary>
     Friend TemporarySurface As MOD_SlopeActivePassive.CriticalFailureSearch
+    ''' <summary>The drawing of the current design section (side view) in PIC_Section; its context menu exports DXF and images.</summary>
+    Friend SectionProject As CalnotoCad.classProject
+    Friend SectionUI As CalnotoCad.classDrawingUI
 
     Public Sub New()
         InitializeComponent()
+        SPLIT_Main.SplitterDistance = 560
         PlanView = New FRM_DrawPlanNew(nDesignSection, True)
         PlanView.Dock = DockStyle.Fill
         SPLIT_Main.Panel1.Controls.Add(PlanView)
         BuildMenu()
         LBL_Status.Text = GeneralLicStatus
+        ShowSection()
+    End Sub
+
+    ''' <summary>Draws the current design section with the drawing engine, over the project's own arrays.</summary>
+    Private Sub ShowSection()
+        Dim P As MOD_3D_Project.Project3D_Deep = Project3D
+        SectionProject = New CalnotoCad.classProject("dxfViewSide")
+        SectionUI = New CalnotoCad.classDrawingUI(SectionProject, ParentDirectory)
+        SectionUI.init(PIC_Section)
+        SectionProject.importDeepXproject(New CalnotoCad.globalArrayReferenceClass(SectionUI, P.DesignSections, P.Tiebacks, P.Struts, P.Slabs, Nothing, P.WaleSections,
+            P.WallSections, P.TimberLaggingSections, P.ConcreteLaggingSections, P.Borings, P.Soils, P.HydraulicStruts, DrawResultsSettings, ParentDirectory, P.TimberStrutSections))
+        SectionProject.setCurrentSection(nDesignSection)
+        SectionProject.render(CalnotoCad.classProject.VIEW_TYPE_SIDE, False, P)
+        SectionUI.zoomToExtend(SectionProject.getDrawingBoundBox, 10.0)
+        SectionUI.updateView()
     End Sub
 
     Friend Sub SetTemporarySurfaceForAutoIteration(ByRef CFS As MOD_SlopeActivePassive.CriticalFailureSearch)
@@ -35,7 +54,7 @@ Public Class FormMainNew
         AddHandler Item.Click, Sub(s, e)
                                    Action()
                                    PlanView.Refresh()
-                                   PIC_Section.Invalidate()
+                                   ShowSection()
                                End Sub
         Parent.DropDownItems.Add(Item)
         Return Item
@@ -57,6 +76,7 @@ Public Class FormMainNew
         Next
         Entry(MenuPlan, "End command", Sub() DeepCommandManager.ResetAllCommand())
 
+        Entry(MenuFile, "Export section DXF...", Sub() SectionUI.exportDXF())
         Entry(MenuFile, "Exit", Sub() Close())
 
         ' Design section screens: each acts on the current section nDesignSection, stage 0.
@@ -87,6 +107,11 @@ Public Class FormMainNew
                                                End Sub)
         Entry(MenuSection, "FE stage options...", Sub()
                                                       Dim F As New FRM_FEM_ARC_LENGTH(nDesignSection, 0)
+                                                  End Sub)
+        Entry(MenuSection, "FE mesh settings...", Sub()
+                                                      Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+                                                      Dim Coarse As Integer = 2, Algo As Integer = 0, RefDX As Double = -1
+                                                      Dim F As New MeshProperties(Coarse, Algo, DS.FE_RefineMeshSurfaces, RefDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
                                                   End Sub)
         Entry(MenuSection, "Report...", Sub()
                                             Dim F As New ReportForm(nDesignSection)
@@ -127,6 +152,20 @@ Public Class FormMainNew
                                                  End Sub)
 
         Entry(MenuCalc, "Analyze current design section", Sub() CalculateCurrentSection())
+        Entry(MenuCalc, "3D frame analysis (walers, struts, anchors, connections)", Sub() Call New MOD_3DCalculator.Calculator3D().Analyze(Project3D.DesignSections, Project3D))
+        Entry(MenuCalc, "Optimize 3D struts from existing sections", Sub()
+                                                                          If Project3D.Frame3DisCalculated Then Call New MOD_3DCalculator.Calculator3D().OptimizeStrutsFromExistingSections(Project3D.Struts3D, Project3D.WaleSegments, Project3D.DesignSections, Project3D.WallPerimeters, Project3D)
+                                                                      End Sub)
+        Entry(MenuCalc, "Optimize steel connections", Sub()
+                                                          Dim R As List(Of String) = MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.OptimizeAllConnections(Project3D.SteelConnections, Project3D)
+                                                          If R IsNot Nothing AndAlso R.Count > 0 Then MsgBox(String.Join(vbNewLine, R), MsgBoxStyle.OkOnly, MyProgName + ":  Steel Connection Optimization")
+                                                      End Sub)
+        Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() TunnelSettlements3D())
+        Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
+        Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
+                                                                    Dim OK As Boolean
+                                                                    MyRCsolver.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, Project3D.Concrete, Project3D.RebarSteel, Project3D.GeneralInfo)
+                                                                End Sub)
         Entry(MenuCalc, "Text command...", Sub() TextCommand())
 
         Entry(MenuHelp, "Licence status...", Sub()
@@ -141,6 +180,18 @@ Public Class FormMainNew
         If F.getValue = "" Then Exit Sub
         Dim MyVC As New MOD_DeepSpeech.MyVoiceCommandActionResult(F.getValue)
         MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, 0)
+    End Sub
+
+    ''' <summary>The project's settlement points along its tunnel networks, per stage, into GlobalSettlements3D (read by the damage calculation and the plan).</summary>
+    Private Sub TunnelSettlements3D()
+        GlobalSettlements3D.StageSettl.Clear()
+        For n As Integer = 0 To Project3D.MaxNumberOfStages()
+            Dim PL As List(Of MOD_SettlementSegment.SettlementPoint) = MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.ReturnSettlementPointsUtilityNetworkList(Project3D.UtilityNetworks, Project3D)
+            If PL Is Nothing Then Exit For
+            MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateSettlementOnPointDueToTunnels3D(Project3D.UtilityNetworks, Project3D, n, PL)
+            GlobalSettlements3D.StageSettl.Add(New MOD_BuildingDamage.StageGlobalSettlement With {.StageIndex = n, .pointList = PL})
+        Next
+        GlobalSettlements3D.SetMaxDV()
     End Sub
 
     Private Sub CalculateCurrentSection()
