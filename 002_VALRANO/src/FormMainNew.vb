@@ -53,6 +53,7 @@ Public Class FormMainNew
         Dim Item As New ToolStripMenuItem(Text)
         AddHandler Item.Click, Sub(s, e)
                                    Action()
+                                   If IsDisposed Then Exit Sub
                                    PlanView.Refresh()
                                    ShowSection()
                                End Sub
@@ -122,7 +123,7 @@ Public Class FormMainNew
                                                                    Dim F As New FRM_NodesVAR()
                                                                End Sub)
         Entry(MenuProject, "Perimeter points...", Sub()
-                                                      Dim F As New FRM_3DPerimeterWiz(Project3D)
+                                                      Dim F As New FRM_3DPerimeterWiz(Project3D.Perimeters3D(0), True)
                                                   End Sub)
         Entry(MenuProject, "3D perimeters...", Sub()
                                                    Dim F As New FRM_3DPerimeters(0)

@@ -2,7 +2,7 @@ Partial Module ModMain
 
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
-    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, concrete tunnel lining,
+    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, concrete tunnel lining, waler section, pile settings, geogrid, geotextile, report options,
     ''' soil, boring, soil codes, one design section and the default plan (perimeters and surfaces), then the main
     ''' window.
     ''' </summary>
@@ -40,6 +40,14 @@ Partial Module ModMain
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         P3.UpdateAllInModel(True)
         nDesignSection = 0
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        MOD_Piles.Reset_PileSettings(P3.GeneralInfo.UnitSystem)
+        MOD_Geogrids.GeoGrids = {New MOD_Geogrids.GeoGrid}
+        MOD_Geogrids.Geotextiles = {New MOD_Geogrids.Geotextile}
+        ReDim MyReports(0)
+        ReDim MyReports(0).graph(0)
+        MyReports(0).graph(0).Line1 = "Graph 1"
+        SetDefaultPrintReports(MyReports)
 
         MyMainForm = New FormMainNew
         Application.Run(MyMainForm)
