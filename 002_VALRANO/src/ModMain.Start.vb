@@ -3,7 +3,7 @@ Partial Module ModMain
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
     ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, concrete tunnel lining, waler section, pile settings, geogrid, geotextile, report options,
-    ''' soil, boring, soil codes, one design section and the default plan (perimeters and surfaces), then the main
+    ''' soil, boring, the built-in soil codes, one design section and the default plan (perimeters and surfaces), then the main
     ''' window.
     ''' </summary>
     <STAThread>
@@ -34,7 +34,7 @@ Partial Module ModMain
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Soil 1"}
         P3.Borings.Add(New MOD_BoringClass.Boring())
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
