@@ -54,6 +54,7 @@ Public Class FormMainNew
         AddHandler Item.Click, Sub(s, e)
                                    Action()
                                    If IsDisposed Then Exit Sub
+                                   Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
                                    PlanView.Refresh()
                                    ShowSection()
                                End Sub

@@ -42,13 +42,8 @@ Partial Module ModMain
         P3.UpdateAllInModel(True)
         nDesignSection = 0
         MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
-        MOD_Piles.Reset_PileSettings(P3.GeneralInfo.UnitSystem)
         MOD_Geogrids.GeoGrids = {New MOD_Geogrids.GeoGrid}
         MOD_Geogrids.Geotextiles = {New MOD_Geogrids.Geotextile}
-        ReDim MyReports(0)
-        ReDim MyReports(0).graph(0)
-        MyReports(0).graph(0).Line1 = "Graph 1"
-        SetDefaultPrintReports(MyReports)
 
         MyMainForm = New FormMainNew
         Application.Run(MyMainForm)
