@@ -135,7 +135,8 @@ Module MOD_DesignSections
 
     ''' <summary>
     ''' Appends a new design section in the project's units, with its boring and wall section set
-    ''' to the first ones; with OptCopyFromCurrent it starts as a copy of the current section.
+    ''' to the first ones and its stage 0 on the default analysis methods (as the wizard gives a new
+    ''' stage); with OptCopyFromCurrent it starts as a copy of the current section.
     ''' </summary>
     Public Sub ADD_DesignSectionEmpty(ByRef DS() As DesignSection, ByVal OptCopyFromCurrent As Boolean, ByRef P3 As MOD_3D_Project.Project3D_Deep)
         Dim n As Integer = -1
@@ -152,6 +153,7 @@ Module MOD_DesignSections
             D.ProjectInfo.Right = D.Staging(0).S(0).SurfaceR(D.Staging(0).S(0).SurfaceR.GetUpperBound(0)).X
             D.ExamineWallBottomAndModelDimensions(P3)
             D.BoringIndex = Math.Max(0, Math.Min(D.BoringIndex, P3.Borings.Count - 1))
+            D.Staging(0).S(0).SetDefaultStageMethods(D, 0, 0)
         End If
         D.Name = "Design Section " & (n + 2)
         D.LinkToDesignSection = False

@@ -13,9 +13,9 @@ Public Class DesignSectionTests
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 0"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 0"}
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}

@@ -11,6 +11,7 @@ Public Class Plan3DTests
         MOD_3D_Project.Project3D = P3
         ModMain.nDesignSection = 0
         ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
         Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(0)
         DS.Staging(0).MyWall.X = 50
