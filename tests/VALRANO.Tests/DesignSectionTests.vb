@@ -96,6 +96,26 @@ Public Class DesignSectionTests
         Assert.Equal(1, DS.Supports.Count)
     End Sub
 
+    ' Job: typed commands go to the command centre as the main window's command box hands them on:
+    ' "add stage" appends stage 1, "excavate right 4" lowers its ground in front of the wall by 4
+    ' (stage 0 keeps its ground), "water left 3" sets its water behind the wall 3 below the wall top.
+    <Fact>
+    Public Sub TextCommandsAddAStageExcavateAndSetTheWater()
+        Dim P3 = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim CC = MOD_DeepCommandCenter.DeepCommandCenter
+        Dim Top As Double = DS.Staging(0).MyWall.Top
+        Dim iDS As Integer = 0, Stage0 As Integer = 0, Stage1 As Integer = 1
+
+        CC.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("add stage"), P3.DesignSections, iDS, Stage0, False)
+        Assert.Equal(1, DS.GetNumberOfStages())
+        CC.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, iDS, Stage1, False)
+        Assert.All(DS.Staging(0).S(1).SurfaceR, Sub(p) Assert.Equal(Top - 4, p.Y, 6))
+        Assert.All(DS.Staging(0).S(0).SurfaceR, Sub(p) Assert.Equal(Top, p.Y, 6))
+        CC.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("water left 3"), P3.DesignSections, iDS, Stage1, False)
+        Assert.Equal(Top - 3, DS.Water(0, 1).Z, 6)
+    End Sub
+
     ' A copy shares no item with its source: changing the copy's support, stage surface or name
     ' leaves the source as it was, and a linked copy keeps its own name.
     <Fact>
