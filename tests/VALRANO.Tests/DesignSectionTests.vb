@@ -63,6 +63,44 @@ Public Class DesignSectionTests
         Assert.Equal("Sand", P3.Soils(Layer.LayerIndx).Name)
     End Sub
 
+    ' Job: build a design section with FRM_Wizard's dialog, as Design section > Wizard... opens it:
+    ' the user presses Next through its pages and OK on the last. The dialog's own entries (SI):
+    ' ground at the wall top, excavation 20 deep, one support row 2 deep dug 2.5 deep: stage 0 is
+    ' the ground as it stands, stage 1 digs to 2.5, stage 2 sets the support, stage 3 digs to 20.
+    <Fact>
+    Public Sub WizardDialogBuildsTheSectionWhenTheUserPressesNextToTheEnd()
+        Dim P3 = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim Top As Double = DS.Staging(0).MyWall.Top
+        Dim Pages As Integer = 0
+        Dim Tm As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                    ' A message on the way (a library file not found) is acknowledged.
+                                    If F.GetType.Name.Contains("MessageBox") AndAlso F.Visible Then F.Close() : Exit For
+                                    If TypeOf F Is FRM_Wizard AndAlso F.Visible Then
+                                        Tm.Stop()
+                                        Dim BtnNext As Button = CType(F.Controls.Find("BTN_Next", True)(0), Button)
+                                        While F.DialogResult = DialogResult.None And Pages < 20
+                                            BtnNext.PerformClick()
+                                            Pages += 1
+                                        End While
+                                        If F.DialogResult = DialogResult.None Then F.Close()
+                                        Exit For
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+        Dim Wiz As New FRM_Wizard(0)
+        Tm.Dispose()
+        Assert.Equal(3, DS.GetNumberOfStages())
+        Assert.Equal(1, DS.Supports.Count)
+        Assert.Equal(Top - 2, DS.Supports(0).Z, 6)
+        Assert.Equal(2, DS.GetSupportFirstStage(DS.Supports(0)))
+        Assert.Equal(Top - 2.5, DS.GetExcavationLevel(0, 1), 6)
+        Assert.Equal(Top - 20, DS.GetExcavationLevel(0, 3), 6)
+    End Sub
+
     ' Job: edit the model through DeepCommandCenters. A stage added to a section with a tieback
     ' and a surcharge gives both a new stage entry; a right wall is added and deleted again.
     <Fact>
