@@ -13,9 +13,9 @@ Public Class DesignSectionTests
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
         ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 0"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 0"}
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}
@@ -63,6 +63,44 @@ Public Class DesignSectionTests
         Assert.Equal("Sand", P3.Soils(Layer.LayerIndx).Name)
     End Sub
 
+    ' Job: build a design section with FRM_Wizard's dialog, as Design section > Wizard... opens it:
+    ' the user presses Next through its pages and OK on the last. The dialog's own entries (SI):
+    ' ground at the wall top, excavation 20 deep, one support row 2 deep dug 2.5 deep: stage 0 is
+    ' the ground as it stands, stage 1 digs to 2.5, stage 2 sets the support, stage 3 digs to 20.
+    <Fact>
+    Public Sub WizardDialogBuildsTheSectionWhenTheUserPressesNextToTheEnd()
+        Dim P3 = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim Top As Double = DS.Staging(0).MyWall.Top
+        Dim Pages As Integer = 0
+        Dim Tm As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                    ' A message on the way (a library file not found) is acknowledged.
+                                    If F.GetType.Name.Contains("MessageBox") AndAlso F.Visible Then F.Close() : Exit For
+                                    If TypeOf F Is FRM_Wizard AndAlso F.Visible Then
+                                        Tm.Stop()
+                                        Dim BtnNext As Button = CType(F.Controls.Find("BTN_Next", True)(0), Button)
+                                        While F.DialogResult = DialogResult.None And Pages < 20
+                                            BtnNext.PerformClick()
+                                            Pages += 1
+                                        End While
+                                        If F.DialogResult = DialogResult.None Then F.Close()
+                                        Exit For
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+        Dim Wiz As New FRM_Wizard(0)
+        Tm.Dispose()
+        Assert.Equal(3, DS.GetNumberOfStages())
+        Assert.Equal(1, DS.Supports.Count)
+        Assert.Equal(Top - 2, DS.Supports(0).Z, 6)
+        Assert.Equal(2, DS.GetSupportFirstStage(DS.Supports(0)))
+        Assert.Equal(Top - 2.5, DS.GetExcavationLevel(0, 1), 6)
+        Assert.Equal(Top - 20, DS.GetExcavationLevel(0, 3), 6)
+    End Sub
+
     ' Job: edit the model through DeepCommandCenters. A stage added to a section with a tieback
     ' and a surcharge gives both a new stage entry; a right wall is added and deleted again.
     <Fact>
@@ -94,6 +132,26 @@ Public Class DesignSectionTests
         Assert.Equal(0, DS.GetNumberOfWalls())
         Assert.False(DS.UseRightWall)
         Assert.Equal(1, DS.Supports.Count)
+    End Sub
+
+    ' Job: typed commands go to the command centre as the main window's command box hands them on:
+    ' "add stage" appends stage 1, "excavate right 4" lowers its ground in front of the wall by 4
+    ' (stage 0 keeps its ground), "water left 3" sets its water behind the wall 3 below the wall top.
+    <Fact>
+    Public Sub TextCommandsAddAStageExcavateAndSetTheWater()
+        Dim P3 = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim CC = MOD_DeepCommandCenter.DeepCommandCenter
+        Dim Top As Double = DS.Staging(0).MyWall.Top
+        Dim iDS As Integer = 0, Stage0 As Integer = 0, Stage1 As Integer = 1
+
+        CC.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("add stage"), P3.DesignSections, iDS, Stage0, False)
+        Assert.Equal(1, DS.GetNumberOfStages())
+        CC.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, iDS, Stage1, False)
+        Assert.All(DS.Staging(0).S(1).SurfaceR, Sub(p) Assert.Equal(Top - 4, p.Y, 6))
+        Assert.All(DS.Staging(0).S(0).SurfaceR, Sub(p) Assert.Equal(Top, p.Y, 6))
+        CC.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("water left 3"), P3.DesignSections, iDS, Stage1, False)
+        Assert.Equal(Top - 3, DS.Water(0, 1).Z, 6)
     End Sub
 
     ' A copy shares no item with its source: changing the copy's support, stage surface or name
