@@ -1247,7 +1247,7 @@ Module MOD_DesignSectionClass
         Public Sub GetTiebackEAgrout(ByRef SP As MOD_Supports.Support, ByRef GroutD As Double, ByRef EAgrout As Double, ByVal OptPerUnitLength As Boolean, ByRef Tiebacks() As Tieback, ByRef Concrete() As StructuralMaterial)
             Dim TB As Tieback = Tiebacks(Math.Min(SP.Index, Tiebacks.GetUpperBound(0)))
             GroutD = TB.Dfix * ProjectInfo.ConvDX
-            EAgrout = PerSpacing(Math.PI * GroutD * GroutD / 4 * Concrete(0).E * ProjectInfo.ConvFY, SP.S, OptPerUnitLength)
+            EAgrout = PerSpacing(Math.PI * GroutD * GroutD / 4 * Concrete(0).E * ProjectInfo.ConvE, SP.S, OptPerUnitLength)
         End Sub
         ''' <summary>Axial stiffness E·A of a strut or raker section (two members when doubled).</summary>
         Public Function GetStrutRakerEA(ByRef SP As MOD_Supports.Support, ByVal OptPerUnitLength As Boolean, ByRef Struts() As Strut, ByRef Steel() As StructuralMaterial) As Double
@@ -1272,7 +1272,7 @@ Module MOD_DesignSectionClass
         Public Sub GetsoilnailEAgrout(ByRef SN As MOD_SlopeStabl.SoilNail, ByRef GroutD As Double, ByRef EAgrout As Double, ByVal OptPerUnitLength As Boolean, ByRef Tiebacks() As Tieback, ByRef Concrete() As StructuralMaterial)
             Dim TB As Tieback = Tiebacks(0)
             GroutD = TB.Dfix * ProjectInfo.ConvDX
-            EAgrout = PerSpacing(Math.PI * GroutD * GroutD / 4 * Concrete(0).E * ProjectInfo.ConvFY, SN.S, OptPerUnitLength)
+            EAgrout = PerSpacing(Math.PI * GroutD * GroutD / 4 * Concrete(0).E * ProjectInfo.ConvE, SN.S, OptPerUnitLength)
         End Sub
         ''' <summary>
         ''' Lengthens the tiebacks whose free length does not reach beyond the active wedge (see

@@ -7,7 +7,7 @@
 '''   2 SI        m, cm, kN/m, kN-m/m, kPa, MPa, cm2, kN/m3
 '''   3 tonnes    m, cm, t/m, t-m/m, t/m2, kg/cm2, cm2, t/m3
 '''   4 m_MN      m, mm, MN/m, MN-m/m, MPa, MPa, mm2, kN/m3
-'''   5 cm_kN     m, cm, kN/m, kN-m/m, kN/cm2, kN/cm2, cm2, kN/m3
+'''   5 cm_kN     m, cm, kN/m, kN-m/m, kPa, kN/cm2, cm2, kN/m3
 ''' </summary>
 Module MOD_UnitConversions
 
@@ -48,9 +48,9 @@ Module MOD_UnitConversions
         T(3) = Factors(m_per_ft, cm_per_in * 10, kN_per_kip / m_per_ft / 1000, kN_per_kip / 1000, kPa_per_ksf / 1000, MPa_per_ksi, (cm_per_in * 10) ^ 2,
                        kgm_per_lbft, kNm3_per_pcf, MPa_per_ksi, (cm_per_in * 10) ^ 3, (cm_per_in * 10) ^ 4,
                        2, 0, 4, 4, 4, 1, 0, 5, 2, 0, 0)
-        T(4) = Factors(m_per_ft, cm_per_in, kN_per_kip / m_per_ft, kN_per_kip, kPa_per_ksf / 10000, MPa_per_ksi / 10, cm_per_in ^ 2,
+        T(4) = Factors(m_per_ft, cm_per_in, kN_per_kip / m_per_ft, kN_per_kip, kPa_per_ksf, MPa_per_ksi / 10, cm_per_in ^ 2,
                        kgm_per_lbft, kNm3_per_pcf, MPa_per_ksi / 10, cm_per_in ^ 3, cm_per_in ^ 4,
-                       2, 1, 1, 1, 4, 2, 1, 2, 2, 0, 0)
+                       2, 1, 1, 1, 1, 2, 1, 2, 2, 0, 0)
         Return T
     End Function
 

@@ -22,7 +22,7 @@ Module MODprojectInfo
         Public UnitI As String      ' moment of inertia
         Public UnitMM As String     ' millimetre label of the system
         Public UnitWL As String     ' line load of a track or strip
-        Public UnitQ As String      ' bond, skin friction
+        Public UnitQ As String      ' bond, grout pressure (psi in US, kN/cm2 in cm_kN)
         Public UnitC As String      ' cohesion
         Public UnitWDL As String    ' weight per length of a member
         Public UnitgMat As String   ' unit weight of a material
@@ -31,11 +31,11 @@ Module MODprojectInfo
         ' conversion factors
         Public ConvDX As Double     ' section dimension to length (in -> ft, cm -> m ...)
         Public ConvLD As Double     ' length to section dimension (1 / ConvDX)
-        Public ConvFY As Double     ' steel strength to stress
-        Public ConvE As Double      ' modulus to stress
+        Public ConvFY As Double     ' steel strength or modulus (UnitFy, UnitE) to force / UnitD^2
+        Public ConvE As Double      ' modulus (UnitE) to force / UnitL^2 (ConvAE * ConvE = ConvFY)
         Public ConvG As Double      ' water unit weight to force / length^3
         Public ConvEA As Double     ' UnitD^2 in a UnitL^2 (length^2 to section dimension^2)
-        Public ConvC As Double      ' cohesion / stress to kPa-like base (stress of the app)
+        Public ConvC As Double      ' cohesion and soil unit weight (UnitC, UnitDS) to force / UnitL^2 and ^3 (as ConvG)
         Public ConvAE As Double     ' area for stress checks (UnitA to UnitD^2)
         Public ConvWLtoF As Double  ' member weight (UnitWDL) to force per length
         Public ConvDC As Double     ' spacing of bars (UnitD to the detailing unit)

@@ -75,7 +75,7 @@ Partial Module ModMain
         Public F As Double      ' force per length of wall
         Public M As Double      ' moment per length of wall
         Public S As Double      ' stress
-        Public D As Double      ' unit weight / density
+        Public D As Double      ' small section dimension (thickness, bar size): as Dx
         Public FC As Double     ' material strength
         Public A As Double      ' section area
         Public W As Double      ' weight per length of a member
@@ -217,7 +217,7 @@ Partial Module ModMain
             Select Case MyU
                 Case eUNIT_SYSTEM.US
                     .UnitL = "ft" : .UnitD = "in" : .UnitMM = "in" : .UnitF = "kip/ft" : .UnitM = "kip-ft/ft"
-                    .UnitS = "ksf" : .UnitC = "psf" : .UnitQ = "psf" : .UnitFy = "ksi" : .UnitE = "ksi" : .UnitA = "in2"
+                    .UnitS = "ksf" : .UnitC = "psf" : .UnitQ = "psi" : .UnitFy = "ksi" : .UnitE = "ksi" : .UnitA = "in2"
                     .UnitSxx = "in3" : .UnitI = "in4" : .UnitWL = "kip/ft" : .UnitWDL = "lb/ft" : .UnitgMat = "pcf" : .UnitDS = "pcf"
                     .ConvDX = 1.0# / 12.0# : .ConvFY = 1.0# : .ConvE = 144.0# : .ConvG = 0.001 : .ConvC = 0.001 : .ConvWLtoF = 0.001
                     .RoundF = 2 : .RoundM = 2 : .RoundDX = 2 : .RoundA = 2 : .RoundIX = 1 : .RoundSX = 1
@@ -241,9 +241,9 @@ Partial Module ModMain
                     .RoundF = 4 : .RoundM = 4 : .RoundDX = 0 : .RoundA = 0 : .RoundIX = 0 : .RoundSX = 0
                 Case eUNIT_SYSTEM.cm_kN
                     .UnitL = "m" : .UnitD = "cm" : .UnitMM = "mm" : .UnitF = "kN/m" : .UnitM = "kN-m/m"
-                    .UnitS = "kN/cm2" : .UnitC = "kPa" : .UnitQ = "kPa" : .UnitFy = "kN/cm2" : .UnitE = "kN/cm2" : .UnitA = "cm2"
+                    .UnitS = "kPa" : .UnitC = "kPa" : .UnitQ = "kN/cm2" : .UnitFy = "kN/cm2" : .UnitE = "kN/cm2" : .UnitA = "cm2"
                     .UnitSxx = "cm3" : .UnitI = "cm4" : .UnitWL = "kN/m" : .UnitWDL = "kg/m" : .UnitgMat = "kN/m3" : .UnitDS = "kN/m3"
-                    .ConvDX = 0.01 : .ConvFY = 1.0# : .ConvE = 1.0# : .ConvG = 1.0# : .ConvC = 0.0001 : .ConvWLtoF = 0.00980665
+                    .ConvDX = 0.01 : .ConvFY = 1.0# : .ConvE = 10000.0# : .ConvG = 1.0# : .ConvC = 1.0# : .ConvWLtoF = 0.00980665
                     .RoundF = 1 : .RoundM = 1 : .RoundDX = 1 : .RoundA = 1 : .RoundIX = 0 : .RoundSX = 0
             End Select
             ' derived factors

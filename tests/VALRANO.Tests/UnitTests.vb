@@ -21,4 +21,69 @@ Public Class UnitTests
         Assert.Equal(3.0, C.TOL_MIN, 6)
     End Sub
 
+    ' Job: the same cantilever analysed in SI, in US and in cm_kN units gives the same wall moment
+    ' and top deflection once converted. A sand (phi 32, 19 kN/m3 = 120.95 pcf) dug 2 and 4 m
+    ' (6.56 and 13.12 ft) in front of a sheet pile of 100 cm4/m (0.734 in4/ft); each project is
+    ' built in its own units (the soil's unit weights, the sheet and the digs converted through
+    ' UnitConvert), and stage 2's largest moment and top deflection are converted back to kN-m/m
+    ' and cm with UnitConvert's ratios. The moment is the same within 2 %; the deflection, which
+    ' follows the wall stiffness E I ConvE / ConvEA of each unit system, within 4 %: the wall
+    ' nodes lie 0.3 length units apart, so the US run integrates on a finer grid (hand value
+    ' 1003 cm; US 997 cm, SI and cm_kN 1031 cm).
+    <Fact>
+    Public Sub CantileverIsTheSameInEveryUnitSystem()
+        Dim Msi As Double, Dsi As Double
+        CantileverResults(eUNIT_SYSTEM.SI, Msi, Dsi)
+        Assert.True(Msi > 10 AndAlso Dsi > 1, "SI moment " & Msi & ", deflection " & Dsi)
+        For Each MyU As Integer In {eUNIT_SYSTEM.US, eUNIT_SYSTEM.cm_kN}
+            Dim M As Double, D As Double
+            CantileverResults(MyU, M, D)
+            Dim ToSI = MOD_UnitConversions.DetermineUnitConvertor(MyU, eUNIT_SYSTEM.SI)
+            Assert.Equal(Msi, M * ToSI.M, Msi * 0.02)
+            Assert.Equal(Dsi, D * ToSI.Dx, Dsi * 0.04)
+        Next
+    End Sub
+
+    Private Shared Sub CantileverResults(ByVal MyU As Integer, ByRef Mmax As Double, ByRef DXtop As Double)
+        Dim U = MOD_UnitConversions.DetermineUnitConvertor(eUNIT_SYSTEM.SI, MyU)
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.nDesignSection = 0
+        ModMain.ResetProjectInfo(P3.GeneralInfo, MyU)
+        ModMain.SetDefaultMaterials(MyU, P3)
+        ReDim P3.WallSections(0)
+        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        P3.WallSections(0).Sheet.Ixx = 100 * U.I / U.L
+        ReDim P3.Tiebacks(0)
+        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
+        ReDim P3.Struts(0)
+        P3.Struts(0) = New MOD_Struts.Strut
+        ReDim P3.Soils(1)
+        P3.Soils(0) = New MODsoils.Soil
+        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20 * U.G, .Gd = 19 * U.G}
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
+        Dim B As New MOD_BoringClass.Boring(False)
+        B.MyLayers(1).EL = 100
+        P3.Borings.Add(B)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
+        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
+        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
+        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        DS.AddStage(P3)
+        For n As Integer = 1 To 2
+            Dim Dig As String = (2 * n * U.L).ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim Cmd As New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & Dig)
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, Cmd, P3.DesignSections, 0, n, False)
+        Next
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Dim R = DS.Staging(0).Wres
+        Mmax = Enumerable.Range(0, R.Nd + 1).Max(Function(i) Math.Abs(R.M(i, 2)))
+        DXtop = Math.Abs(R.dx(0, 2))
+    End Sub
+
 End Class
