@@ -149,7 +149,7 @@ Partial Public Class FRM_Wizard
         End If
     End Sub
 
-    Private Sub BTN_Next_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BTN_Next_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_Next.Click
         Dim myTag As Integer = TBC_Wizard.SelectedIndex
         If myTag = TBC_Wizard.TabPages.Count - 1 Then
 
@@ -160,7 +160,7 @@ Partial Public Class FRM_Wizard
             GenerateMyWizardModel()
 
             ExamineAllLinks(nSectionCur, MOD_3D_Project.Project3D.DesignSections)
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
 
 
         ElseIf myTag = 0 Then
