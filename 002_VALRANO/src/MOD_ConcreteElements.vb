@@ -63,11 +63,13 @@ Module MOD_ConcreteElements
         Public ShearReinfSpacing_NotCritical As Double
         Public ShearReinfPosition() As Double
 
-        ''' <summary>MyU: unit system of the default sections.</summary>
+        ''' <summary>MyU: unit system of the default sections, one at the start (0), middle (1) and end (2),
+        ''' as the loads are.</summary>
         Public Sub New(ByVal MyU As Integer)
-            ReDim Sections(1)
-            Sections(0) = New MOD_ConcreteSections.ConcreteSection(MyU)
-            Sections(1) = New MOD_ConcreteSections.ConcreteSection(MyU)
+            ReDim Sections(2)
+            For i As Integer = 0 To 2
+                Sections(i) = New MOD_ConcreteSections.ConcreteSection(MyU)
+            Next
             ReDim LocalAxes(0, 0)
         End Sub
 

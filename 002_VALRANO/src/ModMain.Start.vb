@@ -19,7 +19,7 @@ Partial Module ModMain
 
         Dim P3 As MOD_3D_Project.Project3D_Deep = Project3D
         ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
-        SetDefaultMaterials(eUNIT_SYSTEM.SI, P3)
+        MyRCsolver.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
         MOD_Piles.Reset_PileSettings(eUNIT_SYSTEM.SI)
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)

@@ -73,4 +73,32 @@ Public Class ConcreteTests
         Assert.InRange(Mpos, 210.71 * 0.99, 210.71 * 1.01)
         Assert.True(Math.Abs(Mneg) < 0.05 * Mpos)
     End Sub
+    <Fact>
+    Public Sub DefaultRCprojectBeamsAreDesignedThroughAnalyzeConcreteElementsForAllItems()
+        ' The start's default RC project (SI): beam section 30 x 60 cm, C30 (fc 30 MPa), fy 500 MPa,
+        ' bars 4 cm from the face (d = 56 cm), designed to the default code ACI 318-11. Hogging
+        ' moments of 100 kNm at the ends need less than the minimum steel, so the ends take
+        ' As,min (Eq. 10-3): 3 sqrt(fc) = 3 sqrt(4351 psi) = 197.9 psi < 200 psi = 1.379 MPa, so
+        ' As,min = 1.379 * 300 * 560 / 500 = 463.3 mm2 = 4.633 cm2.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        B.Load_Min(0).Mxx = -100
+        B.Load_Min(1).Mxx = 100
+        B.Load_Min(2).Mxx = -100
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(OK)
+        Assert.True(B.IsCalculated)
+        Dim AsMin As Double = 200 * 0.0068948 * 30 * 56 / 500
+        Assert.Equal(AsMin, B.As_required_start, 2)
+        Assert.Equal(4.633, B.As_required_End, 3)
+        Assert.Equal(3, B.DetailSec.Length)
+    End Sub
+
 End Class
