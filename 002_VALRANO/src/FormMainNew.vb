@@ -165,8 +165,17 @@ Public Class FormMainNew
         Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() TunnelSettlements3D())
         Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
-                                                                    Dim OK As Boolean
-                                                                    MyRCsolver.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, Project3D.Concrete, Project3D.RebarSteel, Project3D.GeneralInfo)
+                                                                    ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
+                                                                    Dim OK As Boolean, PT As Integer = MyRCsolver.Problem_Type
+                                                                    TXT_Anal_PRG.Text = "RC solver: " & ConcreteCodes(MyRCsolver.CurrentConcreteCode).Name & vbNewLine
+                                                                    For Each T As Integer In If(PT = RCsolver.Problem_Type_Not_Defined, {RCsolver.Problem_Type_Beams, RCsolver.Problem_Type_Columns}, {PT})
+                                                                        MyRCsolver.Problem_Type = T
+                                                                        MyRCsolver.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, Project3D.Concrete, Project3D.RebarSteel, Project3D.GeneralInfo)
+                                                                        For Each E As MOD_ConcreteElements.ConcreteElement In If(T = RCsolver.Problem_Type_Columns, Elements_Columns, If(T = RCsolver.Problem_Type_Beams OrElse T = RCsolver.problem_Type_Frame, Elements_Beams, {}))
+                                                                            TXT_Anal_PRG.AppendText(E.Name_Elem & ": " & If(E.IsCalculated, "designed", "not designed") & ", As required start / middle / end = " & E.As_required_start & " / " & E.As_required_middle & " / " & E.As_required_End & " " & Project3D.GeneralInfo.UnitA & vbNewLine)
+                                                                        Next
+                                                                    Next
+                                                                    MyRCsolver.Problem_Type = PT
                                                                 End Sub)
         Entry(MenuCalc, "Text command...", Sub() TextCommand())
 
