@@ -101,4 +101,24 @@ Public Class ConcreteTests
         Assert.Equal(3, B.DetailSec.Length)
     End Sub
 
+    <Fact>
+    Public Sub BeamEndTakesTheDesignSteelWhenItExceedsTheMinimum()
+        ' The default beam (30 x 60 cm, d = 56 cm, fcd = 0.85 * 30 = 25.5 MPa, fyd = 500 MPa) with a
+        ' hogging end moment of 300 kNm: K = 300e6 / (300 * 560^2 * 25.5) = 0.125, the program's
+        ' design-table fit gives w = -0.5553 K^2 + 1.0129 K + 0.0004 = 0.118, so
+        ' As = 0.118 * 300 * 560 * 25.5 / 500 / 0.85 = 1189.4 mm2, above As,min = 463.3 mm2.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        B.Load_Min(0).Mxx = -300
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.Equal(0.118 * 30 * 56 * 25.5 / 500 / 0.85, B.As_required_start, 2)
+    End Sub
+
 End Class
