@@ -140,11 +140,12 @@ Module MOD_ConcreteElements
         Public Sub Generate_DetailedSections(ByRef SecList() As MOD_ConcreteSections.ConcreteSection, ByVal StartIndex As Integer, ByVal IsColumn As Boolean, ByVal OptResclice As Boolean,
                                              ByVal OptEnvelope As Boolean, ByRef RC As MOD_RCsolver_Calculations.RCsolver, ByVal GeneralMode As Integer, ByVal CodeIndex As Integer,
                                              ByRef MCONC() As StructuralMaterial, ByRef MREB() As StructuralMaterial, ByRef MyI As ProjectInformation)
-            ' Without sections of its own, the element takes its listed section Sec_Index.
+            ' Without sections of its own, the element takes its listed section Sec_Index: a beam at
+            ' its start, middle and end, a column at its two ends.
             If (Sections Is Nothing OrElse Sections.Length = 0) AndAlso SecList IsNot Nothing AndAlso SecList.Length > 0 Then
                 Dim k As Integer = Math.Max(0, Math.Min(Sec_Index, SecList.GetUpperBound(0)))
-                ReDim Sections(1)
-                For i As Integer = 0 To 1
+                ReDim Sections(If(IsColumn, 1, 2))
+                For i As Integer = 0 To Sections.GetUpperBound(0)
                     Sections(i) = New MOD_ConcreteSections.ConcreteSection(0)
                     SecList(k).Copy(Sections(i))
                 Next

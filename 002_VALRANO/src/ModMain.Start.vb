@@ -2,7 +2,7 @@ Partial Module ModMain
 
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
-    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, concrete tunnel lining, waler section, pile settings, geogrid, geotextile, report options,
+    ''' an unlicensed copy under the demo limits), a new project with its default materials (with the RC solver's default codes, bars, sections and members), wall, supports, helical anchor, concrete tunnel lining, waler section, pile settings, geogrid, geotextile, report options,
     ''' soil, boring, the built-in soil codes, one design section and the default plan (perimeters and surfaces), then the main
     ''' window.
     ''' </summary>
