@@ -2,7 +2,7 @@ Partial Module ModMain
 
     ''' <summary>
     ''' The start: the version marker files and the licence check (without a licence the program runs as
-    ''' an unlicensed copy under the demo limits), a new project with its default materials, wall, supports, helical anchor, concrete tunnel lining, waler section, pile settings, geogrid, geotextile, report options,
+    ''' an unlicensed copy under the demo limits), a new project with its default materials (with the RC solver's default codes, bars, sections and members), wall, supports, helical anchor, concrete tunnel lining, waler section, pile settings, geogrid, geotextile, report options,
     ''' soil, boring, the built-in soil codes, one design section and the default plan (perimeters and surfaces), then the main
     ''' window.
     ''' </summary>
@@ -19,7 +19,7 @@ Partial Module ModMain
 
         Dim P3 As MOD_3D_Project.Project3D_Deep = Project3D
         ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
-        SetDefaultMaterials(eUNIT_SYSTEM.SI, P3)
+        MyRCsolver.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
         MOD_Piles.Reset_PileSettings(eUNIT_SYSTEM.SI)
         ReDim P3.WallSections(0)
         MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
