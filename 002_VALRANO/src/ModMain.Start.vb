@@ -34,6 +34,8 @@ Partial Module ModMain
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Soil 1"}
+        ' Borings(0) is the empty template; the design section's boring is Borings(1).
+        P3.Borings.Add(New MOD_BoringClass.Boring(True))
         P3.Borings.Add(New MOD_BoringClass.Boring())
         MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
