@@ -100,12 +100,12 @@ Public Class LayerData
         If Not ReadGrid() Then Exit Sub
         WorkBoring.CopyTo(Project3D.Borings(BoringIndex))
         GetVals = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
         GetVals = False
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BTN_AddLayer_Click(sender As Object, e As EventArgs) Handles BTN_AddLayer.Click
