@@ -546,7 +546,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_AL_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_AL_Validated(sender As Object, e As EventArgs) Handles Txt_AL.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -555,7 +555,7 @@ Public Class FRM_Geogrids
         MySS1(k).AL = sender.Text
     End Sub
 
-    Private Sub TXT_AL_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_AL_Validating(sender As Object, e As CancelEventArgs) Handles Txt_AL.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -564,7 +564,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_AT_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_AT_Validated(sender As Object, e As EventArgs) Handles Txt_AT.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -573,7 +573,7 @@ Public Class FRM_Geogrids
         MySS1(k).AT = sender.Text
     End Sub
 
-    Private Sub TXT_AT_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_AT_Validating(sender As Object, e As CancelEventArgs) Handles Txt_AT.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -582,7 +582,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_WLR_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_WLR_Validated(sender As Object, e As EventArgs) Handles Txt_WLR.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -591,7 +591,7 @@ Public Class FRM_Geogrids
         MySS1(k).WLR = sender.Text
     End Sub
 
-    Private Sub TXT_WLR_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_WLR_Validating(sender As Object, e As CancelEventArgs) Handles Txt_WLR.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -600,7 +600,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_WTR_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_WTR_Validated(sender As Object, e As EventArgs) Handles Txt_WTR.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -609,7 +609,7 @@ Public Class FRM_Geogrids
         MySS1(k).WTR = sender.Text
     End Sub
 
-    Private Sub TXT_WTR_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_WTR_Validating(sender As Object, e As CancelEventArgs) Handles Txt_WTR.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -618,7 +618,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_TJ_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_TJ_Validated(sender As Object, e As EventArgs) Handles Txt_TJ.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -627,7 +627,7 @@ Public Class FRM_Geogrids
         MySS1(k).TJ = sender.Text
     End Sub
 
-    Private Sub TXT_TJ_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_TJ_Validating(sender As Object, e As CancelEventArgs) Handles Txt_TJ.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -636,7 +636,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_TLR_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_TLR_Validated(sender As Object, e As EventArgs) Handles Txt_TLR.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -645,7 +645,7 @@ Public Class FRM_Geogrids
         MySS1(k).TLR = sender.Text
     End Sub
 
-    Private Sub TXT_TLR_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_TLR_Validating(sender As Object, e As CancelEventArgs) Handles Txt_TLR.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -654,7 +654,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_TTR_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_TTR_Validated(sender As Object, e As EventArgs) Handles Txt_TTR.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -663,7 +663,7 @@ Public Class FRM_Geogrids
         MySS1(k).TTR = sender.Text
     End Sub
 
-    Private Sub TXT_TTR_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_TTR_Validating(sender As Object, e As CancelEventArgs) Handles Txt_TTR.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -708,7 +708,7 @@ Public Class FRM_Geogrids
         End Try
 
     End Sub
-    Private Sub TXT_Rweight_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_Rweight_Validated(sender As Object, e As EventArgs) Handles Txt_Rweight.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -717,7 +717,7 @@ Public Class FRM_Geogrids
         MySS1(k).Rweight = sender.Text
     End Sub
 
-    Private Sub TXT_Rweight_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_Rweight_Validating(sender As Object, e As CancelEventArgs) Handles Txt_Rweight.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -759,7 +759,7 @@ Public Class FRM_Geogrids
 
 
     End Sub
-    Private Sub TXT_Jstr_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_Jstr_Validated(sender As Object, e As EventArgs) Handles Txt_Jstr.Validated
         ErrorProvider2.SetError(sender, "")
         Dim k As Integer
         Dim s As String = CStr(sender.text)
@@ -768,7 +768,7 @@ Public Class FRM_Geogrids
         MySS1(k).Jstr = sender.Text
     End Sub
 
-    Private Sub TXT_Jstr_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_Jstr_Validating(sender As Object, e As CancelEventArgs) Handles Txt_Jstr.Validating
         Try
             Call ValidatePositiveNumber(sender)
         Catch ex As Exception

@@ -386,7 +386,7 @@ Partial Public Class FRM_Wizard
 
 #End Region
 
-    Private Sub RB_Q_twoStep_CheckedChanged_1(sender As System.Object, e As System.EventArgs)
+    Private Sub RB_Q_twoStep_CheckedChanged_1(sender As System.Object, e As System.EventArgs) Handles RB_Q_twoStep.CheckedChanged
 
         Me.PAN_SUR_TWOSTEP.Visible = Me.RB_Q_twoStep.Checked
 
@@ -396,7 +396,7 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub RB_Q_triangular_CheckedChanged_1(sender As System.Object, e As System.EventArgs)
+    Private Sub RB_Q_triangular_CheckedChanged_1(sender As System.Object, e As System.EventArgs) Handles RB_Q_triangular.CheckedChanged
 
         ' Errors here are ignored, so a missing image leaves the previous one shown.
         On Error Resume Next
@@ -684,7 +684,7 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub CBX_WallSections_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub CBX_WallSections_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_WallSections.SelectedIndexChanged
 
         ' Skips -1, which occurs while the list is empty or being refilled.
         If Me.CBX_WallSections.SelectedIndex >= 0 Then DrawWallSec() 'UPDATE IMAGE

@@ -346,7 +346,7 @@ Partial Public Class FRM_Wizard
 
         UpdateStrutSections(CBX_StrutType.SelectedIndex, CBX_Index, CBX_Index.SelectedIndex)
     End Sub
-    Private Sub RB_Q_doNotUse_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RB_Q_doNotUse_CheckedChanged(sender As Object, e As EventArgs) Handles RB_Q_doNotUse.CheckedChanged
         If RB_Q_doNotUse.Checked Then
             PBX_Surcharge.Image = Nothing
         End If
@@ -486,7 +486,7 @@ Partial Public Class FRM_Wizard
             VoiceOffForForm = False
         End If
     End Sub
-    Private Sub CBX_Classical_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_Classical_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Classical.SelectedIndexChanged
         Dim PAN_AdaptKaKo_EN As Boolean
         Select Case CBX_Classical.SelectedIndex
             ' Only the EAB methods (4 and 6) show the Ka/Ko adjustment panel; every other choice
@@ -552,7 +552,7 @@ Partial Public Class FRM_Wizard
     Private Sub CHK_IsHYD_CheckedChanged(sender As Object, e As EventArgs)
 
     End Sub
-    Private Sub RB_FEM_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RB_FEM_CheckedChanged(sender As Object, e As EventArgs) Handles RB_FEM.CheckedChanged
         If RB_FEM.Checked Then
             GRB_ClassicalMethods.Enabled = False
             GroupBox4.Enabled = False
@@ -561,7 +561,7 @@ Partial Public Class FRM_Wizard
         End If
 
     End Sub
-    Private Sub RB_SegmentedWall_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RB_SegmentedWall_CheckedChanged(sender As Object, e As EventArgs) Handles RB_SegmentedWall.CheckedChanged
 
 
         ' The group follows the radio button, and EFG_SUP2 is hidden while segmented is chosen.
@@ -570,7 +570,7 @@ Partial Public Class FRM_Wizard
             EFG_SUP2.Visible = False
         End If
     End Sub
-    Private Sub BTN_AddTier_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_AddTier_Click(sender As Object, e As EventArgs) Handles BTN_AddTier.Click
         ' Defaults for a new tier row, with UnitSystem 1 using its own set below. valStpDef is
         ' passed before valStp1stDef, so by default column 3 gets 2.5 and column 4 gets 3.5.
         Dim val1stDef As Double = 16
@@ -603,7 +603,7 @@ Partial Public Class FRM_Wizard
         D(3, i).Value = val1st
         D(4, i).Value = valStp
     End Sub
-    Private Sub BTN_TIERS_AUTO_GEN_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_TIERS_AUTO_GEN_Click(sender As Object, e As EventArgs) Handles BTN_TIERS_AUTO_GEN.Click
 
 
         ' Rows are cleared first so that grid row i matches list index i in the fill loop. CDbl
@@ -673,7 +673,7 @@ Partial Public Class FRM_Wizard
         Next
 
     End Sub
-    Private Sub RB_TIERED_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RB_TIERED_CheckedChanged(sender As Object, e As EventArgs) Handles RB_TIERED.CheckedChanged
         GRB_TIERS.Visible = RB_TIERED.Checked
     End Sub
 #End Region

@@ -110,7 +110,7 @@ Partial Public Class FRM_Wizard
 
     Private Sub CBX_RT_WALL_SelectedIndexChanged(
         ByVal sender As System.Object,
-        ByVal e As System.EventArgs)
+        ByVal e As System.EventArgs) Handles CBX_RT_WALL.SelectedIndexChanged
         ' SelectedIndex is -1 when nothing is selected, and no drawing is done then.
         If CBX_RT_WALL.SelectedIndex >= 0 Then
             Call DrawWallSec()

@@ -174,7 +174,7 @@ Partial Public Class FRM_Wizard
             End Select
         End If
     End Sub
-    Private Sub TXT_TOP_Validated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TXT_TOP_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_Top.Validated
         ErrorProvider1.SetError(sender, "")
         Dim MyVal As Double
         Dim myTxt As String
@@ -185,7 +185,7 @@ Partial Public Class FRM_Wizard
 
         MyW1.Top = MyVal
     End Sub
-    Private Sub TXT_TOP_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_TOP_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_Top.Validating
         Try
             ValidateNumber(sender)
         Catch ex As Exception
@@ -197,7 +197,7 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub TXT_Hwall_Validated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TXT_Hwall_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_Hwall.Validated
         ErrorProvider1.SetError(sender, "")
         Dim MyVal As Double
         Dim myTxt As String
@@ -217,7 +217,7 @@ Partial Public Class FRM_Wizard
         End If
     End Sub
 
-    Private Sub TXT_Hwall_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_Hwall_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_Hwall.Validating
         Try
             ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -226,14 +226,14 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_B_Validated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TXT_B_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_B.Validated
         ErrorProvider1.SetError(sender, "")
         Dim myTxt As String
         myTxt = sender.text
         Dim MyN As Integer
     End Sub
 
-    Private Sub TXT_B_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_B_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_B.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim B As Double = sender.Text
@@ -263,7 +263,7 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_D_Validated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TXT_D_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_D.Validated
         ErrorProvider1.SetError(sender, "")
         Dim MyVal As Double
         Dim myTxt As String
@@ -282,7 +282,7 @@ Partial Public Class FRM_Wizard
         End If
     End Sub
 
-    Private Sub TXT_D_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_D_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_D.Validating
         Try
             ValidatePositiveNumber(sender)
         Catch ex As Exception
@@ -736,7 +736,7 @@ Partial Public Class FRM_Wizard
         End If
     End Sub
 
-    Private Sub TXT_LB_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_LB_Validated(sender As Object, e As EventArgs) Handles TXT_Lb.Validated
         ErrorProvider1.SetError(sender, "")
         Dim myTxt As String
         myTxt = sender.text

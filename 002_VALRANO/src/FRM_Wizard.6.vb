@@ -10,7 +10,7 @@ Imports GeometryLibNET
 Partial Public Class FRM_Wizard
     Inherits System.Windows.Forms.Form
 
-    Private Sub TXT_LB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_LB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_Lb.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim doValue As Double = CType(sender.Text, Double)
@@ -40,14 +40,14 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_Lfix_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_Lfix_Validated(sender As Object, e As EventArgs) Handles TXT_Lfix.Validated
         ' Clears the error icon left by an earlier failed Validating. This only runs after
         ' validation succeeded.
         Me.ErrorProvider1.SetError(sender, "")
         Dim nAns As Integer
     End Sub
 
-    Private Sub TXT_Lfix_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_Lfix_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_Lfix.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim doValue As Double = CType(sender.Text, Double)
@@ -97,12 +97,12 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub TXT_Angle_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_Angle_Validated(sender As Object, e As EventArgs) Handles TXT_Angle.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim nAns As Integer
     End Sub
 
-    Private Sub TXT_Angle_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_Angle_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_Angle.Validating
         Const dblAngleMin As Double = 0.0
         Const dblAngleMax As Double = 65.0
 
@@ -122,12 +122,12 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_AngleB_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_AngleB_Validated(sender As Object, e As EventArgs) Handles TXT_AngleB.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim nAns As Integer
     End Sub
 
-    Private Sub TXT_AngleB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_AngleB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_AngleB.Validating
         Const dblAngleMin As Double = 0.0
         Const dblAngleMax As Double = 60.0
 
@@ -148,14 +148,14 @@ Partial Public Class FRM_Wizard
     End Sub
 
 
-    Private Sub TXT_S_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_S_Validated(sender As Object, e As EventArgs) Handles TXT_S.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim nAns As Integer
         Dim sVal As String
         sVal = sender.text
     End Sub
 
-    Private Sub TXT_S_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_S_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_S.Validating
         Dim doNewValue As Double
         Dim doMinValue As Double
         Dim doMaxValue As Double
@@ -226,12 +226,12 @@ Partial Public Class FRM_Wizard
     End Sub
 
 
-    Private Sub TXT_K_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_K_Validated(sender As Object, e As EventArgs) Handles TXT_K.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim nAns As Integer
     End Sub
 
-    Private Sub TXT_K_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_K_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_K.Validating
         Dim doKValue As Double
 
         Try
@@ -244,7 +244,7 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_CantD_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_CantD_Validated(sender As Object, e As EventArgs) Handles TXT_CantD.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim sVal As String = sender.text
         Dim doCant_D As Double = sender.text
@@ -260,7 +260,7 @@ Partial Public Class FRM_Wizard
         End If
     End Sub
 
-    Private Sub TXT_CantD_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_CantD_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TXT_CantD.Validating
         Dim doNewValue As Double
         Dim doMinValue As Double
         Dim doMaxValue As Double
@@ -308,7 +308,7 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_D1_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_D1_Validated(sender As Object, e As EventArgs) Handles TXT_D1.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim sVal As String = sender.text
         Dim doD1 As Double = sender.text
@@ -321,7 +321,7 @@ Partial Public Class FRM_Wizard
         End If
     End Sub
 
-    Private Sub TXT_D1_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_D1_Validating(sender As Object, e As CancelEventArgs) Handles TXT_D1.Validating
         Dim doNewValue As Double
         Dim doMinValue As Double
         Dim doMaxValue As Double
@@ -379,13 +379,13 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_h_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_h_Validated(sender As Object, e As EventArgs) Handles TXT_h.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim sVal As String = sender.text
         Dim dh As Double = sender.text
     End Sub
 
-    Private Sub TXT_h_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_h_Validating(sender As Object, e As CancelEventArgs) Handles TXT_h.Validating
         Dim doNewValue As Double
         Dim doMinValue As Double
         Dim doMaxValue As Double
@@ -442,7 +442,7 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub TXT_h2_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_h2_Validated(sender As Object, e As EventArgs) Handles TXT_h2.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim nAns As Integer
         Dim sVal As String = sender.text
@@ -450,7 +450,7 @@ Partial Public Class FRM_Wizard
         Dim doh As Double = CDbl(TXT_h2.Text)
     End Sub
 
-    Private Sub TXT_h2_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub TXT_h2_Validating(sender As Object, e As CancelEventArgs) Handles TXT_h2.Validating
         Dim doNewValue As Double
         Dim doMinValue As Double
         Dim doMaxValue As Double

@@ -441,7 +441,7 @@ Partial Public Class FRM_Wizard
             End If
         End If
     End Sub
-    Private Sub TXT_DUR_Validated(sender As Object, e As EventArgs)
+    Private Sub TXT_DUR_Validated(sender As Object, e As EventArgs) Handles TXT_DUR.Validated
         ErrorProvider1.SetError(sender, "")
         Dim senderText As String = sender.text
 
@@ -455,7 +455,7 @@ Partial Public Class FRM_Wizard
     ''' <summary>
     ''' Zero is accepted here, unlike a plain sign check that would also require a nonzero value.
     ''' </summary>
-    Private Sub TXT_DUR_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub TXT_DUR_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TXT_DUR.Validating
         Try
             MOD_DesignSections.ValidateNumber(sender)
             Dim p1 As Double = CDbl(sender.text)
@@ -471,11 +471,11 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub RB_SUP_EL1_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RB_SUP_EL1_CheckedChanged(sender As Object, e As EventArgs) Handles RB_SUP_EL1.CheckedChanged
         EFG_SUP2.Visible = False
         EFG_SUP1.Visible = True
     End Sub
-    Private Sub RB_SUP_EL2_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub RB_SUP_EL2_CheckedChanged(sender As Object, e As EventArgs) Handles RB_SUP_EL2.CheckedChanged
         EFG_SUP1.Visible = False
         EFG_SUP2.Visible = True
         ' The second group is moved onto the first one's position, so the two swap in the same

@@ -171,7 +171,7 @@ Partial Public Class FRM_Wizard
 
     End Sub
     Private Sub DGR_UserDeletingRow(ByVal sender As Object, _
-                                    ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs)
+                                    ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DGR.UserDeletingRow
 
 
         Dim i As Integer
@@ -208,21 +208,21 @@ Partial Public Class FRM_Wizard
     ''' Of the four soil code modes, only this one allows linking to design sections and creating a
     ''' base case.
     ''' </summary>
-    Private Sub RB_Code_ALLinDS_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Code_ALLinDS_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Code_ALLinDS.CheckedChanged
         LAB_SoilCase.Visible = False
         CBX_SoilCodeCase.Visible = False
         CBX_SoilCode.Enabled = True
         CHK_LinkDesignSection.Enabled = True
         CHK_CreateBaseCase.Visible = True
     End Sub
-    Private Sub RB_Code_No_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Code_No_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Code_No.CheckedChanged
         LAB_SoilCase.Visible = False
         CBX_SoilCodeCase.Visible = False
         CBX_SoilCode.Enabled = False
         CHK_LinkDesignSection.Enabled = False
         CHK_CreateBaseCase.Visible = False
     End Sub
-    Private Sub RB_Code_AllinOne_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Code_AllinOne_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Code_AllinOne.CheckedChanged
         LAB_SoilCase.Visible = False
         CBX_SoilCodeCase.Visible = False
         CBX_SoilCode.Enabled = True
@@ -233,7 +233,7 @@ Partial Public Class FRM_Wizard
     ''' <summary>
     ''' Only the single-case mode shows the case selector.
     ''' </summary>
-    Private Sub RB_Code_OneCase_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Code_OneCase_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Code_OneCase.CheckedChanged
         LAB_SoilCase.Visible = True
         CBX_SoilCodeCase.Visible = True
         CBX_SoilCode.Enabled = True
@@ -245,7 +245,7 @@ Partial Public Class FRM_Wizard
     ''' Rebuilds the case list from the selected soil code and selects its first case. With no code
     ''' selected or a code with no cases, the exception is swallowed and the list stays empty.
     ''' </summary>
-    Private Sub CBX_SoilCode_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CBX_SoilCode_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CBX_SoilCode.SelectedIndexChanged
         Dim i As Integer
         Dim k As Integer = CBX_SoilCode.SelectedIndex
         Try
@@ -399,13 +399,13 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub RB_Paratie_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Paratie_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Paratie.Click
 
         GRB_ClassicalMethods.Enabled = False
 
     End Sub
 
-    Private Sub RB_Conventional_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Conventional_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Conventional.Click
 
         GRB_ClassicalMethods.Enabled = True
 
@@ -422,7 +422,7 @@ Partial Public Class FRM_Wizard
     ''' UpdateDescribe gets 2 for both methods, 0 for conventional and 1 for Paratie; the indexes
     ''' must match what it expects.
     ''' </summary>
-    Private Sub RB_AnalysisBoth_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_AnalysisBoth_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_AnalysisBoth.CheckedChanged
 
         If RB_AnalysisBoth.Checked Then
             GRB_ClassicalMethods.Enabled = True
@@ -436,7 +436,7 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub RB_Conventional_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Conventional_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Conventional.CheckedChanged
         If RB_Conventional.Checked Then
             GRB_ClassicalMethods.Enabled = True
             CHK_ConsiderArching.Visible = False
@@ -445,7 +445,7 @@ Partial Public Class FRM_Wizard
         PAN_LEM_PIC.Enabled = RB_Conventional.Checked
     End Sub
 
-    Private Sub RB_Paratie_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Paratie_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Paratie.CheckedChanged
         If RB_Paratie.Checked Then
             GRB_ClassicalMethods.Enabled = False
             CHK_ConsiderArching.Visible = True
@@ -460,7 +460,7 @@ Partial Public Class FRM_Wizard
     ''' Reusing an existing wall locks the wall, setback and section groups so their values are not
     ''' edited.
     ''' </summary>
-    Private Sub CHK_UseExistingWall_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CHK_UseExistingWall_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHK_UseExistingWall.CheckedChanged
         Dim b As Boolean
 
         If CHK_UseExistingWall.Checked Then
@@ -510,7 +510,7 @@ Partial Public Class FRM_Wizard
 
     End Sub
 
-    Private Sub RB_Cantilever_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_Cantilever_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_Cantilever.CheckedChanged
         If RB_Cantilever.Checked Then
             EFG_SUP1.Visible = False
             EFG_SUP2.Visible = False
@@ -522,20 +522,20 @@ Partial Public Class FRM_Wizard
     ''' Each wall type shows ImageList111 entry 0 to 6 (soldier 0, sheet 1, secant 2, tangent 3,
     ''' diaphragm 4, SPTC 5, RT 6); the image list order must match these indexes.
     ''' </summary>
-    Private Sub RB_DiaphragmWall_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_DiaphragmWall_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_DiaphragmWall.CheckedChanged
         If sender.Checked = True Then
             PBX_WallType.Image = ImageList111.Images(4)
         End If
     End Sub
 
-    Private Sub RB_SoldierPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_SoldierPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_SoldierPile.CheckedChanged
         If sender.Checked = True Then
 
             PBX_WallType.Image = ImageList111.Images(0)
             CBX_SoldierPile1.Enabled = True
         End If
     End Sub
-    Private Sub RB_SheetPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_SheetPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_SheetPile.CheckedChanged
         If sender.Checked = True Then
 
             PBX_WallType.Image = ImageList111.Images(1)
@@ -544,20 +544,20 @@ Partial Public Class FRM_Wizard
     End Sub
 
 
-    Private Sub RB_SecantPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_SecantPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_SecantPile.CheckedChanged
         If sender.Checked = True Then
             PBX_WallType.Image = ImageList111.Images(2)
             CBX_SoldierPile1.Enabled = True
         End If
     End Sub
-    Private Sub RB_TangentPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_TangentPile_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_TangentPile.CheckedChanged
         If sender.Checked = True Then
             CBX_SoldierPile1.Enabled = True
             PBX_WallType.Image = ImageList111.Images(3)
         End If
     End Sub
 
-    Private Sub RB_SPTCWall_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_SPTCWall_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_SPTCWall.CheckedChanged
         If sender.Checked = True Then
             CBX_SoldierPile1.Enabled = True
             PBX_WallType.Image = ImageList111.Images(5)
@@ -565,7 +565,7 @@ Partial Public Class FRM_Wizard
     End Sub
 
 
-    Private Sub RB_RT_Wall_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_RT_Wall_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_RT_Wall.CheckedChanged
         If sender.Checked = True Then
 
             PBX_WallType.Image = ImageList111.Images(6)
@@ -575,7 +575,7 @@ Partial Public Class FRM_Wizard
 #Region "TOE AND DESIGN OF HNEXT STAGE-"
 
 
-    Private Sub CBX_TiebackFreeLength_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CBX_TiebackFreeLength_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CBX_TiebackFreeLength.SelectedIndexChanged
 
         EnableDisableTiebackFreeL()
 
@@ -608,7 +608,7 @@ Partial Public Class FRM_Wizard
     ''' Equal spacing hides the per-stage next-level panel, since the depths are then not entered
     ''' individually.
     ''' </summary>
-    Private Sub CHK_EquallySpace_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CHK_EquallySpace_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHK_EquallySpace.CheckedChanged
         If CHK_EquallySpace.Checked Then
             PAN_hNextStage.Visible = False
         Else
@@ -618,7 +618,7 @@ Partial Public Class FRM_Wizard
     End Sub
 
 
-    Private Sub CHK_Toe_AutoDesign_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CHK_Toe_AutoDesign_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CHK_Toe_AutoDesign.CheckedChanged
         PAN_ToeFS.Visible = CHK_Toe_AutoDesign.Checked
 
     End Sub
@@ -628,7 +628,7 @@ Partial Public Class FRM_Wizard
 #Region "CIRCULAR BLOCK"
 
 
-    Private Sub RB_CircularShaft_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RB_CircularShaft_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RB_CircularShaft.CheckedChanged
 
         PIC_Circular.Visible = RB_CircularShaft.Checked
 
