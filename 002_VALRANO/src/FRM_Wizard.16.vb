@@ -342,7 +342,7 @@ Partial Public Class FRM_Wizard
         UpdateAllSoilsLists()
 
     End Sub
-    Private Sub CBX_StrutType_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_StrutType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_StrutType.SelectedIndexChanged
 
         UpdateStrutSections(CBX_StrutType.SelectedIndex, CBX_Index, CBX_Index.SelectedIndex)
     End Sub

@@ -332,7 +332,7 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
 
-    Private Sub UpdateStrutSections(ByRef IsHYD As Integer, ByRef CBX As ComboBox, ByRef MySPIndex As Integer)
+    Private Sub UpdateStrutSections(ByRef IsHYD As Integer, ByRef CBX As System.Windows.Forms.ComboBox, ByRef MySPIndex As Integer)
         ' The items are cleared first so that switching strut type never mixes two lists.
         CBX.Items.Clear()
 
