@@ -116,3 +116,72 @@ Friend Module FormFieldRows
     End Sub
 
 End Module
+
+''' <summary>
+''' The list editors' shared behaviour (FRM_SPT, FRM_HydraulicWaler, FRM_StrutLengthPoints,
+''' FRM_TimberSection): item nSelected of the list is picked in CBX and shown in DGV; edits are kept
+''' when another item is picked; New adds an item and Delete removes the one shown; Restore gives the
+''' list back the items it held.
+''' </summary>
+Friend Class ListEditing
+    Public O As Object
+    Public nSelected As Integer
+    Private ReadOnly MyList As IList
+    Private ReadOnly CBX As ComboBox
+    Private ReadOnly DGV As DataGridView
+    Private ReadOnly Original As List(Of Object)
+
+    Public Sub New(ByVal L As IList, ByVal C As ComboBox, ByVal G As DataGridView, ByVal Names As IEnumerable(Of String), ByVal Index As Integer)
+        MyList = L : CBX = C : DGV = G
+        For Each N In Names : CBX.Items.Add(N) : Next
+        nSelected = Math.Max(0, Math.Min(Index, CBX.Items.Count - 1))
+        O = FormFieldRows.ItemAt(MyList, nSelected)
+        If O IsNot Nothing Then CBX.SelectedIndex = nSelected
+        Original = New List(Of Object)(MyList.Cast(Of Object))
+        FormFieldRows.ShowObject(DGV, O)
+    End Sub
+
+    ''' <summary>Writes the grid back into the item shown (OK).</summary>
+    Public Sub Commit()
+        If O Is Nothing Then Exit Sub
+        O = FormFieldRows.WriteObject(DGV, O)
+        FormFieldRows.SetItemAt(MyList, nSelected, O)
+    End Sub
+
+    ''' <summary>Gives the list back the items it held when the form opened (Cancel).</summary>
+    Public Sub Restore()
+        MyList.Clear()
+        For Each X In Original : MyList.Add(X) : Next
+    End Sub
+
+    ''' <summary>Shows the item picked in the combo box, keeping the edits of the one shown.</summary>
+    Public Sub Pick()
+        If CBX.SelectedIndex = nSelected Then Exit Sub
+        Commit()
+        nSelected = CBX.SelectedIndex
+        O = FormFieldRows.ItemAt(MyList, nSelected)
+        FormFieldRows.ShowObject(DGV, O)
+    End Sub
+
+    ''' <summary>Adds an item at the end of the list and shows it.</summary>
+    Public Sub AddNew(ByVal Item As Object, ByVal Name As String)
+        Commit()
+        MyList.Add(Item)
+        CBX.Items.Add(Name)
+        O = Nothing
+        nSelected = -1
+        CBX.SelectedIndex = MyList.Count - 1
+    End Sub
+
+    ''' <summary>Removes the item shown; the last item left is shown next.</summary>
+    Public Sub Delete()
+        If O Is Nothing Then Exit Sub
+        Dim i As Integer = nSelected
+        O = Nothing
+        nSelected = -1
+        MyList.RemoveAt(i)
+        CBX.Items.RemoveAt(i)
+        CBX.SelectedIndex = CBX.Items.Count - 1
+        If O Is Nothing Then FormFieldRows.ShowObject(DGV, Nothing)
+    End Sub
+End Class
