@@ -6,32 +6,7 @@ Public Class CadTests
     ' A design section made by the wizard without its dialog (as in DesignSectionTests): ground at
     ' 100, excavation to 88, water at 95, tiebacks at 97 and 93, 6 of embedment.
     Private Shared Function NewSection() As MOD_3D_Project.Project3D_Deep
-        Dim P3 As New MOD_3D_Project.Project3D_Deep
-        MOD_3D_Project.Project3D = P3
-        ModMain.nDesignSection = 0
-        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
-        ModMain.SetDefaultMaterials(2, P3)
-        ReDim P3.WallSections(0)
-        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
-        ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
-        ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1"}
-        ReDim P3.Soils(1)
-        P3.Soils(0) = New MODsoils.Soil
-        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}
-        P3.Borings.Add(New MOD_BoringClass.Boring(True))
-        Dim B As New MOD_BoringClass.Boring(False)
-        B.MyLayers(1).EL = 100
-        P3.Borings.Add(B)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
-        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
-        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
-        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
-        Return P3
+        Return TestProjects.WizardProject()
     End Function
 
     ' The side view of the last stage, as the section window shows it: the project takes the

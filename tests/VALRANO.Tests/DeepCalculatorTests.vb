@@ -5,31 +5,7 @@ Public Class DeepCalculatorTests
     ' A small SI project (as in DesignSectionTests): one wall section, one sand and boring 1 of it,
     ' the default soil codes and one empty design section.
     Private Shared Function NewProject() As MOD_3D_Project.Project3D_Deep
-        Dim P3 As New MOD_3D_Project.Project3D_Deep
-        MOD_3D_Project.Project3D = P3
-        ModMain.nDesignSection = 0
-        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
-        ModMain.SetDefaultMaterials(2, P3)
-        ReDim P3.WallSections(0)
-        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
-        ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
-        ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
-        ReDim P3.Soils(1)
-        P3.Soils(0) = New MODsoils.Soil
-        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
-        P3.Borings.Add(New MOD_BoringClass.Boring(True))
-        Dim B As New MOD_BoringClass.Boring(False)
-        B.MyLayers(1).EL = 100
-        P3.Borings.Add(B)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
-        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
-        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
-        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        Return P3
+        Return TestProjects.SandProject()
     End Function
 
     ' Job: the cubic spline of the cross-section tools (Splines, MOD_DeepCommandCenter.10), whose

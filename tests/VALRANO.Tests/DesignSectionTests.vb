@@ -5,31 +5,7 @@ Public Class DesignSectionTests
     ' A small SI project: one wall section, one tieback and one strut section, one sand (soil 1)
     ' and boring 1 made of it from elevation 100, three soil codes, and one design section.
     Private Shared Function NewProject() As MOD_3D_Project.Project3D_Deep
-        Dim P3 As New MOD_3D_Project.Project3D_Deep
-        MOD_3D_Project.Project3D = P3
-        ModMain.nDesignSection = 0
-        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
-        ModMain.SetDefaultMaterials(2, P3)
-        ReDim P3.WallSections(0)
-        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
-        ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 0"}
-        ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 0"}
-        ReDim P3.Soils(1)
-        P3.Soils(0) = New MODsoils.Soil
-        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19}
-        P3.Borings.Add(New MOD_BoringClass.Boring(True))
-        Dim B As New MOD_BoringClass.Boring(False)
-        B.MyLayers(1).EL = 100
-        P3.Borings.Add(B)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
-        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
-        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
-        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
-        Return P3
+        Return TestProjects.SandProject()
     End Function
 
     ' Job: build a design section with FRM_Wizard without its dialog. Ground at 100, excavation

@@ -46,31 +46,8 @@ Public Class UnitTests
 
     Private Shared Sub CantileverResults(ByVal MyU As Integer, ByRef Mmax As Double, ByRef DXtop As Double)
         Dim U = MOD_UnitConversions.DetermineUnitConvertor(eUNIT_SYSTEM.SI, MyU)
-        Dim P3 As New MOD_3D_Project.Project3D_Deep
-        MOD_3D_Project.Project3D = P3
-        ModMain.nDesignSection = 0
-        ModMain.ResetProjectInfo(P3.GeneralInfo, MyU)
-        ModMain.SetDefaultMaterials(MyU, P3)
-        ReDim P3.WallSections(0)
-        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
+        Dim P3 = TestProjects.SandProject(MyU, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20 * U.G, .Gd = 19 * U.G})
         P3.WallSections(0).Sheet.Ixx = 100 * U.I / U.L
-        ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
-        ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
-        ReDim P3.Soils(1)
-        P3.Soils(0) = New MODsoils.Soil
-        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20 * U.G, .Gd = 19 * U.G}
-        P3.Borings.Add(New MOD_BoringClass.Boring(True))
-        Dim B As New MOD_BoringClass.Boring(False)
-        B.MyLayers(1).EL = 100
-        P3.Borings.Add(B)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
-        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
-        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
-        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
         Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(0)
         DS.AddStage(P3)
         DS.AddStage(P3)

@@ -8,30 +8,7 @@ Public Class WedgeTests
     ' the water far below) with a second stage dug by the text command "excavate right" to
     ' ELexc (no surcharge, no supports).
     Private Shared Function NewProject(ByVal ELexc As Double) As MOD_3D_Project.Project3D_Deep
-        Dim P3 As New MOD_3D_Project.Project3D_Deep
-        MOD_3D_Project.Project3D = P3
-        ModMain.nDesignSection = 0
-        ModMain.ResetProjectInfo(P3.GeneralInfo, 2)
-        ModMain.SetDefaultMaterials(2, P3)
-        ReDim P3.WallSections(0)
-        MOD_Walls.SetUpDefaultWall(P3.WallSections(0), P3.GeneralInfo, 0, P3)
-        ReDim P3.Tiebacks(0)
-        P3.Tiebacks(0) = New MOD_Tiebacks.Tieback
-        ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut
-        ReDim P3.Soils(1)
-        P3.Soils(0) = New MODsoils.Soil
-        P3.Soils(1) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19}
-        P3.Borings.Add(New MOD_BoringClass.Boring(True))
-        Dim B As New MOD_BoringClass.Boring(False)
-        B.MyLayers(1).EL = 100
-        P3.Borings.Add(B)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.SoilCodes)
-        ReDim Preserve MOD_SoilCodes.SoilCodes(2)
-        MOD_SoilCodes.SoilCodes(1) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.SoilCodes(2) = MOD_SoilCodes.SoilCodes(0)
-        MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
-        MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19})
         P3.DesignSections(0).AddStage(P3)
         Dim Cmd As New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (100.0 - ELexc))
         MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, Cmd, P3.DesignSections, 0, 1, False)
