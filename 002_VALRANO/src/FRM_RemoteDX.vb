@@ -24,6 +24,6 @@ Public Class FRM_RemoteDX
 
     Private Sub BTNOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNOk.Click
         getVals = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 End Class

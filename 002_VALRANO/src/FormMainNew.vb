@@ -78,7 +78,7 @@ Public Class FormMainNew
         Next
         Entry(MenuPlan, "End command", Sub() DeepCommandManager.ResetAllCommand())
 
-        Entry(MenuFile, "Export section DXF...", Sub() SectionUI.exportDXF())
+        Entry(MenuFile, "Export section DXF...", Sub() If ModuleActive(Enable_DXF, "DXF module") Then SectionUI.exportDXF())
         Entry(MenuFile, "Exit", Sub() Close())
 
         ' Design section screens: each acts on the current section nDesignSection, stage 0.
@@ -162,7 +162,7 @@ Public Class FormMainNew
                                                           Dim R As List(Of String) = MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.OptimizeAllConnections(Project3D.SteelConnections, Project3D)
                                                           If R IsNot Nothing AndAlso R.Count > 0 Then MsgBox(String.Join(vbNewLine, R), MsgBoxStyle.OkOnly, MyProgName + ":  Steel Connection Optimization")
                                                       End Sub)
-        Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() TunnelSettlements3D())
+        Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() If ModuleActive(EnableTunnelSettlement, "Tunnel settlement module") Then TunnelSettlements3D())
         Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
                                                                     ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
@@ -183,6 +183,12 @@ Public Class FormMainNew
                                                  Dim F As New FRM_Marks()
                                              End Sub)
     End Sub
+
+    ''' <summary>A licensed module's entry runs only when the licence enabled it; else the user is told, in FRM_Marks's words.</summary>
+    Friend Shared Function ModuleActive(ByVal Enabled As Boolean, ByVal ModuleName As String) As Boolean
+        If Not Enabled AndAlso RunInSilentMode = False Then MsgBox(ModuleName + " is not active", MsgBoxStyle.OkOnly, MyProgName + ":  Module not activated")
+        Return Enabled
+    End Function
 
     ''' <summary>A typed command goes the way a voice command does.</summary>
     Private Sub TextCommand()

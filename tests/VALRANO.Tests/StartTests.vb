@@ -42,12 +42,32 @@ Public Class StartTests
         Assert.True(Main IsNot Nothing AndAlso Main.Visible, "the main window did not show")
 
         Assert.False(ModMain.Enable_FEM)
+        Assert.False(ModMain.Enable_DXF)
+        Assert.False(ModMain.EnableTunnelSettlement)
+        Assert.False(ModMain.Enable_SoilEst)
         Assert.True(ModMain.VersionDemo)
         Assert.Equal("License cannot be obtained", MOD_ecense.GeneralLicStatus)
         Dim MenuCount As Integer = CInt(Main.Invoke(Function() Main.MenuMain.Items.Count))
         Assert.True(MenuCount >= 5)
         Assert.NotNull(Main.PlanView)
         Assert.Equal(1, MOD_3D_Project.Project3D.DesignSections.Length)
+
+        ' The demo copy refuses the DXF export with the program's own message, and no save dialog opens.
+        Dim Export As ToolStripItem = CType(Main.MenuMain.Items(0), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).First(Function(I) I.Text.StartsWith("Export section DXF"))
+        Main.BeginInvoke(Sub() Export.PerformClick())
+        Dim Said As String = Nothing
+        For k As Integer = 1 To 50
+            Thread.Sleep(200)
+            Said = CStr(Main.Invoke(Function()
+                                        For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                            If F.Visible AndAlso F IsNot Main Then F.Close() : Return F.Text
+                                        Next
+                                        Return Nothing
+                                    End Function))
+            If Said IsNot Nothing Then Exit For
+        Next
+        Assert.Equal(ModMain.MyProgName & ":  Module not activated", Said)
+        Thread.Sleep(1000) ' the entry ends before the window closes
 
         Main.Invoke(Sub() Main.Close())
         Assert.True(T.Join(30000))
