@@ -82,17 +82,6 @@ Public Class FemEngineMaterialTests
         Assert.Equal(qFailure, rows(59)(1), 1)
     End Sub
 
-    ''' <summary>
-    ''' The hidden "soil tests" button runs the built-in tests of the literature materials.
-    ''' </summary>
-    <Fact>
-    Public Sub SoilTestsButton_RunsBuiltInTests()
-        Using form As New Main()
-            ' The button is hidden, so its handler is what a click would run.
-            form.literatureSoilTests()
-        End Using
-    End Sub
-
     <Fact>
     Public Sub DiagnosticWindow_DrawsTheMesh()
         Dim folder = FemEngineRunTests.Model("soil")

@@ -103,29 +103,6 @@ Public Class CadTests
         End Using
     End Sub
 
-    ' Job: DXF export and import of the section drawing. What the drawing engine writes for the
-    ' rendered section reads back with the same lines, polylines and layers.
-    <Fact>
-    Public Sub SectionDrawingExportsToDxfAndReadsBack()
-        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing, pr As CalnotoCad.classProject = Nothing
-        Using pb As New PictureBox With {.Width = 800, .Height = 600}
-            SideView(P3, pr, pb)
-            Dim fname = Path.Combine(Path.GetTempPath(), "valrano_section_" & Guid.NewGuid().ToString("N") & ".dxf")
-            Try
-                Dim io As New CalnotoCad.netDXF_IO
-                io.export(pr, fname, pr.settings.baseTxtHt)
-                Dim back As New CalnotoCad.classProject("import")
-                io.import(back, fname, "")
-                Assert.True(back.entities.lines.Count >= pr.entities.lines.Count)
-                Assert.True(back.entities.polylines.Count >= pr.entities.polylines.Count)
-                Assert.NotNull(back.entities.getLayer("WALL"))
-                Assert.All(pr.entities.labels, Sub(t) Assert.Contains(back.entities.labels, Function(u) u.text = t.text.Trim))
-            Finally
-                File.Delete(fname)
-            End Try
-        End Using
-    End Sub
-
     ' A tieback at 15 degrees from the left wall runs into the retained soil (left) and down, as
     ' the side view draws it from the support angle (azimuth 270 - angle).
     <Fact>

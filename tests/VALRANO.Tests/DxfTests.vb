@@ -1,52 +1,70 @@
-Imports VALRANO.calnotoCad
-
 Public Class DxfTests
 
-    ' Job: export a drawing to DXF and import it again. The program's netDXF_IO writes the project's
-    ' lines, polylines, circles and labels to a file, and its import reads back the same entities
-    ' on the same layers.
+    ' Job: DXF export of the section drawing. What the program's exporter writes for the rendered
+    ' side view of the wizard section (soldier-pile wall 0.5 wide at x 0 to 0.5, ground at 100, dug
+    ' to 88, toe at 82, tiebacks at 97 and 93) is read as DXF text, not through the stand-in's reader:
+    ' the soil outline follows the wall's faces down to its toe, the ground surfaces stand at 100
+    ' behind the wall and 88 in front, the wall's lagging block lies between its faces down to the
+    ' toe, and the supports are inserted on the wall's face at their elevations.
     <Fact>
-    Public Sub ExportThenImportGivesTheSameEntities()
-        Dim pr As New classProject("export")
-        pr.entities.addLine(New slineType(0, 0, 10, 5, "WALLS", "ByLayer"))
-        Dim pl As New sPolylineType("SURFACES", "ByLayer")
-        pl.addVertex(New sPolylineVertexType(0, 0, 0))
-        pl.addVertex(New sPolylineVertexType(4, 0, 0))
-        pl.addVertex(New sPolylineVertexType(4, 3, 0))
-        pl.closed = True
-        pr.entities.addPolyline(pl)
-        pr.entities.addCircle(New sCircleType(New sVertexType(3, 4, 0), 1.5) With {.layer = "WALLS"})
-        pr.entities.addLabel(New sTextType("Wall A", 2, 3, 0.25, 0, "TEXT", "ByLayer"))
-
-        Dim fname = Path.Combine(Path.GetTempPath(), "valrano_dxf_" & Guid.NewGuid().ToString("N") & ".dxf")
+    Public Sub SectionExportWritesWallSoilAndSupportsAtTheSectionsCoordinates()
+        Dim P3 = TestProjects.WizardProject()
+        Dim pr As New CalnotoCad.classProject("dxfViewSide")
+        Dim ui As New CalnotoCad.classDrawingUI(pr, ModMain.ParentDirectory)
+        pr.importDeepXproject(New CalnotoCad.globalArrayReferenceClass(ui, P3.DesignSections, P3.Tiebacks, P3.Struts, P3.Slabs, Nothing,
+                P3.WaleSections, P3.WallSections, P3.TimberLaggingSections, P3.ConcreteLaggingSections, P3.Borings, P3.Soils,
+                P3.HydraulicStruts, Nothing, ModMain.ParentDirectory, P3.TimberStrutSections))
+        pr.setCurrentSection(0)
+        pr.setCurrentSectionStage(P3.DesignSections(0).GetNumberOfStages())
+        pr.render(CalnotoCad.classProject.VIEW_TYPE_SIDE, False, P3)
+        Dim fname = Path.Combine(Path.GetTempPath(), "valrano_section_" & Guid.NewGuid().ToString("N") & ".dxf")
         Try
-            Dim io As New netDXF_IO
-            io.export(pr, fname, 0.25)
-            Dim back As New classProject("import")
-            io.import(back, fname, "")
+            Call New CalnotoCad.netDXF_IO().export(pr, fname, pr.settings.baseTxtHt)
+            ' Each entity of the file as (where: ENTITIES or the block it belongs to, type, layer,
+            ' block name, points), read off the group codes.
+            Dim L = File.ReadAllLines(fname).Select(Function(s) s.Trim).ToArray()
+            Dim Ents As New List(Of DxfEntity)
+            Dim Where As String = "", Sect As String = ""
+            For i As Integer = 0 To L.Length - 2 Step 2
+                Dim Code = L(i), V = L(i + 1)
+                If Code = "0" Then
+                    If Ents.Count > 0 AndAlso Ents.Last.Kind = "SECTION" Then Ents.RemoveAt(Ents.Count - 1)
+                    Ents.Add(New DxfEntity With {.Kind = V, .Where = Where})
+                ElseIf Ents.Count > 0 Then
+                    Dim E = Ents.Last
+                    If Code = "2" And E.Kind = "SECTION" Then Sect = V : Where = V
+                    If Code = "2" And E.Kind = "BLOCK" Then Where = V
+                    If Code = "2" Then E.Name = V
+                    If Code = "8" Then E.Layer = V
+                    If Code = "10" Then E.X.Add(Double.Parse(V, Globalization.CultureInfo.InvariantCulture))
+                    If Code = "20" Then E.Y.Add(Double.Parse(V, Globalization.CultureInfo.InvariantCulture))
+                End If
+                If Code = "0" And V = "ENDBLK" Then Where = Sect
+            Next
+            Dim Model = Ents.Where(Function(e) e.Where = "ENTITIES").ToList()
 
-            Assert.Equal(1, back.entities.lines.Count)
-            Dim ln = back.entities.lines(0)
-            Assert.Equal(New Double() {0, 0, 10, 5}, New Double() {ln.vertex(0).x, ln.vertex(0).y, ln.vertex(1).x, ln.vertex(1).y})
-            Assert.Equal("WALLS", ln.layer)
+            Dim Soil = Model.Single(Function(e) e.Kind = "LWPOLYLINE" And e.Layer = "SOIL")
+            For Each P In {({0.0, 100.0}), ({0.0, 82.0}), ({0.5, 82.0}), ({0.5, 88.0})}
+                Assert.Contains(Enumerable.Range(0, Soil.X.Count), Function(k) Math.Abs(Soil.X(k) - P(0)) < 0.001 And Math.Abs(Soil.Y(k) - P(1)) < 0.001)
+            Next
+            Dim Ground = Model.Where(Function(e) e.Kind = "LWPOLYLINE" And e.Layer = "SURFACES").ToList()
+            Assert.Contains(Ground, Function(e) e.Y.All(Function(y) Math.Abs(y - 100) < 0.001) And e.X.Max() <= 0.001)
+            Assert.Contains(Ground, Function(e) e.Y.All(Function(y) Math.Abs(y - 88) < 0.001) And e.X.Min() >= 0.499)
 
-            Assert.Equal(1, back.entities.polylines.Count)
-            Dim bp = back.entities.polylines(0)
-            Assert.True(bp.closed)
-            Assert.Equal(New Double() {0, 0, 4, 0, 4, 3}, bp.vertex.SelectMany(Function(v) New Double() {v.x, v.y}).ToArray())
-            Assert.Equal("SURFACES", bp.layer)
+            Dim WallBlock = Model.Single(Function(e) e.Kind = "INSERT" And e.Name.StartsWith("walldecor")).Name
+            Dim Lagging = Ents.Where(Function(e) e.Where = WallBlock And e.Kind = "LINE").SelectMany(Function(e) e.Y).Where(Function(y) y < 88).ToList()
+            Assert.Equal(82, Lagging.Min(), 3)
 
-            Assert.Equal(1, back.entities.circles.Count)
-            Dim c = back.entities.circles(0)
-            Assert.Equal(New Double() {3, 4, 1.5}, New Double() {c.center.x, c.center.y, c.radius})
-
-            Assert.Equal(1, back.entities.labels.Count)
-            Assert.Equal("Wall A", back.entities.labels(0).text)
-            Assert.Equal(0.25, back.entities.labels(0).ht, 9)
-            Assert.Equal("TEXT", back.entities.labels(0).layer)
+            Dim Supports = Model.Where(Function(e) e.Kind = "INSERT" And e.Name.StartsWith("Support_")).Select(Function(e) (e.X(0), e.Y(0))).ToList()
+            Assert.Equal({(0.5, 97.0), (0.5, 93.0)}, Supports.OrderByDescending(Function(p) p.Item2))
         Finally
             File.Delete(fname)
         End Try
     End Sub
+
+    Private Class DxfEntity
+        Public Kind As String, Where As String, Layer As String = "", Name As String = ""
+        Public X As New List(Of Double), Y As New List(Of Double)
+    End Class
 
 End Class

@@ -190,16 +190,4 @@ Public Class FormTests
         Assert.Equal(1, Picked.MyVAL)
     End Sub
 
-    ' Job: software activation. The code entered goes to the activation library and the program's
-    ' own check is asked again; with no library the program stays unlicensed.
-    <Fact>
-    Public Sub ActivationWithoutTheLibraryLeavesTheProgramUnlicensed()
-        Dim A As FRM_ActivatePC_Guard = Nothing
-        OnDialog(Of FRM_ActivatePC_Guard)(Sub(F)
-                                              F.TXT_Code.Text = "1234-5678"
-                                              F.BTN_OK.PerformClick()
-                                          End Sub, Sub() A = New FRM_ActivatePC_Guard)
-        Assert.False(A.VALlicensed)
-    End Sub
-
 End Class

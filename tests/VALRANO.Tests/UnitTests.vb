@@ -2,8 +2,9 @@ Imports VALRANO
 
 Public Class UnitTests
 
-    ' Job: switching the unit system of a project. A wall tolerance of 3 in goes to SI through the
-    ' program's own UnitConvert table and conversion routine, reads 7.62 cm, and comes back to 3 in.
+    ' The unit conversion that the catalogue readers apply to values of another unit system
+    ' (DetermineUnitConvertor over the UnitConvert table): a wall tolerance of 3 in goes to SI,
+    ' reads 7.62 cm, and comes back to 3 in.
     <Fact>
     Public Sub ToleranceConvertsToSIAndBack()
         Dim US As MODprojectInfo.ProjectInformation
