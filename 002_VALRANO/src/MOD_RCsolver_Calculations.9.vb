@@ -280,7 +280,7 @@ Partial Module MOD_RCsolver_Calculations
 			Dim TEMPgraph As System.Drawing.Image
 
 			Dim myPICKER As New PixelValuePick
-			Dim path_diag As String = ParentDirectory & "Diagrams"
+			Dim path_diag As String = IO.Path.Combine(ParentDirectory, "Diagrams")
 			Dim path_diagSYM, path_diag_param As String
 			Dim TEMPrtrn As Boolean
 
@@ -305,17 +305,17 @@ Partial Module MOD_RCsolver_Calculations
 			Dim Circular As Boolean = False
 
 			If Myce.Type = 4 Then
-				path_diag = path_diag & "\Circular\"
+				path_diag = IO.Path.Combine(path_diag, "Circular")
 				' Fy is rounded to a whole number first, and everything above 400 uses the S500
 				' files. Math.Round rounds halves to even, so 400.5 becomes 400 and still uses
 				' S400.
 				Select Case Math.Round(Myce.Fy, 0)
 					Case Is <= 400
-						path_diagSYM = path_diag & "Col_S400.BMP"
-						path_diag_param = path_diag & "Circular_S400.XML"
+						path_diagSYM = IO.Path.Combine(path_diag, "Col_S400.BMP")
+						path_diag_param = IO.Path.Combine(path_diag, "Circular_S400.XML")
 					Case Else
-						path_diagSYM = path_diag & "Col_S500.BMP"
-						path_diag_param = path_diag & "Circular_S500.XML"
+						path_diagSYM = IO.Path.Combine(path_diag, "Col_S500.BMP")
+						path_diag_param = IO.Path.Combine(path_diag, "Circular_S500.XML")
 				End Select
 				Circular = True
 			Else
@@ -326,35 +326,35 @@ Partial Module MOD_RCsolver_Calculations
 					Case Is < 0.075
 						Select Case Reinf_Type
 							Case 0
-								path_diag = path_diag & "\Reinforcement_at_4_edges\"
-								path_diagSYM = path_diag & "Point_Reinf_d_h_005.BMP"
-								path_diag_param = path_diag & "GraphSettings_05.XML"
+								path_diag = IO.Path.Combine(path_diag, "Reinforcement_at_4_edges")
+								path_diagSYM = IO.Path.Combine(path_diag, "Point_Reinf_d_h_005.BMP")
+								path_diag_param = IO.Path.Combine(path_diag, "GraphSettings_05.XML")
 							Case 1
-								path_diag = path_diag & "\Continuous_Reinforcement\"
-								path_diagSYM = path_diag & "Cont_Reinf_d_h_005.BMP"
-								path_diag_param = path_diag & "GraphSettings_05.XML"
+								path_diag = IO.Path.Combine(path_diag, "Continuous_Reinforcement")
+								path_diagSYM = IO.Path.Combine(path_diag, "Cont_Reinf_d_h_005.BMP")
+								path_diag_param = IO.Path.Combine(path_diag, "GraphSettings_05.XML")
 						End Select
 					Case 0.075 To 0.125
 						Select Case Reinf_Type
 							Case 0
-								path_diag = path_diag & "\Reinforcement_at_4_edges\"
-								path_diagSYM = path_diag & "Point_Reinf_d_h_010.BMP"
-								path_diag_param = path_diag & "GraphSettings_10.XML"
+								path_diag = IO.Path.Combine(path_diag, "Reinforcement_at_4_edges")
+								path_diagSYM = IO.Path.Combine(path_diag, "Point_Reinf_d_h_010.BMP")
+								path_diag_param = IO.Path.Combine(path_diag, "GraphSettings_10.XML")
 							Case 1
-								path_diag = path_diag & "\Continuous_Reinforcement\"
-								path_diagSYM = path_diag & "Cont_Reinf_d_h_010.BMP"
-								path_diag_param = path_diag & "GraphSettings_10.XML"
+								path_diag = IO.Path.Combine(path_diag, "Continuous_Reinforcement")
+								path_diagSYM = IO.Path.Combine(path_diag, "Cont_Reinf_d_h_010.BMP")
+								path_diag_param = IO.Path.Combine(path_diag, "GraphSettings_10.XML")
 						End Select
 					Case Is > 0.125
 						Select Case Reinf_Type
 							Case 0
-								path_diag = path_diag & "\Reinforcement_at_4_edges\"
-								path_diagSYM = path_diag & "Point_Reinf_d_h_015.BMP"
-								path_diag_param = path_diag & "GraphSettings_15.XML"
+								path_diag = IO.Path.Combine(path_diag, "Reinforcement_at_4_edges")
+								path_diagSYM = IO.Path.Combine(path_diag, "Point_Reinf_d_h_015.BMP")
+								path_diag_param = IO.Path.Combine(path_diag, "GraphSettings_15.XML")
 							Case 1
-								path_diag = path_diag & "\Continuous_Reinforcement\"
-								path_diagSYM = path_diag & "Cont_Reinf_d_h_015.BMP"
-								path_diag_param = path_diag & "GraphSettings_15.XML"
+								path_diag = IO.Path.Combine(path_diag, "Continuous_Reinforcement")
+								path_diagSYM = IO.Path.Combine(path_diag, "Cont_Reinf_d_h_015.BMP")
+								path_diag_param = IO.Path.Combine(path_diag, "GraphSettings_15.XML")
 						End Select
 				End Select
 			End If

@@ -23,7 +23,8 @@ Public Class PixelValuePick
     ''' <summary>
     ''' Reads the calibration of the sectors, in file order, from the Sector elements of the file
     ''' (children Value, X0, Y0, Angle, PixelsPerUnitX, PixelsPerUnitY, CurveFirst, CurveStep,
-    ''' CurveColor as ARGB). Sectors the file does not hold keep their values.
+    ''' CurveColor as ARGB). Sectors the file does not hold are dropped (set to Nothing), so a
+    ''' chart of one sector is read from that sector alone.
     ''' </summary>
     Public Sub ReadXML(ByVal fileName As String, ByRef sectors() As PixelValuePick)
         Dim doc As New Xml.XmlDocument
@@ -47,6 +48,9 @@ Public Class PixelValuePick
             s.CurveFirst = num("CurveFirst", s.CurveFirst)
             s.CurveStep = num("CurveStep", s.CurveStep)
             If n.Item("CurveColor") IsNot Nothing Then s.CurveColor = Color.FromArgb(CInt(num("CurveColor", 0)))
+        Next
+        For i As Integer = nodes.Count To sectors.Length - 1
+            sectors(i) = Nothing
         Next
     End Sub
 
@@ -91,7 +95,8 @@ Public Class PixelValuePick
 
     ''' <summary>
     ''' Walks the ray from the origin through the point's pixel, one pixel at a time, and notes
-    ''' where it crosses curves (a run of curve pixels counts once). The value is interpolated
+    ''' where it crosses curves (a run of curve pixels counts once, gaps of up to two pixels that
+    ''' the rounding of a slanted ray leaves in a drawn curve included). The value is interpolated
     ''' between the crossings before and after the point (the origin counts as CurveFirst - Step).
     ''' </summary>
     Friend Function ReadAt(ByVal bm As Bitmap, ByVal x As Double, ByVal y As Double, ByRef value As Double) As Boolean
@@ -101,15 +106,18 @@ Public Class PixelValuePick
         If dist = 0 Then value = CurveFirst - CurveStep : Return True
         Dim ux = dx / dist, uy = dy / dist
         Dim crossings As New List(Of Double)
-        Dim onRun As Boolean = False, runStart As Double = 0
+        Dim onRun As Boolean = False, runStart As Double = 0, lastOn As Double = 0
         Dim maxT As Double = bm.Width + bm.Height
         For t As Double = 1 To maxT
             Dim ix = CInt(Math.Round(X0 + ux * t)), iy = CInt(Math.Round(Y0 + uy * t))
             If ix < 0 Or iy < 0 Or ix >= bm.Width Or iy >= bm.Height Then Exit For
-            Dim c = OnCurve(bm, ix, iy)
-            If c And Not onRun Then runStart = t
-            If Not c And onRun Then crossings.Add((runStart + t - 1) / 2)
-            onRun = c
+            If OnCurve(bm, ix, iy) Then
+                If Not onRun Then runStart = t
+                onRun = True : lastOn = t
+            ElseIf onRun And t - lastOn > 2 Then
+                crossings.Add((runStart + lastOn) / 2)
+                onRun = False
+            End If
             If crossings.Count > 0 AndAlso crossings(crossings.Count - 1) > dist Then Exit For
         Next
         Dim before = crossings.Where(Function(c) c <= dist).ToList
