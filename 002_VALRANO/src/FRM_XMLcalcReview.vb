@@ -6,6 +6,13 @@ Friend Class FRM_XMLcalcReview
 
     Public Sub New(ByVal Mode As Integer, ByRef MyXML As MOD_XmlResults.MyXML_Result, ByVal Folder As String, ByVal FileName As String)
         InitializeComponent()
+        TXT_Report.Text = WriteHtml(MyXML, Folder, FileName)
+        Me.Text &= " - " & IO.Path.Combine(Folder, FileName)
+        Me.ShowDialog()
+    End Sub
+
+    ''' <summary>Saves the rows of MyXML as an HTML page (FileName in Folder) and returns them as plain text.</summary>
+    Friend Shared Function WriteHtml(ByRef MyXML As MOD_XmlResults.MyXML_Result, ByVal Folder As String, ByVal FileName As String) As String
         Dim Html As New System.Text.StringBuilder("<html><body>")
         Dim Txt As New System.Text.StringBuilder
         If MyXML IsNot Nothing Then
@@ -15,14 +22,13 @@ Friend Class FRM_XMLcalcReview
             Next
         End If
         Html.Append("</body></html>")
-        TXT_Report.Text = Txt.ToString
         Try
             IO.Directory.CreateDirectory(Folder)
             IO.File.WriteAllText(IO.Path.Combine(Folder, FileName), Html.ToString)
         Catch ex As Exception
         End Try
-        Me.ShowDialog()
-    End Sub
+        Return Txt.ToString
+    End Function
 
     ''' <summary>One report row as HTML (subscripts, exponents, fractions) or as plain text.</summary>
     Private Shared Function RowTo(ByVal Row As String, ByVal AsHtml As Boolean) As String

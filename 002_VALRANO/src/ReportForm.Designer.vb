@@ -399,7 +399,6 @@ Partial Class ReportForm
         Me.Button5.TabIndex = 18
         Me.Button5.Text = "Print Report"
         Me.Button5.TextAlign = System.Drawing.ContentAlignment.MiddleRight
-        Me.Button5.Visible = False
         '
         'ErrorProvider1
         '

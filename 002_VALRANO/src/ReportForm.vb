@@ -3,8 +3,8 @@ Imports System.Xml
 
 ''' <summary>
 ''' Holds a working copy of MyReports in REP. The handlers edit only REP(0), and nothing reaches
-''' MyReports until Close calls GetReportForm. Cancel only hides the form, so edits in REP are
-''' dropped.
+''' MyReports until Close (or Print Report) calls GetReportForm. Cancel only closes the form, so
+''' edits in REP are dropped.
 ''' </summary>
 Public Class ReportForm
     ' Copies the values in MyReports to REP and then to the form
@@ -335,10 +335,19 @@ Public Class ReportForm
     ''' </summary>
     Private Sub BTNok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNok.Click
         GetReportForm()
-        Me.Hide()
+        Me.Close()
     End Sub
     Private Sub BTNcancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNcancel.Click
-        Me.Hide()
+        Me.Close()
+    End Sub
+    ''' <summary>
+    ''' Print Report commits the edits as Close does, then writes the report that they select for
+    ''' the current design section (HTML in the calculation folder) and shows it.
+    ''' </summary>
+    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
+        GetReportForm()
+        Dim Report As MOD_XmlResults.MyXML_Result = BuildReport(MyReports(0), nSectionCur, Project3D)
+        Dim F As New FRM_XMLcalcReview(0, Report, XMLcalcDirectory(), ReportFileName(Project3D.DesignSections(nSectionCur)))
     End Sub
 
     Private Sub LST_Graphs_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LST_Graphs.SelectedIndexChanged
