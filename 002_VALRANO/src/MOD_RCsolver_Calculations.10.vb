@@ -61,7 +61,7 @@ Partial Module MOD_RCsolver_Calculations
                     MyXML.MyRow.Add("<row><c><x v='" & lstr(109) & "'/></c></row>")
                 End If
                 If Is_part_of_frame = True Then
-                    MyXML.MyRow.Add("<row><c><x v='" & lstr(443) & Joints(.Node_index1).Name & lstr(422) & Joints(.Node_index2).Name & "'/></c></row>") '   Type [Current]   :    
+                    MyXML.MyRow.Add("<row><c><x v='" & lstr(443) & Joints(.Node_index1).Name & lstr(442) & Joints(.Node_index2).Name & "'/></c></row>") '   Type [Current]   :    
                 End If
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(211) & "L = " & .L & " " & MyI.UnitL & "'/></c></row>") '   Length of Column            :   
 
