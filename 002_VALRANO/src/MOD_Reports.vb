@@ -182,7 +182,7 @@ Module MOD_Reports
                     T(3, 0) = "Max deflection (" & MyI.UnitD & ")" : T(4, 0) = "Max stress ratio"
                     For n As Integer = 0 To nST
                         T(0, n + 1) = DS.Staging(iw).S(n).Name
-                        T(1, n + 1) = Math.Round(MaxAbs(WR.M, n), MyI.RoundM) : T(2, n + 1) = Math.Round(MaxAbs(WR.VI, n), MyI.RoundF)
+                        T(1, n + 1) = Math.Round(0 - MaxAbs(WR.M, n), MyI.RoundM) : T(2, n + 1) = Math.Round(MaxAbs(WR.VI, n), MyI.RoundF)
                         T(3, n + 1) = Math.Round(MaxAbs(WR.dx, n), 3) : T(4, n + 1) = Math.Round(Math.Max(MaxAbs(WR.StressCheck, n), MaxAbs(WR.StressCheckM, n)), 3)
                     Next
                     R.Add_Table(T, "Table: Summary of results, " & If(iw = 0, "left", "right") & " wall")
@@ -236,7 +236,7 @@ Module MOD_Reports
             Next
         Next
         R.Add_Table(T, "Table: " & DS.Staging(iw).S(n).Name & ", " & If(iw = 0, "left", "right") & " wall results")
-        R.Add_SimpleText("Maximum moment " & Math.Round(WR.M(iMax, n), MyI.RoundM) & " " & MyI.UnitM & " at El. " & Math.Round(WR.EL(iMax), 3) & " " & MyI.UnitL)
+        R.Add_SimpleText("Maximum moment " & Math.Round(0 - WR.M(iMax, n), MyI.RoundM) & " " & MyI.UnitM & " at El. " & Math.Round(WR.EL(iMax), 3) & " " & MyI.UnitL)
         ' the wall check at the node of the largest stress ratio
         If WR.MyXML Is Nothing Then Exit Sub
         Dim iChk As Integer = iMax
@@ -248,7 +248,10 @@ Module MOD_Reports
         R.MyRow.AddRange(WR.MyXML(iChk, n).MyRow)
     End Sub
 
-    ''' <summary>Detail d of ReportDetailNames at node i in stage n.</summary>
+    ''' <summary>
+    ''' Detail d of ReportDetailNames at node i in stage n. Moments are written with the sign the
+    ''' program's other reports give them (the envelope table, the calculation log): the stored M negated.
+    ''' </summary>
     Private Function NodeValue(ByRef WR As MOD_WallTemplate.WallResults, ByVal d As Integer, ByVal i As Integer, ByVal n As Integer, ByRef MyI As MODprojectInfo.ProjectInformation) As String
         Select Case d
             Case 0 ' left / right: soil, surcharge and water
@@ -256,7 +259,7 @@ Module MOD_Reports
             Case 1 : Return Math.Round(Spring(WR.SpLI, i, n), 3) & " / " & Math.Round(Spring(WR.SpRI, i, n), 3)
             Case 2 : Return Cell(WR.QpresI, i, n, 3)
             Case 3 : Return Cell(WR.WpresL, i, n, 3) & " / " & Cell(WR.WpresR, i, n, 3)
-            Case 4 : Return Cell(WR.M, i, n, MyI.RoundM)
+            Case 4 : Return Math.Round(0 - Val(Cell(WR.M, i, n, 9)), MyI.RoundM)
             Case 5 : Return Cell(WR.VI, i, n, MyI.RoundF)
             Case 6 : Return Cell(WR.dx, i, n, 3)
             Case 7 : Return Cell(WR.MultL, i, n, MyI.RoundM)

@@ -29,7 +29,7 @@ Public Class ReportJobTests
             For i As Integer = 0 To R.Nd
                 If Math.Abs(R.M(i, n)) > Math.Abs(R.M(iMax, n)) Then iMax = i
             Next
-            Assert.Contains("Maximum moment " & Math.Round(R.M(iMax, n), MyI.RoundM) & " ", Text)
+            Assert.Contains("Maximum moment " & Math.Round(-R.M(iMax, n), MyI.RoundM) & " ", Text)
         Next
         Dim Last As Integer = DS.GetNumberOfStages()
         Assert.Contains(Lines, Function(L) L.StartsWith("0: ") AndAlso L.EndsWith(" | " & Math.Round(SP.Fx(Last), MyI.RoundF)))
