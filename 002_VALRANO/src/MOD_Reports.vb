@@ -91,20 +91,46 @@ Module MOD_Reports
                     Dim WI As MOD_WallTemplate.WallInstance = DS.Staging(iw).MyWall
                     R.Add_SimpleText(If(iw = 0, "Left", "Right") & " wall: " & WS.Name & If(WS.Sheet.Designation <> "", " (" & WS.Sheet.Designation & ")", ""))
                     R.Add_SimpleText("Top El. " & Math.Round(WI.Top, 3) & " " & MyI.UnitL & ", length " & Math.Round(WI.L, 3) & " " & MyI.UnitL & ", X = " & Math.Round(WI.X, 3) & " " & MyI.UnitL)
+                    If WI.UseRT_Wall Then
+                        Dim RT As MOD_RT_WALL.RT_Wall = DS.Staging(iw).RT_Wal, T(,) As String = Nothing
+                        MOD_RT_WALL.GenerateSummaryTable_RT_Wall(RT, T, DS.Staging(iw).S, MyI)
+                        R.Add_Table(T, "Table: Retaining wall summary")
+                        If RT.Blocks.Count > 0 Then
+                            R.Add_Table(RT.GenerateBlockInputTable(MyI), "Table: Blocks")
+                            R.Add_Table(RT.GenerateBlockSummaryTableAllStages(DS.Staging(iw), MyI), "Table: Block results of all stages")
+                        End If
+                    End If
                     If DS.ReqWall_IsDetermined(iw) Then R.Add_SimpleText("Required wall section: " & DS.ReqWall(iw).Name & If(DS.ReqWall(iw).Sheet.Designation <> "", " (" & DS.ReqWall(iw).Sheet.Designation & ")", ""))
                 Next
             Case 5, 6, 7, 8 ' supports of one kind: 5 struts, 6 slabs, 7 tiebacks, 8 rakers
                 Dim Kind As Integer = If(iSec = 5, 1, If(iSec = 6, 3, If(iSec = 7, 0, 2)))
                 Dim L As List(Of MOD_Supports.Support) = DS.Supports.Where(Function(s) s.Type = Kind).ToList
-                If L.Count = 0 Then Exit Select
-                Dim T(5, L.Count) As String
-                T(0, 0) = "Support" : T(1, 0) = "Section" : T(2, 0) = "X (" & MyI.UnitL & ")" : T(3, 0) = "El. (" & MyI.UnitL & ")"
-                T(4, 0) = "Angle (deg)" : T(5, 0) = "Spacing (" & MyI.UnitL & ")"
-                For i As Integer = 0 To L.Count - 1
-                    T(0, i + 1) = DS.Supports.IndexOf(L(i)) : T(1, i + 1) = SupportSectionName(L(i), P3)
-                    T(2, i + 1) = Math.Round(L(i).X, 3) : T(3, i + 1) = Math.Round(L(i).Z, 3) : T(4, i + 1) = L(i).Angle : T(5, i + 1) = L(i).S
-                Next
-                R.Add_Table(T, "Table: " & ReportSectionNames(iSec))
+                If L.Count > 0 Then
+                    Dim T(5, L.Count) As String
+                    T(0, 0) = "Support" : T(1, 0) = "Section" : T(2, 0) = "X (" & MyI.UnitL & ")" : T(3, 0) = "El. (" & MyI.UnitL & ")"
+                    T(4, 0) = "Angle (deg)" : T(5, 0) = "Spacing (" & MyI.UnitL & ")"
+                    For i As Integer = 0 To L.Count - 1
+                        T(0, i + 1) = DS.Supports.IndexOf(L(i)) : T(1, i + 1) = SupportSectionName(L(i), P3)
+                        T(2, i + 1) = Math.Round(L(i).X, 3) : T(3, i + 1) = Math.Round(L(i).Z, 3) : T(4, i + 1) = L(i).Angle : T(5, i + 1) = L(i).S
+                    Next
+                    R.Add_Table(T, "Table: " & ReportSectionNames(iSec))
+                End If
+                ' the project's 3D supports of this kind, as their summary tables give them
+                Dim T3(,) As String = Nothing
+                If iSec = 5 AndAlso P3.Struts3D.Count > 0 Then
+                    MOD_Struts3D.Strut3DD.GenerateSummaryTable(T3, True, P3.Struts3D, True, 0, P3)
+                    R.Add_Table(T3, "Table: 3D struts")
+                End If
+                If iSec = 5 AndAlso P3.WaleSegments.Count > 0 Then
+                    P3.WaleSegments(0).GenerateInputTable(T3, P3.WaleSegments, P3)
+                    R.Add_Table(T3, "Table: 3D wale segments")
+                    P3.WaleSegments(0).GenerateSummaryTable(T3, True, P3.WaleSegments, True, 0, P3)
+                    R.Add_Table(T3, "Table: 3D wale segment results")
+                End If
+                If iSec = 7 AndAlso P3.Anchors3D.Count > 0 Then
+                    MOD_Anchors3D.Anchor3D.GenerateSummaryTable(T3, True, P3.Anchors3D, True, 0, P3)
+                    R.Add_Table(T3, "Table: 3D ground anchors")
+                End If
             Case 10 ' the calculation rows of each stage
                 For iw As Integer = 0 To DS.GetNumberOfWalls
                     For n As Integer = 0 To nST
@@ -162,6 +188,9 @@ Module MOD_Reports
                         Next
                     End If
                 Next
+                If iSec = 14 AndAlso P3.SteelConnections.Count > 0 Then
+                    R.Add_Table(MOD_SteelConnectionInstance.SteelConnectionInstance.PrepareSummaryTable(MyI, P3.SteelConnections, True, 0, P3), "Table: Steel connections")
+                End If
             Case 16 ' toe and basal stability
                 For iw As Integer = 0 To DS.GetNumberOfWalls
                     Dim T(5, nST + 1) As String
