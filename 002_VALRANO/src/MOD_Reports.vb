@@ -189,6 +189,9 @@ Module MOD_Reports
                     End If
                 Next
                 If iSec = 14 AndAlso P3.SteelConnections.Count > 0 Then
+                    For Each CI As MOD_SteelConnectionInstance.SteelConnectionInstance In P3.SteelConnections
+                        If CI.StrutWelds.Count > 0 Then R.Add_Table(CI.PrepareWeldTable(MyI), "Table: Strut welds of connection " & CI.NAME)
+                    Next
                     R.Add_Table(MOD_SteelConnectionInstance.SteelConnectionInstance.PrepareSummaryTable(MyI, P3.SteelConnections, True, 0, P3), "Table: Steel connections")
                 End If
             Case 16 ' toe and basal stability

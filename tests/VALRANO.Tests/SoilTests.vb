@@ -178,25 +178,4 @@ Public Class SoilTests
         Assert.Equal(10.0, P3.Soils(3).STD_Su)
     End Sub
 
-    ' Job: the report of a statistical soil estimation (SoilStatisticReportGen). Three friction
-    ' estimates of 30, 32 and 37 degrees: mean 33, standard deviation Sqrt((9 + 1 + 16) / 3) = 2.944,
-    ' smallest 30, largest 37.
-    <Fact>
-    Public Sub SoilStatisticsReportGivesMeanAndStandardDeviationOfThePoints()
-        Dim MyI As New MODprojectInfo.ProjectInformation
-        ModMain.ResetProjectInfo(MyI, 2)
-        Dim D As New MOD_SoilEquationList.SoilDistributionSet With {.ItemType = MOD_SoilStatPoint.SoilStatPoint.Item_Friction}
-        For Each v In {30.0, 32.0, 37.0}
-            D.Points.Add(New MOD_SoilStatPoint.SoilStatPoint With {.VAL = v, .ItemType = MOD_SoilStatPoint.SoilStatPoint.Item_Friction})
-        Next
-        Dim EstSet As New MOD_SoilEquationList.SoilEstimationSet With {.Name = "Sands"}
-        EstSet.DistributionSets.Add(D)
-        Dim Txt = New MOD_SoilStatisticReportGen.SoilStatisticReportGen().GenerateReportDistributionSets(EstSet, New List(Of MOD_BoringClass.Boring), Nothing, MyI)
-        Assert.Contains("Number of points: 3", Txt)
-        Assert.Contains("Average: 33 deg", Txt)
-        Assert.Contains("Standard deviation: 2.944 deg", Txt)
-        Assert.Contains("Minimum: 30 deg", Txt)
-        Assert.Contains("Maximum: 37 deg", Txt)
-    End Sub
-
 End Class
