@@ -168,7 +168,7 @@ Partial Public Class FRM_ConcreteSectionsOld
             ' Every element is analysed again with the code of the first design section, so edited
             ' sections take effect at once.
             Call MyRCsolver.AnalyzeConcreteElementsForAllItems(False, False, myRESULT,
-                                                            ConcreteCodes(DesignSections(0).ConcCodeIndex))
+                                                            ConcreteCodes(DesignSections(0).ConcCodeIndex), Project3D.Concrete, Project3D.RebarSteel, Project3D.GeneralInfo)
 
 
         End If
@@ -383,7 +383,7 @@ Partial Public Class FRM_ConcreteSectionsOld
                     For i = 0 To len_n
                         ' Strengths are set from the current material lists before the section is
                         ' rebuilt from its casing and the stirrup legs are checked.
-                        MyC1(i).SetFcFy(Concrete, RebarSteel)
+                        MyC1(i).SetFcFy(Project3D.Concrete, Project3D.RebarSteel)
                         ' Only the bar and the count are mirrored from top to bottom, so each side
                         ' keeps its own cover.
                         MyC1(i).RSbot(0).R = MyC1(i).RStop(0).R
@@ -490,14 +490,14 @@ Partial Public Class FRM_ConcreteSectionsOld
         ' Each list is filled in its own Try, so a failure in one still lets the others load.
         ' Errors are swallowed and may leave a list partly filled.
         Try
-            MOD_Materials.UpdateMaterialList(CBX_ConcMat, Concrete)
+            MOD_Materials.UpdateMaterialList(CBX_ConcMat, Project3D.Concrete)
 
         Catch ex As Exception
 
         End Try
 
         Try
-            MOD_Materials.UpdateMaterialList(CBX_RebarMat, RebarSteel)
+            MOD_Materials.UpdateMaterialList(CBX_RebarMat, Project3D.RebarSteel)
 
         Catch ex As Exception
 
@@ -616,7 +616,7 @@ Partial Public Class FRM_ConcreteSectionsOld
 
 
         Try
-            CBX_Fc.Text = Concrete(W1.ConcMatIndex).Fc
+            CBX_Fc.Text = Project3D.Concrete(W1.ConcMatIndex).Fc
 
         Catch ex As Exception
 
@@ -624,7 +624,7 @@ Partial Public Class FRM_ConcreteSectionsOld
 
 
         Try
-            CBX_fyRebar.Text = RebarSteel(W1.RebarMatIndex).Fb
+            CBX_fyRebar.Text = Project3D.RebarSteel(W1.RebarMatIndex).Fb
 
         Catch ex As Exception
 

@@ -450,12 +450,12 @@ Partial Public Class FRM_ConcreteSectionsOld
         ' Errors are ignored, for example when no section is selected and the index is -1.
         MyC1(LST_ConcreteSections.SelectedIndex).ConcMatIndex = CBX_ConcMat.SelectedIndex
         ' The displayed strength follows the chosen concrete material.
-        CBX_Fc.Text = CStr(Concrete.Item(MyC1(LST_ConcreteSections.SelectedIndex).ConcMatIndex).Fc)
+        CBX_Fc.Text = CStr(Project3D.Concrete(MyC1(LST_ConcreteSections.SelectedIndex).ConcMatIndex).Fc)
     End Sub
     Private Sub CBX_RebarMat_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_RebarMat.SelectedIndexChanged
         On Error Resume Next
         MyC1(LST_ConcreteSections.SelectedIndex).RebarMatIndex = CBX_RebarMat.SelectedIndex
-        CBX_fyRebar.Text = CStr(RebarSteel.Item(MyC1(LST_ConcreteSections.SelectedIndex).RebarMatIndex).Fb)
+        CBX_fyRebar.Text = CStr(Project3D.RebarSteel(MyC1(LST_ConcreteSections.SelectedIndex).RebarMatIndex).Fb)
     End Sub
     Private Sub CBX_RBot_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_Rtop.Validated
         Me.ErrorProvider1.SetError(sender, "")

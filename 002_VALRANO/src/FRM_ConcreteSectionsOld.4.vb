@@ -437,7 +437,7 @@ L0:
                 ' the cursor. tempBars is cleared first, so only the current preview is drawn.
                 If (ClickIs = 1) Then
                     st = "Select 2nd point for rebar line"
-                    Dim rb As ReinforcementLayer
+                    Dim rb As New ReinforcementLayer
                     Spos2.x = xd
                     Spos2.y = yd
                     tempBars = Nothing
@@ -453,7 +453,7 @@ L0:
                 End If
             Case COMM_Draw_RebarSingle
                 st = "Select point to add rebar"
-                Dim rb As ReinforcementLayer
+                Dim rb As New ReinforcementLayer
                 ' Before the click, the single-bar preview follows the cursor.
                 If (ClickIs < 1) Then
                     Spos1.x = xd
@@ -488,7 +488,7 @@ L0:
                     Exit Sub
                 End If
                 If (ClickIs = 2) Then
-                    Dim rb As ReinforcementLayer
+                    Dim rb As New ReinforcementLayer
                     Spos2.x = xd
                     Spos2.y = yd
                     rb.X1 = Spos1.x
@@ -521,7 +521,7 @@ L0:
                 ' A single bar is committed on the first click, because ClickIs is at least 1
                 ' right after the increment.
                 If ClickIs >= 1 Then
-                    Dim rb As ReinforcementLayer
+                    Dim rb As New ReinforcementLayer
                     Spos1.x = xd
                     Spos1.y = yd
 

@@ -105,6 +105,14 @@ Module MOD_Concrete
     Public ConcreteCodes() As ConcreteCode = NewDefaultConcreteCodes()
     Public Rebars() As Rebar = NewDefaultRebars(2)
 
+    ''' <summary>An item for the project's non-helical pile sections (Project3D.NonHelicalSections):
+    ''' an independent copy of the concrete pile section C.</summary>
+    Public Function addConcreteSectiontoNonhelical(ByRef C As MOD_ConcreteSections.ConcreteSection) As Object
+        Dim S As New MOD_ConcreteSections.ConcreteSection(0)
+        MOD_ConcreteSections.CopySections(C, S)
+        Return S
+    End Function
+
     ''' <summary>The default codes, indexed as RCsolver numbers them (Code_ACI_318 = 0 ... 
     ''' Code_ACI_318_2019 = 25). ACI and AS 3600 codes use strength reduction factors; the
     ''' Eurocodes use partial factors on the materials (their phi factors are 1/gamma_s for steel

@@ -444,6 +444,12 @@ Module MOD_ConcreteSections
             Return Type = ConcreteSectionType.Circular OrElse Type = ConcreteSectionType.Round OrElse Type = ConcreteSectionType.Octagon
         End Function
 
+        ''' <summary>The concrete section of an item of the project's non-helical pile sections
+        ''' (addConcreteSectiontoNonhelical keeps the section itself there).</summary>
+        Public Function getConcreteSection() As ConcreteSection
+            Return Me
+        End Function
+
         Public Sub SetFcFy(ByRef Conc() As StructuralMaterial, ByRef Reb() As StructuralMaterial)
             If Conc IsNot Nothing AndAlso Conc.Length > 0 Then
                 ConcMatIndex = Math.Max(0, Math.Min(ConcMatIndex, Conc.GetUpperBound(0)))
