@@ -164,6 +164,7 @@ Public Class FormMainNew
                                                       End Sub)
         Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() TunnelSettlements3D())
         Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
+        Entry(MenuCalc, "Concrete sections, members and loads (RC solver)...", Sub() EditRcSolverMembers())
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
                                                                     ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
                                                                     Dim OK As Boolean, PT As Integer = MyRCsolver.Problem_Type
@@ -182,6 +183,39 @@ Public Class FormMainNew
         Entry(MenuHelp, "Licence status...", Sub()
                                                  Dim F As New FRM_Marks()
                                              End Sub)
+    End Sub
+
+    ''' <summary>The RC solver's beams and then columns: the section editor on the section list of the type, then
+    ''' for each member its section and design loads (the same loads at the three beam sections' minimum and maximum).</summary>
+    Private Sub EditRcSolverMembers()
+        Dim U As MODprojectInfo.ProjectInformation = Project3D.GeneralInfo
+        For Each T As Integer In {ConcreteElement.Member_type_beam, ConcreteElement.Member_type_column}
+            Dim SEC() As Object = If(T = ConcreteElement.Member_type_beam, Sections_Beams, Sections_Columns).ToArray()
+            Dim Changed As Boolean
+            Dim F As New FRM_ConcreteSectionsOld(T, 0, SEC, True, Changed)
+            If Changed AndAlso T = ConcreteElement.Member_type_beam Then Sections_Beams = SEC.Cast(Of ConcreteSection).ToArray()
+            If Changed AndAlso T = ConcreteElement.Member_type_column Then Sections_Columns = SEC.Cast(Of ConcreteSection).ToArray()
+            For Each E As ConcreteElement In If(T = ConcreteElement.Member_type_beam, Elements_Beams, Elements_Columns)
+                Dim I As New FRM_GenericInput(E.Name_Elem, "Section number (1 to " & SEC.Length & ")", E.Sec_Index + 1)
+                I.ShowDialog()
+                If I.getValue = "" Then Continue For
+                E.Sec_Index = Math.Max(0, Math.Min(CInt(Val(I.getValue)) - 1, SEC.Length - 1))
+                Dim Caption As String = If(T = ConcreteElement.Member_type_beam, "M start, middle, end (" & U.UnitM & "), V start, end (" & U.UnitF & ")", "N (" & U.UnitF & "), Mx, My (" & U.UnitM & "), V (" & U.UnitF & ")")
+                Dim P() As PointLoading = E.Load_Max
+                Dim Given As String = If(T = ConcreteElement.Member_type_beam, P(0).Mxx & " " & P(1).Mxx & " " & P(2).Mxx & " " & P(0).Vyy & " " & P(2).Vyy, P(0).N & " " & P(0).Mxx & " " & P(0).Myy & " " & P(0).Vyy)
+                I = New FRM_GenericInput(E.Name_Elem & " design loads", Caption, Given)
+                I.ShowDialog()
+                If I.getValue = "" Then Continue For
+                Dim V() As Double = I.getValue.Split({" "c, ";"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) Val(x)).Concat({0, 0, 0, 0, 0}).ToArray()
+                For k As Integer = 0 To 2
+                    Dim L As New PointLoading
+                    If T = ConcreteElement.Member_type_beam Then L.Mxx = V(k) : L.Vyy = V(If(k = 2, 4, 3)) Else L.N = V(0) : L.Mxx = V(1) : L.Myy = V(2) : L.Vyy = V(3)
+                    E.Load_Max(k) = L : E.Load_Min(k) = L
+                Next
+                E.Loads_Defined = True
+                E.IsCalculated = False
+            Next
+        Next
     End Sub
 
     ''' <summary>A typed command goes the way a voice command does.</summary>

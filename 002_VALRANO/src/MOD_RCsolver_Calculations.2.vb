@@ -205,9 +205,9 @@ Partial Module MOD_RCsolver_Calculations
             End If
 
             ' The quadratic turns K into the ratio used by Return_As_calc as As =
-            ' ratio·b·d·Fcd/Fyd. For example, k = 0.1 gives -0.005553 + 0.10129 + 0.0004 =
-            ' 0.096137, which rounds to 0.096.
-            MyVal = -0.5553 * k ^ 2 + 1.0129 * k + 0.0004
+            ' ratio·b·d·Fcd/Fyd; the ratio exceeds K, as the lever arm is less than d. For
+            ' example, k = 0.1 gives 0.005553 + 0.10129 + 0.0004 = 0.107243, which rounds to 0.107.
+            MyVal = 0.5553 * k ^ 2 + 1.0129 * k + 0.0004
 
             MyVal = Math.Round(MyVal, 3)
         End Sub
@@ -234,17 +234,19 @@ Partial Module MOD_RCsolver_Calculations
             d = Return_D(MyCE)
             Fyd = Return_Fyd(MyCode, MyCE, MyCode.gSteel, MyI)
 
-            If MyCE.Type <> ConcreteSectionType.Circular Then
+            ' ACI 318 takes the Whitney stress block with phi = Fb for the sections other than round
+            ' ones (ACI_RECT_TensileArea).
+            If MyCode.IsACI AndAlso MyCE.Type <> ConcreteSectionType.Circular Then
+                Return_As_calc = ACI_RECT_TensileArea(MyCE, M, MyI, MyCode, MyXML, 0.0, MOD_3D_Project.Project3D.RebarSteel)
+            ElseIf MyCE.Type <> ConcreteSectionType.Circular Then
                 Return_As_calc = K * b * d * Fcd / Fyd
             Else
                 Return_As_calc = K
             End If
 
-            ' ACI scales by 1/0.85 and EC2 by 1/kt, while other codes keep the area unchanged. For
-            ' example, kt = 0.85 multiplies the area by about 1.176.
-            If MyCode.IsACI Then
-                Return_As_calc *= 1 / 0.85
-            ElseIf MyCode.IsEC2 Then
+            ' EC2 scales by 1/kt, while other codes keep the area unchanged. For example, kt = 0.85
+            ' multiplies the area by about 1.176.
+            If MyCode.IsEC2 Then
                 Return_As_calc *= 1 / MyCode.kt
             End If
 

@@ -91,9 +91,8 @@ Partial Module MOD_RCsolver_Calculations
         End Sub
 
         ''' <summary>
-        ''' Works out the required tension steel at one section and appends the bars placed to TempS
-        ''' and MyXML. Only the end-section branch writes As_req; the midspan branch (index 1) works
-        ''' in As_calc and leaves As_req as passed in.
+        ''' Works out the required tension steel at one section, writes it to As_req and appends the
+        ''' bars placed to TempS and MyXML.
         ''' </summary>
         Public Sub Beams_Calculate_As_req(ByRef MyCE As ConcreteElement, ByRef Section_index As Integer, ByRef As_req As Double, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyCode As ConcreteCode, ByRef Calc_resulted As Boolean, ByRef MyXML As MyXML_Result)
             Dim As_max As Double
@@ -130,8 +129,9 @@ Partial Module MOD_RCsolver_Calculations
                         End If
                     Case 2
                         As_min = ACI_BeamMinReinforcement(A_temp, As_calc, MyCE.Sections(Section_index).Fc, MyCE.Sections(Section_index).Fy, MyCE.Sections(Section_index), MyXML, Is_A, MyCode, MyI)
-                        If As_min < As_calc Then As_calc = As_min
+                        If As_min > As_calc Then As_calc = As_min
                 End Select
+                As_req = As_calc
                 ' The unit is written as cm² regardless of MyI.UnitA, while the TempS lines use
                 ' MyI.UnitA.
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(121) & "A'/><s v='s,req'/><x v=' = " & As_calc & " cm'/><e v='2'/></c></row>")
@@ -149,7 +149,7 @@ Partial Module MOD_RCsolver_Calculations
                 ' Passed to the EC8 minimum-steel routine, so that option is always off here.
                 Const Add_3d4_on_line_1_in_EC8_as_design_steel As Boolean = False
                 Select Case Code_Selected
-                    Case 0
+                    Case 0, 2
                         As_min = ACI_BeamMinReinforcement(A_temp, As_calc, MyCE.Sections(Section_index).Fc, MyCE.Sections(Section_index).Fy, MyCE.Sections(Section_index), MyXML, Is_A, MyCode, MyI)
                         As_calc = Return_As_calc(MyCE.Sections(Section_index), TempS, MyI, MyCode, Calc_resulted, MyXML, MyCE.Load_Min(Section_index).Mxx, Is_A)
                         As_max = EC2_Return_As_max(MyCE.Sections(Section_index), TempS, MyI, MyXML, Is_A)
@@ -170,7 +170,6 @@ Partial Module MOD_RCsolver_Calculations
                         As_req = Math.Max(As_calc, As_min)
                         As_req = Math.Round(As_req, 3)
                 End Select
-                ' If Code_Selected is neither 0 nor 1, As_req is reported at its incoming value.
                 TempS = TempS & "So, As_req= " & As_req & MyI.UnitA & vbCrLf
 
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(121) & "A'/><s v='s,req'/><x v=' = " & As_req & " cm'/><e v='2'/></c></row>")

@@ -457,7 +457,7 @@ Partial Module MOD_RCsolver_Calculations
             StructuralSystem = SS_Frame
 
 
-            Code_Selected = Code_Selected_EC2
+            PassConcreteCodeSettings(ConcreteCodes(CurrentConcreteCode), CurrentConcreteCode)
             Code_Selected_Str = Code_Selected_EC2_Str
 
             ' National_Annex_Selected uses the Code_* numbering (Greek EC2 = 21), not the
