@@ -179,15 +179,15 @@ Partial Public Class FRM_ConcreteSectionsOld
 
     End Sub
     Private Sub BTNOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTNOk.Click
-        ' GetVals marks that the dialog was accepted. Hide keeps the form and its sections
-        ' available to the caller.
+        ' GetVals marks that the dialog was accepted. Closing a modal dialog keeps the form and
+        ' its sections available to the caller.
         GetVals = True
-        Hide()
+        Close()
     End Sub
-    Private Sub BTNCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.Hide()
+    Private Sub BTNCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTNCancel.Click
+        Me.Close()
     End Sub
-    Private Sub BTNNew_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub BTNNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RBTN_New1.Click
         Dim Last As Integer = MyC1.GetUpperBound(0)
 
         ReDim Preserve MyC1(Last + 1)
@@ -203,7 +203,7 @@ Partial Public Class FRM_ConcreteSectionsOld
         LST_ConcreteSections.SelectedIndex = Last + 1
         UpdateMyWaleForm(MyC1(Last + 1))
     End Sub
-    Private Sub BTNdelete_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub BTNdelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RBTN_Delete1.Click
         Dim J, Last, idx As Integer
         Last = MyC1.GetUpperBound(0)
         idx = LST_ConcreteSections.SelectedIndex
@@ -445,7 +445,7 @@ Partial Public Class FRM_ConcreteSectionsOld
     Private Sub RBTN_G_Section_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         PBX_Sections.Image = ImageList1.Images.Item(3)
     End Sub
-    Private Sub CBX_ConcMat_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CBX_ConcMat_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_ConcMat.SelectedIndexChanged
         On Error Resume Next
         ' Errors are ignored, for example when no section is selected and the index is -1.
         MyC1(LST_ConcreteSections.SelectedIndex).ConcMatIndex = CBX_ConcMat.SelectedIndex

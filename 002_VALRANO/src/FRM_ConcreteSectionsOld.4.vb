@@ -241,7 +241,7 @@ jmp1:
         PIC_Draw1.Invalidate()
     End Sub
 
-    Private Sub CBX_Rtop_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_Rtop_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Rtop.SelectedIndexChanged
         ' Failing steps, such as a non-numeric count or no selected section, are skipped, and the
         ' detailed section is still rebuilt.
         On Error Resume Next
@@ -267,7 +267,7 @@ jmp1:
         ResetDetailedSection(n)
     End Sub
 
-    Private Sub CBX_Rbot_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_Rbot_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Rbot.SelectedIndexChanged
         On Error Resume Next
         Dim n As Integer
         Dim k As Integer
@@ -285,7 +285,7 @@ jmp1:
         ResetDetailedSection(n)
     End Sub
 
-    Private Sub CBX_Rv_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_Rv_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_Rv.SelectedIndexChanged
         Dim n As Integer
         Dim k As Integer
         Dim sdt As String
@@ -299,7 +299,7 @@ jmp1:
         End If
     End Sub
 
-    Private Sub BTN_EST_Beff_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_EST_Beff_Click(sender As Object, e As EventArgs) Handles BTN_EST_Beff.Click
         Dim n As Integer
         Dim bef As Double
         n = Me.LST_ConcreteSections.SelectedIndex
@@ -317,7 +317,7 @@ jmp1:
     End Sub
 
 
-    Private Sub BTN_EST_Clearance_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_EST_Clearance_Click(sender As Object, e As EventArgs) Handles BTN_EST_Clearance.Click
 
         Dim n As Integer
         Dim nbot As Integer
@@ -349,7 +349,7 @@ jmp1:
     End Sub
 
 
-    Private Sub BTN_Type_Rect_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_Type_Rect_Click(sender As Object, e As EventArgs) Handles BTN_Type_Rect.Click, BTN_Type_T_section.Click, BTN_Type_ReverseT.Click, BTN_Type_Gamma.Click, BTN_Type_Circular.Click
         On Error Resume Next
 
         ' Each shape button's Tag gives the section type, so one handler serves all of them.
@@ -387,7 +387,7 @@ jmp1:
     End Sub
 
 
-    Private Sub PIC1_Paint(sender As Object, e As PaintEventArgs)
+    Private Sub PIC1_Paint(sender As Object, e As PaintEventArgs) Handles PIC_Draw1.Paint
         ' Any error, such as no section being selected (index -1) or DetailSec(n) not yet built,
         ' ends painting without drawing.
         On Error GoTo L0
@@ -470,7 +470,7 @@ L0:
         End Select
         TXT_Detect.Text = st
     End Sub
-    Private Sub PIC_Draw1_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PIC_Draw1_MouseClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles PIC_Draw1.MouseClick
         On Error Resume Next
         Dim xd As Double
         Dim yd As Double

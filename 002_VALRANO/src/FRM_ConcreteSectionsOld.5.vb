@@ -63,7 +63,7 @@ L4:
     ''' Custom reinforcement replaces the top and bottom inputs, so those panels are disabled while
     ''' the custom grid is shown.
     ''' </summary>
-    Private Sub CHK_UseCustomReinforcement_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub CHK_UseCustomReinforcement_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_UseCustomReinforcement.CheckedChanged
         GRB_User.Visible = CHK_UseCustomReinforcement.Checked
         If (CHK_UseCustomReinforcement.Checked = True) Then
             Panel_Rebars_Bot.Enabled = False
@@ -79,7 +79,7 @@ L4:
     ''' With no list selection SelectedIndex is -1. Resume Next then skips the failing index, and
     ''' the tab and repaint steps still run.
     ''' </summary>
-    Private Sub CHK_UseCustomReinforcement_Clicked(sender As Object, e As EventArgs)
+    Private Sub CHK_UseCustomReinforcement_Clicked(sender As Object, e As EventArgs) Handles CHK_UseCustomReinforcement.Click
 
         On Error Resume Next
 
@@ -114,7 +114,7 @@ L4:
         Me.Invalidate()
     End Sub
 
-    Private Sub BTN_ResetUserBars_Click(sender As Object, e As EventArgs)
+    Private Sub BTN_ResetUserBars_Click(sender As Object, e As EventArgs) Handles BTN_ResetUserBars.Click
 
         On Error Resume Next
         Dim A As Integer = LST_ConcreteSections.SelectedIndex
@@ -164,7 +164,7 @@ L4:
     End Sub
 
 
-    Private Sub TOG_Add_Line_PressedChanged(sender As Object, e As EventArgs) Handles TOG_Add_Single.PressedChanged
+    Private Sub TOG_Add_Line_PressedChanged(sender As Object, e As EventArgs) Handles TOG_Add_Line.PressedChanged
         ' Cleared first, so a released toggle leaves no drawing command active.
         COMM_Current = 0
         If TOG_Add_Line.Pressed = True Then
@@ -209,7 +209,7 @@ L4:
     ''' <summary>
     ''' Empties all user layers without rebuilding them from the general layout.
     ''' </summary>
-    Private Sub BTN__Click(sender As Object, e As EventArgs)
+    Private Sub BTN__Click(sender As Object, e As EventArgs) Handles BTN_.Click
         On Error Resume Next
         Dim A As Integer = LST_ConcreteSections.SelectedIndex
         MyC1(A).UserRebars.Clear()
@@ -217,7 +217,7 @@ L4:
         ResetDetailedSection(A)
     End Sub
 
-    Private Sub DGV_User_CellContentClick(sender As Object, e As DataGridViewCellEventArgs)
+    Private Sub DGV_User_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles DGV_User.CellContentClick
         On Error Resume Next
 
         ' Column 1 holds the layer text. The row index equals the UserRebars index because the
@@ -233,7 +233,7 @@ L4:
         End Select
     End Sub
 
-    Private Sub DGV_User_RowDeleted(sender As Object, e As DataGridViewRowEventArgs)
+    Private Sub DGV_User_RowDeleted(sender As Object, e As DataGridViewRowEventArgs) Handles DGV_User.UserDeletedRow
         On Error Resume Next
         Dim ss As Integer = LST_ConcreteSections.SelectedIndex
         ' Removes the layer at the current row, then refills the grid so the group labels
@@ -244,7 +244,7 @@ L4:
         PIC_Draw1.Invalidate()
     End Sub
 
-    Private Sub CBX_ShowReinforcement_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub CBX_ShowReinforcement_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CBX_ShowReinforcement.SelectedIndexChanged
         On Error GoTo L0
         ' Every section's detailed view is rebuilt in the chosen display mode, not only the
         ' selected one. DetailSec must be at least as long as MyC1. An error skips the repaint.
@@ -261,7 +261,7 @@ L4:
 L0:
     End Sub
 
-    Private Sub CBX_N_of_stirrup_legs_SelectedChangeCommitted(sender As Object, e As EventArgs)
+    Private Sub CBX_N_of_stirrup_legs_SelectedChangeCommitted(sender As Object, e As EventArgs) Handles CBX_N_of_stirrup_legs.SelectionChangeCommitted
         On Error Resume Next
         Dim I As Integer = LST_ConcreteSections.SelectedIndex
         ' The combo text is converted implicitly to an integer.

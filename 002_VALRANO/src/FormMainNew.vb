@@ -185,16 +185,13 @@ Public Class FormMainNew
                                              End Sub)
     End Sub
 
-    ''' <summary>The RC solver's beams and then columns: the section editor on the section list of the type, then
+    ''' <summary>The RC solver's beams and then columns: the section editor on the project's sections of the type, then
     ''' for each member its section and design loads (the same loads at the three beam sections' minimum and maximum).</summary>
     Private Sub EditRcSolverMembers()
         Dim U As MODprojectInfo.ProjectInformation = Project3D.GeneralInfo
         For Each T As Integer In {ConcreteElement.Member_type_beam, ConcreteElement.Member_type_column}
-            Dim SEC() As Object = If(T = ConcreteElement.Member_type_beam, Sections_Beams, Sections_Columns).ToArray()
-            Dim Changed As Boolean
-            Dim F As New FRM_ConcreteSectionsOld(T, 0, SEC, True, Changed)
-            If Changed AndAlso T = ConcreteElement.Member_type_beam Then Sections_Beams = SEC.Cast(Of ConcreteSection).ToArray()
-            If Changed AndAlso T = ConcreteElement.Member_type_column Then Sections_Columns = SEC.Cast(Of ConcreteSection).ToArray()
+            Dim F As New FRM_ConcreteSectionsOld(T, 0)
+            Dim SEC() As ConcreteSection = If(T = ConcreteElement.Member_type_beam, Sections_Beams, Sections_Columns)
             For Each E As ConcreteElement In If(T = ConcreteElement.Member_type_beam, Elements_Beams, Elements_Columns)
                 Dim I As New FRM_GenericInput(E.Name_Elem, "Section number (1 to " & SEC.Length & ")", E.Sec_Index + 1)
                 I.ShowDialog()
