@@ -5,7 +5,7 @@ Imports DeepEx
 Partial Public Class FRM_ConcreteSectionsOld
     Inherits System.Windows.Forms.Form
 
-    Private Sub CBX_Rbot_Validating(ByVal sender As Object, ByVal e As CancelEventArgs) Handles CBX_Rbot.Validated
+    Private Sub CBX_Rbot_Validating(ByVal sender As Object, ByVal e As CancelEventArgs) Handles CBX_Rbot.Validating
         Try
             Dim i As Integer
             Dim stp As String

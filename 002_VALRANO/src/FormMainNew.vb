@@ -197,16 +197,18 @@ Public Class FormMainNew
                 I.ShowDialog()
                 If I.getValue = "" Then Continue For
                 E.Sec_Index = Math.Max(0, Math.Min(CInt(Val(I.getValue)) - 1, SEC.Length - 1))
-                Dim Caption As String = If(T = ConcreteElement.Member_type_beam, "M start, middle, end (" & U.UnitM & "), V start, end (" & U.UnitF & ")", "N (" & U.UnitF & "), Mx, My (" & U.UnitM & "), V (" & U.UnitF & ")")
+                Dim Beam As Boolean = (T = ConcreteElement.Member_type_beam)
                 Dim P() As PointLoading = E.Load_Max
-                Dim Given As String = If(T = ConcreteElement.Member_type_beam, P(0).Mxx & " " & P(1).Mxx & " " & P(2).Mxx & " " & P(0).Vyy & " " & P(2).Vyy, P(0).N & " " & P(0).Mxx & " " & P(0).Myy & " " & P(0).Vyy)
-                I = New FRM_GenericInput(E.Name_Elem & " design loads", Caption, Given)
-                I.ShowDialog()
-                If I.getValue = "" Then Continue For
-                Dim V() As Double = I.getValue.Split({" "c, ";"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) Val(x)).Concat({0, 0, 0, 0, 0}).ToArray()
+                Dim Names() As String = If(Beam, {"M start", "M middle", "M end", "V start", "V end"}, {"N", "Mx", "My", "V"})
+                Dim V() As Double = If(Beam, {P(0).Mxx, P(1).Mxx, P(2).Mxx, P(0).Vyy, P(2).Vyy}, {P(0).N, P(0).Mxx, P(0).Myy, P(0).Vyy})
+                For j As Integer = 0 To Names.Length - 1
+                    I = New FRM_GenericInput(E.Name_Elem, E.Name_Elem & ": " & Names(j) & " (" & If(Names(j).StartsWith("M"), U.UnitM, U.UnitF).Split("/"c)(0) & ")", V(j))
+                    I.ShowDialog()
+                    If I.getValue <> "" Then V(j) = Val(I.getValue)
+                Next
                 For k As Integer = 0 To 2
                     Dim L As New PointLoading
-                    If T = ConcreteElement.Member_type_beam Then L.Mxx = V(k) : L.Vyy = V(If(k = 2, 4, 3)) Else L.N = V(0) : L.Mxx = V(1) : L.Myy = V(2) : L.Vyy = V(3)
+                    If Beam Then L.Mxx = V(k) : L.Vyy = V(If(k = 2, 4, 3)) Else L.N = V(0) : L.Mxx = V(1) : L.Myy = V(2) : L.Vyy = V(3)
                     E.Load_Max(k) = L : E.Load_Min(k) = L
                 Next
                 E.Loads_Defined = True

@@ -81,6 +81,7 @@ Public Class ConcreteTests
         ' As,min (Eq. 10-3): 3 sqrt(fc) = 3 sqrt(4351 psi) = 197.9 psi < 200 psi = 1.379 MPa, so
         ' As,min = 1.379 * 300 * 560 / 500 = 463.3 mm2 = 4.633 cm2.
         Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
         ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
         Dim RC As New MOD_RCsolver_Calculations.RCsolver
         RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
@@ -103,11 +104,12 @@ Public Class ConcreteTests
 
     <Fact>
     Public Sub BeamEndTakesTheDesignSteelWhenItExceedsTheMinimum()
-        ' The default beam (30 x 60 cm, d = 56 cm, fcd = 0.85 * 30 = 25.5 MPa, fyd = 500 MPa) with a
-        ' hogging end moment of 300 kNm: K = 300e6 / (300 * 560^2 * 25.5) = 0.125, the program's
-        ' design-table fit gives w = -0.5553 K^2 + 1.0129 K + 0.0004 = 0.118, so
-        ' As = 0.118 * 300 * 560 * 25.5 / 500 / 0.85 = 1189.4 mm2, above As,min = 463.3 mm2.
+        ' The default beam (30 x 60 cm, d = 56 cm, fc 30 MPa, fy 500 MPa) with a hogging end moment
+        ' of 300 kNm, ACI 318-11 (phi 0.9, Whitney block): K = (300e6 / 0.9) / (300 * 560^2 * 0.85 * 30)
+        ' = 0.1389, w = 1 - sqrt(1 - 2 K) = 0.1502, so As = 0.1502 * 300 * 560 * 25.5 / 500 = 1286.6 mm2,
+        ' above As,min = 463.3 mm2.
         Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
         ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
         Dim RC As New MOD_RCsolver_Calculations.RCsolver
         RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
@@ -118,7 +120,7 @@ Public Class ConcreteTests
 
         RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
 
-        Assert.Equal(0.118 * 30 * 56 * 25.5 / 500 / 0.85, B.As_required_start, 2)
+        Assert.Equal(12.87, B.As_required_start, 2)
     End Sub
 
 End Class

@@ -1,0 +1,33 @@
+''' <summary>
+''' The RC solver's design of the members a user enters (Calculate, concrete sections, members and
+''' loads; then concrete elements design), through the start's default RC project.
+''' </summary>
+Public Class RcDesignTests
+
+    <Fact>
+    Public Sub BeamUnderSaggingMomentTakesTheAciStressBlockArea()
+        ' 30 x 60 cm, bars 4 cm from the face (d = 56 cm), fc 30 MPa, fy 500 MPa, ACI 318-11 with
+        ' phi 0.9: Mn = 400 / 0.9 = 444.4 kNm, a = d - sqrt(d^2 - 2 Mn / (0.85 fc b)) = 11.57 cm,
+        ' As = Mn / (fy (d - a / 2)) = 17.70 cm2 at the ends and at midspan alike.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        For k As Integer = 0 To 2
+            B.Load_Min(k).Mxx = 400
+            B.Load_Max(k).Mxx = 400
+        Next
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(B.IsCalculated)
+        Assert.Equal(17.7, B.As_required_start, 1)
+        Assert.Equal(17.7, B.As_required_middle, 1)
+        Assert.Equal(17.7, B.As_required_End, 1)
+    End Sub
+
+End Class
