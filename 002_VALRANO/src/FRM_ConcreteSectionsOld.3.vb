@@ -202,6 +202,7 @@ Partial Public Class FRM_ConcreteSectionsOld
         ' Selecting the new entry also raises SelectedIndexChanged, which redraws the section.
         LST_ConcreteSections.SelectedIndex = Last + 1
         UpdateMyWaleForm(MyC1(Last + 1))
+        ResetDetailedSection(Last + 1)
     End Sub
     Private Sub BTNdelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RBTN_Delete1.Click
         Dim J, Last, idx As Integer
