@@ -164,6 +164,7 @@ Public Class FormMainNew
                                                       End Sub)
         Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() If ModuleActive(EnableTunnelSettlement, "Tunnel settlement module") Then TunnelSettlements3D())
         Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
+        Entry(MenuCalc, "Concrete sections, members and loads (RC solver)...", Sub() EditRcSolverMembers())
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
                                                                     ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
                                                                     Dim OK As Boolean, PT As Integer = MyRCsolver.Problem_Type
@@ -189,6 +190,38 @@ Public Class FormMainNew
         If Not Enabled AndAlso RunInSilentMode = False Then MsgBox(ModuleName + " is not active", MsgBoxStyle.OkOnly, MyProgName + ":  Module not activated")
         Return Enabled
     End Function
+
+    ''' <summary>The RC solver's beams and then columns: the section editor on the project's sections of the type, then
+    ''' for each member its section and design loads (the same loads at the three beam sections' minimum and maximum).</summary>
+    Private Sub EditRcSolverMembers()
+        Dim U As MODprojectInfo.ProjectInformation = Project3D.GeneralInfo
+        For Each T As Integer In {ConcreteElement.Member_type_beam, ConcreteElement.Member_type_column}
+            Dim F As New FRM_ConcreteSectionsOld(T, 0)
+            Dim SEC() As ConcreteSection = If(T = ConcreteElement.Member_type_beam, Sections_Beams, Sections_Columns)
+            For Each E As ConcreteElement In If(T = ConcreteElement.Member_type_beam, Elements_Beams, Elements_Columns)
+                Dim I As New FRM_GenericInput(E.Name_Elem, "Section number (1 to " & SEC.Length & ")", E.Sec_Index + 1)
+                I.ShowDialog()
+                If I.getValue = "" Then Continue For
+                E.Sec_Index = Math.Max(0, Math.Min(CInt(Val(I.getValue)) - 1, SEC.Length - 1))
+                Dim Beam As Boolean = (T = ConcreteElement.Member_type_beam)
+                Dim P() As PointLoading = E.Load_Max
+                Dim Names() As String = If(Beam, {"M start", "M middle", "M end", "V start", "V end"}, {"N", "Mx", "My", "V"})
+                Dim V() As Double = If(Beam, {P(0).Mxx, P(1).Mxx, P(2).Mxx, P(0).Vyy, P(2).Vyy}, {P(0).N, P(0).Mxx, P(0).Myy, P(0).Vyy})
+                For j As Integer = 0 To Names.Length - 1
+                    I = New FRM_GenericInput(E.Name_Elem, E.Name_Elem & ": " & Names(j) & " (" & If(Names(j).StartsWith("M"), U.UnitM, U.UnitF).Split("/"c)(0) & ")", V(j))
+                    I.ShowDialog()
+                    If I.getValue <> "" Then V(j) = Val(I.getValue)
+                Next
+                For k As Integer = 0 To 2
+                    Dim L As New PointLoading
+                    If Beam Then L.Mxx = V(k) : L.Vyy = V(If(k = 2, 4, 3)) Else L.N = V(0) : L.Mxx = V(1) : L.Myy = V(2) : L.Vyy = V(3)
+                    E.Load_Max(k) = L : E.Load_Min(k) = L
+                Next
+                E.Loads_Defined = True
+                E.IsCalculated = False
+            Next
+        Next
+    End Sub
 
     ''' <summary>A typed command goes the way a voice command does.</summary>
     Private Sub TextCommand()
