@@ -370,8 +370,8 @@ Module MOD_ConcreteDetailSection
 
             ReDim Menv(Ms.Count - 1) : ReDim Nenv(Ns.Count - 1)
             For i As Integer = 0 To Ms.Count - 1
-                Menv(i) = Ms(i) / 12.0# * FromUS.M
-                Nenv(i) = Ns(i) * FromUS.F
+                Menv(i) = Ms(i) / 12.0# * FromUS.M * FromUS.L ' kip-ft and kip of the whole section: the wall's per-length factors times the length unit
+                Nenv(i) = Ns(i) * FromUS.F * FromUS.L
             Next
         End Sub
 
