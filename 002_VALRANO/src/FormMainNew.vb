@@ -115,6 +115,12 @@ Public Class FormMainNew
                                                       Dim Coarse As Integer = 2, Algo As Integer = 0, RefDX As Double = -1
                                                       Dim F As New MeshProperties(Coarse, Algo, DS.FE_RefineMeshSurfaces, RefDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
                                                   End Sub)
+        Entry(MenuSection, "Tunnels of the section...", Sub()
+                                                           For Each T As MOD_Tunnels.TunnelInstance In Project3D.DesignSections(nDesignSection).TunnelInstances
+                                                               Dim F As New FRM_TunnelInstance(T, 0)
+                                                           Next
+                                                       End Sub)
+        Entry(MenuSection, "Tunnel settlement analysis on/off", Sub() TunnelSettlementsOnOff())
         Entry(MenuSection, "Report...", Sub()
                                             Dim F As New ReportForm(nDesignSection)
                                         End Sub)
@@ -205,6 +211,32 @@ Public Class FormMainNew
         GlobalSettlements3D.SetMaxDV()
     End Sub
 
+    ''' <summary>Switches the tunnel settlement analysis (TunnelOpts.PerformAnalysis) of every stage of the current section on or off.</summary>
+    Private Sub TunnelSettlementsOnOff()
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim OnOff As Boolean = Not DS.Staging(0).S(0).TunnelOpts.PerformAnalysis
+        For n As Integer = 0 To DS.GetNumberOfStages
+            DS.Staging(0).S(n).TunnelOpts.PerformAnalysis = OnOff
+        Next
+        MsgBox("Tunnel settlement analysis: " & If(OnOff, "on", "off"), MsgBoxStyle.OkOnly, MyProgName)
+    End Sub
+
+    ''' <summary>The surface settlement trough of the section's tunnels at each analysed stage, in the log.</summary>
+    Private Sub LogTunnelSettlements(ByRef DS As MOD_DesignSectionClass.DesignSection)
+        For Each R As MOD_TunnelSettlementCalcs.TunnelSettlementResults2D In DS.TunnelSettlementResults
+            If R.P.Count = 0 Then Continue For
+            Dim iMax As Integer = 0
+            For k As Integer = 1 To R.P.Count - 1
+                If R.P(k).Y > R.P(iMax).Y Then iMax = k
+            Next
+            TXT_Anal_PRG.AppendText(vbNewLine & "Tunnel settlements, stage " & R.StageNumber & ": Smax = " & Math.Round(R.P(iMax).Y, 3) & " " & DS.ProjectInfo.UnitD & " at x = " & Math.Round(R.P(iMax).X, 2) & vbNewLine)
+            Dim Stp As Integer = Math.Max(1, R.P.Count \ 25)
+            For k As Integer = 0 To R.P.Count - 1 Step Stp
+                TXT_Anal_PRG.AppendText("  x = " & Math.Round(R.P(k).X, 2) & "  S = " & Math.Round(R.P(k).Y, 4) & vbNewLine)
+            Next
+        Next
+    End Sub
+
     Private Sub CalculateCurrentSection()
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
         Dim Scratch As New MOD_ScratchWriter.ScratchWriter
@@ -213,6 +245,7 @@ Public Class FormMainNew
         Scratch.StartFile(nDesignSection)
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(Project3D, Scratch, DS, TXT_Anal_PRG, TXT_Anal_PRG, nDesignSection, PBAR, 0, Me1, True, False)
         Scratch.CloseFile()
+        LogTunnelSettlements(DS)
     End Sub
 
 End Class

@@ -24,10 +24,10 @@ Module MOD_Tunnels
         sheetpile = 4
     End Enum
 
-    ''' <summary>How a section of a 3D tunnel line meets its neighbour.</summary>
+    ''' <summary>How a section of a 3D tunnel line meets its neighbour: intersec is the excavated outline (the region type MODEL_REGION_TYPE.Excavation), drawn between consecutive points.</summary>
     Public Enum TypeIntersection
-        none = 0
-        intersec = 1
+        none = -1
+        intersec = 0
     End Enum
 
     ''' <summary>What a region of a tunnel model stands for.</summary>

@@ -40,6 +40,8 @@ Partial Module ModMain
         MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
         MOD_SoilCodes.Reset_SoilCode(MOD_SoilCodes.UserSoilCodes)
         MOD_DesignSections.ADD_DesignSectionEmpty(P3.DesignSections, False, P3)
+        ' The boring starts at the section's ground (the wall top).
+        P3.Borings(1).MyLayers(1).EL = P3.DesignSections(0).Staging(0).MyWall.Top
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         P3.UpdateAllInModel(True)
         nDesignSection = 0

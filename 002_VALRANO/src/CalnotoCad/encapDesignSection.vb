@@ -88,6 +88,7 @@ Friend Class encapDesignSection
         renderWalls(prj, indx, surfaceList, 2, False, P3) 'render Walls
 
         renderWallElements(prj, indx) 'render wall elements
+        renderTunnels(prj, indx)
 
         Dim ProfLeftWallRightX As Double = thisSection.Staging(0).MyWall.X + thisSection.Staging(0).MyWall.W()
         Dim ProfRightWallLeftX As Double
@@ -877,6 +878,23 @@ Friend Class encapDesignSection
         Return Math.Abs(returnVar)
     End Function
 
+
+    ''' <summary>The outline of each tunnel of the section with its name: its outer perimeter at the stage where it is active, else
+    ''' its excavation outline on the inactive layer (as supports not yet installed).</summary>
+    Friend Sub renderTunnels(prj As classProject, ByVal indx As Integer)
+        For Each T As MOD_Tunnels.TunnelInstance In thisSection.TunnelInstances
+            Dim Layer As String = layerName_Walls
+            Dim CUT As PerimeterLine = MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.GetTunnelOuterPerimeter(T, indx)
+            If CUT Is Nothing AndAlso T.Models.Count > 0 Then CUT = T.Models(0).outer : Layer = layerName_SupportInactive
+            If CUT Is Nothing OrElse CUT.pt.Count < 2 Then Continue For
+            Dim polyline As New sPolylineType(Layer, "ByLayer") With {.closed = True}
+            For Each point In CUT.pt
+                polyline.addVertex(New sVertexType(point.X, point.Y))
+            Next
+            prj.entities.addPolyline(polyline)
+            prj.entities.addLabel(New sTextType(T.Name, T.x, T.z, prj.settings.baseTxtHt, 0, Layer))
+        Next
+    End Sub
 
     Friend Function renderSlopes(prj As classProject, ByVal indx As Integer)
         Dim ret
