@@ -139,11 +139,11 @@ Public Class FRM_ItemStageProperties
 
     Private Sub BTNOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTNOk.Click
         Me.getVals = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BTNCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTNCancel.Click
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BTN_ADD_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BTN_ADD.Click

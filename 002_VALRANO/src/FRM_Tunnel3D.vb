@@ -9,6 +9,7 @@ Public Class FRM_Tunnel3D
     Public GetVals As Boolean
     Private WithEvents TXT_Name As New TextBox With {.Location = New Point(12, 5), .Width = 200}
     Private WithEvents CBX_Section As New ComboBox With {.Location = New Point(220, 5), .Width = 200, .DropDownStyle = ComboBoxStyle.DropDownList}
+    Private WithEvents BTN_Stages As New Button With {.Location = New Point(430, 4), .Width = 130, .Text = "Stage properties..."}
 
     Friend Sub New(ByRef Net As UtilityNetwork, ByVal Index As Integer)
         InitializeComponent()
@@ -16,6 +17,7 @@ Public Class FRM_Tunnel3D
         Me.Index = Index
         PNL_Top.Controls.Add(TXT_Name)
         PNL_Top.Controls.Add(CBX_Section)
+        PNL_Top.Controls.Add(BTN_Stages)
         TXT_Name.Text = U.NAME
         DGV.Columns.Add("Name", "Point")
         DGV.Columns.Add("X", "x")
@@ -55,6 +57,12 @@ Public Class FRM_Tunnel3D
         U.Regenerate(MOD_3D_Project.Project3D.GeneralInfo, MOD_3D_Project.Project3D.Linings, MOD_3D_Project.Project3D.TunnelSections)
         GetVals = True
         Me.Close()
+    End Sub
+    ''' <summary>The line's per-stage volume loss, drawdown, consolidation and permeability (FRM_ItemStageProperties).</summary>
+    Private Sub BTN_Stages_Click(sender As Object, e As EventArgs) Handles BTN_Stages.Click
+        If Index < 0 OrElse Index >= U.Items.Count Then Exit Sub
+        Dim L As ItemLineSegment = U.Items(Index)
+        Dim F As New FRM_ItemStageProperties(L.StageProperties, MOD_3D_Project.Project3D.MaxNumberOfStages, 0)
     End Sub
     Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
         Me.Close()

@@ -207,8 +207,10 @@ Public Class FormMainNew
             If PL Is Nothing Then Exit For
             MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateSettlementOnPointDueToTunnels3D(Project3D.UtilityNetworks, Project3D, n, PL)
             GlobalSettlements3D.StageSettl.Add(New MOD_BuildingDamage.StageGlobalSettlement With {.StageIndex = n, .pointList = PL})
+            If PL.Count > 0 Then TXT_Anal_PRG.AppendText("Tunnel settlements, stage " & n & ": " & PL.Count & " points, largest settlement " & Math.Round(PL.Max(Function(q) q.DV), 4) & " " & Project3D.GeneralInfo.UnitD & vbNewLine)
         Next
         GlobalSettlements3D.SetMaxDV()
+        DrawMyResults(24) = True ' the settlement points in the plan
     End Sub
 
     ''' <summary>Switches the tunnel settlement analysis (TunnelOpts.PerformAnalysis) of every stage of the current section on or off.</summary>

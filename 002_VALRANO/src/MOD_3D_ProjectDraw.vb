@@ -46,18 +46,6 @@ Partial Module MOD_3D_ProjectDraw
 
 
             Try
-                DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.EmbankmentLines, MyG, MyXo, MyYo, MyN)
-            Catch ex As Exception
-
-            End Try
-
-            Try
-                DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.UtilityNetworks, MyG, MyXo, MyYo, MyN)
-            Catch ex As Exception
-
-            End Try
-
-            Try
                 ' If SubwayLines is Nothing, the Count call throws and the Catch skips the subway
                 ' layer.
                 If P3.SubwayLines.Count > 0 Then
@@ -107,6 +95,19 @@ Partial Module MOD_3D_ProjectDraw
             'FILL PLAN SLABS
             Try
                 DrawPlan_3DSlabs(g, MyN, P3.Slabs3D, P3.NODES, P3.NODES_VAR, P3.Perimeters3D, P3.Surfaces3D, MyXo, MyYo, MyG, MyI, SCLP, P3)
+            Catch ex As Exception
+
+            End Try
+
+            ' Embankments and tunnel lines (semi-transparent) over the ground surfaces, which would hide them.
+            Try
+                DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.EmbankmentLines, MyG, MyXo, MyYo, MyN)
+            Catch ex As Exception
+
+            End Try
+
+            Try
+                DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.UtilityNetworks, MyG, MyXo, MyYo, MyN)
             Catch ex As Exception
 
             End Try

@@ -100,7 +100,7 @@ Friend Class PerimeterLine3D
 
     ''' <summary>
     ''' Places the section outline P: a section point (X, Y) goes to plan position N1 + X·SCLX along
-    ''' the unit plan vector normal to DIR (the line direction), at elevation N1.z + Y·SCLY. Yref
+    ''' the unit plan vector DIR (the direction across the line), at elevation N1.z + Y·SCLY. Yref
     ''' (the callers pass N1.y) is not used for the placement.
     ''' </summary>
     Public Sub GenerateAndPosition(ByRef P As PerimeterLine, ByVal Yref As Double, ByRef DIR As sNodeCl, ByRef N1 As sNodeCl, ByVal SCLX As Double, ByVal SCLY As Double)
@@ -109,10 +109,16 @@ Friend Class PerimeterLine3D
         Dim dx As Double = DIR.x, dy As Double = DIR.y
         Dim L As Double = Math.Sqrt(dx * dx + dy * dy)
         If L <= 0 Then dx = 1 : dy = 0 : L = 1
-        ' normal to the line in plan
-        Dim nx As Double = -dy / L, ny As Double = dx / L
+        ' DIR is the direction across the line in plan (the callers turn each leg by -90 degrees), along which the section lies
+        Dim nx As Double = dx / L, ny As Double = dy / L
         For Each q In P.pt
             PT.Add(New Node3D With {.X = N1.x + q.X * SCLX * nx, .Y = N1.y + q.X * SCLX * ny, .Z = N1.z + q.Y * SCLY})
+        Next
+        ' the extremes: in elevation, and across the line (the outline's own X), which the plan draws as the line's width
+        SetMinYminYmax()
+        For i = 0 To P.pt.Count - 1
+            If P.pt(i).X < P.pt(iXMin).X Then iXMin = i
+            If P.pt(i).X > P.pt(iXMax).X Then iXMax = i
         Next
     End Sub
 
