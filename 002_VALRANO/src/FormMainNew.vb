@@ -155,6 +155,7 @@ Public Class FormMainNew
         Entry(MenuProject, "Tunnel settlement spacings...", Sub()
                                                                 Dim F As New FRM_TunnelSettlementGeneralSpacings(Project3D)
                                                             End Sub)
+        Entry(MenuProject, "Add building...", Sub() AddBuilding())
         Entry(MenuProject, "Soil statistics...", Sub()
                                                      Dim F As New FRM_SoilStatistics()
                                                  End Sub)
@@ -169,7 +170,7 @@ Public Class FormMainNew
                                                           If R IsNot Nothing AndAlso R.Count > 0 Then MsgBox(String.Join(vbNewLine, R), MsgBoxStyle.OkOnly, MyProgName + ":  Steel Connection Optimization")
                                                       End Sub)
         Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() TunnelSettlements3D())
-        Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
+        Entry(MenuCalc, "Building, structure and utility damage", Sub() DamageCalc())
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
                                                                     ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
                                                                     Dim OK As Boolean, PT As Integer = MyRCsolver.Problem_Type
@@ -235,6 +236,60 @@ Public Class FormMainNew
             Dim Stp As Integer = Math.Max(1, R.P.Count \ 25)
             For k As Integer = 0 To R.P.Count - 1 Step Stp
                 TXT_Anal_PRG.AppendText("  x = " & Math.Round(R.P(k).X, 2) & "  S = " & Math.Round(R.P(k).Y, 4) & vbNewLine)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A building of continuous exterior walls on four footings at the plan corners the user types (by default beside the
+    ''' current section, 10 to 30 past its wall), its damage taken from the section's settlements; its fields then in the
+    ''' building editor.
+    ''' </summary>
+    Private Sub AddBuilding()
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        Dim C(3) As Double
+        DS.PlanPointAtX(W.X + W.W() + 10, C(0), C(1))
+        DS.PlanPointAtX(W.X + W.W() + 30, C(2), C(3))
+        Dim F As New FRM_GenericInput("Add building", "Plan corners x1 y1 x2 y2", Math.Round(C(0), 2) & " " & Math.Round(C(1) - 5, 2) & " " & Math.Round(C(2), 2) & " " & Math.Round(C(3) + 5, 2))
+        F.ShowDialog()
+        Dim V() As String = CStr(F.getValue).Split(New Char() {" "c, ";"c}, StringSplitOptions.RemoveEmptyEntries)
+        If V.Length < 4 Then Exit Sub
+        For k As Integer = 0 To 3
+            If Not Double.TryParse(V(k), C(k)) Then Exit Sub
+        Next
+        Dim nST As Integer = DS.GetNumberOfStages
+        Dim B As New MOD_Buildings.Building With {.Name = "Building " & (Project3D.Buildings.Count + 1), .TAG = "BLD_" & (Project3D.Buildings.Count + 1), .H = 6, .GradeEL = W.Top,
+            .DamageAnalysisMode = 1, .DSindex = nDesignSection, .X0 = C(0), .Y0 = C(1), .Xwidth = Math.Abs(C(2) - C(0))}
+        ReDim B.Foot(1, 1), B.IsActive(nST)
+        For n As Integer = 0 To nST
+            B.IsActive(n) = True
+        Next
+        For i As Integer = 0 To 1
+            For j As Integer = 0 To 1
+                B.Foot(i, j) = New MOD_Buildings.BuildingFooting With {.Name = "F" & i & j, .x = C(2 * i), .y = C(1 + 2 * j), .z = New Double() {W.Top}}
+                B.Foot(i, j).RedimStages(nST)
+            Next
+        Next
+        Project3D.Buildings.Add(B)
+        Dim FB As New FRM_Footing(0, -1, Project3D.GeneralInfo.UnitSystem, 0, True, Project3D.Buildings.Count - 1, 0, 0, nDesignSection)
+    End Sub
+
+    ''' <summary>The damage of the buildings, structures and utility lines, with each building's damage category and each line's largest movement in the log, the lines coloured by settlement in the plan.</summary>
+    Private Sub DamageCalc()
+        BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D)
+        MOD_LineResults3d.LineResults3d.ShowContour = MOD_LineResults3d.LineResults3d.Contour_Settlement
+        Dim Cat = Function(i As Integer) If(i < 0, "not computed", MOD_BuildingDamage.BuildingDamageAssessmentMethods.Names(Math.Min(i, 5)))
+        For Each B As MOD_Buildings.Building In Project3D.Buildings
+            TXT_Anal_PRG.AppendText(B.Name & ": damage category " & Cat(B.WallDamageSummary.DamageIndexMax) & ", largest settlement " & Math.Round(B.WallDamageSummary.DZmax, 4) & ", deflection ratio " & B.WallDamageSummary.DeflectionRatio.ToString("0.00E+0") & vbNewLine)
+        Next
+        For Each E As MOD_ExtrudedStructure.ExtrudedStructure In Project3D.ExtrudedStructures
+            TXT_Anal_PRG.AppendText(E.Name & ": damage category " & Cat(E.WallDamageSummary.DamageIndexMax) & vbNewLine)
+        Next
+        For Each L As MOD_LineResults3d.LineResults3d In Project3D.LineDisplacementResults
+            For Each R As MOD_LineResults3d.NodeResult3DSET In L.RES
+                If R.RES.Count = 0 Then Continue For
+                TXT_Anal_PRG.AppendText(If(L.MyRef.Index1 >= 0 AndAlso L.MyRef.Index1 < Project3D.UtilityLines.Count, Project3D.UtilityLines(L.MyRef.Index1).name, L.TAG_OWNER) & ", stage " & R.StageIndex & ": largest settlement " & Math.Round(R.RES.Max(Function(q) q.Displacement.Z), 4) & ", largest horizontal movement " & Math.Round(R.RES.Max(Function(q) q.Dxy), 4) & vbNewLine)
             Next
         Next
     End Sub
