@@ -438,11 +438,24 @@ Module MOD_TunnelSettlementCalcs
         End Sub
 
         Public Shared Sub SuperImposeOnStageSettlements(ByRef ST As Stage, ByRef TR As TunnelSettlementResults2D)
-            'insert settlement
-            If ST.SETTL_xy Is Nothing Then Exit Sub
-            ' A single settlement point is treated as no settlement line and left unchanged.
-            If ST.SETTL_xy.GetUpperBound(0) = 0 Then Exit Sub
             Dim nP As Integer = TR.P.Count - 1
+            'insert settlement
+            If ST.SETTL_xy Is Nothing OrElse ST.SETTL_xy.GetUpperBound(0) = 0 OrElse Not ST.SETTL_Calculated Then
+                ' No settlement line of the excavation at this stage (none, a single point, or one not computed by this
+                ' analysis): the trough is the stage's settlement line, its points at the ground.
+                If nP < 1 Then Exit Sub
+                ReDim ST.SETTL_xy(nP), ST.SETTL_dv(nP), ST.SETTL_dH(nP)
+                For n As Integer = 0 To nP
+                    ST.SETTL_xy(n).X = TR.P(n).X
+                    ST.SETTL_xy(n).Y = TR.P(n).Z
+                    ST.SETTL_dv(n) = TR.P(n).Y
+                    If n < TR.DXPT.Count Then ST.SETTL_dH(n) = TR.DXPT(n)
+                Next
+                ST.SETTL_nD = nP
+                ST.SETTL_Max = ST.SETTL_dv.Max
+                ST.SETTL_Min = ST.SETTL_dv.Min
+                Exit Sub
+            End If
             Dim x0(nP) As Double
             Dim y0(nP) As Double
             For n As Integer = 0 To nP
