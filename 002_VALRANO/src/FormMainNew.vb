@@ -156,6 +156,8 @@ Public Class FormMainNew
                                                                 Dim F As New FRM_TunnelSettlementGeneralSpacings(Project3D)
                                                             End Sub)
         Entry(MenuProject, "Add building...", Sub() AddBuilding())
+        Entry(MenuProject, "Load-cell reading...", Sub() LoadCellReading())
+        Entry(MenuProject, "Link load cell to support...", Sub() LinkLoadCell())
         Entry(MenuProject, "Soil statistics...", Sub()
                                                      Dim F As New FRM_SoilStatistics()
                                                  End Sub)
@@ -171,6 +173,7 @@ Public Class FormMainNew
                                                       End Sub)
         Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() TunnelSettlements3D())
         Entry(MenuCalc, "Building, structure and utility damage", Sub() DamageCalc())
+        Entry(MenuCalc, "Support loads from load cells", Sub() SensorSupportLoads())
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
                                                                     ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
                                                                     Dim OK As Boolean, PT As Integer = MyRCsolver.Problem_Type
@@ -291,6 +294,48 @@ Public Class FormMainNew
                 If R.RES.Count = 0 Then Continue For
                 TXT_Anal_PRG.AppendText(If(L.MyRef.Index1 >= 0 AndAlso L.MyRef.Index1 < Project3D.UtilityLines.Count, Project3D.UtilityLines(L.MyRef.Index1).name, L.TAG_OWNER) & ", stage " & R.StageIndex & ": largest settlement " & Math.Round(R.RES.Max(Function(q) q.Displacement.Z), 4) & ", largest horizontal movement " & Math.Round(R.RES.Max(Function(q) q.Dxy), 4) & vbNewLine)
             Next
+        Next
+    End Sub
+
+    ''' <summary>Asks for several values on one line (separated by spaces); Nothing when cancelled or too few.</summary>
+    Private Shared Function AskValues(ByVal Title As String, ByVal Caption As String, ByVal Value As String, ByVal n As Integer) As String()
+        Dim F As New FRM_GenericInput(Title, Caption, Value)
+        F.ShowDialog()
+        Dim V() As String = CStr(F.getValue).Split(New Char() {" "c, ";"c}, StringSplitOptions.RemoveEmptyEntries)
+        Return If(V.Length < n, Nothing, V)
+    End Function
+
+    ''' <summary>A reading of a load cell of the monitoring site (made when the project has none).</summary>
+    Private Sub LoadCellReading()
+        Dim V() As String = AskValues("Load-cell reading", "Load cell, date (yyyy-mm-dd), load", "LC_1 " & Today.ToString("yyyy-MM-dd") & " 0", 3)
+        Dim D As Date, F As Double
+        If V Is Nothing OrElse Not Date.TryParse(V(1), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, D) OrElse Not Double.TryParse(V(2), F) Then Exit Sub
+        If MySite Is Nothing Then MySite = New Saite With {.Name = "Site"}
+        MOD_TiltMeter.SensorCollection.AddReading(MySite.Sensors, V(0), MOD_TiltMeter.ENUM_GENERAL_TYPE.LOAD_CELL, D, F)
+    End Sub
+
+    ''' <summary>Links a load cell, with its partial factor, to a 3D strut or anchor by its tag.</summary>
+    Private Sub LinkLoadCell()
+        Dim Sup As String = If(Project3D.Struts3D.Count > 0, Project3D.Struts3D(0).Tag, If(Project3D.Anchors3D.Count > 0, Project3D.Anchors3D(0).Tag, "STR_1"))
+        Dim V() As String = AskValues("Link load cell", "Support tag, load cell, partial factor", Sup & " LC_1 1", 3)
+        Dim PF As Double
+        If V Is Nothing OrElse Not Double.TryParse(V(2), PF) Then Exit Sub
+        SensorToSupportConnector.Link(Project3D.SensorSupportConnectors, V(0), V(1), PF, Project3D)
+    End Sub
+
+    ''' <summary>The support loads from the load cells at their latest reading (SensorSupportCalculator), with the checks of the supports found, in the log and as notes on the plan.</summary>
+    Private Sub SensorSupportLoads()
+        If MySite Is Nothing OrElse MySite.Sensors.All(Function(q) q.Readings.Count = 0) Then Exit Sub
+        Dim D As Date = MySite.Sensors.Where(Function(q) q.Readings.Count > 0).Max(Function(q) q.Readings.Last.DATE_READ)
+        MOD_SensorSupportCalculator.SensorSupportCalculator.CalculateOnUpdatedDate = True
+        MOD_SensorSupportCalculator.SensorSupportCalculator.CalculateForProject3D(Project3D, D, MySite)
+        MOD_SensorSupportResultDraw.SensorSupportResultsDraw.ShowStressCheckMax = True
+        TXT_Anal_PRG.AppendText("Support loads from load cells on " & D.ToString("yyyy-MM-dd") & ":" & vbNewLine)
+        For Each C As SensorToSupportConnector In Project3D.SensorSupportConnectors
+            TXT_Anal_PRG.AppendText("  " & C.ITEM_TAG & ": load " & Math.Round(MOD_SensorSupportCalculator.SensorSupportCalculator.ReturnDesignForce(C, Project3D, D, MySite), 3) & " from " & C.SENSOR_CONNECT.Count & " load cell(s)" & vbNewLine)
+        Next
+        For Each R As MOD_SensorSupportCalculator.SensorSupportResult In Project3D.SensorSupportResults
+            TXT_Anal_PRG.AppendText("  checked support: load " & Math.Round(R.Force, 3) & ", capacity " & Math.Round(R.CAP_DES, 3) & ", ratio " & Math.Round(R.RAT_MAX, 3) & vbNewLine)
         Next
     End Sub
 

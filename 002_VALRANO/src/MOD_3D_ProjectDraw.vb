@@ -45,34 +45,6 @@ Partial Module MOD_3D_ProjectDraw
             ConvD = MyI.ConvDX * SCLP
 
 
-            Try
-                ' If SubwayLines is Nothing, the Count call throws and the Catch skips the subway
-                ' layer.
-                If P3.SubwayLines.Count > 0 Then
-                    Dim SubwayPen = New Pen(Color.Blue, 3)
-                    SubwayPen.DashStyle = DashStyle.Solid
-
-                    For i = 0 To P3.SubwayLines.Count - 1
-                        P3.SubwayLines(i).Draw(g, MyG, SubwayPen, -1)
-                    Next
-                End If
-            Catch ex As Exception
-
-            End Try
-
-            Try
-                If P3.UtilityLines.Count > 0 Then
-                    For i = 0 To P3.UtilityLines.Count - 1
-                        ' Each utility line gets its own pen in that line's colour.
-                        Dim UtilityPen = New Pen(P3.UtilityLines(i).MyColor, 3)
-                        UtilityPen.DashStyle = DashStyle.Solid
-                        P3.UtilityLines(i).Draw(g, MyG, UtilityPen, -1)
-                    Next
-                End If
-            Catch ex As Exception
-
-            End Try
-
             'draw DTM
             Try
                 DrawElevationDTM(g, MyG, MyXo, MyYo, P3)
@@ -99,7 +71,7 @@ Partial Module MOD_3D_ProjectDraw
 
             End Try
 
-            ' Embankments and tunnel lines (semi-transparent) over the ground surfaces, which would hide them.
+            ' The lines (tunnels semi-transparent) over the ground surfaces, which would hide them.
             Try
                 DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.EmbankmentLines, MyG, MyXo, MyYo, MyN)
             Catch ex As Exception
@@ -108,6 +80,34 @@ Partial Module MOD_3D_ProjectDraw
 
             Try
                 DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.UtilityNetworks, MyG, MyXo, MyYo, MyN)
+            Catch ex As Exception
+
+            End Try
+
+            Try
+                ' If SubwayLines is Nothing, the Count call throws and the Catch skips the subway
+                ' layer.
+                If P3.SubwayLines.Count > 0 Then
+                    Dim SubwayPen = New Pen(Color.Blue, 3)
+                    SubwayPen.DashStyle = DashStyle.Solid
+
+                    For i = 0 To P3.SubwayLines.Count - 1
+                        P3.SubwayLines(i).Draw(g, MyG, SubwayPen, -1)
+                    Next
+                End If
+            Catch ex As Exception
+
+            End Try
+
+            Try
+                If P3.UtilityLines.Count > 0 Then
+                    For i = 0 To P3.UtilityLines.Count - 1
+                        ' Each utility line gets its own pen in that line's colour.
+                        Dim UtilityPen = New Pen(P3.UtilityLines(i).MyColor, 3)
+                        UtilityPen.DashStyle = DashStyle.Solid
+                        P3.UtilityLines(i).Draw(g, MyG, UtilityPen, -1)
+                    Next
+                End If
             Catch ex As Exception
 
             End Try

@@ -66,6 +66,8 @@ Module MOD_SensorSupportCalculator
             ' The force is worked out before the type is known, and is 0 when no sensor has a
             ' usable reading on MyDate.
             Dim DesignForce As Double = ReturnDesignForce(s, P3, MyDate, MyS)
+            R.Force = DesignForce
+            R.SUP_TYPE = s.TYPE
 
             Select Case s.TYPE
 

@@ -62,6 +62,22 @@ Module MOD_TiltMeter
             Next
             Return -1
         End Function
+        ''' <summary>
+        ''' Enters a reading of channel 0 of sensor TAG of the site on MyDate (the sensor, of kind T, made when the site has
+        ''' none of that tag); a reading of the same date is replaced, and the readings stay in date order.
+        ''' </summary>
+        Public Shared Sub AddReading(ByRef L As List(Of SensorCollection), ByVal TAG As String, ByVal T As ENUM_GENERAL_TYPE, ByVal MyDate As Date, ByVal Value As Double)
+            Dim S As SensorCollection = SelectSensorByTag(TAG, L)
+            If S Is Nothing Then
+                S = New SensorCollection With {.Name = TAG, .TAG = TAG, .GeneralType = T}
+                L.Add(S)
+            End If
+            S.Readings.RemoveAll(Function(q) q.DATE_READ = MyDate)
+            Dim R As New SensorReading With {.DATE_READ = MyDate}
+            R.READ.Add(New ChannelReading With {.VALUE = Value})
+            S.Readings.Add(R)
+            S.Readings.Sort(Function(a, b) a.DATE_READ.CompareTo(b.DATE_READ))
+        End Sub
         Public Shared Function SelectSensorByTag(ByVal TAG As String, ByRef L As List(Of SensorCollection)) As SensorCollection
             If L Is Nothing Then Return Nothing
             For Each s In L

@@ -1015,7 +1015,7 @@ Module MOD_TunnelSettlementCalcs
                         VectorLineSegmentIntersect(pT, VertexDIR, SurfaceArea(1), SurfaceArea(2), R2, False)
                         Dim LenLine As Double = Node_DistancePlan(R2, R1)
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, pT)
+                            Dim Rx As Double = Node_DistancePlan(R1, pT)
                             ' RAT is the position across the quad from the left edge, so lookups
                             ' in the end profiles use 0 to 1.
                             Dim RAT As Double = Rx / LenLine
@@ -1065,7 +1065,7 @@ Module MOD_TunnelSettlementCalcs
                         Ppoint.X = PL(iT).x
                         Ppoint.Y = PL(iT).y
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, Ppoint)
+                            Dim Rx As Double = Node_DistancePlan(R1, Ppoint)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer
@@ -1565,7 +1565,7 @@ Module MOD_TunnelSettlementCalcs
                         VectorLineSegmentIntersect(pT, VertexDIR, SurfaceArea(1), SurfaceArea(2), R2, False)
                         Dim LenLine As Double = Node_DistancePlan(R2, R1)
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, pT)
+                            Dim Rx As Double = Node_DistancePlan(R1, pT)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer
@@ -1607,7 +1607,7 @@ Module MOD_TunnelSettlementCalcs
                         Ppoint.X = PL(iT).x
                         Ppoint.Y = PL(iT).y
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, Ppoint)
+                            Dim Rx As Double = Node_DistancePlan(R1, Ppoint)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer
@@ -2123,7 +2123,7 @@ Module MOD_TunnelSettlementCalcs
                         VectorLineSegmentIntersect(pT, VertexDIR, SurfaceArea(1), SurfaceArea(2), R2, False)
                         Dim LenLine As Double = Node_DistancePlan(R2, R1)
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, pT)
+                            Dim Rx As Double = Node_DistancePlan(R1, pT)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer
@@ -2165,7 +2165,7 @@ Module MOD_TunnelSettlementCalcs
                         Ppoint.X = PL(iT).x
                         Ppoint.Y = PL(iT).y
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, Ppoint)
+                            Dim Rx As Double = Node_DistancePlan(R1, Ppoint)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer
@@ -2602,7 +2602,7 @@ Module MOD_TunnelSettlementCalcs
                         VectorLineSegmentIntersect(pT, VertexDIR, SurfaceArea(1), SurfaceArea(2), R2, False)
                         Dim LenLine As Double = Node_DistancePlan(R2, R1)
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, pT)
+                            Dim Rx As Double = Node_DistancePlan(R1, pT)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer
@@ -2645,7 +2645,7 @@ Module MOD_TunnelSettlementCalcs
                         Ppoint.X = PL(iT).x
                         Ppoint.Y = PL(iT).y
                         If LenLine > 0.0# Then
-                            Dim Rx As Double = Node_Distance(R1, Ppoint)
+                            Dim Rx As Double = Node_DistancePlan(R1, Ppoint)
                             Dim RAT As Double = Rx / LenLine
                             'find vloss for the current point on the vertex line
                             Dim DistIndx As Integer

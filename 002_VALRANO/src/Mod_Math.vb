@@ -720,7 +720,7 @@ Module Mod_Math
         If V1 AndAlso V2 Then Return False
         If V1 Then Xi = X1 : Yi = Y2 + M2 * (X1 - X2) : Return True
         If V2 Then Xi = X2 : Yi = Y1 + M1 * (X2 - X1) : Return True
-        If M1 = M2 Then Return False
+        If Math.Abs(M1 - M2) < GEOM_EPS Then Return False ' parallel (slopes equal to rounding)
         Xi = (Y2 - Y1 + M1 * X1 - M2 * X2) / (M1 - M2)
         Yi = Y1 + M1 * (Xi - X1)
         Return True

@@ -23,4 +23,18 @@ Friend Class SensorToSupportConnector
     Public ITEM_TAG As String = ""
     Public CALC_TYPE As Integer
     Public SENSOR_CONNECT As New List(Of SensorLocationConnection)
+
+    ''' <summary>
+    ''' Links channel 0 of sensor SensorTag, with its partial factor, to the support ITEM_TAG (an anchor when the project has
+    ''' an anchor of that tag, else a strut): to the support's connector of the list, made when it has none.
+    ''' </summary>
+    Public Shared Sub Link(ByRef L As List(Of SensorToSupportConnector), ByVal ITEM_TAG As String, ByVal SensorTag As String, ByVal PartialFactor As Double, ByRef P3 As MOD_3D_Project.Project3D_Deep)
+        Dim C As SensorToSupportConnector = L.FirstOrDefault(Function(q) q.ITEM_TAG = ITEM_TAG)
+        If C Is Nothing Then
+            C = New SensorToSupportConnector With {.Name = ITEM_TAG, .ITEM_TAG = ITEM_TAG, .TYPE = If(MOD_Anchors3D.Anchor3D.ReturnIndexFromTag(P3.Anchors3D, ITEM_TAG) >= 0, OBJECT_TYPE.ANCHOR, OBJECT_TYPE.STRUT)}
+            L.Add(C)
+        End If
+        C.SENSOR_CONNECT.RemoveAll(Function(q) q.SensorTag = SensorTag)
+        C.SENSOR_CONNECT.Add(New SensorLocationConnection With {.SensorTag = SensorTag, .ChannelIndex = 0, .PartialFactor = PartialFactor})
+    End Sub
 End Class

@@ -91,4 +91,41 @@ Public Class SettlementJobTests
         Main.Dispose()
     End Sub
 
+    ' Job: a utility line over a tunnel line of the project. A tunnel line (the default tunnel section) along
+    ' plan y at x 20, elevation 80, with 1 % volume loss from stage 0 (its stage properties), and a utility
+    ' line across it at y 20, as the plan commands make them; the project settlements and the damage run
+    ' from the window: the ground over the tunnel axis settles by the Gaussian trough's Smax (0.784 cm),
+    ' and the log gives the line's largest settlement, near it (the line is sampled every 3).
+    <Fact>
+    Public Sub UtilityLineOverATunnelLineGetsItsSettlement()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3) ' the start's plan and ground model
+        Dim TS As New MOD_Tunnels.TunnelSection(True)
+        TS.SetDefault(P3.GeneralInfo)
+        P3.TunnelSections.Add(TS)
+        Dim S As New ModBorings.SurfaceLine With {.PT = New Dpoint(1) {}}
+        S.PT(0).X = 20 : S.PT(0).Y = 60
+        S.PT(1).X = 20 : S.PT(1).Y = -20
+        Dim T As New MOD_UtilityLines.UtilityNetwork(True) With {.NAME = "Tunnel 1"}
+        T.AddFromSurfaceLine(S, 80, TS, P3.GeneralInfo, P3.Linings)
+        T.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
+        P3.UtilityNetworks.Add(T)
+        Dim U As New MOD_SubwayAlignment.SubwayAlignment("UT_1") With {.Name = "Utility 1", .TYPE = ENUM_LineType.utility}
+        U.AddPoint(-20, 20)
+        U.AddPoint(60, 20)
+        P3.UtilityLines.Add(U)
+        Dim Main As New FormMainNew
+        Click(Main, "Tunnel and drawdown settlements (project)")
+        Click(Main, "Building, structure and utility damage")
+        ' the Gaussian trough of the default section (radius 3) 20 below the sand: Smax = 0.01 pi 9 / (sqrt(2 pi) 0.7197 20) = 0.784 cm
+        Dim Smax As Double = 0.01 * Math.PI * 9 / (Math.Sqrt(2 * Math.PI) * 0.7197 * 20) * 100
+        Dim Over = MOD_BuildingDamage.GlobalSettlements3D.StageSettl(0).pointList.Where(Function(q) Math.Abs(q.x - 20) < 0.5).ToList()
+        Assert.NotEmpty(Over)
+        Assert.All(Over, Sub(q) Assert.InRange(q.DV, 0.98 * Smax, 1.01 * Smax))
+        Dim M = System.Text.RegularExpressions.Regex.Match(Main.TXT_Anal_PRG.Text, "Utility 1, stage 0: largest settlement (\S+),")
+        Assert.True(M.Success)
+        Assert.InRange(CDbl(M.Groups(1).Value), 0.95 * Smax, 1.01 * Smax)
+        Main.Dispose()
+    End Sub
+
 End Class
