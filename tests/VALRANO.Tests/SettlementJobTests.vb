@@ -17,6 +17,16 @@ Public Class SettlementJobTests
         Tm.Stop()
     End Sub
 
+    ' Answers the one-line input dialog with Text (OK); closes any other dialog.
+    Private Shared Function Answer(ByVal Text As String) As Action(Of Form)
+        Return Sub(F)
+                   Dim G As FRM_GenericInput = TryCast(F, FRM_GenericInput)
+                   If G Is Nothing Then F.Close() : Exit Sub
+                   G.TXT_Value.Text = Text
+                   G.BTN_OK.PerformClick()
+               End Sub
+    End Function
+
     ' The sand project (phi 32, ground 100) with a TBM tunnel of radius 2.5 at x 20, elevation 85, 1 %
     ' volume loss from stage 0, made by the tunnel wizard as the main window opens it; the window on it.
     Private Shared Function TunnelProject(ByRef Main As FormMainNew) As MOD_3D_Project.Project3D_Deep
@@ -69,9 +79,7 @@ Public Class SettlementJobTests
         Dim P3 = TunnelProject(Main)
         Click(Main, "Tunnel settlement analysis on/off")
         Click(Main, "Analyze current design section")
-        Click(Main, "Add building...", Sub(F)
-                                           If TypeOf F Is FRM_GenericInput Then CType(F, FRM_GenericInput).BTN_OK.PerformClick() Else F.Close()
-                                       End Sub)
+        Click(Main, "Add building...", Answer("10.5 -5 30.5 5"))
         Assert.Equal(1, P3.Buildings.Count)
         Dim Refused As String = Nothing
         Click(Main, "Building, structure and utility damage", Sub(F)
@@ -125,6 +133,25 @@ Public Class SettlementJobTests
         Dim M = System.Text.RegularExpressions.Regex.Match(Main.TXT_Anal_PRG.Text, "Utility 1, stage 0: largest settlement (\S+),")
         Assert.True(M.Success)
         Assert.InRange(CDbl(M.Groups(1).Value), 0.95 * Smax, 1.01 * Smax)
+        Main.Dispose()
+    End Sub
+
+    ' Job: load-cell readings and the support load. Two load cells on strut STR_1, read on 1 and 10 March
+    ' (A 400 then 500, B 300 then 200) and linked to it (B with partial factor 3) from the window; the run
+    ' takes the latest readings and logs the strut's load, the largest of its cells: 500 on 10 March.
+    <Fact>
+    Public Sub LoadCellReadingsGiveTheSupportLoadFromTheWindow()
+        TestProjects.SandProject()
+        MOD_InclinoViewer.MySite = Nothing
+        Dim Main As New FormMainNew
+        For Each V In {"LC_A 2026-03-01 400", "LC_B 2026-03-01 300", "LC_A 2026-03-10 500", "LC_B 2026-03-10 200"}
+            Click(Main, "Load-cell reading...", Answer(V))
+        Next
+        For Each V In {"STR_1 LC_A 1", "STR_1 LC_B 3"}
+            Click(Main, "Link load cell to support...", Answer(V))
+        Next
+        Click(Main, "Support loads from load cells")
+        Assert.Contains("Support loads from load cells on 2026-03-10:" & vbNewLine & "  STR_1: load 500 from 2 load cell(s)", Main.TXT_Anal_PRG.Text)
         Main.Dispose()
     End Sub
 
