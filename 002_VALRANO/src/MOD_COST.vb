@@ -78,6 +78,11 @@ Module MOD_COST
                 H.S(n).Cost_S = STC
             Next
         Next
+        ' The anchors priced are the project's, so the stage costs are the project's (3D) cost per stage; tunnels have no rates here.
+        ReDim MOD_COST3D.Cost3D.MyCost(DS.Staging(0).S.Count - 1)
+        For n = 0 To DS.Staging(0).S.Count - 1
+            MOD_COST3D.Cost3D.MyCost(n) = New MOD_COST3D.Cost3D With {.C_Total = DS.Staging(0).S(n).Cost_S.TotalTiebackCost}
+        Next
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG(vbNewLine & "Stage costs of tiebacks calculated")
     End Sub
 
