@@ -158,7 +158,7 @@ Public Class FormMainNew
         Entry(MenuProject, "Add building...", Sub() AddBuilding())
         Entry(MenuProject, "Load-cell reading...", Sub() LoadCellReading())
         Entry(MenuProject, "Link load cell to support...", Sub() LinkLoadCell())
-        Entry(MenuProject, "Show the cost on the plan on/off", Sub() Project3D.ShowCost3D = Not Project3D.ShowCost3D)
+        Entry(MenuProject, "Show the cost on the map view on/off", Sub() Project3D.ShowCost3D = Not Project3D.ShowCost3D)
         Entry(MenuProject, "Soil statistics...", Sub()
                                                      Dim F As New FRM_SoilStatistics()
                                                  End Sub)
