@@ -115,6 +115,12 @@ Public Class FormMainNew
                                                       Dim Coarse As Integer = 2, Algo As Integer = 0, RefDX As Double = -1
                                                       Dim F As New MeshProperties(Coarse, Algo, DS.FE_RefineMeshSurfaces, RefDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
                                                   End Sub)
+        Entry(MenuSection, "Tunnels of the section...", Sub()
+                                                           For Each T As MOD_Tunnels.TunnelInstance In Project3D.DesignSections(nDesignSection).TunnelInstances
+                                                               Dim F As New FRM_TunnelInstance(T, 0)
+                                                           Next
+                                                       End Sub)
+        Entry(MenuSection, "Tunnel settlement analysis on/off", Sub() If ModuleActive(EnableTunnelSettlement, "Tunnel settlement module") Then TunnelSettlementsOnOff())
         Entry(MenuSection, "Report...", Sub()
                                             Dim F As New ReportForm(nDesignSection)
                                         End Sub)
@@ -149,6 +155,10 @@ Public Class FormMainNew
         Entry(MenuProject, "Tunnel settlement spacings...", Sub()
                                                                 Dim F As New FRM_TunnelSettlementGeneralSpacings(Project3D)
                                                             End Sub)
+        Entry(MenuProject, "Add building...", Sub() AddBuilding())
+        Entry(MenuProject, "Load-cell reading...", Sub() LoadCellReading())
+        Entry(MenuProject, "Link load cell to support...", Sub() LinkLoadCell())
+        Entry(MenuProject, "Show the cost on the map view on/off", Sub() Project3D.ShowCost3D = Not Project3D.ShowCost3D)
         Entry(MenuProject, "Soil statistics...", Sub()
                                                      Dim F As New FRM_SoilStatistics()
                                                  End Sub)
@@ -163,7 +173,8 @@ Public Class FormMainNew
                                                           If R IsNot Nothing AndAlso R.Count > 0 Then MsgBox(String.Join(vbNewLine, R), MsgBoxStyle.OkOnly, MyProgName + ":  Steel Connection Optimization")
                                                       End Sub)
         Entry(MenuCalc, "Tunnel and drawdown settlements (project)", Sub() If ModuleActive(EnableTunnelSettlement, "Tunnel settlement module") Then TunnelSettlements3D())
-        Entry(MenuCalc, "Building, structure and utility damage", Sub() BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D))
+        Entry(MenuCalc, "Building, structure and utility damage", Sub() DamageCalc())
+        Entry(MenuCalc, "Support loads from load cells", Sub() SensorSupportLoads())
         Entry(MenuCalc, "Concrete sections, members and loads (RC solver)...", Sub() EditRcSolverMembers())
         Entry(MenuCalc, "Concrete elements design (RC solver)", Sub()
                                                                     ' With no problem type chosen, the beams and then the columns are designed; the log lists each member's required steel.
@@ -240,8 +251,132 @@ Public Class FormMainNew
             If PL Is Nothing Then Exit For
             MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateSettlementOnPointDueToTunnels3D(Project3D.UtilityNetworks, Project3D, n, PL)
             GlobalSettlements3D.StageSettl.Add(New MOD_BuildingDamage.StageGlobalSettlement With {.StageIndex = n, .pointList = PL})
+            If PL.Count > 0 Then TXT_Anal_PRG.AppendText("Tunnel settlements, stage " & n & ": " & PL.Count & " points, largest settlement " & Math.Round(PL.Max(Function(q) q.DV), 4) & " " & Project3D.GeneralInfo.UnitD & vbNewLine)
         Next
         GlobalSettlements3D.SetMaxDV()
+        DrawMyResults(24) = True ' the settlement points in the plan
+    End Sub
+
+    ''' <summary>Switches the tunnel settlement analysis (TunnelOpts.PerformAnalysis) of every stage of the current section on or off.</summary>
+    Private Sub TunnelSettlementsOnOff()
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim OnOff As Boolean = Not DS.Staging(0).S(0).TunnelOpts.PerformAnalysis
+        For n As Integer = 0 To DS.GetNumberOfStages
+            DS.Staging(0).S(n).TunnelOpts.PerformAnalysis = OnOff
+        Next
+        MsgBox("Tunnel settlement analysis: " & If(OnOff, "on", "off"), MsgBoxStyle.OkOnly, MyProgName)
+    End Sub
+
+    ''' <summary>The surface settlement trough of the section's tunnels at each analysed stage, in the log.</summary>
+    Private Sub LogTunnelSettlements(ByRef DS As MOD_DesignSectionClass.DesignSection)
+        For Each R As MOD_TunnelSettlementCalcs.TunnelSettlementResults2D In DS.TunnelSettlementResults
+            If R.P.Count = 0 Then Continue For
+            Dim iMax As Integer = 0
+            For k As Integer = 1 To R.P.Count - 1
+                If R.P(k).Y > R.P(iMax).Y Then iMax = k
+            Next
+            TXT_Anal_PRG.AppendText(vbNewLine & "Tunnel settlements, stage " & R.StageNumber & ": Smax = " & Math.Round(R.P(iMax).Y, 3) & " " & DS.ProjectInfo.UnitD & " at x = " & Math.Round(R.P(iMax).X, 2) & vbNewLine)
+            Dim Stp As Integer = Math.Max(1, R.P.Count \ 25)
+            For k As Integer = 0 To R.P.Count - 1 Step Stp
+                TXT_Anal_PRG.AppendText("  x = " & Math.Round(R.P(k).X, 2) & "  S = " & Math.Round(R.P(k).Y, 4) & vbNewLine)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A building of continuous exterior walls on four footings at the plan corners the user types (by default beside the
+    ''' current section, 10 to 30 past its wall), its damage taken from the section's settlements; its fields then in the
+    ''' building editor.
+    ''' </summary>
+    Private Sub AddBuilding()
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        Dim C(3) As Double
+        DS.PlanPointAtX(W.X + W.W() + 10, C(0), C(1))
+        DS.PlanPointAtX(W.X + W.W() + 30, C(2), C(3))
+        Dim F As New FRM_GenericInput("Add building", "Plan corners x1 y1 x2 y2", Math.Round(C(0), 2) & " " & Math.Round(C(1) - 5, 2) & " " & Math.Round(C(2), 2) & " " & Math.Round(C(3) + 5, 2))
+        F.ShowDialog()
+        Dim V() As String = CStr(F.getValue).Split(New Char() {" "c, ";"c}, StringSplitOptions.RemoveEmptyEntries)
+        If V.Length < 4 Then Exit Sub
+        For k As Integer = 0 To 3
+            If Not Double.TryParse(V(k), C(k)) Then Exit Sub
+        Next
+        Dim nST As Integer = DS.GetNumberOfStages
+        Dim B As New MOD_Buildings.Building With {.Name = "Building " & (Project3D.Buildings.Count + 1), .TAG = "BLD_" & (Project3D.Buildings.Count + 1), .H = 6, .GradeEL = W.Top,
+            .DamageAnalysisMode = 1, .DSindex = nDesignSection, .X0 = C(0), .Y0 = C(1), .Xwidth = Math.Abs(C(2) - C(0))}
+        ReDim B.Foot(1, 1), B.IsActive(nST)
+        For n As Integer = 0 To nST
+            B.IsActive(n) = True
+        Next
+        For i As Integer = 0 To 1
+            For j As Integer = 0 To 1
+                B.Foot(i, j) = New MOD_Buildings.BuildingFooting With {.Name = "F" & i & j, .x = C(2 * i), .y = C(1 + 2 * j), .z = New Double() {W.Top}}
+                B.Foot(i, j).RedimStages(nST)
+            Next
+        Next
+        Project3D.Buildings.Add(B)
+        Dim FB As New FRM_Footing(0, -1, Project3D.GeneralInfo.UnitSystem, 0, True, Project3D.Buildings.Count - 1, 0, 0, nDesignSection)
+    End Sub
+
+    ''' <summary>The damage of the buildings, structures and utility lines, with each building's damage category and each line's largest movement in the log, the lines coloured by settlement in the plan.</summary>
+    Private Sub DamageCalc()
+        BuildingDamageCalc.CalculateAllBuildingsAndStructures(Project3D.Buildings, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D.ExtrudedStructures, Project3D)
+        MOD_LineResults3d.LineResults3d.ShowContour = MOD_LineResults3d.LineResults3d.Contour_Settlement
+        Dim Cat = Function(i As Integer) If(i < 0, "not computed", MOD_BuildingDamage.BuildingDamageAssessmentMethods.Names(Math.Min(i, 5)))
+        For Each B As MOD_Buildings.Building In Project3D.Buildings
+            TXT_Anal_PRG.AppendText(B.Name & ": damage category " & Cat(B.WallDamageSummary.DamageIndexMax) & ", largest settlement " & Math.Round(B.WallDamageSummary.DZmax, 4) & ", deflection ratio " & B.WallDamageSummary.DeflectionRatio.ToString("0.00E+0") & vbNewLine)
+        Next
+        For Each E As MOD_ExtrudedStructure.ExtrudedStructure In Project3D.ExtrudedStructures
+            TXT_Anal_PRG.AppendText(E.Name & ": damage category " & Cat(E.WallDamageSummary.DamageIndexMax) & vbNewLine)
+        Next
+        For Each L As MOD_LineResults3d.LineResults3d In Project3D.LineDisplacementResults
+            For Each R As MOD_LineResults3d.NodeResult3DSET In L.RES
+                If R.RES.Count = 0 Then Continue For
+                TXT_Anal_PRG.AppendText(If(L.MyRef.Index1 >= 0 AndAlso L.MyRef.Index1 < Project3D.UtilityLines.Count, Project3D.UtilityLines(L.MyRef.Index1).name, L.TAG_OWNER) & ", stage " & R.StageIndex & ": largest settlement " & Math.Round(R.RES.Max(Function(q) q.Displacement.Z), 4) & ", largest horizontal movement " & Math.Round(R.RES.Max(Function(q) q.Dxy), 4) & vbNewLine)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>Asks for several values on one line (separated by spaces); Nothing when cancelled or too few.</summary>
+    Private Shared Function AskValues(ByVal Title As String, ByVal Caption As String, ByVal Value As String, ByVal n As Integer) As String()
+        Dim F As New FRM_GenericInput(Title, Caption, Value)
+        F.ShowDialog()
+        Dim V() As String = CStr(F.getValue).Split(New Char() {" "c, ";"c}, StringSplitOptions.RemoveEmptyEntries)
+        Return If(V.Length < n, Nothing, V)
+    End Function
+
+    ''' <summary>A reading of a load cell of the monitoring site (made when the project has none).</summary>
+    Private Sub LoadCellReading()
+        Dim V() As String = AskValues("Load-cell reading", "Load cell, date (yyyy-mm-dd), load", "LC_1 " & Today.ToString("yyyy-MM-dd") & " 0", 3)
+        Dim D As Date, F As Double
+        If V Is Nothing OrElse Not Date.TryParse(V(1), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, D) OrElse Not Double.TryParse(V(2), F) Then Exit Sub
+        If MySite Is Nothing Then MySite = New Saite With {.Name = "Site"}
+        MOD_TiltMeter.SensorCollection.AddReading(MySite.Sensors, V(0), MOD_TiltMeter.ENUM_GENERAL_TYPE.LOAD_CELL, D, F)
+    End Sub
+
+    ''' <summary>Links a load cell, with its partial factor, to a 3D strut or anchor by its tag.</summary>
+    Private Sub LinkLoadCell()
+        Dim Sup As String = If(Project3D.Struts3D.Count > 0, Project3D.Struts3D(0).Tag, If(Project3D.Anchors3D.Count > 0, Project3D.Anchors3D(0).Tag, "STR_1"))
+        Dim V() As String = AskValues("Link load cell", "Support tag, load cell, partial factor", Sup & " LC_1 1", 3)
+        Dim PF As Double
+        If V Is Nothing OrElse Not Double.TryParse(V(2), PF) Then Exit Sub
+        SensorToSupportConnector.Link(Project3D.SensorSupportConnectors, V(0), V(1), PF, Project3D)
+    End Sub
+
+    ''' <summary>The support loads from the load cells at their latest reading (SensorSupportCalculator), with the checks of the supports found, in the log and as notes on the plan.</summary>
+    Private Sub SensorSupportLoads()
+        If MySite Is Nothing OrElse MySite.Sensors.All(Function(q) q.Readings.Count = 0) Then Exit Sub
+        Dim D As Date = MySite.Sensors.Where(Function(q) q.Readings.Count > 0).Max(Function(q) q.Readings.Last.DATE_READ)
+        MOD_SensorSupportCalculator.SensorSupportCalculator.CalculateOnUpdatedDate = True
+        MOD_SensorSupportCalculator.SensorSupportCalculator.CalculateForProject3D(Project3D, D, MySite)
+        MOD_SensorSupportResultDraw.SensorSupportResultsDraw.ShowStressCheckMax = True
+        TXT_Anal_PRG.AppendText("Support loads from load cells on " & D.ToString("yyyy-MM-dd") & ":" & vbNewLine)
+        For Each C As SensorToSupportConnector In Project3D.SensorSupportConnectors
+            TXT_Anal_PRG.AppendText("  " & C.ITEM_TAG & ": load " & Math.Round(MOD_SensorSupportCalculator.SensorSupportCalculator.ReturnDesignForce(C, Project3D, D, MySite), 3) & " from " & C.SENSOR_CONNECT.Count & " load cell(s)" & vbNewLine)
+        Next
+        For Each R As MOD_SensorSupportCalculator.SensorSupportResult In Project3D.SensorSupportResults
+            TXT_Anal_PRG.AppendText("  checked support: load " & Math.Round(R.Force, 3) & ", capacity " & Math.Round(R.CAP_DES, 3) & ", ratio " & Math.Round(R.RAT_MAX, 3) & vbNewLine)
+        Next
     End Sub
 
     Private Sub CalculateCurrentSection()
@@ -252,6 +387,7 @@ Public Class FormMainNew
         Scratch.StartFile(nDesignSection)
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(Project3D, Scratch, DS, TXT_Anal_PRG, TXT_Anal_PRG, nDesignSection, PBAR, 0, Me1, True, False)
         Scratch.CloseFile()
+        LogTunnelSettlements(DS)
     End Sub
 
 End Class

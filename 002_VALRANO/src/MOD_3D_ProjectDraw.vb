@@ -45,6 +45,33 @@ Partial Module MOD_3D_ProjectDraw
             ConvD = MyI.ConvDX * SCLP
 
 
+            'draw DTM
+            Try
+                DrawElevationDTM(g, MyG, MyXo, MyYo, P3)
+            Catch ex As Exception
+
+            End Try
+
+
+            'FILL PLAN surfaces
+            Try
+                ' Surface fills are left out in black-and-white mode; slabs below are still
+                ' filled.
+                If Not OptDrawBlackWhite Then
+                    DrawPlan_3Dsurfaces(MyN, g, P3.NODES, P3.NODES_VAR, P3.Perimeters3D, P3.Surfaces3D, MyXo, MyYo, MyG, MyI, SCLP)
+                End If
+            Catch ex As Exception
+
+            End Try
+
+            'FILL PLAN SLABS
+            Try
+                DrawPlan_3DSlabs(g, MyN, P3.Slabs3D, P3.NODES, P3.NODES_VAR, P3.Perimeters3D, P3.Surfaces3D, MyXo, MyYo, MyG, MyI, SCLP, P3)
+            Catch ex As Exception
+
+            End Try
+
+            ' The lines (tunnels semi-transparent) over the ground surfaces, which would hide them.
             Try
                 DrawUtilityLinesPlan.DrawUtilityPlans(g, P3.EmbankmentLines, MyG, MyXo, MyYo, MyN)
             Catch ex As Exception
@@ -81,32 +108,6 @@ Partial Module MOD_3D_ProjectDraw
                         P3.UtilityLines(i).Draw(g, MyG, UtilityPen, -1)
                     Next
                 End If
-            Catch ex As Exception
-
-            End Try
-
-            'draw DTM
-            Try
-                DrawElevationDTM(g, MyG, MyXo, MyYo, P3)
-            Catch ex As Exception
-
-            End Try
-
-
-            'FILL PLAN surfaces
-            Try
-                ' Surface fills are left out in black-and-white mode; slabs below are still
-                ' filled.
-                If Not OptDrawBlackWhite Then
-                    DrawPlan_3Dsurfaces(MyN, g, P3.NODES, P3.NODES_VAR, P3.Perimeters3D, P3.Surfaces3D, MyXo, MyYo, MyG, MyI, SCLP)
-                End If
-            Catch ex As Exception
-
-            End Try
-
-            'FILL PLAN SLABS
-            Try
-                DrawPlan_3DSlabs(g, MyN, P3.Slabs3D, P3.NODES, P3.NODES_VAR, P3.Perimeters3D, P3.Surfaces3D, MyXo, MyYo, MyG, MyI, SCLP, P3)
             Catch ex As Exception
 
             End Try

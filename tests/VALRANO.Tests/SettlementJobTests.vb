@@ -1,0 +1,168 @@
+' Tunnels, settlements, building and utility damage and monitoring as a user reaches them from the main
+' window (issue 26): the window's menu entries are clicked, and the dialogs they open are answered.
+Public Class SettlementJobTests
+    Implements IDisposable
+
+    ' The tunnel settlements are a licensed module: the tests run behind its gate (the demo copy refuses them).
+    Public Sub New()
+        ModMain.EnableTunnelSettlement = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ModMain.EnableTunnelSettlement = False
+    End Sub
+
+    ' Clicks the main window's menu entry Text; each dialog that shows meanwhile goes to Answer (which
+    ' closes it), or is closed.
+    Private Shared Sub Click(ByVal Main As FormMainNew, ByVal Text As String, Optional ByVal Answer As Action(Of Form) = Nothing)
+        Dim Tm As New Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                    If F Is Main OrElse Not F.Visible OrElse Not F.Modal Then Continue For
+                                    If Answer IsNot Nothing Then Answer(F) Else F.Close()
+                                Next
+                            End Sub
+        Tm.Start()
+        Main.MenuMain.Items.Cast(Of ToolStripMenuItem).SelectMany(Function(M) M.DropDownItems.Cast(Of ToolStripItem)).First(Function(I) I.Text = Text).PerformClick()
+        Tm.Stop()
+    End Sub
+
+    ' Answers the one-line input dialog with Text (OK); closes any other dialog.
+    Private Shared Function Answer(ByVal Text As String) As Action(Of Form)
+        Return Sub(F)
+                   Dim G As FRM_GenericInput = TryCast(F, FRM_GenericInput)
+                   If G Is Nothing Then F.Close() : Exit Sub
+                   G.TXT_Value.Text = Text
+                   G.BTN_OK.PerformClick()
+               End Sub
+    End Function
+
+    ' The sand project (phi 32, ground 100) with a TBM tunnel of radius 2.5 at x 20, elevation 85, 1 %
+    ' volume loss from stage 0, made by the tunnel wizard as the main window opens it; the window on it.
+    Private Shared Function TunnelProject(ByRef Main As FormMainNew) As MOD_3D_Project.Project3D_Deep
+        Dim P3 = TestProjects.SandProject()
+        P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
+        Dim W As New Tunnel_Wizard(P3.DesignSections(0))
+        W.txt_tbm_xc.Text = "20"
+        W.TXT_tbm_zc.Text = "85"
+        W.TXT_TBM_radius.Text = "2.5"
+        W.TXT_TBM1_totalsoilloss.Text = "1"
+        W.CBX_TBM_startingstage.SelectedIndex = 0
+        W.addTunnels()
+        W.Dispose()
+        Main = New FormMainNew
+        Return P3
+    End Function
+
+    ' Job: a tunnel in the section and its settlement trough. The tunnel is drawn in the section (its
+    ' outline around x 20, elevation 85); with the settlement analysis switched on the analysis logs the
+    ' trough, whose points lie on S = Smax exp(-x^2 / 2 i^2): i = K z with K = 1 / (sqrt(2 pi) tan(45 -
+    ' phi/2)) = 0.7197 and z = 15, Smax = 0.01 pi 2.5^2 / (sqrt(2 pi) i) = 0.725 cm.
+    <Fact>
+    Public Sub TunnelIsDrawnAndItsSettlementTroughIsLogged()
+        Dim Main As FormMainNew = Nothing
+        Dim P3 = TunnelProject(Main)
+        Dim Outline = Main.SectionProject.entities.polylines.Where(Function(L) L.closed AndAlso L.vertex.Count > 8).ToList()
+        Assert.Contains(Outline, Function(L) Math.Abs(L.vertex.Average(Function(v) v.x) - 20) < 0.1 AndAlso Math.Abs(L.vertex.Max(Function(v) v.y) - 87.5) < 0.2)
+
+        Click(Main, "Tunnel settlement analysis on/off")
+        Click(Main, "Analyze current design section")
+        Dim i As Double = 0.7197 * 15, Smax As Double = 0.01 * Math.PI * 2.5 ^ 2 / (Math.Sqrt(2 * Math.PI) * i) * 100
+        Dim Log As String = Main.TXT_Anal_PRG.Text
+        Assert.Contains("Tunnel settlements, stage 2: Smax = 0.724 cm at x = 20", Log)
+        Dim Pts = System.Text.RegularExpressions.Regex.Matches(Log.Substring(Log.LastIndexOf("Tunnel settlements")), "x = (\S+)  S = (\S+)").Cast(Of System.Text.RegularExpressions.Match).ToList()
+        Assert.True(Pts.Count > 10)
+        For Each M In Pts
+            Dim x As Double = CDbl(M.Groups(1).Value) - 20
+            Assert.InRange(CDbl(M.Groups(2).Value), Smax * Math.Exp(-x ^ 2 / (2 * i ^ 2)) - 0.02 * Smax, Smax * Math.Exp(-x ^ 2 / (2 * i ^ 2)) + 0.02 * Smax)
+        Next
+        Main.Dispose()
+    End Sub
+
+    ' Job: a building beside the tunnel and its damage category. Added from the window at its default
+    ' place (10 to 30 past the wall, over the trough) after the analysis; with the building damage
+    ' module the run logs its category (0, negligible: the walls settle as the trough, 0.72 cm at most,
+    ' deflection ratio 1.3e-4); without it the licence gate refuses and nothing is computed.
+    <Fact>
+    Public Sub BuildingBesideTheTunnelGetsItsDamageCategoryBehindTheLicenceGate()
+        Dim Main As FormMainNew = Nothing
+        Dim P3 = TunnelProject(Main)
+        Click(Main, "Tunnel settlement analysis on/off")
+        Click(Main, "Analyze current design section")
+        Click(Main, "Add building...", Answer("10.5 -5 30.5 5"))
+        Assert.Equal(1, P3.Buildings.Count)
+        Dim Refused As String = Nothing
+        Click(Main, "Building, structure and utility damage", Sub(F)
+                                                                  Refused = F.Text
+                                                                  F.Close()
+                                                              End Sub)
+        Assert.Contains("Module not active", Refused)
+        Assert.Contains("Building 1: damage category not computed", Main.TXT_Anal_PRG.Text)
+        Try
+            ModMain.Enable_BuildingDamage = True
+            Click(Main, "Building, structure and utility damage")
+        Finally
+            ModMain.Enable_BuildingDamage = False
+        End Try
+        Assert.Contains("Building 1: damage category 0: Negligible, largest settlement 0.72", Main.TXT_Anal_PRG.Text)
+        Assert.Equal(0, P3.Buildings(0).WallDamageSummary.DamageIndexMax)
+        Main.Dispose()
+    End Sub
+
+    ' Job: a utility line over a tunnel line of the project. A tunnel line (the default tunnel section) along
+    ' plan y at x 20, elevation 80, with 1 % volume loss from stage 0 (its stage properties), and a utility
+    ' line across it at y 20, as the plan commands make them; the project settlements and the damage run
+    ' from the window: the ground over the tunnel axis settles by the Gaussian trough's Smax (0.784 cm),
+    ' and the log gives the line's largest settlement, near it (the line is sampled every 3).
+    <Fact>
+    Public Sub UtilityLineOverATunnelLineGetsItsSettlement()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3) ' the start's plan and ground model
+        Dim TS As New MOD_Tunnels.TunnelSection(True)
+        TS.SetDefault(P3.GeneralInfo)
+        P3.TunnelSections.Add(TS)
+        Dim S As New ModBorings.SurfaceLine With {.PT = New Dpoint(1) {}}
+        S.PT(0).X = 20 : S.PT(0).Y = 60
+        S.PT(1).X = 20 : S.PT(1).Y = -20
+        Dim T As New MOD_UtilityLines.UtilityNetwork(True) With {.NAME = "Tunnel 1"}
+        T.AddFromSurfaceLine(S, 80, TS, P3.GeneralInfo, P3.Linings)
+        T.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
+        P3.UtilityNetworks.Add(T)
+        Dim U As New MOD_SubwayAlignment.SubwayAlignment("UT_1") With {.Name = "Utility 1", .TYPE = ENUM_LineType.utility}
+        U.AddPoint(-20, 20)
+        U.AddPoint(60, 20)
+        P3.UtilityLines.Add(U)
+        Dim Main As New FormMainNew
+        Click(Main, "Tunnel and drawdown settlements (project)")
+        Click(Main, "Building, structure and utility damage")
+        ' the Gaussian trough of the default section (radius 3) 20 below the sand: Smax = 0.01 pi 9 / (sqrt(2 pi) 0.7197 20) = 0.784 cm
+        Dim Smax As Double = 0.01 * Math.PI * 9 / (Math.Sqrt(2 * Math.PI) * 0.7197 * 20) * 100
+        Dim Over = MOD_BuildingDamage.GlobalSettlements3D.StageSettl(0).pointList.Where(Function(q) Math.Abs(q.x - 20) < 0.5).ToList()
+        Assert.NotEmpty(Over)
+        Assert.All(Over, Sub(q) Assert.InRange(q.DV, 0.98 * Smax, 1.01 * Smax))
+        Dim M = System.Text.RegularExpressions.Regex.Match(Main.TXT_Anal_PRG.Text, "Utility 1, stage 0: largest settlement (\S+),")
+        Assert.True(M.Success)
+        Assert.InRange(CDbl(M.Groups(1).Value), 0.95 * Smax, 1.01 * Smax)
+        Main.Dispose()
+    End Sub
+
+    ' Job: load-cell readings and the support load. Two load cells on strut STR_1, read on 1 and 10 March
+    ' (A 400 then 500, B 300 then 200) and linked to it (B with partial factor 3) from the window; the run
+    ' takes the latest readings and logs the strut's load, the largest of its cells: 500 on 10 March.
+    <Fact>
+    Public Sub LoadCellReadingsGiveTheSupportLoadFromTheWindow()
+        TestProjects.SandProject()
+        MOD_InclinoViewer.MySite = Nothing
+        Dim Main As New FormMainNew
+        For Each V In {"LC_A 2026-03-01 400", "LC_B 2026-03-01 300", "LC_A 2026-03-10 500", "LC_B 2026-03-10 200"}
+            Click(Main, "Load-cell reading...", Answer(V))
+        Next
+        For Each V In {"STR_1 LC_A 1", "STR_1 LC_B 3"}
+            Click(Main, "Link load cell to support...", Answer(V))
+        Next
+        Click(Main, "Support loads from load cells")
+        Assert.Contains("Support loads from load cells on 2026-03-10:" & vbNewLine & "  STR_1: load 500 from 2 load cell(s)", Main.TXT_Anal_PRG.Text)
+        Main.Dispose()
+    End Sub
+
+End Class
