@@ -203,7 +203,8 @@ Public Class TunnelTests
         Next
     End Sub
 
-    ' Job: sensor readings turned into support loads. Two load cells on a strut, read on 1 and 10
+    ' The rules of a support's load from its load cells (ReturnDesignForce, which Calculate > Support loads
+    ' from load cells reaches through CalculateForProject3D): maximum, average and factored. Two load cells on a strut, read on 1 and 10
     ' March (cell A 400 then 500, cell B 300 then 200; partial factors 1 and 3): on 5 March the
     ' 1 March readings hold, so the load is 400 (maximum), 350 (average) or (400 + 3 x 300) / 4 =
     ' 325 (factored); on 10 March 500, 350 and 275; before the first reading there is none (0).
