@@ -7,6 +7,8 @@ Partial Class FRM_Wall
     Friend WithEvents BTN_OK As System.Windows.Forms.Button
     Friend WithEvents BTN_Cancel As System.Windows.Forms.Button
     Friend WithEvents PNL_Top As System.Windows.Forms.Panel
+    Friend WithEvents LAB_Combined As System.Windows.Forms.Label
+    Friend WithEvents CBX_Combined As System.Windows.Forms.ComboBox
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then components.Dispose()
@@ -19,10 +21,15 @@ Partial Class FRM_Wall
         Me.BTN_OK = New System.Windows.Forms.Button()
         Me.BTN_Cancel = New System.Windows.Forms.Button()
         Me.PNL_Top = New System.Windows.Forms.Panel()
+        Me.LAB_Combined = New System.Windows.Forms.Label()
+        Me.CBX_Combined = New System.Windows.Forms.ComboBox()
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PNL_Top.SuspendLayout()
         Me.SuspendLayout()
         Me.PNL_Top.Dock = System.Windows.Forms.DockStyle.Top : Me.PNL_Top.Height = 0
+        Me.LAB_Combined.Name = "LAB_Combined" : Me.LAB_Combined.Text = "Combined wall section" : Me.LAB_Combined.Location = New System.Drawing.Point(12, 7) : Me.LAB_Combined.Size = New System.Drawing.Size(150, 20)
+        Me.CBX_Combined.Name = "CBX_Combined" : Me.CBX_Combined.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList : Me.CBX_Combined.Location = New System.Drawing.Point(170, 4) : Me.CBX_Combined.Size = New System.Drawing.Size(250, 21)
+        Me.PNL_Top.Controls.AddRange(New System.Windows.Forms.Control() {Me.LAB_Combined, Me.CBX_Combined})
         Me.DGV.Name = "DGV" : Me.DGV.Location = New System.Drawing.Point(12, 6) : Me.DGV.Size = New System.Drawing.Size(560, 260)
         Me.DGV.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
         Me.DGV.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill

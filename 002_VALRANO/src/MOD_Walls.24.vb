@@ -49,18 +49,16 @@ Partial Module MOD_Walls
     End Sub
 
     ''' <summary>
-    ''' Combined walls: per spacing S one king pile (its section modulus) and the sheets over the
-    ''' clear space between king piles (section modulus per length).
+    ''' Combined walls: per spacing S (the system width) the combined section of king piles and
+    ''' sheets, its smaller section modulus and area per length (CombinedSheet, from the catalogue).
     ''' </summary>
     Sub COMBINEDSHEETWALL_Mcapacity(ByVal MyN As Integer, ByRef MyWsec As Wall, ByRef MyST As Stage, ByRef MySP As List(Of Support), ByVal MyP() As Double, ByRef MyU As Integer,
                                     ByRef Windex As Integer, ByRef DS As DesignSection, ByRef aUD As Double, ByRef MyW As WallResults)
         Dim MyI As ProjectInformation = DS.ProjectInfo
         Dim C As Steel_Code = WallSteelCode(DS)
         Dim S As Double = If(MyWsec.S > 0, MyWsec.S, 1.0#)
-        Dim Clear As Double = Math.Max(0, S - MyWsec.Beam.bf * MyI.ConvDX)
-        Dim nK As Double = If(MyWsec.UseDoubleChannel, 2.0#, 1.0#)
-        Dim Sx As Double = nK * MyWsec.Beam.Sxx + MyWsec.Sheet.Sxx * Clear
-        Dim A As Double = nK * MyWsec.Beam.A + MyWsec.Sheet.A * Clear
+        Dim Sx As Double = MyWsec.CombinedSheet.Sxx * S
+        Dim A As Double = MyWsec.CombinedSheet.A * S
         Dim Fy As Double = If(MyWsec.Beam.Fy > 0, MyWsec.Beam.Fy, MyWsec.FySteel)
         For i As Integer = 0 To MyW.Nd
             If WallPointSkipped(MyW, i, MyN) Then Continue For
@@ -108,13 +106,18 @@ Partial Module MOD_Walls
         Next
     End Sub
 
-    ''' <summary>Shear capacity of a combined wall: the king pile's web (Vcap_SoldierPile) per spacing.</summary>
+    ''' <summary>
+    ''' Shear capacity of a combined wall: the king piles' webs (Vcap_SoldierPile) per spacing, two
+    ''' for double H piles (class 27; the pipe reader sets UseDoubleChannel for its symmetry alone).
+    ''' </summary>
     Public Sub VCombinedSheetPile_Wall(ByRef MyWsec As Wall, ByVal MyN As Integer, ByVal MyU As Integer, ByRef DS As DesignSection, ByRef MyW As WallResults, ByRef Winst As WallInstance)
         Dim iCode As Integer = Math.Max(0, Math.Min(DS.MySteelCode, SteelCodes.Count - 1))
-        Dim nK As Double = If(MyWsec.UseDoubleChannel, 2.0#, 1.0#)
+        Dim nK As Double = If(MyWsec.WallTypeClassIndex = 27, 2.0#, 1.0#)
+        Dim B As SteelBeam = MyWsec.Beam
+        If B.Fy <= 0 Then B.Fy = MyWsec.FySteel
         For i As Integer = 0 To MyW.Nd
             If WallPointSkipped(MyW, i, MyN) Then Continue For
-            Dim V As Double = nK * Vcap_SoldierPile(MyWsec.Beam, iCode, MyU, WallPointXML(MyW, i, MyN), SteelCodes(iCode), DS.ProjectInfo)
+            Dim V As Double = nK * Vcap_SoldierPile(B, iCode, MyU, WallPointXML(MyW, i, MyN), SteelCodes(iCode), DS.ProjectInfo)
             MyW.VultL(i, MyN) = V
             MyW.VultR(i, MyN) = V
         Next

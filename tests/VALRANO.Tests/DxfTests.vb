@@ -4,8 +4,9 @@ Public Class DxfTests
     ' side view of the wizard section (soldier-pile wall 0.5 wide at x 0 to 0.5, ground at 100, dug
     ' to 88, toe at 82, tiebacks at 97 and 93) is read as DXF text, not through the stand-in's reader:
     ' the soil outline follows the wall's faces down to its toe, the ground surfaces stand at 100
-    ' behind the wall and 88 in front, the wall's lagging block lies between its faces down to the
-    ' toe, and the supports are inserted on the wall's face at their elevations.
+    ' behind the wall and 88 in front, the wall's ground hatch (its decoration block) lies in the soil
+    ' beside its faces and round the toe, a band 1.9 text heights (0.475) wide, and the supports are
+    ' inserted on the wall's face at their elevations.
     <Fact>
     Public Sub SectionExportWritesWallSoilAndSupportsAtTheSectionsCoordinates()
         Dim P3 = TestProjects.WizardProject()
@@ -52,8 +53,9 @@ Public Class DxfTests
             Assert.Contains(Ground, Function(e) e.Y.All(Function(y) Math.Abs(y - 88) < 0.001) And e.X.Min() >= 0.499)
 
             Dim WallBlock = Model.Single(Function(e) e.Kind = "INSERT" And e.Name.StartsWith("walldecor")).Name
-            Dim Lagging = Ents.Where(Function(e) e.Where = WallBlock And e.Kind = "LINE").SelectMany(Function(e) e.Y).Where(Function(y) y < 88).ToList()
-            Assert.Equal(82, Lagging.Min(), 3)
+            Dim Hatch = Ents.Where(Function(e) e.Where = WallBlock And e.Kind = "LINE").SelectMany(Function(e) e.X.Zip(e.Y, Function(x, y) (x, y))).ToList()
+            Assert.All(Hatch, Sub(p) Assert.True(p.x <= 0.001 Or p.x >= 0.499 Or p.y <= 82.001))
+            Assert.Equal(82 - 0.475, Hatch.Min(Function(p) p.y), 3)
 
             Dim Supports = Model.Where(Function(e) e.Kind = "INSERT" And e.Name.StartsWith("Support_")).Select(Function(e) (e.X(0), e.Y(0))).ToList()
             Assert.Equal({(0.5, 97.0), (0.5, 93.0)}, Supports.OrderByDescending(Function(p) p.Item2))

@@ -328,12 +328,12 @@ Namespace calnotoCad
             Return target
         End Function
 
-        ''' <summary>The parallel line at distance d, to the left of the direction for d &gt; 0.</summary>
+        ''' <summary>The parallel line at distance d, to the right of the direction for d &gt; 0 (as the beam and sheet outlines offset their flanges inwards).</summary>
         Public Function calcOffset(ByVal d As Double) As slineType
             Dim l = length()
             If l = 0 Then Return copyProps(New slineType(vertex(0), vertex(1)))
-            Dim nx = -(vertex(1).y - vertex(0).y) / l * d
-            Dim ny = (vertex(1).x - vertex(0).x) / l * d
+            Dim nx = (vertex(1).y - vertex(0).y) / l * d
+            Dim ny = -(vertex(1).x - vertex(0).x) / l * d
             Return copyProps(New slineType(vertex(0).x + nx, vertex(0).y + ny, vertex(1).x + nx, vertex(1).y + ny, layer, color))
         End Function
 
@@ -385,9 +385,9 @@ Namespace calnotoCad
         Public Function extrude(ByVal d As Double, Optional ByVal closed As Boolean = True, Optional ByVal bothSides As Boolean = False) As sPolylineType
             Dim a As slineType, b As slineType
             If bothSides Then
-                a = calcOffset(-d / 2) : b = calcOffset(d / 2)
+                a = calcOffset(d / 2) : b = calcOffset(-d / 2)
             Else
-                a = copyProps(New slineType(vertex(0), vertex(1), layer, color)) : b = calcOffset(d)
+                a = copyProps(New slineType(vertex(0), vertex(1), layer, color)) : b = calcOffset(-d)
             End If
             Dim pl As New sPolylineType(layer, color)
             pl.addVertex(a.vertex(0)) : pl.addVertex(a.vertex(1))
@@ -657,7 +657,7 @@ Namespace calnotoCad
             Return v(v.Count - 1).y
         End Function
 
-        ''' <summary>The polyline moved by d to the left of its direction (negative: right), corners mitred.</summary>
+        ''' <summary>The polyline moved by d to the right of its direction (negative: left), corners mitred.</summary>
         Public Function calcOffset(ByVal d As Double) As sPolylineType
             Dim res = newLike()
             res.closed = closed
@@ -1118,7 +1118,7 @@ Namespace calnotoCad
                     Dim yy = (vertex(0).y + vertex(1).y) / 2 - dimOffset
                     d1 = New sVertexType(vertex(0).x, yy) : d2 = New sVertexType(vertex(1).x, yy)
                 Case Else
-                    Dim l = New slineType(vertex(0), vertex(1)).calcOffset(-dimOffset)
+                    Dim l = New slineType(vertex(0), vertex(1)).calcOffset(dimOffset)
                     d1 = l.vertex(0) : d2 = l.vertex(1)
             End Select
         End Sub
