@@ -6,8 +6,9 @@ Public Class CombinedWallTests
     ' (WallTypeClassIndex 26) lists SingleHpileCombinedSheetData.txt; W14X48/PZ 22 picked and OK
     ' fill the wall from it (US table into this SI project): system width 52.03 in = 1.322 m,
     ' combined Ixx 194.7507 in4/ft = 26,595 cm4/m. Dug to 4 m in two stages and analysed, the
-    ' wall's EI is that inertia times E and the system width; its plan view draws the king pile and
-    ' the pair of sheets between it and the next.
+    ' wall's EI is that inertia times E and the system width, its moment capacity exceeds the
+    ' largest moment and its shear capacity is not nil; its plan view draws the king pile centred
+    ' on the wall axis and the pair of sheets between it and the next.
     <Fact>
     Public Sub CombinedWallPickedFromTheTableIsAnalysedAndDrawn()
         Dim P3 = TestProjects.SandProject()
@@ -26,6 +27,7 @@ Public Class CombinedWallTests
                             End Sub
         Tm.Start()
         Dim Frm As New FRM_Wall(False, 0, Changed)
+        Frm.Dispose()
         Tm.Dispose()
         Assert.True(Changed)
         Assert.Equal({"W14X48/PZ 22", "W18X50/PZ 22", "W18X50/PZ 27", "HP14X73/PZ 27"}, Listed)
