@@ -149,7 +149,7 @@ Partial Public Class FRM_DrawPlanNew
         TBC_Stages.SelectedIndex = iStage
         SetFirstTimeG = True
     End Sub
-    Private Sub UpdateTBCStages()
+    Friend Sub UpdateTBCStages()
         ' This flag stays False unless at least one tab is added, so the selected tab is left
         ' alone when the count has not grown.
         Dim found As Boolean

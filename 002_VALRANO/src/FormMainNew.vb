@@ -20,19 +20,35 @@ Public Class FormMainNew
         SPLIT_Main.Panel1.Controls.Add(PlanView)
         BuildMenu()
         LBL_Status.Text = GeneralLicStatus
+        ' The section drawing is made once; ShowSection imports the project into it again and renders it.
+        SectionProject = New CalnotoCad.classProject("dxfViewSide")
+        ' The result diagrams drawn beside the walls of an analysed section: pressures, moments, shears, deflections, support reactions.
+        For Each i As Integer In {0, 8, 9, 10, 13}
+            DrawMyResults(i) = True
+            SectionProject.settings.settingDiagramEnabled(i) = True
+        Next
+        SectionUI = New CalnotoCad.classDrawingUI(SectionProject, ParentDirectory)
+        SectionUI.init(PIC_Section)
+        DrawingMenu = SectionUI.contextMenuMan
+        AddHandler PIC_Section.MouseDown, AddressOf Section_MouseDown
+        AddHandler PIC_Section.MouseDoubleClick, AddressOf Section_MouseDoubleClick
+        AddHandler PIC_Section.Paint, AddressOf Section_PaintResults
+        AddHandler PlanView.TBC_Stages.SelectedIndexChanged, AddressOf PlanStage_Changed
         ShowSection()
     End Sub
 
-    ''' <summary>Draws the current design section with the drawing engine, over the project's own arrays.</summary>
-    Private Sub ShowSection()
+    ''' <summary>
+    ''' Draws the current stage (DS.StageCur) of the current design section with the drawing engine, over the
+    ''' project's own arrays; an analysed section is drawn with its result diagrams beside the walls.
+    ''' </summary>
+    Friend Sub ShowSection()
         Dim P As MOD_3D_Project.Project3D_Deep = Project3D
-        SectionProject = New CalnotoCad.classProject("dxfViewSide")
-        SectionUI = New CalnotoCad.classDrawingUI(SectionProject, ParentDirectory)
-        SectionUI.init(PIC_Section)
+        Dim DS As MOD_DesignSectionClass.DesignSection = P.DesignSections(nDesignSection)
         SectionProject.importDeepXproject(New CalnotoCad.globalArrayReferenceClass(SectionUI, P.DesignSections, P.Tiebacks, P.Struts, P.Slabs, Nothing, P.WaleSections,
             P.WallSections, P.TimberLaggingSections, P.ConcreteLaggingSections, P.Borings, P.Soils, P.HydraulicStruts, DrawResultsSettings, ParentDirectory, P.TimberStrutSections))
         SectionProject.setCurrentSection(nDesignSection)
-        SectionProject.render(CalnotoCad.classProject.VIEW_TYPE_SIDE, False, P)
+        SectionProject.setCurrentSectionStage(Math.Max(0, Math.Min(DS.StageCur, DS.GetNumberOfStages)))
+        SectionProject.render(If(DS.IsCalculated, CalnotoCad.classProject.VIEW_TYPE_PRESSURE, CalnotoCad.classProject.VIEW_TYPE_SIDE), False, P)
         SectionUI.zoomToExtend(SectionProject.getDrawingBoundBox, 10.0)
         SectionUI.updateView()
     End Sub
@@ -56,6 +72,7 @@ Public Class FormMainNew
                                    If IsDisposed Then Exit Sub
                                    Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
                                    PlanView.Refresh()
+                                   FollowStageInPlan()
                                    ShowSection()
                                End Sub
         Parent.DropDownItems.Add(Item)
@@ -81,16 +98,16 @@ Public Class FormMainNew
         Entry(MenuFile, "Export section DXF...", Sub() SectionUI.exportDXF())
         Entry(MenuFile, "Exit", Sub() Close())
 
-        ' Design section screens: each acts on the current section nDesignSection, stage 0.
+        ' Design section screens: each acts on the current section nDesignSection, at its current stage where they take one.
         Entry(MenuSection, "Wizard...", Sub()
                                             Dim F As New FRM_Wizard(nDesignSection)
                                         End Sub)
         Entry(MenuSection, "Surcharges...", Sub()
-                                                Dim F As New FRM_Surcharges_Man(0, nDesignSection)
+                                                Dim F As New FRM_Surcharges_Man(Project3D.DesignSections(nDesignSection).StageCur, nDesignSection)
                                             End Sub)
         Entry(MenuSection, "Stage coordinates...", Sub()
                                                        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
-                                                       Dim F As New FRM_StageCoord(0, nDesignSection, DS.GetNumberOfStages, 0)
+                                                       Dim F As New FRM_StageCoord(0, nDesignSection, DS.GetNumberOfStages, DS.StageCur)
                                                    End Sub)
         Entry(MenuSection, "Soil codes and factors...", Sub()
                                                             Dim F As New FRM_SoilCodeSummary(nDesignSection, False)
@@ -108,7 +125,7 @@ Public Class FormMainNew
                                                    Dim F As New FRM_PileSettings(nDesignSection)
                                                End Sub)
         Entry(MenuSection, "FE stage options...", Sub()
-                                                      Dim F As New FRM_FEM_ARC_LENGTH(nDesignSection, 0)
+                                                      Dim F As New FRM_FEM_ARC_LENGTH(nDesignSection, Project3D.DesignSections(nDesignSection).StageCur)
                                                   End Sub)
         Entry(MenuSection, "FE mesh settings...", Sub()
                                                       Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
@@ -190,8 +207,25 @@ Public Class FormMainNew
         F.ShowDialog()
         If F.getValue = "" Then Exit Sub
         Dim MyVC As New MOD_DeepSpeech.MyVoiceCommandActionResult(F.getValue)
-        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, 0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, Project3D.DesignSections(nDesignSection).StageCur)
     End Sub
+
+    ''' <summary>The plan's stage tabs list the section's stages (a stage added shows its tab) and select its current stage.</summary>
+    Private Sub FollowStageInPlan()
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        PlanView.UpdateTBCStages()
+        If DS.StageCur < PlanView.TBC_Stages.TabCount Then PlanView.TBC_Stages.SelectedIndex = DS.StageCur
+    End Sub
+
+    ''' <summary>The stage picked in the plan's tabs becomes the section's current stage, drawn and acted on by the text commands.</summary>
+    Private Sub PlanStage_Changed(ByVal sender As Object, ByVal e As EventArgs)
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim n As Integer = PlanView.TBC_Stages.SelectedIndex
+        If n < 0 OrElse n > DS.GetNumberOfStages OrElse n = DS.StageCur Then Exit Sub
+        DS.StageCur = n
+        ShowSection()
+    End Sub
+
 
     ''' <summary>The project's settlement points along its tunnel networks, per stage, into GlobalSettlements3D (read by the damage calculation and the plan).</summary>
     Private Sub TunnelSettlements3D()
@@ -212,7 +246,95 @@ Public Class FormMainNew
         TXT_Anal_PRG.Text = ""
         Scratch.StartFile(nDesignSection)
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(Project3D, Scratch, DS, TXT_Anal_PRG, TXT_Anal_PRG, nDesignSection, PBAR, 0, Me1, True, False)
+        ' The results that the calculation log holds are shown in the window's log too.
+        Dim Start As Integer = Scratch.Text.Length
+        If DS.IsCalculated Then Scratch.WriteResultSummary(DS)
         Scratch.CloseFile()
+        TXT_Anal_PRG.AppendText(vbNewLine & Scratch.Text.ToString(Start, Scratch.Text.Length - Start).Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf) & "Calculation log: " & Scratch.FileName & vbNewLine)
+    End Sub
+
+    ''' <summary>The pile support elements' result diagrams of an analysed section, over the section drawing at the drawn stage.</summary>
+    Private Sub Section_PaintResults(ByVal sender As Object, ByVal e As PaintEventArgs)
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        If Not DS.IsCalculated OrElse DS.SupportElements Is Nothing OrElse DS.SupportElements.Count = 0 Then Exit Sub
+        e.Graphics.ResetTransform()
+        ' Drawing units to the screen as the drawing engine maps them: x·scale + dx, dy - z·scale.
+        Dim T As CalnotoCad.sTransform = SectionUI.draw_transform
+        Dim MyG As New MODgraphs.GraphSetting With {.Xmin = 0, .Ymax = 0, .ScaleX = T.scale, .ScaleY = T.scale}
+        Dim Xo As Integer = CInt(T.dx), Yo As Integer = CInt(T.dy), n As Integer = SectionProject.getCurrentSection.currentStageIndex
+        MOD_DrawHelicalPileResults.DrawHelicalPileResults.Draw_SupportElement_Pile(DS.ProjectInfo, e.Graphics, n, DrawMyResults, MyG, Xo, Yo, 60.0, 0.0, DS,
+            New List(Of MODgraphs.GraphSettingArrays) From {New MODgraphs.GraphSettingArrays}, New Integer() {}, 0.0, 0.0)
+    End Sub
+
+    ''' <summary>The item of the section drawing under screen point (X, Y) at the drawn stage: its kind (wall, support, surcharge) and index, or Nothing.</summary>
+    Private Function ItemAt(ByVal X As Integer, ByVal Y As Integer, ByRef Index As Integer) As String
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim Pt As PointF = SectionUI.translateScreenCoord(X, Y)
+        Dim Xc As Double = Pt.X, Zc As Double = Pt.Y, n As Integer = DS.StageCur
+        Dim GL As New MODgraphs.GraphSetting With {.ScaleX = SectionUI.draw_transform.scale, .ScaleY = SectionUI.draw_transform.scale}
+        Index = MOD_DetectItems.DetectSupport(DS, GL, Xc, Zc, Project3D)
+        If Index >= 0 Then Return "support"
+        Index = MOD_DetectItems.DetectWall(DS, Xc, Zc, False, True, n)
+        If Index >= 0 Then Return "wall"
+        Index = MOD_DetectItems.DetectSurcharges(DS, n, Xc, Zc)
+        If Index >= 0 Then Return "surcharge"
+        Return Nothing
+    End Function
+
+    Private ItemKind As String, ItemIndex As Integer
+    Private DrawingMenu As CalnotoCad.classContextMenuManager
+    Private ReadOnly ItemMenu As New CalnotoCad.classContextMenuManager
+
+    ''' <summary>A double click on a wall, support or surcharge of the section drawing opens its dialog.</summary>
+    Private Sub Section_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        ItemKind = ItemAt(e.X, e.Y, ItemIndex)
+        If ItemKind IsNot Nothing Then ItemCommand(3)
+    End Sub
+
+    ''' <summary>A right click on an item gives the item's context actions in place of the drawing's own menu.</summary>
+    Private Sub Section_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If e.Button <> MouseButtons.Right Then Exit Sub
+        ItemKind = ItemAt(e.X, e.Y, ItemIndex)
+        If ItemKind Is Nothing Then
+            SectionUI.contextMenuMan = DrawingMenu
+            Exit Sub
+        End If
+        Dim Def(,) As String = {{"Edit " & ItemKind & " " & ItemIndex & "...", "3", "ON", "ENABLED"}, {"Active in this stage", "1", "OFF", "ENABLED"},
+            {"Inactive in this stage", "2", "OFF", "ENABLED"}, {"Active from this stage on", "4", "OFF", "ENABLED"}, {"Inactive from this stage on", "5", "OFF", "ENABLED"},
+            {"Active up to this stage", "6", "OFF", "ENABLED"}, {"Inactive up to this stage", "7", "OFF", "ENABLED"}, {"Active in all stages", "8", "OFF", "ENABLED"},
+            {"Inactive in all stages", "9", "ON", "ENABLED"}, {"Delete wall", "10", "OFF", If(ItemKind = "wall", "ENABLED", "DISABLED")}}
+        ItemMenu.initContextMenu(Sub() ItemCommand(CInt(ItemMenu.getMenuCommand)), Def)
+        SectionUI.contextMenuMan = ItemMenu
+    End Sub
+
+    ''' <summary>
+    ''' Context command CommandType (3 edit, 10 delete, else a stage command of MOD_DetectItems) on the item picked in
+    ''' the section drawing, at the drawn stage; the section's results are reset and the drawing follows.
+    ''' </summary>
+    Private Sub ItemCommand(ByVal CommandType As Integer)
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim n As Integer = DS.StageCur, nMax As Integer = DS.GetNumberOfStages, Changed As Boolean
+        Select Case ItemKind
+            Case "wall"
+                MOD_DetectItems.Handle_ItemContextCommand(5, ItemIndex, CommandType, n, nMax, DS, 0, Project3D)
+            Case "support"
+                If CommandType = 3 Then
+                    Dim F As New FRM_ModSupport(ItemIndex, n, nDesignSection, Changed)
+                Else
+                    MOD_DetectItems.Handle_ItemOptions(DS.Supports(ItemIndex), CommandType, n, nMax, ItemIndex)
+                End If
+            Case "surcharge"
+                If CommandType = 3 Then
+                    Dim F As New FRM_EditSurfaceLoad(ItemIndex, n, nDesignSection)
+                Else
+                    MOD_DetectItems.Handle_ItemOptions(DS.Surcharges(ItemIndex), CommandType, n, nMax, ItemIndex)
+                End If
+        End Select
+        Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
+        MOD_DesignSections.ExamineAllLinks(nDesignSection, Project3D.DesignSections)
+        PlanView.Refresh()
+        ShowSection()
     End Sub
 
 End Class

@@ -1497,6 +1497,17 @@ Module MOD_DesignSectionClass
             SI.RecordModel(ModelDir)
             SI.RunAnalysis(DSindex, Root, ModelDir, ResultDir, DS, ModMain.ParentDirectory, 0, 0)
             SI.ImportData(ResultDir, DSindex, DS)
+            ' The stress contour values (effective and total stresses, head, pore pressures at the mesh nodes) of each stage go to the calculation log.
+            If MyScratch Is Nothing Then Exit Sub
+            For n As Integer = 0 To DS.GetNumberOfStages
+                If Not DS.Stages(n).FEM_IsCalculated Then Continue For
+                Dim S(,) As String = Nothing
+                SI.PostProcessStressContourresults(S, ResultDir, DSindex, n, DS, True)
+                MyScratch.WriteMSG("FEM stresses at the mesh nodes, stage " & n)
+                For r As Integer = 0 To S.GetUpperBound(1)
+                    MyScratch.WriteMSG(String.Join(vbTab, Enumerable.Range(0, S.GetUpperBound(0) + 1).Select(Function(c) S(c, r))))
+                Next
+            Next
         End Sub
 
         ''' <summary>

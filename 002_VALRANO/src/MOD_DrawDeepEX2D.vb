@@ -64,6 +64,8 @@ Module MOD_DrawDeepEX2D
         For i As Integer = 0 To S.GetUpperBound(0)
             DefaultSingleDataSeriesSettings(S(i), C(i Mod C.Length))
         Next
+        ' The titles of the wall diagrams: soil pressures, moments, shears, deflections, support reactions.
+        S(0).ShortTitle = "Pressures" : S(8).ShortTitle = "Moment" : S(9).ShortTitle = "Shear" : S(10).ShortTitle = "Deflection" : S(13).ShortTitle = "Reactions"
         Return S
     End Function
 

@@ -34,6 +34,36 @@ Module MOD_ScratchWriter
             WriteMsg("---- Stage " & CStr(iStage) & " ----")
         End Sub
 
+        ''' <summary>
+        ''' Writes the results of each analysed stage: per wall the largest moments and shears, the largest
+        ''' deflection and the toe safety factor; per active support its load and the load per unit length
+        ''' (load / horizontal spacing). Units as the section drawing labels them.
+        ''' </summary>
+        Public Sub WriteResultSummary(ByRef DS As MOD_DesignSectionClass.DesignSection)
+            Dim MyI As MODprojectInfo.ProjectInformation = DS.ProjectInfo
+            WriteMsg("Results of design section " & DS.Name)
+            For n As Integer = 0 To DS.GetNumberOfStages
+                WriteMsg("Stage " & n & " (" & DS.Staging(0).S(n).Name & ")")
+                For w As Integer = 0 To If(DS.UseRightWall, DS.GetNumberOfWalls, 0)
+                    Dim R As WallResults = DS.Staging(w).Wres, ST As MOD_StageClass.Stage = DS.Staging(w).S(n)
+                    If R.M Is Nothing OrElse n > R.M.GetUpperBound(1) OrElse Not ST.BaseWallIsActive Then Continue For
+                    Dim DXmax As Double = 0
+                    For i As Integer = 0 To Math.Min(R.dx.GetUpperBound(0), R.EL.GetUpperBound(0))
+                        If Math.Abs(R.dx(i, n)) > Math.Abs(DXmax) Then DXmax = R.dx(i, n)
+                    Next
+                    WriteMsg("  Wall " & w & ": moment max " & Math.Round(R.MmaxST(n), 2) & " / min " & Math.Round(R.MminST(n), 2) & " " & MyI.UnitM & "/" & MyI.UnitL &
+                             ", shear max " & Math.Round(R.VmaxST(n), 2) & " / min " & Math.Round(R.VminST(n), 2) & " " & MyI.UnitF & "/" & MyI.UnitL &
+                             ", deflection max " & Math.Round(DXmax, 3) & " " & MyI.UnitD & ", toe safety factor " & Math.Round(ST.ToeFS, 3))
+                Next
+                For j As Integer = 0 To DS.Supports.Count - 1
+                    Dim SP As MOD_Supports.Support = DS.Supports(j)
+                    If SP.IsActive Is Nothing OrElse n > SP.IsActive.GetUpperBound(0) OrElse Not SP.IsActive(n) OrElse SP.Fx Is Nothing OrElse n > SP.Fx.GetUpperBound(0) Then Continue For
+                    WriteMsg("  Support " & j & " (" & If(SP.Type >= 0 AndAlso SP.Type <= 6, {"tieback", "strut", "raker", "slab", "fixed support", "spring", "wale"}(SP.Type), "type " & SP.Type) & " at " & Math.Round(SP.Z, 2) & " " & MyI.UnitL & "): load " & Math.Round(SP.Fx(n), 2) & " " & MyI.UnitF &
+                             ", " & Math.Round(SP.Fx(n) / SP.S, 2) & " " & MyI.UnitF & "/" & MyI.UnitL)
+                Next
+            Next
+        End Sub
+
         ''' <summary>Writes the factors of one case of a soil code as a table, a line a row.</summary>
         Public Sub WriteSoilCodeCaseTable(ByRef Code As MOD_SoilCodes.General_SoilCode, ByVal CaseIndex As Integer)
             Dim s(,) As String = Nothing

@@ -26,7 +26,9 @@ Partial Module ModMain
         ReDim P3.Tiebacks(0)
         P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
         ReDim P3.Struts(0)
-        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1"}
+        ' The default strut is a steel member of the shipped section table, in the project's steel.
+        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1", .BM = New MOD_SteelBeams.SteelBeam With {.E = P3.Steel(0).E, .Fy = P3.Steel(0).Ft(0)}}
+        MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W14X48", P3.Struts(0).BM, ReadMetricSteelMemberDatabase, P3.GeneralInfo.UnitSystem, True)
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
         P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
