@@ -104,10 +104,12 @@ Public Class FormMainNew
                                         End Sub)
         Entry(MenuSection, "Surcharges...", Sub()
                                                 Dim F As New FRM_Surcharges_Man(Project3D.DesignSections(nDesignSection).StageCur, nDesignSection)
+                                                MOD_DesignSections.ResetCalculatedDesignSection(Project3D.DesignSections(nDesignSection), False)
                                             End Sub)
         Entry(MenuSection, "Stage coordinates...", Sub()
                                                        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
                                                        Dim F As New FRM_StageCoord(0, nDesignSection, DS.GetNumberOfStages, DS.StageCur)
+                                                       MOD_DesignSections.ResetCalculatedDesignSection(DS, False)
                                                    End Sub)
         Entry(MenuSection, "Soil codes and factors...", Sub()
                                                             Dim F As New FRM_SoilCodeSummary(nDesignSection, False)
@@ -206,8 +208,18 @@ Public Class FormMainNew
         Dim F As New FRM_GenericInput("Command", "Command", "")
         F.ShowDialog()
         If F.getValue = "" Then Exit Sub
-        Dim MyVC As New MOD_DeepSpeech.MyVoiceCommandActionResult(F.getValue)
-        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, Project3D.DesignSections(nDesignSection).StageCur)
+        RunTextCommand(F.getValue)
+    End Sub
+
+    ''' <summary>Command Text acts on the current stage of the current section; the plan's tabs and the drawing follow.</summary>
+    Friend Sub RunTextCommand(ByVal Text As String, Optional ByVal LaunchEditForms As Boolean = True)
+        Dim MyVC As New MOD_DeepSpeech.MyVoiceCommandActionResult(Text)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, Project3D.DesignSections(nDesignSection).StageCur, LaunchEditForms)
+        ' The section has changed: its results no longer hold until it is analysed again.
+        MOD_DesignSections.ResetCalculatedDesignSection(Project3D.DesignSections(nDesignSection), False)
+        Enabled = True
+        FollowStageInPlan()
+        ShowSection()
     End Sub
 
     ''' <summary>The plan's stage tabs list the section's stages (a stage added shows its tab) and select its current stage.</summary>
@@ -239,7 +251,7 @@ Public Class FormMainNew
         GlobalSettlements3D.SetMaxDV()
     End Sub
 
-    Private Sub CalculateCurrentSection()
+    Friend Sub CalculateCurrentSection()
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
         Dim Scratch As New MOD_ScratchWriter.ScratchWriter
         Dim Me1 As FormMainNew = Me
@@ -267,7 +279,7 @@ Public Class FormMainNew
     End Sub
 
     ''' <summary>The item of the section drawing under screen point (X, Y) at the drawn stage: its kind (wall, support, surcharge) and index, or Nothing.</summary>
-    Private Function ItemAt(ByVal X As Integer, ByVal Y As Integer, ByRef Index As Integer) As String
+    Friend Function ItemAt(ByVal X As Integer, ByVal Y As Integer, ByRef Index As Integer) As String
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
         Dim Pt As PointF = SectionUI.translateScreenCoord(X, Y)
         Dim Xc As Double = Pt.X, Zc As Double = Pt.Y, n As Integer = DS.StageCur
@@ -281,7 +293,7 @@ Public Class FormMainNew
         Return Nothing
     End Function
 
-    Private ItemKind As String, ItemIndex As Integer
+    Friend ItemKind As String, ItemIndex As Integer
     Private DrawingMenu As CalnotoCad.classContextMenuManager
     Private ReadOnly ItemMenu As New CalnotoCad.classContextMenuManager
 
@@ -312,7 +324,7 @@ Public Class FormMainNew
     ''' Context command CommandType (3 edit, 10 delete, else a stage command of MOD_DetectItems) on the item picked in
     ''' the section drawing, at the drawn stage; the section's results are reset and the drawing follows.
     ''' </summary>
-    Private Sub ItemCommand(ByVal CommandType As Integer)
+    Friend Sub ItemCommand(ByVal CommandType As Integer)
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
         Dim n As Integer = DS.StageCur, nMax As Integer = DS.GetNumberOfStages, Changed As Boolean
         Select Case ItemKind
@@ -332,6 +344,7 @@ Public Class FormMainNew
                 End If
         End Select
         Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
+        MOD_DesignSections.ResetCalculatedDesignSection(DS, False)
         MOD_DesignSections.ExamineAllLinks(nDesignSection, Project3D.DesignSections)
         PlanView.Refresh()
         ShowSection()

@@ -274,8 +274,10 @@ Partial Module MOD_DeepCommandCenter
 
             yL = xS
 
-            ' X2 and Y2 are passed as 0. AddNewStrut sets Lfix to 0 itself and, for a two-wall
+            ' The far end lies Lfix away from the wall in the direction AngleDefault (as for a raker), so a
+            ' strut of one wall has that length. AddNewStrut sets Lfix to 0 itself and, for a two-wall
             ' strut, takes X, angle and Lfree from the walls.
+            X2 = XW - Lfix * Math.Cos(AngleDefault * Math.PI / 180)
             AddNewStrutWithForm(P3, DS.Supports, XW, yL, X2, Y2, Lfix, P3.Struts(0), DS_Index, i, Windx_End, MyN, DS, DS_Index, LaunchForm)
 
 

@@ -51,15 +51,15 @@ Module MOD_ScratchWriter
                     For i As Integer = 0 To Math.Min(R.dx.GetUpperBound(0), R.EL.GetUpperBound(0))
                         If Math.Abs(R.dx(i, n)) > Math.Abs(DXmax) Then DXmax = R.dx(i, n)
                     Next
-                    WriteMsg("  Wall " & w & ": moment max " & Math.Round(R.MmaxST(n), 2) & " / min " & Math.Round(R.MminST(n), 2) & " " & MyI.UnitM & "/" & MyI.UnitL &
-                             ", shear max " & Math.Round(R.VmaxST(n), 2) & " / min " & Math.Round(R.VminST(n), 2) & " " & MyI.UnitF & "/" & MyI.UnitL &
-                             ", deflection max " & Math.Round(DXmax, 3) & " " & MyI.UnitD & ", toe safety factor " & Math.Round(ST.ToeFS, 3))
+                    WriteMsg("  Wall " & w & ": moment max " & Math.Round(R.MmaxST(n), 2) & " / min " & Math.Round(R.MminST(n), 2) & " " & MyI.UnitM &
+                             ", shear max " & Math.Round(R.VmaxST(n), 2) & " / min " & Math.Round(R.VminST(n), 2) & " " & MyI.UnitF &
+                             ", deflection max " & Math.Round(DXmax, 3) & " " & MyI.UnitD & ", toe safety factor " & Math.Round(ST.ToeFS, 3) & If(ST.HasFailed, " (the wall fails in this stage)", ""))
                 Next
                 For j As Integer = 0 To DS.Supports.Count - 1
                     Dim SP As MOD_Supports.Support = DS.Supports(j)
                     If SP.IsActive Is Nothing OrElse n > SP.IsActive.GetUpperBound(0) OrElse Not SP.IsActive(n) OrElse SP.Fx Is Nothing OrElse n > SP.Fx.GetUpperBound(0) Then Continue For
-                    WriteMsg("  Support " & j & " (" & If(SP.Type >= 0 AndAlso SP.Type <= 6, {"tieback", "strut", "raker", "slab", "fixed support", "spring", "wale"}(SP.Type), "type " & SP.Type) & " at " & Math.Round(SP.Z, 2) & " " & MyI.UnitL & "): load " & Math.Round(SP.Fx(n), 2) & " " & MyI.UnitF &
-                             ", " & Math.Round(SP.Fx(n) / SP.S, 2) & " " & MyI.UnitF & "/" & MyI.UnitL)
+                    WriteMsg("  Support " & j & " (" & If(SP.Type >= 0 AndAlso SP.Type <= 6, {"tieback", "strut", "raker", "slab", "fixed support", "spring", "wale"}(SP.Type), "type " & SP.Type) & " at " & Math.Round(SP.Z, 2) & " " & MyI.UnitL & "): load " & Math.Round(SP.Fx(n), 2) & " " & MyI.UnitF.Replace("/" & MyI.UnitL, "") &
+                             ", " & Math.Round(SP.Fx(n) / SP.S, 2) & " " & MyI.UnitF & " along the wall")
                 Next
             Next
         End Sub

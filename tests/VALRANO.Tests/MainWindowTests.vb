@@ -1,0 +1,125 @@
+Imports System.Threading
+Imports VALRANO.MOD_DesignSectionClass
+
+''' <summary>
+''' The main window (FormMainNew) as a user works in it: text commands on the current stage, the
+''' section drawing of that stage, the analysis results in the window and the drawing, and the
+''' items picked in the drawing.
+''' </summary>
+Public Class MainWindowTests
+
+    ' The wizard's section of TestProjects (ground at 100, dug to 88 in stages, tiebacks at 97 and
+    ' 93) with the plan the start gives, and a main window over it. The section is deeper than the
+    ' demo copy allows, so the tests run it as a licensed copy would.
+    Private Shared Function NewMainWindow() As FormMainNew
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.UpdateAllInModel(True)
+        ModMain.VersionDemo = False
+        Dim Main As New FormMainNew
+        Main.Show()
+        Return Main
+    End Function
+
+    ' Job: adding a strut by text command ("add strut 2") to the section of the program's start
+    ' (ModMain.Main). The start's strut section is a W14X48 of the steel table (35.05 cm deep in
+    ' SI), the strut reaches Lfix = 2/3 x 18 = 12 m from the wall, and the section with it is drawn.
+    <Fact>
+    Public Sub StrutAddedToTheStartSectionIsDrawn()
+        MOD_DeepEXcloud.DXremote.UserName = "user"
+        MOD_DeepEXcloud.DXremote.Pass = "pass"
+        MOD_DeepEXcloud.DXremote.actCode = "code"
+        MOD_DeepEXcloud.DXremote.SaveToFile(ModMain.ParentDirectory & MOD_DeepEXcloud.DXremote.Fname)
+        MOD_3D_Project.Project3D = New MOD_3D_Project.Project3D_Deep
+        ModMain.MyMainForm = Nothing
+        Dim T As New Thread(Sub() ModMain.Main())
+        T.SetApartmentState(ApartmentState.STA)
+        T.Start()
+        Dim Deadline As Date = Now.AddSeconds(60)
+        While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline
+            Thread.Sleep(2000)
+            If ModMain.MyMainForm Is Nothing Then Process.Start("xdotool", "key Return").WaitForExit()
+        End While
+        Dim Main As FormMainNew = ModMain.MyMainForm
+        Main.Invoke(Sub() Main.RunTextCommand("add strut 2", False))
+        Dim P3 = MOD_3D_Project.Project3D, SP = P3.DesignSections(0).Supports.Last
+        Assert.Equal(35.05, P3.Struts(0).BM.D, 2)
+        Assert.Equal(MOD_Supports.SupportType.Strut, CType(SP.Type, MOD_Supports.SupportType))
+        Assert.Equal(98.0, SP.Z, 6)
+        Assert.Equal(12.0, SP.Lfree, 6)
+        Assert.True(Main.SectionProject.entities.lines.Count > 0)
+        Main.Invoke(Sub() Main.Close())
+        Assert.True(T.Join(30000))
+    End Sub
+
+    ' Job: the stages of the main window. A text command acts on the current stage: "add stage"
+    ' makes the new stage current, its tab shows in the plan and the drawing shows it; "excavate
+    ' right 1" then digs that stage 1 deeper, to 87, and leaves the one before at 88. Picking a stage tab in
+    ' the plan makes that stage current and draws it.
+    <Fact>
+    Public Sub TextCommandsAndTheDrawingFollowTheCurrentStage()
+        Using Main As FormMainNew = NewMainWindow()
+            Dim DS As DesignSection = MOD_3D_Project.Project3D.DesignSections(0)
+            Dim n As Integer = DS.GetNumberOfStages + 1
+            Main.RunTextCommand("add stage")
+            Assert.Equal(n, DS.StageCur)
+            Assert.Equal(n, Main.PlanView.TBC_Stages.SelectedIndex)
+            Assert.Equal(n, Main.SectionProject.getCurrentSection.currentStageIndex)
+            Main.RunTextCommand("excavate right 1")
+            Assert.Equal(87.0, DS.Staging(0).S(n).SurfaceR(0).Y, 6)
+            Assert.Equal(88.0, DS.Staging(0).S(n - 1).SurfaceR(0).Y, 6)
+            Main.PlanView.TBC_Stages.SelectedIndex = 1
+            Assert.Equal(1, DS.StageCur)
+            Assert.Equal(1, Main.SectionProject.getCurrentSection.currentStageIndex)
+        End Using
+    End Sub
+
+    ' Job: Calculate > Analyze in the main window. The window's log lists, for each stage, the
+    ' wall's moments, shears, deflection and toe safety factor and the tiebacks' loads, as the
+    ' section's results hold them, and the drawing turns to the view with the result diagrams.
+    <Fact>
+    Public Sub AnalysisResultsAreShownInTheWindowAndTheDrawing()
+        Using Main As FormMainNew = NewMainWindow()
+            Dim DS As DesignSection = MOD_3D_Project.Project3D.DesignSections(0)
+            Main.CalculateCurrentSection()
+            Main.ShowSection()
+            Dim n As Integer = DS.GetNumberOfStages, R = DS.Staging(0).Wres, SP = DS.Supports(1)
+            Dim Log As String = Main.TXT_Anal_PRG.Text
+            Assert.Contains("Wall 0: moment max " & Math.Round(R.MmaxST(n), 2) & " / min " & Math.Round(R.MminST(n), 2) & " kN-m/m, shear max " & Math.Round(R.VmaxST(n), 2), Log)
+            Assert.Contains("toe safety factor " & Math.Round(DS.Staging(0).S(n).ToeFS, 3), Log)
+            Assert.Contains("Support 1 (tieback at 93 m): load " & Math.Round(SP.Fx(n), 2) & " kN, " & Math.Round(SP.Fx(n) / SP.S, 2) & " kN/m along the wall", Log)
+            Assert.True(Math.Abs(SP.Fx(n)) > 1.0)
+            Assert.Equal(CalnotoCad.classProject.VIEW_TYPE_PRESSURE, Main.SectionProject.viewType)
+            Assert.True(Main.SectionProject.renderedDiagramsWidth > 0)
+        End Using
+    End Sub
+
+    ' Job: picking items in the section drawing (MOD_DetectItems). A point on the wall and one on
+    ' the upper tieback, as the drawing maps them to the screen, find the wall and support 0; the
+    ' context action "inactive in this stage" turns each off in the current stage only.
+    <Fact>
+    Public Sub ItemsPickedInTheDrawingTakeTheirContextActions()
+        Using Main As FormMainNew = NewMainWindow()
+            Dim DS As DesignSection = MOD_3D_Project.Project3D.DesignSections(0)
+            Dim n As Integer = DS.GetNumberOfStages
+            Main.PlanView.TBC_Stages.SelectedIndex = n
+            Dim Tr = Main.SectionUI.draw_transform, W = DS.Staging(0).MyWall, SP = DS.Supports(0)
+            Dim Screen = Function(X As Double, Z As Double) New Point(CInt(X * Tr.scale + Tr.dx), CInt(Tr.dy - Z * Tr.scale))
+            Dim A As Double = SP.Angle * Math.PI / 180, L As Double = (SP.Lfree + SP.Lfix) / 2
+            Dim P As Point = Screen(SP.X - L * Math.Cos(A), SP.Z - L * Math.Sin(A))
+            Main.ItemKind = Main.ItemAt(P.X, P.Y, Main.ItemIndex)
+            Assert.Equal("support", Main.ItemKind)
+            Assert.Equal(0, Main.ItemIndex)
+            Main.ItemCommand(2)
+            Assert.False(SP.IsActive(n))
+            Assert.True(SP.IsActive(n - 1))
+            P = Screen(W.X + 0.25, W.Top - W.L + 1)
+            Main.ItemKind = Main.ItemAt(P.X, P.Y, Main.ItemIndex)
+            Assert.Equal("wall", Main.ItemKind)
+            Main.ItemCommand(2)
+            Assert.False(DS.Staging(0).S(n).BaseWallIsActive)
+            Assert.True(DS.Staging(0).S(n - 1).BaseWallIsActive)
+        End Using
+    End Sub
+
+End Class
