@@ -322,14 +322,16 @@ Public Class FormMainNew
 
     ''' <summary>
     ''' Context command CommandType (3 edit, 10 delete, else a stage command of MOD_DetectItems) on the item picked in
-    ''' the section drawing, at the drawn stage; the section's results are reset and the drawing follows.
+    ''' the section drawing, at the drawn stage; a change resets the section's results and the drawing follows.
     ''' </summary>
     Friend Sub ItemCommand(ByVal CommandType As Integer)
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
-        Dim n As Integer = DS.StageCur, nMax As Integer = DS.GetNumberOfStages, Changed As Boolean
+        Dim n As Integer = DS.StageCur, nMax As Integer = DS.GetNumberOfStages, Changed As Boolean = (CommandType <> 3)
         Select Case ItemKind
             Case "wall"
+                UpdateGenTreeNow = False
                 MOD_DetectItems.Handle_ItemContextCommand(5, ItemIndex, CommandType, n, nMax, DS, 0, Project3D)
+                Changed = Changed OrElse UpdateGenTreeNow
             Case "support"
                 If CommandType = 3 Then
                     Dim F As New FRM_ModSupport(ItemIndex, n, nDesignSection, Changed)
@@ -339,11 +341,13 @@ Public Class FormMainNew
             Case "surcharge"
                 If CommandType = 3 Then
                     Dim F As New FRM_EditSurfaceLoad(ItemIndex, n, nDesignSection)
+                    Changed = F.GetValues
                 Else
                     MOD_DetectItems.Handle_ItemOptions(DS.Surcharges(ItemIndex), CommandType, n, nMax, ItemIndex)
                 End If
         End Select
         Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
+        If Not Changed Then Exit Sub
         MOD_DesignSections.ResetCalculatedDesignSection(DS, False)
         MOD_DesignSections.ExamineAllLinks(nDesignSection, Project3D.DesignSections)
         PlanView.Refresh()
