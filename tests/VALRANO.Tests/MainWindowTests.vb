@@ -122,4 +122,26 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ' Job: the FE stress contour values after the FE analysis of a section (DesignSection.PerformFEM,
+    ' on the section of FemTests): the stresses, heads and pore pressures at the mesh nodes of each
+    ' calculated stage go to the calculation log, a header row and then three rows a mesh triangle.
+    <Fact>
+    Public Sub FemStressContourValuesOfEachStageGoToTheCalculationLog()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 20, .gd = 19, .E = 30000, .v = 0.3, .c = 1},
+                                          New MOD_Tiebacks.Tieback With {.Name = "Tieback 1", .Nstrands = 4, .Afree = 5.6, .Fy = 1860, .Dfix = 15})
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 80.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Dim DS As DesignSection = P3.DesignSections(0), Scratch As New MOD_ScratchWriter.ScratchWriter
+        DS.PassWallInstanceToResultsAllWalls(P3)
+        DS.PerformFEM(0, DS, P3.Soils, Scratch)
+        Dim n As Integer = DS.GetNumberOfStages
+        Assert.True(DS.Stages(n).FEM_IsCalculated)
+        Dim Lines As List(Of String) = Scratch.Text.ToString.Split({vbLf}, StringSplitOptions.None).Select(Function(L) L.TrimEnd(vbCr)).ToList
+        Dim i As Integer = Lines.IndexOf("FEM stresses at the mesh nodes, stage " & n)
+        Assert.True(i > 0)
+        Assert.StartsWith(vbTab & "element id" & vbTab & "node id" & vbTab & "X (m)" & vbTab & "Z (m)" & vbTab & "sxx,eff (kPa)", Lines(i + 1))
+        Dim Row() As String = Lines(i + 2).Split(vbTab)
+        Assert.Equal({"0", "1"}, Row.Take(2).ToArray)
+        Assert.Equal(12, Row.Length)
+    End Sub
+
 End Class
