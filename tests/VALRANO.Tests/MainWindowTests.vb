@@ -8,18 +8,31 @@ Imports VALRANO.MOD_DesignSectionClass
 ''' </summary>
 Public Class MainWindowTests
 
-    ' The wizard's section of TestProjects (ground at 100, dug to 88 in stages, tiebacks at 97 and
-    ' 93) with the plan the start gives, and a main window over it. The section is deeper than the
-    ' demo copy allows, so the tests run it as a licensed copy would.
-    Private Shared Function NewMainWindow() As FormMainNew
-        Dim P3 = TestProjects.WizardProject()
+    ' The main window over project P3 with the plan the start gives, run on a thread of its own as
+    ' the program runs it: Act works in it once it shows, and what fails there fails the test. The
+    ' sections are deeper than the demo copy allows, so the tests run as a licensed copy would.
+    Private Shared Sub InMainWindow(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Act As Action(Of FormMainNew))
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         P3.UpdateAllInModel(True)
         ModMain.VersionDemo = False
-        Dim Main As New FormMainNew
-        Main.Show()
-        Return Main
-    End Function
+        Dim Failure As Exception = Nothing
+        Dim T As New Thread(Sub()
+                                Dim Main As New FormMainNew
+                                AddHandler Main.Shown, Sub()
+                                                           Try
+                                                               Act(Main)
+                                                           Catch ex As Exception
+                                                               Failure = ex
+                                                           End Try
+                                                           Main.Close()
+                                                       End Sub
+                                Application.Run(Main)
+                            End Sub)
+        T.SetApartmentState(ApartmentState.STA)
+        T.Start()
+        Assert.True(T.Join(120000))
+        If Failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Failure).Throw()
+    End Sub
 
     ' Job: adding a strut by text command ("add strut 2") to the section of the program's start
     ' (ModMain.Main). The start's strut section is a W14X48 of the steel table (35.05 cm deep in
@@ -58,7 +71,7 @@ Public Class MainWindowTests
     ' the plan makes that stage current and draws it.
     <Fact>
     Public Sub TextCommandsAndTheDrawingFollowTheCurrentStage()
-        Using Main As FormMainNew = NewMainWindow()
+        InMainWindow(TestProjects.WizardProject(), Sub(Main)
             Dim DS As DesignSection = MOD_3D_Project.Project3D.DesignSections(0)
             Dim n As Integer = DS.GetNumberOfStages + 1
             Main.RunTextCommand("add stage")
@@ -71,7 +84,7 @@ Public Class MainWindowTests
             Main.PlanView.TBC_Stages.SelectedIndex = 1
             Assert.Equal(1, DS.StageCur)
             Assert.Equal(1, Main.SectionProject.getCurrentSection.currentStageIndex)
-        End Using
+                         End Sub)
     End Sub
 
     ' Job: Calculate > Analyze in the main window. The window's log lists, for each stage, the
@@ -79,7 +92,7 @@ Public Class MainWindowTests
     ' section's results hold them, and the drawing turns to the view with the result diagrams.
     <Fact>
     Public Sub AnalysisResultsAreShownInTheWindowAndTheDrawing()
-        Using Main As FormMainNew = NewMainWindow()
+        InMainWindow(TestProjects.WizardProject(), Sub(Main)
             Dim DS As DesignSection = MOD_3D_Project.Project3D.DesignSections(0)
             Main.CalculateCurrentSection()
             Main.ShowSection()
@@ -91,7 +104,7 @@ Public Class MainWindowTests
             Assert.True(Math.Abs(SP.Fx(n)) > 1.0)
             Assert.Equal(CalnotoCad.classProject.VIEW_TYPE_PRESSURE, Main.SectionProject.viewType)
             Assert.True(Main.SectionProject.renderedDiagramsWidth > 0)
-        End Using
+                         End Sub)
     End Sub
 
     ' Job: picking items in the section drawing (MOD_DetectItems). A point on the wall and one on
@@ -99,7 +112,7 @@ Public Class MainWindowTests
     ' context action "inactive in this stage" turns each off in the current stage only.
     <Fact>
     Public Sub ItemsPickedInTheDrawingTakeTheirContextActions()
-        Using Main As FormMainNew = NewMainWindow()
+        InMainWindow(TestProjects.WizardProject(), Sub(Main)
             Dim DS As DesignSection = MOD_3D_Project.Project3D.DesignSections(0)
             Dim n As Integer = DS.GetNumberOfStages
             Main.PlanView.TBC_Stages.SelectedIndex = n
@@ -119,7 +132,7 @@ Public Class MainWindowTests
             Main.ItemCommand(2)
             Assert.False(DS.Staging(0).S(n).BaseWallIsActive)
             Assert.True(DS.Staging(0).S(n - 1).BaseWallIsActive)
-        End Using
+                         End Sub)
     End Sub
 
     ' Job: the FE stress contour values after the FE analysis of a section (DesignSection.PerformFEM,
@@ -142,6 +155,52 @@ Public Class MainWindowTests
         Dim Row() As String = Lines(i + 2).Split(vbTab)
         Assert.Equal({"0", "1"}, Row.Take(2).ToArray)
         Assert.Equal(12, Row.Length)
+    End Sub
+
+    ' Job: the result diagrams of a pile support element (MOD_DrawHelicalPileResults) over the
+    ' section drawing of an analysed section: a strut at 99 resting on a helical pile from 99 to 86
+    ' at X 3 beside a 4 m dig (as in WedgeTests). The diagrams the window shows (DrawMyResults) are
+    ' drawn along the pile: without them the drawing differs there, and nowhere else.
+    <Fact>
+    Public Sub PileResultsAreDrawnAlongThePileOverTheAnalysedSection()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19})
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 1, False)
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor With {.Dp = 10}
+        P3.HelicalAnchors(0).MyPlates(0).Dh = 30
+        MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W14X48", P3.Struts(0).BM, False, 2, False)
+        Dim CC = MOD_DeepCommandCenter.DeepCommandCenter
+        CC.AddStrut(P3, DS, 0, 1, 0, 99.0)
+        CC.AddSupportElementPile(P3, DS.SupportElements, New Double() {3.0, 3.0}, New Double() {99.0, 86.0}, 1, DS, New List(Of String) From {DS.Supports(0).Tag}, False)
+        DS.SupportElements(0).MyPile.Pile.isHelical = True
+        InMainWindow(P3, Sub(Main)
+            Main.CalculateCurrentSection()
+            Main.PlanView.TBC_Stages.SelectedIndex = 1
+            Main.ShowSection()
+            Assert.True(DS.SupportElements(0).MyRes.ResultsExist(1))
+            Dim Shot = Function() As Bitmap
+                           Dim B As New Bitmap(Main.PIC_Section.Width, Main.PIC_Section.Height)
+                           Main.PIC_Section.DrawToBitmap(B, New Rectangle(0, 0, B.Width, B.Height))
+                           Return B
+                       End Function
+            Dim Shown As Bitmap = Shot()
+            For Each i As Integer In {0, 8, 9, 10}
+                DrawMyResults(i) = False
+            Next
+            Dim Without As Bitmap = Shot()
+            Dim T = Main.SectionUI.draw_transform, Xpile As Double = 3 * T.scale + T.dx
+            Dim Near As Integer = 0, Far As Integer = 0
+            For x As Integer = 0 To Shown.Width - 1
+                For y As Integer = 0 To Shown.Height - 1
+                    If Shown.GetPixel(x, y) = Without.GetPixel(x, y) Then Continue For
+                    If Math.Abs(x - Xpile) < 100 Then Near += 1 Else Far += 1
+                Next
+            Next
+            Assert.True(Near > 0)
+            Assert.Equal(0, Far)
+                         End Sub)
     End Sub
 
 End Class
