@@ -217,7 +217,7 @@ Public Class FormMainNew
         MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, Project3D.DesignSections(nDesignSection).StageCur, LaunchEditForms)
         ' The section has changed: its results no longer hold until it is analysed again.
         MOD_DesignSections.ResetCalculatedDesignSection(Project3D.DesignSections(nDesignSection), False)
-        Enabled = True
+        Enabled = True ' Mono leaves the owner disabled after an edit dialog that hides itself
         FollowStageInPlan()
         ShowSection()
     End Sub
@@ -237,7 +237,6 @@ Public Class FormMainNew
         DS.StageCur = n
         ShowSection()
     End Sub
-
 
     ''' <summary>The project's settlement points along its tunnel networks, per stage, into GlobalSettlements3D (read by the damage calculation and the plan).</summary>
     Private Sub TunnelSettlements3D()
