@@ -78,6 +78,10 @@ Public Class FormMainNew
         Next
         Entry(MenuPlan, "End command", Sub() DeepCommandManager.ResetAllCommand())
 
+        Entry(MenuFile, "Open...", Sub() OpenProject(False))
+        Entry(MenuFile, "Save", Sub() SaveProject(False))
+        Entry(MenuFile, "Save as...", Sub() SaveProject(True))
+        Entry(MenuFile, "Merge design sections from project...", Sub() OpenProject(True))
         Entry(MenuFile, "Export section DXF...", Sub() SectionUI.exportDXF())
         Entry(MenuFile, "Exit", Sub() Close())
 
@@ -182,6 +186,33 @@ Public Class FormMainNew
         Entry(MenuHelp, "Licence status...", Sub()
                                                  Dim F As New FRM_Marks()
                                              End Sub)
+    End Sub
+
+    ''' <summary>Writes the project to its file; asks for the file the first time or with AskFile (Save as).</summary>
+    Private Sub SaveProject(ByVal AskFile As Boolean)
+        If AskFile OrElse ProjectFileName = "" Then
+            Dim D As New SaveFileDialog With {.Filter = "VALRANO project (*.xml)|*.xml|All files (*.*)|*.*", .FileName = IO.Path.GetFileName(ProjectFileName)}
+            If D.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+            ProjectFileName = D.FileName
+        End If
+        SaveProjectFile(Project3D, ProjectFileName)
+        Text = MyProgName & " - " & IO.Path.GetFileName(ProjectFileName)
+    End Sub
+
+    ''' <summary>Opens a project file in place of the current project, or with Merge adds its design sections (with their soils, borings, materials and sections) to the current one.</summary>
+    Private Sub OpenProject(ByVal Merge As Boolean)
+        Dim D As New OpenFileDialog With {.Filter = "VALRANO project (*.xml)|*.xml|All files (*.*)|*.*"}
+        If D.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+        Dim P As MOD_3D_Project.Project3D_Deep = OpenProjectFile(D.FileName)
+        If Merge Then
+            Project3D.MergeOtherProject2D(P)
+        Else
+            Project3D = P
+            nDesignSection = 0
+            ProjectFileName = D.FileName
+            Text = MyProgName & " - " & IO.Path.GetFileName(ProjectFileName)
+        End If
+        Project3D.UpdateAllInModel(True)
     End Sub
 
     ''' <summary>A typed command goes the way a voice command does.</summary>
