@@ -48,7 +48,9 @@ Partial Module MOD_3D_Project
             Dim SoilsMerged As New List(Of Integer)
             Dim Soil_indx As New List(Of Integer)
             Dim SoilIndx As Integer
-            Dim LastSoilIndx As Integer = P.Soils.GetUpperBound(0) '0 Plug.... so starting index is 1
+            Dim LastSoilIndx As Integer = Soils.GetUpperBound(0) '0 Plug.... so starting index is 1
+            ' Soil 0 of P maps onto this project's soil 0, so Soil_indx is indexed by P's soil index.
+            Soil_indx.Add(0)
             'find all soil Matches
             For i = 1 To P.Soils.GetUpperBound(0)
                 SoilsMerged.Add(i)

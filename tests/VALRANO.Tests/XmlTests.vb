@@ -42,6 +42,44 @@ Public Class XmlTests
         Assert.True(Math.Abs(CDbl(SP(0).Fx(NS))) > 1.0)
     End Sub
 
+    ' Job: File > Merge design sections from project (Project3D_Deep.MergeOtherProject2D). A saved
+    ' project whose sand has phi 28 is merged into one holding sand (phi 32) and a clay: the clay
+    ' stays, the other sand is added as a new soil, and the merged section, analysed in the merged
+    ' project, gives the support forces and moments it gives in its own project.
+    <Fact>
+    Public Sub MergedSectionKeepsItsSoilAndAnalysis()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        Dim F As String = IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_XmlTests_merge.xml")
+        ModMain.SaveProjectFile(P3, F)
+        Dim P2 = ModMain.OpenProjectFile(F)
+        P2.Soils(1).FR = 28
+        ModMain.SaveProjectFile(P2, F)
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Clay", .FR = 0, .C = 40}
+        P3.MergeOtherProject2D(ModMain.OpenProjectFile(F))
+        IO.File.Delete(F)
+
+        Assert.Equal(2, P3.DesignSections.Length)
+        Assert.Equal({"Sand", "Clay", "Sand"}, {P3.Soils(1).Name, P3.Soils(2).Name, P3.Soils(3).Name})
+        Assert.Equal(28.0, P3.Soils(3).FR)
+        Dim Log As New TextBox With {.Multiline = True}
+        Dim R(1) As MOD_WallTemplate.WallResults, SP(1) As MOD_Supports.Support
+        For k As Integer = 0 To 1
+            Dim P = If(k = 0, P2, P3)
+            MOD_3D_Project.Project3D = P
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P, Nothing, P.DesignSections(k), Log, Log, k, Nothing, 0, Nothing, True, False)
+            R(k) = P.DesignSections(k).Staging(0).Wres
+            SP(k) = P.DesignSections(k).Supports(0)
+        Next
+        For n As Integer = 1 To P2.DesignSections(0).GetNumberOfStages()
+            Assert.Equal(CDbl(SP(0).Fx(n)), CDbl(SP(1).Fx(n)), 9)
+            For i As Integer = 0 To R(0).Nd
+                Assert.Equal(R(0).M(i, n), R(1).M(i, n), 9)
+            Next
+        Next
+    End Sub
+
     ' An array that was never set is saved empty and reads back as no array, as before saving.
     <Fact>
     Public Sub UnsetArraysReadBackAsNothing()
