@@ -436,10 +436,9 @@ Partial Module MOD_Walls
             If W2.Lslabsection(m) <> W1.Lslabsection(m) Then Return False
             If W2.Diaphragm(m).Matches(W1.Diaphragm(m)) = False Then Return False
         Next
-        ' UserBeams must be non-Nothing on both walls, and both must have the same length to
-        ' match.
-        count = W1.UserBeams.GetUpperBound(0)
-        If W2.UserBeams.GetUpperBound(0) <> count Then Return False
+        ' Both walls must have the same number of user beams (none when UserBeams is Nothing).
+        count = If(W1.UserBeams Is Nothing, -1, W1.UserBeams.GetUpperBound(0))
+        If If(W2.UserBeams Is Nothing, -1, W2.UserBeams.GetUpperBound(0)) <> count Then Return False
 
         For m = 0 To count
             If W2.UserBeams(m).t <> W1.UserBeams(m).t Then Return False

@@ -123,7 +123,7 @@ Partial Module MOD_Walls
                                     End If
                                 Case "UserBeam"
                                     I += 1
-                                    ModMain.ReadUserBeamXML(node, UserBeams(I))
+                                    ModMain.ReadUserBeamXML(subNode, UserBeams(I))
                             End Select
                         Next
                     Case "LagIndex_Conc" : LagIndex_Conc = CInt(node.InnerText)

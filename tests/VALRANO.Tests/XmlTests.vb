@@ -42,25 +42,29 @@ Public Class XmlTests
         Assert.True(Math.Abs(CDbl(SP(0).Fx(NS))) > 1.0)
     End Sub
 
-    ' Job: File > Merge design sections from project (Project3D_Deep.MergeOtherProject2D). A saved
-    ' project whose sand has phi 28 is merged into one holding sand (phi 32) and a clay: the clay
-    ' stays, the other sand is added as a new soil, and the merged section, analysed in the merged
-    ' project, gives the support forces and moments it gives in its own project.
+    ' Job: File > Merge design sections from project (Project3D_Deep.MergeOtherProject2D). The
+    ' saved wizard project is opened, a clay added, and the same file with its sand at phi 28
+    ' merged in: the wall section (the same) is shared, the clay stays, the other sand is added as
+    ' a new soil, and the merged section, analysed in the merged project, gives the support forces
+    ' and moments it gives in its own project.
     <Fact>
     Public Sub MergedSectionKeepsItsSoilAndAnalysis()
-        Dim P3 = TestProjects.WizardProject()
-        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        Dim P0 = TestProjects.WizardProject()
+        MOD_Wales.SetDefaultWales(P0.WaleSections, P0)
         Dim F As String = IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_XmlTests_merge.xml")
-        ModMain.SaveProjectFile(P3, F)
+        ModMain.SaveProjectFile(P0, F)
+        Dim P3 = ModMain.OpenProjectFile(F)
         Dim P2 = ModMain.OpenProjectFile(F)
         P2.Soils(1).FR = 28
         ModMain.SaveProjectFile(P2, F)
         ReDim Preserve P3.Soils(2)
         P3.Soils(2) = New MODsoils.Soil With {.Name = "Clay", .FR = 0, .C = 40}
+        MOD_3D_Project.Project3D = P3
         P3.MergeOtherProject2D(ModMain.OpenProjectFile(F))
         IO.File.Delete(F)
 
         Assert.Equal(2, P3.DesignSections.Length)
+        Assert.Single(P3.WallSections)
         Assert.Equal({"Sand", "Clay", "Sand"}, {P3.Soils(1).Name, P3.Soils(2).Name, P3.Soils(3).Name})
         Assert.Equal(28.0, P3.Soils(3).FR)
         Dim Log As New TextBox With {.Multiline = True}
