@@ -149,9 +149,10 @@ Partial Module ModMain
 
     ''' <summary>
     ''' Writes the public fields and auto-implemented properties of O (a class or structure of the
-    ''' program), except those named in Skip, as child elements of element Name: numbers, text, flags and enums as text (numbers in
-    ''' the invariant culture, doubles to the last digit), arrays and lists as "i" items, other
-    ''' classes and structures field by field. An unset value is written with nil="1".
+    ''' program), except those named in Skip, as child elements of element Name: numbers, text,
+    ''' flags and enums as text (numbers in the invariant culture, doubles to the last digit),
+    ''' arrays and lists as "i" items, other classes and structures field by field. An unset value
+    ''' is written with nil="1".
     ''' </summary>
     Public Sub WriteFieldsToXML(ByRef w As XmlWriter, ByVal Name As String, ByVal O As Object, Optional ByVal Skip() As String = Nothing)
         w.WriteStartElement(Name)
