@@ -4,12 +4,14 @@ Imports VALRANO
 Public Class XmlTests
 
     ' Job: saving and reopening a project (File > Save, File > Open: ModMain.SaveProjectFile,
-    ' OpenProjectFile). The wizard's section (sand, tiebacks at 97 and 93, dig to 88, water at 95)
-    ' with a 10 kPa strip surcharge behind the wall is saved, opened again and analysed: moments,
-    ' deflections and support forces in every stage are those of the project before saving.
+    ' OpenProjectFile). A section built by the wizard (sand, a tieback at 98, dig to 96, water at
+    ' 94, inside the demo limits) with a 10 kPa strip surcharge behind the wall is saved, opened
+    ' again and analysed: moments, deflections and support forces in every stage are those of the
+    ' project before saving.
     <Fact>
     Public Sub SavedAndReopenedProjectGivesTheSameAnalysis()
-        Dim P3 = TestProjects.WizardProject()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 94.0, New List(Of Double) From {98.0}, 2.5, 4.0)
         Dim One As Integer = 1
         MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(P3.DesignSections(0).Surcharges, -20.0, 100.0, -2.0, 100.0, 10.0, 0.0, P3.DesignSections(0), One)
         Dim F As String = IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_XmlTests.xml")
@@ -24,10 +26,10 @@ Public Class XmlTests
             MOD_3D_Project.Project3D = P
             MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P, Nothing, P.DesignSections(0), Log, Log, 0, Nothing, 0, Nothing, True, False)
             R(k) = P.DesignSections(0).Staging(0).Wres
-            SP(k) = P.DesignSections(0).Supports(1)
+            SP(k) = P.DesignSections(0).Supports(0)
         Next
         Dim NS As Integer = P3.DesignSections(0).GetNumberOfStages()
-        Assert.True(NS >= 4)
+        Assert.True(NS >= 3)
         Assert.Equal(NS, P2.DesignSections(0).GetNumberOfStages())
         Assert.Equal(P3.DesignSections(0).Surcharges.Count, P2.DesignSections(0).Surcharges.Count)
         Assert.Equal(R(0).Nd, R(1).Nd)
@@ -42,14 +44,15 @@ Public Class XmlTests
         Assert.True(Math.Abs(CDbl(SP(0).Fx(NS))) > 1.0)
     End Sub
 
-    ' Job: File > Merge design sections from project (Project3D_Deep.MergeOtherProject2D). The
+    ' Job: File > Merge design sections from project (Project3D_Deep.MergeOtherProject2D). A
     ' saved wizard project is opened, a clay added, and the same file with its sand at phi 28
     ' merged in: the wall section (the same) is shared, the clay stays, the other sand is added as
     ' a new soil, and the merged section, analysed in the merged project, gives the support forces
     ' and moments it gives in its own project.
     <Fact>
     Public Sub MergedSectionKeepsItsSoilAndAnalysis()
-        Dim P0 = TestProjects.WizardProject()
+        Dim P0 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 94.0, New List(Of Double) From {98.0}, 2.5, 4.0)
         MOD_Wales.SetDefaultWales(P0.WaleSections, P0)
         Dim F As String = IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_XmlTests_merge.xml")
         ModMain.SaveProjectFile(P0, F)
