@@ -71,6 +71,7 @@ Public Class StartTests
 
         Main.Invoke(Sub() Main.Close())
         Assert.True(T.Join(30000))
+        ModMain.VersionDemo = False ' the other tests build their projects as a fresh process's globals hold them
     End Sub
 
 End Class
