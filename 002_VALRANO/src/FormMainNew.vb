@@ -18,9 +18,16 @@ Public Class FormMainNew
         PlanView = New FRM_DrawPlanNew(nDesignSection, True)
         PlanView.Dock = DockStyle.Fill
         SPLIT_Main.Panel1.Controls.Add(PlanView)
+        ' The plan's commands open dialogs on a click: enable the window again after them, as after the menu entries.
+        AddHandler PlanView.MouseClick, AddressOf PlanClicked
+        If PlanView.GMP IsNot Nothing Then AddHandler PlanView.GMP.MouseClick, AddressOf PlanClicked
         BuildMenu()
         LBL_Status.Text = GeneralLicStatus
         ShowSection()
+    End Sub
+
+    Private Sub PlanClicked(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If Not IsDisposed Then Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
     End Sub
 
     ''' <summary>Draws the current design section with the drawing engine, over the project's own arrays.</summary>

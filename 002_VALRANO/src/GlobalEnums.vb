@@ -38,7 +38,7 @@ Public Enum _Global
     sectorBoth = 3
 End Enum
 
-''' <summary>Mouse tracking mode of the plan view (TrackCommand): plain clicks, or the zoom buttons (1, 2).</summary>
+''' <summary>Mouse tracking mode of the plan view (TrackCommand): 0 plain clicks, the zoom buttons (1, 2), or OnClick, where a click re-centres the plan.</summary>
 Public Enum TrackingType
-    OnClick = 0
+    OnClick = 3
 End Enum

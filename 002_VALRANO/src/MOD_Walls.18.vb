@@ -26,6 +26,8 @@ Partial Module MOD_Walls
         End If
 
         MyW.Name = "Wall 1"
+        ' The tag names the wall's template for the 3D model (walls generated from a perimeter).
+        MyW.Tag = P3.SetNextWallSectionTag()
         MyW.WallType = 1 'midwest default to nothing... different from section
         MyW.WallTypeClassIndex = 7
 

@@ -236,8 +236,9 @@ Partial Module ModMain
         MyL = CType(Box, MOD_LineLoads.LineLoad)
     End Sub
 
-    ''' <summary>Sizes the per-stage input arrays of a support to stages 0..nStages and sets its wall (when MyWallIndex >= 0).</summary>
+    ''' <summary>Sizes the per-stage input arrays of a support to stages 0..nStages and sets its wall (when MyWallIndex >= 0); a 3D item without a support yet gets one.</summary>
     Public Sub Redim_Support_Nstages(ByRef MySupport As MOD_Supports.Support, ByVal nStages As Integer, ByVal MyWallIndex As Integer)
+        If MySupport Is Nothing Then MySupport = New MOD_Supports.Support
         REDIM_Support_Parameters(nStages, MySupport)
         If MyWallIndex >= 0 Then MySupport.WallIndex = MyWallIndex
     End Sub
