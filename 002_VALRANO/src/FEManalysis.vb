@@ -296,6 +296,7 @@ Public Class FEMbeamElement
     End Sub
 
     Public Sub SetDisplacements(ByVal Ug() As Double)
+        uTable = Nothing
         Dim d() As Integer = Dofs()
         Dim tm = T()
         For ia = 0 To 5
@@ -370,21 +371,28 @@ Public Class FEMbeamElement
     ''' </summary>
     Public Function GetU(ByVal x As Double) As Double
         If E * I = 0 Or L = 0 Then Return uL(1) + (uL(4) - uL(1)) * x / L
-        Dim vEnd As Double = Integrated(L)
-        Return Integrated(x) + (uL(4) - vEnd) * x / L
+        Dim n As Integer = 200
+        If uTable Is Nothing Then uTable = Integrated(n)
+        Dim t As Double = Math.Max(0, Math.Min(n, x / L * n))
+        Dim k0 As Integer = Math.Min(CInt(Math.Floor(t)), n - 1)
+        Return uTable(k0) + (uTable(k0 + 1) - uTable(k0)) * (t - k0) + (uL(4) - uTable(n)) * x / L
     End Function
 
-    Private Function Integrated(ByVal x As Double) As Double
-        Dim v As Double = uL(1) + uL(2) * x
-        Dim n As Integer = 100
-        Dim h As Double = x / n
-        Dim slope As Double = 0
+    ''' <summary>The deflection from the start values and the moments at n + 1 points along the element (worked out once per solution: GetU is asked at every station).</summary>
+    Private uTable() As Double
+    Private Function Integrated(ByVal n As Integer) As Double()
+        Dim u(n) As Double
+        Dim v As Double = uL(1)
+        Dim h As Double = L / n
+        Dim slope As Double = uL(2)
+        u(0) = v
         For k = 0 To n - 1
             Dim sx As Double = (k + 0.5) * h
             Dim mk As Double = Forces(sx, False)(3, 1)
             v += (slope + mk / (E * I) * h / 2) * h
             slope += mk / (E * I) * h
+            u(k + 1) = v
         Next
-        Return v
+        Return u
     End Function
 End Class

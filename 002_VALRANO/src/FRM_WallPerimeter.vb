@@ -310,7 +310,7 @@ Public Class FRM_WallPerimeter
 
     ''' <summary>
     ''' Grid edits reach WPS only here, when the grid loses focus. Rows are matched to SEGS by
-    ''' position.
+    ''' position; a row past the last segment adds one.
     ''' </summary>
     Private Sub DGR_Validated(sender As Object, e As EventArgs) Handles DGR.Validated
         Dim i As Integer, j As Integer
@@ -326,6 +326,8 @@ Public Class FRM_WallPerimeter
                 ' The For limit is evaluated once, so reusing j as the inner counter below does
                 ' not change the number of rows processed.
                 For i = 0 To j
+                    ' a row added in the grid is a new segment of the perimeter
+                    If i >= WPS(indexWP).SEGS.Count Then WPS(indexWP).AddNewSegment()
                     WPS(indexWP).SEGS(i).Name = DGR.Item(0, i).Value
                     Dim indexName As Integer = 0
 

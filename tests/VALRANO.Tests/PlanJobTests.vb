@@ -1,0 +1,84 @@
+Imports VALRANO.MOD_3D_Project
+
+Public Class PlanJobTests
+
+    ''' <summary>The plan's "wall perimeter from topo elevations with anchors" on a 30 x 20 perimeter drawn on the start's plan.</summary>
+    Private Shared Function GeneratedProject(ByVal AnchorOption As Integer) As Project3D_Deep
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 95.0, New List(Of Double) From {98.0}, 2.5, 6.0)
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        P3.UpdateAllInModel(True)
+        Dim PT() As ModMain.Dpoint = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 30, .Y = 0},
+            New ModMain.Dpoint With {.X = 30, .Y = 20}, New ModMain.Dpoint With {.X = 0, .Y = 20}, New ModMain.Dpoint With {.X = 0, .Y = 0}}
+        Dim p As New MOD_Perimeters3D.Perimeter3D
+        Project3D_Utilities.Perimeters.GeneratePerimeterAndNodesFromDpoints(p, P3.NODES, PT, 0, True, 0.5)
+        P3.Perimeters3D.Add(New MOD_Perimeters3D.Perimeter3D)
+        Dim iP As Integer = P3.Perimeters3D.Count - 1
+        Project3D_Deep.AdjustPerimeterElevationsForTopo(p, P3)
+        p.Copy(P3.Perimeters3D(iP))
+        Project3D_Deep.AdjustPerimeterElevationsForTopo(P3.Perimeters3D(iP), P3)
+        ' as FRM_DrawPlanNew.Handle_Perimeter3DdrawCompleted does for the fourth choice
+        Dim MinStage As Integer = P3.DesignSections(0).GetNumberOfStages(), MaxStage As Integer = 0
+        Dim WALL = P3.WallSections(P3.DesignSections(0).MyWallIndex(0))
+        Dim WP As New MOD_WallPerimeters.WallPerimeter(True, P3)
+        P3.WallPerimeters.Add(WP)
+        Dim iW As Integer = P3.WallPerimeters.Count - 1
+        ReDim Preserve WP.IsActive(MinStage)
+        WP.SetFromPerimeter(P3.Perimeters3D(iP), iP, 0, 0, MinStage, MaxStage, P3, 0, p.N1.GetUpperBound(0))
+        Mod_Math.ArraySetVal(WP.IsActive, -1)
+        P3.InitializeFromProject()
+        P3.UpdateWallSectionsInModel()
+        Project3D_Utilities.WallPerimeterWiz.GenerateWallItemsForWallPerimeter(WP, P3, WALL)
+        P3.UpdateWallPerimetersInModel()
+        Project3D_Deep.AdjustWallPerimeterElevationsForTopo(WP, P3)
+        P3.UpdateWallPerimetersInModel()
+        P3.DxLinkWrap.UpdateFromProject(P3)
+        Dim S As New MOD_Surfaces3D.Surface3D With {.UsePerimeter = True, .iPER = iP}
+        S = S.SetDefault_ExcavationSurface(P3.NODES_VAR, P3.DesignSections(0), P3.NODES, P3.Perimeters3D(iP), iP, 1)
+        ReDim Preserve S.Zuser(1)
+        S.Zuser(1) = 94.0
+        P3.Surfaces3D.Add(S)
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateLevelsAnchorsTopoWallPerimeter(3.5, 3.5, 0.5, WP, P3.Surfaces3D(P3.Surfaces3D.Count - 1), P3, AnchorOption, iW)
+        P3.UpdateSupportsInModel(False)
+        P3.RESET_3D_LEVELS()
+        Return P3
+    End Function
+
+    ' Job: "Draw Waler Full3 D" on a wall segment adds a waler (Wall perimeter.AddWalerSegment) and
+    ' sets it at the lowest active level; the first waler of a project is active, so the level is its own.
+    <Fact>
+    Public Sub FirstWalerDrawnOnThePlanSetsTheLowestLevel()
+        Dim P3 = TestProjects.SandProject()
+        Dim WP As New MOD_WallPerimeters.WallPerimeter(True, P3)
+        WP.AddWalerSegment(P3.WaleSegments, True, P3)
+        P3.WaleSegments(0).Z = 97.0
+        Assert.Equal(97.0, Project3D_Deep.Return_3D_LowestLevel(0, P3.WaleSegments, -1, P3))
+    End Sub
+
+    ' Job: walls and anchors generated from a perimeter on the start's wall section, then the 3D
+    ' frame analysis (behind its gate). An anchor at each pile (piles 1 m apart) carries the 2D
+    ' section's support force per metre (Fx / S) times its 1 m of wall.
+    <Fact>
+    Public Sub AnchorsGeneratedFromAPerimeterCarryTheSectionForces()
+        Dim P3 = GeneratedProject(0)
+        Assert.Equal(83, P3.WallPerimeters.Last.SEGS.Sum(Function(sg) sg.GetSegmentDx(P3).ItemList.Count))
+        Assert.Equal(52, P3.Anchors3D.Count)
+        Dim Log As New TextBox With {.Multiline = True}
+        For Each DS In P3.DesignSections
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Next
+        ModMain.EnableFrame3Dcalcs = True
+        Try
+            Call New MOD_3DCalculator.Calculator3D().Analyze(P3.DesignSections, P3)
+        Finally
+            ModMain.EnableFrame3Dcalcs = False
+        End Try
+        Dim SP As MOD_Supports.Support = P3.DesignSections(1).Supports(0)
+        Dim A2 = P3.Anchors3D(1)
+        Assert.Equal(1.0, P3.Anchors3D(2).X_START.X - A2.X_START.X, 6)
+        Assert.True(SP.Fx(3) > 100)
+        Assert.Equal(SP.Fx(3) / SP.S * 1.0, A2.MySupport.FxST(3), 6)
+    End Sub
+
+End Class
