@@ -636,6 +636,12 @@ JumpHere:
             Case 1
                 ReNumberingFlow()
                 TempFlux = SolveSteadyFlowProblem()
+                ' heads that are not numbers (a soil without permeability) fail the stage
+                If CType(TempFlux, Double()).Any(Function(h) Double.IsNaN(h)) Then
+                    ConsoleWrite("Flow analysis failed: the heads are not numbers (check the permeabilities).")
+                    FailedToConverge = True
+                    Exit Sub
+                End If
             Case 2
                 SolveUnconfinedSteadyFlowProblem()
         End Select

@@ -119,8 +119,7 @@ Public Class FormMainNew
                                                   End Sub)
         Entry(MenuSection, "FE mesh settings...", Sub()
                                                       Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
-                                                      Dim Coarse As Integer = 2, Algo As Integer = 0, RefDX As Double = -1
-                                                      Dim F As New MeshProperties(Coarse, Algo, DS.FE_RefineMeshSurfaces, RefDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
+                                                      Dim F As New MeshProperties(DS.FE_MeshCoarseness, DS.FE_SolverAlgorithm, DS.FE_RefineMeshSurfaces, DS.FE_MeshRefineDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
                                                   End Sub)
         Entry(MenuSection, "Report...", Sub()
                                             Dim F As New ReportForm(nDesignSection)

@@ -192,6 +192,12 @@ Module MOD_DesignSectionClass
         Public FE_HardeningSoil_Solution As Integer
         Public FE_TensionCutoffMode As Integer
         Public FE_RefineMeshSurfaces As Boolean
+        ' FE mesh settings: coarseness 0 (very coarse) to 4 (very fine), the FE engine's solver
+        ' (0 Newton with line search, 1 modified Newton, 2 Krylov Newton) and the spacing of the
+        ' points on refined layer surfaces (-1 default: under the ground surface points)
+        Public FE_MeshCoarseness As Integer = 1
+        Public FE_SolverAlgorithm As Integer
+        Public FE_MeshRefineDX As Double = -1
         Public FEMenableK0Conditions As Boolean
         Public femInteractorSYS As systematicInteractor
         Public FEM_sectionLines As New List(Of Object)
@@ -1489,13 +1495,13 @@ Module MOD_DesignSectionClass
             For Each D As String In {MeshDir, ModelDir, ResultDir}
                 IO.Directory.CreateDirectory(D)
             Next
-            Dim SI As New systematicInteractor(DS, MySoils, systematicInteractor.QuadTriangles, DS.ProjectInfo.Left, DS.ProjectInfo.Right, DS.ProjectInfo.Bottom, DS.ProjectInfo.Top)
+            Dim SI As New systematicInteractor(DS, MySoils, systematicInteractor.QuadTriangles, DS.ProjectInfo.Left, DS.ProjectInfo.Right, DS.ProjectInfo.Bottom, DS.ProjectInfo.Top, DS.FE_MeshCoarseness)
             femInteractorSYS = SI
             If MyScratch IsNot Nothing Then MyScratch.WriteMSG("FEM analysis of design section " & DSindex & " in " & Root)
             SI.GenerateFEMSystemPlastic(MeshDir)
             If SI.PreAnalysisFail Then Exit Sub
             SI.RecordModel(ModelDir)
-            SI.RunAnalysis(DSindex, Root, ModelDir, ResultDir, DS, ModMain.ParentDirectory, 0, 0)
+            SI.RunAnalysis(DSindex, Root, ModelDir, ResultDir, DS, ModMain.ParentDirectory, DS.FE_SolverAlgorithm, 0)
             SI.ImportData(ResultDir, DSindex, DS)
         End Sub
 

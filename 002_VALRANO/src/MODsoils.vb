@@ -60,8 +60,9 @@ Module MODsoils
         Public SpringType As Integer
         Public F As Double
         Public rKur As Double = 1
-        Public Kx As Double
-        Public Kz As Double
+        ' permeabilities (length per second), a sand's; horizontal three times vertical as the text command's soils
+        Public Kx As Double = 0.00003
+        Public Kz As Double = 0.00001
         Public E50 As Double
         Public kReese As Double
 

@@ -239,10 +239,11 @@ Partial Class systematicInteractor
                     DS.Staging(n).S(m).FEM_ResultsAvailable = True
                 Next
                 ' The failed stage keeps FEM_ResultsAvailable True even though IsCalculated is
-                ' False, so its partial output can still be imported.
-                DS.Staging(n).S(exitCode - 1).FEM_IsCalculated = False
-                DS.Staging(n).S(exitCode - 1).IsCalculated = False
-                DS.Staging(n).S(exitCode - 1).FEM_ResultsAvailable = True
+                ' False, so its partial output can still be imported. Exit code 0 (the initial
+                ' stage failed) marks stage 0.
+                DS.Staging(n).S(Math.Max(exitCode - 1, 0)).FEM_IsCalculated = False
+                DS.Staging(n).S(Math.Max(exitCode - 1, 0)).IsCalculated = False
+                DS.Staging(n).S(Math.Max(exitCode - 1, 0)).FEM_ResultsAvailable = True
             Next
         End If
 

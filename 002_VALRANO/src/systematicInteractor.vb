@@ -270,6 +270,13 @@ Partial Class systematicInteractor
                     For node = 0 To StageSurfaces(0).x.Count - 1
                         FES.addPoint(StageSurfaces(0).x(node), boring.MyLayers(i).EL, boring.MyLayers(i).EL)
                     Next
+                    ' a spacing given in the mesh settings puts a point every DX instead
+                    If DS.FE_MeshRefineDX > 0 Then
+                        FES = New FEsurfaces()
+                        For node = 0 To CInt(Math.Ceiling((right - left) / DS.FE_MeshRefineDX))
+                            FES.addPoint(Math.Min(left + node * DS.FE_MeshRefineDX, right), boring.MyLayers(i).EL, boring.MyLayers(i).EL)
+                        Next
+                    End If
                     soillayers.Add(FES)
                 Next
             Else

@@ -81,4 +81,32 @@ Public Class PlanJobTests
         Assert.Equal(SP.Fx(3) / SP.S * 1.0, A2.MySupport.FxST(3), 6)
     End Sub
 
+    ' Job: the FE analysis (behind its gate) of the wizard's tieback section with the water at 95,
+    ' inside the model: the soils carry a permeability, so the wall bends and the tieback holds it.
+    ' A soil given no permeability makes the heads fail, and the first stage is reported failed.
+    <Fact>
+    Public Sub FeAnalysisWithWaterInsideTheModelGivesWallMomentsAndSupportForces()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19, .E = 30000, .v = 0.3, .C = 1},
+                                          New MOD_Tiebacks.Tieback With {.Name = "Tieback 1", .Nstrands = 4, .Afree = 5.6, .Fy = 1860, .Dfix = 15})
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 95.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Dim DS = P3.DesignSections(0)
+        DS.UseFE = True
+        Dim Log As New TextBox With {.Multiline = True}
+        Dim last As Integer = DS.GetNumberOfStages()
+        ModMain.Enable_FEM = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+            Dim R = DS.Staging(0).Wres
+            Assert.True(DS.Staging(0).S(last).FEM_IsCalculated)
+            Assert.True(Enumerable.Range(0, R.Nd + 1).Max(Function(k) Math.Abs(R.M(k, last))) > 10)
+            Assert.True(DS.Supports(0).Fx(last) > 10)
+
+            P3.Soils(1).Kx = 0 : P3.Soils(1).Kz = 0
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+            Assert.False(DS.Staging(0).S(0).FEM_IsCalculated)
+        Finally
+            ModMain.Enable_FEM = False
+        End Try
+    End Sub
+
 End Class
