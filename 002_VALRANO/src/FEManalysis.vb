@@ -75,6 +75,11 @@ Public Class FEManalysis
         For ia = 0 To nd - 1
             If Math.Abs(K(ia, ia)) < kmax * 0.000000000001 Then K(ia, ia) += kmax * 0.000000001
         Next
+        ' a pin support holds the beam against turning by a tiny spring, so a waler on a single
+        ' anchor (the generator's one anchor for every two piles) stands as two cantilevers from it
+        For n = 0 To nN - 1
+            If fixity(n)(0) AndAlso fixity(n)(1) AndAlso Not fixity(n)(2) Then K(3 * n + 2, 3 * n + 2) += kmax * 0.000000001
+        Next
         Dim isFixed(nd - 1) As Boolean
         For n = 0 To nN - 1
             For c = 0 To 2

@@ -201,7 +201,9 @@ Module MOD_Wales
         W(0).SL.RStop(0).C = 5
         ' 40 * 40 = 1600, set before the unit conversion below.
         W(0).SL.A = W(0).SL.H * W(0).SL.Bf
-        W(0).Beta = 90
+        ' upright, as a section read back from a file has it (a stored 90 reads as 0); the 3D
+        ' waler's load factor 1 / cos(Beta) has no value at 90
+        W(0).Beta = 0
         W(0).Auto_Internal = True
         ' The converter goes from UnitConvert(1) to the project's system, UnitConvert(UnitSystem -
         ' 1).

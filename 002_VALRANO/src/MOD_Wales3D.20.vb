@@ -262,6 +262,9 @@ Partial Module MOD_Wales3D
             For j = 0 To PilePL.Count - 1
                 PilePL(j) += -DL
             Next
+            ' only the piles along this waler load it; the loads come back one per pile kept, in order
+            PilePL = PilePL.Where(Function(xp) Find_iAtX(xp) >= 0).ToList()
+            If PilePL.Count = 0 Then Exit Sub
             Dim RP As New List(Of Double)
             RP = PlacePilePointLoadsWithAdjacentWallsForBracingLine(MyN, PilePL, WP, NN, NV)
 

@@ -109,4 +109,33 @@ Public Class PlanJobTests
         End Try
     End Sub
 
+    ' Job: walers and anchors generated from a perimeter, one waler and anchor for every two piles,
+    ' under the 3D frame analysis. The section's support force at the last stage, horizontal (anchor
+    ' at 20 degrees) per metre, q = Fx cos 20 / S, reaches each 1.5 m waler (two piles 1 m apart and
+    ' a pile width) as pile loads of its stretch (0.5 q and q, at 0 and 1); the anchor at 0.75 takes
+    ' them all and the waler is a cantilever either side of it: M = 0.75 x the first pile's load.
+    <Fact>
+    Public Sub WalersGeneratedFromAPerimeterCarryThePileLoadsToTheirAnchors()
+        Dim P3 = GeneratedProject(1)
+        Dim Log As New TextBox With {.Multiline = True}
+        For Each DS In P3.DesignSections
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Next
+        ModMain.EnableFrame3Dcalcs = True
+        Try
+            Call New MOD_3DCalculator.Calculator3D().Analyze(P3.DesignSections, P3)
+        Finally
+            ModMain.EnableFrame3Dcalcs = False
+        End Try
+        Dim SP As MOD_Supports.Support = P3.DesignSections(1).Supports(0)
+        Dim q As Double = SP.Fx(3) * Math.Cos(SP.Angle * Math.PI / 180) / SP.S
+        Dim W2 = P3.WaleSegments(1)
+        Dim QL = W2.MyWaler.RES(3).QL.Where(Function(v) v <> 0).ToList
+        Assert.Equal(2, QL.Count)
+        Assert.Equal(0.5 * q, QL(0), 0.01 * q)
+        Assert.Equal(q, QL(1), 0.01 * q)
+        Assert.Equal(QL(0) + QL(1), P3.Anchors3D(1).MySupport.FxST(3), 3)
+        Assert.Equal(0.75 * QL(0), W2.MyWaler.MMax, 2)
+    End Sub
+
 End Class
