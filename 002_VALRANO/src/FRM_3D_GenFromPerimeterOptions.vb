@@ -102,13 +102,14 @@ Public Class FRM_3D_GenFromPerimeterOptions
 
         DS_Index = CBX_DS.SelectedIndex
         WallIndex = CBX_WI.SelectedIndex
-        ' Hide keeps the form alive so its fields stay readable after ShowDialog returns.
-        Me.Hide()
+        ' A modal form closed by Close stays alive, so its fields stay readable after ShowDialog
+        ' returns (Hide would leave the main window disabled under Mono).
+        Me.Close()
     End Sub
 
 
     Private Sub BTNCancel_Click(sender As System.Object, e As System.EventArgs) Handles BTNCancel.Click
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub RB_TYPE_1_WP_CheckedChanged(sender As Object, e As EventArgs) Handles RB_TYPE_1_WP.CheckedChanged

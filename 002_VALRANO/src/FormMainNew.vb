@@ -132,6 +132,14 @@ Public Class FormMainNew
         Entry(MenuProject, "Perimeter points...", Sub()
                                                       Dim F As New FRM_3DPerimeterWiz(Project3D.Perimeters3D(0), True)
                                                   End Sub)
+        Entry(MenuProject, "Import perimeter from file...", Sub()
+                                                                ' a header line, then name, X, Y, Z (or X, Y, Z) separated by tabs
+                                                                Using D As New OpenFileDialog With {.Filter = "Perimeter points (*.txt)|*.txt|All files (*.*)|*.*"}
+                                                                    If D.ShowDialog() <> DialogResult.OK Then Exit Sub
+                                                                    Dim PER = MOD_3D_Project.Project3D_Utilities.Perimeters.ImportPerimeterFromFile(D.FileName, Project3D)
+                                                                    If PER IsNot Nothing Then Project3D.Perimeters3D.Add(PER)
+                                                                End Using
+                                                            End Sub)
         Entry(MenuProject, "3D perimeters...", Sub()
                                                    Dim F As New FRM_3DPerimeters(0)
                                                End Sub)

@@ -5,7 +5,7 @@ Public Class PlanJobTests
     ''' <summary>The plan's "wall perimeter from topo elevations with anchors" on a 30 x 20 perimeter drawn on the start's plan.</summary>
     Private Shared Function GeneratedProject(ByVal AnchorOption As Integer) As Project3D_Deep
         Dim P3 = TestProjects.SandProject()
-        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 95.0, New List(Of Double) From {98.0}, 2.5, 6.0)
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 95.0, New List(Of Double) From {98.0}, 2.5, 6.0)
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
         P3.UpdateAllInModel(True)
@@ -37,7 +37,7 @@ Public Class PlanJobTests
         Dim S As New MOD_Surfaces3D.Surface3D With {.UsePerimeter = True, .iPER = iP}
         S = S.SetDefault_ExcavationSurface(P3.NODES_VAR, P3.DesignSections(0), P3.NODES, P3.Perimeters3D(iP), iP, 1)
         ReDim Preserve S.Zuser(1)
-        S.Zuser(1) = 94.0
+        S.Zuser(1) = 96.0
         P3.Surfaces3D.Add(S)
         MOD_3D_Wizard.WizardDeepEX3D.GenerateLevelsAnchorsTopoWallPerimeter(3.5, 3.5, 0.5, WP, P3.Surfaces3D(P3.Surfaces3D.Count - 1), P3, AnchorOption, iW)
         P3.UpdateSupportsInModel(False)
@@ -81,14 +81,15 @@ Public Class PlanJobTests
         Assert.Equal(SP.Fx(3) / SP.S * 1.0, A2.MySupport.FxST(3), 6)
     End Sub
 
-    ' Job: the FE analysis (behind its gate) of the wizard's tieback section with the water at 95,
+    ' Job: the FE analysis (behind its gate) of the wizard's tieback section (dug to 96, tieback at
+    ' 98) with the water at 95,
     ' inside the model: the soils carry a permeability, so the wall bends and the tieback holds it.
     ' A soil given no permeability makes the heads fail, and the first stage is reported failed.
     <Fact>
     Public Sub FeAnalysisWithWaterInsideTheModelGivesWallMomentsAndSupportForces()
         Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19, .E = 30000, .v = 0.3, .C = 1},
                                           New MOD_Tiebacks.Tieback With {.Name = "Tieback 1", .Nstrands = 4, .Afree = 5.6, .Fy = 1860, .Dfix = 15})
-        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 95.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 95.0, New List(Of Double) From {98.0}, 2.5, 5.0)
         Dim DS = P3.DesignSections(0)
         DS.UseFE = True
         Dim Log As New TextBox With {.Multiline = True}
@@ -136,6 +137,23 @@ Public Class PlanJobTests
         Assert.Equal(q, QL(1), 0.01 * q)
         Assert.Equal(QL(0) + QL(1), P3.Anchors3D(1).MySupport.FxST(3), 3)
         Assert.Equal(0.75 * QL(0), W2.MyWaler.MMax, 2)
+    End Sub
+
+    ' Job: Project -> Import perimeter from file: a header line, then name, X, Y, Z rows; a last
+    ' row back on the first point closes the perimeter, and the points become new plan nodes.
+    <Fact>
+    Public Sub PerimeterImportedFromAFileClosesOnItsFirstPoint()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim n0 As Integer = P3.NODES.Length
+        Dim F As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(F, "Name" & vbTab & "X" & vbTab & "Y" & vbTab & "Z" & vbCrLf & "A" & vbTab & "0" & vbTab & "0" & vbTab & "100" & vbCrLf &
+                             "B" & vbTab & "30" & vbTab & "0" & vbTab & "100" & vbCrLf & "C" & vbTab & "30" & vbTab & "20" & vbTab & "99" & vbCrLf & "A" & vbTab & "0" & vbTab & "0" & vbTab & "100" & vbCrLf)
+        Dim PER = Project3D_Utilities.Perimeters.ImportPerimeterFromFile(F, P3)
+        Assert.False(PER.IsOpen)
+        Assert.Equal({n0, n0 + 1, n0 + 2}, PER.N1)
+        Assert.Equal("C", P3.NODES(n0 + 2).Name)
+        Assert.Equal(99.0, P3.NODES(n0 + 2).Z)
     End Sub
 
 End Class
