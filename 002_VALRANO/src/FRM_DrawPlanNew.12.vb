@@ -246,6 +246,8 @@ Partial Public Class FRM_DrawPlanNew
                 Next
             End If
         End If
+        ' the next segment starts from a fresh click, as after a perimeter
+        ClickIs = 0
         UpdateDrawing()
     End Sub
 

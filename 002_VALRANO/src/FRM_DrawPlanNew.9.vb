@@ -167,6 +167,12 @@ Partial Public Class FRM_DrawPlanNew
                     End If
                 End If
             End If
+            ' A station is edited in its own editor; it lies on its line, so it is tried first.
+            If obj.valSubStations IsNot Nothing AndAlso obj.valSubStations.Count > 0 Then
+                Dim myFrm As New FRM_SubwayStationEditor(P3.SubwayLines(obj.valSubStations(0).Index1).Stations(obj.valSubStations(0).Index2))
+                Me.Invalidate()
+                Exit Sub
+            End If
             If obj.valSubwayLines IsNot Nothing Then
                 If obj.valSubwayLines.Count > 0 Then
                     Dim myFrm As New FRM_SubwayLineEditor(P3.SubwayLines(obj.valSubwayLines(0)))

@@ -16,7 +16,7 @@ Public Class FRM_SubwayStationEditor
 
         LAB_L5.Text = LAB_L1.Text
         UpdateFRM(o)
-        ' ShowDialog blocks until OK or Cancel hides the form, so the constructor returns only
+        ' ShowDialog blocks until OK or Cancel closes the form, so the constructor returns only
         ' after editing ends, and o is changed only when OK set GetVals.
         ShowDialog()
 
@@ -90,10 +90,10 @@ Public Class FRM_SubwayStationEditor
 
     Private Sub BTNOk_Click(sender As Object, e As EventArgs) Handles BTNOk.Click
         GetVals = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BTNCancel_Click(sender As Object, e As EventArgs) Handles BTNCancel.Click
-        Me.Hide()
+        Me.Close()
     End Sub
 End Class

@@ -18,9 +18,13 @@ Public Class FormMainNew
         PlanView = New FRM_DrawPlanNew(nDesignSection, True)
         PlanView.Dock = DockStyle.Fill
         SPLIT_Main.Panel1.Controls.Add(PlanView)
-        ' The plan's commands open dialogs on a click: enable the window again after them, as after the menu entries.
+        ' The plan's commands open dialogs on a click or on Enter in its command box, its items' editors on a double click: enable the window again after them, as after the menu entries.
         AddHandler PlanView.MouseClick, AddressOf PlanClicked
+        AddHandler PlanView.MouseDoubleClick, AddressOf PlanClicked
+        AddHandler PlanView.KeyDown, Sub(s, e) PlanClicked(s, Nothing)
+        AddHandler PlanView.MTXT_Command.KeyDown, Sub(s, e) PlanClicked(s, Nothing)
         If PlanView.GMP IsNot Nothing Then AddHandler PlanView.GMP.MouseClick, AddressOf PlanClicked
+        If PlanView.GMP IsNot Nothing Then AddHandler PlanView.GMP.MouseDoubleClick, AddressOf PlanClicked
         BuildMenu()
         LBL_Status.Text = GeneralLicStatus
         ShowSection()
