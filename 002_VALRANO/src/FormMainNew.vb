@@ -18,6 +18,13 @@ Public Class FormMainNew
         PlanView = New FRM_DrawPlanNew(nDesignSection, True)
         PlanView.Dock = DockStyle.Fill
         SPLIT_Main.Panel1.Controls.Add(PlanView)
+        ' The plan's commands open dialogs on a click or on Enter in its command box, its items' editors on a double click: enable the window again after them, as after the menu entries.
+        AddHandler PlanView.MouseClick, AddressOf PlanClicked
+        AddHandler PlanView.MouseDoubleClick, AddressOf PlanClicked
+        AddHandler PlanView.KeyDown, Sub(s, e) PlanClicked(s, Nothing)
+        AddHandler PlanView.MTXT_Command.KeyDown, Sub(s, e) PlanClicked(s, Nothing)
+        If PlanView.GMP IsNot Nothing Then AddHandler PlanView.GMP.MouseClick, AddressOf PlanClicked
+        If PlanView.GMP IsNot Nothing Then AddHandler PlanView.GMP.MouseDoubleClick, AddressOf PlanClicked
         BuildMenu()
         LBL_Status.Text = GeneralLicStatus
         ' The section drawing is made once; ShowSection imports the project into it again and renders it.
@@ -35,6 +42,10 @@ Public Class FormMainNew
         AddHandler PIC_Section.Paint, AddressOf Section_PaintResults
         AddHandler PlanView.TBC_Stages.SelectedIndexChanged, AddressOf PlanStage_Changed
         ShowSection()
+    End Sub
+
+    Private Sub PlanClicked(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If Not IsDisposed Then Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
     End Sub
 
     ''' <summary>
@@ -135,8 +146,7 @@ Public Class FormMainNew
                                                   End Sub)
         Entry(MenuSection, "FE mesh settings...", Sub()
                                                       Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
-                                                      Dim Coarse As Integer = 2, Algo As Integer = 0, RefDX As Double = -1
-                                                      Dim F As New MeshProperties(Coarse, Algo, DS.FE_RefineMeshSurfaces, RefDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
+                                                      Dim F As New MeshProperties(DS.FE_MeshCoarseness, DS.FE_SolverAlgorithm, DS.FE_RefineMeshSurfaces, DS.FE_MeshRefineDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
                                                   End Sub)
         Entry(MenuSection, "Tunnels of the section...", Sub()
                                                            For Each T As MOD_Tunnels.TunnelInstance In Project3D.DesignSections(nDesignSection).TunnelInstances
@@ -155,6 +165,14 @@ Public Class FormMainNew
         Entry(MenuProject, "Perimeter points...", Sub()
                                                       Dim F As New FRM_3DPerimeterWiz(Project3D.Perimeters3D(0), True)
                                                   End Sub)
+        Entry(MenuProject, "Import perimeter from file...", Sub()
+                                                                ' a header line, then name, X, Y, Z (or X, Y, Z) separated by tabs
+                                                                Using D As New OpenFileDialog With {.Filter = "Perimeter points (*.txt)|*.txt|All files (*.*)|*.*"}
+                                                                    If D.ShowDialog() <> DialogResult.OK Then Exit Sub
+                                                                    Dim PER = MOD_3D_Project.Project3D_Utilities.Perimeters.ImportPerimeterFromFile(D.FileName, Project3D)
+                                                                    If PER IsNot Nothing Then Project3D.Perimeters3D.Add(PER)
+                                                                End Using
+                                                            End Sub)
         Entry(MenuProject, "3D perimeters...", Sub()
                                                    Dim F As New FRM_3DPerimeters(0)
                                                End Sub)
