@@ -127,7 +127,10 @@ Partial Public Class FRM_ConcreteSectionsOld
         W1.Type = DRP_Type.Tag
         W1.RebarMatIndex = CBX_RebarMat.SelectedIndex
         W1.ConcMatIndex = CBX_ConcMat.SelectedIndex
-        W1.A = CDbl(TXT_Afix.Text)
+        ' A rectangle's width is the web box (the flange box is hidden), and the gross area follows the
+        ' dimensions (the area box is only shown).
+        If W1.Type = ConcreteSectionType.Rectangle Then W1.Bf = W1.Tw
+        W1.A = W1.Return_Area(False, GeneralInfo)
         W1.RStop(0).C = CDbl(TXT_C.Text)
         W1.RSbot(0).C = CDbl(TXT_C.Text)
         ' Side rebar sets may be absent, so they are updated only when present.
@@ -224,11 +227,11 @@ Partial Public Class FRM_ConcreteSectionsOld
     Private Sub Check_Number_of_stirrup_legs(ByRef S As MOD_ConcreteSections.ConcreteSection)
         Dim n As Integer
 
-        ' Only rectangular columns are checked. The larger of width and depth picks the leg count:
+        ' Only rectangular columns are checked. The larger of width and depth, in metres, picks the leg count:
         ' below 0.31 gives 2, 0.31 to 0.46 inclusive gives 3, above 0.46 gives 4. For example, Tw
-        ' 0.30 and H 0.40 give A = 0.40, so 3 legs.
+        ' 30 and H 40 (cm) give A = 0.40, so 3 legs.
         If S.IsColumn And (S.Type = 0) Then
-            Dim A As Double = Math.Max(S.Tw, S.H)
+            Dim A As Double = Math.Max(S.Tw, S.H) * UnitConvert(GeneralInfo.UnitSystem - 1).Dx / UnitConvert(eUNIT_SYSTEM.SI - 1).Dx / 100
             Select Case A
                 Case Is < 0.31
                     n = 2
