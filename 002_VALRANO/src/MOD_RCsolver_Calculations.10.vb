@@ -130,6 +130,10 @@ Partial Module MOD_RCsolver_Calculations
                 B_st = Return_B_st(MyCE)
 
                 Fyd = Return_Fyd(MyCode, MyCE, MyCode.gSteel, myI)
+                ' ACI 318 takes no partial factors, so the charts' strengths carry phi: the compression member's
+                ' (spiral or tied) under axial compression, the bending one without.
+                Dim Phi As Double = If(Ned > 0, If(.IsSpiral, MyCode.FaSpriral, MyCode.Fa), MyCode.Fb)
+                If MyCode.IsACI Then Fcd *= Phi : Fyd *= Phi
                 fc = .Fc
                 Fy = .Fy
                 d_div_h = Return_d_div_h(MyCE, h, tempS, Version_Show_Equations, MyXML)
@@ -141,7 +145,7 @@ Partial Module MOD_RCsolver_Calculations
                 mmy_col = Return_mmy_col(MyCE, Mey, b, h, Fcd, tempS, Version_Show_Equations, MyXML, myI)
                 mmz_col = Return_mmz_col(MyCE, Mez, b, h, Fcd, tempS, Version_Show_Equations, MyXML, myI)
                 '   Determine  ω
-                found = Return_Graph_Omega(MyCE, Column_Reinf_Type, mmy_col, mmz_col, -v_col, d_div_h, r_graph, tempS)
+                found = Return_Graph_Omega(MyCE, Column_Reinf_Type, mmy_col, mmz_col, -v_col, d_div_h, r_graph, tempS, myI)
                 ' When no omega is found, As_req keeps whatever value it had on entry, no min/max
                 ' limits are applied, and Resulted is set to False.
                 If Not found Then

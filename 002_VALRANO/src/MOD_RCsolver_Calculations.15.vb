@@ -334,7 +334,7 @@ Partial Module MOD_RCsolver_Calculations
 
             For huge_i = 0 To maxis
                 ' The chart lookup receives the axial ratio with its sign reversed.
-                Ok = Return_Graph_Omega(MyCE, Column_Reinf_Type, mmY(huge_i), mmZ(huge_i), -v, d_divh, Omega(huge_i), S_begin_T)
+                Ok = Return_Graph_Omega(MyCE, Column_Reinf_Type, mmY(huge_i), mmZ(huge_i), -v, d_divh, Omega(huge_i), S_begin_T, MyI)
                 ' The loop stops at the first combination the chart cannot resolve. Resulted is
                 ' only ever set to False here, so the caller must set it to True beforehand.
                 If Not Ok Then
@@ -550,7 +550,7 @@ Partial Module MOD_RCsolver_Calculations
             mmZ = Return_mmz_col(MyCE.Sections(MRD_norm_loc), M_load_Zdir, dimen1, dimen2, fcd, TempS, Version_Show_Equations, MyXML, MyI)
 
             '
-            Ok = Return_Graph_Omega(MyCE.Sections(MRD_norm_loc), MyCE.Column_Reinf_Type, mmY, mmZ, -v, d_divh, Omega_New, TempS)
+            Ok = Return_Graph_Omega(MyCE.Sections(MRD_norm_loc), MyCE.Column_Reinf_Type, mmY, mmZ, -v, d_divh, Omega_New, TempS, MyI)
 
             If Not Ok Then
                 Resulted = False

@@ -275,7 +275,7 @@ Partial Module MOD_RCsolver_Calculations
 
 		End Function
 
-		Public Function Return_Graph_Omega(ByRef Myce As ConcreteSection, ByRef Reinf_Type As Integer, ByRef mmy As Double, ByRef mmz As Double, ByRef v As Double, ByRef D_H As Double, ByRef Omega As Double, ByRef tempS As String) As Boolean
+		Public Function Return_Graph_Omega(ByRef Myce As ConcreteSection, ByRef Reinf_Type As Integer, ByRef mmy As Double, ByRef mmz As Double, ByRef v As Double, ByRef D_H As Double, ByRef Omega As Double, ByRef tempS As String, ByRef MyI As ProjectInformation) As Boolean
 
 			Dim TEMPgraph As System.Drawing.Image
 
@@ -306,10 +306,10 @@ Partial Module MOD_RCsolver_Calculations
 
 			If Myce.Type = 4 Then
 				path_diag = IO.Path.Combine(path_diag, "Circular")
-				' Fy is rounded to a whole number first, and everything above 400 uses the S500
+				' Fy in MPa is rounded to a whole number first, and everything above 400 uses the S500
 				' files. Math.Round rounds halves to even, so 400.5 becomes 400 and still uses
 				' S400.
-				Select Case Math.Round(Myce.Fy, 0)
+				Select Case Math.Round(Myce.Fy * UnitConvert(MyI.UnitSystem - 1).FC / UnitConvert(eUNIT_SYSTEM.SI - 1).FC, 0)
 					Case Is <= 400
 						path_diagSYM = IO.Path.Combine(path_diag, "Col_S400.BMP")
 						path_diag_param = IO.Path.Combine(path_diag, "Circular_S400.XML")

@@ -458,12 +458,13 @@ Partial Module MOD_RCsolver_Calculations
 
 
             PassConcreteCodeSettings(ConcreteCodes(CurrentConcreteCode), CurrentConcreteCode)
-            Code_Selected_Str = Code_Selected_EC2_Str
+            ' The report header names the code that runs (CurrentConcreteCode).
+            Code_Selected_Str = If(ConcreteCodes(CurrentConcreteCode).IsEC2, Code_Selected_EC2_Str, ConcreteCodes(CurrentConcreteCode).Name)
 
             ' National_Annex_Selected uses the Code_* numbering (Greek EC2 = 21), not the
             ' Code_Selected_* family numbering.
             National_Annex_Selected = Code_EC2_Greek
-            National_Annex_Selected_Str = Greek_Annex_Str
+            National_Annex_Selected_Str = If(CurrentConcreteCode = Code_EC2_Greek, Greek_Annex_Str, If(ConcreteCodes(CurrentConcreteCode).IsEC2, ConcreteCodes(CurrentConcreteCode).Name, "-"))
 
             Irreg_InPlan = False
             Irreg_InElevation = False
