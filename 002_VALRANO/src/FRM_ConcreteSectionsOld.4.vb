@@ -237,6 +237,9 @@ jmp1:
         If DetailSec(n) Is Nothing Then
             DetailSec(n) = New ConcreteDetailedSection
         End If
+        ' An edited dimension gives the section its gross area (a rectangle's width is its web width).
+        If MyC1(n).Type = ConcreteSectionType.Rectangle Then MyC1(n).Bf = MyC1(n).Tw
+        MyC1(n).A = MyC1(n).Return_Area(False, GeneralInfo)
         DetailSec(n).SetFromConcreteSection(MyC1(n), 0.0R, norm, False, False, 0, isBeam, MyRCsolver.GeneralMode)
         PIC_Draw1.Invalidate()
     End Sub

@@ -20,7 +20,7 @@ Public Class RcSolverRuleTests
 
     <Fact>
     Public Sub EditorKeepsTheAreaOfTheEditedColumnAndAsksNoLegsForIt()
-        ' The two 40 x 40 columns with 3 legs, the first widened to 45 in the editor: A = 45 * 40 = 1800 cm2 (so the ACI
+        ' The two 40 x 40 columns with 3 legs, the first widened to 45 in the editor before the second is chosen: A = 45 * 40 = 1800 cm2 (so the ACI
         ' minimum is 18 cm2), and 0.45 m asks for 3 legs, so the editor asks nothing.
         Dim P3 = NewRcProject()
         P3.DesignSections = {New MOD_DesignSectionClass.DesignSection}
@@ -36,7 +36,10 @@ Public Class RcSolverRuleTests
                                         If F.Visible Then Asked = F.Text : F.Close()
                                     ElseIf E.Visible AndAlso Not Shown Then
                                         Shown = True
+                                        E.TXT_Bw.Focus()
                                         E.TXT_Bw.Text = "45"
+                                        E.LST_ConcreteSections.Focus()
+                                        E.LST_ConcreteSections.SelectedIndex = 1
                                         E.BTNOk.PerformClick()
                                     End If
                                 Next
