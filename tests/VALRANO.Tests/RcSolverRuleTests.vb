@@ -20,8 +20,9 @@ Public Class RcSolverRuleTests
 
     <Fact>
     Public Sub EditorKeepsTheAreaOfTheEditedColumnAndAsksNoLegsForIt()
-        ' The two 40 x 40 columns with 3 legs, the first widened to 45 in the editor before the second is chosen: A = 45 * 40 = 1800 cm2 (so the ACI
-        ' minimum is 18 cm2), and 0.45 m asks for 3 legs, so the editor asks nothing.
+        ' The two 40 x 40 columns with 3 legs, the first widened to 45 in the editor before the second is
+        ' chosen: A = 45 * 40 = 1800 cm2 (so the ACI minimum is 18 cm2), and 0.45 m asks for 3 legs, so the
+        ' editor asks nothing (centimetres against metre limits asked for 4).
         Dim P3 = NewRcProject()
         P3.DesignSections = {New MOD_DesignSectionClass.DesignSection}
         For Each C As ConcreteSection In MOD_ConcreteElements.Sections_Columns
