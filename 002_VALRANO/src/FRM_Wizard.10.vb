@@ -31,6 +31,10 @@ Partial Public Class FRM_Wizard
                 DrvType = 2
             Case 3
                 DrvType = 60
+            Case 5, 6 ' German EAB (method 10)
+                DrvType = 78
+            Case 7 ' WMATA (method 11)
+                DrvType = 79
         End Select
 
         DS.UseSprings = UseParatieB
@@ -478,6 +482,9 @@ Partial Public Class FRM_Wizard
                             ' stage is swallowed so the other stages still run.
                             If DS.Supports(k).IsActive(Iacts) Then
                                 MOD_DeepCommandCenter.DeepCommandCenters.Update_Calc_CommandNewDS(DS, Iacts, DrvType, True, 0, False, False, 0, 0)
+                                ' the driving pressures of the choice (calculation method 1000 + DrvType); WMATA with its beam analysis
+                                Call New MOD_DeepCommandCenter.DeepCommandCenters().Apply_CalculationMethod(1000 + DrvType, DS, Iacts, Iacts)
+                                If DrvType = 79 Then DS.Staging(0).S(Iacts).WallBeamAnalysisType = 4
 
                                 Exit For
                             End If

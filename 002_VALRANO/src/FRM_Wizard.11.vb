@@ -37,6 +37,10 @@ Partial Public Class FRM_Wizard
                 PCODE = 3
             Case Is = 2
                 PCODE = 2
+            Case 5, 6 ' German EAB (method 10)
+                PCODE = 78
+            Case 7 ' WMATA (method 11)
+                PCODE = 79
         End Select
         '   ------------------------------------------------------------------------
         DS.UseSprings = UseParatie
@@ -324,6 +328,9 @@ Partial Public Class FRM_Wizard
                                                                 False, _
                                                                 0, _
                                                                 0)
+                                    ' the driving pressures of the choice (calculation method 1000 + PCODE); WMATA with its beam analysis
+                                    Call New MOD_DeepCommandCenter.DeepCommandCenters().Apply_CalculationMethod(1000 + PCODE, DS, i, i)
+                                    If PCODE = 79 Then DS.Staging(0).S(i).WallBeamAnalysisType = 4
                                     Exit For
                                 End If
                             Next

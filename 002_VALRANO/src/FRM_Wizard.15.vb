@@ -54,6 +54,10 @@ Partial Public Class FRM_Wizard
                 nSclass = 3
             Case 2  'MLR
                 nSclass = 2
+            Case 5, 6 ' German EAB (method 10)
+                nSclass = 78
+            Case 7 ' WMATA (method 11)
+                nSclass = 79
 
         End Select
 
@@ -121,6 +125,9 @@ Partial Public Class FRM_Wizard
             STinf = DS.Staging(0).S(0)
 
             STinf.SetDefaultStageMethods(DS, 0, 0)
+            ' the driving pressures of the choice (calculation method 1000 + nSclass); WMATA with its beam analysis
+            Call New MOD_DeepCommandCenter.DeepCommandCenters().Apply_DrivingPressureMethods(STinf, 1000 + nSclass)
+            If nSclass = 79 Then STinf.WallBeamAnalysisType = 4
 
             ' Stage 0 always leaves this block with at least one basal FS method; an empty list
             ' gets one using the VarAa equation.

@@ -101,7 +101,7 @@ Partial Public Class FRM_Wizard
     ''' = 95. Any conversion error is swallowed and the row is left as it was.
     ''' </summary>
     Private Sub DGR__CellValidated(ByVal sender As Object, _
-                                   ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+                                   ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGR.CellValidated
         Dim row As Integer
         Dim col As Integer
         Dim S As String

@@ -548,6 +548,8 @@ SC2:                    'Reset Support arrays if required.
                             ' JUNE 5, 2006
                             If bPreWarned = False Then
                                 bPreWarned = True
+                                ' the standard warnings table, in the section's units
+                                MOD_Warnings.SetStandardWarnings(StandardWarnings, DS.ProjectInfo.UnitSystem, UnitConvert, LangNumber)
                                 PerformPreWarningTests(DS, StandardWarnings, DSindex, True, P3)
 
                             End If
@@ -1049,6 +1051,11 @@ CalcComplete:
 
                 Try
                     MOD_Warnings.PerformPostAnalysisWarningChecks(DS, DS.MyWarnings, StandardWarnings, DSindex, P3)
+                    If MyScratch IsNot Nothing Then
+                        For Each Wn As MOD_Warnings.Warning In DS.MyWarnings
+                            MyScratch.WriteMSG("    Warning " & Wn.BaseID & ": " & Wn.Subject & ". " & Wn.Description & ", value " & Wn.Value & " (limit " & Wn.ValueRec & "). " & Wn.Recommend)
+                        Next
+                    End If
                 Catch ex As Exception
 
                 End Try

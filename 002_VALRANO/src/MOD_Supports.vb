@@ -381,7 +381,7 @@ Module MOD_Supports
                     If S.Index < 0 OrElse S.Index >= P3.HydraulicStruts.Count Then Exit Sub
                     MOD_SteelBeams.Check_Steel_Strut(MyN, BC, L, S, P3.HydraulicStruts(S.Index).MainStrutSection, C, False, False, LL, MyI.UnitSystem, 0, MyI, C.IsService, DS, XML, XML Is Nothing, FS)
                 Case 2
-                    If S.Index < 0 OrElse S.Index >= P3.TimberStrutSections.Count OrElse MOD_TimberDesign.TimberCodes.Count = 0 Then Exit Sub
+                    If S.Index < 0 OrElse S.Index >= P3.TimberStrutSections.Count Then Exit Sub
                     Dim T As MOD_TimberSections.TimberSection = P3.TimberStrutSections(S.Index)
                     If P3.Timber Is Nothing OrElse T.TimbMatIndex < 0 OrElse T.TimbMatIndex > P3.Timber.GetUpperBound(0) Then Exit Sub
                     Dim TC As MOD_TimberDesign.TimberDesignCode = MOD_TimberDesign.TimberCodes(Math.Max(0, Math.Min(DS.TimberCodeIndex, MOD_TimberDesign.TimberCodes.Count - 1)))

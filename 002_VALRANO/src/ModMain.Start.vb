@@ -44,6 +44,7 @@ Partial Module ModMain
         P3.UpdateAllInModel(True)
         nDesignSection = 0
         MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        MOD_TimberDesign.SetUpTimberDesignCodes()
         MOD_Geogrids.GeoGrids = {New MOD_Geogrids.GeoGrid}
         MOD_Geogrids.Geotextiles = {New MOD_Geogrids.Geotextile}
 

@@ -721,6 +721,24 @@ Partial Module ModMain
         End Try
         Dim F As Double = 0, Cs As Double = 0, Cg As Double = 0
         If Active Then
+            ' The checks of the support fill its capacities: a tieback's tendon and pull-out, a strut's section.
+            Dim SN As New MOD_Supports.Support_New
+            Select Case CInt(Sp.Type)
+                Case MOD_Supports.SupportType.Tieback
+                    Dim RfR As Double = 1, RstR As Double = 1, FusLK As Double = 1
+                    Dim St As Stage = DS.Staging(0).S(Math.Min(MyN, DS.GetNumberOfStages))
+                    ' as the 3D tiebacks: a failure while reading the soil-code factors leaves them at 1
+                    Try
+                        If St.UseMultipleCodes Or St.SoilCode_Use Then
+                            RfR = TempUserCode.S(0).F_Qskin
+                            FusLK = TempUserCode.PileR(2).GammaB(0) : RstR = TempUserCode.PileR(2).GammaST(0)
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    SN.PerformTiebackChecks(Sp, CInt(Sp.Index), MyN, DS, RfR, TempUserCode, False, 1.0#, RstR, FusLK, MyWall, MySoils, MyB, UseCustomLineMode, "", "", EchoS, P3)
+                Case MOD_Supports.SupportType.Strut, MOD_Supports.SupportType.Raker
+                    SN.PerformStrutSTRchecks(Sp, MyN, CInt(Sp.Index), DS, False, 1.0#, P3)
+            End Select
             F = Math.Abs(CDbl(Sp.Fx(MyN)))
             Dim Ps As Double = CDbl(Sp.PallSTR(MyN)), Pg As Double = CDbl(Sp.PallGEO(MyN))
             If Ps > 0 Then Cs = F / Ps

@@ -1,0 +1,99 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+''' <summary>The checks of the 2D analysis: support capacities, warnings, the wizard's pressure methods.</summary>
+Public Class AnalysisChecksTests
+
+    Private Shared Function Analyze(ByVal P3 As MOD_3D_Project.Project3D_Deep) As DesignSection
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Return DS
+    End Function
+
+    ' Job: support checks (tieback). The wizard's section (ground 100, dig to 94, tieback at 97) with
+    ' a strand tieback of Fy 186 kN/cm2, a 15 cm grout body on a bond of 100 kPa and FSgeo 2. The
+    ' structural capacity is the tendon's with the ASD factor of the support steel code (AISC 2005
+    ' ASD, 0.6): 0.6 x Fy x Afree x 0.1 (kN/cm2 to kN per cm2 of area ... as ConvFY); the pull-out
+    ' capacity is pi x 0.15 m x 100 kPa x Lfix 8 m = 376.99 kN, allowable 188.50 kN; each ratio is
+    ' the tieback force over its allowable capacity.
+    <Fact>
+    Public Sub WizardTiebackGetsStructuralAndGeotechnicalRatios()
+        Dim TB As New MOD_Tiebacks.Tieback With {.Name = "Tieback 1", .Type = 0, .Nstrands = 4, .Afree = 5.6, .Fy = 186.0,
+                                                 .Dfix = 15, .IsPressured = True, .Pressure = 100, .FSgeo = 2}
+        Dim P3 = TestProjects.SandProject(TB:=TB)
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 90.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Dim DS As DesignSection = Analyze(P3)
+
+        Dim SP As MOD_Supports.Support = DS.Supports(0), T = P3.Tiebacks(0), n As Integer = DS.GetNumberOfStages
+        Assert.True(SP.IsActive(n))
+        Dim Fall As Double = 0.6 * T.Fy * T.Afree * 0.1
+        Assert.Equal(Fall, SP.PallSTR(n), 6)
+        Assert.Equal(Math.PI * 0.15 * 100 * 8, SP.PultGEO(n), 6)
+        Assert.Equal(188.5, SP.PallGEO(n), 2)
+        Dim F As Double = Math.Abs(SP.Fx(n))
+        Assert.True(F > 1.0)
+        Assert.Equal(Math.Round(F / Fall, 3), SP.StressCheckSTR(n), 6)
+        Assert.Equal(Math.Round(F / (Math.PI * 0.15 * 100 * 8 / 2), 3), SP.StressCheckGEO(n), 6)
+    End Sub
+
+    ' Job: support checks (steel strut). The wizard's strutted section (dig 6, width 10) with a
+    ' W360X72 strut (A 90.968 cm2, ry 4.8514 cm) of steel 345 MPa, E 200,000 MPa, free length 9.5:
+    ' KL/r = 950 / 4.8514 = 195.8 > 4.71 sqrt(E / Fy), so Fcr = 0.877 pi^2 E / (KL/r)^2 = 45.15 MPa
+    ' and the ASD capacity (AISC 2005 ASD) is Fcr A / 1.67 = 245.9 kN; the ratio is the strut force
+    ' over it.
+    <Fact>
+    Public Sub WizardStrutGetsTheAxialCapacityOfItsSection()
+        Dim P3 = TestProjects.SandProject()
+        Dim BM As New MOD_SteelBeams.SteelBeam
+        Assert.True(MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W360X72", BM, True, 2, True))
+        P3.Struts(0).BM = BM
+        Dim Wiz As New FRM_Wizard(0, 6.0, 1, 1, False, 10.0)
+        Dim DS As DesignSection = Analyze(P3)
+
+        Dim SP As MOD_Supports.Support = DS.Supports(0), n As Integer = DS.GetNumberOfStages
+        Assert.Equal(9.5, SP.Lfree, 6)
+        Dim KLr As Double = SP.Lfree * 100 / BM.rY
+        Dim Pall As Double = 0.877 * Math.PI ^ 2 * 200000.0 / KLr ^ 2 * BM.A / 10 / 1.67
+        Assert.Equal(245.9, Pall, 1)
+        Assert.Equal(Pall, SP.PallSTR(n), 1)
+        Dim F As Double = Math.Abs(SP.Fx(n))
+        Assert.True(F > 1.0)
+        Assert.Equal(F / SP.PallSTR(n), SP.StressCheckSTR(n), 3)
+    End Sub
+
+    ' Job: the standard warnings. A sand of phi 65 and total unit weight 40 kN/m3 is above the
+    ' table's safe ranges (45 deg, 23 kN/m3): the analysis gives warnings 26 and 35 with the soil's
+    ' values; the plain sand of phi 32 gives neither.
+    <Fact>
+    Public Sub SoilOutsideTheSafeRangesIsWarned()
+        Dim P3 = TestProjects.SandProject()
+        Dim DS As DesignSection = Analyze(P3)
+        Assert.DoesNotContain(DS.MyWarnings, Function(W) W.BaseID = 26 Or W.BaseID = 35)
+
+        P3 = TestProjects.SandProject(Sand:=New MODsoils.Soil With {.Name = "Dense", .FR = 65, .Gt = 40, .Gd = 19})
+        DS = Analyze(P3)
+        Dim W26 = DS.MyWarnings.Single(Function(W) W.BaseID = 26)
+        Assert.Equal("65", W26.Value)
+        Assert.Contains("Dense", W26.Description)
+        Assert.Equal("40", DS.MyWarnings.Single(Function(W) W.BaseID = 35).Value)
+    End Sub
+
+    ' Job: the wizard's pressure choices. "German EAB (From active pressures)" gives the stages with
+    ' a support the EAB method (10); "WMATA" the WMATA pressures (11) with the WMATA beam analysis (4).
+    <Fact>
+    Public Sub WizardEabAndWmataChoicesReachTheStages()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 90.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim n As Integer = DS.GetNumberOfStages
+        Wiz.CBX_Classical.SelectedIndex = 5
+        Wiz.GenerateMyWizardModel()
+        Assert.Equal(10, DS.Staging(0).S(n).Drive_PressureMethod)
+        Wiz.CBX_LEM_BeamSupportAnalysis.SelectedIndex = 6 ' the WMATA beam analysis, so the choice asks nothing
+        Wiz.CBX_Classical.SelectedIndex = 7
+        Wiz.GenerateMyWizardModel()
+        Assert.Equal(11, DS.Staging(0).S(n).Drive_PressureMethod)
+        Assert.Equal(4, DS.Staging(0).S(n).WallBeamAnalysisType)
+    End Sub
+
+End Class
