@@ -2,7 +2,7 @@
 ''' Results of one statistical (Monte Carlo) iteration of a stage: extreme wall moments, shears,
 ''' displacements, support reactions and safety factors.
 ''' </summary>
-Public Class DEEP_Statistic
+Public Structure DEEP_Statistic
     Public nI As Integer
     Public SpringHasFailed As Boolean
     Public Mmax As Double
@@ -18,4 +18,4 @@ Public Class DEEP_Statistic
     Public FSrot As Double
     Public FSslope As Double
     Public FSbasal As Double
-End Class
+End Structure

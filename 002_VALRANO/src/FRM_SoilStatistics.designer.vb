@@ -73,6 +73,7 @@ Partial Class FRM_SoilStatistics
         Me.BTNCancel = New System.Windows.Forms.Button()
         Me.BTNOk = New System.Windows.Forms.Button()
         Me.Button1 = New System.Windows.Forms.Button()
+        Me.CHK_STAT_Use = New System.Windows.Forms.CheckBox()
         Me.ErrorProvider1 = New System.Windows.Forms.ErrorProvider(Me.components)
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.FormFrameSkinner1 = New Elegant.Ui.FormFrameSkinner()
@@ -604,7 +605,18 @@ Partial Class FRM_SoilStatistics
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(213, Byte), Integer), CType(CType(228, Byte), Integer), CType(CType(242, Byte), Integer))
-        Me.ClientSize = New System.Drawing.Size(434, 309)
+        '
+        'CHK_STAT_Use
+        '
+        Me.CHK_STAT_Use.AutoSize = True
+        Me.CHK_STAT_Use.Location = New System.Drawing.Point(93, 314)
+        Me.CHK_STAT_Use.Name = "CHK_STAT_Use"
+        Me.CHK_STAT_Use.Size = New System.Drawing.Size(330, 17)
+        Me.CHK_STAT_Use.TabIndex = 14
+        Me.CHK_STAT_Use.Text = "Monte Carlo analysis of the current design section"
+        Me.CHK_STAT_Use.UseVisualStyleBackColor = True
+        Me.ClientSize = New System.Drawing.Size(434, 337)
+        Me.Controls.Add(Me.CHK_STAT_Use)
         Me.Controls.Add(Me.Button1)
         Me.Controls.Add(Me.BTNCancel)
         Me.Controls.Add(Me.BTNOk)
@@ -678,6 +690,7 @@ Partial Class FRM_SoilStatistics
     Friend WithEvents BTNCancel As System.Windows.Forms.Button
     Friend WithEvents BTNOk As System.Windows.Forms.Button
     Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents CHK_STAT_Use As System.Windows.Forms.CheckBox
     Friend WithEvents ErrorProvider1 As System.Windows.Forms.ErrorProvider
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents Label15 As System.Windows.Forms.Label

@@ -58,8 +58,11 @@ Public Class FRM_SoilStatistics
         Catch ex As Exception
         End Try
         ' The constructor itself shows the dialog modally, so New() returns only after OK or
-        ' Cancel has hidden the form. Any reading of MySoils or Project3D by the caller happens
+        ' Cancel has closed the form. Any reading of MySoils or Project3D by the caller happens
         ' after that.
+        ' the Monte Carlo analysis of the current design section (a project without sections has none)
+        CHK_STAT_Use.Enabled = Project3D.DesignSections IsNot Nothing AndAlso nDesignSection >= 0 AndAlso nDesignSection <= Project3D.DesignSections.GetUpperBound(0)
+        If CHK_STAT_Use.Enabled Then CHK_STAT_Use.Checked = Project3D.DesignSections(nDesignSection).STAT_Use
         ShowDialog()
 
 
@@ -797,24 +800,25 @@ Public Class FRM_SoilStatistics
                 ' are written back.
                 Project3D.DesignSections(0).Staging(0).S(0).IsCalculated = False
             Else
-                ' Choosing Cancel in the message box hides the form without calling GetSoilStats,
+                ' Choosing Cancel in the message box closes the form without calling GetSoilStats,
                 ' so no edits reach Project3D.
-                Me.Hide()
+                Me.Close()
                 Exit Sub
             End If
         End If
 
         GetSoilStats(1)
+        If CHK_STAT_Use.Enabled Then Project3D.DesignSections(nDesignSection).STAT_Use = CHK_STAT_Use.Checked
 
-        Me.Hide()
+        Me.Close()
 
     End Sub
 
     ''' <summary>
-    ''' Hides without calling GetSoilStats.
+    ''' Closes without calling GetSoilStats.
     ''' </summary>
     Private Sub BTNCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BTNCancel.Click
-        Me.Hide()
+        Me.Close()
     End Sub
 
     ''' <summary>

@@ -116,6 +116,8 @@ Partial Module MOD_Walls
     ''' </summary>
     Public Sub CopyWall(ByRef W1 As MOD_WallTemplate.WallResults, ByRef W2 As MOD_WallTemplate.WallResults, ByRef MyNST As Integer, ByRef DoCopyName As Boolean, ByRef DoCopyResults As Boolean, ByRef DoCopyCoordinates As Boolean, ByRef DoCopyPressures As Boolean, ByRef DoCopySprings As Boolean, ByRef DS As DesignSection, ByRef CopyRTwall As Boolean, ByRef RTwindex As Integer, ByRef DoCopySettings As Boolean, ByRef DoCopyFriction As Boolean, ByRef CopyRestrains As Boolean, ByRef Windex As Integer, ByRef CopyActive As Boolean, Optional ByVal CopyID As Boolean = False, Optional ByVal CopyTag As Boolean = False)
 
+        ' W2 is ByRef, so a wall created here replaces the caller's Nothing.
+        If W2 Is Nothing Then W2 = New MOD_WallTemplate.WallResults
         ' These five fields are copied whatever the flags say.
         W2.x = W1.x : W2.S = W1.S : W2.Spass = W1.Spass : W2.Sact = W1.Sact : W2.BMSTL_Check = W1.BMSTL_Check
 

@@ -490,7 +490,7 @@ Module MODsoils
     ''' mean − LIMmD·STD and mean + LIMmU·STD. The results go to SoilsOut. Mode other than 0
     ''' copies the means.
     ''' </summary>
-    Public Sub SOIL_AllSoilsStatistical(ByRef SoilsOut() As Soil, ByRef SoilsIn() As Soil, ByVal Mode As Integer)
+    Public Sub SOIL_AllSoilsStatistical(ByRef SoilsIn() As Soil, ByRef SoilsOut() As Soil, ByVal Mode As Integer)
         If SoilsIn Is Nothing OrElse SoilsOut Is Nothing Then Exit Sub
         For i As Integer = 0 To Math.Min(SoilsIn.GetUpperBound(0), SoilsOut.GetUpperBound(0))
             Dim S As Soil = SoilsIn(i)

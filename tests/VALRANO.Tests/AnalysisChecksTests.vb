@@ -96,4 +96,27 @@ Public Class AnalysisChecksTests
         Assert.Equal(4, DS.Staging(0).S(n).WallBeamAnalysisType)
     End Sub
 
+    ' Job: Monte Carlo analysis, behind the demo gate (the licensed copy here). The sand's friction
+    ' angle varies (32 deg, standard deviation 3 deg, within 2 deviations): five sampled passes of
+    ' the wizard's tieback section each record the extreme wall moment of every stage, so the last
+    ' stage has a mean moment and a spread, and the confidence level is set from them.
+    <Fact>
+    Public Sub MonteCarloGivesEachStageAMeanAndSpread()
+        ModMain.VersionDemo = False
+        Dim Sand As New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19, .UseInVariation = True, .VAR_FR = True, .STD_Fr = 3, .LIMmD_Fr = 2, .LIMmU_Fr = 2}
+        Dim P3 = TestProjects.SandProject(Sand:=Sand)
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 90.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        P3.DesignSections(0).STAT_Use = True
+        P3.DesignSections(0).STAT_nITER = 5
+        Dim DS As DesignSection = Analyze(P3)
+
+        Dim ST = DS.Staging(0).S(DS.GetNumberOfStages)
+        Assert.Equal(5, ST.STAT.Length)
+        Dim M = ST.STAT.Select(Function(X) Math.Max(Math.Abs(X.Mmax), Math.Abs(X.Mmin))).ToList
+        Dim Mean As Double = M.Average, Spread As Double = Math.Sqrt(M.Sum(Function(X) (X - Mean) ^ 2) / (M.Count - 1))
+        Assert.True(Mean > 1.0)
+        Assert.True(Spread > 0.01 * Mean, "mean " & Mean & ", spread " & Spread)
+        Assert.True(Math.Max(Math.Abs(ST.STAT_ConfidenceParameters.Mmax), Math.Abs(ST.STAT_ConfidenceParameters.Mmin)) > 0)
+    End Sub
+
 End Class
