@@ -112,8 +112,9 @@ Partial Public Class FRM_Wizard
             '---Here  we find the selected Cycle number 
             col = e.ColumnIndex
             row = e.RowIndex
-            '----The value of the selected cell in the editing grid
-            S = sender(col, row).Value.ToString
+            '----The value of the selected cell in the editing grid (as edited: under Mono the edit
+            ' is committed to Value only after this event)
+            S = sender(col, row).EditedFormattedValue.ToString
 
 
             Select Case col

@@ -1,7 +1,6 @@
 ''' <summary>
 ''' Voice commands reach the program as text commands (there is no speech engine). A command text
-''' such as "excavate left 12.5", "add tieback at elevation 95" or "method all
-''' drive_calculateusingcaquot" is read into a
+''' such as "excavate left 12.5" or "add tieback at elevation 95" is read into a
 ''' MyVoiceCommandActionResult: what to do (MyIntends), how (MyReasonActs), the numbers said
 ''' (MyNumber) and ordinals (MyOrder); DeepCommandCenters.HandleVoiceCommandResult applies it to the
 ''' design sections. A dialog sets VoiceOffForForm while it is shown: the main window then takes no command.
@@ -102,7 +101,6 @@ Module MOD_DeepSpeech
                 L.Add("  " & String.Join(", ", G.Select(Function(kv) kv.Key.Replace("-", " "))))
             Next
             L.Add("  left wall, right wall, wall surcharge")
-            L.Add("Calculation options by name, after ""method"": " & String.Join(", ", [Enum].GetNames(GetType(_DesktopCommands))))
             L.Add("Numbers (12.5) are taken in the order said; " & String.Join(", ", OrdinalWords) & " pick an item by its place.")
             Return L
         End Function
@@ -123,12 +121,6 @@ Module MOD_DeepSpeech
                 Dim V As Double
                 If Double.TryParse(Word, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, V) Then
                     MyNumber.Add(V)
-                    Continue For
-                End If
-                ' a calculation option by its name (_DesktopCommands), e.g. "method drive_calculateusingcaquot"
-                Dim Option1 As _DesktopCommands
-                If Word.Contains("_") AndAlso [Enum].TryParse(Word, True, Option1) Then
-                    AddReason(CInt(Option1))
                     Continue For
                 End If
                 Dim k As Integer = Array.IndexOf(OrdinalWords, Word)

@@ -44,7 +44,10 @@ Partial Module ModMain
         P3.UpdateAllInModel(True)
         nDesignSection = 0
         MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        ' the analysis checks: timber design codes, and the default tieback's strand tendon (4 strands of
+        ' 1.4 cm2, 1860 MPa) and grout body (15 cm, safety factor 2) that its capacities come from
         MOD_TimberDesign.SetUpTimberDesignCodes()
+        With P3.Tiebacks(0) : .Nstrands = 4 : .Afree = 5.6 : .Fy = 1860 : .Dfix = 15 : .FSgeo = 2 : End With
         MOD_Geogrids.GeoGrids = {New MOD_Geogrids.GeoGrid}
         MOD_Geogrids.Geotextiles = {New MOD_Geogrids.Geotextile}
 
