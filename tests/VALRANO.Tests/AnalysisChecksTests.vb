@@ -119,4 +119,26 @@ Public Class AnalysisChecksTests
         Assert.True(Math.Max(Math.Abs(ST.STAT_ConfidenceParameters.Mmax), Math.Abs(ST.STAT_ConfidenceParameters.Mmin)) > 0)
     End Sub
 
+    ' Job: timber strut check. The wizard's strutted section with a 30 x 30 cm timber strut of the
+    ' project's first timber (Fc 7.6 MPa; the timber design codes set up as the start does, service
+    ' code phi c 0.18): the strut gets the axial capacity of its section over its 9.5 m length, below
+    ' the squash load phi Fc A = 123.1 kN, and its ratio.
+    <Fact>
+    Public Sub TimberStrutGetsItsCheck()
+        Dim P3 = TestProjects.SandProject()
+        MOD_TimberDesign.SetUpTimberDesignCodes()
+        P3.TimberStrutSections.Add(New MOD_TimberSections.TimberSection With {.Name = "30x30", .SectionType = 1, .D = 30, .b = 30, .A = 900, .TimbMatIndex = 0})
+        Dim Wiz As New FRM_Wizard(0, 6.0, 1, 1, False, 10.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.Supports(0).StrutSectionType = 2
+        DS.Supports(0).Index = 0
+        Analyze(P3)
+
+        Dim SP As MOD_Supports.Support = DS.Supports(0), n As Integer = DS.GetNumberOfStages
+        Dim M = P3.Timber(0), TC = MOD_TimberDesign.TimberCodes(DS.TimberCodeIndex)
+        Dim Squash As Double = TC.PHI_C * M.Fc * 900 / 10 ' MPa x cm2 to kN
+        Assert.InRange(SP.PallSTR(n), 0.5 * Squash, Squash)
+        Assert.Equal(Math.Abs(SP.Fx(n)) / SP.PallSTR(n), SP.StressCheckSTR(n), 3)
+    End Sub
+
 End Class
