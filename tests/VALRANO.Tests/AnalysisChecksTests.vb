@@ -141,4 +141,20 @@ Public Class AnalysisChecksTests
         Assert.Equal(Math.Abs(SP.Fx(n)) / SP.PallSTR(n), SP.StressCheckSTR(n), 3)
     End Sub
 
+    ' Job: the wizard's stages grid. A support depth of 4 typed under ground 100 (subgrade 0.5 below
+    ' each support) gives, when the cell is left, the dig 4.5 and the support elevation 96.
+    <Fact>
+    Public Sub WizardStagesGridRecomputesAfterAnEdit()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 90.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Wiz.TXT_Top.Text = "100"
+        Wiz.TXT_h2B.Text = "0.5"
+        Dim G As DataGridView = Wiz.DGR
+        G(0, 0).Value = 4
+        ' the grid raises CellValidated as the cell is left
+        GetType(DataGridView).GetMethod("OnCellValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(G, {New DataGridViewCellEventArgs(0, 0)})
+        Assert.Equal(4.5, CDbl(G(1, 0).Value), 6)
+        Assert.Equal(96.0, CDbl(G(2, 0).Value), 6)
+    End Sub
+
 End Class
