@@ -14,6 +14,12 @@ Partial Public Class FRM_Wizard
 
     Private Sub WizardSetupQuayProblem(ByRef DS As MOD_DesignSectionClass.DesignSection, ByRef P3 As MOD_3D_Project.Project3D_Deep)
 
+        ' A project without retaining wall sections gets the default one, on this section's wall.
+        If P3.RT_WallSections.Count = 0 Then
+            Dim RT0 As New RT_Wall With {.Name = "Quaywall 1"}
+            Set_Default_RTwall(RT0, DS.Staging(0).MyWall, DS.ProjectInfo, P3)
+            P3.RT_WallSections.Add(RT0)
+        End If
         ' A combo with no selection returns -1, so wall 0 is used then.
         Dim IRT As Integer = Max(CBX_RT_WALL.SelectedIndex, 0)  'The index of the rt wall to be used with our problem
         Dim iParent As Integer = MOD_DesignSections.GetMyDSparent(P3.DesignSections, nDesignSection)
