@@ -101,7 +101,7 @@ Partial Public Class FRM_Wizard
     ''' = 95. Any conversion error is swallowed and the row is left as it was.
     ''' </summary>
     Private Sub DGR__CellValidated(ByVal sender As Object, _
-                                   ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+                                   ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGR.CellValidated
         Dim row As Integer
         Dim col As Integer
         Dim S As String
@@ -112,8 +112,9 @@ Partial Public Class FRM_Wizard
             '---Here  we find the selected Cycle number 
             col = e.ColumnIndex
             row = e.RowIndex
-            '----The value of the selected cell in the editing grid
-            S = sender(col, row).Value.ToString
+            '----The value of the selected cell in the editing grid (as edited: under Mono the edit
+            ' is committed to Value only after this event)
+            S = sender(col, row).EditedFormattedValue.ToString
 
 
             Select Case col
