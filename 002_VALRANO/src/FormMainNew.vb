@@ -485,6 +485,10 @@ Public Class FormMainNew
         If DS.IsCalculated Then Scratch.WriteResultSummary(DS)
         Scratch.CloseFile()
         TXT_Anal_PRG.AppendText(vbNewLine & Scratch.Text.ToString(Start, Scratch.Text.Length - Start).Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf) & "Calculation log: " & Scratch.FileName & vbNewLine)
+        ' The analysis's warnings (each once), as the calculation log lists them.
+        For Each W As String In DS.MyWarnings.Select(Function(Wn) "  Warning " & Wn.BaseID & ": " & Wn.Subject & ". " & Wn.Description & ", value " & Wn.Value & ". " & Wn.Recommend).Distinct()
+            TXT_Anal_PRG.AppendText(W & vbNewLine)
+        Next
         LogTunnelSettlements(DS)
     End Sub
 
