@@ -11,6 +11,7 @@ Partial Class FRM_SPT
     Friend WithEvents BTN_New As System.Windows.Forms.Button
     Friend WithEvents BTN_Delete As System.Windows.Forms.Button
     Friend WithEvents PNL_Top As System.Windows.Forms.Panel
+    Friend WithEvents DGV_Points As System.Windows.Forms.DataGridView
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then components.Dispose()
@@ -27,7 +28,9 @@ Partial Class FRM_SPT
         Me.BTN_New = New System.Windows.Forms.Button()
         Me.BTN_Delete = New System.Windows.Forms.Button()
         Me.PNL_Top = New System.Windows.Forms.Panel()
+        Me.DGV_Points = New System.Windows.Forms.DataGridView()
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.DGV_Points, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PNL_Top.SuspendLayout()
         Me.SuspendLayout()
         Me.LBL_Record.Text = "SPT record" : Me.LBL_Record.Location = New System.Drawing.Point(12, 9) : Me.LBL_Record.Size = New System.Drawing.Size(200, 20)
@@ -35,8 +38,13 @@ Partial Class FRM_SPT
         Me.CBX_Record.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.PNL_Top.Dock = System.Windows.Forms.DockStyle.Top : Me.PNL_Top.Height = 32
         Me.PNL_Top.Controls.AddRange(New System.Windows.Forms.Control() {Me.LBL_Record, Me.CBX_Record})
-        Me.DGV.Name = "DGV" : Me.DGV.Location = New System.Drawing.Point(12, 38) : Me.DGV.Size = New System.Drawing.Size(560, 260)
-        Me.DGV.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
+        Me.DGV.Name = "DGV" : Me.DGV.Location = New System.Drawing.Point(12, 38) : Me.DGV.Size = New System.Drawing.Size(560, 70)
+        Me.DGV.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
+        Me.DGV_Points.Name = "DGV_Points" : Me.DGV_Points.Location = New System.Drawing.Point(12, 114) : Me.DGV_Points.Size = New System.Drawing.Size(560, 184)
+        Me.DGV_Points.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
+        Me.DGV_Points.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
+        Me.DGV_Points.Columns.Add("Z", "Depth below ground surface")
+        Me.DGV_Points.Columns.Add("SPT", "Blow count N60")
         Me.DGV.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.BTN_OK.Name = "BTN_OK" : Me.BTN_OK.Text = "OK" : Me.BTN_OK.Location = New System.Drawing.Point(416, 306) : Me.BTN_OK.Size = New System.Drawing.Size(75, 25)
         Me.BTN_OK.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
@@ -48,11 +56,12 @@ Partial Class FRM_SPT
         Me.BTN_Delete.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left
         Me.CancelButton = Me.BTN_Cancel
         Me.ClientSize = New System.Drawing.Size(584, 342)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.DGV, Me.BTN_OK, Me.BTN_Cancel, Me.BTN_New, Me.BTN_Delete, Me.PNL_Top})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.DGV, Me.DGV_Points, Me.BTN_OK, Me.BTN_Cancel, Me.BTN_New, Me.BTN_Delete, Me.PNL_Top})
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Name = "FRM_SPT"
         Me.Text = "SPT records"
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.DGV_Points, System.ComponentModel.ISupportInitialize).EndInit()
         Me.PNL_Top.ResumeLayout(False)
         Me.ResumeLayout(False)
     End Sub

@@ -18,6 +18,8 @@ Partial Public Class FRM_Wizard
 
         ' Boring (the list shows the borings from index 1) and wall.
         If FRM.CBX_Borings.SelectedIndex >= 0 Then DS.BoringIndex = Math.Min(FRM.CBX_Borings.SelectedIndex + 1, P3.Borings.Count - 1)
+        ' The SPT list starts with "Not selected/default", so entry k is record k - 1.
+        If FRM.CBX_SPTS.SelectedIndex >= 0 Then DS.SPTindex = FRM.CBX_SPTS.SelectedIndex - 1
         If FRM.CBX_WallSections.SelectedIndex >= 0 Then MyW.MyWallIndex = FRM.CBX_WallSections.SelectedIndex
         MyW.MyWallIndex = Math.Max(0, Math.Min(MyW.MyWallIndex, P3.WallSections.GetUpperBound(0)))
         If Not FRM.CHK_UseExistingWall.Checked Then GetWall(P3.WallSections(MyW.MyWallIndex))

@@ -169,7 +169,7 @@ Partial Public Class FRM_Wizard
 
             If LangNumber = 1 Then RB_Cantilever.Text = "Mensola"
 
-            UpdateSPTlist(0)
+            UpdateSPTlist(Project3D.DesignSections(nSectionCur).SPTindex + 1)
             ' Selections made after this line happen with FormIsUpdating False, unlike all those
             ' above.
             FormIsUpdating = False

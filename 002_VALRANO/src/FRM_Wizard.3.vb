@@ -42,7 +42,7 @@ Partial Public Class FRM_Wizard
             Initialize_Wiz(MyUnitSystem0, ExcavationDepth)
             UpdateAllSoilsLists()
             Update_BoringListElegant(CBX_Borings, Project3D.Borings)
-            UpdateSPTlist(0)
+            UpdateSPTlist(Project3D.DesignSections(nSectionCur).SPTindex + 1)
 
             ' BoringIndex is one-based here, so a value of 0 gives -1, which clears the selection.
             CBX_Borings.SelectedIndex = Project3D.DesignSections(nSectionCur).BoringIndex - 1
@@ -278,7 +278,7 @@ Partial Public Class FRM_Wizard
             Initialize_Wiz(MyUnitSystem0, ExcavationDepth)
             UpdateAllSoilsLists()
             Update_BoringListElegant(CBX_Borings, Project3D.Borings)
-            UpdateSPTlist(0)
+            UpdateSPTlist(Project3D.DesignSections(nSectionCur).SPTindex + 1)
 
             CBX_Borings.SelectedIndex = Project3D.DesignSections(nSectionCur).BoringIndex - 1
             CBX_StrutType.SelectedIndex = 0

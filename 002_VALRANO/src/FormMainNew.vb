@@ -115,6 +115,8 @@ Public Class FormMainNew
                                                       Dim Coarse As Integer = 2, Algo As Integer = 0, RefDX As Double = -1
                                                       Dim F As New MeshProperties(Coarse, Algo, DS.FE_RefineMeshSurfaces, RefDX, DS.FE_HardeningSoil_Solution, DS.FEMenableK0Conditions)
                                                   End Sub)
+        Entry(MenuSection, "Soils from SPT: average of each soil...", Sub() SoilsFromSPTtoLog(0))
+        Entry(MenuSection, "Soils from SPT: one soil per layer...", Sub() SoilsFromSPTtoLog(1))
         Entry(MenuSection, "Report...", Sub()
                                             Dim F As New ReportForm(nDesignSection)
                                         End Sub)
@@ -149,6 +151,7 @@ Public Class FormMainNew
         Entry(MenuProject, "Tunnel settlement spacings...", Sub()
                                                                 Dim F As New FRM_TunnelSettlementGeneralSpacings(Project3D)
                                                             End Sub)
+        Entry(MenuProject, "Soils from SPT (all sections)...", Sub() SoilsFromSPTtoLog(2))
         Entry(MenuProject, "Soil statistics...", Sub()
                                                      Dim F As New FRM_SoilStatistics()
                                                  End Sub)
@@ -188,6 +191,59 @@ Public Class FormMainNew
     Friend Shared Function ModuleActive(ByVal Enabled As Boolean, ByVal ModuleName As String) As Boolean
         If Not Enabled AndAlso RunInSilentMode = False Then MsgBox(ModuleName + " is not active", MsgBoxStyle.OkOnly, MyProgName + ":  Module not activated")
         Return Enabled
+    End Function
+
+    Private Sub SoilsFromSPTtoLog(ByVal Mode As Integer)
+        Dim R As String = EstimateSoilsFromSPT(Mode, True)
+        If R <> "" Then TXT_Anal_PRG.Text = R
+    End Sub
+
+    ''' <summary>
+    ''' The soil estimate from the SPT records (licensed module): Mode 0 averages the tests of the
+    ''' current section's SPT record (chosen in the wizard) per soil of its boring, 1 gives each layer
+    ''' of the boring its own soil, 2 pools the records of all sections per soil. With Ask the SPT
+    ''' friction correlation is asked first; the unit weights, E and Su are estimated too. Returns
+    ''' the soils of the layers, or "" when nothing was estimated.
+    ''' </summary>
+    Friend Shared Function EstimateSoilsFromSPT(ByVal Mode As Integer, ByVal Ask As Boolean) As String
+        If Not ModuleActive(Enable_SoilEst, "Soil estimation module") Then Return ""
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Project3D
+        Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(nDesignSection)
+        If P3.SPT_Records.Count = 0 OrElse (Mode < 2 AndAlso (DS.SPTindex < 0 OrElse DS.SPTindex >= P3.SPT_Records.Count)) Then
+            If Not RunInSilentMode Then MsgBox("Enter the SPT records and choose the section's record in the wizard (Soil layers) first.", MsgBoxStyle.OkOnly, MyProgName)
+            Return ""
+        End If
+        Dim EQ As MOD_Soil_Equations.Soil_Equations = DS.Soil_Equation
+        If Ask Then
+            Dim F As New FRM_GenericInput("Soils from SPT", "Friction correlation: 1 Perko, 2 FTC, 3 Kulhawy-Chen 2007, 4 Peck, 5 PILOT, 6 Parry 1977 (clays), 7 Kulhawy-Mayne 1990, 8 Sabatini 2000",
+                                          If(EQ.SoilFrictionSPT_Equation > 0, EQ.SoilFrictionSPT_Equation, 3))
+            F.ShowDialog()
+            Dim k As Integer
+            If Not Integer.TryParse(F.getValue, k) OrElse k < 1 OrElse k > 8 Then Return ""
+            EQ.SoilFrictionSPT_Equation = k
+            EQ.EstimateE_FromSPT = True
+            EQ.EstimateSu_FromSPT = True
+        End If
+        Dim B As MOD_BoringClass.Boring = P3.Borings(DS.BoringIndex)
+        Select Case Mode
+            Case 0
+                DeepCommandCenter.EstimateSoilsForLayersFromSPT(B, DS, P3.Soils, P3.SPT_Records(DS.SPTindex), EQ, P3.Slabs, P3)
+            Case 1
+                Dim B_out As MOD_BoringClass.Boring = Nothing, SoilsOut() As MODsoils.Soil = Nothing
+                DeepCommandCenter.SetBoringAndAverageSoilsSPT(DS, B, B_out, P3.SPT_Records(DS.SPTindex), P3.Soils, SoilsOut, P3.Slabs, P3)
+                P3.Borings(DS.BoringIndex) = B_out
+                P3.Soils = SoilsOut
+                B = B_out
+            Case Else
+                DeepCommandCenter.EstimateSoilLayersFromSPT_AllDS(P3.DesignSections, P3.Borings, P3.SPT_Records, EQ, P3.Soils, P3)
+        End Select
+        Dim T As New System.Text.StringBuilder("Soils from SPT, boring " & B.Name & vbNewLine)
+        For i As Integer = 1 To B.Nlayers()
+            Dim S As MODsoils.Soil = P3.Soils(B.MyLayers(i).LayerIndx)
+            T.AppendLine("Layer " & i & " from EL " & B.MyLayers(i).EL & ": " & S.Name & ", phi = " & Math.Round(S.FR, 1) & " deg, Su = " & Math.Round(S.Su, 1) &
+                         ", E = " & Math.Round(S.E, 0) & ", gt = " & Math.Round(S.gt, 1) & ", gd = " & Math.Round(S.gd, 1))
+        Next
+        Return T.ToString
     End Function
 
     ''' <summary>A typed command goes the way a voice command does.</summary>

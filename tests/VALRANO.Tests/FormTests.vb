@@ -36,7 +36,7 @@ Public Class FormTests
 
     ' Runs Open; when a form of type T shows, Act is done on it once (Act closes it). A form or message
     ' box still open after 30 s is closed, and the test fails instead of hanging.
-    Private Shared Sub OnDialog(Of T As System.Windows.Forms.Form)(ByVal Act As Action(Of T), ByVal Open As Action)
+    Friend Shared Sub OnDialog(Of T As System.Windows.Forms.Form)(ByVal Act As Action(Of T), ByVal Open As Action)
         Dim Done As Boolean = False, Late As Boolean = False, Failure As Exception = Nothing
         Dim Deadline As Date = Now.AddSeconds(30)
         Dim Tm As New System.Windows.Forms.Timer With {.Interval = 50}

@@ -1,0 +1,46 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+' The section commands and the walls, footings and soils of issue 29, each reached the way the main
+' window and the text commands reach it, on the wizard's sand section (ground at 100, dig to 88,
+' water at 95, tiebacks at 97 and 93).
+Public Class SectionCommandTests
+
+    ' Job: SPT records with depths and blow counts give the layers' soils. The record editor takes
+    ' the tests in its grid; the main window's estimate (licensed) then averages them for the sand
+    ' of the section's boring. The demo copy refuses it and leaves the soil as it was.
+    <Fact>
+    Public Sub SptRecordsGiveTheLayersSoilsBehindTheLicence()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        FormTests.OnDialog(Of FRM_SPT)(Sub(F)
+                                           F.BTN_New.PerformClick()
+                                           F.DGV_Points.Rows.Add("8", "22")
+                                           F.DGV_Points.Rows.Add("2", "8")
+                                           F.DGV_Points.Rows.Add("5", "14")
+                                           F.BTN_OK.PerformClick()
+                                       End Sub, Sub()
+                                                    Dim E As New FRM_SPT(0, -1)
+                                                End Sub)
+        Assert.Equal({8.0, 14.0, 22.0}, P3.SPT_Records(0).DP.Select(Function(P) P.SPT).ToArray)
+        DS.SPTindex = 0
+        DS.Soil_Equation.SoilFrictionSPT_Equation = MOD_Soil_Equations.Soil_Equations.SoilFrictionSPT_Perko
+        DS.Soil_Equation.EstimateE_FromSPT = True
+
+        ModMain.RunInSilentMode = True
+        Try
+            Assert.Equal("", FormMainNew.EstimateSoilsFromSPT(0, False))
+            Assert.Equal(32.0, P3.Soils(1).FR)
+            ModMain.Enable_SoilEst = True
+            Dim R As String = FormMainNew.EstimateSoilsFromSPT(0, False)
+            Assert.Contains("Layer 1 from EL 100", R)
+        Finally
+            ModMain.Enable_SoilEst = False
+            ModMain.RunInSilentMode = False
+        End Try
+        ' Perko: phi = 27 + 0.3 (N1)60 with (N1)60 up to 2 N60, so more than 27 and not 32 any more
+        Assert.InRange(P3.Soils(1).FR, 27.5, 45.0)
+        Assert.NotEqual(32.0, P3.Soils(1).FR)
+        Assert.NotEqual(20000.0, P3.Soils(1).E)
+    End Sub
+
+End Class
