@@ -431,15 +431,7 @@ Partial Module MOD_DeepCommandCenter
             H = yL - clearanceFromWall * Math.Sin(AngleDefault * Math.PI / 180)
 
             ' MyN also serves as the activation stage. -1 leaves the raker off any heel block.
-            AddNewRaker(P3, DS.Supports, XW, xS, xL, H, clearanceFromWall, P3.Struts(0), DS_Index, i, MyN, DS, -1)
-
-
-            If LaunchForm Then
-
-                Dim MyNewForm As New FRM_ModSupport(DS.Supports.Count - 1, MyN, DS_Index, False)
-
-
-            End If
+            AddNewRakerWithForm(P3, DS.Supports, XW, xS, xL, H, clearanceFromWall, P3.Struts(0), DS_Index, i, MyN, DS, -1, LaunchForm)
 
         End Sub
 

@@ -26,8 +26,15 @@ Module MOD_DeepSpeech
         Raker = 102
         Slab = 103
         Fixity = 104
+        Tiedown = 105
+        Column = 106
+        Pile = 107
+        Tunnel = 108
+        Replicate = 109
+        Element = 110
         GeneralSurcharge = 300
         WallSurcharge = 302
+        Train = 304
         Stage = 400
         RightWall = 401
         Soils = 500
@@ -70,7 +77,7 @@ Module MOD_DeepSpeech
 
         ''' <summary>Words and the codes they give: intents first, then reasons. Several words may give one code.</summary>
         Private Shared ReadOnly IntentWords As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
-            {"help", -1}, {"excavate", 0}, {"excavation", 0}, {"dig", 0}, {"add", 1}, {"insert", 1}, {"set", 1},
+            {"help", -1}, {"excavate", 0}, {"excavation", 0}, {"dig", 0}, {"add", 1}, {"insert", 1}, {"set", 1}, {"replicate", 1}, {"repeat", 1},
             {"backfill", 2}, {"fill", 2}, {"slope", 3}, {"water", 4}, {"edit", 5}, {"modify", 5}, {"change", 5},
             {"create", 6}, {"make", 6}, {"new", 6}, {"method", 7}, {"optimize", 9}, {"optimise", 9}}
         Private Shared ReadOnly ReasonWords As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
@@ -78,6 +85,8 @@ Module MOD_DeepSpeech
             {"positive", 3}, {"depth", 5}, {"elevation", 6}, {"el", 6},
             {"tieback", 100}, {"tiebacks", 100}, {"anchor", 100}, {"anchors", 100}, {"strut", 101}, {"struts", 101},
             {"raker", 102}, {"rakers", 102}, {"slab", 103}, {"slabs", 103}, {"fixity", 104}, {"fixed", 104},
+            {"tiedown", 105}, {"tiedowns", 105}, {"column", 106}, {"columns", 106}, {"pile", 107}, {"piles", 107}, {"tunnel", 108},
+            {"replicate", 109}, {"repeat", 109}, {"element", 110}, {"train", 304}, {"track", 304},
             {"surcharge", 300}, {"stage", 400}, {"wall", 401}, {"soils", 500}, {"soil", 501}, {"layers", 502}, {"layer", 501},
             {"spt", 503}, {"all", -10}, {"top", -1000}, {"bottom", -999}, {"calculate", -98}, {"embedment", -50},
             {"gravel", 1999}, {"sand", 2000}, {"silt", 2001}, {"clay", 2002},

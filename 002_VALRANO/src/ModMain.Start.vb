@@ -27,6 +27,8 @@ Partial Module ModMain
         P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
         ReDim P3.Struts(0)
         P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1"}
+        ReDim P3.Slabs(0)
+        P3.Slabs(0) = New MOD_ConcreteSections.ConcreteSection(eUNIT_SYSTEM.SI) With {.Name = "Slab 1"}
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
         P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))

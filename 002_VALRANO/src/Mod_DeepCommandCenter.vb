@@ -376,6 +376,8 @@ Partial Module MOD_DeepCommandCenter
             Dim myVal As Double = 1
 
             ' ADD or SET like 
+            ' support elements, raker piles, tunnels, trains and loads placed by number
+            If HandleSectionItemAdd(P3, MyVC, DS, DSindex, MyN, LaunchEditForms) Then Exit Sub
 
             If MyVC.HasSupportItems Then
                 ' LOOK at MAKE A COMMAND:

@@ -43,4 +43,42 @@ Public Class SectionCommandTests
         Assert.NotEqual(20000.0, P3.Soils(1).E)
     End Sub
 
+    Private Shared Sub Command(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Text As String)
+        ModMain.RunInSilentMode = True
+        Try
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(Text), P3.DesignSections, 0, 0, False)
+        Finally
+            ModMain.RunInSilentMode = False
+        End Try
+    End Sub
+
+    ' Job: the section's items added by text command (Calculate > Text command). A raker goes on
+    ' the wall; a tiedown hangs from the slab down to the elevation said; a pile stands free from
+    ' its head to its tip; "replicate" repeats the tiedown along the slab at the spacing said.
+    <Fact>
+    Public Sub TextCommandsAddRakerTiedownPileAndReplicate()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim N0 As Integer = DS.Supports.Count
+        ReDim P3.Slabs(0)
+        P3.Slabs(0) = New MOD_ConcreteSections.ConcreteSection(2)
+        Command(P3, "add raker at elevation 94")
+        Assert.Equal(N0 + 1, DS.Supports.Count)
+        Assert.Equal(94.0, DS.Supports(N0).Z)
+        Command(P3, "add tiedown 80")
+        Assert.Empty(DS.SupportElements)
+        Command(P3, "add slab at elevation 89")
+        Dim Slab = DS.Supports.Last
+        Assert.Equal(3, Slab.Type)
+        Command(P3, "add tiedown 80")
+        Dim T = DS.SupportElements.Single
+        Assert.Equal(Slab.Tag, T.ConnectStartItemTag)
+        Assert.Equal(89.0 - 80.0, T.Lfree + T.Lfix, 3)
+        Command(P3, "add pile 88 70 -5")
+        Assert.Equal(4, DS.SupportElements(1).Type)
+        Assert.Equal(70.0, DS.SupportElements(1).z2)
+        Command(P3, "replicate 2")
+        Assert.True(DS.SupportElements.Count > 2)
+    End Sub
+
 End Class
