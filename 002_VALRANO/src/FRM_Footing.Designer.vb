@@ -7,6 +7,7 @@ Partial Class FRM_Footing
     Friend WithEvents BTN_OK As System.Windows.Forms.Button
     Friend WithEvents BTN_Cancel As System.Windows.Forms.Button
     Friend WithEvents PNL_Top As System.Windows.Forms.Panel
+    Friend WithEvents DGV_Piles As System.Windows.Forms.DataGridView
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then components.Dispose()
@@ -19,24 +20,35 @@ Partial Class FRM_Footing
         Me.BTN_OK = New System.Windows.Forms.Button()
         Me.BTN_Cancel = New System.Windows.Forms.Button()
         Me.PNL_Top = New System.Windows.Forms.Panel()
+        Me.DGV_Piles = New System.Windows.Forms.DataGridView()
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.DGV_Piles, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PNL_Top.SuspendLayout()
         Me.SuspendLayout()
         Me.PNL_Top.Dock = System.Windows.Forms.DockStyle.Top : Me.PNL_Top.Height = 0
         Me.DGV.Name = "DGV" : Me.DGV.Location = New System.Drawing.Point(12, 6) : Me.DGV.Size = New System.Drawing.Size(560, 260)
         Me.DGV.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
+        Me.DGV_Piles.Name = "DGV_Piles" : Me.DGV_Piles.Location = New System.Drawing.Point(584, 6) : Me.DGV_Piles.Size = New System.Drawing.Size(420, 260)
+        Me.DGV_Piles.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
+        Me.DGV_Piles.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
+        Me.DGV_Piles.Columns.Add("Name", "Pile")
+        Me.DGV_Piles.Columns.Add("localX", "x from centre")
+        Me.DGV_Piles.Columns.Add("localY", "y from centre")
+        Me.DGV_Piles.Columns.Add("L", "Length")
+        Me.DGV_Piles.Columns.Add("Section", "Helical section no.")
         Me.DGV.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
-        Me.BTN_OK.Name = "BTN_OK" : Me.BTN_OK.Text = "OK" : Me.BTN_OK.Location = New System.Drawing.Point(416, 274) : Me.BTN_OK.Size = New System.Drawing.Size(75, 25)
+        Me.BTN_OK.Name = "BTN_OK" : Me.BTN_OK.Text = "OK" : Me.BTN_OK.Location = New System.Drawing.Point(848, 274) : Me.BTN_OK.Size = New System.Drawing.Size(75, 25)
         Me.BTN_OK.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
-        Me.BTN_Cancel.Name = "BTN_Cancel" : Me.BTN_Cancel.Text = "Cancel" : Me.BTN_Cancel.Location = New System.Drawing.Point(497, 274) : Me.BTN_Cancel.Size = New System.Drawing.Size(75, 25)
+        Me.BTN_Cancel.Name = "BTN_Cancel" : Me.BTN_Cancel.Text = "Cancel" : Me.BTN_Cancel.Location = New System.Drawing.Point(929, 274) : Me.BTN_Cancel.Size = New System.Drawing.Size(75, 25)
         Me.BTN_Cancel.Anchor = System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right
         Me.CancelButton = Me.BTN_Cancel
-        Me.ClientSize = New System.Drawing.Size(584, 310)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.DGV, Me.BTN_OK, Me.BTN_Cancel, Me.PNL_Top})
+        Me.ClientSize = New System.Drawing.Size(1016, 310)
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.DGV, Me.DGV_Piles, Me.BTN_OK, Me.BTN_Cancel, Me.PNL_Top})
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Name = "FRM_Footing"
         Me.Text = "Footing"
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.DGV_Piles, System.ComponentModel.ISupportInitialize).EndInit()
         Me.PNL_Top.ResumeLayout(False)
         Me.ResumeLayout(False)
     End Sub

@@ -198,6 +198,8 @@ Partial Module MOD_DeepCalculator
 
         Public Shared Sub AnalyzeAllFootingsWithPiles(ByRef DS As DesignSection, ByRef DSindex As Integer, ByRef F As List(Of Footing), _
                                                       ByRef MySoils() As Soil, ByRef P3 As Project3D_Deep)
+            ' The results of an earlier run go first: the SOE pass finds a footing's first result.
+            DS.Results.ClearFootings()
             If (F.Count = 0) Then Exit Sub
             Dim i As Integer
             For i = 0 To F.Count - 1

@@ -81,4 +81,34 @@ Public Class SectionCommandTests
         Assert.True(DS.SupportElements.Count > 2)
     End Sub
 
+    ' Job: a footing on piles. Its editor lists the piles (position from the footing's centre,
+    ' length); the section's analysis then shares the footing load among them and gives each pile
+    ' its axial load and geotechnical capacity, which the main window lists.
+    <Fact>
+    Public Sub FootingWithPilesGivesPileLoads()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
+        Dim F As New MOD_Footings.Footing
+        F.SetDefault(-6, 99.5, 400, 0, Nothing, 2, Nothing, DS.GetNumberOfStages, P3)
+        P3.Footings.Add(F)
+        FormTests.OnDialog(Of FRM_Footing)(Sub(Fm)
+                                               Fm.DGV_Piles.Rows.Add("A", "-0.5", "0", "12", "0")
+                                               Fm.DGV_Piles.Rows.Add("B", "0.5", "0", "12", "0")
+                                               Fm.BTN_OK.PerformClick()
+                                           End Sub, Sub()
+                                                        Dim E As New FRM_Footing(0, 0, 2, 0, False, -1, -1, -1, 0)
+                                                    End Sub)
+        Assert.Equal(2, F.Piles.Count)
+        Assert.Equal(12.0, F.Piles(1).Pile.GetLength, 6)
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Dim R = DS.Results.FootPileRes.Single.PileRes
+        Dim n As Integer = DS.GetNumberOfStages
+        Assert.Equal(400.0, R(0).Fx(n) + R(1).Fx(n), 1)
+        Assert.True(R(0).PultGEO(n) > 0)
+        Assert.Contains("Footing 1, pile A", FormMainNew.FootingPileLoads(DS))
+    End Sub
+
 End Class
