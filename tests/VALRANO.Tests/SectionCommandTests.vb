@@ -43,10 +43,10 @@ Public Class SectionCommandTests
         Assert.NotEqual(20000.0, P3.Soils(1).E)
     End Sub
 
-    Private Shared Sub Command(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Text As String)
+    Private Shared Sub Command(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Text As String, Optional ByVal MyN As Integer = 0)
         ModMain.RunInSilentMode = True
         Try
-            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(Text), P3.DesignSections, 0, 0, False)
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(Text), P3.DesignSections, 0, MyN, False)
         Finally
             ModMain.RunInSilentMode = False
         End Try
@@ -109,6 +109,33 @@ Public Class SectionCommandTests
         Assert.Equal(400.0, R(0).Fx(n) + R(1).Fx(n), 1)
         Assert.True(R(0).PultGEO(n) > 0)
         Assert.Contains("Footing 1, pile A", FormMainNew.FootingPileLoads(DS))
+    End Sub
+
+    ' Job: sheet-pile corrosion. The cantilever sheet-pile wall of DeepCalculatorTests (dug 2 and
+    ' 4 below the ground at 100) needs PZ 22; with corrosion switched on in its screen (0.8 cm of flange
+    ' thickness lost in every zone) the flange left carries less, and a heavier section is required.
+    <Fact>
+    Public Sub SheetPileCorrosionRequiresAHeavierSection()
+        Dim P3 = TestProjects.SandProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        DS.AddStage(P3)
+        Command(P3, "excavate right 2", 1)
+        Command(P3, "excavate right 4", 2)
+        FormTests.OnDialog(Of FRM_SheetPileCorrosion)(Sub(F)
+                                                          For Each Name In {"ExamineCorrosion", "AnalysisType", "ThickLossSplashZone", "ThickLossSoil", "ThickLossIntertidalZone"}
+                                                              F.DGV.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = Name).Cells(1).Value = If(Name = "ExamineCorrosion", "True", If(Name = "AnalysisType", "1", "0.8"))
+                                                          Next
+                                                          F.BTN_OK.PerformClick()
+                                                      End Sub, Sub()
+                                                                   Dim E As New FRM_SheetPileCorrosion(0, 0)
+                                                               End Sub)
+        Assert.True(DS.Staging(0).S(2).SheetPileCorrosionSettings.ExamineCorrosion)
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Assert.True(DS.ReqWall_IsDetermined(0), Log.Text)
+        Assert.NotEqual("PZ 22", DS.ReqWall(0).Sheet.Designation)
+        Assert.True(DS.ReqWall(0).Sheet.Sxx > 973)
     End Sub
 
 End Class
