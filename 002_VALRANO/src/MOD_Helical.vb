@@ -104,13 +104,14 @@ Module MOD_Helical
     End Class
 
     ''' <summary>
-    ''' Fills H with the helical sections of the maker catalogue file (HelicalCatalogue.csv beside
-    ''' the program: name, Dp, Tp, A, I, Sxx, Fy, plate Dh, Th, torque rating per line, in the US
-    ''' units of the program) converted to unit system MyU. No file gives no sections.
+    ''' Adds to H the helical sections of the catalogue file (TXTdata\HelicalCatalogue.csv: name,
+    ''' Dp, Tp, A, I, Sxx, Fy, plate Dh, Th, torque rating per line, in the US units of the
+    ''' program) converted to unit system MyU. H Nothing starts an empty list; no file adds none.
     ''' </summary>
     Public Sub Import_Magnum(ByRef H() As Helical_Anchor, ByVal MyU As Integer)
         Dim L As New List(Of Helical_Anchor)
-        Dim F As String = IO.Path.Combine(ModMain.ParentDirectory, "HelicalCatalogue.csv")
+        If H IsNot Nothing Then L.AddRange(H)
+        Dim F As String = IO.Path.Combine(ModMain.ParentDirectory, "TXTdata", "HelicalCatalogue.csv")
         If IO.File.Exists(F) Then
             Dim Inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
             ' Section sizes in in (or in2, in4, in3), Fy in ksi, torque in kip-ft; the other unit

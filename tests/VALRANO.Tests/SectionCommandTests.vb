@@ -138,4 +138,16 @@ Public Class SectionCommandTests
         Assert.True(DS.ReqWall(0).Sheet.Sxx > 973)
     End Sub
 
+    ' Job: the helical catalogue (helical-anchor screen, catalogue button, "No": add). The shipped
+    ' catalogue's sections are added after the user's own, converted from inches to cm.
+    <Fact>
+    Public Sub HelicalCatalogueAddsItsSectionsToTheUsers()
+        Dim H() As MOD_Helical.Helical_Anchor = {New MOD_Helical.Helical_Anchor With {.Name = "Mine"}}
+        MOD_Helical.Import_Magnum(H, 2)
+        Assert.Equal(5, H.Length)
+        Assert.Equal("Mine", H(0).Name)
+        Assert.Equal("HP 3-1/2 x 0.300", H(3).Name)
+        Assert.Equal(3.5 * 2.54, H(3).Dp, 2)
+    End Sub
+
 End Class
