@@ -256,6 +256,16 @@ Public Class FormMainNew
         If F.getValue = "" Then Exit Sub
         Dim MyVC As New MOD_DeepSpeech.MyVoiceCommandActionResult(F.getValue)
         MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, 0)
+        ' The section's supports and support elements as the command left them (the drawing shows no support elements).
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim T As New System.Text.StringBuilder("Command: " & F.getValue & vbNewLine)
+        For Each Sp In DS.Supports
+            T.AppendLine("Support " & Sp.Tag & " type " & Sp.Type & " at X " & Sp.X & ", EL " & Sp.Z & ", angle " & Sp.Angle & ", Lfree " & Sp.Lfree & ", Lfix " & Sp.Lfix)
+        Next
+        For Each SE In DS.SupportElements
+            T.AppendLine("Support element " & SE.Tag & " type " & SE.Type & " from X " & Math.Round(SE.x1, 2) & ", EL " & Math.Round(SE.z1, 2) & ", angle " & Math.Round(SE.Angle, 1) & ", Lfree " & SE.Lfree & ", Lfix " & SE.Lfix)
+        Next
+        TXT_Anal_PRG.Text = T.ToString
     End Sub
 
     ''' <summary>The project's settlement points along its tunnel networks, per stage, into GlobalSettlements3D (read by the damage calculation and the plan).</summary>

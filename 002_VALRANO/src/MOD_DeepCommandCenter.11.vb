@@ -32,13 +32,13 @@ Partial Module MOD_DeepCommandCenter
             ElseIf Has(ReasonAction.Tiedown) Then
                 Dim Slab = D.Supports.LastOrDefault(Function(S) S.Type = 3)
                 If Slab Is Nothing Then Return Message("Add a slab first (add slab at elevation ...).")
-                Dim Dir As Double = If(Slab.Angle > 90, 1, -1)
+                Dim Dir As Double = If(DrivingSideBasic(D, 0, MyN) > 0, -1, 1) ' into the excavation
                 Dim X As Double = Slab.X + Dir * Num(1, If(SI, 1.5, 5))
                 AddSupportElementTiedown(D.SupportElements, {X, X}, {Slab.Z, Num(0, Slab.Z - If(SI, 10, 30))}, MyN, D, New List(Of String) From {Slab.Tag}, False, P3)
             ElseIf Has(ReasonAction.Column) Then
                 If Slabs.Count < 2 Then Return Message("A column joins two struts or slabs: add them first.")
                 Dim A = Slabs(Slabs.Count - 2), B = Slabs(Slabs.Count - 1)
-                Dim X As Double = A.X + If(A.Angle > 90, 1, -1) * Num(0, If(SI, 3, 10))
+                Dim X As Double = A.X + If(DrivingSideBasic(D, 0, MyN) > 0, -1, 1) * Num(0, If(SI, 3, 10))
                 AddSupportElementColumn(D.SupportElements, {X, X}, {A.Z, B.Z}, MyN, D, New List(Of String) From {A.Tag, B.Tag}, False)
             ElseIf Has(ReasonAction.Pile) Then
                 Dim X As Double = Num(2, Wx - If(SI, 5, 15))

@@ -27,6 +27,7 @@ Partial Module ModMain
         P3.Tiebacks(0) = New MOD_Tiebacks.Tieback With {.Name = "Tieback 1"}
         ReDim P3.Struts(0)
         P3.Struts(0) = New MOD_Struts.Strut With {.Name = "Strut 1"}
+        MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W250X49.1", P3.Struts(0).BM, True, eUNIT_SYSTEM.SI, False)
         ReDim P3.Slabs(0)
         P3.Slabs(0) = New MOD_ConcreteSections.ConcreteSection(eUNIT_SYSTEM.SI) With {.Name = "Slab 1"}
         ReDim P3.HelicalAnchors(0)
