@@ -291,14 +291,17 @@ Public Class FormMainNew
         TXT_Anal_PRG.AppendText(FootingPileLoads(DS))
     End Sub
 
-    ''' <summary>The loads and capacities of the piles under the footings, at the last stage, as the analysis left them.</summary>
+    ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
     Friend Shared Function FootingPileLoads(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
         Dim T As New System.Text.StringBuilder
-        Dim n As Integer = DS.GetNumberOfStages
         For Each FR In DS.Results.FootPileRes
             Dim F As MOD_Footings.Footing = Project3D.Footings(FR.FootingIndex)
             For i As Integer = 0 To Math.Min(FR.PileRes.Length, F.Piles.Count) - 1
                 Dim R = FR.PileRes(i)
+                Dim n As Integer = 0
+                For k As Integer = 0 To DS.GetNumberOfStages
+                    If Math.Abs(MOD_SlopeStabl.SlopeStageValue(R.Fx, k)) > Math.Abs(MOD_SlopeStabl.SlopeStageValue(R.Fx, n)) Then n = k
+                Next
                 T.AppendLine(F.Name & ", pile " & F.Piles(i).Pile.Name & " (stage " & n & "): axial load = " & Math.Round(MOD_SlopeStabl.SlopeStageValue(R.Fx, n), 2) &
                              ", ultimate geotechnical capacity = " & Math.Round(MOD_SlopeStabl.SlopeStageValue(R.PultGEO, n), 2) & ", allowable = " & Math.Round(MOD_SlopeStabl.SlopeStageValue(R.PallGEO, n), 2))
             Next
