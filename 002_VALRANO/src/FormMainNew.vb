@@ -289,7 +289,13 @@ Public Class FormMainNew
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(Project3D, Scratch, DS, TXT_Anal_PRG, TXT_Anal_PRG, nDesignSection, PBAR, 0, Me1, True, False)
         Scratch.CloseFile()
         TXT_Anal_PRG.AppendText(FootingPileLoads(DS))
+        ' The sheet pile that the wall needs (with the corrosion losses when they are examined).
+        If WallSectionOf(DS).WallType = 1 AndAlso DS.ReqWall_IsDetermined IsNot Nothing AndAlso DS.ReqWall_IsDetermined(0) Then TXT_Anal_PRG.AppendText("Required sheet pile: " & DS.ReqWall(0).Sheet.Designation & ", Sxx = " & DS.ReqWall(0).Sheet.Sxx & vbNewLine)
     End Sub
+
+    Private Shared Function WallSectionOf(ByVal DS As MOD_DesignSectionClass.DesignSection) As MOD_Walls.Wall
+        Return Project3D.WallSections(Math.Max(0, Math.Min(DS.Staging(0).MyWall.MyWallIndex, Project3D.WallSections.GetUpperBound(0))))
+    End Function
 
     ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
     Friend Shared Function FootingPileLoads(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
