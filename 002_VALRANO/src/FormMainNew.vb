@@ -265,6 +265,11 @@ Public Class FormMainNew
         For Each SE In DS.SupportElements
             T.AppendLine("Support element " & SE.Tag & " type " & SE.Type & " from X " & Math.Round(SE.x1, 2) & ", EL " & Math.Round(SE.z1, 2) & ", angle " & Math.Round(SE.Angle, 1) & ", Lfree " & SE.Lfree & ", Lfix " & SE.Lfix)
         Next
+        If DS.MSEwalls IsNot Nothing Then
+            For Each M In DS.MSEwalls
+                If M IsNot Nothing Then T.AppendLine(M.Name & ": face from X " & M.Pbot.X & ", EL " & Math.Round(M.Pbot.Y, 2) & " to EL " & Math.Round(M.Ptop.Y, 2) & ", " & (M.nBlocks + 1) & " block rows")
+            Next
+        End If
         TXT_Anal_PRG.Text = T.ToString
     End Sub
 
@@ -289,6 +294,11 @@ Public Class FormMainNew
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(Project3D, Scratch, DS, TXT_Anal_PRG, TXT_Anal_PRG, nDesignSection, PBAR, 0, Me1, True, False)
         Scratch.CloseFile()
         TXT_Anal_PRG.AppendText(FootingPileLoads(DS))
+        If DS.MSEwalls IsNot Nothing Then
+            For Each M In DS.MSEwalls
+                If M IsNot Nothing Then TXT_Anal_PRG.AppendText(String.Join(vbNewLine, MOD_MSE.CalculateMSEwallStability(M, DS, Project3D)) & vbNewLine)
+            Next
+        End If
         ' The sheet pile that the wall needs (with the corrosion losses when they are examined).
         If WallSectionOf(DS).WallType = 1 AndAlso DS.ReqWall_IsDetermined IsNot Nothing AndAlso DS.ReqWall_IsDetermined(0) Then TXT_Anal_PRG.AppendText("Required sheet pile: " & DS.ReqWall(0).Sheet.Designation & ", Sxx = " & DS.ReqWall(0).Sheet.Sxx & vbNewLine)
     End Sub

@@ -9,7 +9,7 @@ Partial Module MOD_DeepCommandCenter
         ''' [X2]" stand free, "add tunnel [X] [EL]" places a copy of the section's first tunnel (or a
         ''' default one), "add train [X]" a track, "add surcharge X1 X2 q" and "add wall surcharge EL1
         ''' EL2 q" a load by its ends, and "replicate [spacing]" repeats the last support element
-        ''' along its support. Returns False when the command named none of these.
+        ''' along its support, "add mse wall [top EL] [bottom EL] [X]" an MSE block wall. Returns False when the command named none of these.
         ''' </summary>
         Public Function HandleSectionItemAdd(ByRef P3 As Project3D_Deep, ByVal MyVC As MyVoiceCommandActionResult, ByRef DS() As DesignSection,
                                              ByRef DSindex As Integer, ByRef MyN As Integer, ByVal LaunchForm As Boolean) As Boolean
@@ -47,6 +47,17 @@ Partial Module MOD_DeepCommandCenter
             ElseIf Has(ReasonAction.Slab) AndAlso Has(ReasonAction.Element) Then
                 Dim EL As Double = Num(0, Ground)
                 AddSupportElementSlab(P3, D.SupportElements, {Num(1, Wx - If(SI, 10, 30)), Num(2, Wx)}, {EL, EL}, MyN, D, Tags, False)
+            ElseIf Has(ReasonAction.MSE) Then
+                ' an MSE (block) wall with its face from the top to the bottom elevation at X
+                Dim Top As Double = Num(0, Ground), Bot As Double = Num(1, Top - If(SI, 4, 12)), X As Double = Num(2, Wx - If(SI, 15, 50))
+                MOD_MSE.Create_New_MSEWall(D, {New Dpoint With {.X = X, .Y = Top}, New Dpoint With {.X = X, .Y = Bot}})
+                Dim M As MOD_MSE.MSEwall = D.MSEwalls(D.MSEwalls.GetUpperBound(0))
+                M.WallType = 1
+                M.Name = "MSE wall " & D.MSEwalls.Length
+                M.GenerateBlockWallFromUserPoints({X, X}, {Top, Bot}, D, MyN)
+                If LaunchForm Then
+                    Dim F As New FRM_MseWall(D.MSEwalls.GetUpperBound(0))
+                End If
             ElseIf Has(ReasonAction.Tunnel) Then
                 Dim T As TunnelInstance = If(D.TunnelInstances.Count > 0, D.TunnelInstances(0), New TunnelInstance)
                 T = T.Clone(False)

@@ -150,4 +150,23 @@ Public Class SectionCommandTests
         Assert.Equal(3.5 * 2.54, H(3).Dp, 2)
     End Sub
 
+    ' Job: an MSE wall added by text command and analysed. A 4 m block wall in the sand (phi 32,
+    ' gamma 20) with L = 0.7 H: Ka = tan^2(29) = 0.3073, sliding 2 L tan(phi) / (Ka H) = 2.847,
+    ' overturning 3 L^2 / (Ka H^2) = 4.784, bearing on B' = L - Ka H^2 / (3 L) with
+    ' Ngamma = 2 (Nq + 1) tan(phi) = 30.22: 0.5 gamma B'^2 Ngamma / W = 6.62.
+    <Fact>
+    Public Sub MseWallAddedByCommandGivesItsExternalStability()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Command(P3, "add mse wall 100 96 -15")
+        Dim M = DS.MSEwalls.Single
+        Assert.Equal(100.0, M.Ptop.Y, 6)
+        Assert.Equal(96.0, M.Pbot.Y, 6)
+        Dim R = MOD_MSE.CalculateMSEwallStability(M, DS, P3)
+        Assert.NotEmpty(R)
+        Assert.Equal(2.847, M.FS_SLIDE(0), 3)
+        Assert.Equal(4.784, M.FS_ROT(0), 3)
+        Assert.Equal(6.62, M.FS_Bearing(0), 2)
+    End Sub
+
 End Class
