@@ -83,10 +83,12 @@ Public Class SectionCommandTests
 
     ' Job: a footing on piles. Its editor lists the piles (position from the footing's centre,
     ' length); the section's analysis then shares the footing load among them and gives each pile
-    ' its axial load and geotechnical capacity, which the main window lists.
+    ' its axial load and geotechnical capacity, which the main window lists (a section the demo copy
+    ' analyses: one tieback at 98, dug to 96).
     <Fact>
     Public Sub FootingWithPilesGivesPileLoads()
-        Dim P3 = TestProjects.WizardProject()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 94.0, New List(Of Double) From {98.0}, 2.5, 4.0)
         Dim DS As DesignSection = P3.DesignSections(0)
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
