@@ -138,6 +138,9 @@ Public Class FormMainNew
         Entry(MenuSection, "Helical anchors...", Sub()
                                                      Dim F As New FRM_Helical(0, nDesignSection)
                                                  End Sub)
+        Entry(MenuSection, "Sheet-pile corrosion...", Sub()
+                                                          Dim F As New FRM_SheetPileCorrosion(nDesignSection, 0)
+                                                      End Sub)
         Entry(MenuSection, "Pile settings...", Sub()
                                                    Dim F As New FRM_PileSettings(nDesignSection)
                                                End Sub)
@@ -154,6 +157,8 @@ Public Class FormMainNew
                                                            Next
                                                        End Sub)
         Entry(MenuSection, "Tunnel settlement analysis on/off", Sub() If ModuleActive(EnableTunnelSettlement, "Tunnel settlement module") Then TunnelSettlementsOnOff())
+        Entry(MenuSection, "Soils from SPT: average of each soil...", Sub() SoilsFromSPTtoLog(0))
+        Entry(MenuSection, "Soils from SPT: one soil per layer...", Sub() SoilsFromSPTtoLog(1))
         Entry(MenuSection, "Report...", Sub()
                                             Dim F As New ReportForm(nDesignSection)
                                         End Sub)
@@ -200,6 +205,7 @@ Public Class FormMainNew
         Entry(MenuProject, "Load-cell reading...", Sub() LoadCellReading())
         Entry(MenuProject, "Link load cell to support...", Sub() LinkLoadCell())
         Entry(MenuProject, "Show the cost on the map view on/off", Sub() Project3D.ShowCost3D = Not Project3D.ShowCost3D)
+        Entry(MenuProject, "Soils from SPT (all sections)...", Sub() SoilsFromSPTtoLog(2))
         Entry(MenuProject, "Soil statistics...", Sub()
                                                      Dim F As New FRM_SoilStatistics()
                                                  End Sub)
@@ -302,6 +308,59 @@ Public Class FormMainNew
         Project3D.UpdateAllInModel(True)
     End Sub
 
+    Private Sub SoilsFromSPTtoLog(ByVal Mode As Integer)
+        Dim R As String = EstimateSoilsFromSPT(Mode, True)
+        If R <> "" Then TXT_Anal_PRG.Text = R
+    End Sub
+
+    ''' <summary>
+    ''' The soil estimate from the SPT records (licensed module): Mode 0 averages the tests of the
+    ''' current section's SPT record (chosen in the wizard) per soil of its boring, 1 gives each layer
+    ''' of the boring its own soil, 2 pools the records of all sections per soil. With Ask the SPT
+    ''' friction correlation is asked first; the unit weights, E and Su are estimated too. Returns
+    ''' the soils of the layers, or "" when nothing was estimated.
+    ''' </summary>
+    Friend Shared Function EstimateSoilsFromSPT(ByVal Mode As Integer, ByVal Ask As Boolean) As String
+        If Not ModuleActive(Enable_SoilEst, "Soil estimation module") Then Return ""
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Project3D
+        Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(nDesignSection)
+        If P3.SPT_Records.Count = 0 OrElse (Mode < 2 AndAlso (DS.SPTindex < 0 OrElse DS.SPTindex >= P3.SPT_Records.Count)) Then
+            If Not RunInSilentMode Then MsgBox("Enter the SPT records and choose the section's record in the wizard (Soil layers) first.", MsgBoxStyle.OkOnly, MyProgName)
+            Return ""
+        End If
+        Dim EQ As MOD_Soil_Equations.Soil_Equations = DS.Soil_Equation
+        If Ask Then
+            Dim F As New FRM_GenericInput("Soils from SPT", "Friction correlation: 1 Perko, 2 FTC, 3 Kulhawy-Chen 2007, 4 Peck, 5 PILOT, 6 Parry 1977 (clays), 7 Kulhawy-Mayne 1990, 8 Sabatini 2000",
+                                          If(EQ.SoilFrictionSPT_Equation > 0, EQ.SoilFrictionSPT_Equation, 3))
+            F.ShowDialog()
+            Dim k As Integer
+            If Not Integer.TryParse(F.getValue, k) OrElse k < 1 OrElse k > 8 Then Return ""
+            EQ.SoilFrictionSPT_Equation = k
+            EQ.EstimateE_FromSPT = True
+            EQ.EstimateSu_FromSPT = True
+        End If
+        Dim B As MOD_BoringClass.Boring = P3.Borings(DS.BoringIndex)
+        Select Case Mode
+            Case 0
+                DeepCommandCenter.EstimateSoilsForLayersFromSPT(B, DS, P3.Soils, P3.SPT_Records(DS.SPTindex), EQ, P3.Slabs, P3)
+            Case 1
+                Dim B_out As MOD_BoringClass.Boring = Nothing, SoilsOut() As MODsoils.Soil = Nothing
+                DeepCommandCenter.SetBoringAndAverageSoilsSPT(DS, B, B_out, P3.SPT_Records(DS.SPTindex), P3.Soils, SoilsOut, P3.Slabs, P3)
+                P3.Borings(DS.BoringIndex) = B_out
+                P3.Soils = SoilsOut
+                B = B_out
+            Case Else
+                DeepCommandCenter.EstimateSoilLayersFromSPT_AllDS(P3.DesignSections, P3.Borings, P3.SPT_Records, EQ, P3.Soils, P3)
+        End Select
+        Dim T As New System.Text.StringBuilder("Soils from SPT, boring " & B.Name & vbNewLine)
+        For i As Integer = 1 To B.Nlayers()
+            Dim S As MODsoils.Soil = P3.Soils(B.MyLayers(i).LayerIndx)
+            T.AppendLine("Layer " & i & " from EL " & B.MyLayers(i).EL & ": " & S.Name & ", phi = " & Math.Round(S.FR, 1) & " deg, Su = " & Math.Round(S.Su, 1) &
+                         ", E = " & Math.Round(S.E, 0) & ", gt = " & Math.Round(S.gt, 1) & ", gd = " & Math.Round(S.gd, 1))
+        Next
+        Return T.ToString
+    End Function
+
     ''' <summary>A typed command goes the way a voice command does.</summary>
     Private Sub TextCommand()
         Dim F As New FRM_GenericInput("Command", "Command", "")
@@ -316,6 +375,21 @@ Public Class FormMainNew
         MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(Project3D, MyVC, Project3D.DesignSections, nDesignSection, Project3D.DesignSections(nDesignSection).StageCur, LaunchEditForms)
         ' The section has changed: its results no longer hold until it is analysed again.
         MOD_DesignSections.ResetCalculatedDesignSection(Project3D.DesignSections(nDesignSection), False)
+        ' The section's supports and support elements as the command left them (the drawing shows no support elements).
+        Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
+        Dim T As New System.Text.StringBuilder("Command: " & Text & vbNewLine)
+        For Each Sp In DS.Supports
+            T.AppendLine("Support " & Sp.Tag & " type " & Sp.Type & " at X " & Sp.X & ", EL " & Sp.Z & ", angle " & Sp.Angle & ", Lfree " & Sp.Lfree & ", Lfix " & Sp.Lfix)
+        Next
+        For Each SE In DS.SupportElements
+            T.AppendLine("Support element " & SE.Tag & " type " & SE.Type & " from X " & Math.Round(SE.x1, 2) & ", EL " & Math.Round(SE.z1, 2) & ", angle " & Math.Round(SE.Angle, 1) & ", Lfree " & SE.Lfree & ", Lfix " & SE.Lfix)
+        Next
+        If DS.MSEwalls IsNot Nothing Then
+            For Each M In DS.MSEwalls
+                If M IsNot Nothing Then T.AppendLine(M.Name & ": face from X " & M.Pbot.X & ", EL " & Math.Round(M.Pbot.Y, 2) & " to EL " & Math.Round(M.Ptop.Y, 2) & ", " & (M.nBlocks + 1) & " block rows")
+            Next
+        End If
+        TXT_Anal_PRG.Text = T.ToString
         Enabled = True ' Mono leaves the owner disabled after an edit dialog that hides itself
         FollowStageInPlan()
         ShowSection()
@@ -489,6 +563,14 @@ Public Class FormMainNew
         For Each W As String In DS.MyWarnings.Select(Function(Wn) "  Warning " & Wn.BaseID & ": " & Wn.Subject & ". " & Wn.Description & ", value " & Wn.Value & ". " & Wn.Recommend).Distinct()
             TXT_Anal_PRG.AppendText(W & vbNewLine)
         Next
+        TXT_Anal_PRG.AppendText(FootingPileLoads(DS))
+        If DS.MSEwalls IsNot Nothing Then
+            For Each M In DS.MSEwalls
+                If M IsNot Nothing Then TXT_Anal_PRG.AppendText(String.Join(vbNewLine, MOD_MSE.CalculateMSEwallStability(M, DS, Project3D)) & vbNewLine)
+            Next
+        End If
+        ' The sheet pile that the wall needs (with the corrosion losses when they are examined).
+        If WallSectionOf(DS).WallType = 1 AndAlso DS.ReqWall_IsDetermined IsNot Nothing AndAlso DS.ReqWall_IsDetermined(0) Then TXT_Anal_PRG.AppendText("Required sheet pile: " & DS.ReqWall(0).Sheet.Designation & ", Sxx = " & DS.ReqWall(0).Sheet.Sxx & vbNewLine)
         LogTunnelSettlements(DS)
     End Sub
 
@@ -580,5 +662,27 @@ Public Class FormMainNew
         PlanView.Refresh()
         ShowSection()
     End Sub
+
+    Private Shared Function WallSectionOf(ByVal DS As MOD_DesignSectionClass.DesignSection) As MOD_Walls.Wall
+        Return Project3D.WallSections(Math.Max(0, Math.Min(DS.Staging(0).MyWall.MyWallIndex, Project3D.WallSections.GetUpperBound(0))))
+    End Function
+
+    ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
+    Friend Shared Function FootingPileLoads(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
+        Dim T As New System.Text.StringBuilder
+        For Each FR In DS.Results.FootPileRes
+            Dim F As MOD_Footings.Footing = Project3D.Footings(FR.FootingIndex)
+            For i As Integer = 0 To Math.Min(FR.PileRes.Length, F.Piles.Count) - 1
+                Dim R = FR.PileRes(i)
+                Dim n As Integer = 0
+                For k As Integer = 0 To DS.GetNumberOfStages
+                    If Math.Abs(MOD_SlopeStabl.SlopeStageValue(R.Fx, k)) > Math.Abs(MOD_SlopeStabl.SlopeStageValue(R.Fx, n)) Then n = k
+                Next
+                T.AppendLine(F.Name & ", pile " & F.Piles(i).Pile.Name & " (stage " & n & "): axial load = " & Math.Round(MOD_SlopeStabl.SlopeStageValue(R.Fx, n), 2) &
+                             ", ultimate geotechnical capacity = " & Math.Round(MOD_SlopeStabl.SlopeStageValue(R.PultGEO, n), 2) & ", allowable = " & Math.Round(MOD_SlopeStabl.SlopeStageValue(R.PallGEO, n), 2))
+            Next
+        Next
+        Return T.ToString
+    End Function
 
 End Class
