@@ -126,7 +126,7 @@ Module MOD_Helical
                     If Not Double.TryParse(T(k).Trim(), Globalization.NumberStyles.Float, Inv, v(k - 1)) Then Ok = False
                 Next
                 If Not Ok Then Continue For
-                Dim A As New Helical_Anchor With {.Name = T(0).Trim(), .MAN = "Magnum Piering"}
+                Dim A As New Helical_Anchor With {.Name = T(0).Trim(), .MAN = "Catalogue"} ' generic shaft sizes, no maker's data
                 A.Dp = v(0) * U.Dx : A.Tp = v(1) * U.Dx : A.A = v(2) * U.A : A.I = v(3) * U.I : A.Sxx = v(4) * U.Sx
                 A.Fy = v(5) * U.FC
                 A.MyPlates(0).Dh = v(6) * U.Dx
