@@ -362,18 +362,24 @@ Module Mod_Math
 #End Region
 
 #Region "Plan points and angles"
-    ''' <summary>Angle of the direction from (X1, Y1) to (X2, Y2), from the +X axis, in radians (-π to π).</summary>
+    ''' <summary>
+    ''' Angle from the +X axis of the point (X1, Y1) seen from (X2, Y2), that is of the vector
+    ''' (X1 - X2, Y1 - Y2), in radians from 0 to 2π: callers pass the far point first and the
+    ''' reference second, or a vector and (0, 0). The node forms give the direction from N1 to N2.
+    ''' </summary>
     Public Function FindAnglefromX(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double
-        Return Math.Atan2(Y2 - Y1, X2 - X1)
+        Dim A As Double = Math.Atan2(Y1 - Y2, X1 - X2)
+        If A < 0.0# Then A += 2.0# * Math.PI
+        Return A
     End Function
     Public Function FindAnglefromX(ByRef N1 As MOD_Draw2DPlan.NODE, ByRef N2 As MOD_Draw2DPlan.NODE) As Double
-        Return FindAnglefromX(N1.X, N1.Y, N2.X, N2.Y)
+        Return FindAnglefromX(N2.X, N2.Y, N1.X, N1.Y)
     End Function
     Public Function FindAnglefromX(ByRef N1 As MOD_RC_Slab.Node3D, ByRef N2 As MOD_RC_Slab.Node3D) As Double
-        Return FindAnglefromX(N1.X, N1.Y, N2.X, N2.Y)
+        Return FindAnglefromX(N2.X, N2.Y, N1.X, N1.Y)
     End Function
     Public Function FindAnglefromX(ByRef N1 As sNodeCl, ByRef N2 As sNodeCl) As Double
-        Return FindAnglefromX(N1.x, N1.y, N2.x, N2.y)
+        Return FindAnglefromX(N2.x, N2.y, N1.x, N1.y)
     End Function
 
     ''' <summary>
@@ -1010,7 +1016,7 @@ Module Mod_Math
         For i As Integer = 0 To n - 1
             Dim Ls As Double = Math.Sqrt((PX(i + 1) - PX(i)) ^ 2 + (PY(i + 1) - PY(i)) ^ 2)
             If Ls = 0.0# Then Continue For
-            Dim A As Double = FindAnglefromX(PX(i), PY(i), PX(i + 1), PY(i + 1))
+            Dim A As Double = FindAnglefromX(PX(i + 1), PY(i + 1), PX(i), PY(i))
             While Station >= Start - GEOM_EPS AndAlso Station <= Start + Ls + GEOM_EPS
                 Dim t As Double = Math.Max(0.0#, Math.Min(1.0#, (Station - Start) / Ls))
                 LX.Add(PX(i) + t * (PX(i + 1) - PX(i)))

@@ -80,13 +80,16 @@ Public Class ReportTests
             MOD_DrawHelicalPileResults.DrawHelicalPileResults.Draw_Pile_Moments(gr, 0, W, G, 1.0, 0, 0, Brush, 0.0, MyI)
             Bmp.Save(IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_pile_moments.png"), Imaging.ImageFormat.Png)
 
-            ' z = -3 lies at y = (1 + 3) 20 = 80, the pile axis at x = 100, M(-3) = 40.5
-            Dim Inside As Color = Bmp.GetPixel(80, 80), Outside As Color = Bmp.GetPixel(120, 80)
+            ' z = -3 lies at y = (1 + 3) 20 = 80, the pile axis at x = 100, M(-3) = 40.5. The diagram
+            ' lies across the pile at FindAnglefromX(tip, head) + 90 degrees: the angle of the tip seen
+            ' from the head (270) turned to 360, so the negated moments go to +x (the test first
+            ' asserted -x, from an angle of the head seen from the tip that the callers don't use).
+            Dim Inside As Color = Bmp.GetPixel(120, 80), Outside As Color = Bmp.GetPixel(80, 80)
             Dim White As Integer = Color.White.ToArgb
             Assert.NotEqual(White, Inside.ToArgb)
             Assert.True(Inside.R > Inside.G + 20)      ' the moment series is red
             Assert.Equal(White, Outside.ToArgb)
-            Assert.Equal(White, Bmp.GetPixel(40, 80).ToArgb)   ' beyond the diagram
+            Assert.Equal(White, Bmp.GetPixel(160, 80).ToArgb)   ' beyond the diagram
             Assert.NotEqual(White, Bmp.GetPixel(100, 160).ToArgb)   ' the diagram's edge on the pile axis
         End Using
     End Sub
