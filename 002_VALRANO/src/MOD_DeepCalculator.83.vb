@@ -169,7 +169,7 @@ Partial Module MOD_DeepCalculator
             If iFirst >= 0 And iLast >= 0 Then
                 iMax = ArrayDoubleFindMaxAbsBetweenIndexes(r.uWave, MyN, iFirst, iLast)
                 Dim myseg As Integer = r.xp.GetUpperBound(0)
-                ' The direction is taken once, from the last point to the first, so the whole line
+                ' The direction is taken once, from the first point to the last, so the whole line
                 ' is loaded as one straight segment and intermediate points do not bend the load.
                 ' Subtracting PI/2 turns the line direction into its normal.
                 Dim TetaD As Double = Mod_Math.FindAnglefromX(r.xp(myseg), r.yp(myseg), r.xp(0), r.yp(0)) - Math.PI / 2

@@ -237,7 +237,7 @@ Partial Module MOD_DeepCommandCenter
                         ' and end (3,4) give 5 - 0.1 = 4.9, which rounds to 5.
                         MySEinstance.Lfix = Math.Round(Math.Abs(Math.Sqrt((pp.X - x(1)) ^ 2 + (pp.Y - y(1)) ^ 2)) - MySEinstance.Lfree, 0)
                         Dim INTernalAngleOfTunnel As Double = FindAnglefromX(x(1), y(1), x(0), y(0)) * 180.0# / Math.PI
-                        ' The angle runs from the bolt end back to the start and is given in
+                        ' The angle runs from the start to the bolt end and is given in
                         ' degrees, less 180. Example: a direction of pi/2 gives 90 - 180 = -90.
                         MySEinstance.Angle = INTernalAngleOfTunnel - 180.0#
 

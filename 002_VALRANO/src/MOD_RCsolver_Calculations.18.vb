@@ -136,7 +136,7 @@ Partial Module MOD_RCsolver_Calculations
             End If
             'Left Column, X,X1, Y,Y1  
             For j = 0 To k
-                ' Beam direction runs from P1 to P0. It is compared with the column rotation at 4
+                ' Beam direction runs from P0 to P1. It is compared with the column rotation at 4
                 ' decimals so that tiny floating differences do not send a beam to the wrong axis.
                 Beams_direction = FindAnglefromX(MyBeams(j).P1.X, MyBeams(j).P1.Y, MyBeams(j).P0.X, MyBeams(j).P0.Y)
                 If MyBeams(j).Node_index1 = MyCols(Current_Column).Node_index1 Or MyBeams(j).Node_index1 = MyCols(Current_Column).Node_index2 Then

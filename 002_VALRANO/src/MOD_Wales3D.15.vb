@@ -29,7 +29,7 @@ Partial Module MOD_Wales3D
 
                 J = W.y.GetUpperBound(0)
                 thea = FindAnglefromX(W.x(J), W.y(J), W.x(0), W.y(0))
-                ' Adding a right angle turns the direction of the waler, taken from end to start,
+                ' Adding a right angle turns the direction of the waler, taken from start to end,
                 ' into its normal, which is the direction the values are plotted.
                 thea = thea + PI / 2
 
