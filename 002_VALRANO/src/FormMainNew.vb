@@ -178,6 +178,12 @@ Public Class FormMainNew
                                                                     If PER IsNot Nothing Then Project3D.Perimeters3D.Add(PER)
                                                                 End Using
                                                             End Sub)
+        ' Topography: the topo points of the first surface come with a project file and are triangulated as it is read.
+        Entry(MenuProject, "Topography: triangulate the points as a grid...", Sub()
+                                                                                   Dim F As New FRM_GenericInput("Topography grid", "Points in a grid row", 10)
+                                                                                   If F.ShowDialog() = DialogResult.OK AndAlso Val(F.getValue) > 1 Then Project3D.GenerateInitialSurfaceDTMGrid(CInt(Val(F.getValue)))
+                                                                               End Sub)
+        Entry(MenuProject, "Topography: move design sections to the ground", Sub() MOD_3D_Wizard.WizardDeepEX3D.MoveDesignSectionsForTopoGround(Project3D))
         Entry(MenuProject, "3D perimeters...", Sub()
                                                    Dim F As New FRM_3DPerimeters(0)
                                                End Sub)
@@ -306,6 +312,7 @@ Public Class FormMainNew
             Text = MyProgName & " - " & IO.Path.GetFileName(ProjectFileName)
         End If
         Project3D.UpdateAllInModel(True)
+        Project3D.GenerateInitialSurfaceDTM() ' the elevation range of the plan's topography shading
     End Sub
 
     Private Sub SoilsFromSPTtoLog(ByVal Mode As Integer)

@@ -25,4 +25,25 @@ Public Class PlanJobTests2
         End Using
     End Sub
 
+    ' Job: topography in a project file. Its points are triangulated as the project is read (File, Open,
+    ' which also sets the plan's shading range), then "Topography: move design sections to the ground"
+    ' lifts the section so its wall top meets the ground at 102.5 under the wall.
+    <Fact>
+    Public Sub DesignSectionsMoveToTheGroundOfTheTopoPointsOfAProjectFile()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.UpdateAllInModel(True)
+        P3.Surfaces3D(0).TopoPoints = New VALRANO.calnotoCad.TopoPointCollection
+        For Each XY In {-100, 100}.SelectMany(Function(x) {New VALRANO.calnotoCad.sVector3(x, -100, 102.5), New VALRANO.calnotoCad.sVector3(x, 100, 102.5)})
+            P3.Surfaces3D(0).TopoPoints.Points.Add(XY)
+        Next
+        Dim F As String = IO.Path.GetTempFileName
+        ModMain.SaveProjectFile(P3, F)
+        P3 = ModMain.OpenProjectFile(F)
+        P3.GenerateInitialSurfaceDTM()
+        Assert.Equal({102.0, 103.0}, {P3.TopoViewOptions.MinEL, P3.TopoViewOptions.MaxEL})
+        MOD_3D_Wizard.WizardDeepEX3D.MoveDesignSectionsForTopoGround(P3)
+        Assert.Equal(102.5, P3.DesignSections(0).Staging(0).MyWall.Top, 6)
+    End Sub
+
 End Class
