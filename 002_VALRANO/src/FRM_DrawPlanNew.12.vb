@@ -378,7 +378,7 @@ Partial Public Class FRM_DrawPlanNew
             ET.TOP_EL = ElevationDefault
             ET.TAG = Project3D.GetNextEmbankmentTemplateTag()
             Dim FRM_ET = New FRM_EmbankmentTemplate(ET)
-            If FRM.getValue = False Then Exit Sub
+            If FRM_ET.GetVals = False Then Exit Sub
             Project3D.EmbankmentTemplates.Add(ET)
         End If
 

@@ -17,6 +17,8 @@ Friend Class FRM_Embankment3D
 
     Private Sub BTN_OK_Click(sender As Object, e As EventArgs) Handles BTN_OK.Click
         O = FormFieldRows.WriteObject(DGV, O, Stage)
+        ' the sections that the plan draws, from the line's embankment template (as FRM_Tunnel3D regenerates a tunnel line)
+        UtilityNetwork.Regenerate(MOD_3D_Project.Project3D.GeneralInfo, MOD_3D_Project.Project3D.EmbankmentTemplates, O)
         GetVals = True
         Me.DialogResult = DialogResult.OK
         Me.Close()

@@ -46,4 +46,33 @@ Public Class PlanJobTests2
         Assert.Equal(102.5, P3.DesignSections(0).Staging(0).MyWall.Top, 6)
     End Sub
 
+    ' Job: "Draw Embankment Alignment" on the plan (FRM_DrawPlanNew.Handle_Embankment_Alignment_Completed):
+    ' after FRM_Embankment3D's OK each point of the line carries the section that the plan draws, the
+    ' template's 10 m crest with 2:1 slopes down 15 m, 10 + 2 x 2 x 15 = 70 m wide across the line.
+    <Fact>
+    Public Sub EmbankmentDrawnOnThePlanGetsTheSectionsThePlanDraws()
+        Dim P3 = TestProjects.SandProject()
+        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
+        P3.EmbankmentTemplates.Add(ET)
+        Dim L As New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}}}
+        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
+        U.AddFromSurfaceLineForEmbankment(L, 105, ET, P3.GeneralInfo)
+        Dim Tm As New Timer With {.Interval = 50}
+        AddHandler Tm.Tick, Sub()
+                                Dim F = Application.OpenForms.OfType(Of FRM_Embankment3D).FirstOrDefault
+                                If F Is Nothing OrElse Not F.Visible Then Exit Sub
+                                Tm.Stop()
+                                F.BTN_OK.PerformClick()
+                            End Sub
+        Tm.Start()
+        Dim Frm As New FRM_Embankment3D(U)
+        Tm.Dispose()
+        Assert.True(Frm.GetVals)
+        For Each P As MOD_UtilityLines.ItemLinePoint In U.Items(0).Items
+            Assert.Equal(1, P.Sections.Count)
+            Dim Outline = P.Sections(0).outer.PT
+            Assert.Equal(70.0, Outline.Max(Function(v) v.Y) - Outline.Min(Function(v) v.Y), 6)
+        Next
+    End Sub
+
 End Class
