@@ -26,7 +26,7 @@ Public Class PlanJobTests2
     End Sub
 
     ' Job: topography in a project file. Its points are triangulated as the project is read (File, Open,
-    ' which also sets the plan's shading range), then "Topography: move design sections to the ground"
+    ' which also sets the plan's shading range) or as a grid, then "Topography: move design sections to the ground"
     ' lifts the section so its wall top meets the ground at 102.5 under the wall.
     <Fact>
     Public Sub DesignSectionsMoveToTheGroundOfTheTopoPointsOfAProjectFile()
@@ -40,8 +40,11 @@ Public Class PlanJobTests2
         Dim F As String = IO.Path.GetTempFileName
         ModMain.SaveProjectFile(P3, F)
         P3 = ModMain.OpenProjectFile(F)
+        IO.File.Delete(F)
         P3.GenerateInitialSurfaceDTM()
         Assert.Equal({102.0, 103.0}, {P3.TopoViewOptions.MinEL, P3.TopoViewOptions.MaxEL})
+        P3.GenerateInitialSurfaceDTMGrid(2) ' "Topography: triangulate the points as a grid...": 2 x 2 points, one cell
+        Assert.Equal(2, P3.Surfaces3D(0).SurfaceDtm.triangleList.Count)
         MOD_3D_Wizard.WizardDeepEX3D.MoveDesignSectionsForTopoGround(P3)
         Assert.Equal(102.5, P3.DesignSections(0).Staging(0).MyWall.Top, 6)
     End Sub
