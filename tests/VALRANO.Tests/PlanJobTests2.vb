@@ -17,7 +17,9 @@ Public Class PlanJobTests2
         P3.SubwayLines.Add(U)
         Using Main As New FormMainNew
             Main.AddSubwayLineCrossSectionTab(0)
-            Dim V As List(Of MOD_SubwayAlignment.SubwayVerticalViewItem) = Main.OwnedForms(0).Tag
+            Dim View As Form = Main.OwnedForms(0)
+            Dim V As List(Of MOD_SubwayAlignment.SubwayVerticalViewItem) = View.Tag
+            View.Dispose()
             Assert.Equal(1, V.Count)
             Assert.Equal({0.0, 100.0}, V(0).Xpos.ToArray)
             Assert.Equal({81.0, 81.0}, V(0).TOPZ.ToArray)
