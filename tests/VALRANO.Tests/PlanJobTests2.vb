@@ -1,0 +1,83 @@
+Imports VALRANO.MOD_3D_Project
+
+Public Class PlanJobTests2
+
+    ' Job: the plan's subway context menu "elevation profile" (FRM_DrawPlanNew.CNTM_SUB_ELEV_PROFILE_Click)
+    ' opens the line's vertical cross section from the main window. A line 100 m long at elevation 80 in
+    ' one construction section whose tunnel section is not defined is one tunnel stretch, 1 m above and below.
+    <Fact>
+    Public Sub SubwayLineElevationProfileShowsItsTunnelStretch()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.UpdateAllInModel(True)
+        Dim U As New MOD_SubwayAlignment.SubwayAlignment("S1") With {.Name = "Line 1"}
+        U.AddPoint(New Node3D With {.X = 0, .Y = 0, .Z = 80}, 0)
+        U.AddPoint(New Node3D With {.X = 100, .Y = 0, .Z = 80}, 0)
+        U.ConstructionSections.Add(New MOD_SubwayAlignment.SubwayConstructionSection With {.StationFrom = 0, .StationTo = 100, .TUNNEL_SECTION_TAG = "T1"})
+        P3.SubwayLines.Add(U)
+        Using Main As New FormMainNew
+            Main.AddSubwayLineCrossSectionTab(0)
+            Dim View As Form = Main.OwnedForms(0)
+            Dim V As List(Of MOD_SubwayAlignment.SubwayVerticalViewItem) = View.Tag
+            View.Dispose()
+            Assert.Equal(1, V.Count)
+            Assert.Equal({0.0, 100.0}, V(0).Xpos.ToArray)
+            Assert.Equal({81.0, 81.0}, V(0).TOPZ.ToArray)
+            Assert.Equal({79.0, 79.0}, V(0).BOTZ.ToArray)
+        End Using
+    End Sub
+
+    ' Job: topography in a project file. Its points are triangulated as the project is read (File, Open,
+    ' which also sets the plan's shading range) or as a grid, then "Topography: move design sections to the ground"
+    ' lifts the section so its wall top meets the ground at 102.5 under the wall.
+    <Fact>
+    Public Sub DesignSectionsMoveToTheGroundOfTheTopoPointsOfAProjectFile()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.UpdateAllInModel(True)
+        P3.Surfaces3D(0).TopoPoints = New VALRANO.calnotoCad.TopoPointCollection
+        For Each XY In {-100, 100}.SelectMany(Function(x) {New VALRANO.calnotoCad.sVector3(x, -100, 102.5), New VALRANO.calnotoCad.sVector3(x, 100, 102.5)})
+            P3.Surfaces3D(0).TopoPoints.Points.Add(XY)
+        Next
+        Dim F As String = IO.Path.GetTempFileName
+        ModMain.SaveProjectFile(P3, F)
+        P3 = ModMain.OpenProjectFile(F)
+        IO.File.Delete(F)
+        P3.GenerateInitialSurfaceDTM()
+        Assert.Equal({102.0, 103.0}, {P3.TopoViewOptions.MinEL, P3.TopoViewOptions.MaxEL})
+        P3.GenerateInitialSurfaceDTMGrid(2) ' "Topography: triangulate the points as a grid...": 2 x 2 points, one cell
+        Assert.Equal(2, P3.Surfaces3D(0).SurfaceDtm.triangleList.Count)
+        MOD_3D_Wizard.WizardDeepEX3D.MoveDesignSectionsForTopoGround(P3)
+        Assert.Equal(102.5, P3.DesignSections(0).Staging(0).MyWall.Top, 6)
+    End Sub
+
+    ' Job: "Draw Embankment Alignment" on the plan (FRM_DrawPlanNew.Handle_Embankment_Alignment_Completed):
+    ' after FRM_Embankment3D's OK each point of the line carries the section that the plan draws, the
+    ' template's 10 m crest with 2:1 slopes down 15 m, 10 + 2 x 2 x 15 = 70 m wide across the line.
+    <Fact>
+    Public Sub EmbankmentDrawnOnThePlanGetsTheSectionsThePlanDraws()
+        Dim P3 = TestProjects.SandProject()
+        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
+        P3.EmbankmentTemplates.Add(ET)
+        Dim L As New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}}}
+        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
+        U.AddFromSurfaceLineForEmbankment(L, 105, ET, P3.GeneralInfo)
+        Dim Tm As New Timer With {.Interval = 50}
+        AddHandler Tm.Tick, Sub()
+                                Dim F = Application.OpenForms.OfType(Of FRM_Embankment3D).FirstOrDefault
+                                If F Is Nothing OrElse Not F.Visible Then Exit Sub
+                                Tm.Stop()
+                                F.BTN_OK.PerformClick()
+                            End Sub
+        Tm.Start()
+        Dim Frm As New FRM_Embankment3D(U)
+        Tm.Dispose()
+        Assert.True(Frm.GetVals)
+        For Each P As MOD_UtilityLines.ItemLinePoint In U.Items(0).Items
+            Assert.Equal(1, P.Sections.Count)
+            Dim Outline = P.Sections(0).outer.PT
+            Assert.Equal(70.0, Outline.Max(Function(v) v.Y) - Outline.Min(Function(v) v.Y), 6)
+        Next
+    End Sub
+
+End Class
