@@ -659,6 +659,7 @@ Module MOD_ABUTMENT_PILE_CALCS
                 If F.MyResults.FSbear(i) < 1.0 Then S.S(i).HasFailed = True Else S.S(i).HasFailed = False
 
                 For u = 0 To F.RL.GetUpperBound(0)
+                    If F.RL(u).IsAtBot Is Nothing Then Continue For ' a line not on the base, as the base length reads it
                     For i2 = 0 To F.RL(u).IsAtBot.GetUpperBound(0)
                         ' Base-reaction stresses on bottom elements are cleared for every stage.
                         If F.RL(u).IsAtBot(i2) Then

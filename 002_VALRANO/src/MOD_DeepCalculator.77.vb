@@ -565,6 +565,8 @@ SC2:                    'Reset Support arrays if required.
                         DS.SetInclinedWallAngles() ' sets the angle variable based on whether or not the wall has changed direction.
 
                         AnalyzeAllFootingsWithPiles(DS, DSindex, P3.Footings, SoilsInitial, P3) ' 7/30/2020 added P3
+                        ' the piles' results the stages read (the pile effects of a gravity wall on the walls beside it)
+                        PreanalyzeAbutmentPiles(DS, DSindex, SoilsInitial, P3)
 
                         iCodeCount = 0
                         For i = 0 To DS.GetNumberOfStages()

@@ -9,7 +9,7 @@ Partial Module MOD_DeepCommandCenter
         ''' [X2]" stand free, "add tunnel [X] [EL]" places a copy of the section's first tunnel (or a
         ''' default one), "add train [X]" a track, "add surcharge X1 X2 q" and "add wall surcharge EL1
         ''' EL2 q" a load by its ends, and "replicate [spacing]" repeats the last support element
-        ''' along its support, "add mse wall [top EL] [bottom EL] [X]" an MSE block wall. Returns False when the command named none of these.
+        ''' along its support, "add mse wall [top EL] [bottom EL] [X]" an MSE block wall, "add abutment pile [X from wall] [length] [angle]" a pile under the gravity wall. Returns False when the command named none of these.
         ''' </summary>
         Public Function HandleSectionItemAdd(ByRef P3 As Project3D_Deep, ByVal MyVC As MyVoiceCommandActionResult, ByRef DS() As DesignSection,
                                              ByRef DSindex As Integer, ByRef MyN As Integer, ByVal LaunchForm As Boolean) As Boolean
@@ -40,6 +40,18 @@ Partial Module MOD_DeepCommandCenter
                 Dim A = Slabs(Slabs.Count - 2), B = Slabs(Slabs.Count - 1)
                 Dim X As Double = A.X + If(DrivingSideBasic(D, 0, MyN) > 0, -1, 1) * Num(0, If(SI, 3, 10))
                 AddSupportElementColumn(D.SupportElements, {X, X}, {A.Z, B.Z}, MyN, D, New List(Of String) From {A.Tag, B.Tag}, False)
+            ElseIf Has(ReasonAction.Abutment) AndAlso Has(ReasonAction.Pile) Then
+                ' a pile under the section's gravity wall: X from the wall, length, angle from horizontal
+                If Not D.UseRT_Wall(0) Then Return Message("Piles go under a gravity wall: choose one in the Wizard first.")
+                Dim R As MOD_RT_WALL.RT_Wall = D.Staging(0).RT_Wal
+                Dim P As New MOD_Footings.FootingPile
+                Dim Lp As Double = Num(1, If(SI, 10, 30))
+                P.localX = Num(0, 0) : P.Pile.Name = "P" & (R.Piles.Count + 1)
+                P.Pile.Lfree = 0 : P.Pile.Lfix = Lp : P.Pile.Angle = Num(2, 90)
+                P.Pile.Li.Clear()
+                P.Pile.Li.Add(New MOD_Lsection.Lsection(Lp, P.Pile.Index))
+                R.Piles.Add(P)
+                R.ResetPileXYZ(Wx, D.Staging(0).MyWall.Y, D.Staging(0).MyWall.Top - R.H, P3, 0)
             ElseIf Has(ReasonAction.Pile) Then
                 Dim X As Double = Num(2, Wx - If(SI, 5, 15))
                 Dim Head As Double = Num(0, Y_SurfaceGeneral(MyN, X, D, P3))

@@ -32,6 +32,7 @@ Module MOD_DeepSpeech
         Replicate = 109
         Element = 110
         MSE = 111
+        Abutment = 112
         GeneralSurcharge = 300
         WallSurcharge = 302
         Train = 304
@@ -86,7 +87,7 @@ Module MOD_DeepSpeech
             {"tieback", 100}, {"tiebacks", 100}, {"anchor", 100}, {"anchors", 100}, {"strut", 101}, {"struts", 101},
             {"raker", 102}, {"rakers", 102}, {"slab", 103}, {"slabs", 103}, {"fixity", 104}, {"fixed", 104},
             {"tiedown", 105}, {"tiedowns", 105}, {"column", 106}, {"columns", 106}, {"pile", 107}, {"piles", 107}, {"tunnel", 108},
-            {"replicate", 109}, {"repeat", 109}, {"element", 110}, {"mse", 111}, {"train", 304}, {"track", 304},
+            {"replicate", 109}, {"repeat", 109}, {"element", 110}, {"mse", 111}, {"abutment", 112}, {"train", 304}, {"track", 304},
             {"surcharge", 300}, {"stage", 400}, {"wall", 401}, {"soils", 500}, {"soil", 501}, {"layers", 502}, {"layer", 501},
             {"spt", 503}, {"all", -10}, {"top", -1000}, {"bottom", -999}, {"calculate", -98}, {"embedment", -50},
             {"gravel", 1999}, {"sand", 2000}, {"silt", 2001}, {"clay", 2002},

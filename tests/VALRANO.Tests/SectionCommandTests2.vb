@@ -1,0 +1,54 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+' Issue 29, the rest: abutment piles under a gravity wall and the geogrid catalogue.
+Public Class SectionCommandTests2
+
+    Private Shared Sub Command(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Text As String)
+        ModMain.RunInSilentMode = True
+        Try
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(Text), P3.DesignSections, 0, 0, False)
+        Finally
+            ModMain.RunInSilentMode = False
+        End Try
+    End Sub
+
+    ' Job: piles under a gravity wall (abutment), added by text command; the section's analysis
+    ' runs the push-over of the piles before the stages and their group analysis after them (the
+    ' demo copy refuses a gravity wall with piles before it gets there: CheckABT).
+    <Fact>
+    Public Sub AbutmentPilesAddedByCommandGetTheirCapacity()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 97.0, 94.0, New List(Of Double), 2.5, 1.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
+        Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        W.UseRT_Wall = True
+        W.BaseDeltaPercent = 66
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        R.H = 4.0 : R.B = 2.0 : R.Th = 4.0 : R.Ts = 2.0 : R.Tt = 4.0
+        R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
+        MOD_RT_WALL.Set_RT_WallPath(R, W, DS.ProjectInfo, P3)
+        MOD_RT_WALL.Redim_RT_Wall_Param(R, DS.GetNumberOfStages, True)
+        Command(P3, "add abutment pile 0.5 12")
+        Command(P3, "add abutment pile 1.5 12")
+        Assert.Equal(2, R.Piles.Count)
+        Assert.Equal(W.X + 1.5, R.Piles(1).Pile.X, 6)
+        ' as the section's analysis runs them, before and after its stages (the wall's soil first)
+        Dim Code As MOD_SoilCodes.General_SoilCode
+        MOD_SoilCodes.Reset_SoilCode(Code)
+        DS.Return_TempUserCode(0, DS.Return_CurrentUserSoilCode(), Code)
+        Dim n As Integer = DS.GetNumberOfStages
+        For j As Integer = 0 To n
+            MOD_RT_WALL.Place_RT_Wal_SoilP(j, P3.Borings(DS.BoringIndex), DS.Staging(0).S(j), W, R, P3.Soils, Code, DS.ProjectInfo.UnitSystem, DS, False, P3)
+            MOD_RT_WALL.Calculate_RT_WallStress(R, W, j, DS.Staging(0).S(j), -1, P3.Borings(DS.BoringIndex), DS.Water(0, j), DS.ProjectInfo.UnitSystem, P3.Soils, DS, 0, Code, 0, False, 1.0,
+                                                MOD_Concrete.ConcreteCodes(0), False, 0, -1, DS.Staging(0).Wres, Nothing, P3)
+        Next
+        MOD_DeepCalculator.DeepCalculator.PreanalyzeAbutmentPiles(DS, 0, P3.Soils, P3)
+        Assert.NotNull(R.MyResults.PYresp)
+        MOD_DeepCalculator.DeepCalculator.AnalysisAbutmentPiles(DS, 0, P3.Soils, 0, P3)
+        Assert.True(R.MyResults.PileRES(0).PultGEO(n) > 0)
+        Assert.Contains("P2", R.GeneratePileSummaryTable(n, P3.HelicalAnchors, P3.NonHelicalSections, DS.ProjectInfo)(0, 3))
+    End Sub
+
+End Class
