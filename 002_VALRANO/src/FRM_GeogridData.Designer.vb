@@ -7,6 +7,7 @@ Partial Class FRM_GeogridData
     Friend WithEvents BTN_OK As System.Windows.Forms.Button
     Friend WithEvents BTN_Cancel As System.Windows.Forms.Button
     Friend WithEvents PNL_Top As System.Windows.Forms.Panel
+    Friend WithEvents CBX_Catalogue As System.Windows.Forms.ComboBox
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then components.Dispose()
@@ -19,11 +20,15 @@ Partial Class FRM_GeogridData
         Me.BTN_OK = New System.Windows.Forms.Button()
         Me.BTN_Cancel = New System.Windows.Forms.Button()
         Me.PNL_Top = New System.Windows.Forms.Panel()
+        Me.CBX_Catalogue = New System.Windows.Forms.ComboBox()
         CType(Me.DGV, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PNL_Top.SuspendLayout()
         Me.SuspendLayout()
-        Me.PNL_Top.Dock = System.Windows.Forms.DockStyle.Top : Me.PNL_Top.Height = 0
-        Me.DGV.Name = "DGV" : Me.DGV.Location = New System.Drawing.Point(12, 6) : Me.DGV.Size = New System.Drawing.Size(560, 260)
+        Me.PNL_Top.Dock = System.Windows.Forms.DockStyle.Top : Me.PNL_Top.Height = 32
+        Me.CBX_Catalogue.Name = "CBX_Catalogue" : Me.CBX_Catalogue.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.CBX_Catalogue.Location = New System.Drawing.Point(12, 5) : Me.CBX_Catalogue.Size = New System.Drawing.Size(560, 21)
+        Me.PNL_Top.Controls.Add(Me.CBX_Catalogue)
+        Me.DGV.Name = "DGV" : Me.DGV.Location = New System.Drawing.Point(12, 38) : Me.DGV.Size = New System.Drawing.Size(560, 228)
         Me.DGV.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
         Me.DGV.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.BTN_OK.Name = "BTN_OK" : Me.BTN_OK.Text = "OK" : Me.BTN_OK.Location = New System.Drawing.Point(416, 274) : Me.BTN_OK.Size = New System.Drawing.Size(75, 25)

@@ -51,4 +51,23 @@ Public Class SectionCommandTests2
         Assert.Contains("P2", R.GeneratePileSummaryTable(n, P3.HelicalAnchors, P3.NonHelicalSections, DS.ProjectInfo)(0, 3))
     End Sub
 
+    ' Job: Geogrids > Import from database. The catalogue shipped in TXTdata lists generic geogrids;
+    ' the one picked comes back to the geogrid screen, in the project's units (kN/m in SI, kip/ft in US).
+    <Fact>
+    Public Sub GeogridCatalogueGivesThePickedProduct()
+        Dim P3 = TestProjects.SandProject()
+        Dim G As New MOD_Geogrids.GeoGrid
+        Dim F As FRM_GeogridData = Nothing
+        FormTests.OnDialog(Of FRM_GeogridData)(Sub(Fm)
+                                                  Fm.CBX_Catalogue.SelectedItem = "Generic uniaxial HDPE 60"
+                                                  Fm.BTN_OK.PerformClick()
+                                              End Sub, Sub() F = New FRM_GeogridData)
+        Assert.True(F.PassValues)
+        F.PassToGeotextile(G)
+        Assert.Equal("Generic uniaxial HDPE 60", G.Name)
+        Assert.True(G.Is_Unixial)
+        Assert.Equal(If(P3.GeneralInfo.UnitSystem = 2, 60.0, 4.11), G.ULS, 2)
+        Assert.Equal(4.11, FRM_GeogridData.ReadCatalogue(ModMain.ParentDirectory & "TXTdata\GeogridCatalogue.csv", 1)(1).ULS, 2)
+    End Sub
+
 End Class
