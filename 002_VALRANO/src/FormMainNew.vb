@@ -574,16 +574,18 @@ Public Class FormMainNew
         LogTunnelSettlements(DS)
     End Sub
 
-    ''' <summary>The pile support elements' result diagrams of an analysed section, over the section drawing at the drawn stage.</summary>
+    ''' <summary>The section's MSE walls and the pile support elements' result diagrams of an analysed section, over the section drawing at the drawn stage.</summary>
     Private Sub Section_PaintResults(ByVal sender As Object, ByVal e As PaintEventArgs)
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
-        If Not DS.IsCalculated OrElse DS.SupportElements Is Nothing OrElse DS.SupportElements.Count = 0 Then Exit Sub
+        Dim HasPiles As Boolean = DS.IsCalculated AndAlso DS.SupportElements IsNot Nothing AndAlso DS.SupportElements.Count > 0
+        If Not HasPiles AndAlso DS.MSEwalls Is Nothing Then Exit Sub
         e.Graphics.ResetTransform()
         ' Drawing units to the screen as the drawing engine maps them: x·scale + dx, dy - z·scale.
         Dim T As CalnotoCad.sTransform = SectionUI.draw_transform
         Dim MyG As New MODgraphs.GraphSetting With {.Xmin = 0, .Ymax = 0, .ScaleX = T.scale, .ScaleY = T.scale}
         Dim Xo As Integer = CInt(T.dx), Yo As Integer = CInt(T.dy), n As Integer = SectionProject.getCurrentSection.currentStageIndex
-        MOD_DrawHelicalPileResults.DrawHelicalPileResults.Draw_SupportElement_Pile(DS.ProjectInfo, e.Graphics, n, DrawMyResults, MyG, Xo, Yo, 60.0, 0.0, DS,
+        MOD_MSE.DrawMSEWalls(DS, n, e.Graphics, Xo, Yo, MyG, DS.ProjectInfo, False, 255, False, Font) ' the engine draws no MSE wall
+        If HasPiles Then MOD_DrawHelicalPileResults.DrawHelicalPileResults.Draw_SupportElement_Pile(DS.ProjectInfo, e.Graphics, n, DrawMyResults, MyG, Xo, Yo, 60.0, 0.0, DS,
             New List(Of MODgraphs.GraphSettingArrays) From {New MODgraphs.GraphSettingArrays}, New Integer() {}, 0.0, 0.0)
     End Sub
 
