@@ -11,7 +11,7 @@ Public Class MainWindowTests
     ' The main window over project P3 with the plan the start gives, run on a thread of its own as
     ' the program runs it: Act works in it once it shows, and what fails there fails the test. The
     ' sections are deeper than the demo copy allows, so the tests run as a licensed copy would.
-    Private Shared Sub InMainWindow(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Act As Action(Of FormMainNew))
+    Friend Shared Sub InMainWindow(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Act As Action(Of FormMainNew))
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         P3.UpdateAllInModel(True)
         ModMain.VersionDemo = False

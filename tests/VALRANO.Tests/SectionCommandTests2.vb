@@ -70,4 +70,36 @@ Public Class SectionCommandTests2
         Assert.Equal(4.11, FRM_GeogridData.ReadCatalogue(ModMain.ParentDirectory & "TXTdata\GeogridCatalogue.csv", 1)(1).ULS, 2)
     End Sub
 
+    ' Job: an MSE wall in the section view. The drawing engine draws none; the window's Paint
+    ' handler draws its blocks (DrawMSEWalls) at the wall's face, X -15 from EL 96 to 100.
+    <Fact>
+    Public Sub MseWallIsDrawnInTheSectionView()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Command(P3, "add mse wall 100 96 -15")
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            Main.ShowSection()
+            Dim Shot = Function() As Bitmap
+                           Dim B As New Bitmap(Main.PIC_Section.Width, Main.PIC_Section.Height)
+                           Main.PIC_Section.DrawToBitmap(B, New Rectangle(0, 0, B.Width, B.Height))
+                           Return B
+                       End Function
+            Dim Shown As Bitmap = Shot()
+            Dim M = DS.MSEwalls
+            DS.MSEwalls = Nothing
+            Dim Without As Bitmap = Shot()
+            DS.MSEwalls = M
+            Dim T = Main.SectionUI.draw_transform, Xw As Double = -15 * T.scale + T.dx
+            Dim Near As Integer = 0, Far As Integer = 0
+            For x As Integer = 0 To Shown.Width - 1
+                For y As Integer = 0 To Shown.Height - 1
+                    If Shown.GetPixel(x, y) = Without.GetPixel(x, y) Then Continue For
+                    If Math.Abs(x - Xw) < 40 Then Near += 1 Else Far += 1
+                Next
+            Next
+            Assert.True(Near > 20, Near & " near, " & Far & " far")
+            Assert.Equal(0, Far)
+        End Sub)
+    End Sub
+
 End Class
