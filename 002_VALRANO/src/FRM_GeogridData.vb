@@ -28,31 +28,22 @@ Friend Class FRM_GeogridData
         Dim L As New List(Of GeoGrid)
         If Not IO.File.Exists(FileName) Then Return L
         Dim U As UnitConversion = DetermineUnitConvertor(2, MyU)
-        Dim nFILE As Integer = FreeFile()
-        FileOpen(nFILE, FileName, OpenMode.Input)
-        Try
-            Dim e As String = "", n As Integer
+        Dim Lines() As String = IO.File.ReadAllLines(FileName)
+        For k As Integer = 1 To Lines.Length - 1 ' after the heading
+            If Lines(k).Trim = "" Then Continue For
             Dim G As New GeoGrid
-            G.ReadFileLineAndResetN(e, nFILE, n) ' the heading
-            Do While Not EOF(nFILE)
-                G = New GeoGrid
-                G.ReadFileLineAndResetN(e, nFILE, n)
-                If e.Trim = "" Then Continue Do
-                G.FromString(e, n, ",", 0)
-                If MyU <> 2 Then
-                    ' lengths, apertures and ribs, strength per length of wall (ModifyUnits_GeoGrid takes
-                    ' the strength as a member weight); masses in lb where the screen shows lbs
-                    G.LL = Math.Round(G.LL * U.L, 2) : G.LW = Math.Round(G.LW * U.L, 2) : G.ULS = Math.Round(G.ULS * U.F, 3)
-                    G.AL = Math.Round(G.AL * U.Dx, 3) : G.AT = Math.Round(G.AT * U.Dx, 3) : G.WLR = Math.Round(G.WLR * U.Dx, 3)
-                    G.WTR = Math.Round(G.WTR * U.Dx, 3) : G.TJ = Math.Round(G.TJ * U.Dx, 3)
-                    G.TLR = Math.Round(G.TLR * U.Dx, 3) : G.TTR = Math.Round(G.TTR * U.Dx, 3)
-                    If MyU = 1 Then G.Uweight = Math.Round(G.Uweight / 4.8824, 3) : G.Rweight = Math.Round(G.Rweight / 0.45359, 1)
-                End If
-                L.Add(G)
-            Loop
-        Finally
-            FileClose(nFILE)
-        End Try
+            G.FromString(Lines(k) & vbCrLf, 0, ",", 0)
+            If MyU <> 2 Then
+                ' lengths, apertures and ribs, strength per length of wall (ModifyUnits_GeoGrid takes
+                ' the strength as a member weight); masses in lb where the screen shows lbs
+                G.LL = Math.Round(G.LL * U.L, 2) : G.LW = Math.Round(G.LW * U.L, 2) : G.ULS = Math.Round(G.ULS * U.F, 3)
+                G.AL = Math.Round(G.AL * U.Dx, 3) : G.AT = Math.Round(G.AT * U.Dx, 3) : G.WLR = Math.Round(G.WLR * U.Dx, 3)
+                G.WTR = Math.Round(G.WTR * U.Dx, 3) : G.TJ = Math.Round(G.TJ * U.Dx, 3)
+                G.TLR = Math.Round(G.TLR * U.Dx, 3) : G.TTR = Math.Round(G.TTR * U.Dx, 3)
+                If MyU = 1 Then G.Uweight = Math.Round(G.Uweight / 4.8824, 3) : G.Rweight = Math.Round(G.Rweight / 0.45359, 1)
+            End If
+            L.Add(G)
+        Next
         Return L
     End Function
 
