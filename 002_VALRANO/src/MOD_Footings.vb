@@ -690,12 +690,18 @@ Module MOD_Footings
                                                    ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double, ByVal iFooting As Integer, ByRef Windex As Integer, ByRef MySoils() As Soil,
                                                    ByRef MyWi As WallInstance, ByVal OptB As Boolean, ByRef MyScratch As ScratchWriter, ByRef P3 As Project3D_Deep)
         ' Lateral pressure of the footing on a rigid wall: twice the elastic horizontal stress of
-        ' the footing pressure at the wall face, at every wall node, times the load factor.
+        ' the footing pressure at the wall face, at every wall node, times the load factor; with the
+        ' section's WMATA surcharge option, the WMATA footing load instead.
         If F Is Nothing OrElse MyW Is Nothing OrElse MyW.EL Is Nothing Then Exit Sub
         If Not MOD_SlopeStabl.SlopeStageFlag(F.IsActive, MyN) Then Exit Sub
         Dim Echo As String = ""
         Dim LF As Double = ModMain.SurchargeLoadFactor(F.X, ST, tempUserCode, DR_Side, UseStandardFactorB, StandardFactor, Echo, vbTab, "Footing " & CStr(iFooting))
         EchoString &= Echo
+        If DS.OptUseDistributionSurchargeApproachLEM = 6 Then
+            ' WMATA methods (as for line loads and strips): the footing's load in the wall's influence zone
+            MOD_WMATA.WMATA_METHODS.CalculateFootingLoad(F, MyN, DR_Side, ST, MyW, DS, tempUserCode, SoilCase1, UseStandardFactorB, StandardFactor, LF, 0.0, 0.0, MyWi, P3)
+            Exit Sub
+        End If
         Dim q As Double = MOD_SlopeStabl.SlopeStageValue(F.P, MyN) / Math.Max(F.Bx * F.By, 0.000001) * LF
         If q = 0 Then Exit Sub
         Dim Xw As Double = MyWi.X, Yw As Double = MyWi.Y

@@ -102,4 +102,30 @@ Public Class SectionCommandTests2
         End Sub)
     End Sub
 
+    ' Job: a footing's load on the wall by the WMATA methods (the section's surcharge option 6, as
+    ' line loads and strips take it): the part of the footing in the wall's influence zone goes on
+    ' the wall as the WMATA point-load pressure, not as the elastic one.
+    <Fact>
+    Public Sub FootingLoadOnTheWallByTheWmataMethods()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 94.0, New List(Of Double) From {98.0}, 2.5, 4.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Dim F As New MOD_Footings.Footing
+        F.SetDefault(-2, 99.5, 400, 0, Nothing, 2, Nothing, DS.GetNumberOfStages, P3)
+        Dim n As Integer = DS.GetNumberOfStages, W = DS.Staging(0).Wres
+        Dim Code As MOD_SoilCodes.General_SoilCode
+        MOD_SoilCodes.Reset_SoilCode(Code)
+        Dim Total = Function(Opt As Integer) As Double
+                        DS.OptUseDistributionSurchargeApproachLEM = Opt
+                        For i As Integer = 0 To W.Nd : W.QpresI(i, n) = 0 : Next
+                        MOD_Footings.Calculate_FootingStressesOnWall(New List(Of MOD_Footings.Footing) From {F}, W, DS.Staging(0).S(n), n, DS, Code, 0, "", -1, False, 1.0, 0, P3.Soils, DS.Staging(0).MyWall, True, Nothing, P3)
+                        Return Enumerable.Range(0, W.Nd + 1).Sum(Function(i) W.QpresI(i, n))
+                    End Function
+        Dim Elastic As Double = Total(0), Wmata As Double = Total(6)
+        Assert.True(Wmata > 0, Elastic & " " & Wmata)
+        Assert.NotEqual(Elastic, Wmata, 3)
+    End Sub
+
 End Class
