@@ -563,7 +563,7 @@ Public Class FormMainNew
         For Each W As String In DS.MyWarnings.Select(Function(Wn) "  Warning " & Wn.BaseID & ": " & Wn.Subject & ". " & Wn.Description & ", value " & Wn.Value & ". " & Wn.Recommend).Distinct()
             TXT_Anal_PRG.AppendText(W & vbNewLine)
         Next
-        TXT_Anal_PRG.AppendText(FootingPileLoads(DS))
+        TXT_Anal_PRG.AppendText(FootingPileLoads(DS) & AbutmentPileTable(DS))
         If DS.MSEwalls IsNot Nothing Then
             For Each M In DS.MSEwalls
                 If M IsNot Nothing Then TXT_Anal_PRG.AppendText(String.Join(vbNewLine, MOD_MSE.CalculateMSEwallStability(M, DS, Project3D)) & vbNewLine)
@@ -670,6 +670,15 @@ Public Class FormMainNew
     End Function
 
     ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
+    ''' <summary>The piles under the section's gravity wall at the stage of the highest ratio, one row a pile, tab separated.</summary>
+    Friend Shared Function AbutmentPileTable(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal, n As Integer = 0
+        If Not DS.UseRT_Wall(0) OrElse R.Piles.Count = 0 OrElse R.MyResults.PileRES Is Nothing Then Return ""
+        Dim T(,) As String = R.GeneratePileSummaryTableAllStages(n, Project3D.HelicalAnchors, Project3D.NonHelicalSections, DS.ProjectInfo)
+        If T Is Nothing Then Return ""
+        Return "Gravity wall piles (stage " & n & "):" & vbNewLine & String.Join(vbNewLine, Enumerable.Range(0, T.GetLength(1)).Select(Function(j) String.Join(vbTab, Enumerable.Range(0, T.GetLength(0)).Select(Function(c) T(c, j))))) & vbNewLine
+    End Function
+
     Friend Shared Function FootingPileLoads(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
         Dim T As New System.Text.StringBuilder
         For Each FR In DS.Results.FootPileRes

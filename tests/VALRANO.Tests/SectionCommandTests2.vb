@@ -48,7 +48,7 @@ Public Class SectionCommandTests2
         Assert.NotNull(R.MyResults.PYresp)
         MOD_DeepCalculator.DeepCalculator.AnalysisAbutmentPiles(DS, 0, P3.Soils, 0, P3)
         Assert.True(R.MyResults.PileRES(0).PultGEO(n) > 0)
-        Assert.Contains("P2", R.GeneratePileSummaryTable(n, P3.HelicalAnchors, P3.NonHelicalSections, DS.ProjectInfo)(0, 3))
+        Assert.Contains(vbNewLine & "P2" & vbTab, FormMainNew.AbutmentPileTable(DS))
     End Sub
 
     ' Job: Geogrids > Import from database. The catalogue shipped in TXTdata lists generic geogrids;
