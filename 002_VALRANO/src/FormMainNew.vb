@@ -570,7 +570,7 @@ Public Class FormMainNew
         For Each W As String In DS.MyWarnings.Select(Function(Wn) "  Warning " & Wn.BaseID & ": " & Wn.Subject & ". " & Wn.Description & ", value " & Wn.Value & ". " & Wn.Recommend).Distinct()
             TXT_Anal_PRG.AppendText(W & vbNewLine)
         Next
-        TXT_Anal_PRG.AppendText(FootingPileLoads(DS))
+        TXT_Anal_PRG.AppendText(FootingPileLoads(DS) & AbutmentPileTable(DS))
         If DS.MSEwalls IsNot Nothing Then
             For Each M In DS.MSEwalls
                 If M IsNot Nothing Then TXT_Anal_PRG.AppendText(String.Join(vbNewLine, MOD_MSE.CalculateMSEwallStability(M, DS, Project3D)) & vbNewLine)
@@ -581,16 +581,18 @@ Public Class FormMainNew
         LogTunnelSettlements(DS)
     End Sub
 
-    ''' <summary>The pile support elements' result diagrams of an analysed section, over the section drawing at the drawn stage.</summary>
+    ''' <summary>The section's MSE walls and the pile support elements' result diagrams of an analysed section, over the section drawing at the drawn stage.</summary>
     Private Sub Section_PaintResults(ByVal sender As Object, ByVal e As PaintEventArgs)
         Dim DS As MOD_DesignSectionClass.DesignSection = Project3D.DesignSections(nDesignSection)
-        If Not DS.IsCalculated OrElse DS.SupportElements Is Nothing OrElse DS.SupportElements.Count = 0 Then Exit Sub
+        Dim HasPiles As Boolean = DS.IsCalculated AndAlso DS.SupportElements IsNot Nothing AndAlso DS.SupportElements.Count > 0
+        If Not HasPiles AndAlso DS.MSEwalls Is Nothing Then Exit Sub
         e.Graphics.ResetTransform()
         ' Drawing units to the screen as the drawing engine maps them: x·scale + dx, dy - z·scale.
         Dim T As CalnotoCad.sTransform = SectionUI.draw_transform
         Dim MyG As New MODgraphs.GraphSetting With {.Xmin = 0, .Ymax = 0, .ScaleX = T.scale, .ScaleY = T.scale}
         Dim Xo As Integer = CInt(T.dx), Yo As Integer = CInt(T.dy), n As Integer = SectionProject.getCurrentSection.currentStageIndex
-        MOD_DrawHelicalPileResults.DrawHelicalPileResults.Draw_SupportElement_Pile(DS.ProjectInfo, e.Graphics, n, DrawMyResults, MyG, Xo, Yo, 60.0, 0.0, DS,
+        MOD_MSE.DrawMSEWalls(DS, n, e.Graphics, Xo, Yo, MyG, DS.ProjectInfo, False, 255, False, Font) ' the engine draws no MSE wall
+        If HasPiles Then MOD_DrawHelicalPileResults.DrawHelicalPileResults.Draw_SupportElement_Pile(DS.ProjectInfo, e.Graphics, n, DrawMyResults, MyG, Xo, Yo, 60.0, 0.0, DS,
             New List(Of MODgraphs.GraphSettingArrays) From {New MODgraphs.GraphSettingArrays}, New Integer() {}, 0.0, 0.0)
     End Sub
 
@@ -675,6 +677,15 @@ Public Class FormMainNew
     End Function
 
     ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
+    ''' <summary>The piles under the section's gravity wall at the stage of the highest ratio, one row a pile, tab separated.</summary>
+    Friend Shared Function AbutmentPileTable(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal, n As Integer = 0
+        If Not DS.UseRT_Wall(0) OrElse R.Piles.Count = 0 OrElse R.MyResults.PileRES Is Nothing Then Return ""
+        Dim T(,) As String = R.GeneratePileSummaryTableAllStages(n, Project3D.HelicalAnchors, Project3D.NonHelicalSections, DS.ProjectInfo)
+        If T Is Nothing Then Return ""
+        Return "Gravity wall piles (stage " & n & "):" & vbNewLine & String.Join(vbNewLine, Enumerable.Range(0, T.GetLength(1)).Select(Function(j) String.Join(vbTab, Enumerable.Range(0, T.GetLength(0)).Select(Function(c) T(c, j))))) & vbNewLine
+    End Function
+
     Friend Shared Function FootingPileLoads(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
         Dim T As New System.Text.StringBuilder
         For Each FR In DS.Results.FootPileRes
