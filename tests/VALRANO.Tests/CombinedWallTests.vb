@@ -18,7 +18,7 @@ Public Class CombinedWallTests
         Dim Listed As New List(Of String), Changed As Boolean = False
         Dim Tm As New Timer With {.Interval = 50}
         AddHandler Tm.Tick, Sub()
-                                Dim F = Application.OpenForms.OfType(Of FRM_Wall).FirstOrDefault
+                                Dim F = Application.OpenForms.OfType(Of FRM_Wall).FirstOrDefault(Function(x) x.Visible) ' not a hidden one that an earlier test left
                                 If F Is Nothing OrElse Not F.Visible Then Exit Sub
                                 Tm.Stop()
                                 Listed.AddRange(F.CBX_Combined.Items.Cast(Of String))

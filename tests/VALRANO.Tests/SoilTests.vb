@@ -118,7 +118,7 @@ Public Class SoilTests
                     Dim Tick As New Timer With {.Interval = 300}
                     AddHandler Tick.Tick,
                         Sub()
-                            Dim F = Application.OpenForms.OfType(Of FRM_SoilStatistics).FirstOrDefault()
+                            Dim F = Application.OpenForms.OfType(Of FRM_SoilStatistics).FirstOrDefault(Function(x) x.Visible)
                             If F Is Nothing OrElse Not F.Visible Then Exit Sub
                             Tick.Stop()
                             User(Function(n As String) F.Controls.Find(n, True)(0))
