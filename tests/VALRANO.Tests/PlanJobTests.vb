@@ -56,14 +56,8 @@ Public Class PlanJobTests
         Assert.Equal(97.0, Project3D_Deep.Return_3D_LowestLevel(0, P3.WaleSegments, -1, P3))
     End Sub
 
-    ' Job: walls and anchors generated from a perimeter on the start's wall section, then the 3D
-    ' frame analysis (behind its gate). An anchor at each pile (piles 1 m apart) carries the 2D
-    ' section's support force per metre (Fx / S) times its 1 m of wall.
-    <Fact>
-    Public Sub AnchorsGeneratedFromAPerimeterCarryTheSectionForces()
-        Dim P3 = GeneratedProject(0)
-        Assert.Equal(83, P3.WallPerimeters.Last.SEGS.Sum(Function(sg) sg.GetSegmentDx(P3).ItemList.Count))
-        Assert.Equal(52, P3.Anchors3D.Count)
+    ' Every design section analysed, then the 3D frame analysis behind its gate.
+    Private Shared Sub AnalyzeSectionsAndFrame(ByVal P3 As MOD_3D_Project.Project3D_Deep)
         Dim Log As New TextBox With {.Multiline = True}
         For Each DS In P3.DesignSections
             MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
@@ -74,6 +68,17 @@ Public Class PlanJobTests
         Finally
             ModMain.EnableFrame3Dcalcs = False
         End Try
+    End Sub
+
+    ' Job: walls and anchors generated from a perimeter on the start's wall section, then the 3D
+    ' frame analysis (behind its gate). An anchor at each pile (piles 1 m apart) carries the 2D
+    ' section's support force per metre (Fx / S) times its 1 m of wall.
+    <Fact>
+    Public Sub AnchorsGeneratedFromAPerimeterCarryTheSectionForces()
+        Dim P3 = GeneratedProject(0)
+        Assert.Equal(83, P3.WallPerimeters.Last.SEGS.Sum(Function(sg) sg.GetSegmentDx(P3).ItemList.Count))
+        Assert.Equal(52, P3.Anchors3D.Count)
+        AnalyzeSectionsAndFrame(P3)
         Dim SP As MOD_Supports.Support = P3.DesignSections(1).Supports(0)
         Dim A2 = P3.Anchors3D(1)
         Assert.Equal(1.0, P3.Anchors3D(2).X_START.X - A2.X_START.X, 6)
@@ -118,16 +123,7 @@ Public Class PlanJobTests
     <Fact>
     Public Sub WalersGeneratedFromAPerimeterCarryThePileLoadsToTheirAnchors()
         Dim P3 = GeneratedProject(1)
-        Dim Log As New TextBox With {.Multiline = True}
-        For Each DS In P3.DesignSections
-            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
-        Next
-        ModMain.EnableFrame3Dcalcs = True
-        Try
-            Call New MOD_3DCalculator.Calculator3D().Analyze(P3.DesignSections, P3)
-        Finally
-            ModMain.EnableFrame3Dcalcs = False
-        End Try
+        AnalyzeSectionsAndFrame(P3)
         Dim SP As MOD_Supports.Support = P3.DesignSections(1).Supports(0)
         Dim q As Double = SP.Fx(3) * Math.Cos(SP.Angle * Math.PI / 180) / SP.S
         Dim W2 = P3.WaleSegments(1)
