@@ -16,19 +16,14 @@ Public Class CombinedWallTests
         W.WallType = 8
         W.WallTypeClassIndex = 26
         Dim Listed As New List(Of String), Changed As Boolean = False
-        Dim Tm As New Timer With {.Interval = 50}
-        AddHandler Tm.Tick, Sub()
-                                Dim F = Application.OpenForms.OfType(Of FRM_Wall).FirstOrDefault(Function(x) x.Visible) ' not a hidden one that an earlier test left
-                                If F Is Nothing OrElse Not F.Visible Then Exit Sub
-                                Tm.Stop()
-                                Listed.AddRange(F.CBX_Combined.Items.Cast(Of String))
-                                F.CBX_Combined.SelectedItem = "W14X48/PZ 22"
-                                F.BTN_OK.PerformClick()
-                            End Sub
-        Tm.Start()
-        Dim Frm As New FRM_Wall(False, 0, Changed)
-        Frm.Dispose()
-        Tm.Dispose()
+        FormTests.OnDialog(Of FRM_Wall)(Sub(F)
+                                            Listed.AddRange(F.CBX_Combined.Items.Cast(Of String))
+                                            F.CBX_Combined.SelectedItem = "W14X48/PZ 22"
+                                            F.BTN_OK.PerformClick()
+                                        End Sub, Sub()
+                                                     Dim Frm As New FRM_Wall(False, 0, Changed)
+                                                     Frm.Dispose()
+                                                 End Sub)
         Assert.True(Changed)
         Assert.Equal({"W14X48/PZ 22", "W18X50/PZ 22", "W18X50/PZ 27", "HP14X73/PZ 27"}, Listed)
         Assert.Equal("W14X48", W.Beam.Name)

@@ -67,7 +67,9 @@ Public Class DesignSectionTests
                                 Next
                             End Sub
         Tm.Start()
-        Dim Wiz As New FRM_Wizard(0)
+        FormTests.OnDialog(Of Form)(Nothing, Sub()
+                                                 Dim Wiz As New FRM_Wizard(0)
+                                             End Sub)
         Tm.Dispose()
         Assert.Equal(3, DS.GetNumberOfStages())
         Assert.Equal(1, DS.Supports.Count)

@@ -29,6 +29,7 @@ Public Class MainWindowTests
                                 Application.Run(Main)
                             End Sub)
         T.SetApartmentState(ApartmentState.STA)
+        T.IsBackground = True ' a window left open ends with the test run
         T.Start()
         Assert.True(T.Join(120000))
         If Failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Failure).Throw()
@@ -47,6 +48,7 @@ Public Class MainWindowTests
         ModMain.MyMainForm = Nothing
         Dim T As New Thread(Sub() ModMain.Main())
         T.SetApartmentState(ApartmentState.STA)
+        T.IsBackground = True ' a window left open ends with the test run
         T.Start()
         Dim Deadline As Date = Now.AddSeconds(60)
         While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline
@@ -63,6 +65,7 @@ Public Class MainWindowTests
         Assert.True(Main.SectionProject.entities.lines.Count > 0)
         Main.Invoke(Sub() Main.Close())
         Assert.True(T.Join(30000))
+        ModMain.VersionDemo = False ' as in StartTests: the other tests build their projects as a fresh process's globals hold them
     End Sub
 
     ' Job: the stages of the main window. A text command acts on the current stage: "add stage"

@@ -62,16 +62,8 @@ Public Class PlanJobTests2
         Dim L As New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}}}
         Dim U As New MOD_UtilityLines.UtilityNetwork(True)
         U.AddFromSurfaceLineForEmbankment(L, 105, ET, P3.GeneralInfo)
-        Dim Tm As New Timer With {.Interval = 50}
-        AddHandler Tm.Tick, Sub()
-                                Dim F = Application.OpenForms.OfType(Of FRM_Embankment3D).FirstOrDefault
-                                If F Is Nothing OrElse Not F.Visible Then Exit Sub
-                                Tm.Stop()
-                                F.BTN_OK.PerformClick()
-                            End Sub
-        Tm.Start()
-        Dim Frm As New FRM_Embankment3D(U)
-        Tm.Dispose()
+        Dim Frm As FRM_Embankment3D = Nothing
+        FormTests.OnDialog(Of FRM_Embankment3D)(Sub(F) F.BTN_OK.PerformClick(), Sub() Frm = New FRM_Embankment3D(U))
         Assert.True(Frm.GetVals)
         For Each P As MOD_UtilityLines.ItemLinePoint In U.Items(0).Items
             Assert.Equal(1, P.Sections.Count)

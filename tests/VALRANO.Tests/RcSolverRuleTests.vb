@@ -46,7 +46,9 @@ Public Class RcSolverRuleTests
                                 Next
                             End Sub
         Tm.Start()
-        Dim Editor As New FRM_ConcreteSectionsOld(1, 0)
+        FormTests.OnDialog(Of Form)(Nothing, Sub()
+                                                 Dim Editor As New FRM_ConcreteSectionsOld(1, 0)
+                                             End Sub)
         Tm.Stop()
 
         Assert.True(Shown)

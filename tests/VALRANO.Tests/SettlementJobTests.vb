@@ -23,7 +23,7 @@ Public Class SettlementJobTests
                                 Next
                             End Sub
         Tm.Start()
-        Main.MenuMain.Items.Cast(Of ToolStripMenuItem).SelectMany(Function(M) M.DropDownItems.Cast(Of ToolStripItem)).First(Function(I) I.Text = Text).PerformClick()
+        FormTests.OnDialog(Of Form)(Nothing, Sub() Main.MenuMain.Items.Cast(Of ToolStripMenuItem).SelectMany(Function(M) M.DropDownItems.Cast(Of ToolStripItem)).First(Function(I) I.Text = Text).PerformClick())
         Tm.Stop()
     End Sub
 

@@ -111,29 +111,10 @@ Public Class SoilTests
     ' Opens Project -> Soil statistics... as the main window does (the dialog shows itself) and,
     ' once it is on screen, lets User work its controls (found by name); User closes it.
     Private Shared Sub UseSoilStatisticsDialog(ByVal User As Action(Of Func(Of String, Control)))
-        Dim Failure As Exception = Nothing
-        Dim T As New Threading.Thread(
-            Sub()
-                Try
-                    Dim Tick As New Timer With {.Interval = 300}
-                    AddHandler Tick.Tick,
-                        Sub()
-                            Dim F = Application.OpenForms.OfType(Of FRM_SoilStatistics).FirstOrDefault(Function(x) x.Visible)
-                            If F Is Nothing OrElse Not F.Visible Then Exit Sub
-                            Tick.Stop()
-                            User(Function(n As String) F.Controls.Find(n, True)(0))
-                        End Sub
-                    Tick.Start()
-                    Dim Dialog As New FRM_SoilStatistics()
-                    Tick.Dispose()
-                Catch ex As Exception
-                    Failure = ex
-                End Try
-            End Sub)
-        T.SetApartmentState(Threading.ApartmentState.STA)
-        T.Start()
-        Assert.True(T.Join(60000), "the dialog did not close")
-        Assert.Null(Failure)
+        FormTests.OnDialog(Of FRM_SoilStatistics)(Sub(F) User(Function(n As String) F.Controls.Find(n, True)(0)),
+                                                  Sub()
+                                                      Dim Dialog As New FRM_SoilStatistics()
+                                                  End Sub)
     End Sub
 
     ' Job: the statistics of the project's soils (Project -> Soil statistics..., FRM_SoilStatistics).

@@ -30,6 +30,7 @@ Public Class StartTests
                                 End Try
                             End Sub)
         T.SetApartmentState(ApartmentState.STA)
+        T.IsBackground = True ' a window left open ends with the test run
         T.Start()
         Dim Deadline As Date = Now.AddSeconds(60)
         While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline And Failure Is Nothing
