@@ -46,6 +46,7 @@ Friend Class FRM_XMLcalcReview
             Case "x" : Return T
             Case "s" : Return If(AsHtml, "<sub>" & T & "</sub>", "_" & T)
             Case "e" : Return If(AsHtml, "<sup>" & T & "</sup>", "^" & T)
+            Case "img" : Return If(AsHtml, "<img src=""" & T & """>", "[image " & T & "]")
             Case "f" : Return "(" & Render(El.Element("n"), AsHtml) & ") / (" & Render(El.Element("d"), AsHtml) & ")"
         End Select
         Dim S As String = ""

@@ -131,6 +131,15 @@ Module MOD_Reports
                     MOD_Anchors3D.Anchor3D.GenerateSummaryTable(T3, True, P3.Anchors3D, True, 0, P3)
                     R.Add_Table(T3, "Table: 3D ground anchors")
                 End If
+            Case 9 ' the sketch of each stage, as the main window draws the section
+                AddStageImages(R, DS, DSindex, P3, CalnotoCad.classProject.VIEW_TYPE_SIDE, Nothing, "sketch")
+            Case 12 ' each graph to print: every stage drawn with the result diagrams that the graph includes
+                If Not DS.IsCalculated OrElse REP.graph Is Nothing OrElse REP.printGraph Is Nothing Then Exit Select
+                For j As Integer = 0 To Math.Min(REP.graph.GetUpperBound(0), REP.printGraph.GetUpperBound(0))
+                    If Not REP.printGraph(j) Then Continue For
+                    R.Add_SimpleText(REP.graph(j).Line1 & " " & REP.graph(j).Line2)
+                    AddStageImages(R, DS, DSindex, P3, CalnotoCad.classProject.VIEW_TYPE_PRESSURE, REP.graph(j).IncludedGR, "graph " & (j + 1))
+                Next
             Case 10 ' the calculation rows of each stage
                 For iw As Integer = 0 To DS.GetNumberOfWalls
                     For n As Integer = 0 To nST
@@ -230,6 +239,39 @@ Module MOD_Reports
                     R.Add_Table(DS.Staging(iw).Wres.GenerateEnvelopeCustomTable(0, nST, MyI, False, False, DS), "Table: Envelope of all stages, " & If(iw = 0, "left", "right") & " wall")
                 Next
         End Select
+    End Sub
+
+    ''' <summary>The curves of the report graphs (IncludedGR, ReportForm's list 0..7) as diagrams of the section drawing: total (net), soil, surcharge and water pressures, moments, shears, deflections, seismic pressures.</summary>
+    Private ReadOnly GraphDiagrams() As Integer = {6, 0, 23, 1, 8, 9, 10, 7}
+
+    ''' <summary>
+    ''' Each stage of design section DSindex drawn by the section drawing (classProject, as the main
+    ''' window draws it) in ViewType with the diagrams of Curves, saved as a PNG beside the report
+    ''' ("name report stage n Name.png" in the calculation folder), and a row that shows it.
+    ''' </summary>
+    Private Sub AddStageImages(ByRef R As MOD_XmlResults.MyXML_Result, ByRef DS As MOD_DesignSectionClass.DesignSection, ByVal DSindex As Integer, ByRef P3 As MOD_3D_Project.Project3D_Deep,
+                               ByVal ViewType As Integer, ByVal Curves() As Integer, ByVal Name As String)
+        Dim Prj As New CalnotoCad.classProject("dxfViewSide")
+        Dim UI As New CalnotoCad.classDrawingUI(Prj, ParentDirectory)
+        UI.initNoMenu(New PictureBox With {.Width = 1200, .Height = 900})
+        For Each k As Integer In If(Curves, {})
+            If k >= 0 And k <= GraphDiagrams.GetUpperBound(0) Then Prj.settings.settingDiagramEnabled(GraphDiagrams(k)) = True
+        Next
+        Prj.importDeepXproject(New CalnotoCad.globalArrayReferenceClass(UI, P3.DesignSections, P3.Tiebacks, P3.Struts, P3.Slabs, Nothing, P3.WaleSections,
+            P3.WallSections, P3.TimberLaggingSections, P3.ConcreteLaggingSections, P3.Borings, P3.Soils, P3.HydraulicStruts, DrawResultsSettings, ParentDirectory, P3.TimberStrutSections))
+        Prj.setCurrentSection(DSindex)
+        ' The image is saved by the native graphics library, which under Mono reads no backslash paths.
+        Dim Folder As String = XMLcalcDirectory().Replace("\"c, IO.Path.DirectorySeparatorChar)
+        IO.Directory.CreateDirectory(Folder)
+        For n As Integer = 0 To DS.GetNumberOfStages
+            Prj.setCurrentSectionStage(n)
+            Prj.render(ViewType, False, P3)
+            UI.zoomToExtend(Prj.getDrawingBoundBox, 10.0)
+            Dim F As String = IO.Path.GetFileNameWithoutExtension(ReportFileName(DS)) & " stage " & n & " " & Name & ".png"
+            Prj.exportViewportAsBitmap(IO.Path.Combine(Folder, F), Prj.getCurrentViewport(UI), 1200, 900)
+            R.Add_SimpleText(DS.Staging(0).S(n).Name)
+            R.MyRow.Add("<row><img v=""" & Security.SecurityElement.Escape(F) & """/></row>")
+        Next
     End Sub
 
     ''' <summary>
