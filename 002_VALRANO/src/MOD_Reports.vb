@@ -2,9 +2,10 @@
 ''' The calculation report of a design section, as the report options (PrintReport, edited in
 ''' ReportForm) select it. Each chosen report section, in print order, is built from the analysed
 ''' section by the program's own report builders into one MyXML_Result: text rows, the
-''' Generate*Table tables, and the calculation rows that the analysis wrote for the stages, the
-''' wall nodes and the supports. ReportForm's Print Report saves it as an HTML page in the
-''' calculation folder (XMLcalcDirectory, ReportFileName) and shows it.
+''' Generate*Table tables, the calculation rows that the analysis wrote for the stages, the wall
+''' nodes and the supports, and the stages drawn as PNG files beside the page. ReportForm's Print
+''' Report saves it as an HTML page in the calculation folder (XMLcalcDirectory, ReportFileName)
+''' and shows it.
 ''' </summary>
 Module MOD_Reports
 
