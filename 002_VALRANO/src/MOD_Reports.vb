@@ -224,7 +224,7 @@ Module MOD_Reports
                     T(3, 0) = "Max deflection (" & MyI.UnitD & ")" : T(4, 0) = "Max stress ratio"
                     For n As Integer = 0 To nST
                         T(0, n + 1) = DS.Staging(iw).S(n).Name
-                        T(1, n + 1) = Math.Round(0 - MaxAbs(WR.M, n), MyI.RoundM) : T(2, n + 1) = Math.Round(MaxAbs(WR.VI, n), MyI.RoundF)
+                        T(1, n + 1) = Math.Round(0 - MaxAbs(WR.M, n), MyI.RoundM) : T(2, n + 1) = Math.Round(If(Math.Abs(MaxAbs(WR.VJ, n)) > Math.Abs(MaxAbs(WR.VI, n)), MaxAbs(WR.VJ, n), MaxAbs(WR.VI, n)), MyI.RoundF)
                         T(3, n + 1) = Math.Round(MaxAbs(WR.dx, n), 3) : T(4, n + 1) = Math.Round(Math.Max(MaxAbs(WR.StressCheck, n), MaxAbs(WR.StressCheckM, n)), 3)
                     Next
                     R.Add_Table(T, "Table: Summary of results, " & If(iw = 0, "left", "right") & " wall")
