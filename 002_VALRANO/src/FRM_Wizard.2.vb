@@ -101,7 +101,7 @@ Partial Public Class FRM_Wizard
             ' The first DGR row gets defaults of 2 and 2.5. A failure here is ignored.
             Try
                 DGR.Rows.Add(1)
-                DGR.Item(0, 0).Value = 2
+                DGR.Item(0, 0).Value = 2.0#
                 DGR.Item(1, 0).Value = 2.5
 
             Catch ex As Exception
