@@ -55,7 +55,7 @@ Partial Class FRM_liningSections
         End If
     End Sub
 
-    Private Sub CBX_latticeType_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub CBX_latticeType_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_latticeType.SelectedIndexChanged
         updateLatticeGirderList(CBX_latticeDatabase, CBX_latticeType.SelectedIndex)
         ' Index 0 uses the 3-bar file and shows d2. Other types hide d2 and show d3 under the
         ' label d2.
@@ -76,7 +76,7 @@ Partial Class FRM_liningSections
         CBX_latticeDatabase.SelectedIndex = 0
     End Sub
 
-    Private Sub CBX_latticeDatabase_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub CBX_latticeDatabase_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles CBX_latticeDatabase.SelectedIndexChanged
         loadDataLatticeInForm(CBX_latticeDatabase.SelectedItem)
         ' The flag only controls whether form values are written to the section. Properties are
         ' recalculated either way.
@@ -101,10 +101,8 @@ Partial Class FRM_liningSections
             Dim line_item() As String
             line = Read.ReadLine
             line_item = line.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
-            ' The first two lines are skipped as headers. Each later line is split on spaces and
-            ' tabs, and column 0 holds the girder name.
-            line = Read.ReadLine
-            line_item = line.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
+            ' The first line is skipped as the header, as the girder list does. Each later line is
+            ' split on spaces and tabs, and column 0 holds the girder name.
             Do Until Read.EndOfStream = True
                 line = Read.ReadLine
                 line_item = line.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)

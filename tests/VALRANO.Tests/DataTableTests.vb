@@ -1,0 +1,40 @@
+''' <summary>
+''' The data tables that ship with the program in TXTdata, read by the screens as a user reaches them.
+''' </summary>
+Public Class DataTableTests
+
+    Private Shared Function Find(Of T As Control)(ByVal F As Form, ByVal Name As String) As T
+        Return CType(F.Controls.Find(Name, True).Single(), T)
+    End Function
+
+    ' Job: a lattice-girder lining from the shipped table. In Lining sections... (as the main window
+    ' opens it) the user makes lining 1 "concrete with lattice beams", picks the 3-bar type and the
+    ' second girder of TXTdata\latticeGirders\3bar.txt (LG3-115-20-25: H 11.5, B 16, Ixx 208.3 cm4,
+    ' chords Φ20 and Φ25); OK stores the lining with that girder, and its bending stiffness per metre
+    ' takes the girder's Ixx over its spacing on top of the concrete's t^3/12.
+    <Fact>
+    Public Sub LatticeLiningTakesTheGirderFromTheShippedTable()
+        Dim P3 = TestProjects.SandProject()
+        MyRCsolver.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        P3.Linings.Clear()
+        P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
+        FormTests.OnDialog(Of FRM_liningSections)(Sub(F)
+                                                      Dim G = Find(Of Elegant.Ui.Gallery)(F, "GAL_Linings")
+                                                      G.SelectedItem = G.Items(1)
+                                                      Find(Of Elegant.Ui.ComboBox)(F, "CBX_latticeType").SelectedIndex = 0
+                                                      Dim List = Find(Of Elegant.Ui.ComboBox)(F, "CBX_latticeDatabase")
+                                                      Assert.Equal({"LG3-95-20-25", "LG3-115-20-25", "LG3-130-22-28", "LG3-150-25-32"}, List.Items.Cast(Of Object).Select(Function(o) CStr(o)))
+                                                      List.SelectedIndex = 1
+                                                      Find(Of Button)(F, "BTNOk").PerformClick()
+                                                  End Sub, Sub() Call New FRM_liningSections(0).ShowDialog())
+        Dim L = CType(P3.Linings(0), MOD_Tunnels.reinforcedConcreteLining)
+        Assert.True(L.hasLatticebeam)
+        Assert.Equal("LG3-115-20-25", L.LatticeBeam.name)
+        Assert.Equal(11.5, L.LatticeBeam.H)
+        Assert.Equal(208.3, L.LatticeBeam.Ixx)
+        Assert.Equal("Φ25", L.LatticeBeam.d2.Name)
+        Dim t = L.Wc * P3.GeneralInfo.ConvDX
+        Assert.True(L.Ieq > t ^ 3 / 12)
+    End Sub
+
+End Class
