@@ -37,4 +37,45 @@ Public Class DataTableTests
         Assert.True(L.Ieq > t ^ 3 / 12)
     End Sub
 
+    ' Presses the button of a message box on the way (Mono's message box is a form with buttons).
+    Private Shared Function Answer(ByVal Text As String) As Timer
+        Dim Tm As New Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                    If F.Visible AndAlso F.GetType.Name.Contains("MessageBox") Then
+                                        F.Controls.OfType(Of Button).First(Function(B) B.Text = Text).PerformClick()
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+        Return Tm
+    End Function
+
+    ' Job: the user soil-code library of Soil codes and factors... The user's combinations are saved
+    ' to TXTdata\SoilCodeDatabase.txt (answering OK), and Import database (answering Yes to replace
+    ' them) reads back the same combinations.
+    <Fact>
+    Public Sub UserSoilCodeLibrarySavesAndLoads()
+        Dim P3 = TestProjects.SandProject()
+        MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
+        Dim Names As List(Of String) = Nothing, Back As List(Of String) = Nothing
+        FormTests.OnDialog(Of FRM_SoilCodeSummary)(Sub(F)
+                                                       Dim G = Find(Of DataGridView)(F, "DGR")
+                                                       Names = G.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+                                                       Using Answer("OK")
+                                                           Find(Of Button)(F, "BTN_SaveDatabase").PerformClick()
+                                                       End Using
+                                                       G.Rows.Clear()
+                                                       Using Answer("Yes")
+                                                           Find(Of Button)(F, "BTN_ImportDatabase").PerformClick()
+                                                       End Using
+                                                       Back = G.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+                                                       F.Close()
+                                                   End Sub, Sub()
+                                                                Dim F As New FRM_SoilCodeSummary(0, True)
+                                                            End Sub)
+        Assert.NotEmpty(Names)
+        Assert.Equal(Names, Back)
+    End Sub
+
 End Class
