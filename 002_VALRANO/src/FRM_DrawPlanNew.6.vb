@@ -425,7 +425,7 @@ FINISH:
                 Try
                     Dim newPen As New Pen(Color.Red, 2)
                     newPen.DashStyle = Drawing2D.DashStyle.Dash
-                    TempSubwayLine.Draw(g, MyG, newPen, selectedpoint)
+                    TempSubwayLine.Draw(g, MyG, newPen, selectedpoint, MyXo, MyYo)
                 Catch ex As Exception
 
                 End Try

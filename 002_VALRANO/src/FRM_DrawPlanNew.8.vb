@@ -498,7 +498,7 @@ ShowDetectedText:
             P.DashStyle = DashStyle.Solid
             For i = 0 To Project3D.SubwayLines.Count - 1
                 If Project3D.SubwayLines(i).MyDetect.IsSelected Then
-                    Project3D.SubwayLines(i).Draw(g, myG, P, selectedpoint)
+                    Project3D.SubwayLines(i).Draw(g, myG, P, selectedpoint, MyXo, MyYo)
                     g.DrawPath(MyPen, Project3D.SubwayLines(i).MyDetect.GRP)
                 End If
                 For Each Stn In Project3D.SubwayLines(i).Stations

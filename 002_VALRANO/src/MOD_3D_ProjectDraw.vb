@@ -92,7 +92,7 @@ Partial Module MOD_3D_ProjectDraw
                     SubwayPen.DashStyle = DashStyle.Solid
 
                     For i = 0 To P3.SubwayLines.Count - 1
-                        P3.SubwayLines(i).Draw(g, MyG, SubwayPen, -1)
+                        P3.SubwayLines(i).Draw(g, MyG, SubwayPen, -1, MyXo, MyYo)
                     Next
                 End If
             Catch ex As Exception
@@ -105,7 +105,7 @@ Partial Module MOD_3D_ProjectDraw
                         ' Each utility line gets its own pen in that line's colour.
                         Dim UtilityPen = New Pen(P3.UtilityLines(i).MyColor, 3)
                         UtilityPen.DashStyle = DashStyle.Solid
-                        P3.UtilityLines(i).Draw(g, MyG, UtilityPen, -1)
+                        P3.UtilityLines(i).Draw(g, MyG, UtilityPen, -1, MyXo, MyYo)
                     Next
                 End If
             Catch ex As Exception

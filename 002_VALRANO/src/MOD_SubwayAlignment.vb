@@ -1,4 +1,4 @@
-Imports System.Xml
+﻿Imports System.Xml
 ''' <summary>
 ''' Subway and utility alignments drawn on the project plan: the alignment nodes with their
 ''' chainage, the stations along them, the construction sections (tunnel section per chainage
@@ -320,11 +320,11 @@ Module MOD_SubwayAlignment
             Return bestSta
         End Function
         ''' <summary>The path (its outline becomes the detection path), the nodes (SelectedPoint larger) and the stations.</summary>
-        Public Sub Draw(ByRef g As Graphics, ByRef MyG As Object, ByRef P As Pen, ByRef SelectedPoint As Integer)
+        Public Sub Draw(ByRef g As Graphics, ByRef MyG As Object, ByRef P As Pen, ByRef SelectedPoint As Integer, Optional ByVal Xo As Double = 0, Optional ByVal Yo As Double = 0)
             Dim L As List(Of Node3D) = GenereratePathPointList()
             If L.Count = 0 Then Exit Sub
             Dim xmin As Double = MyG.Xmin, ymax As Double = MyG.Ymax, sx As Double = MyG.ScaleX, sy As Double = MyG.ScaleY
-            Dim pts() As PointF = L.Select(Function(n) New PointF(CSng((n.X - xmin) * sx), CSng((ymax - n.Y) * sy))).ToArray
+            Dim pts() As PointF = L.Select(Function(n) New PointF(CSng(Xo + (n.X - xmin) * sx), CSng(Yo + (ymax - n.Y) * sy))).ToArray
             If pts.Length > 1 Then
                 Dim GRP As New Drawing2D.GraphicsPath
                 GRP.AddLines(pts)
@@ -332,12 +332,12 @@ Module MOD_SubwayAlignment
                 g.DrawPath(P, GRP)
             End If
             For i = 0 To Points.Count - 1
-                Dim q As New PointF(CSng((Points(i).Point.X - MyG.Xmin) * MyG.ScaleX), CSng((MyG.Ymax - Points(i).Point.Y) * MyG.ScaleY))
+                Dim q As New PointF(CSng(Xo + (Points(i).Point.X - MyG.Xmin) * MyG.ScaleX), CSng(Yo + (MyG.Ymax - Points(i).Point.Y) * MyG.ScaleY))
                 Dim r As Single = If(i = SelectedPoint, 5.0F, 3.0F)
                 g.FillEllipse(Brushes.Blue, q.X - r, q.Y - r, 2 * r, 2 * r)
             Next
             For Each S In Stations
-                S.Draw(g, MyG, P, 0, 0)
+                S.Draw(g, MyG, P, Xo, Yo)
             Next
         End Sub
     End Class
