@@ -37,7 +37,8 @@ Module MOD_ScratchWriter
         ''' <summary>
         ''' Writes the results of each analysed stage: per wall the largest moments and shears, the largest
         ''' deflection and the toe safety factor; per active support its load and the load per unit length
-        ''' (load / horizontal spacing). Units as the section drawing labels them.
+        ''' (load / horizontal spacing) and its structural and geotechnical check ratios. Units as the section
+        ''' drawing labels them.
         ''' </summary>
         Public Sub WriteResultSummary(ByRef DS As MOD_DesignSectionClass.DesignSection)
             Dim MyI As MODprojectInfo.ProjectInformation = DS.ProjectInfo
@@ -59,7 +60,8 @@ Module MOD_ScratchWriter
                     Dim SP As MOD_Supports.Support = DS.Supports(j)
                     If SP.IsActive Is Nothing OrElse n > SP.IsActive.GetUpperBound(0) OrElse Not SP.IsActive(n) OrElse SP.Fx Is Nothing OrElse n > SP.Fx.GetUpperBound(0) Then Continue For
                     WriteMsg("  Support " & j & " (" & If(SP.Type >= 0 AndAlso SP.Type <= 6, {"tieback", "strut", "raker", "slab", "fixed support", "spring", "wale"}(SP.Type), "type " & SP.Type) & " at " & Math.Round(SP.Z, 2) & " " & MyI.UnitL & "): load " & Math.Round(SP.Fx(n), 2) & " " & MyI.UnitF.Replace("/" & MyI.UnitL, "") &
-                             ", " & Math.Round(SP.Fx(n) / SP.S, 2) & " " & MyI.UnitF & " along the wall")
+                             ", " & Math.Round(SP.Fx(n) / SP.S, 2) & " " & MyI.UnitF & " along the wall" &
+                             If(SP.StressCheckSTR Is Nothing OrElse n > SP.StressCheckSTR.GetUpperBound(0), "", ", structural check " & SP.StressCheckSTR(n) & ", geotechnical check " & SP.StressCheckGEO(n)))
                 Next
             Next
         End Sub

@@ -91,7 +91,7 @@ Public Class MainWindowTests
     End Sub
 
     ' Job: Calculate > Analyze in the main window. The window's log lists, for each stage, the
-    ' wall's moments, shears, deflection and toe safety factor and the tiebacks' loads, as the
+    ' wall's moments, shears, deflection and toe safety factor and the tiebacks' loads and check ratios, as the
     ' section's results hold them, and the drawing turns to the view with the result diagrams.
     <Fact>
     Public Sub AnalysisResultsAreShownInTheWindowAndTheDrawing()
@@ -103,7 +103,7 @@ Public Class MainWindowTests
             Dim Log As String = Main.TXT_Anal_PRG.Text
             Assert.Contains("Wall 0: moment max " & Math.Round(R.MmaxST(n), 2) & " / min " & Math.Round(R.MminST(n), 2) & " kN-m/m, shear max " & Math.Round(R.VmaxST(n), 2), Log)
             Assert.Contains("toe safety factor " & Math.Round(DS.Staging(0).S(n).ToeFS, 3), Log)
-            Assert.Contains("Support 1 (tieback at 93 m): load " & Math.Round(SP.Fx(n), 2) & " kN, " & Math.Round(SP.Fx(n) / SP.S, 2) & " kN/m along the wall", Log)
+            Assert.Contains("Support 1 (tieback at 93 m): load " & Math.Round(SP.Fx(n), 2) & " kN, " & Math.Round(SP.Fx(n) / SP.S, 2) & " kN/m along the wall, structural check " & SP.StressCheckSTR(n) & ", geotechnical check " & SP.StressCheckGEO(n), Log)
             Assert.True(Math.Abs(SP.Fx(n)) > 1.0)
             Assert.Equal(CalnotoCad.classProject.VIEW_TYPE_PRESSURE, Main.SectionProject.viewType)
             Assert.True(Main.SectionProject.renderedDiagramsWidth > 0)
