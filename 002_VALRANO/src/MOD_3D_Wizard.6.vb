@@ -198,6 +198,8 @@ Partial Module MOD_3D_Wizard
                             ' The tags and that support list must therefore be in the same level
                             ' order, and the list must be at least as long.
                             AssignToBracingListsDSandSupport(P3.DesignSections(nIndexDS), nIndexDS, listSegSupportStrings, WSEG)
+                            ' The walers and anchors read their supports from the perimeter's section.
+                            WP.DS_Index = nIndexDS
                             ' Level j is given stage (j+1)*2, the second entry of its elevation
                             ' pair in Zuser, and nSTmax is the last Zuser index.
                             AddAnchors3DtoBracingLinesAndWallItems(listSegSupportStrings, P3, n_CANTILEVER_TO_ESTABLISH_STAGING, WSEGx, WSEG, AnchorGenerationMode, WP, WP_Index, nIND_WSEG, VanchorListTMP)

@@ -3,9 +3,9 @@ Imports VALRANO.MOD_3D_Project
 Public Class PlanJobTests
 
     ''' <summary>The plan's "wall perimeter from topo elevations with anchors" on a 30 x 20 perimeter drawn on the start's plan.</summary>
-    Private Shared Function GeneratedProject(ByVal AnchorOption As Integer) As Project3D_Deep
+    Friend Shared Function GeneratedProject(ByVal AnchorOption As Integer, Optional ByVal Wizard2D As Boolean = True) As Project3D_Deep
         Dim P3 = TestProjects.SandProject()
-        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 95.0, New List(Of Double) From {98.0}, 2.5, 6.0)
+        If Wizard2D Then Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 95.0, New List(Of Double) From {98.0}, 2.5, 6.0)
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
         P3.UpdateAllInModel(True)
