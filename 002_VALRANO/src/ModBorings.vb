@@ -1,4 +1,4 @@
-' Surface lines (layer lines, custom water surfaces, drawn plan lines) and layer look-up in borings.
+﻿' Surface lines (layer lines, custom water surfaces, drawn plan lines) and layer look-up in borings.
 Module ModBorings
 
     ''' <summary>
@@ -122,9 +122,13 @@ Module ModBorings
             End If
         End Sub
 
-        ''' <summary>Appends the point (X, Y).</summary>
+        ''' <summary>
+        ''' Adds the clicked point (X, Y) of a line drawn on the plan: the last point, the end that
+        ''' follows the mouse, is fixed at (X, Y) and a new last point starts there.
+        ''' </summary>
         Public Sub AddPoint(ByVal X As Double, ByVal Y As Double)
             Dim n As Integer = If(PT Is Nothing, -1, PT.GetUpperBound(0))
+            If n >= 0 Then PT(n) = New Dpoint With {.X = X, .Y = Y}
             ReDim Preserve PT(n + 1)
             PT(n + 1) = New Dpoint With {.X = X, .Y = Y}
         End Sub
