@@ -1,4 +1,4 @@
-﻿' Surface lines (layer lines, custom water surfaces, drawn plan lines) and layer look-up in borings.
+' Surface lines (layer lines, custom water surfaces, drawn plan lines) and layer look-up in borings.
 Module ModBorings
 
     ''' <summary>
