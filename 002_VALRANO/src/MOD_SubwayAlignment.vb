@@ -1,4 +1,4 @@
-﻿Imports System.Xml
+Imports System.Xml
 ''' <summary>
 ''' Subway and utility alignments drawn on the project plan: the alignment nodes with their
 ''' chainage, the stations along them, the construction sections (tunnel section per chainage
