@@ -3,9 +3,9 @@
 ''' ReportForm) select it. Each chosen report section, in print order, is built from the analysed
 ''' section by the program's own report builders into one MyXML_Result: text rows, the
 ''' Generate*Table tables, the calculation rows that the analysis wrote for the stages, the wall
-''' nodes and the supports, and the stages drawn as PNG files beside the page. ReportForm's Print
-''' Report saves it as an HTML page in the calculation folder (XMLcalcDirectory, ReportFileName)
-''' and shows it.
+''' nodes and the supports, and the stages and the Monte Carlo statistics drawn as PNG files beside
+''' the page. ReportForm's Print Report saves it as an HTML page in the calculation folder
+''' (XMLcalcDirectory, ReportFileName) and shows it.
 ''' </summary>
 Module MOD_Reports
 
@@ -234,10 +234,22 @@ Module MOD_Reports
                         R.Add_SimpleText(Line)
                     Next
                 Next
-            Case 32 ' envelopes over all stages
+            Case 32 ' the statistical summary of a Monte Carlo analysis: all stages, then each stage, drawn to PNG files beside the report
+                If Not DS.STAT_Use OrElse Not DS.IsCalculated Then Exit Select
+                Dim Folder As String = XMLcalcDirectory().Replace("\"c, IO.Path.DirectorySeparatorChar)
+                IO.Directory.CreateDirectory(Folder)
                 For iw As Integer = 0 To DS.GetNumberOfWalls
-                    If DS.Staging(iw).Wres.EL Is Nothing Then Continue For
-                    R.Add_Table(DS.Staging(iw).Wres.GenerateEnvelopeCustomTable(0, nST, MyI, False, False, DS), "Table: Envelope of all stages, " & If(iw = 0, "left", "right") & " wall")
+                    Dim ST As List(Of MOD_StageClass.Stage) = DS.Staging(iw).S, Wall As String = If(iw = 0, "left", "right") & " wall"
+                    If ST(0).STAT Is Nothing Then Continue For
+                    For n As Integer = -1 To nST
+                        Dim F As String = IO.Path.GetFileNameWithoutExtension(ReportFileName(DS)) & " statistics " & Wall & If(n < 0, "", " stage " & n) & ".png"
+                        Using B As New Bitmap(700, 360), g As Graphics = Graphics.FromImage(B), FT As New Font("Arial", 11, FontStyle.Bold), FC As New Font("Arial", 9)
+                            g.Clear(Color.White)
+                            If n < 0 Then DRAW_StatisticalSummaryTable(g, ST, True, MyI.UnitSystem, 10, 10, "(" & Wall & ")", DS, FT, FC) Else DRAW_StatisticalSummaryTableStage(n, g, ST, True, MyI.UnitSystem, 10, 10, "(" & Wall & ")", DS, FT, FC)
+                            B.Save(IO.Path.Combine(Folder, F), Imaging.ImageFormat.Png)
+                        End Using
+                        R.MyRow.Add("<row><img v=""" & Security.SecurityElement.Escape(F) & """/></row>")
+                    Next
                 Next
         End Select
     End Sub

@@ -32,4 +32,43 @@ Public Class ReportGraphTests
         End Using
     End Sub
 
+    ' Job: Monte Carlo analysis, then Report... → Print Report with "Statistical Results All Stages"
+    ' (behind the demo gate: the licensed copy here). The sand's friction angle varies; the wizard's
+    ' tieback section analysed with five sampled passes gets its statistical summary, all stages and
+    ' then each stage, drawn to PNG files beside the report, and the report shows them.
+    <Fact>
+    Public Sub MonteCarloSummaryIsDrawnBesideTheReport()
+        Dim Was As Boolean = ModMain.VersionDemo
+        ModMain.VersionDemo = False
+        Try
+            Dim Sand As New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19, .UseInVariation = True, .VAR_FR = True, .STD_Fr = 2, .LIMmD_Fr = 2, .LIMmU_Fr = 2}
+            Dim P3 As MOD_3D_Project.Project3D_Deep = TestProjects.SandProject(Sand:=Sand)
+            Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 90.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+            Dim DS As DesignSection = P3.DesignSections(0)
+            DS.STAT_Use = True
+            DS.STAT_nITER = 5
+            Dim Log As New TextBox With {.Multiline = True}
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+
+            Dim Report As MOD_XmlResults.MyXML_Result = MOD_Reports.BuildReport(New PrintReport With {.Sections = {32}}, 0, P3)
+            FRM_XMLcalcReview.WriteHtml(Report, XMLcalcDirectory(), MOD_Reports.ReportFileName(DS))
+            Dim Html As String = IO.File.ReadAllText(IO.Path.Combine(XMLcalcDirectory(), MOD_Reports.ReportFileName(DS)))
+            For Each Name As String In {" statistics left wall.png", " statistics left wall stage " & DS.GetNumberOfStages() & ".png"}
+                Dim F As String = IO.Path.GetFileNameWithoutExtension(MOD_Reports.ReportFileName(DS)) & Name
+                Assert.Contains("<img src=""" & Net.WebUtility.HtmlEncode(F) & """>", Html)
+                Using S As IO.Stream = IO.File.OpenRead(IO.Path.Combine(XMLcalcDirectory(), F)), B As New Bitmap(S)
+                    Dim Drawn As Integer = 0
+                    For x As Integer = 0 To B.Width - 1 Step 2
+                        For y As Integer = 0 To B.Height - 1 Step 2
+                            If B.GetPixel(x, y).ToArgb <> Color.White.ToArgb Then Drawn += 1
+                        Next
+                    Next
+                    Assert.True(Drawn > 500, F & " is blank")
+                End Using
+            Next
+        Finally
+            ModMain.VersionDemo = Was
+        End Try
+    End Sub
+
 End Class
