@@ -31,6 +31,8 @@ Partial Module ModMain
         MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W14X48", P3.Struts(0).BM, ReadMetricSteelMemberDatabase, P3.GeneralInfo.UnitSystem, True)
         ReDim P3.Slabs(0)
         P3.Slabs(0) = New MOD_ConcreteSections.ConcreteSection(eUNIT_SYSTEM.SI) With {.Name = "Slab 1"}
+        ' A slab section is per unit length of wall (Bf 100 cm): the slab support's spacing is Bf / ConvLD.
+        P3.Slabs(0).Update_Section_PropertiesWall(0, 0, True, P3.GeneralInfo)
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
         P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))

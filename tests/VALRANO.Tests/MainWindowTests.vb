@@ -40,22 +40,8 @@ Public Class MainWindowTests
     ' SI), the strut reaches Lfix = 2/3 x 18 = 12 m from the wall, and the section with it is drawn.
     <Fact>
     Public Sub StrutAddedToTheStartSectionIsDrawn()
-        MOD_DeepEXcloud.DXremote.UserName = "user"
-        MOD_DeepEXcloud.DXremote.Pass = "pass"
-        MOD_DeepEXcloud.DXremote.actCode = "code"
-        MOD_DeepEXcloud.DXremote.SaveToFile(ModMain.ParentDirectory & MOD_DeepEXcloud.DXremote.Fname)
-        MOD_3D_Project.Project3D = New MOD_3D_Project.Project3D_Deep
-        ModMain.MyMainForm = Nothing
-        Dim T As New Thread(Sub() ModMain.Main())
-        T.SetApartmentState(ApartmentState.STA)
-        T.IsBackground = True ' a window left open ends with the test run
-        T.Start()
-        Dim Deadline As Date = Now.AddSeconds(60)
-        While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline
-            Thread.Sleep(2000)
-            If ModMain.MyMainForm Is Nothing Then Process.Start("xdotool", "key Return").WaitForExit()
-        End While
-        Dim Main As FormMainNew = ModMain.MyMainForm
+        Dim T As Thread = Nothing
+        Dim Main As FormMainNew = StartedProgram(T)
         Main.Invoke(Sub() Main.RunTextCommand("add strut 2", False))
         Dim P3 = MOD_3D_Project.Project3D, SP = P3.DesignSections(0).Supports.Last
         Assert.Equal(35.05, P3.Struts(0).BM.D, 2)
@@ -67,6 +53,49 @@ Public Class MainWindowTests
         Assert.True(T.Join(30000))
         ModMain.VersionDemo = False ' as in StartTests: the other tests build their projects as a fresh process's globals hold them
     End Sub
+
+    ' Job: a slab added by text command to the start's section dug 4 m, then Analyze. The start's
+    ' slab section is per metre of wall (Bf 100 cm), so the slab's spacing is 1 and the window gives
+    ' its load: by hand 54.0 kN/m (Rankine, phi 30, gamma 18: active less passive down to 0.5 m
+    ' below the dig).
+    <Fact>
+    Public Sub SlabAddedToTheStartSectionCarriesItsLoad()
+        Dim T As Thread = Nothing
+        Dim Main As FormMainNew = StartedProgram(T)
+        Main.Invoke(Sub()
+                        Main.RunTextCommand("excavate right 4", False)
+                        Main.RunTextCommand("add slab at elevation 97", False)
+                        Main.CalculateCurrentSection()
+                    End Sub)
+        Dim SP = MOD_3D_Project.Project3D.DesignSections(0).Supports(0)
+        Assert.Equal(1.0, SP.S)
+        Assert.Equal(54.0, Math.Abs(SP.Fx(0)), 0)
+        Assert.Contains("Support 0 (slab at 97 m): load " & Math.Round(SP.Fx(0), 2) & " kN, " & Math.Round(SP.Fx(0), 2) & " kN/m", CStr(Main.Invoke(Function() Main.TXT_Anal_PRG.Text)))
+        Main.Invoke(Sub() Main.Close())
+        Assert.True(T.Join(30000))
+        ModMain.VersionDemo = False
+    End Sub
+
+    ' The program's start (ModMain.Main) on thread T, the cloud licence refused as in StartTests:
+    ' its main window once it shows.
+    Private Shared Function StartedProgram(ByRef T As Thread) As FormMainNew
+        MOD_DeepEXcloud.DXremote.UserName = "user"
+        MOD_DeepEXcloud.DXremote.Pass = "pass"
+        MOD_DeepEXcloud.DXremote.actCode = "code"
+        MOD_DeepEXcloud.DXremote.SaveToFile(ModMain.ParentDirectory & MOD_DeepEXcloud.DXremote.Fname)
+        MOD_3D_Project.Project3D = New MOD_3D_Project.Project3D_Deep
+        ModMain.MyMainForm = Nothing
+        T = New Thread(Sub() ModMain.Main())
+        T.SetApartmentState(ApartmentState.STA)
+        T.IsBackground = True ' a window left open ends with the test run
+        T.Start()
+        Dim Deadline As Date = Now.AddSeconds(60)
+        While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline
+            Thread.Sleep(2000)
+            If ModMain.MyMainForm Is Nothing Then Process.Start("xdotool", "key Return").WaitForExit()
+        End While
+        Return ModMain.MyMainForm
+    End Function
 
     ' Job: the stages of the main window. A text command acts on the current stage: "add stage"
     ' makes the new stage current, its tab shows in the plan and the drawing shows it; "excavate
