@@ -222,6 +222,7 @@ Public Class FormMainNew
                                                                           If Project3D.Frame3DisCalculated Then Call New MOD_3DCalculator.Calculator3D().OptimizeStrutsFromExistingSections(Project3D.Struts3D, Project3D.WaleSegments, Project3D.DesignSections, Project3D.WallPerimeters, Project3D)
                                                                       End Sub)
         Entry(MenuCalc, "Optimize steel connections", Sub()
+                                                          If Not ModuleActive(EnableSteelConnections, "Steel connections module") Then Exit Sub
                                                           Dim R As List(Of String) = MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.OptimizeAllConnections(Project3D.SteelConnections, Project3D)
                                                           If R IsNot Nothing AndAlso R.Count > 0 Then MsgBox(String.Join(vbNewLine, R), MsgBoxStyle.OkOnly, MyProgName + ":  Steel Connection Optimization")
                                                       End Sub)

@@ -9,7 +9,7 @@ Imports VALRANO.MOD_NewDrawingFunctions
 
 Partial Module MOD_SteelConnectionInstance
 
-    Public EnableSteelConnections As Boolean = True
+    Public EnableSteelConnections As Boolean = False
 
 
     Partial Public Class SteelConnectionInstance

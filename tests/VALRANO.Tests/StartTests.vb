@@ -46,6 +46,7 @@ Public Class StartTests
         Assert.False(ModMain.Enable_DXF)
         Assert.False(ModMain.EnableTunnelSettlement)
         Assert.False(ModMain.Enable_SoilEst)
+        Assert.False(MOD_SteelConnectionInstance.EnableSteelConnections)
         Assert.True(ModMain.VersionDemo)
         Assert.Equal("License cannot be obtained", MOD_ecense.GeneralLicStatus)
         Dim MenuCount As Integer = CInt(Main.Invoke(Function() Main.MenuMain.Items.Count))
