@@ -95,7 +95,7 @@ Module MODsoils
         Public nSPT As Double
 
         ' statistics (Monte Carlo variation)
-        Public UseInVariation As Boolean
+        Public UseInVariation As Boolean = True ' every soil takes the soil code's factors (the analysis reads this flag) and its variation
         Public Use_Percentages As Boolean
         Public VAR_C As Boolean, VAR_FR As Boolean, VAR_Su As Boolean, VAR_E As Boolean, VAR_K As Boolean, VAR_mE As Boolean, VAR_Rur As Boolean
         Public STD_c As Double, STD_Fr As Double, STD_Su As Double, STD_E As Double, STD_K As Double, STD_mE As Double, STD_Rur As Double

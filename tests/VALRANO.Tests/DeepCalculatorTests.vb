@@ -135,6 +135,32 @@ Public Class DeepCalculatorTests
         Assert.True(Math.Abs(CDbl(SP.Fx(3))) > 1.0)
     End Sub
 
+    ' Job: the soil code's partial factors in the analysis (licensed copy), as Soil codes and
+    ' factors sets the stage: the start's soil (phi 30, dry gamma 18) dug 4 m, free-earth
+    ' cantilever. EC7 2007 DA-1 Comb. 2 takes tan(phi) / 1.25 (phi 24.79, Ka 0.4091, Kp 2.4442):
+    ' y = 4 sqrt(Ka) / (sqrt(Kp) - sqrt(Ka)) = 2.769, M = 18 (Ka 6.769^3 - Kp y^3) / 6 = 225.0
+    ' kN-m/m; "Default" (no factors: Ka 1/3, Kp 3, y 2) gives 144.0.
+    <Fact>
+    Public Sub SoilCodeFactorsReachTheWallMoment()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Soil 1"})
+        MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
+        Dim DS As DesignSection = P3.DesignSections(0), ST = DS.Staging(0).S(0), Was As Boolean = ModMain.VersionDemo
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+        ST.SoilCode_Use = True
+        Try
+            ModMain.VersionDemo = False
+            For Each C In {(Code:=2, CodeCase:=1, M:=225.0), (Code:=0, CodeCase:=0, M:=144.0)} ' EC7, 2007 / DA-1, Comb. 2; Default / Service
+                ST.SoilCode_Index = C.Code
+                ST.SoilCode_Case = C.CodeCase
+                MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+                Dim R = DS.Staging(0).Wres
+                Assert.Equal(C.M, Enumerable.Range(0, R.Nd + 1).Max(Function(i) Math.Abs(R.M(i, 0))), C.M * 0.01)
+            Next
+        Finally
+            ModMain.VersionDemo = Was
+        End Try
+    End Sub
+
     ' The steel section tables that the wall and strut designs search: W14X48 of the US table
     ' (inches) read into an SI project is the W360X72 of the metric table: Ixx 484 in4 = 484 x
     ' 2.54^4 = 20,146 cm4, A 14.1 in2 = 91.0 cm2, d 13.8 in = 35.05 cm; the section read back from
