@@ -4,8 +4,9 @@ Module MOD_BasalFS
     ''' <summary>
     ''' Basal stability safety factor of stage ST for wall MyW (Terzaghi / Bjerrum-Eide form for a
     ''' wide cut): FS = 5.7 Su / svtBOT, with svtBOT the total vertical stress at the excavation level
-    ''' on the retained side and Su the average undrained strength below the excavation down to the
-    ''' first rock layer or the model bottom. dBase returns that depth below the excavation. The steps
+    ''' on the retained side and Su the average undrained strength of the undrained clays below the
+    ''' excavation down to the first rock layer or the model bottom (FS 100, the check not applying,
+    ''' where there is none). dBase returns that depth below the excavation. The steps
     ''' are added to Comm and, with OptRecord, to MyXML.
     ''' </summary>
     Public Function Calculate_BasalFSIndex_Basic(ByRef MyN As Integer, ByRef MyW As MOD_WallTemplate.WallResults, ByRef MyB As Boring,
@@ -43,9 +44,9 @@ Module MOD_BasalFS
                     ELbase = EL
                     Exit For
                 End If
-                ' cohesive soils carry Su, the others their cohesion (cohesion unit to stress)
-                Dim Su As Double = If(S.SoilType = 1 OrElse S.SoilType = 2 OrElse S.IsUndrained, S.Su, S.C)
-                SuSum += Su * MyI.ConvC
+                ' only a clay flagged undrained has an undrained strength; drained soils are left out
+                If S.SoilType <> 1 OrElse Not S.IsUndrained Then Continue For
+                SuSum += S.Su * MyI.ConvC
                 nSu += 1
             Next
         End If
@@ -53,7 +54,7 @@ Module MOD_BasalFS
         Dim SuAvg As Double = If(nSu > 0, SuSum / nSu, 0.0#)
 
         Dim FS As Double
-        If svtBOT > 0 Then
+        If svtBOT > 0 AndAlso nSu > 0 Then
             FS = 5.7 * SuAvg / svtBOT
         Else
             FS = 100.0#

@@ -367,7 +367,8 @@ Partial Module ModMain
     ''' Bjerrum-Eide Nc*Su/(gamma*H+q); 3 Prandtl and 1 Prandtl with friction: bearing of the soil
     ''' below the wall tip against the weight of the soil behind; 2 circular about the lowest
     ''' support, see Calculate_BasalFSIndex_CircularSlope). Each FS is kept in its method; the
-    ''' smallest is returned and the circular one is also given in FS_Circular.
+    ''' smallest is returned and the circular one is also given in FS_Circular. The undrained checks
+    ''' (standard, Prandtl) give 1000, not applying, where the soil below has no undrained strength.
     ''' </summary>
     Public Function Calculate_BasalFSIndex(ByRef MyN As Object, ByRef MyW As Object, ByRef MyB As Object, ByRef MyST As Object, ByRef MyST0 As Object, ByRef MyGWT As Object, ByRef MyI As Object,
                                            ByRef MySoils As Object, ByRef TempUserCode As Object, ByRef DS As Object, ByRef FS_Circular As Object, ByRef UseCustomLineMode As Object,
@@ -393,12 +394,12 @@ Partial Module ModMain
                     End If
                     Dim Res As Double = G.GammaBelow * G.D * Nq + G.SuBelow * Nc
                     Dim Drv As Double = G.GammaBehind * (G.H + G.D) + G.q
-                    FS = If(Drv > 0, Res / Drv, 1000.0#)
+                    FS = If(Drv > 0 AndAlso (G.Undrained OrElse phi > 0), Res / Drv, 1000.0#)
                 Case Else
                     Dim B As Double = Math.Max(G.B, 0.001)
                     Dim Nc As Double = Math.Min(5.14 * (1 + 0.2 * G.H / B), 7.5)
                     Dim Drv As Double = G.GammaBehind * G.H + G.q
-                    FS = If(Drv > 0, Nc * G.SuBelow / Drv, 1000.0#)
+                    FS = If(Drv > 0 AndAlso G.Undrained, Nc * G.SuBelow / Drv, 1000.0#)
             End Select
             FS = Math.Round(FS, 3)
             M.FSbasal = FS
@@ -416,7 +417,8 @@ Partial Module ModMain
         Dim q As Double             ' surcharge behind (vertical stress at the excavation level - soil weight)
         Dim GammaBehind As Double
         Dim GammaBelow As Double
-        Dim SuBelow As Double
+        Dim SuBelow As Double       ' Su of an undrained clay below the excavation, else c'
+        Dim Undrained As Boolean    ' the soil below is a clay flagged undrained (SoilType 1)
         Dim PhiBelow As Double
         Dim ELexc As Double
         Dim ELtop As Double
@@ -444,8 +446,9 @@ Partial Module ModMain
         Dim Sx As Soil = SoilNear(N, G.Xw, G.ELexc - 0.01, MyB, DS, MySoils, P3)
         G.GammaBehind = Sb.Gt * Inf.ConvG
         G.GammaBelow = Sx.Gt * Inf.ConvG
-        G.SuBelow = If(Sx.IsUndrained, Sx.Su, Sx.C) * Inf.ConvC
-        G.PhiBelow = If(Sx.IsUndrained, 0.0#, Sx.FR)
+        G.Undrained = Sx.SoilType = 1 AndAlso Sx.IsUndrained
+        G.SuBelow = If(G.Undrained, Sx.Su, Sx.C) * Inf.ConvC
+        G.PhiBelow = If(G.Undrained, 0.0#, Sx.FR)
         ' surcharge: the vertical stress behind the wall at the excavation level beyond the soil weight
         G.q = 0
         Try
@@ -482,13 +485,16 @@ Partial Module ModMain
         End Try
         Dim R As Double = Zs - G.Tip
         If R <= 0 Then Return 1000.0#
-        ' average undrained strength along the circle, from the soils at the wall below the support
+        ' average undrained strength along the circle, from the undrained clays at the wall below the
+        ' support (none: the check does not apply)
         Dim SuSum As Double = 0, nS As Integer = 0
         For k As Integer = 1 To 9
             Dim Sk As Soil = SoilNear(N, G.Xw, Zs - R * k / 10, MyB, DS, CType(MySoils, Soil()), P3)
-            SuSum += If(Sk.IsUndrained, Sk.Su, Sk.C) * Inf.ConvC
+            If Sk.SoilType <> 1 OrElse Not Sk.IsUndrained Then Continue For
+            SuSum += Sk.Su * Inf.ConvC
             nS += 1
         Next
+        If nS = 0 Then Return 1000.0#
         Dim Su As Double = SuSum / nS
         Dim Hs As Double = Math.Max(0.0#, G.ELtop - Zs)
         Dim Mdr As Double = (G.GammaBehind * Hs + G.q) * R * R / 2
