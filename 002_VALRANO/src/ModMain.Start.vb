@@ -38,6 +38,7 @@ Partial Module ModMain
         ReDim P3.Soils(1)
         P3.Soils(0) = New MODsoils.Soil
         P3.Soils(1) = New MODsoils.Soil With {.Name = "Soil 1"}
+        MODsoils.ResetSoilsToRankine(P3.Soils(1))
         ' Borings(0) is the empty template; the design section's boring is Borings(1).
         P3.Borings.Add(New MOD_BoringClass.Boring(True))
         P3.Borings.Add(New MOD_BoringClass.Boring())

@@ -43,6 +43,8 @@ Public Class SoilData
                     Catch ex As Exception
                     End Try
                 Next
+                ' the Ka, Kp that the warnings check follow the friction angle entered
+                ResetSoilsToRankine(S(i))
                 r += 1
             Next
         End If
