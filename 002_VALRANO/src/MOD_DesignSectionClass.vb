@@ -1549,12 +1549,31 @@ Module MOD_DesignSectionClass
             Dim D As New DesignSection
             D.ProjectInfo = P3.GeneralInfo
             D.MyInfo = P3.GeneralInfo
+            D.Staging(0).S(0).SetDefaultStageMethods(D, 0, 0)
             For Each S As MOD_StageClass.Stage In D.Staging(0).S
                 S.BaseWallIsActive = False
                 S.AnyWallIsActive = False
             Next
             Return D
         End Function
+
+        ''' <summary>
+        ''' Raises the ground line S to the embankment of template T whose crest (elevation Zc, TOP_WIDTH
+        ''' wide) is centred at section X Xc: its sides fall at the template's slopes until they meet the ground.
+        ''' </summary>
+        Private Shared Sub RaiseGroundToEmbankment(ByRef S() As Dpoint, ByVal T As MOD_EmbankmentTemplate.EmbankmentTemplate, ByVal Xc As Double, ByVal Zc As Double)
+            If S Is Nothing OrElse S.Length < 2 Then Exit Sub
+            Dim Q As Double = T.TOP_WIDTH / 2
+            Dim E As Func(Of Double, Double) = Function(v) Zc - Math.Max(0, Xc - Q - v) * T.SLOPE_LEFT_V / T.SLOPE_LEFT_H - Math.Max(0, v - Xc - Q) * T.SLOPE_RIGHT_V / T.SLOPE_RIGHT_H
+            Dim G As List(Of Dpoint) = S.ToList
+            Dim X As List(Of Double) = G.Select(Function(p) p.X).Concat({Xc - Q, Xc + Q}.Where(Function(v) v > G(0).X AndAlso v < G.Last.X)).Distinct.OrderBy(Function(v) v).ToList
+            ' The toes: between two of these points both lines are straight, so a side meets the ground where their difference changes sign.
+            For i As Integer = X.Count - 2 To 0 Step -1
+                Dim d0 As Double = E(X(i)) - SlopeInterpY(G, X(i)), d1 As Double = E(X(i + 1)) - SlopeInterpY(G, X(i + 1))
+                If d0 * d1 < 0 Then X.Insert(i + 1, X(i) + (X(i + 1) - X(i)) * d0 / (d0 - d1))
+            Next
+            MOD_3D_Project.Project3D_Deep.SetSurfaceArrayFromList(S, X.Select(Function(v) New Dpoint With {.X = v, .Y = Math.Max(E(v), SlopeInterpY(G, v))}).ToList)
+        End Sub
 
         ''' <summary>
         ''' A section along the plan line L (its first to its last point) through the project's
@@ -1610,11 +1629,16 @@ Module MOD_DesignSectionClass
         ''' A section across the plan line SP1 to SP2 (no standing wall, its origin at the middle)
         ''' with a tunnel instance wherever the line crosses a segment of the project's utility
         ''' networks. The crossings are listed in U (network index, segment index and plan point).
-        ''' With UseWizardTunnel each instance is a copy of TIwiz placed at the crossing.
+        ''' With UseWizardTunnel each instance is a copy of TIwiz placed at the crossing, and the
+        ''' section has the construction stages that the wizard gave design section 0 (the plan opens
+        ''' it there).
         ''' </summary>
         Public Shared Function GenerateFrom3DPlanAndSectionWithTunnelInstances(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef SP1 As NODE, ByRef SP2 As NODE, ByRef U As List(Of MOD_UtilityLines.UtilityIntersectionTemp),
                                                                                ByVal UseWizardTunnel As Boolean, ByRef TIwiz As MOD_Tunnels.TunnelInstance) As DesignSection
             Dim D As DesignSection = NewSectionWithoutWall(P3)
+            While UseWizardTunnel AndAlso D.GetNumberOfStages < P3.DesignSections(0).GetNumberOfStages
+                D.AddStage(P3)
+            End While
             PlaceSectionInPlan(D, SP1.X, SP1.Y, SP2.X, SP2.Y, (SP1.X + SP2.X) / 2, (SP1.Y + SP2.Y) / 2, P3)
             If U Is Nothing Then U = New List(Of MOD_UtilityLines.UtilityIntersectionTemp)
             If P3.UtilityNetworks Is Nothing Then Return D
@@ -1655,15 +1679,40 @@ Module MOD_DesignSectionClass
 
         ''' <summary>
         ''' A section across the plan line SP1 to SP2 (no standing wall, its origin at the middle)
-        ''' with its ground from the topography, embankments included. It has one stage, the ground
-        ''' as it stands (OptAddStages and OptCondensedModel change nothing in it). With
-        ''' OptSetCustomWater the water stands at ELwaterLeft on the left and ELwaterRight on the
-        ''' right.
+        ''' with its ground from the topography, embankments included: where the line crosses an
+        ''' embankment line, the ground rises to the embankment's template (crest at the line's
+        ''' elevation). With OptAddStages the condensed model (OptCondensedModel) has two stages, the
+        ''' ground as it was and then with the embankments; otherwise the section has the plan's
+        ''' stages, each with the embankment legs active in it. Without OptAddStages it has one
+        ''' stage, the ground as it stands. With OptSetCustomWater the water stands at ELwaterLeft
+        ''' on the left and ELwaterRight on the right.
         ''' </summary>
         Public Shared Function GenerateFrom3DPlanAndSectionWithEmbankmentIntersection(ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef SP1 As NODE, ByRef SP2 As NODE, ByVal OptAddStages As Boolean,
                                                                                       ByVal OptSetCustomWater As Boolean, ByVal ELwaterLeft As Double, ByVal ELwaterRight As Double, ByVal OptCondensedModel As Boolean) As DesignSection
             Dim D As DesignSection = NewSectionWithoutWall(P3)
             PlaceSectionInPlan(D, SP1.X, SP1.Y, SP2.X, SP2.Y, (SP1.X + SP2.X) / 2, (SP1.Y + SP2.Y) / 2, P3)
+            If OptAddStages Then
+                While D.GetNumberOfStages < If(OptCondensedModel, 1, P3.MaxNumberOfStages)
+                    D.AddStage(P3)
+                End While
+            End If
+            Dim NS As Integer = D.GetNumberOfStages
+            For n As Integer = If(OptCondensedModel, NS, 0) To NS
+                For Each EL As MOD_UtilityLines.UtilityNetwork In P3.EmbankmentLines
+                    For Each G As MOD_UtilityLines.ItemLineSegment In EL.Items
+                        Dim T As MOD_EmbankmentTemplate.EmbankmentTemplate = MOD_EmbankmentTemplate.EmbankmentTemplate.ReturnBasedOnTag(G.SECTION_TAG, P3.EmbankmentTemplates)
+                        Dim Legs As New List(Of Integer)
+                        Dim Cross As List(Of NODE) = G.ListOfIntersectionPointsWithLineWithItemList(SP1, SP2, Legs)
+                        For k As Integer = 0 To Cross.Count - 1
+                            If T Is Nothing OrElse Not (OptCondensedModel OrElse G.IsActiveGeneral(n, G.Items(Legs(k)), G.Items(Legs(k) + 1))) Then Continue For
+                            Dim Xc As Double = D.GetProjectedXCoordinateToDSlocalXaxis(Cross(k).X, Cross(k).Y)
+                            RaiseGroundToEmbankment(D.Staging(0).S(n).SurfaceL, T, Xc, Cross(k).Z)
+                            RaiseGroundToEmbankment(D.Staging(0).S(n).SurfaceR, T, Xc, Cross(k).Z)
+                        Next
+                    Next
+                Next
+            Next
+            D.ExamineWallBottomAndModelDimensions(P3)
             If OptSetCustomWater Then
                 For Each H As MOD_StageHolders.StageHolder In D.Staging
                     For Each S As MOD_StageClass.Stage In H.S

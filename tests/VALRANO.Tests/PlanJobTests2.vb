@@ -72,4 +72,51 @@ Public Class PlanJobTests2
         Next
     End Sub
 
+    ' Job: "Draw 2D design sections at embankment" (FRM_DrawPlanNew, condensed model) on an embankment
+    ' 20 m long (crest El. 105 over 10 m, 2:1 sides, on ground at 100), then "... at tunnels" on a tunnel
+    ' line beside it with the tunnel wizard's tunnel, every 10 m. Each embankment section's last stage
+    ' rises at 2:1 from the toes 15 m either side of the line to the crest 5 m either side; each tunnel
+    ' section has the wizard's construction stages; every section is analysed, and Save as and Open
+    ' keep them all, the crest too.
+    <Fact>
+    Public Sub SectionsDrawnAtAnEmbankmentAndATunnelShowTheCrestAnalyseAndSave()
+        Dim P3 = TestProjects.SandProject()
+        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
+        P3.EmbankmentTemplates.Add(ET)
+        Dim L As New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 20, .Y = 0}}}
+        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
+        U.AddFromSurfaceLineForEmbankment(L, 105, ET, P3.GeneralInfo)
+        P3.EmbankmentLines.Add(U)
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, False, 0, 0, True)
+        P3.TunnelSections.Add(New MOD_Tunnels.TunnelSection(True))
+        Dim T As New MOD_UtilityLines.UtilityNetwork(True)
+        T.AddFromSurfaceLine(New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 100}, New ModMain.Dpoint With {.X = 20, .Y = 100}}}, 85, P3.TunnelSections(0), P3.GeneralInfo, P3.Linings)
+        P3.UtilityNetworks.Add(T)
+        P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
+        Dim W As New Tunnel_Wizard(P3.DesignSections(0), True) ' "Generate construction stages and tunnel section with the FEM tunnel wizard?" Yes, Add
+        W.addTunnels()
+        W.Dispose()
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughTunnelRegularIntevals(T, 10.0, 50.0, P3, 0, True, W.tunnelinstanceref, -1)
+        Dim Log As New TextBox With {.Multiline = True}
+        For Each DS In P3.DesignSections
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+            Assert.True(DS.IsCalculated)
+        Next
+        Dim F As String = IO.Path.GetTempFileName
+        ModMain.SaveProjectFile(P3, F)
+        P3 = ModMain.OpenProjectFile(F)
+        IO.File.Delete(F)
+        Assert.Equal(5, P3.DesignSections.Length)
+        For Each i In {1, 2}
+            Dim S = P3.DesignSections(i).Stages.Last, Xc As Double = P3.DesignSections(i).Staging(0).MyWall.X
+            Dim G = S.SurfaceL.Concat(S.SurfaceR).Select(Function(p) (Math.Round(p.X - Xc, 6), Math.Round(p.Y, 6))).ToList
+            For Each P In {(-15.0, 100.0), (-5.0, 105.0), (5.0, 105.0), (15.0, 100.0)}
+                Assert.Contains(P, G)
+            Next
+            Assert.Equal(105.0, G.Max(Function(p) p.Item2))
+            Assert.Equal(P3.DesignSections(0).GetNumberOfStages, P3.DesignSections(i + 2).GetNumberOfStages) ' the wizard's stages, its tunnel in them
+            Assert.Single(P3.DesignSections(i + 2).TunnelInstances)
+        Next
+    End Sub
+
 End Class
