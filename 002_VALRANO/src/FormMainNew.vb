@@ -46,6 +46,11 @@ Public Class FormMainNew
 
     Private Sub PlanClicked(ByVal sender As Object, ByVal e As MouseEventArgs)
         If Not IsDisposed Then Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
+        ' A design section picked or made on the plan becomes the current one (the plan stores its index).
+        If UpdateSelectLastDesignSectionTab < 0 OrElse UpdateSelectLastDesignSectionTab > Project3D.DesignSections.GetUpperBound(0) Then Exit Sub
+        nDesignSection = UpdateSelectLastDesignSectionTab
+        UpdateSelectLastDesignSectionTab = -1
+        ShowSection()
     End Sub
 
     ''' <summary>

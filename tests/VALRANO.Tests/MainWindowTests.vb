@@ -167,6 +167,38 @@ Public Class MainWindowTests
                          End Sub)
     End Sub
 
+    ' Job: a design section double-clicked on the plan becomes the current one (the plan stores its
+    ' index for the window): the drawing shows it and Analyze acts on it. The sections are those drawn
+    ' at an embankment; the click is on the section line, away from the embankment.
+    <Fact>
+    Public Sub SectionDoubleClickedOnThePlanBecomesTheCurrentOne()
+        Dim P3 = TestProjects.WizardProject()
+        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
+        P3.EmbankmentTemplates.Add(ET)
+        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
+        U.AddFromSurfaceLineForEmbankment(New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 20, .Y = 0}}}, 105, ET, P3.GeneralInfo)
+        P3.EmbankmentLines.Add(U)
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, False, 0, 0, True)
+        Try
+            InMainWindow(P3, Sub(Main)
+                Dim V As FRM_DrawPlanNew = Main.PlanView
+                V.Refresh()
+                Dim G = P3.DesignSections(1).MyPlanDetect.GRP.PathPoints, A = G.First, B = G.Last
+                Dim Pt As New Point(CInt(A.X + 0.1 * (B.X - A.X)), CInt(A.Y + 0.1 * (B.Y - A.Y)))
+                For Each Name In {"OnMouseMove", "OnMouseDoubleClick"}
+                    GetType(Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(V, {New MouseEventArgs(MouseButtons.Left, 2, Pt.X, Pt.Y, 0)})
+                Next
+                Assert.Equal(1, ModMain.nDesignSection)
+                Assert.Equal(1, Main.SectionProject.currentSectionIndex)
+                Main.CalculateCurrentSection()
+                Assert.True(P3.DesignSections(1).IsCalculated)
+                Assert.False(P3.DesignSections(0).IsCalculated)
+                             End Sub)
+        Finally
+            ModMain.nDesignSection = 0
+        End Try
+    End Sub
+
     ' Job: the FE stress contour values after the FE analysis of a section (DesignSection.PerformFEM,
     ' on the section of FemTests): the stresses, heads and pore pressures at the mesh nodes of each
     ' calculated stage go to the calculation log, a header row and then three rows a mesh triangle.
