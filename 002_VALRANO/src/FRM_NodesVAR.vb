@@ -108,6 +108,9 @@ Public Class FRM_NodesVAR
         End Try
 
 
+        ' Mono raises the grids' row and cell events while it binds them as the dialog is made; the
+        ' handlers wait for Load (a removed new-row dropped a node, CurrentRow was Nothing).
+        InitADD = True
         ShowDialog()
         ' GetValues becomes True only through OK. Cancel or closing the window leaves the model
         ' untouched.
@@ -481,6 +484,7 @@ Public Class FRM_NodesVAR
     Public Sub Form_loading(sender As System.Object, e As System.EventArgs) Handles Me.Load
         ' VoiceOffForForm is True while the form is shown and is reset when it hides.
         VoiceOffForForm = True
+        InitADD = False
     End Sub
 
     Public Sub Form_VisibleChanged(sender As System.Object, e As System.EventArgs) Handles Me.VisibleChanged

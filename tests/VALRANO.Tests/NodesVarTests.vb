@@ -1,0 +1,29 @@
+Public Class NodesVarTests
+
+    ' Job: Project > Nodes with variable elevation (FRM_NodesVAR, as the menu opens it). Mono raises the
+    ' grids' row and cell events while it binds them as the dialog is made: the dialog shows, a Z
+    ' edited to 102 on NV0 is taken on OK, and the ground perimeter that the plan draws keeps its four
+    ' nodes. (An exception in those events leaves Mono waiting for the window for ever: it fails here.)
+    <Fact>
+    Public Sub NodeElevationEditedInTheDialogIsTaken()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim H As New Threading.ThreadExceptionEventHandler(Sub(s, e) Throw e.Exception)
+        AddHandler Application.ThreadException, H
+        Try
+            FormTests.OnDialog(Of FRM_NodesVAR)(Sub(D)
+                                                    D.DGR_Z.Focus()
+                                                    D.DGR_Z.Item(0, 0).Value = 102.0
+                                                    D.BTNOk.Focus()
+                                                    D.BTNOk.PerformClick()
+                                                End Sub, Sub()
+                                                             Dim F As New FRM_NodesVAR()
+                                                         End Sub)
+        Finally
+            RemoveHandler Application.ThreadException, H
+        End Try
+        Assert.Equal(102.0, P3.NODES_VAR(0).Z(0))
+        Assert.Equal({0, 1, 2, 3}, P3.Perimeters3D(0).N1)
+    End Sub
+
+End Class
