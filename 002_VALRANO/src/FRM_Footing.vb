@@ -8,11 +8,13 @@ Friend Class FRM_Footing
     Public GetVals As Boolean
     Private O As Object
     Private Stage As Integer = -1
+    Private Mode As Integer
 
     Public Sub New(ByVal Mode As Integer, ByVal Index As Integer, ByVal UnitSystem As Integer, ByVal MyN As Integer, ByVal IsBuilding As Boolean, ByVal BuildingIndex As Integer, ByVal i As Integer, ByVal j As Integer, ByVal nDS As Integer)
         InitializeComponent()
         If IsBuilding Then O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.Buildings, BuildingIndex) Else O = FormFieldRows.ItemAt(MOD_3D_Project.Project3D.Footings, Index)
         Stage = MyN
+        Me.Mode = Mode
         If O Is Nothing Then Exit Sub
         FormFieldRows.ShowObject(DGV, O, Stage)
         Dim F = TryCast(O, MOD_Footings.Footing)
@@ -29,6 +31,12 @@ Friend Class FRM_Footing
         O = FormFieldRows.WriteObject(DGV, O, Stage)
         Dim F = TryCast(O, MOD_Footings.Footing)
         If F IsNot Nothing Then WritePiles(F)
+        ' A new footing (Mode 0) keeps the values given at its stage in the stages that follow.
+        If F IsNot Nothing AndAlso Mode = 0 Then
+            For i As Integer = Stage + 1 To F.P.GetUpperBound(0)
+                F.P(i) = F.P(Stage) : F.Z(i) = F.Z(Stage) : F.IsActive(i) = F.IsActive(Stage)
+            Next
+        End If
         GetVals = True
         Me.DialogResult = DialogResult.OK
         Me.Close()

@@ -52,15 +52,14 @@ Module MOD_Footings
             End If
         End Sub
 
-        Public Sub SetDefault(ByVal X As Double, ByVal EL As Double, ByVal Pnew As Double, ByVal Y As Double, ByRef Stages As List(Of Stage), ByVal UnitSystem As Integer,
+        ''' <summary>Footing Index of the project at X, base EL, added at stage MyN: active from MyN on, with no load until one is given.</summary>
+        Public Sub SetDefault(ByVal X As Double, ByVal EL As Double, ByVal Index As Integer, ByVal MyN As Integer, ByRef Stages As List(Of Stage), ByVal UnitSystem As Integer,
                               ByRef MyWall As WallInstance, ByVal nStages As Integer, ByRef P3 As Project3D_Deep)
             Me.X = X
-            Me.Y = Y
             RedimStages(nStages, False)
             For i As Integer = 0 To nStages
                 Z(i) = EL
-                P(i) = Pnew
-                IsActive(i) = True
+                IsActive(i) = i >= MyN
             Next
             If UnitSystem = 1 Then
                 Bx = 5 : By = 5 : T = 2
@@ -68,9 +67,7 @@ Module MOD_Footings
                 Bx = 1.5 : By = 1.5 : T = 0.6
             End If
             THETA = 0
-            Dim n As Integer = 1
-            If P3 IsNot Nothing AndAlso P3.Footings IsNot Nothing Then n = P3.Footings.Count + 1
-            Name = "Footing " & n
+            Name = "Footing " & (Index + 1)
         End Sub
 
         Public Function DetectPlan(ByVal Xp As Double, ByVal Yp As Double, ByVal MyN As Integer) As Boolean

@@ -93,7 +93,8 @@ Public Class SectionCommandTests
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
         Dim F As New MOD_Footings.Footing
-        F.SetDefault(-6, 99.5, 400, 0, Nothing, 2, Nothing, DS.GetNumberOfStages, P3)
+        F.SetDefault(-6, 99.5, 0, 0, Nothing, 2, Nothing, DS.GetNumberOfStages, P3)
+        F.P(0) = 400 ' the load its editor shows at stage 0 and keeps in the stages that follow
         P3.Footings.Add(F)
         FormTests.OnDialog(Of FRM_Footing)(Sub(Fm)
                                                Fm.DGV_Piles.Rows.Add("A", "-0.5", "0", "12", "0")

@@ -113,7 +113,8 @@ Public Class SectionCommandTests2
         Dim Log As New TextBox With {.Multiline = True}
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
         Dim F As New MOD_Footings.Footing
-        F.SetDefault(-2, 99.5, 400, 0, Nothing, 2, Nothing, DS.GetNumberOfStages, P3)
+        F.SetDefault(-2, 99.5, 0, 0, Nothing, 2, Nothing, DS.GetNumberOfStages, P3)
+        F.P = Enumerable.Repeat(400.0, DS.GetNumberOfStages + 1).ToArray
         Dim n As Integer = DS.GetNumberOfStages, W = DS.Staging(0).Wres
         Dim Code As MOD_SoilCodes.General_SoilCode
         MOD_SoilCodes.Reset_SoilCode(Code)
