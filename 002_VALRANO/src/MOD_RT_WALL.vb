@@ -23,6 +23,11 @@ Partial Module MOD_RT_WALL
         R.REB_Shrink = RebarFrom(Rebars, "#3")
         R.REB_ShrinkS = 6
         R.REB_ShrinkAS = 0
+        ' One reinforcement line, as a file with no saved bars gets from the wall section's diaphragm;
+        ' Set_RT_Wall_Lines repeats it along each line of the outline.
+        Dim D As ConcreteSection = p3.WallSections(0).Diaphragm(0)
+        R.REB = {D.RSbot(0).R} : R.REB_C = {D.RSbot(0).C} : R.REB_N = {1} : R.REB_Use = {True} : R.REB_Ast = {D.RSbot(0).R.Ast}
+        R.REB_S = {If(D.RSbot(0).N >= 1, Math.Round(D.Bf / D.RSbot(0).N, 2), 12)}
 
         Set_RT_WallPath(R, W, MyI, p3)
         ' GeneralType is assigned only after the path is built. The pile reset inside
