@@ -212,13 +212,31 @@ Module MOD_Footings
         Public Function BearingCapacityEquation_qU(ByRef MyScratch As ScratchWriter, ByVal B As Double, ByVal L As Double, ByVal IsStrip As Boolean, ByVal IsCircular As Boolean, ByVal Df As Double,
                                                    ByVal BetaDeg As Double, ByVal Gamma As Double, ByVal C As Double, ByVal FR As Double, ByVal q As Double, ByVal BaseTilt As Double,
                                                    ByVal cACotPHI As Double, ByVal FX As Double, ByVal N As Double, ByVal EquationIndex As Integer) As Double
+            ' Bearing capacity qu of the equation below, with the base tilt.
+            Dim Nc, Nq, Ng, Fcs, Fqs, Fgs, Fcd, Fqd, Fgd, Fci, Fqi, Fgi As Double
+            Dim qu As Double = BearingCapacityEquation_qU(MyScratch, B, L, IsStrip, IsCircular, Df, BetaDeg, Gamma, C, FR, q, Nc, Nq, Ng, Fcs, Fqs, Fgs, Fcd, Fqd, Fgd, Fci, Fqi, Fgi,
+                                                          cACotPHI, FX, N, EquationIndex, 1, 1)
+            ' Base tilt (radians): (1 - a tan phi)^2 on the q and gamma terms.
+            Dim phi As Double = FR * Math.PI / 180
+            If BaseTilt <> 0 AndAlso phi > 0 Then
+                Dim bt As Double = Math.Max(1 - Math.Abs(BaseTilt) * Math.Tan(phi), 0) ^ 2
+                qu *= bt
+            End If
+            Return qu
+        End Function
+
+        Public Function BearingCapacityEquation_qU(ByRef MyScratch As ScratchWriter, ByVal B As Double, ByVal L As Double, ByVal IsStrip As Boolean, ByVal IsCircular As Boolean, ByVal Df As Double,
+                                                   ByVal BetaDeg As Double, ByVal Gamma As Double, ByVal C As Double, ByVal FR As Double, ByVal q As Double,
+                                                   ByRef Nc As Double, ByRef Nq As Double, ByRef Ng As Double, ByRef Fcs As Double, ByRef Fqs As Double, ByRef Fgs As Double,
+                                                   ByRef Fcd As Double, ByRef Fqd As Double, ByRef Fgd As Double, ByRef Fci As Double, ByRef Fqi As Double, ByRef Fgi As Double,
+                                                   ByVal cACotPHI As Double, ByVal FX As Double, ByVal N As Double, ByVal EquationIndex As Integer, ByVal Fcb As Double, ByVal Fqb As Double) As Double
             ' Bearing capacity qu = c Nc sc dc ic gc + q Nq sq dq iq gq + 0.5 gamma B Ng sg dg ig gg
             ' (bearing factors: 1 Meyerhof, 3 Hansen, else Vesic; shape factors of De Beer, depth
-            ' factors of Hansen, load inclination of Meyerhof, ground slope and base tilt).
+            ' factors of Hansen, load inclination of Meyerhof, ground slope). The factors are worked
+            ' out here and handed back in Nc ... Fgi (a gravity wall keeps them for each stage).
             Dim phi As Double = FR * Math.PI / 180
-            Dim Nq As Double = FOOT_Nq(FR)
-            Dim Nc As Double = If(phi > 0.0001, (Nq - 1) / Math.Tan(phi), Math.PI + 2)
-            Dim Ng As Double
+            Nq = FOOT_Nq(FR)
+            Nc = If(phi > 0.0001, (Nq - 1) / Math.Tan(phi), Math.PI + 2)
             Select Case EquationIndex
                 Case 1 : Ng = (Nq - 1) * Math.Tan(1.4 * phi)
                 Case 3 : Ng = 1.5 * (Nq - 1) * Math.Tan(phi)
@@ -230,38 +248,22 @@ Module MOD_Footings
             ElseIf Not IsStrip AndAlso L > 0 Then
                 BL = Math.Min(B, L) / Math.Max(B, L)
             End If
-            Dim Fcs As Double = 1 + BL * Nq / Nc
-            Dim Fqs As Double = 1 + BL * Math.Tan(phi)
-            Dim Fgs As Double = Math.Max(1 - 0.4 * BL, 0.6)
+            Fcs = 1 + BL * Nq / Nc
+            Fqs = 1 + BL * Math.Tan(phi)
+            Fgs = Math.Max(1 - 0.4 * BL, 0.6)
             Dim k As Double = If(B > 0, If(Df / B <= 1, Df / B, Math.Atan(Df / B)), 0)
-            Dim Fqd As Double = 1 + 2 * Math.Tan(phi) * (1 - Math.Sin(phi)) ^ 2 * k
-            Dim Fcd As Double = If(phi > 0.0001, Fqd - (1 - Fqd) / (Nc * Math.Tan(phi)), 1 + 0.4 * k)
-            Dim Fgd As Double = 1
+            Fqd = 1 + 2 * Math.Tan(phi) * (1 - Math.Sin(phi)) ^ 2 * k
+            Fcd = If(phi > 0.0001, Fqd - (1 - Fqd) / (Nc * Math.Tan(phi)), 1 + 0.4 * k)
+            Fgd = 1
             Dim beta As Double = If(N > 0, Math.Atan(Math.Abs(FX) / N), 0)
-            Dim Fci As Double = (1 - beta / (Math.PI / 2)) ^ 2
-            Dim Fqi As Double = Fci
-            Dim Fgi As Double = If(phi > 0.0001, Math.Max(1 - beta / phi, 0) ^ 2, 1)
-            Dim qu As Double = BearingCapacityEquation_qU(MyScratch, B, L, IsStrip, IsCircular, Df, BetaDeg, Gamma, C, FR, q, Nc, Nq, Ng, Fcs, Fqs, Fgs, Fcd, Fqd, Fgd, Fci, Fqi, Fgi,
-                                                          cACotPHI, FX, N, EquationIndex, 1, 1)
-            ' Base tilt (radians): (1 - a tan phi)^2 on the q and gamma terms.
-            If BaseTilt <> 0 AndAlso phi > 0 Then
-                Dim bt As Double = Math.Max(1 - Math.Abs(BaseTilt) * Math.Tan(phi), 0) ^ 2
-                qu *= bt
-            End If
-            Return qu
-        End Function
-
-        Public Function BearingCapacityEquation_qU(ByRef MyScratch As ScratchWriter, ByVal B As Double, ByVal L As Double, ByVal IsStrip As Boolean, ByVal IsCircular As Boolean, ByVal Df As Double,
-                                                   ByVal BetaDeg As Double, ByVal Gamma As Double, ByVal C As Double, ByVal FR As Double, ByVal q As Double,
-                                                   ByVal Nc As Double, ByVal Nq As Double, ByVal Ng As Double, ByVal Fcs As Double, ByVal Fqs As Double, ByVal Fgs As Double,
-                                                   ByVal Fcd As Double, ByVal Fqd As Double, ByVal Fgd As Double, ByVal Fci As Double, ByVal Fqi As Double, ByVal Fgi As Double,
-                                                   ByVal cACotPHI As Double, ByVal FX As Double, ByVal N As Double, ByVal EquationIndex As Integer, ByVal Fcb As Double, ByVal Fqb As Double) As Double
+            Fci = (1 - beta / (Math.PI / 2)) ^ 2
+            Fqi = Fci
+            Fgi = If(phi > 0.0001, Math.Max(1 - beta / phi, 0) ^ 2, 1)
             ' Ground slope beta (degrees): (1 - tan beta)^2 on q and gamma terms.
             Dim Fgb As Double = Fqb
             If BetaDeg <> 0 Then
                 Dim tb As Double = Math.Max(1 - Math.Tan(Math.Abs(BetaDeg) * Math.PI / 180), 0) ^ 2
                 Fqb *= tb : Fgb *= tb
-                Dim phi As Double = FR * Math.PI / 180
                 If phi > 0.0001 Then Fcb *= Fqb - (1 - Fqb) / (Nc * Math.Tan(phi)) Else Fcb *= 1 - 2 * Math.Abs(BetaDeg) * Math.PI / 180 / (Math.PI + 2)
             End If
             Dim qc As Double = C * Nc * Fcs * Fcd * Fci * Fcb
