@@ -36,9 +36,10 @@ Module MOD_ScratchWriter
 
         ''' <summary>
         ''' Writes the results of each analysed stage: per wall the largest moments and shears, the largest
-        ''' deflection and the toe safety factor; per active support its load and the load per unit length
-        ''' (load / horizontal spacing) and its structural and geotechnical check ratios. Units as the section
-        ''' drawing labels them.
+        ''' deflection and the toe safety factor (a gravity wall also its weight, driving and resisting forces,
+        ''' overturning, sliding and bearing safety factors and base pressures); per active support its load and
+        ''' the load per unit length (load / horizontal spacing) and its structural and geotechnical check ratios.
+        ''' Units as the section drawing labels them.
         ''' </summary>
         Public Sub WriteResultSummary(ByRef DS As MOD_DesignSectionClass.DesignSection)
             Dim MyI As MODprojectInfo.ProjectInformation = DS.ProjectInfo
@@ -55,6 +56,11 @@ Module MOD_ScratchWriter
                     WriteMsg("  Wall " & w & ": moment max " & Math.Round(R.MmaxST(n), 2) & " / min " & Math.Round(R.MminST(n), 2) & " " & MyI.UnitM &
                              ", shear max " & Math.Round(R.VmaxST(n), 2) & " / min " & Math.Round(R.VminST(n), 2) & " " & MyI.UnitF &
                              ", deflection max " & Math.Round(DXmax, 3) & " " & MyI.UnitD & ", toe safety factor " & Math.Round(ST.ToeFS, 3) & If(ST.HasFailed, " (the wall fails in this stage)", ""))
+                    Dim G As MOD_RT_WALL.RT_Wall_Results = DS.Staging(w).RT_Wal.MyResults
+                    If Not DS.Staging(w).MyWall.UseRT_Wall OrElse G.FSrot Is Nothing OrElse n > G.FSrot.GetUpperBound(0) Then Continue For
+                    WriteMsg("  Gravity wall " & w & ": weight " & Math.Round(G.Wwall(n), 2) & " " & MyI.UnitF & ", driving force " & Math.Round(G.FxDR(n), 2) & " " & MyI.UnitF & ", resisting force " & Math.Round(G.FXres(n), 2) & " " & MyI.UnitF &
+                             ", overturning safety factor " & Math.Round(ST.ToeFSrot, 3) & ", sliding safety factor " & Math.Round(ST.ToeFSpas, 3) & ", bearing safety factor " & Math.Round(ST.FS_Bearing, 3) &
+                             ", base pressures " & Math.Round(G.qMax(n), 2) & " / " & Math.Round(G.qMin(n), 2) & " " & MyI.UnitS)
                 Next
                 For j As Integer = 0 To DS.Supports.Count - 1
                     Dim SP As MOD_Supports.Support = DS.Supports(j)

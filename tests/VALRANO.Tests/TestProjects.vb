@@ -41,4 +41,22 @@ Friend Module TestProjects
         Return P3
     End Function
 
+    ''' <summary>The sand project with phi 32, gamma 19, its section dug to 97 in front of a gravity wall: a block
+    ''' 4 high and 2 wide of the project's concrete (gamma 24) from the ground at 100, registered as the project's
+    ''' gravity-wall section and copied to the section's wall as the wizard does.</summary>
+    Public Function GravityBlockProject() As MOD_3D_Project.Project3D_Deep
+        Dim P3 = SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 19, .gd = 19})
+        Dim DS = P3.DesignSections(0), W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 3"), P3.DesignSections, 0, 0, False)
+        W.UseRT_Wall = True : W.BaseDeltaPercent = 66 : W.L = 4.0
+        Dim R As New MOD_RT_WALL.RT_Wall With {.Name = "Block"}
+        MOD_RT_WALL.Set_Default_RTwall(R, W, DS.ProjectInfo, P3)
+        R.H = 4.0 : R.B = 2.0 : R.Xs = 0 : R.Th = 4.0 : R.Ts = 2.0 : R.Tt = 4.0 : R.Xt = 0
+        R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
+        P3.RT_WallSections.Add(R)
+        MOD_RT_WALL.Copy_RT_Wall(R, DS.Staging(0).RT_Wal)
+        MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, W, DS.ProjectInfo, P3)
+        Return P3
+    End Function
+
 End Module

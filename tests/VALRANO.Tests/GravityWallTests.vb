@@ -1,0 +1,68 @@
+Imports VALRANO.MOD_DesignSectionClass
+
+' Issue 42: a gravity wall made by the wizard or registered as the wizard does, analysed by Calculate >
+' Analyze (the window's CalculateCurrentSection), as a licensed copy with the gravity-wall module.
+Public Class GravityWallTests
+
+    ' Calculate > Analyze in the main window, with the gravity-wall and pile-abutment modules on (put back
+    ' after); the window's log.
+    Friend Shared Function Analyze(ByVal P3 As MOD_3D_Project.Project3D_Deep) As String
+        Dim Log As String = ""
+        ModMain.Enable_RT_Wall = True : ModMain.Enable_PILE_ABUTMENTS = True
+        Try
+            MainWindowTests.InMainWindow(P3, Sub(Main)
+                                                 Main.CalculateCurrentSection()
+                                                 Log = Main.TXT_Anal_PRG.Text
+                                             End Sub)
+        Finally
+            ModMain.Enable_RT_Wall = False : ModMain.Enable_PILE_ABUTMENTS = False
+        End Try
+        Return Log
+    End Function
+
+    ' Job: Section > Wizard..., "Caisson walls" (tile 14), wall height 4, OK, Yes to sizing the gravity
+    ' wall (No to the wave and seismic settings), then Analyze. The sized wall (4 high, 3 wide, heel and
+    ' toe) has the bars its heel and toe checks read, so the analysis runs to the end, and each of the
+    ' four stages shows the wall's stability figures in the window.
+    <Fact>
+    Public Sub WizardCaissonWallIsAnalysedAndItsStabilityShown()
+        Dim P3 = TestProjects.SandProject()
+        Dim Answer As New Timer With {.Interval = 100}
+        AddHandler Answer.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                        If Not F.Visible OrElse Not F.GetType.Name.Contains("MessageBox") Then Continue For
+                                        F.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = If(F.Text.EndsWith("size"), "Yes", "No")).PerformClick()
+                                        Exit For
+                                    Next
+                                End Sub
+        Answer.Start()
+        FormTests.OnDialog(Of FRM_Wizard)(Sub(W)
+                                              W.GAL_PROB_TYPE.SelectedItem = W.GAL_PROB_TYPE.Items(14)
+                                              W.TXT_Hwall.Text = "4"
+                                              For Page As Integer = 1 To 20
+                                                  If W.DialogResult = DialogResult.None Then W.BTN_Next.PerformClick()
+                                              Next
+                                          End Sub, Sub()
+                                                       Dim Wiz As New FRM_Wizard(0)
+                                                   End Sub)
+        Answer.Dispose()
+        Dim Log As String = Analyze(P3)
+        Dim DS As DesignSection = P3.DesignSections(0), R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        Assert.Equal(3.0, R.B)
+        Assert.Equal(4, Split(Log, "  Gravity wall 0: weight ").Length - 1)
+        Assert.Contains("overturning safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSrot, 3) & ", sliding safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSpas, 3), Log)
+    End Sub
+
+    ' Job: the stability of a gravity wall in the window. The block of TestProjects (4 x 2, gamma 24)
+    ' retains sand phi 32, gamma 19, dug 3 in front. By hand: weight 24 x 8 = 192; active thrust
+    ' 0.5 x 19 x 4^2 x tan^2(29) = 46.7 at 4/3; passive 0.5 x 19 x 1^2 x tan^2(61) = 30.9 at 1/3;
+    ' overturning (192 x 1 + 30.9 / 3) / (46.7 x 4 / 3) = 3.25; sliding (192 tan(0.66 x 32) + 30.9) / 46.7
+    ' = 2.25; e = 1 - (192 + 10.3 - 62.3) / 192 = 0.271, base pressures 96 (1 +- 6 e / 2) = 173.9 / 18.1.
+    ' The bearing capacity is a number (the factors of its overturning combination were 0, and it NaN).
+    <Fact>
+    Public Sub GravityBlockStabilityAgreesWithTheHandFigures()
+        Dim Log As String = Analyze(TestProjects.GravityBlockProject())
+        Assert.Contains("  Gravity wall 0: weight 192 kN/m, driving force 46.7 kN/m, resisting force 30.92 kN/m, overturning safety factor 3.249, sliding safety factor 2.25, bearing safety factor 2.552, base pressures 173.94 / 18.06 kPa", Log)
+    End Sub
+
+End Class
