@@ -607,8 +607,8 @@ Module MOD_ABUTMENT_PILE_CALCS
                 TheICT = AbutmentFindPileLocalCentroidYY(F, MyN, ReportedSettlY)
 
                 ' These are the second moments of the weights about the weighted centroid, in X
-                ' and in Y. Each needs at least one pile with a nonzero weight off the centroid
-                ' line, because they are the divisors below.
+                ' and in Y. A row of piles (or one pile) has none about the line it lies on and
+                ' takes no moment about that line below.
                 For iP2 = 0 To F.Piles.Count - 1
                     SUMzC += Math.Abs(F.Piles(iP2).localX + WallX - PilelocalX) ^ 2 * Math.Abs(AxialLoadPiles(iP2) * Math.Sin(RAD(.Piles(iP2).Pile.Angle)))
                     SUMzC2 += Math.Abs(F.Piles(iP2).localY - TheICT) ^ 2 * Math.Abs(AxialLoadPiles(iP2) * Math.Sin(RAD(.Piles(iP2).Pile.Angle)))
@@ -629,8 +629,8 @@ Module MOD_ABUTMENT_PILE_CALCS
             ' give SUMasd = 2k and SUMzC = 2k, so the loads are 50 - 25 = 25 and 50 + 25 = 75.
             For i = 0 To F.Piles.Count - 1
                 Dim V As Double = Pnet * AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle)) / SUMasd
-                V += MmyIC * (F.Piles(i).localX + WallX - PilelocalX) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle))) / SUMzC
-                V += VmyIC * (F.Piles(i).localY - TheICT) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle)) / SUMzC2)
+                If SUMzC > 0 Then V += MmyIC * (F.Piles(i).localX + WallX - PilelocalX) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle))) / SUMzC
+                If SUMzC2 > 0 Then V += VmyIC * (F.Piles(i).localY - TheICT) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle)) / SUMzC2)
 
                 V /= Math.Abs(Math.Sin(RAD(F.Piles(i).Pile.Angle)))
 

@@ -461,10 +461,18 @@ Module MOD_PileAnalysisCalculator
                                                    ByRef Piles As List(Of MOD_PILE_DEEPFND.Helical_Pile), ByRef Settings As List(Of MOD_HelicalPileAnalysisSettings.Helical_Analysis_Settings),
                                                    ByRef RES() As MOD_HelicalPileResults.HelicalPileResults, ByRef Loads As List(Of LoadGroup), ByRef TrapLoads As List(Of MOD_TrapLoadGroup.TrapLoadGroup),
                                                    ByRef Pred() As PYred, ByRef P3 As Project3D_Deep) As Integer
-            ' Analyses stage MyN of every pile of the group; 0 when all ran, else the number that failed.
+            ' Analyses stage MyN of every pile of the group under the wall F's loads of the stage: the base's normal
+            ' force and moment shared by the piles' load-settlement curves (CalculateAxialLoadsOnPiles), the net
+            ' driving force by each pile's share of the group load. 0 when all ran, else the number that failed.
             If Piles Is Nothing Then Return 0
             Dim Failed As Integer = 0
+            Dim Axial As List(Of Double) = New MOD_ABUTMENT_PILE_CALCS.AbutmentPileCalculator().CalculateAxialLoadsOnPiles(F, MyS.MyWall, DS.ProjectInfo, MyN)
             For i As Integer = 0 To Piles.Count - 1
+                RES(i).Fx(MyN) = Math.Max(Axial(i), 0) : RES(i).FxTension(MyN) = Math.Min(Axial(i), 0)
+                If Loads IsNot Nothing AndAlso i < Loads.Count Then
+                    Loads(i).MyLoads(0).FX(MyN) = (F.FXdr(MyN) - F.FXres(MyN)) * PYred.GetShareOfLoad(Pred, MyN, i) : Loads(i).MyLoads(0).FY(MyN) = Axial(i)
+                    Loads(i).CalculateAllLoadsAllStages(DS)
+                End If
                 Try
                     Dim nW As Integer = 0
                     Dim MyB As Boring = DS.BoringAtX(Piles(i).X, nW, P3.Soils, P3.Borings, P3)

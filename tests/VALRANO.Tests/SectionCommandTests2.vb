@@ -12,43 +12,22 @@ Public Class SectionCommandTests2
         End Try
     End Sub
 
-    ' Job: piles under a gravity wall (abutment), added by text command; the section's analysis
-    ' runs the push-over of the piles before the stages and their group analysis after them (the
-    ' demo copy refuses a gravity wall with piles before it gets there: CheckABT).
+    ' Job: piles under a gravity wall (abutment), added by text command, then Analyze (the demo copy
+    ' refuses a gravity wall with piles: CheckABT). Under the block of TestProjects (weight 192 on a
+    ' base 2 wide, net moment about the base centre 192 x 0.271 = 52 from the thrust less the passive)
+    ' two piles 0.5 and 1.5 from the wall take 96 each from the weight and -+ 52 from the moment, 44
+    ' and 148, and the window lists them.
     <Fact>
-    Public Sub AbutmentPilesAddedByCommandGetTheirCapacity()
-        Dim P3 = TestProjects.SandProject()
-        Dim Wiz As New FRM_Wizard(0, 100.0, 97.0, 94.0, New List(Of Double), 2.5, 1.0)
-        Dim DS As DesignSection = P3.DesignSections(0)
+    Public Sub AbutmentPilesAddedByCommandCarryTheWallsLoad()
+        Dim P3 = TestProjects.GravityBlockProject()
         ReDim P3.HelicalAnchors(0)
         P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
-        Dim W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
-        W.UseRT_Wall = True
-        W.BaseDeltaPercent = 66
-        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
-        R.H = 4.0 : R.B = 2.0 : R.Th = 4.0 : R.Ts = 2.0 : R.Tt = 4.0
-        R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
-        MOD_RT_WALL.Set_RT_WallPath(R, W, DS.ProjectInfo, P3)
-        MOD_RT_WALL.Redim_RT_Wall_Param(R, DS.GetNumberOfStages, True)
         Command(P3, "add abutment pile 0.5 12")
         Command(P3, "add abutment pile 1.5 12")
-        Assert.Equal(2, R.Piles.Count)
-        Assert.Equal(W.X + 1.5, R.Piles(1).Pile.X, 6)
-        ' as the section's analysis runs them, before and after its stages (the wall's soil first)
-        Dim Code As MOD_SoilCodes.General_SoilCode
-        MOD_SoilCodes.Reset_SoilCode(Code)
-        DS.Return_TempUserCode(0, DS.Return_CurrentUserSoilCode(), Code)
-        Dim n As Integer = DS.GetNumberOfStages
-        For j As Integer = 0 To n
-            MOD_RT_WALL.Place_RT_Wal_SoilP(j, P3.Borings(DS.BoringIndex), DS.Staging(0).S(j), W, R, P3.Soils, Code, DS.ProjectInfo.UnitSystem, DS, False, P3)
-            MOD_RT_WALL.Calculate_RT_WallStress(R, W, j, DS.Staging(0).S(j), -1, P3.Borings(DS.BoringIndex), DS.Water(0, j), DS.ProjectInfo.UnitSystem, P3.Soils, DS, 0, Code, 0, False, 1.0,
-                                                MOD_Concrete.ConcreteCodes(0), False, 0, -1, DS.Staging(0).Wres, Nothing, P3)
-        Next
-        MOD_DeepCalculator.DeepCalculator.PreanalyzeAbutmentPiles(DS, 0, P3.Soils, P3)
-        Assert.NotNull(R.MyResults.PYresp)
-        MOD_DeepCalculator.DeepCalculator.AnalysisAbutmentPiles(DS, 0, P3.Soils, 0, P3)
-        Assert.True(R.MyResults.PileRES(0).PultGEO(n) > 0)
-        Assert.Contains(vbNewLine & "P2" & vbTab, FormMainNew.AbutmentPileTable(DS))
+        Assert.Equal(1.5, P3.DesignSections(0).Staging(0).RT_Wal.Piles(1).Pile.X, 6)
+        Dim Log As String = GravityWallTests.Analyze(P3)
+        Assert.Contains(vbNewLine & "P1" & vbTab & "0.5" & vbTab & "0" & vbTab & "96" & vbTab & "90" & vbTab & "12" & vbTab & "P1" & vbTab & "44" & vbTab, Log)
+        Assert.Contains(vbNewLine & "P2" & vbTab & "1.5" & vbTab & "0" & vbTab & "96" & vbTab & "90" & vbTab & "12" & vbTab & "P2" & vbTab & "148" & vbTab, Log)
     End Sub
 
     ' Job: Geogrids > Import from database. The catalogue shipped in TXTdata lists generic geogrids;
