@@ -224,8 +224,8 @@ Partial Public Class FRM_Wizard
             .LayerLines(1).Index = IPRESS
             UserX = 0.0
             ' For segmental walls the point moves to the leftmost wall face at ZD plus the first
-            ' block's offset.
-            If MyProblemType = ProblemType_QuayWallSegmental Or MyProblemType = 16 Then
+            ' block's offset (a wall kept by No to the sizing has no blocks and keeps the face).
+            If (MyProblemType = ProblemType_QuayWallSegmental Or MyProblemType = 16) AndAlso RTWall.Blocks.Count > 0 Then
                 'FIND WALL OFFSET
                 Dim XS() As Double
                 ' If no crossing is found, UserX stays 0, the wall's default face.
@@ -246,7 +246,7 @@ Partial Public Class FRM_Wizard
             .LayerLines(2).PT(1) = New Dpoint With {.X = xa, .Y = Za}
             .LayerLines(2).PT(2) = New Dpoint With {.X = XD, .Y = Z2}
             UserX = 0.0
-            If MyProblemType = ProblemType_QuayWallSegmental Or MyProblemType = 16 Then
+            If (MyProblemType = ProblemType_QuayWallSegmental Or MyProblemType = 16) AndAlso RTWall.Blocks.Count > 0 Then
                 'FIND WALL OFFSET
                 Dim XS() As Double
                 If Inter_ClosedPath_MultiYatX(RTWall.y, RTWall.x, XS, Z2, False) Then UserX = Array_FindMin(XS) + RTWall.Blocks(0).Offset * (.ProjectInfo.ConvDX)
@@ -264,7 +264,7 @@ Partial Public Class FRM_Wizard
             .LayerLines(3).PT(2) = New Dpoint With {.X = x2, .Y = Z2}
             UserX = 0.0
             Dim UserZ As Double = WB / 2
-            If MyProblemType = ProblemType_QuayWallSegmental Or MyProblemType = 16 Then
+            If (MyProblemType = ProblemType_QuayWallSegmental Or MyProblemType = 16) AndAlso RTWall.Blocks.Count > 0 Then
                 'FIND WALL OFFSET
                 UserX = .RT_Wal(0).Blocks(0).pt(0).X
             End If

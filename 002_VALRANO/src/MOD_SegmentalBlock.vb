@@ -128,6 +128,10 @@ Module MOD_SegmentalBlock
             For k As Integer = RightSides.Count - 1 To 0 Step -1
                 R.AddRange(RightSides(k))
             Next
+            ' The top lies at TopEL (the block heights summed from Yo can miss it by a rounding).
+            For i As Integer = 0 To R.Count - 1
+                If Math.Abs(R(i).Y - TopEL) < 0.000001 Then R(i) = New Dpoint With {.X = R(i).X, .Y = TopEL}
+            Next
             If R.Count > 0 Then R.Add(R(0))
             Return R
         End Function

@@ -20,37 +20,60 @@ Public Class GravityWallTests
         Return Log
     End Function
 
-    ' Job: Section > Wizard..., "Caisson walls" (tile 14), wall height 4, OK, Yes to sizing the gravity
-    ' wall (No to the wave and seismic settings), then Analyze. The sized wall (4 high, 3 wide, heel and
-    ' toe) has the bars its heel and toe checks read, so the analysis runs to the end, and each of the
-    ' four stages shows the wall's stability figures in the window.
-    <Fact>
-    Public Sub WizardCaissonWallIsAnalysedAndItsStabilityShown()
+    ' Section > Wizard..., the problem type tile Tile, wall height 4, OK, Yes (or No) to sizing the
+    ' gravity wall and No to the wave and seismic settings; the project.
+    Private Shared Function WizardWall(ByVal Tile As Integer, ByVal Yes As Boolean) As MOD_3D_Project.Project3D_Deep
         Dim P3 = TestProjects.SandProject()
         Dim Answer As New Timer With {.Interval = 100}
         AddHandler Answer.Tick, Sub()
                                     For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
                                         If Not F.Visible OrElse Not F.GetType.Name.Contains("MessageBox") Then Continue For
-                                        F.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = If(F.Text.EndsWith("size"), "Yes", "No")).PerformClick()
+                                        F.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = If(Yes AndAlso F.Text.EndsWith("size"), "Yes", "No")).PerformClick()
                                         Exit For
                                     Next
                                 End Sub
         Answer.Start()
-        FormTests.OnDialog(Of FRM_Wizard)(Sub(W)
-                                              W.GAL_PROB_TYPE.SelectedItem = W.GAL_PROB_TYPE.Items(14)
-                                              W.TXT_Hwall.Text = "4"
-                                              For Page As Integer = 1 To 20
-                                                  If W.DialogResult = DialogResult.None Then W.BTN_Next.PerformClick()
-                                              Next
-                                          End Sub, Sub()
-                                                       Dim Wiz As New FRM_Wizard(0)
-                                                   End Sub)
-        Answer.Dispose()
+        Try
+            FormTests.OnDialog(Of FRM_Wizard)(Sub(W)
+                                                  W.GAL_PROB_TYPE.SelectedItem = W.GAL_PROB_TYPE.Items(Tile)
+                                                  W.TXT_Hwall.Text = "4"
+                                                  For Page As Integer = 1 To 20
+                                                      If W.DialogResult = DialogResult.None Then W.BTN_Next.PerformClick()
+                                                  Next
+                                              End Sub, Sub()
+                                                           Dim Wiz As New FRM_Wizard(0)
+                                                       End Sub)
+        Finally
+            Answer.Dispose()
+        End Try
+        Return P3
+    End Function
+
+    ' Job: the wizard's "Caisson walls" (tile 14) sized by Yes, then Analyze. The sized wall (4 high,
+    ' 3 wide, heel and toe) has the bars its heel and toe checks read, so the analysis runs to the end,
+    ' and each of the four stages shows the wall's stability figures in the window.
+    <Fact>
+    Public Sub WizardCaissonWallIsAnalysedAndItsStabilityShown()
+        Dim P3 = WizardWall(14, True)
         Dim Log As String = Analyze(P3)
         Dim DS As DesignSection = P3.DesignSections(0), R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
         Assert.Equal(3.0, R.B)
         Assert.Equal(4, Split(Log, "  Gravity wall 0: weight ").Length - 1)
         Assert.Contains("overturning safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSrot, 3) & ", sliding safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSpas, 3), Log)
+    End Sub
+
+    ' Job: the wizard's block walls. "Slanted segmental block wall" (tile 15) sized by Yes: the stack's
+    ' top lies at the wall top (the block heights summed from the base missed it by 2e-15, so the top
+    ' node got no face angle and its NaN thrust ended Analyze). "Quay wall with slanted base blocks"
+    ' (tile 16) answered No keeps the project's gravity wall, which has no blocks, and the wizard builds
+    ' its section (it ended on the first block's offset).
+    <Fact>
+    Public Sub WizardBlockWallsAreBuiltAndAnalysed()
+        Dim Log As String = Analyze(WizardWall(15, True))
+        Assert.Equal(4, Split(Log, "  Gravity wall 0: weight ").Length - 1)
+        Dim DS As DesignSection = WizardWall(16, False).DesignSections(0)
+        Assert.True(DS.Staging(0).MyWall.UseRT_Wall)
+        Assert.Equal(3, DS.GetNumberOfStages)
     End Sub
 
     ' Job: the stability of a gravity wall in the window. The block of TestProjects (4 x 2, gamma 24)
