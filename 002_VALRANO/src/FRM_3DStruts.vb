@@ -325,10 +325,10 @@ Public Class FRM_3DStruts
                 DGR_ACT.Rows.Add()
                 DGR_ACT.Rows(sRow).HeaderCell.Value = sRow.ToString
                 If S.IsActive(sRow) Then
-                    ' 1 and 0 match the TrueValue and FalseValue of COL_ACT.
-                    DGR_ACT.Item(0, sRow).Value = 1
+                    ' Booleans: Mono's checkbox cell ticks no other value (and hands back True/False).
+                    DGR_ACT.Item(0, sRow).Value = True
                 Else
-                    DGR_ACT.Item(0, sRow).Value = 0
+                    DGR_ACT.Item(0, sRow).Value = False
                 End If
             Next
 
@@ -1213,12 +1213,12 @@ Public Class FRM_3DStruts
                 Ix = LST_Struts.SelectedIndex
                 s4 = DGR_ACT.Rows.Count - 2
                 If s4 >= 0 Then
-                    ' ReDim without Preserve resets every stage to False, so a cell holding
-                    ' neither 0 nor 1 leaves its stage inactive.
+                    ' ReDim without Preserve resets every stage to False. CBool reads a tick as
+                    ' Mono's True or .NET's "1" alike.
                     ReDim STR3D(Ix).IsActive(s4)
 
                     For i = 0 To s4
-                        s3 = DGR_ACT.Item(0, i).Value
+                        s3 = If(CBool(DGR_ACT.Item(0, i).Value), 1, 0)
                         DGR_ACT.Rows(i).HeaderCell.Value = i.ToString
                         If s3 = 0 Then
                             STR3D(Ix).IsActive(i) = False

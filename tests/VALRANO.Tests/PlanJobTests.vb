@@ -56,6 +56,41 @@ Public Class PlanJobTests
         Assert.Equal(97.0, Project3D_Deep.Return_3D_LowestLevel(0, P3.WaleSegments, -1, P3))
     End Sub
 
+    ' Job: "Add Strut3 D" between two walers (FRM_DrawPlanNew.Handle_Add_Strut3D): the strut is active
+    ' from the plan's stage 1 on and its dialog opens. The activation grid shows those stages ticked, and
+    ' a stage clicked (0 ticked, 2 unticked, as Mono's grid hands a click on the box to the cell) is the
+    ' strut's after OK; Mono's checkbox cell shows and hands back only True and False.
+    <Fact>
+    Public Sub StrutBetweenTwoWalersKeepsTheStagesTickedInItsDialog()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        For Each k In {0, 2}
+            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
+            With P3.WaleSegments.Last
+                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
+            End With
+        Next
+        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
+        T.Add_NewStrut3D(P3.Struts3D, 1, 3, P3)
+        Dim Ticked As Object() = Nothing
+        FormTests.OnDialog(Of FRM_3DStruts)(Sub(F)
+                                                Dim G As DataGridView = F.DGR_ACT
+                                                Ticked = Enumerable.Range(0, 4).Select(Function(r) G(0, r).FormattedValue).ToArray
+                                                G.Focus()
+                                                For Each r In {2, 0}
+                                                    G.CurrentCell = G(0, r)
+                                                    GetType(DataGridViewCell).GetMethod("OnContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(G(0, r), {New DataGridViewCellEventArgs(0, r)})
+                                                Next
+                                                F.BTNOk.Focus()
+                                                F.BTNOk.PerformClick()
+                                            End Sub, Sub()
+                                                         Dim D As New FRM_3DStruts(0, P3.Struts3D, P3)
+                                                     End Sub)
+        Assert.Equal(New Object() {False, True, True, True}, Ticked)
+        Assert.Equal({True, True, False, True}, P3.Struts3D(0).IsActive)
+    End Sub
+
     ' Every design section analysed, then the 3D frame analysis behind its gate.
     Private Shared Sub AnalyzeSectionsAndFrame(ByVal P3 As MOD_3D_Project.Project3D_Deep)
         Dim Log As New TextBox With {.Multiline = True}
