@@ -39,6 +39,9 @@ Partial Module MOD_Struts3D
             ' Any exception ends the drawing of this strut without being reported. Whatever was
             ' drawn on g before that point stays.
             Try
+                ' A strut read from a file or copied back by its dialog has no path until the plan's
+                ' detection makes one; the members are drawn into it.
+                If Me.DetectPath Is Nothing Then Me.DetectPath = New DetectionPath(0, 0, 0, 0)
                 With Me
                     Dim inda As Integer = .SP_Index
                     Dim NODE1 As NODE = NN(.N1)
