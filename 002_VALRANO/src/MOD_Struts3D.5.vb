@@ -185,6 +185,8 @@ Partial Module MOD_Struts3D
         End Function
         Public Sub Reset_Support_Results(ByVal nST As Integer)
             Redim_Support_Nstages(MySupport, nST, 0)
+            ' The result arrays too (Fx, the checks), as an anchor's ResetResults sizes them.
+            REDIM_Support_Results(nST, MySupport, False, Nothing, Nothing)
             ' ReDim without Preserve clears every earlier stage value.
             ReDim MySupport.FxEND(nST)
             ReDim MySupport.FxST(nST)
