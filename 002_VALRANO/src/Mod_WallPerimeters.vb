@@ -843,12 +843,12 @@ L0:
             End If
         End Sub
         ''' <summary>
-        ''' Appends a waler with an empty detection path, active from stage 0 on. With OptCopyLast, and at least one waler
+        ''' Appends a waler with an empty detection path, active in every stage of the perimeter's section. With OptCopyLast, and at least one waler
         ''' already present, the new waler starts as a copy of the previous last one.
         ''' </summary>
         Public Sub AddWalerSegment(ByRef WL3 As List(Of WaleSegment), ByRef OptCopyLast As Boolean, ByRef P3 As Project3D_Deep)
             Dim iADD As Integer = -1
-            WL3.Add(New WaleSegment(True, P3) With {.IsActive = {True}})
+            WL3.Add(New WaleSegment(True, P3) With {.IsActive = Enumerable.Repeat(True, P3.DesignSections(DS_Index).GetNumberOfStages + 1).ToArray})
             iADD = WL3.Count - 1
             WL3(iADD).DetectPath = New DetectionPath(0, 0, 0, 0)
             If iADD > 0 And OptCopyLast Then

@@ -56,10 +56,14 @@ Public Class PlanJobTests
         Assert.Equal(97.0, Project3D_Deep.Return_3D_LowestLevel(0, P3.WaleSegments, -1, P3))
     End Sub
 
-    ' Job: "Add Strut3 D" between two walers (FRM_DrawPlanNew.Handle_Add_Strut3D): the strut is active
-    ' from the plan's stage 1 on and its dialog opens. The activation grid shows those stages ticked, and
-    ' a stage clicked (0 ticked, 2 unticked, as Mono's grid hands a click on the box to the cell) is the
-    ' strut's after OK; Mono's checkbox cell shows and hands back only True and False.
+    ' Job: "Add Strut3 D" between two walers drawn on the plan (FRM_DrawPlanNew.Handle_Add_Strut3D): the
+    ' strut is active from the plan's stage 1 on and its dialog opens. The activation grid shows those
+    ' stages ticked, and a stage clicked (0 ticked, 2 unticked, as Mono's grid hands a click on the box to
+    ' the cell) is the strut's after OK; Mono's checkbox cell shows and hands back only True and False.
+    ' The 3D frame analysis then loads the strut from the walers, but not in stage 2, where it is
+    ' unticked: in stage 3 the section's tieback at 97 (3 m apart, 20 degrees) gives the 30 m waler
+    ' q = Fx cos 20 / 3, and the strut 7 m along it is the middle support of spans a = 7 and b = 23
+    ' with pinned ends: M = q (a^3 + b^3) / 8 (a + b), R = q (a + b) / 2 + M (1/a + 1/b) = 24.71 q.
     <Fact>
     Public Sub StrutBetweenTwoWalersKeepsTheStagesTickedInItsDialog()
         Dim P3 = TestProjects.WizardProject()
@@ -72,7 +76,7 @@ Public Class PlanJobTests
             End With
         Next
         Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
-        T.Add_NewStrut3D(P3.Struts3D, 1, 3, P3)
+        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
         Dim Ticked As Object() = Nothing
         FormTests.OnDialog(Of FRM_3DStruts)(Sub(F)
                                                 Dim G As DataGridView = F.DGR_ACT
@@ -88,7 +92,12 @@ Public Class PlanJobTests
                                                          Dim D As New FRM_3DStruts(0, P3.Struts3D, P3)
                                                      End Sub)
         Assert.Equal(New Object() {False, True, True, True}, Ticked)
-        Assert.Equal({True, True, False, True}, P3.Struts3D(0).IsActive)
+        Assert.Equal({True, True, False, True, True, True}, P3.Struts3D(0).IsActive)
+        AnalyzeSectionsAndFrame(P3)
+        Dim SP As MOD_Supports.Support = P3.DesignSections(0).Supports(0)
+        Dim q As Double = SP.Fx(3) * Math.Cos(SP.Angle * Math.PI / 180) / SP.S
+        Assert.Equal(0.0, P3.Struts3D(0).MySupport.FxST(2))
+        Assert.Equal(24.71 * q, P3.Struts3D(0).MySupport.FxST(3), 0.01 * 24.71 * q)
     End Sub
 
     ' Every design section analysed, then the 3D frame analysis behind its gate.
