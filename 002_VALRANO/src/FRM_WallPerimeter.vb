@@ -193,10 +193,11 @@ Public Class FRM_WallPerimeter
             For i = 0 To tempI
                 DGR_ACT.Rows.Add()
                 DGR_ACT.Rows.Item(i).HeaderCell.Value = i.ToString()
+                ' Booleans: Mono's checkbox cell ticks no other value (and hands back True/False).
                 If WP.IsActive(i) = True Then
-                    DGR_ACT.Item(0, i).Value = 1
+                    DGR_ACT.Item(0, i).Value = True
                 Else
-                    DGR_ACT.Item(0, i).Value = 0
+                    DGR_ACT.Item(0, i).Value = False
                 End If
             Next
 
@@ -237,9 +238,9 @@ Public Class FRM_WallPerimeter
                 DGR.Item(5, i).Value = WP.SEGS(i).L2
 
                 If WP.SEGS(i).UseCustomDS = True Then
-                    DGR.Item(6, i).Value = 1
+                    DGR.Item(6, i).Value = True
                 Else
-                    DGR.Item(6, i).Value = 0
+                    DGR.Item(6, i).Value = False
                 End If
 
                 ' DSindex and WallIndex are used directly as item positions in COL_DES and
@@ -415,9 +416,9 @@ ContinueHere2:
                 If j >= 0 Then
                     ReDim WPS(indexWP).IsActive(j)
                     For i = 0 To j
-                        ' ReDim without Preserve resets every entry to False, so an indeterminate
-                        ' cell (-1) leaves its stage inactive.
-                        UAmain = DGR_ACT.Item(0, i).Value
+                        ' ReDim without Preserve resets every entry to False. CBool reads a tick as
+                        ' Mono's True or .NET's "1" alike.
+                        UAmain = If(CBool(DGR_ACT.Item(0, i).Value), 1, 0)
                         DGR_ACT.Rows.Item(i).HeaderCell.Value = i.ToString()
                         If UAmain = 0 Then
                             WPS(indexWP).IsActive(i) = False
