@@ -97,13 +97,13 @@ Partial Public Class FRM_SoilCodeSummary
         DT.Item(N + 20, i).Value = CB.S(CaseIndex1).UseGlobalMultiplierInParatie
         DT.Item(N + 21, i).Value = CB.S(CaseIndex1).UseWallFS
 
-        ' Because IsSpec is True, "Not IsSpec" matches False. So AllowFSgeoUSER = True writes 0
-        ' and False writes 1, the same inverse mapping UpdateDGRuserCodes uses.
+        ' Because IsSpec is True, "Not IsSpec" matches False. So AllowFSgeoUSER = True writes False
+        ' and False writes True, the same inverse mapping UpdateDGRuserCodes uses.
         Select Case CB.S(CaseIndex1).AllowFSgeoUSER
             Case Not IsSpec
-                DT.Item(N + 22, i).Value = 1
+                DT.Item(N + 22, i).Value = True
             Case IsSpec
-                DT.Item(N + 22, i).Value = 0
+                DT.Item(N + 22, i).Value = False
         End Select
         DT.Item(N + 23, i).Value = CB.S(CaseIndex1).F_Qskin
         DT.Item(N + 24, i).Value = CB.S(CaseIndex1).F_QskinNails
@@ -127,9 +127,9 @@ Partial Public Class FRM_SoilCodeSummary
         DT.Item(N + 40, i).Value = CB.S(CaseIndex1).FS_Geosynthetics_Static
         DT.Item(N + 41, i).Value = CB.S(CaseIndex1).FS_Geosynthetics_Eq
         If CB.S(CaseIndex1).DoNotUseNetWaterMethod Then
-            DT.Item(N + 42, i).Value = 1
+            DT.Item(N + 42, i).Value = True
         Else
-            DT.Item(N + 42, i).Value = 0
+            DT.Item(N + 42, i).Value = False
         End If
         DT.Item(N + 43, i).Value = CB.S(CaseIndex1).F_Bearing
         DT.Item(N + 44, i).Value = CB.S(CaseIndex1).F_Sliding
@@ -152,10 +152,11 @@ Partial Public Class FRM_SoilCodeSummary
                     DT.Rows.Add()
                     DT.Item(0, j).Value = CB(j).name
                     DT.Item(1, j).Value = CB(j).S(0).name
+                    ' The checkbox columns take Booleans: Mono's cell ticks no other value.
                     If CB(j).S(0).IsService Then
-                        DT.Item(2, j).Value = 1
+                        DT.Item(2, j).Value = True
                     Else
-                        DT.Item(2, j).Value = 0
+                        DT.Item(2, j).Value = False
                     End If
                     DT.Item(3, j).Value = CB(j).S(0).F_Fr
                     DT.Item(4, j).Value = CB(j).S(0).F_C
@@ -175,22 +176,22 @@ Partial Public Class FRM_SoilCodeSummary
                     DT.Item(18, j).Value = CB(j).S(0).F_HYDgSTAB
                     DT.Item(19, j).Value = CB(j).S(0).F_HYDgDST
                     If CB(j).S(0).UseGlobalMultiplierInParatie Then
-                        DT.Item(20, j).Value = 1
+                        DT.Item(20, j).Value = True
                     Else
-                        DT.Item(20, j).Value = 0
+                        DT.Item(20, j).Value = False
                     End If
                     If CB(j).S(0).UseWallFS Then
-                        DT.Item(21, j).Value = 1
+                        DT.Item(21, j).Value = True
                     Else
-                        DT.Item(21, j).Value = 0
+                        DT.Item(21, j).Value = False
                     End If
-                    ' The column stores the inverse of AllowFSgeoUSER: 0 when it is allowed, 1
-                    ' when it is not. UpdateROWfromCB writes the same mapping, so both writers
+                    ' The column stores the inverse of AllowFSgeoUSER: False when it is allowed,
+                    ' True when it is not. UpdateROWfromCB writes the same mapping, so both writers
                     ' must change together.
                     If CB(j).S(0).AllowFSgeoUSER Then
-                        DT.Item(22, j).Value = 0
+                        DT.Item(22, j).Value = False
                     Else
-                        DT.Item(22, j).Value = 1
+                        DT.Item(22, j).Value = True
                     End If
                     DT.Item(23, j).Value = CB(j).S(0).F_Qskin
                     DT.Item(24, j).Value = CB(j).S(0).F_QskinNails
@@ -215,9 +216,9 @@ Partial Public Class FRM_SoilCodeSummary
 
 
                     If CB(j).S(0).DoNotUseNetWaterMethod Then
-                        DT.Item(42, j).Value = 1
+                        DT.Item(42, j).Value = True
                     Else
-                        DT.Item(42, j).Value = 0
+                        DT.Item(42, j).Value = False
                     End If
                     DT.Item(43, j).Value = CB(j).S(0).F_Bearing
                     DT.Item(44, j).Value = CB(j).S(0).F_Sliding
@@ -358,10 +359,8 @@ Partial Public Class FRM_SoilCodeSummary
         Try
             ReDim Preserve Me.DSuserCodeUsage(Ncomb, Nuc)
             For DSi = 0 To Ncomb
-                ' Column 0 is expected to hold "0" or "1". Any other text leaves DSuseMulti(DSi)
-                ' as it was. An empty cell makes ToString throw, which skips all remaining
-                ' sections.
-                CbCase = DGV_DSuserNew.Item(0, DSi).Value.ToString
+                ' Column 0 is a tick: Mono's True/False or .NET's "1"/"0", read alike by CBool.
+                CbCase = If(CBool(DGV_DSuserNew.Item(0, DSi).Value), "1", "0")
 
                 Select Case CbCase
                     Case "0"

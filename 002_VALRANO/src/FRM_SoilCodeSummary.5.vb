@@ -163,7 +163,7 @@ Partial Public Class FRM_SoilCodeSummary
                 SL(Area).Name = DGR.Item(0, Area).Value
                 SL(Area).S(0).Name = DGR.Item(1, Area).Value
 
-                If DGR.Item(2, Area).Value = 1 Then
+                If CBool(DGR.Item(2, Area).Value) Then
                     SL(Area).S(0).IsService = True
                 Else
                     SL(Area).S(0).IsService = False
@@ -202,8 +202,8 @@ Partial Public Class FRM_SoilCodeSummary
                         SL(Area).S(0).UseWallFS = False
                 End Select
 
-                ' Inverted: "0" in column 22 means external user factors are allowed.
-                If DGR.Item(22, Area).Value.ToString = "0" Then 'allow external
+                ' Inverted: an unticked column 22 means external user factors are allowed.
+                If Not CBool(DGR.Item(22, Area).Value) Then 'allow external
                     SL(Area).S(0).AllowFSgeoUSER = True
                 Else
                     SL(Area).S(0).AllowFSgeoUSER = False
@@ -229,9 +229,9 @@ Partial Public Class FRM_SoilCodeSummary
                 SL(Area).S(0).FS_Geosynthetics_Static = DGR.Item(40, Area).Value
                 SL(Area).S(0).FS_Geosynthetics_Eq = DGR.Item(41, Area).Value
 
-                ' Column 42 holds the opposite sense of DoNotUseNetWaterMethod: "0" leaves the net
-                ' water method in use.
-                If DGR.Item(42, Area).Value.ToString = "0" Then
+                ' Column 42 holds the opposite sense of DoNotUseNetWaterMethod: unticked leaves the
+                ' net water method in use.
+                If Not CBool(DGR.Item(42, Area).Value) Then
                     SL(Area).S(0).DoNotUseNetWaterMethod = False
                 Else
                     SL(Area).S(0).DoNotUseNetWaterMethod = True
@@ -304,7 +304,7 @@ Partial Public Class FRM_SoilCodeSummary
                 ReDim Preserve SL(Area).S(0)
                 SL(Area).Name = DGR.Item(0, Area).Value
                 SL(Area).S(0).Name = DGR.Item(1, Area).Value
-                If DGR.Item(2, Area).Value = 1 Then
+                If CBool(DGR.Item(2, Area).Value) Then
                     SL(Area).S(0).IsService = True
                 Else
                     SL(Area).S(0).IsService = False
@@ -326,22 +326,20 @@ Partial Public Class FRM_SoilCodeSummary
                 SL(Area).S(0).F_WaterRES = DGR.Item(17, Area).Value
                 SL(Area).S(0).F_HYDgSTAB = DGR.Item(18, Area).Value
                 SL(Area).S(0).F_HYDgDST = DGR.Item(19, Area).Value
-                ' Only the text "1" sets the flag here. A Boolean True cell reads as False, unlike
-                ' in GetUserMultipleCodes, which also accepts "True".
-                If DGR.Item(20, Area).Value.ToString = "1" Then  'use it in Paratie
+                If CBool(DGR.Item(20, Area).Value) Then  'use it in Paratie
                     SL(Area).S(0).UseGlobalMultiplierInParatie = True
                 Else
                     SL(Area).S(0).UseGlobalMultiplierInParatie = False
                 End If
 
-                If DGR.Item(21, Area).Value.ToString = "1" Then  'use walls in Stability
+                If CBool(DGR.Item(21, Area).Value) Then  'use walls in Stability
                     SL(Area).S(0).UseWallFS = True
                 Else
                     SL(Area).S(0).UseWallFS = False
                 End If
 
-                ' Inverted as in GetUserMultipleCodes: "0" allows external user factors.
-                If DGR.Item(22, Area).Value.ToString = "0" Then  'allow external
+                ' Inverted as in GetUserMultipleCodes: unticked allows external user factors.
+                If Not CBool(DGR.Item(22, Area).Value) Then  'allow external
                     SL(Area).S(0).AllowFSgeoUSER = True
                 Else
                     SL(Area).S(0).AllowFSgeoUSER = False
@@ -365,7 +363,7 @@ Partial Public Class FRM_SoilCodeSummary
                 SL(Area).S(0).FS_SteelGrid_Eq = DGR.Item(39, Area).Value
                 SL(Area).S(0).FS_Geosynthetics_Static = DGR.Item(40, Area).Value
                 SL(Area).S(0).FS_Geosynthetics_Eq = DGR.Item(41, Area).Value
-                If DGR.Item(42, Area).Value.ToString = "0" Then
+                If Not CBool(DGR.Item(42, Area).Value) Then
                     SL(Area).S(0).DoNotUseNetWaterMethod = False
                 Else
                     SL(Area).S(0).DoNotUseNetWaterMethod = True

@@ -24,9 +24,9 @@ Partial Public Class FRM_SoilCodeSummary
             Try
                 For nD = 0 To tDS
                     If DSuseMulti(nD) = True Then
-                        D(0, nD).Value = 1
+                        D(0, nD).Value = True
                     Else
-                        D(0, nD).Value = 0
+                        D(0, nD).Value = False
                     End If
                 Next
             Catch ex As Exception
@@ -102,7 +102,7 @@ nD:         Next
             nG = e.ColumnIndex
 
             If nG = 0 Then
-                Dim temps2 = CStr(DGV_DSuserNew(nG, nD).Value)
+                Dim temps2 = If(CBool(DGV_DSuserNew(nG, nD).Value), 1, 0)
                 Select Case temps2
                     Case 0
                         DSuseMulti(nD) = False
