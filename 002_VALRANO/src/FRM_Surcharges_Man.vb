@@ -172,9 +172,10 @@ Public Class FRM_Surcharges_Man
                 Case 0
                     ' Only the selected stage is switched on or off. Other stages keep their own
                     ' flag.
-                    Project3D.DesignSections(nSectionCur).Surcharges(nR).IsActive(nS) = CBool(DGR.Item(nC, nR).Value)
+                    ' The tick as edited (under Mono it reaches Value only after this event, as True/False).
+                    Project3D.DesignSections(nSectionCur).Surcharges(nR).IsActive(nS) = CBool(DGR.Item(nC, nR).EditedFormattedValue)
                 Case 1
-                    m = CInt(DGR.Item(nC, nR).Value)
+                    m = If(CBool(DGR.Item(nC, nR).EditedFormattedValue), 1, 0)
                     Select Case m
                         Case 0   'userChecked1.userCheckState  False = Unchecked
                         Case 1   ' userChecked.userCheckState = True = Checked
@@ -213,7 +214,7 @@ Public Class FRM_Surcharges_Man
                     ' m is 0 or 1 and is stored as the Boolean flag.
                     Project3D.DesignSections(nSectionCur).Surcharges(nR).IsOnWall = m
                 Case 2
-                    m = CInt(DGR.Item(nC, nR).Value)
+                    m = If(CBool(DGR.Item(nC, nR).EditedFormattedValue), 1, 0)
                     Select Case m
                         Case 0   'userChecked1.userCheckState  False = Unchecked
                         Case 1   ' userChecked.userCheckState = True = Checked
