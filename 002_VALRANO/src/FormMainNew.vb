@@ -682,7 +682,6 @@ Public Class FormMainNew
         Return Project3D.WallSections(Math.Max(0, Math.Min(DS.Staging(0).MyWall.MyWallIndex, Project3D.WallSections.GetUpperBound(0))))
     End Function
 
-    ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
     ''' <summary>The piles under the section's gravity wall at the stage of the highest ratio, one row a pile, tab separated.</summary>
     Friend Shared Function AbutmentPileTable(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
         Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal, n As Integer = 0
@@ -692,6 +691,7 @@ Public Class FormMainNew
         Return "Gravity wall piles (stage " & n & "):" & vbNewLine & String.Join(vbNewLine, Enumerable.Range(0, T.GetLength(1)).Select(Function(j) String.Join(vbTab, Enumerable.Range(0, T.GetLength(0)).Select(Function(c) T(c, j))))) & vbNewLine
     End Function
 
+    ''' <summary>The loads and capacities of the piles under the footings, at the stage of each pile's largest load, as the analysis left them.</summary>
     Friend Shared Function FootingPileLoads(ByVal DS As MOD_DesignSectionClass.DesignSection) As String
         Dim T As New System.Text.StringBuilder
         For Each FR In DS.Results.FootPileRes
