@@ -50,6 +50,7 @@ Public Class FormMainNew
         If UpdateSelectLastDesignSectionTab < 0 OrElse UpdateSelectLastDesignSectionTab > Project3D.DesignSections.GetUpperBound(0) Then Exit Sub
         nDesignSection = UpdateSelectLastDesignSectionTab
         UpdateSelectLastDesignSectionTab = -1
+        FollowStageInPlan()
         ShowSection()
     End Sub
 
