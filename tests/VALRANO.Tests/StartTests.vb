@@ -32,8 +32,10 @@ Public Class StartTests
         T.SetApartmentState(ApartmentState.STA)
         T.IsBackground = True ' a window left open ends with the test run
         T.Start()
+        ' Mono shows the window's handle (IsHandleCreated) before it names the window's thread, and until
+        ' then Invoke runs on the calling thread: wait until Invoke goes to the window's thread.
         Dim Deadline As Date = Now.AddSeconds(60)
-        While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.IsHandleCreated OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline And Failure Is Nothing
+        While (ModMain.MyMainForm Is Nothing OrElse Not ModMain.MyMainForm.InvokeRequired OrElse Not ModMain.MyMainForm.Visible) And Now < Deadline And Failure Is Nothing
             Thread.Sleep(2000)
             ' The refusal is shown in a message box: the user presses Enter.
             If ModMain.MyMainForm Is Nothing Then Process.Start("xdotool", "key Return").WaitForExit()
