@@ -175,10 +175,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub SectionDoubleClickedOnThePlanBecomesTheCurrentOne()
         Dim P3 = TestProjects.WizardProject()
-        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
-        P3.EmbankmentTemplates.Add(ET)
-        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
-        U.AddFromSurfaceLineForEmbankment(New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 20, .Y = 0}}}, 105, ET, P3.GeneralInfo)
+        Dim U = TestProjects.EmbankmentLine(P3, 20)
         P3.EmbankmentLines.Add(U)
         MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, False, 0, 0, True)
         Try

@@ -57,11 +57,7 @@ Public Class PlanJobTests2
     <Fact>
     Public Sub EmbankmentDrawnOnThePlanGetsTheSectionsThePlanDraws()
         Dim P3 = TestProjects.SandProject()
-        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
-        P3.EmbankmentTemplates.Add(ET)
-        Dim L As New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}}}
-        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
-        U.AddFromSurfaceLineForEmbankment(L, 105, ET, P3.GeneralInfo)
+        Dim U = TestProjects.EmbankmentLine(P3, 50)
         Dim Frm As FRM_Embankment3D = Nothing
         FormTests.OnDialog(Of FRM_Embankment3D)(Sub(F) F.BTN_OK.PerformClick(), Sub() Frm = New FRM_Embankment3D(U))
         Assert.True(Frm.GetVals)
@@ -81,11 +77,7 @@ Public Class PlanJobTests2
     <Fact>
     Public Sub SectionsDrawnAtAnEmbankmentAndATunnelShowTheCrestAnalyseAndSave()
         Dim P3 = TestProjects.SandProject()
-        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
-        P3.EmbankmentTemplates.Add(ET)
-        Dim L As New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 20, .Y = 0}}}
-        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
-        U.AddFromSurfaceLineForEmbankment(L, 105, ET, P3.GeneralInfo)
+        Dim U = TestProjects.EmbankmentLine(P3, 20)
         P3.EmbankmentLines.Add(U)
         MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, False, 0, 0, True)
         P3.TunnelSections.Add(New MOD_Tunnels.TunnelSection(True))

@@ -20,16 +20,7 @@ Public Class ReportGraphTests
         Dim Html As String = IO.File.ReadAllText(IO.Path.Combine(XMLcalcDirectory(), MOD_Reports.ReportFileName(DS)))
 
         Dim F As String = IO.Path.GetFileNameWithoutExtension(MOD_Reports.ReportFileName(DS)) & " stage " & DS.GetNumberOfStages() & " graph 1.png"
-        Assert.Contains("<img src=""" & Net.WebUtility.HtmlEncode(F) & """>", Html)
-        Using S As IO.Stream = IO.File.OpenRead(IO.Path.Combine(XMLcalcDirectory(), F)), B As New Bitmap(S)
-            Dim Drawn As Integer = 0
-            For x As Integer = 0 To B.Width - 1 Step 4
-                For y As Integer = 0 To B.Height - 1 Step 4
-                    If B.GetPixel(x, y).ToArgb <> Color.White.ToArgb Then Drawn += 1
-                Next
-            Next
-            Assert.True(Drawn > 100, "the stage graph is blank")
-        End Using
+        Assert.True(ShownAndDrawn(Html, F, 4) > 100, "the stage graph is blank")
     End Sub
 
     ' Job: Monte Carlo analysis, then Report... → Print Report with "Statistical Results All Stages"
@@ -55,20 +46,25 @@ Public Class ReportGraphTests
             Dim Html As String = IO.File.ReadAllText(IO.Path.Combine(XMLcalcDirectory(), MOD_Reports.ReportFileName(DS)))
             For Each Name As String In {" statistics left wall.png", " statistics left wall stage " & DS.GetNumberOfStages() & ".png"}
                 Dim F As String = IO.Path.GetFileNameWithoutExtension(MOD_Reports.ReportFileName(DS)) & Name
-                Assert.Contains("<img src=""" & Net.WebUtility.HtmlEncode(F) & """>", Html)
-                Using S As IO.Stream = IO.File.OpenRead(IO.Path.Combine(XMLcalcDirectory(), F)), B As New Bitmap(S)
-                    Dim Drawn As Integer = 0
-                    For x As Integer = 0 To B.Width - 1 Step 2
-                        For y As Integer = 0 To B.Height - 1 Step 2
-                            If B.GetPixel(x, y).ToArgb <> Color.White.ToArgb Then Drawn += 1
-                        Next
-                    Next
-                    Assert.True(Drawn > 500, F & " is blank")
-                End Using
+                Assert.True(ShownAndDrawn(Html, F, 2) > 500, F & " is blank")
             Next
         Finally
             ModMain.VersionDemo = Was
         End Try
     End Sub
+
+    ' The report page shows image F (beside it in the calculation folder): its pixels that are not white, one in Step x Step.
+    Private Shared Function ShownAndDrawn(ByVal Html As String, ByVal F As String, ByVal [Step] As Integer) As Integer
+        Assert.Contains("<img src=""" & Net.WebUtility.HtmlEncode(F) & """>", Html)
+        Dim Drawn As Integer = 0
+        Using S As IO.Stream = IO.File.OpenRead(IO.Path.Combine(XMLcalcDirectory(), F)), B As New Bitmap(S)
+            For x As Integer = 0 To B.Width - 1 Step [Step]
+                For y As Integer = 0 To B.Height - 1 Step [Step]
+                    If B.GetPixel(x, y).ToArgb <> Color.White.ToArgb Then Drawn += 1
+                Next
+            Next
+        End Using
+        Return Drawn
+    End Function
 
 End Class

@@ -59,4 +59,14 @@ Friend Module TestProjects
         Return P3
     End Function
 
+    ''' <summary>An embankment line of P3 along X from 0 to Length (plan Y 0) with the template crest
+    ''' El. 105, 10 m wide, 2:1 sides, as Draw Embankment Alignment makes it; not yet in P3.EmbankmentLines.</summary>
+    Public Function EmbankmentLine(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Length As Double) As MOD_UtilityLines.UtilityNetwork
+        Dim ET As New MOD_EmbankmentTemplate.EmbankmentTemplate With {.NAME = "Embankment section", .TOP_EL = 105, .TAG = P3.GetNextEmbankmentTemplateTag()}
+        P3.EmbankmentTemplates.Add(ET)
+        Dim U As New MOD_UtilityLines.UtilityNetwork(True)
+        U.AddFromSurfaceLineForEmbankment(New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = Length, .Y = 0}}}, 105, ET, P3.GeneralInfo)
+        Return U
+    End Function
+
 End Module
