@@ -61,6 +61,9 @@ Partial Public Class FRM_Wizard
                         P3.RT_WallSections(IRT).UseStem = True
                         P3.RT_WallSections(IRT).UseToe = True
                         P3.RT_WallSections(IRT).UseHeel = True
+                        P3.RT_WallSections(IRT).UseKey = False
+                        P3.RT_WallSections(IRT).UseBackSlope = False
+                        P3.RT_WallSections(IRT).UseFrontSlope = False
                         P3.RT_WallSections(IRT).Ts = Math.Round(P3.RT_WallSections(IRT).B - 2 * P3.RT_WallSections(IRT).Xs, 3)
 
                     Case 15

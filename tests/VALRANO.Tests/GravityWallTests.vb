@@ -20,9 +20,9 @@ Public Class GravityWallTests
         Return Log
     End Function
 
-    ' Section > Wizard..., the problem type tile Tile, wall height 4, OK, Yes (or No) to sizing the
+    ' Section > Wizard..., the problem type tile Tile, wall height Height, OK, Yes (or No) to sizing the
     ' gravity wall and No to the wave and seismic settings; the project.
-    Private Shared Function WizardWall(ByVal Tile As Integer, ByVal Yes As Boolean) As MOD_3D_Project.Project3D_Deep
+    Private Shared Function WizardWall(ByVal Tile As Integer, ByVal Yes As Boolean, Optional ByVal Height As String = "4") As MOD_3D_Project.Project3D_Deep
         Dim P3 = TestProjects.SandProject()
         Dim Answer As New Timer With {.Interval = 100}
         AddHandler Answer.Tick, Sub()
@@ -36,7 +36,7 @@ Public Class GravityWallTests
         Try
             FormTests.OnDialog(Of FRM_Wizard)(Sub(W)
                                                   W.GAL_PROB_TYPE.SelectedItem = W.GAL_PROB_TYPE.Items(Tile)
-                                                  W.TXT_Hwall.Text = "4"
+                                                  W.TXT_Hwall.Text = Height
                                                   For Page As Integer = 1 To 20
                                                       If W.DialogResult = DialogResult.None Then W.BTN_Next.PerformClick()
                                                   Next
@@ -49,17 +49,19 @@ Public Class GravityWallTests
         Return P3
     End Function
 
-    ' Job: the wizard's "Caisson walls" (tile 14) sized by Yes, then Analyze. The sized wall (4 high,
-    ' 3 wide, heel and toe) has the bars its heel and toe checks read, so the analysis runs to the end,
-    ' and each of the four stages shows the wall's stability figures in the window.
+    ' Job: the wizard's "Caisson walls" (tile 14), height 10, sized by Yes, then Analyze. The sized wall is
+    ' the sizing's plain section, with no key or slopes left from the default gravity wall (its outline
+    ' crossed itself: weight 3252, sliding factor 1.1e16): B 8, toe and heel 1.5, stem 5, weight
+    ' (8 x 1.5 + 5 x 8.5) x 24 = 1308 in each of the four stages. Stage 1: earth 183.32 (Coulomb, delta 16,
+    ' Ka cos 16 = 0.2674 on 2.5 dry and 7.5 submerged) + water 292.5 - 187.2 = 288.62; overturning
+    ' 6463.6 / 2625.2 = 2.462; sliding 1080.05 tan(0.66 x 32) / 288.62 = 1.445.
     <Fact>
     Public Sub WizardCaissonWallIsAnalysedAndItsStabilityShown()
-        Dim P3 = WizardWall(14, True)
+        Dim P3 = WizardWall(14, True, "10")
         Dim Log As String = Analyze(P3)
-        Dim DS As DesignSection = P3.DesignSections(0), R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
-        Assert.Equal(3.0, R.B)
-        Assert.Equal(4, Split(Log, "  Gravity wall 0: weight ").Length - 1)
-        Assert.Contains("overturning safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSrot, 3) & ", sliding safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSpas, 3), Log)
+        Assert.Equal(8.0, P3.DesignSections(0).Staging(0).RT_Wal.B)
+        Assert.Equal(4, Split(Log, "  Gravity wall 0: weight 1308 kN/m, ").Length - 1)
+        Assert.Contains("  Gravity wall 0: weight 1308 kN/m, driving force 288.62 kN/m, resisting force 0 kN/m, overturning safety factor 2.462, sliding safety factor 1.445, ", Log)
     End Sub
 
     ' Job: the wizard's block walls. "Slanted segmental block wall" (tile 15) sized by Yes: the stack's
