@@ -554,11 +554,15 @@ Namespace calnotoCad
             If vertex.Count = 0 Then res.Add(cur) : Return res
             cur.addVertex(vertex(0))
             Dim pieces As New List(Of sPolylineType)
+            Dim a = line.vertex(0), b = line.vertex(1)
+            Dim Side = Function(v As sVertexType) (b.x - a.x) * (v.y - a.y) - (b.y - a.y) * (v.x - a.x)
             For i = 0 To segmentCount() - 1
                 Dim sg = getSegmentFromIndex(i)
-                Dim t As Double, u As Double
-                If sg.intersectParams(line, t, u) AndAlso t > 0.000000001 AndAlso t < 1 - 0.000000001 Then
-                    Dim p = sg.getPointAtDistanceFraction(t)
+                ' A vertex on the line counts as right of it, so an outline that meets the line at a vertex (the toe of
+                ' a slope on a layer top) is cut there once.
+                Dim s0 = Side(sg.vertex(0)), s1 = Side(sg.vertex(1))
+                If (s0 > 0) <> (s1 > 0) Then
+                    Dim p = sg.getPointAtDistanceFraction(s0 / (s0 - s1))
                     cur.addVertex(p)
                     pieces.Add(cur)
                     cur = newLike()
@@ -580,13 +584,11 @@ Namespace calnotoCad
             last.vertex.RemoveAt(last.vertex.Count - 1)
             last.vertex.AddRange(first.vertex)
             pieces.RemoveAt(0)
-            Dim a = line.vertex(0), b = line.vertex(1)
             Dim sideA = newLike(), sideB = newLike()
             For Each pc In pieces
                 Dim m = pc.vertex(pc.vertex.Count \ 2)
                 If pc.vertex.Count = 2 Then m = New sPolylineVertexType(New sVertexType((pc.vertex(0).x + pc.vertex(1).x) / 2, (pc.vertex(0).y + pc.vertex(1).y) / 2))
-                Dim side As Double = (b.x - a.x) * (m.y - a.y) - (b.y - a.y) * (m.x - a.x)
-                Dim target = If(side > 0, sideA, sideB)
+                Dim target = If(Side(m) > 0, sideA, sideB)
                 target.addVertexArray(pc.vertex)
             Next
             ' the part right of the line's direction comes first (below a line drawn left to right)
