@@ -1697,6 +1697,7 @@ Module MOD_DesignSectionClass
                 End While
             End If
             Dim NS As Integer = D.GetNumberOfStages
+            Dim Fill As MOD_EmbankmentTemplate.EmbankmentTemplate = Nothing
             For n As Integer = If(OptCondensedModel, NS, 0) To NS
                 For Each EL As MOD_UtilityLines.UtilityNetwork In P3.EmbankmentLines
                     For Each G As MOD_UtilityLines.ItemLineSegment In EL.Items
@@ -1708,10 +1709,20 @@ Module MOD_DesignSectionClass
                             Dim Xc As Double = D.GetProjectedXCoordinateToDSlocalXaxis(Cross(k).X, Cross(k).Y)
                             RaiseGroundToEmbankment(D.Staging(0).S(n).SurfaceL, T, Xc, Cross(k).Z)
                             RaiseGroundToEmbankment(D.Staging(0).S(n).SurfaceR, T, Xc, Cross(k).Z)
+                            Fill = T
                         Next
                     Next
                 Next
             Next
+            ' The template's fill (SOIL_INDEX) lies on the section's boring: the section takes a copy of it, added to the
+            ' project's borings, with a top layer of the fill from the highest ground of the last stage down to the boring's top.
+            If Fill IsNot Nothing Then
+                Dim B As MOD_BoringClass.Boring = Nothing
+                P3.Borings(D.BoringIndex).CopyTo(B)
+                B.MyLayers.Insert(1, New MOD_BoringClass.SoilLayer With {.EL = D.Staging(0).S(NS).SurfaceL.Concat(D.Staging(0).S(NS).SurfaceR).Max(Function(p) p.Y), .LayerIndx = Fill.SOIL_INDEX})
+                P3.Borings.Add(B)
+                D.BoringIndex = P3.Borings.Count - 1
+            End If
             D.ExamineWallBottomAndModelDimensions(P3)
             If OptSetCustomWater Then
                 For Each H As MOD_StageHolders.StageHolder In D.Staging

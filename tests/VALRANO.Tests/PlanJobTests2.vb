@@ -73,13 +73,32 @@ Public Class PlanJobTests2
     ' line beside it with the tunnel wizard's tunnel, every 10 m. Each embankment section's last stage
     ' rises at 2:1 from the toes 15 m either side of the line to the crest 5 m either side; each tunnel
     ' section has the wizard's construction stages; every section is analysed, and Save as and Open
-    ' keep them all, the crest too.
+    ' keep them all, the crest too. The template's soil is a second soil "Fill": under the crest the last
+    ' stage has Fill above the original ground (at 104 and 101) and the boring's Sand below (at 99);
+    ' stage 0, without the embankment, has Sand at the ground (100). The window draws the fill in Fill's
+    ' colour in the last stage and none in stage 0.
     <Fact>
     Public Sub SectionsDrawnAtAnEmbankmentAndATunnelShowTheCrestAnalyseAndSave()
         Dim P3 = TestProjects.SandProject()
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Fill", .FR = 36, .Gt = 22, .Gd = 22, .Color = Color.LimeGreen}
         Dim U = TestProjects.EmbankmentLine(P3, 20)
+        P3.EmbankmentTemplates(0).SOIL_INDEX = 2 ' Soil type "Fill"
         P3.EmbankmentLines.Add(U)
         MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, False, 0, 0, True)
+        ModMain.nDesignSection = 1
+        Try
+            MainWindowTests.InMainWindow(P3, Sub(Main)
+                Dim FillHatches = Function(n As Integer)
+                                      P3.DesignSections(1).StageCur = n
+                                      Main.ShowSection()
+                                      Return Main.SectionProject.entities.hatches.Where(Function(h) h.layer = "SOIL" AndAlso h.fillColor = MOD_DrawDeepEX2D.getClosestDXFcolorByRGB(Color.LimeGreen)).Count
+                                  End Function
+                Assert.Equal({1, 0}, {FillHatches(1), FillHatches(0)})
+                                             End Sub)
+        Finally
+            ModMain.nDesignSection = 0
+        End Try
         P3.TunnelSections.Add(New MOD_Tunnels.TunnelSection(True))
         Dim T As New MOD_UtilityLines.UtilityNetwork(True)
         T.AddFromSurfaceLine(New ModBorings.SurfaceLine With {.PT = {New ModMain.Dpoint With {.X = 0, .Y = 100}, New ModMain.Dpoint With {.X = 20, .Y = 100}}}, 85, P3.TunnelSections(0), P3.GeneralInfo, P3.Linings)
@@ -106,6 +125,8 @@ Public Class PlanJobTests2
                 Assert.Contains(P, G)
             Next
             Assert.Equal(105.0, G.Max(Function(p) p.Item2))
+            Dim D = P3.DesignSections(i), SoilAt = Function(n As Integer, Z As Double) ModMain.SoilIndexAt_XYZ(n, Xc, Z, Nothing, D, False, P3.Soils, P3)
+            Assert.Equal({2, 2, 1, 1}, {SoilAt(1, 104), SoilAt(1, 101), SoilAt(1, 99), SoilAt(0, 100)})
             Assert.Equal(P3.DesignSections(0).GetNumberOfStages, P3.DesignSections(i + 2).GetNumberOfStages) ' the wizard's stages, its tunnel in them
             Assert.Single(P3.DesignSections(i + 2).TunnelInstances)
         Next
