@@ -202,12 +202,12 @@ Module MOD_SegmentalBlock
         End Function
 
         Public Shared Sub PositionBlockList(ByRef L As List(Of SegmentalBlock), ByVal Xo As Double, ByVal Yo As Double, ByVal Theta As Double, ByRef MyI As ProjectInformation)
-            ' Block 0 sits at (Xo, Yo); each next block on top of it, moved Offset (section units) along X.
+            ' Block 0 sits at (Xo, Yo); each next block on top of it, set back Offset (section units) to -X.
             If L Is Nothing Then Exit Sub
             Dim cv As Double = If(MyI.ConvDX > 0, MyI.ConvDX, 1)
             Dim x As Double = Xo, y As Double = Yo
             For k As Integer = 0 To L.Count - 1
-                If k > 0 Then x += L(k).Offset * cv
+                If k > 0 Then x -= L(k).Offset * cv
                 L(k).Place(x, y, MyI)
                 y += L(k).h
             Next
