@@ -444,8 +444,9 @@ Partial Module MOD_RT_WALL
             Find_RT_Xlimits_AtEL(R, MyW.EL(i), xBott, xTop)
             ' Stepping 0.01 length units outside the wall limits takes the stresses just beyond
             ' the concrete. If the wall spans 2 to 5 at this elevation, stresses are taken at 1.99
-            ' and 5.01.
-            xBott = xBott - 0.01
+            ' and 5.01. The left side is taken no further right than the wall X, where the left
+            ' surface ends (the faces of a block stack set back from its top lie right of it).
+            xBott = Math.Min(xBott, MyWinst.X) - 0.01
             xTop = xTop + 0.01
 
 

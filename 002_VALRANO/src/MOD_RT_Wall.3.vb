@@ -488,8 +488,10 @@ RecheckRight:
                                 End If
                             End If
                             ' Outside the outline, the node's side of W.x picks left or right wall
-                            ' pressure. A node exactly at W.x takes the left side.
-                            If m1 <= W.x And R.RL(k).xDir(i) <> 0 Then
+                            ' pressure. A node exactly at W.x takes the left side, and so does a node
+                            ' of a face that looks left (xDir 1) right of W.x, as the top corner of a
+                            ' block face set back under the block above.
+                            If (m1 <= W.x Or R.RL(k).xDir(i) = 1) And R.RL(k).xDir(i) <> 0 Then
                                 '@---------------------------------------------------------
                                 '@ X on the left side of the wall
                                 '@---------------------------------------------------------
@@ -512,8 +514,8 @@ NextLine:
                         End If
                     Next
                     ' m1 still holds the last node's x from the loop above, so the side test uses
-                    ' the line's last node.
-                    If m1 <= W.x Then
+                    ' the line's last node; a face that looks left (xDir 1) is on the left side.
+                    If m1 <= W.x Or R.RL(k).xDir(np) = 1 Then
                         If R.RL(k).sveb(0, n) = 0 Then R.RL(k).sxj(0, n) = 0.0#
                         If R.RL(k).sveb(np, n) = 0 Then R.RL(k).sxi(np, n) = 0.0#
                     Else

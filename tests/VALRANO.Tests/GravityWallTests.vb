@@ -62,15 +62,30 @@ Public Class GravityWallTests
         Assert.Contains("overturning safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSrot, 3) & ", sliding safety factor " & Math.Round(DS.Staging(0).S(3).ToeFSpas, 3), Log)
     End Sub
 
-    ' Job: the wizard's block walls. "Slanted segmental block wall" (tile 15) sized by Yes: the stack's
-    ' top lies at the wall top (the block heights summed from the base missed it by 2e-15, so the top
-    ' node got no face angle and its NaN thrust ended Analyze). "Quay wall with slanted base blocks"
-    ' (tile 16) answered No keeps the project's gravity wall, which has no blocks, and the wizard builds
-    ' its section (it ended on the first block's offset).
+    ' Job: the wizard's block walls. "Slanted segmental block wall" (tile 15) and "Quay wall with slanted
+    ' base blocks" (tile 16) sized by Yes: the stack's top lies at the wall top (the block heights summed
+    ' from the base missed it by 2e-15, so the top node got no face angle and its NaN thrust ended
+    ' Analyze) and its face reaches the wall's X there (each block was moved +Offset from the one below,
+    ' away from the fill). Each dug stage drives the stack's retained face, fill 2.5 over water at 0 down
+    ' to the base at -17.5, by hand 0.2674 (Coulomb, phi 32, delta 16, horizontal) x (19 x 2.5^2 / 2 +
+    ' 19 x 2.5 x 17.5 + 9.6 x 17.5^2 / 2) = 631.3 kN/m (the faces set back right of the wall's X took
+    ' the dredged side's ground: 0.08 kN/m, sliding factor 12711), and sliding follows from it.
+    ' "Quay wall with slanted base blocks" answered No keeps the project's gravity wall, which has no
+    ' blocks, and the wizard builds its section (it ended on the first block's offset).
     <Fact>
     Public Sub WizardBlockWallsAreBuiltAndAnalysed()
-        Dim Log As String = Analyze(WizardWall(15, True))
-        Assert.Equal(4, Split(Log, "  Gravity wall 0: weight ").Length - 1)
+        For Each Tile As Integer In {15, 16}
+            Dim P3 = WizardWall(Tile, True)
+            Dim Log As String = Analyze(P3)
+            Assert.Equal(4, Split(Log, "  Gravity wall 0: weight ").Length - 1)
+            Dim S = P3.DesignSections(0).Staging(0), R As MOD_RT_WALL.RT_Wall = S.RT_Wal
+            Assert.Equal(S.MyWall.X, Enumerable.Range(0, R.x.Length).Where(Function(i) R.y(i) = S.MyWall.Top).Min(Function(i) R.x(i)), 6)
+            For n As Integer = 1 To 3
+                Assert.InRange(R.MyResults.FXdr_SoilX(n), 630.0, 632.6)
+                Assert.Equal((R.MyResults.Nbase(n) * Math.Tan(0.66 * 32 * Math.PI / 180) + R.MyResults.FXres(n)) / R.MyResults.FxDR(n), S.S(n).ToeFSpas, 2)
+                Assert.InRange(S.S(n).ToeFSrot, 2.0, 3.5)
+            Next
+        Next
         Dim DS As DesignSection = WizardWall(16, False).DesignSections(0)
         Assert.True(DS.Staging(0).MyWall.UseRT_Wall)
         Assert.Equal(3, DS.GetNumberOfStages)
