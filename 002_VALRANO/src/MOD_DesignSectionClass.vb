@@ -1678,7 +1678,7 @@ Module MOD_DesignSectionClass
         End Function
 
         ''' <summary>
-        ''' A section across the plan line SP1 to SP2 (no standing wall, its origin at the middle)
+        ''' A section across the plan line SP1 to SP2 (no standing wall but a template's, its origin at the middle)
         ''' with its ground from the topography, embankments included: where the line crosses an
         ''' embankment line, the ground rises to the embankment's template (crest at the line's
         ''' elevation). With OptAddStages the condensed model (OptCondensedModel) has two stages, the
@@ -1706,6 +1706,11 @@ Module MOD_DesignSectionClass
                         For k As Integer = 0 To Cross.Count - 1
                             If T Is Nothing OrElse Not (OptCondensedModel OrElse G.IsActiveGeneral(n, G.Items(Legs(k)), G.Items(Legs(k) + 1))) Then Continue For
                             Dim Xc As Double = D.GetProjectedXCoordinateToDSlocalXaxis(Cross(k).X, Cross(k).Y)
+                            If T.UseWall Then ' the template's wall as wall 0 at the crossing, embedded below the ground there before the embankment
+                                Dim W As MOD_WallTemplate.WallInstance = D.Staging(0).MyWall, S As MOD_StageClass.Stage = D.Staging(0).S(n)
+                                W.MyWallIndex = T.WallSectionIndex : W.Top = If(T.UseStickUpElevation, T.WallTopEL, Cross(k).Z)
+                                W.L = W.Top - SlopeInterpY(S.SurfaceL.ToList, Xc) + T.WallEmbedBelowBase : S.BaseWallIsActive = True : S.AnyWallIsActive = True
+                            End If
                             RaiseGroundToEmbankment(D.Staging(0).S(n).SurfaceL, T, Xc, Cross(k).Z)
                             RaiseGroundToEmbankment(D.Staging(0).S(n).SurfaceR, T, Xc, Cross(k).Z)
                         Next
@@ -1716,7 +1721,7 @@ Module MOD_DesignSectionClass
             If OptSetCustomWater Then
                 For Each H As MOD_StageHolders.StageHolder In D.Staging
                     For Each S As MOD_StageClass.Stage In H.S
-                        S.Water.UseCustomSurface = False
+                        S.Water.UseCustomSurface = False : S.Water.Type = 2 ' the levels as given, not drawn down to the ground in front of the wall
                         S.Water.Z = ELwaterLeft
                         S.Water.Zexc = ELwaterRight
                     Next

@@ -111,4 +111,49 @@ Public Class PlanJobTests2
         Next
     End Sub
 
+    ' Job: the same command (condensed model) with the template's "Use wall" ticked: the project's wall
+    ' section, stick-up top 106, embedded 6 below the base (ground 100, so the toe at 94), once without
+    ' and once with the flood water that the command asks for (104.5 on the left, 100 on the right).
+    ' Wall 0 stands at the crossing in the stage with the embankment only, and Analyze in the window
+    ' gives its results there. The flood stands against it as given: 4.5 x 9.81 = 44.145 kPa more on
+    ' the left at the toe, and a lower toe safety factor. Save as and Open keep the wall; without the
+    ' tick the section has no wall.
+    <Fact>
+    Public Sub SectionDrawnAtAnEmbankmentWithAWallCarriesTheFlood()
+        Dim ToeFS As New List(Of Double)
+        For Each Flood In {False, True}
+            Dim P3 = TestProjects.SandProject(), Log As String = ""
+            Dim U = TestProjects.EmbankmentLine(P3, 10)
+            P3.EmbankmentLines.Add(U)
+            With P3.EmbankmentTemplates(0)
+                .UseWall = True : .WallSectionIndex = 0 : .UseStickUpElevation = True : .WallTopEL = 106 : .WallEmbedBelowBase = 6
+            End With
+            MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, Flood, 104.5, 100, True)
+            ModMain.nDesignSection = 1
+            Try
+                MainWindowTests.InMainWindow(P3, Sub(Main)
+                                                     Main.CalculateCurrentSection()
+                                                     Log = Main.TXT_Anal_PRG.Text
+                                                 End Sub)
+            Finally
+                ModMain.nDesignSection = 0
+            End Try
+            Assert.Contains("Stage 1 (Stage 1)" & vbCrLf & "  Wall 0: moment max", Log)
+            Dim R = P3.DesignSections(1).Staging(0).Wres
+            Assert.Equal(If(Flood, 44.145, 0), R.WpresL(R.Nd, 1) - R.WpresR(R.Nd, 1), 6)
+            ToeFS.Add(P3.DesignSections(1).Stages(1).ToeFS)
+            Dim F As String = IO.Path.GetTempFileName
+            ModMain.SaveProjectFile(P3, F)
+            Dim DS = ModMain.OpenProjectFile(F).DesignSections(1), W = DS.Staging(0).MyWall
+            IO.File.Delete(F)
+            Assert.Equal({106.0, 94.0, 0}, {W.Top, W.Top - W.L, W.MyWallIndex})
+            Assert.Equal({False, True}, DS.Stages.Select(Function(S) S.BaseWallIsActive))
+        Next
+        Assert.True(ToeFS(1) < ToeFS(0), String.Join(" ", ToeFS))
+        Dim P4 = TestProjects.SandProject(), U4 = TestProjects.EmbankmentLine(P4, 10)
+        P4.EmbankmentLines.Add(U4)
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U4, 10.0, 50.0, P4, -1, False, 0, 0, True)
+        Assert.False(P4.DesignSections(1).Stages.Any(Function(S) S.BaseWallIsActive))
+    End Sub
+
 End Class
