@@ -7,17 +7,12 @@ Public Class GravityWallTests
     ' Calculate > Analyze in the main window, with the gravity-wall and pile-abutment modules on (put back
     ' after); the window's log.
     Friend Shared Function Analyze(ByVal P3 As MOD_3D_Project.Project3D_Deep) As String
-        Dim Log As String = ""
         ModMain.Enable_RT_Wall = True : ModMain.Enable_PILE_ABUTMENTS = True
         Try
-            MainWindowTests.InMainWindow(P3, Sub(Main)
-                                                 Main.CalculateCurrentSection()
-                                                 Log = Main.TXT_Anal_PRG.Text
-                                             End Sub)
+            Return MainWindowTests.AnalyzeInWindow(P3)
         Finally
             ModMain.Enable_RT_Wall = False : ModMain.Enable_PILE_ABUTMENTS = False
         End Try
-        Return Log
     End Function
 
     ' Section > Wizard..., the problem type tile Tile, wall height Height, OK, Yes (or No) to sizing the

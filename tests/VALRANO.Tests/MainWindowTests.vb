@@ -8,6 +8,16 @@ Imports VALRANO.MOD_DesignSectionClass
 ''' </summary>
 Public Class MainWindowTests
 
+    ' Calculate > Analyze in the main window over P3 (CalculateCurrentSection); the window's log.
+    Friend Shared Function AnalyzeInWindow(ByVal P3 As MOD_3D_Project.Project3D_Deep) As String
+        Dim Log As String = ""
+        InMainWindow(P3, Sub(Main)
+                             Main.CalculateCurrentSection()
+                             Log = Main.TXT_Anal_PRG.Text
+                         End Sub)
+        Return Log
+    End Function
+
     ' The main window over project P3 with the plan the start gives, run on a thread of its own as
     ' the program runs it: Act works in it once it shows, and what fails there fails the test. The
     ' sections are deeper than the demo copy allows, so the tests run as a licensed copy would.

@@ -152,10 +152,7 @@ Public Class PlanJobTests2
             MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, Flood, 104.5, 100, True)
             ModMain.nDesignSection = 1
             Try
-                MainWindowTests.InMainWindow(P3, Sub(Main)
-                                                     Main.CalculateCurrentSection()
-                                                     Log = Main.TXT_Anal_PRG.Text
-                                                 End Sub)
+                Log = MainWindowTests.AnalyzeInWindow(P3)
             Finally
                 ModMain.nDesignSection = 0
             End Try
