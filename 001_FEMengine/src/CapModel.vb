@@ -91,6 +91,7 @@ Public Class CapModel
             etotTemp(1) = etot(1) + de(1)
             etotTemp(2) = etot(2)
             etotTemp(5) = etot(5) + de(2) / 2
+            etotalplasticTemp = etotalplastic
             IsYielded = False
         Else
             'The constitutive equations need to be iterated
@@ -128,7 +129,7 @@ Public Class CapModel
                 etotTemp(1) = etot(1) + de(1)
                 etotTemp(5) = etot(5) + de(2) / 2
 
-                etotalplasticTemp = etotalplasticTemp + dg
+                etotalplasticTemp = etotalplastic + dg
             Else
                 ApexReturn = True
                 Dim ksiOeta As Double
@@ -140,6 +141,7 @@ Public Class CapModel
                 Pbar1 = Ptr - K * etaAi
                 Sn(0) = Pbar1
                 Sn(1) = Pbar1
+                Sn(2) = 0
                 Sn(3) = Pbar1
                 sDevtotTemp(0) = 0
                 sDevtotTemp(1) = 0
@@ -151,7 +153,7 @@ Public Class CapModel
                 etotTemp(1) = etot(1) + de(1)
                 etotTemp(5) = etot(5) + de(2) / 2
 
-                etotalplasticTemp = etotalplasticTemp + dg
+                etotalplasticTemp = etotalplastic + dg
 
             End If
         End If
