@@ -71,8 +71,8 @@ Public Class ExponentialCohOpt
         ct = 0 * co
         'Tension cut-off
         etat = Math.Atan(1 + 0.5 * Math.Tan(eta))
-        If ct >= co Or co = 0 Then TensionCUTOFF = False
         TensionCUTOFF = tensioncutoff
+        If ct >= co Or co = 0 Then TensionCUTOFF = False
         ' With Applyonlytension the cone takes the cut-off slope and cohesion, so one surface does
         ' the work of the cut-off and the separate check is switched off.
         If Applyonlytension Then
@@ -89,6 +89,8 @@ Public Class ExponentialCohOpt
     ''' </summary>
     Public Overrides Sub ModifyStrength(ByVal cN As Double, ByVal phiN As Double, ByVal psiN As Double)
         co = cN
+        ph = phiN
+        ps = psiN
         eta = 3 * Math.Tan(phiN) / Math.Sqrt(9 + 12 * Math.Tan(phiN) ^ 2)
         ksi = 3 / Math.Sqrt(9 + 12 * Math.Tan(phiN) ^ 2)
         etaBar = 3 * Math.Tan(psiN) / Math.Sqrt(9 + 12 * Math.Tan(psiN) ^ 2)
@@ -108,7 +110,8 @@ Public Class ExponentialCohOpt
         Dim devid(3), dgstar As Double
         ' Plane strain: ezz is zero, so the volumetric strain is exx + eyy.
         dpress1 = de(0) + de(1)
-        dpress2 = K * dpress1
+        Dim p0 As Double = (stot(0) + stot(1) + stot(3)) / 3
+        dpress2 = p0 + K * dpress1
 
 
         devid(0) = de(0) - dpress1 / 3
@@ -117,10 +120,14 @@ Public Class ExponentialCohOpt
         devid(2) = de(2) / 2
         devid(3) = -dpress1 / 3
 
-        Se(0) = stot(0) + 2 * G * devid(0)
-        Se(1) = stot(1) + 2 * G * devid(1)
+        Se(0) = stot(0) - p0 + 2 * G * devid(0)
+        Se(1) = stot(1) - p0 + 2 * G * devid(1)
         Se(2) = stot(2) + 2 * G * devid(2)
-        Se(3) = stot(3) + 2 * G * devid(3)
+        Se(3) = stot(3) - p0 + 2 * G * devid(3)
+        sstr(0) = Se(0) + dpress2
+        sstr(1) = Se(1) + dpress2
+        sstr(2) = Se(2)
+        sstr(3) = Se(3) + dpress2
 
 
         q = Math.Sqrt(Se(2) ^ 2 + 0.5 * (Se(0) ^ 2 + Se(1) ^ 2 + Se(3) ^ 2)) 'Mises equivalent stress
@@ -267,12 +274,18 @@ Public Class ExponentialCohOpt
                 'Check Drucker-Prager sides
                 If dqstar + eta * dpress2 - ksi * co > tol Then
                     RetrunSurface = 3
-                    If eta > 0 Then
+                    If etat <> eta Then
                         'Non smooth portion, apex
-                        Dim dgb0 = (ksi * (co - ct) + dpress2 * (etat - eta)) / (K * etaBar * (etat - eta))
+                        Dim a11 As Double = G + eta * K * etaBar
+                        Dim a12 As Double = G + eta * K * etat
+                        Dim a21 As Double = G + etat * K * etaBar
+                        Dim a22 As Double = G + etat * K * etat
+                        Dim r1 As Double = q + eta * dpress2 - ksi * co
+                        Dim r2 As Double = q + etat * dpress2 - ksi * ct
+                        Dim det As Double = a11 * a22 - a12 * a21
                         c2 = -etat / etaBar
-                        dgb = (q - G * dgb0 + eta * dpress2 - eta * K * etaBar * dgb0 - ksi * co) / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
-                        dg = dgb0 + c2 * dgb
+                        dgb = (a11 * r2 - a21 * r1) / det
+                        dg = (r1 * a22 - a12 * r2) / det
 
                     Else
                         MsgBox("eta=0")
@@ -375,7 +388,7 @@ Public Class ExponentialCohOpt
         'Deviatoric components
         dev1(0) = epstres(0) - xpress / 3
         dev1(1) = epstres(1) - xpress / 3
-        dev1(2) = epstres(2) / 2
+        dev1(2) = epstres(2)
         dev1(3) = epstres(3) - xpress / 3
 
         If IsYielded = False Then
@@ -437,14 +450,14 @@ Public Class ExponentialCohOpt
                     Mf(i) = dev1(i) * dA
                 Next
 
-                ' Same denominator as the corner solve for dgb.
-                dA = 1 / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
+                ' On the corner p and q are fixed, so only the direction of the deviator changes;
+                ' the terms that divided by etaBar cancel to zero.
                 dB = 2 * G * (1 - (dg + dgb) / (Math.Sqrt(2) * devium2))
                 Cd = dB / 3
-                Cdv = 2 * G * ((dg + dgb) / (Math.Sqrt(2) * devium2) - G * dA * (1 + c2))
-                Cvd = -(Math.Sqrt(2) * G * K * (-dA * G / (K * etaBar) - c2 * G * dA / (K * etaBar) + 1 / (K * etaBar)))
-                Cvd2 = -(Math.Sqrt(2) * G * K * dA * (etaBar * c2 + etat))
-                Cv = K * (1 - K * (etaBar * ((-c2 * G * dA + 1) / (K * etaBar)) + etat * (-dA * G / (K * etaBar))))
+                Cdv = -dB
+                Cvd = 0
+                Cvd2 = 0
+                Cv = 0
 
                 'Elasto-plastic algorithmic moduli, Simo pag. 215
                 For i = 0 To 2
@@ -550,10 +563,10 @@ Public Class ExponentialCohOpt
         Dim dpress2 As Double
         Dim f2, ro, q As Double
         Dim dgstar As Double
-        devel1(0) = Sxx
-        devel1(1) = Syy
+        devel1(0) = Sxx - (Sxx + Syy + Szz) / 3
+        devel1(1) = Syy - (Sxx + Syy + Szz) / 3
         devel1(2) = Sxy
-        devel1(3) = Szz
+        devel1(3) = Szz - (Sxx + Syy + Szz) / 3
         dpress1 = (Sxx + Syy + Szz) / 3
         dpress2 = dpress1
         q = Math.Sqrt(devel1(2) ^ 2 + 0.5 * (devel1(0) ^ 2 + devel1(1) ^ 2 + devel1(3) ^ 2)) 'Mises equivalent stress
@@ -668,12 +681,18 @@ Public Class ExponentialCohOpt
                 'Check Drucker-Prager sides
                 If dqstar + eta * dpress2 - ksi * co > tol Then
                     RetrunSurface = 3
-                    If eta > 0 Then
+                    If etat <> eta Then
                         'Non smooth portion, apex
-                        Dim dgb0 = (ksi * (co - ct) + dpress2 * (etat - eta)) / (K * etaBar * (etat - eta))
+                        Dim a11 As Double = G + eta * K * etaBar
+                        Dim a12 As Double = G + eta * K * etat
+                        Dim a21 As Double = G + etat * K * etaBar
+                        Dim a22 As Double = G + etat * K * etat
+                        Dim r1 As Double = q + eta * dpress2 - ksi * co
+                        Dim r2 As Double = q + etat * dpress2 - ksi * ct
+                        Dim det As Double = a11 * a22 - a12 * a21
                         c2 = -etat / etaBar
-                        dgb = (q - G * dgb0 + eta * dpress2 - eta * K * etaBar * dgb0 - ksi * co) / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
-                        dg = dgb0 + c2 * dgb
+                        dgb = (a11 * r2 - a21 * r1) / det
+                        dg = (r1 * a22 - a12 * r2) / det
 
                     Else
                         MsgBox("eta=0")
