@@ -144,7 +144,7 @@ Public Class ExponentialOpt
 
         d(0) = ((stot(0) - stot(1) * v - stot(3) * v) / E) / 10
         d(1) = ((stot(1) - stot(0) * v - stot(3) * v) / E) / 10
-        d(2) = (1 + v) * stot(2) / E / 10
+        d(2) = 2.0 * (1 + v) * stot(2) / E / 10
 
         Dim st(3) As Double
 
@@ -1158,11 +1158,11 @@ Public Class ExponentialOpt
             Dim eigenVectors As Matrix(Of Double) = evd.EigenVectors
 
             eigproj(0, 0) = eigenVectors(0, 0) ^ 2
-            eigproj(1, 0) = eigenVectors(0, 0) * eigenVectors(1, 0)
-            eigproj(2, 0) = eigenVectors(0, 1) ^ 2
+            eigproj(1, 0) = eigenVectors(1, 0) ^ 2
+            eigproj(2, 0) = eigenVectors(0, 0) * eigenVectors(1, 0)
             eigproj(0, 1) = eigenVectors(0, 1) ^ 2
-            eigproj(1, 1) = eigenVectors(0, 1) * eigenVectors(1, 1)
-            eigproj(2, 1) = eigenVectors(1, 1) ^ 2
+            eigproj(1, 1) = eigenVectors(1, 1) ^ 2
+            eigproj(2, 1) = eigenVectors(0, 1) * eigenVectors(1, 1)
 
 
             Return
