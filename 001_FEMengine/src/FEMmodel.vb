@@ -551,7 +551,7 @@ Partial Public Class FemSolver
         'convert sparse matrix CSR representation
         Dim nonzero As Integer
         For i = 1 To Npwfree
-            nonzero = nonzero + rowind(i - 1).Count
+            nonzero = nonzero + Max(rowind(i - 1).Count, 1)
         Next
         Dim ig(0 To Npwfree) As Integer
         ' Sized with duplicates still counted, which is an upper bound on the merged entries.
@@ -589,6 +589,9 @@ Partial Public Class FemSolver
         For row = 0 To Npwfree - 1
             If rowind(row).Count = 0 Then
                 MsgBox(RenumberedDOFtoNodeDOFflow(row))
+                rowind(row).Add(row)
+                Values(row).Add(1)
+                QminusQb(row) = 0
             End If
             k = k + 1
             jg(k) = rowind(row)(0)
