@@ -275,11 +275,11 @@ Partial Public Class FemSolver
     'Renumbering of the degrees of freedom of the flow analysis. Only deals with the first DOF of each node. 
 
     Public Sub ReNumberingFlow()
-        ' These counts come from the list lengths, so the two lists must not share nodes or repeat
-        ' one, or Npwfree will not match the flags and the mapped indices go out of range.
-        NpwConstrained = FemStages(currentStage).imposeHnodesFlow.Count
-        NpwInactive = FemStages(currentStage).DeactivateNodesFlow.Count
-        Npwfree = Nodes.Count - NpwInactive - NpwConstrained
+        ' These counts are taken from the final flags below, so overlapping or repeated node lists
+        ' do not upset the numbering.
+        NpwConstrained = 0
+        NpwInactive = 0
+        Npwfree = 0
 
         'flag 0 if the dof is left free, 1 if constrained,2 if inactive
         Dim flag(Nodes.Count - 1) As Integer
@@ -298,6 +298,16 @@ Partial Public Class FemSolver
         For i As Integer = 0 To FemStages(currentStage).DeactivateNodesFlow.Count - 1
             flag(FemStages(currentStage).DeactivateNodesFlow(i) - 1) = 2
         Next i
+
+        For i As Integer = 0 To flag.Count - 1
+            If (flag(i) = 0) Then
+                Npwfree += 1
+            ElseIf (flag(i) = 1) Then
+                NpwConstrained += 1
+            ElseIf (flag(i) = 2) Then
+                NpwInactive += 1
+            End If
+        Next
 
         For i As Integer = 0 To Nodes.Count - 1
             If (flag(i) = 0) Then
