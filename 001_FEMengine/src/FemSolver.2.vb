@@ -250,7 +250,8 @@ Partial Public Class FemSolver
         createGlobalF(du, du0)
 
         'multistep increments till load is applied
-        While distancedone + distancestep <= 1.0
+        While distancedone < 1.0
+            If distancedone + distancestep > 1.0 Then distancestep = Math.Round(1.0 - distancedone, 7)
             iterations = 0
             tolerance = 100000
             Dim errorPrev, RelativeTolDenominator, errorCurrent As Double
@@ -372,10 +373,16 @@ Partial Public Class FemSolver
     Public Sub tangent_solve_step(ByRef du() As Double, ByRef dupr() As Double, ByRef stepload() As Double, ByRef iterations As Integer, ByRef tolerance As Double, ByRef RelativeTolDenominator As Double, ByRef distanceDone As Double, ByRef distancestep As Double, ByRef reduceStep As Double, ByRef FailedToconverge As Double)
         'iterate till tolerance criterion is met.
         Dim toleranceAll As New List(Of Double)
-        While tolerance >= SubstepingTolerance * RelativeTolDenominator
+        ' Not < rather than >=, so a NaN tolerance left by a failed algorithm still enters the loop and fails.
+        While Not tolerance < SubstepingTolerance * RelativeTolDenominator
             dynamicStorageCSRassemblyLSS(du, stepload, tolerance, SubstepingTolerance * RelativeTolDenominator)
             iterations += 1
             toleranceAll.Add(tolerance)
+            If Double.IsNaN(tolerance) Then
+                ConsoleWrite("Stage failed to Converge after " + CStr(iterations) + " iterations, with tolerance:" + CStr(tolerance / RelativeTolDenominator))
+                FailedToconverge = -1
+                Exit While
+            End If
             If tolerance < SubstepingTolerance * RelativeTolDenominator Then
                 ConsoleWrite("Stage substep Converged at " + CStr(Math.Round((distanceDone + distancestep) * 100.0, 1)) + "% of total step at " + CStr(iterations) + " iterations.")
                 Exit While
@@ -414,7 +421,8 @@ Partial Public Class FemSolver
         assemble_initial_stiffness(Tattr, Tcoef, Tval, i10)  'initial tangent matrix
 
         Dim du0(0 To NfreeDofs - 1) As Double
-        While tolerance >= SubstepingTolerance * RelativeTolDenominator
+        ' Not < rather than >=, so a NaN tolerance left by a failed algorithm still enters the loop and fails.
+        While Not tolerance < SubstepingTolerance * RelativeTolDenominator
 
             createGlobalF(du, du0)
 
@@ -432,7 +440,7 @@ Partial Public Class FemSolver
             toleranceAll.Add(tolerance)
 
             ' This is a fixed cap of 100 iterations, independent of MaxIterations.
-            If iterations > 100 Then
+            If iterations > 100 Or Double.IsNaN(tolerance) Then
                 ConsoleWrite("Stage failed to Converge after " + CStr(iterations) + " iterations, with tolerance:" + CStr(tolerance / RelativeTolDenominator))
                 FailedToconverge = -1
                 Exit While
@@ -577,7 +585,7 @@ Partial Public Class FemSolver
         For i = 1 To Nls
 
             For j = 0 To dutest.GetUpperBound(0)
-                dutest(j) = lambda * dutest(j)
+                If i > 1 Then dutest(j) = dutest(j) / 2.0
             Next
 
             Dim du0(NDofs - 1) As Double
