@@ -142,7 +142,8 @@ Partial Public Class FemSolver
         tolerance = Math.Sqrt(tolerance)
 
         ' At or below the acceptance value no solve is done; instead, active elements call update.
-        If tolerance > SolverAcceptanceTolerance Then
+        ' A NaN tolerance takes the solve branch, so no element commits a NaN state.
+        If Not tolerance <= SolverAcceptanceTolerance Then
 
             'mind SUPERLU input does not need the zero diag entries
             Dim NNZ As Integer = 0
@@ -182,7 +183,11 @@ Partial Public Class FemSolver
             For ir = 0 To NfreeDofs - 1
                 ' An empty row means no active element contributes stiffness to that dof. The
                 ' message names its node and dof.
-                If MATrow(ir).Count = 0 Then MsgBox(RenumberedDOFtoNodeDOF(ir))
+                If MATrow(ir).Count = 0 Then
+                    MsgBox(RenumberedDOFtoNodeDOF(ir))
+                    xa(ir + 1) = diag_idx + 1
+                    Continue For
+                End If
                 'Sets to system matrix (vector per vector)
                 diag_idx += 1
 
@@ -254,10 +259,9 @@ Partial Public Class FemSolver
 
                 'Scale the displacement increment by LSS beta
                 For iLSs = 0 To duTotal.GetUpperBound(0)
-                    ' duTotal keeps the previous try's scaled values, so the scaling compounds.
-                    ' The applied fractions of the solved increment are 1, 0.5, 0.125, 0.0078 and
-                    ' so on, not 1, 0.5, 0.25.
-                    duTotal(iLSs) = LSSbeta * duTotal(iLSs)
+                    ' Each try rebuilds the increment from duSolved, so the applied fractions of
+                    ' the solved increment are 1, 0.5, 0.25 and so on.
+                    duTotal(iLSs) = LSSbeta * duSolved(If(SlavingMap(iLSs) <> -1, SlavingMap(iLSs), iLSs))
                 Next
 
                 Dim utotalLS(NDofs - 1) As Double
@@ -438,7 +442,11 @@ Partial Public Class FemSolver
             'check for missing diagonals
             Dim diag_idx As Integer = -1
             For ir = 0 To NfreeDofs - 1
-                If MATrow(ir).Count = 0 Then MsgBox(RenumberedDOFtoNodeDOF(ir))
+                If MATrow(ir).Count = 0 Then
+                    MsgBox(RenumberedDOFtoNodeDOF(ir))
+                    xa(ir + 1) = diag_idx + 1
+                    Continue For
+                End If
                 'Sets to system matrix (vector per vector)
                 diag_idx += 1
 
@@ -474,8 +482,8 @@ Partial Public Class FemSolver
             Next
 
             For j = 0 To NDofs - 1
-                If SlavingMap(MappingSchemeInv(j)) <> -1 Then
-                    du(j) += duTotal(SlavingMap(MappingSchemeInv(j)))
+                If SlavingMap(j) <> -1 Then
+                    du(j) += duTotal(SlavingMap(j))
                 Else : du(j) += duTotal(j)
                 End If
             Next
@@ -810,7 +818,11 @@ Partial Public Class FemSolver
         'check for missing diagonals
         Dim idx As Integer = -1
         For i = 0 To NfreeDofs - 1
-            If MATrow(i).Count = 0 Then MsgBox(RenumberedDOFtoNodeDOF(i))
+            If MATrow(i).Count = 0 Then
+                MsgBox(RenumberedDOFtoNodeDOF(i))
+                xa(i + 1) = idx + 1
+                Continue For
+            End If
             'Sets to system matrix (vector per vector)
             idx += 1
 
