@@ -11,8 +11,8 @@ Partial Public Class FemSolver
         'perform N*N items, while with diagonal stored matrices,Those proportinal to
         ' ne*ne or 2ne*2ne items are much faster,This method store all neccessary data
         'into Lists and then Vectors
-        Dim IndexVecI(Npwfree - 1) As List(Of Integer)
-        Dim C_gradT_Vec(Npwfree - 1) As List(Of Double)
+        Dim IndexVecI(NfreeDofs - 1) As List(Of Integer)
+        Dim C_gradT_Vec(NfreeDofs - 1) As List(Of Double)
         For i = 0 To IndexVecI.Length - 1
             IndexVecI(i) = New List(Of Integer)
             C_gradT_Vec(i) = New List(Of Double)
@@ -64,7 +64,7 @@ Partial Public Class FemSolver
             End If
         Next
         Dim cleanListsize As Integer = 0
-        For i = 1 To Npwfree
+        For i = 1 To NfreeDofs
             cleanListsize += IndexVecI(i - 1).Count
         Next
 
@@ -72,11 +72,11 @@ Partial Public Class FemSolver
         Dim xp As Double()
         Dim itemp As Integer, jPosition As Integer
         Dim vtemp As Double
-        ReDim ip(Npwfree)
+        ReDim ip(NfreeDofs)
         ' jp and xp get one slot per collected entry, with duplicate columns counted separately.
         ReDim jp(cleanListsize - 1)
         ReDim xp(cleanListsize - 1)
-        For irow = 0 To Npwfree - 1
+        For irow = 0 To NfreeDofs - 1
             ' Sorting starts at k = 1 because a one-item prefix is already sorted. Empty and
             ' single-item rows are left unchanged. Indices and values are moved together so each
             ' value stays with its column.
@@ -364,20 +364,26 @@ Partial Public Class FemSolver
         'Nodes
         urlstring = urlnodes
         fileSR = New StreamReader(urlstring)
+        Try
         While fileSR.EndOfStream <> True
             ' Splitting on spaces and tabs with empty entries removed lets columns be separated by
             ' any run of whitespace. A node line needs at least four fields.
             str = fileSR.ReadLine().Split(New String() {" ", ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+            If str.Length = 0 Then Continue While
             count += 1
             tempNode = New node2d(str(0), str(1), str(2), str(3))
             Me.addNode(tempNode)
         End While
+        Finally
         fileSR.Dispose()
+        End Try
         'Constraints
         urlstring = urlConstraints
         fileSR = New StreamReader(urlstring)
+        Try
         While fileSR.EndOfStream <> True
             str = fileSR.ReadLine().Split(New String() {" ", ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+            If str.Length = 0 Then Continue While
             ' Four fields mean node id plus three restraint flags. Any other count is read as node
             ' id plus two flags. CBool accepts True/False or numeric text.
             If UBound(str) = 3 Then
@@ -386,18 +392,21 @@ Partial Public Class FemSolver
                 Me.AddnodeRestrains2D(CInt(str(0)), {CBool(str(1)), CBool(str(2))})
             End If
         End While
+        Finally
         fileSR.Dispose()
+        End Try
     End Sub
     Public Sub inputMaterials(ByVal urlMaterials As String)
         Dim str() As String
         Dim urlstring As String = urlMaterials
         Dim fileSR As New StreamReader(urlstring)
 
+        Try
         'Not reach End Of File
         While fileSR.EndOfStream <> True
             str = fileSR.ReadLine().Split(New String() {" ", ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
-            ' Lines with a single token are skipped.
-            If str.GetUpperBound(0) = 0 Then
+            ' Blank lines and lines with a single token are skipped.
+            If str.GetUpperBound(0) <= 0 Then
             ElseIf str(0) = "VonMisesOpt" Then
                 ' The position of the drainage flag depends on the material type. The field after
                 ' it is only read when it says undrained; otherwise 0 is passed.
@@ -451,7 +460,9 @@ Partial Public Class FemSolver
                 ConsoleWarning("Unknown Material tag.Material entry Ignored..")
             End If
         End While
+        Finally
         fileSR.Dispose()
+        End Try
     End Sub
 
 End Class
