@@ -9,10 +9,11 @@ Partial Public Class FemSolver
 
     Public Sub input2DElements(ByVal urlElements As String)
         Dim urlnodes = urlElements
-        Dim Reader1 As New System.IO.StreamReader(urlnodes)
+        Using Reader1 As New System.IO.StreamReader(urlnodes)
         While Reader1.EndOfStream = False
-            ' A blank line splits to an empty array, so reading line(0) throws.
+            ' A blank line splits to an empty array and is skipped.
             Dim line As String() = Reader1.ReadLine.Split(New String() {" ", ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+            If line.Length = 0 Then Continue While
             If line(0) = "Triangle" Then
 
             ElseIf line(0) = "TriangleQuad" Then
@@ -112,7 +113,7 @@ Partial Public Class FemSolver
                 ConsoleWarning("Unknown Element.Element entry Ignored..")
             End If
         End While
-        Reader1.Dispose()
+        End Using
 
     End Sub
 
@@ -121,9 +122,10 @@ Partial Public Class FemSolver
         ' file is read.
         Dim currpattern As New LoadPattern
         Dim urlnodes = urlLoads
-        Dim Reader1 As New System.IO.StreamReader(urlnodes)
+        Using Reader1 As New System.IO.StreamReader(urlnodes)
         While Reader1.EndOfStream = False
             Dim line As String() = Reader1.ReadLine.Split(New String() {" ", ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+            If line.Length = 0 Then Continue While
             ' Four tokens give a three-component load, anything else a two-component one. The node
             ' id in line(0) is passed as written, without the -1 shift.
             If UBound(line) = 3 Then
@@ -141,7 +143,7 @@ Partial Public Class FemSolver
 
             End If
         End While
-        Reader1.Dispose()
+        End Using
         addLoadPattern(currpattern)
     End Sub
 End Class
