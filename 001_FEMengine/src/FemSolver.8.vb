@@ -7,11 +7,12 @@ Partial Public Class FemSolver
 
     Public Sub inputStages(ByVal urlStages As String)
 
-        Dim objReader As New System.IO.StreamReader(urlStages)
+        Using objReader As New System.IO.StreamReader(urlStages)
 
         Do While objReader.EndOfStream = False
             'reading row
             Dim stringArray() As String = objReader.ReadLine().Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
+            If stringArray.Length = 0 Then Continue Do
 
             ' Every tag except "stage" writes to the last stage added, so a "stage" line must come
             ' before any other tag in this file.
@@ -143,7 +144,7 @@ Partial Public Class FemSolver
             End If
 
         Loop
-        objReader.Dispose()
+        End Using
 
     End Sub
 
@@ -156,6 +157,7 @@ Partial Public Class FemSolver
         Do While objReader.EndOfStream = False
             'reading row
             Dim stringArray() As String = objReader.ReadLine().Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
+            If stringArray.Length = 0 Then Continue Do
 
             ' FlowAnalysisType codes are 0 Dry, 1 SteadyStateFlow and 2 SteadyStateFlowAuto.
             If stringArray(0) = "SteadyStateFlow" Then
