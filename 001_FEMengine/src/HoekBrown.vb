@@ -417,7 +417,7 @@ failed:
 
     Public Function leftHB(ByVal sinpsim As Double, ByVal s1tr As Double, ByVal s2tr As Double, ByVal s3tr As Double, ByVal b1 As Double, ByVal b2 As Double, ByVal b3 As Double) As Double
         Dim l2 As Double = (s2tr - s1tr) / (-b2 + b1)
-        Dim a0 As Double = (s1tr - s3tr + l2 * (b3 - b2)) ^ 2 - sci ^ 2 * s + sci * mb * s1tr - sci * mb * (b1 + b2) * l2
+        Dim a0 As Double = (s1tr - s3tr + l2 * (b3 - b2)) ^ 2 - sci ^ 2 * s + sci * mb * s1tr - sci * mb * b2 * l2
         Dim a1 As Double = 2 * (2 * b3 - b2 - b1) * (s1tr - s3tr + l2 * (b3 - b2)) - sci * mb * (b1 + b2)
         Dim a2 As Double = (2 * b3 - b2 - b1) ^ 2
         Dim k2 As Double = a2 / 100
@@ -592,11 +592,11 @@ failed:
             Dim vector As MathNet.Numerics.LinearAlgebra.Matrix(Of Double)
             vector = ev.EigenVectors
             eigproj(0, 0) = vector(0, 0) ^ 2
-            eigproj(1, 0) = vector(0, 0) * vector(1, 0)
-            eigproj(2, 0) = vector(0, 1) ^ 2
+            eigproj(1, 0) = vector(1, 0) ^ 2
+            eigproj(2, 0) = vector(0, 0) * vector(1, 0)
             eigproj(0, 1) = vector(0, 1) ^ 2
-            eigproj(1, 1) = vector(0, 1) * vector(1, 1)
-            eigproj(2, 1) = vector(1, 1) ^ 2
+            eigproj(1, 1) = vector(1, 1) ^ 2
+            eigproj(2, 1) = vector(0, 1) * vector(1, 1)
 
         Else
             repeat = False
