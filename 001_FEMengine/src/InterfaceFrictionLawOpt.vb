@@ -30,7 +30,7 @@ Public Class InterfaceFrictionLawOpt
         ' 0.577.
         hp = Math.Tan(psi / 360 * 2 * Math.PI)
         h = Math.Tan(phi / 360 * 2 * Math.PI)
-        elasticOnly = True
+        elasticOnly = iselastic
         ' A nonzero value selects the tension cut-off branch.
         hasTensioncutoff = -1
     End Sub
