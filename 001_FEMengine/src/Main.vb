@@ -5,7 +5,7 @@ Public Class Main
     Dim CorectArguments As Boolean = True
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        BackgroundWorker1.RunWorkerAsync()
+        If Not BackgroundWorker1.IsBusy Then BackgroundWorker1.RunWorkerAsync()
     End Sub
     Private Sub Main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ConstantValues.parametrizeConstants()
@@ -21,7 +21,7 @@ Public Class Main
         If args.GetUpperBound(0) >= 1 Then
             ' SoilTest mode reads args(3), so it needs at least three arguments after the
             ' executable. It exits with code 0 and never starts the worker.
-            If args(1) = "SoilTest" Then
+            If args(1) = "SoilTest" AndAlso args.GetUpperBound(0) >= 3 Then
                 RunSoilTest(args)
                 Environment.Exit(0)
             End If
@@ -135,6 +135,9 @@ Public Class Main
         RichTextBox1.ScrollToCaret()
     End Sub
     Private Sub backgroundprocessworker_Finished(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            Me.RichTextBox1.Text = RichTextBox1.Text + vbNewLine + e.Error.Message
+        End If
         Dim reader As String() = RichTextBox1.Text.Split(vbNewLine.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         Dim filename As String
         If CorectArguments = True Then
