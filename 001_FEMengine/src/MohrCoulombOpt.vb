@@ -154,6 +154,10 @@ Public Class MohrCoulombOpt
                 lad = str(icorMin)
             End If
         Next
+        ' With all three values equal both indices land on the same entry; keep them distinct.
+        If icorMax = icorMin Then
+            icorMin = 0
+        End If
         ' ncorner becomes the index that is neither max nor min.
         If ((Not icorMax = 1) And (Not icorMin = 1)) Then
 
@@ -426,6 +430,9 @@ Public Class MohrCoulombOpt
             End If
 
         Next
+        If ICORM0 = ICORM1 Then
+            ICORM1 = 0
+        End If
 
 
         If ((Not ICORM0 = 1) And (Not ICORM1 = 1)) Then
@@ -574,6 +581,8 @@ Public Class MohrCoulombOpt
             etotTemp(0) = etot(0) + de(0)
             etotTemp(1) = etot(1) + de(1)
             etotTemp(2) = etot(2) + de(2)
+
+            IsYielded = True
 
         Else
 
@@ -1103,6 +1112,9 @@ Public Class MohrCoulombOpt
         sinp(2) = stot(3)
 
         Dim corner1, corner2, corner3, stotMC As Double
+        corner1 = Max(Max(sinp(0), sinp(1)), sinp(2))
+        corner3 = Min(Min(sinp(0), sinp(1)), sinp(2))
+        corner2 = sinp(0) + sinp(1) + sinp(2) - corner1 - corner3
         stotMC = (corner1 - corner3) / 2 / ((corner1 + 13) * sinphi + co)
         Return New Double() {corner1, corner2, corner3, stotMC, E}
     End Function
@@ -1177,6 +1189,9 @@ Public Class MohrCoulombOpt
 
             End If
         Next
+        If icorMax = icorMin Then
+            icorMin = 0
+        End If
         If ((Not icorMax = 1) And (Not icorMin = 1)) Then
             ncorner = 1
         End If
@@ -1436,11 +1451,11 @@ Public Class MohrCoulombOpt
             '     eigenvectors
 
             eigproj(0, 0) = SeigD(0, 0) ^ 2
-            eigproj(1, 0) = SeigD(0, 0) * SeigD(1, 0)
-            eigproj(2, 0) = SeigD(0, 1) ^ 2
+            eigproj(1, 0) = SeigD(1, 0) ^ 2
+            eigproj(2, 0) = SeigD(0, 0) * SeigD(1, 0)
             eigproj(0, 1) = SeigD(0, 1) ^ 2
-            eigproj(1, 1) = SeigD(0, 1) * SeigD(1, 1)
-            eigproj(2, 1) = SeigD(1, 1) ^ 2
+            eigproj(1, 1) = SeigD(1, 1) ^ 2
+            eigproj(2, 1) = SeigD(0, 1) * SeigD(1, 1)
 
 
 
