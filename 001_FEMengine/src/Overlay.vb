@@ -208,7 +208,11 @@ Public Class Overlay
             shearstress = gamma07 / 2
             tn1 = 1 + (0.385 * tauicap / (2 * shearstress))
             t0r = 1 + (0.385 * taui / (2 * shearstress))
-            G = G0 / yieldlimit * (tauicap / tn1 - taui / t0r)
+            If yieldlimit > 0 Then
+                G = G0 / yieldlimit * (tauicap / tn1 - taui / t0r)
+            Else
+                G = G0 * (1 / t0r - taui / (shearstress / 0.385) / (t0r ^ 2))
+            End If
         End If
 
 
@@ -394,7 +398,11 @@ Public Class Overlay
             shearstress = gamma07 / 2
             tn1 = 1 + (0.385 * tauicap / (2 * shearstress))
             t0r = 1 + (0.385 * taui / (2 * shearstress))
-            G = G0 / yieldlimit * (tauicap / tn1 - taui / t0r)
+            If yieldlimit > 0 Then
+                G = G0 / yieldlimit * (tauicap / tn1 - taui / t0r)
+            Else
+                G = G0 * (1 / t0r - taui / (shearstress / 0.385) / (t0r ^ 2))
+            End If
         End If
 
         ' Near-zero tauicap restores G0, but only in the principal form.
@@ -502,6 +510,7 @@ Public Class Overlay
 
         Sexcesspore = SexcessPoreTemp
 
+        E = 2 * G * (1 + v)
         G = E / 2 / (1 + v)
         K = E / 3 / (1 - 2 * v)
     End Sub
