@@ -70,6 +70,7 @@ Module Solvers
         process.WaitForExit()
 
         Dim intExitCode As Integer = process.ExitCode
+        process.Dispose()
         ' A nonzero exit code only raises a message box. No exception is thrown, so the caller
         ' carries on.
         If intExitCode <> 0 Then
@@ -90,7 +91,7 @@ Module Solvers
 
         Using memstream As New System.IO.MemoryStream
             'writes all the text file x array
-            Dim sw As New System.IO.StreamWriter(memstream, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim sw As New System.IO.StreamWriter(memstream, New System.Text.UTF8Encoding(False), 64 * 1024)
             sw.AutoFlush = False
             For c = 0 To xa.Count - 1
                 sw.WriteLine(xa(c))
@@ -100,7 +101,7 @@ Module Solvers
             sw.Flush()
 
             'code that really writes the file, using a 64kB buffer
-            Dim writeStream As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/xa.txt"), False, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim writeStream As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/xa.txt"), False, New System.Text.UTF8Encoding(False), 64 * 1024)
             ' The bytes go straight to the file's base stream, bypassing the StreamWriter's own
             ' encoder.
             memstream.WriteTo(writeStream.BaseStream)
@@ -109,7 +110,7 @@ Module Solvers
 
         Using memstream As New System.IO.MemoryStream
             'writes all the text file asup array
-            Dim sw As New System.IO.StreamWriter(memstream, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim sw As New System.IO.StreamWriter(memstream, New System.Text.UTF8Encoding(False), 64 * 1024)
             sw.AutoFlush = False
             For c = 0 To NNZ - 1
                 sw.WriteLine(Cls(c))
@@ -117,14 +118,14 @@ Module Solvers
             sw.Flush()
 
             'code that really writes the file, using a 64kB buffer
-            Dim writeStream2 As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/asup.txt"), False, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim writeStream2 As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/asup.txt"), False, New System.Text.UTF8Encoding(False), 64 * 1024)
             memstream.WriteTo(writeStream2.BaseStream)
             writeStream2.Close()
         End Using
 
         Using memstream As New System.IO.MemoryStream
             'writes all the text file Vs array
-            Dim sw As New System.IO.StreamWriter(memstream, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim sw As New System.IO.StreamWriter(memstream, New System.Text.UTF8Encoding(False), 64 * 1024)
             sw.AutoFlush = False
             For c = 0 To NNZ - 1
                 sw.WriteLine(Vs(c))
@@ -132,14 +133,14 @@ Module Solvers
             sw.Flush()
 
             'code that really writes the file, using a 64kB buffer
-            Dim writeStream3 As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/vS.txt"), False, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim writeStream3 As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/vS.txt"), False, New System.Text.UTF8Encoding(False), 64 * 1024)
             memstream.WriteTo(writeStream3.BaseStream)
             writeStream3.Close()
         End Using
 
         Using memstream As New System.IO.MemoryStream
             'writes all the text file load vector
-            Dim sw As New System.IO.StreamWriter(memstream, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim sw As New System.IO.StreamWriter(memstream, New System.Text.UTF8Encoding(False), 64 * 1024)
             sw.AutoFlush = False
             For c = 0 To loadvector.Count - 1
                 sw.WriteLine(loadvector(c))
@@ -147,7 +148,7 @@ Module Solvers
             sw.Flush()
 
             'code that really writes the file, using a 64kB buffer
-            Dim writeStream4 As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/b.txt"), False, System.Text.Encoding.UTF8, 64 * 1024)
+            Dim writeStream4 As New System.IO.StreamWriter(resultsUrl + Convert.ToString("/b.txt"), False, New System.Text.UTF8Encoding(False), 64 * 1024)
             memstream.WriteTo(writeStream4.BaseStream)
             writeStream4.Close()
         End Using
@@ -175,6 +176,7 @@ Module Solvers
         process.WaitForExit()
 
         Dim intExitCode As Integer = process.ExitCode
+        process.Dispose()
         If intExitCode <> 0 Then
             MsgBox("SuperLU solver crushed. error code: " + CStr(intExitCode))
         End If
@@ -215,6 +217,7 @@ Module Solvers
         process.WaitForExit()
 
         Dim intExitCode As Integer = process.ExitCode
+        process.Dispose()
         If intExitCode <> 0 Then
             MsgBox("SuperLU solver crushed. error code: " + CStr(intExitCode))
         End If
