@@ -74,7 +74,7 @@ salida:
     Public Sub RunOedometryTest(ByVal deList As List(Of Double))
 
         Dim Stress() As Double
-        Dim eaxial As New List(Of Double)()
+        Dim eaxial As List(Of Double) = Me.eaxial
         Dim deps(0 To 2) As Double
         Dim sig(0 To 2) As Double
 
