@@ -9,7 +9,7 @@ Public Class AutoSoiltest
     ''' </summary>
     Public Sub readAndRun(ByVal url As String)
         Dim locurl As String = url
-        Dim inputstream As IO.StreamReader = New IO.StreamReader(locurl & "\soiltest.txt")
+        Using inputstream As IO.StreamReader = New IO.StreamReader(locurl & "\soiltest.txt")
         ' Tokens split on spaces or tabs with empty ones dropped, so repeated separators do not
         ' shift indices.
         Dim entries As String() = inputstream.ReadLine.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
@@ -82,7 +82,7 @@ Public Class AutoSoiltest
                 inputstream.ReadLine()
             Loop
         End If
-        inputstream.Dispose()
+        End Using
 
     End Sub
 
