@@ -193,6 +193,7 @@ Public Class cable2D
             Fin = Klocal.Multiply(utemp.Add(ffogf))
             Fitemp = Fin.Clone
             'elastic
+            Klocal = New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 4)
             Klocal(0, 0) = EAdl
             Klocal(0, 2) = -EAdl
             Klocal(2, 0) = -EAdl
