@@ -74,7 +74,8 @@ Public Class diagnosticCad
     ''' </summary>
     Public Sub draw(ByRef illustration As PictureBox, ByRef graphics As Graphics, ByVal stage As Integer, ByVal type As Integer)
         Dim context As BufferedGraphicsContext = BufferedGraphicsManager.Current
-        Dim mybuffer As BufferedGraphics = context.Allocate(illustration.CreateGraphics(), _
+        Dim targetGraphics As System.Drawing.Graphics = illustration.CreateGraphics()
+        Dim mybuffer As BufferedGraphics = context.Allocate(targetGraphics, _
                                  illustration.DisplayRectangle)
 
         mybuffer.Graphics.Clear(illustration.BackColor) 'Clear the buffer
@@ -88,6 +89,8 @@ Public Class diagnosticCad
 
         ' Everything is composed off-screen and copied once, so partial frames never show.
         mybuffer.Render(graphics)
+        mybuffer.Dispose()
+        targetGraphics.Dispose()
 
     End Sub
     ''' <summary>
@@ -113,18 +116,18 @@ Public Class diagnosticCad
         For i = 0 To nodesList.Count - 1
             ' 8 / scale drawing units always comes out as 8 pixels at any zoom. Width / 2 is
             ' converted to the Integer parameter with round-half-to-even, so 301 gives 150.
-            drawFillCircle(mybuffer, Brushes.LightBlue, New Pen(Color.Black), window.Width / 2, window.Height / 2, 8 / scale, _
+            drawFillCircle(mybuffer, Brushes.LightBlue, Pens.Black, window.Width / 2, window.Height / 2, 8 / scale, _
                         nodesList(i).x, nodesList(i).y)
         Next
 
         Dim allteamRestrainNodes As List(Of node2d) = femSolver.getrestrainedNodes()
         For i = 0 To allteamRestrainNodes.Count - 1
-            drawFillCircle(mybuffer, Brushes.Purple, New Pen(Color.Black), window.Width / 2, window.Height / 2, 8 / scale, allteamRestrainNodes(i).x, allteamRestrainNodes(i).y)
+            drawFillCircle(mybuffer, Brushes.Purple, Pens.Black, window.Width / 2, window.Height / 2, 8 / scale, allteamRestrainNodes(i).x, allteamRestrainNodes(i).y)
         Next
         'Display the deactivated plastic nodes
         Dim allDeactivateNodes As List(Of node2d) = femSolver.getDeactivateNodes()
         For i = 0 To allDeactivateNodes.Count - 1
-            drawFillCircle(mybuffer, Brushes.Red, New Pen(Color.Black), window.Width / 2, window.Height / 2, 8 / scale, allDeactivateNodes(i).x, allDeactivateNodes(i).y)
+            drawFillCircle(mybuffer, Brushes.Red, Pens.Black, window.Width / 2, window.Height / 2, 8 / scale, allDeactivateNodes(i).x, allDeactivateNodes(i).y)
         Next
     End Sub
     Public Sub drawFEMflow(ByRef window As PictureBox, ByRef mybuffer As BufferedGraphics, ByRef stg As Integer)
@@ -143,14 +146,14 @@ Public Class diagnosticCad
         'display the nodes
         Dim nodesList As List(Of node2d) = femSolver.getNodes()
         For i = 0 To nodesList.Count - 1
-            drawFillCircle(mybuffer, Brushes.LightBlue, New Pen(Color.Black), window.Width / 2, window.Height / 2, 8 / scale, _
+            drawFillCircle(mybuffer, Brushes.LightBlue, Pens.Black, window.Width / 2, window.Height / 2, 8 / scale, _
                         nodesList(i).x, nodesList(i).y)
         Next
 
         'Display the deactivated flow nodes
         Dim allDeactivateNodesFlow As List(Of node2d) = femSolver.getDeactivateNodesFlow()
         For i = 0 To allDeactivateNodesFlow.Count - 1
-            drawFillCircle(mybuffer, Brushes.Red, New Pen(Color.Black), window.Width / 2, window.Height / 2, 8 / scale, allDeactivateNodesFlow(i).x, allDeactivateNodesFlow(i).y)
+            drawFillCircle(mybuffer, Brushes.Red, Pens.Black, window.Width / 2, window.Height / 2, 8 / scale, allDeactivateNodesFlow(i).x, allDeactivateNodesFlow(i).y)
         Next
         
 
@@ -158,7 +161,7 @@ Public Class diagnosticCad
         Dim allHonodes As List(Of node2d) = femSolver.getHonodes()
         ' Drawn last, so yellow covers red or light blue on the same node.
         For i = 0 To allHonodes.Count - 1
-            drawFillCircle(mybuffer, Brushes.Yellow, New Pen(Color.Black), window.Width / 2, window.Height / 2, 8 / scale, allHonodes(i).x, allHonodes(i).y)
+            drawFillCircle(mybuffer, Brushes.Yellow, Pens.Black, window.Width / 2, window.Height / 2, 8 / scale, allHonodes(i).x, allHonodes(i).y)
         Next
 
     End Sub
@@ -220,6 +223,7 @@ Public Class diagnosticCad
                 'exit loop when at end of window
             Loop Until disttostart > (midheight / 2) * scale
 
+            gridlinepen.Dispose()
         End If
         'y axis
         drawline(mybuffer, Pens.SteelBlue, midwidth / 2, midheight / 2, 0, 0, 0, 40 / scale)
