@@ -167,6 +167,9 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
         ' iA indexes s1, iB indexes s3 and iC indexes s2. psapp(2) is zz, so any slot, including
         ' the out-of-plane one, can hold s1.
         findPrincCoordinates(iA, iB, iC, s1tr, s2tr, s3tr, psapp)
+        strp(0) = s1tr
+        strp(1) = s2tr
+        strp(2) = s3tr
 
         '   plastic trial stress ----------------------------
         '
@@ -174,7 +177,7 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
         Dim psip As Double
         ' psip receives the value returned by calculateDilatancyAngle and is passed as the
         ' dilatancy sine to returnhardening.
-        psip = calculateDilatancyAngle(iA, iB)
+        psip = calculateDilatancyAngle(If(iA = 2, 3, iA), If(iB = 2, 3, iB))
         'calculate the s1cap adjustment
         Dim sratio As Double
         ' Committed G/G0 ratio relative to the unloading shear modulus. Example: history ratio 1,
@@ -862,7 +865,7 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
             H0 = -0.1 * (LadK * Math.Exp(1.0 / 15.0 * Math.Log(tHG)) - LadF)
             psip = H0
         End If
-        Return lela
+        Return psip
     End Function
 
 
