@@ -90,7 +90,7 @@ Public Class multilinearSpring2D
                 End If
             Else
                 If udoftot <= uvalues(j) And udoftot >= uvalues(j + 1) Then
-                    dudof = -udoftot - uvalues(j)
+                    dudof = uvalues(j) - udoftot
                     Return -dudof / (uvalues(j + 1) - uvalues(j)) * (Fvalues(j + 1) - Fvalues(j)) + Fvalues(j)
 
                 End If
@@ -102,7 +102,7 @@ Public Class multilinearSpring2D
             dudof = udoftot - uvalues(nv - 1)
             Return dudof / (uvalues(nv) - uvalues(nv - 1)) * (Fvalues(nv) - Fvalues(nv - 1)) + Fvalues(nv - 1)
         Else
-            dudof = -udoftot - uvalues(nv - 1)
+            dudof = uvalues(nv - 1) - udoftot
             Return -dudof / (uvalues(nv) - uvalues(nv - 1)) * (Fvalues(nv) - Fvalues(nv - 1)) + Fvalues(nv - 1)
         End If
 
