@@ -17,7 +17,7 @@ Public Class triaxialTest
 
     Public Sub ReadTriaxial(ByVal urlTriaxial)
         Dim url As String = urlTriaxial
-        Dim InputFile As New System.IO.StreamReader(url)
+        Using InputFile As New System.IO.StreamReader(url)
         Do While Not InputFile.EndOfStream()
             Dim materialparameters = InputFile.ReadLine.Split({" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
             ' Lines with a single token are skipped.
@@ -41,7 +41,7 @@ Public Class triaxialTest
             ElseIf materialparameters(0) = "InitialStress" Then
             End If
         Loop
-        InputFile.Dispose()
+        End Using
 
     End Sub
 
