@@ -131,6 +131,7 @@ Public Class truss2D
 
             ' The returned force uses the possibly reduced stiffness, but the returned Klocal is
             ' always the full linear stiffness.
+            Klocal = New DenseMatrix(4, 4)
             Klocal(0, 0) = k
             Klocal(0, 2) = -k
             Klocal(2, 0) = -k
