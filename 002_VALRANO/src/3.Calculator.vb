@@ -490,6 +490,8 @@ Partial Module MOD_DeepCalculator
         ' The note is placed under the table assuming 20-pixel rows plus a 30-pixel gap. With 13
         ' rows it starts at MyYo + 290.
         g.DrawString(cmt, MyFont, mySolidBrush, MyXo, MyYo + (MyTABLE2.GetUpperBound(1) + 1) * 20 + 30)
+        MyFont.Dispose()
+        mySolidBrush.Dispose()
 
 
     End Sub
@@ -577,9 +579,9 @@ Partial Module MOD_DeepCalculator
         If DS.UseSprings Then
             '-----------------------------------------------------------------
             For k = 0 To opt
-                ' As in the all-stages table, the failure count and the warning percentage come
-                ' from stage 0, not from stage MyN.
-                If ST(0).STAT(k).SpringHasFailed Then NumberOfFailedSpringRows = NumberOfFailedSpringRows + 1
+                ' The failure count and the warning percentage come from stage MyN, the stage
+                ' shown in this table.
+                If ST(MyN).STAT(k).SpringHasFailed Then NumberOfFailedSpringRows = NumberOfFailedSpringRows + 1
             Next
             '-----------------------------------------------------------------
         End If
@@ -939,6 +941,8 @@ Partial Module MOD_DeepCalculator
         ' Same placement as in the all-stages table: 13 rows at 20 pixels plus 30 put the note at
         ' MyYo + 290.
         g.DrawString(cmt, MyFont, mySolidBrush, MyXo, MyYo + (MyTABLE2.GetUpperBound(1) + 1) * 20 + 30)
+        MyFont.Dispose()
+        mySolidBrush.Dispose()
 
 
     End Sub
