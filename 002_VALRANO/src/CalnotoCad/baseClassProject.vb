@@ -187,6 +187,7 @@ Namespace CalnotoCad
             End If
 
             flag.drawOverlays = overlayStatus
+            g.Dispose()
             Return bm
 
         End Function
@@ -204,6 +205,7 @@ Namespace CalnotoCad
                     bm.Save(fname, Imaging.ImageFormat.Png)
             End Select
 
+            bm.Dispose()
             Return True
         End Function
 
