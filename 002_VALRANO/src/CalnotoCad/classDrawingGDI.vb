@@ -99,12 +99,14 @@ Namespace calnotoCad
                     Dim pty As Double = 50 / transform.scale
                     surf.DrawLine(linepen, New PointF(X - pty, -Y), New PointF(X + pty, -Y))
                     surf.DrawLine(linepen, New PointF(X, -Y - pty), New PointF(X, -Y + pty))
+                    linepen.Dispose()
 
                 Case sPointerWidget.PICKBOX
                     Dim pen As New Pen(Brushes.Cyan, 1 / transform.scale)
                     ' The pick box is 17 pixels square, centred on the cursor.
                     Dim pick_r As Double = 17 / transform.scale
                     surf.DrawRectangles(pen, {New RectangleF(X - pick_r / 2, -Y - pick_r / 2, pick_r, pick_r)})
+                    pen.Dispose()
 
             End Select
 
@@ -122,6 +124,7 @@ Namespace calnotoCad
                             surf.DrawRectangles(pen, {New RectangleF(snapX - pick_r / 2, -snapY - pick_r / 2, pick_r, pick_r)})
                         Catch ex As Exception
                         End Try
+                        pen.Dispose()
 
                     Case sSnapType.POINT
 
@@ -132,6 +135,7 @@ Namespace calnotoCad
                             surf.DrawEllipse(pen, New RectangleF(snapX - pick_r, -snapY - pick_r, 2 * pick_r, 2 * pick_r))
                         Catch ex As Exception
                         End Try
+                        pen.Dispose()
 
 
                     Case sSnapType.INCLINOMETER
@@ -144,6 +148,7 @@ Namespace calnotoCad
 
                         Catch ex As Exception
                         End Try
+                        pen.Dispose()
 
 
                     Case 2
@@ -205,6 +210,7 @@ Namespace calnotoCad
             transform_matr.Translate(draw_transform.dx, draw_transform.dy, MatrixOrder.Append)
 
             e.Graphics.Transform = transform_matr
+            transform_matr.Dispose()
             parentProject.draw(e.Graphics)
             drawing_ExtraPaint(e.Graphics)
 
