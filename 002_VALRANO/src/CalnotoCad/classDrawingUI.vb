@@ -91,7 +91,7 @@ Friend Class classDrawingUI
                                 CLIP += "                ptArray = {" & Environment.NewLine
                                 Dim index = 1
                                 For Each vertex In polyLine.vertex
-                                    Dim vertexLine = "                           " & String.Format("{0}, {1:0.000}, {2:0.000}, {3:0.000},", index, vertex.x, vertex.y, vertex.bulge)
+                                    Dim vertexLine = "                           " & String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0}, {1:0.000}, {2:0.000}, {3:0.000},", index, vertex.x, vertex.y, vertex.bulge)
                                     CLIP += vertexLine & Environment.NewLine
                                     index += 1
                                 Next
