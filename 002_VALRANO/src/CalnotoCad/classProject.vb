@@ -272,7 +272,7 @@ Friend Class classProject
 
         End Select
 
-        If settings.settingUseTemplate Then
+        If useTemplate Then
             If settings.settingSingleViewport Or resizeViewports = False Then
                 ' The minimum of two negatives keeps the taller of model and template, and the
                 ' maximum keeps the wider column, so one viewport can hold the whole drawing.
@@ -399,7 +399,7 @@ Friend Class classProject
 
 
 
-        If settings.settingDrawViewports And settings.settingUseTemplate Then
+        If settings.settingDrawViewports And useTemplate Then
             Dim vpStartX As Double
             Dim vpStartY As Double
 
