@@ -72,7 +72,7 @@ Public Class deepSectionGenerator
         End Sub
         Public Function getPointByIndex(index As Integer) As searchableByPosition Implements vertexProvider.getPointByIndex
             Dim temp As searchableByPosition = points(index)
-            Return New sTopoPointType
+            Return temp
         End Function
 
         Public Function getPointIndicesList() As List(Of Integer) Implements vertexProvider.getPointIndicesList
@@ -145,8 +145,8 @@ Public Class deepSectionGenerator
         Dim tempy As Double
         If tmpPnt.Count > 0 Then
             'do the first step here
-            tempx = tmpPnt(0).position.x
-            tempy = tmpPnt(0).position.y
+            tempx = tmpPnt(mainIndices(0)).position.x
+            tempy = tmpPnt(mainIndices(0)).position.y
         End If
         ' Sweep the points in x order and keep one vertex per distinct x with the highest y, which
         ' gives the upper envelope. For example, (0,1), (0,3), (2,2) become (0,3), (2,2).
@@ -167,10 +167,10 @@ Public Class deepSectionGenerator
 
         'parse the last vertical
 
-        If tempens.Count > 0 Then
+        If tmpPnt.Count > 0 Then
             ' The last x group is still pending after the loop, so add it here. If all points
-            ' share one x, nothing was ever emitted and the result is an empty list.
-            If tempx > tempens(tempens.Count - 1).x Then
+            ' share one x, nothing was emitted in the loop and that single group is added here.
+            If tempens.Count = 0 OrElse tempx > tempens(tempens.Count - 1).x Then
 
                 Dim tmpend As New sVertexType(tempx, tempy, 0)
                 tempens.Add(tmpend)
@@ -288,7 +288,7 @@ Public Class deepSectionGenerator
 
             ' Create a TextWriter for the serializer to  
             ' use (pass it the name of the file to create).
-            Dim writer As IO.StreamWriter = New IO.StreamWriter(filename)
+            Using writer As IO.StreamWriter = New IO.StreamWriter(filename)
 
             ' Use the Serialize method to convert the object
             ' to XML and write it to the stream.
@@ -298,6 +298,7 @@ Public Class deepSectionGenerator
             ' Close the Writer. This will flush the buffer
             ' and close the underlying stream.
             writer.Close()
+            End Using
             Return True
         Catch ex As Exception
             ' Any failure only beeps and returns False, so the caller has to check the result.
@@ -309,7 +310,7 @@ Public Class deepSectionGenerator
         Try
             Dim mser As Xml.Serialization.XmlSerializer =
               New Xml.Serialization.XmlSerializer(GetType(deepSectionGenerator))
-            Dim writer As IO.StreamReader = New IO.StreamReader(filename)
+            Using writer As IO.StreamReader = New IO.StreamReader(filename)
 
             Dim mpl As deepSectionGenerator
 
@@ -317,6 +318,7 @@ Public Class deepSectionGenerator
 
             writer.Close()
             Return mpl
+            End Using
         Catch ex As Exception
             Beep()
             ' On any failure the result is Nothing, and callers must test for it before use.
