@@ -236,6 +236,7 @@ Friend Class encapDesignSection
                 Dim elevMarkerStyle As Integer
 
                 For Each element In thisSection.WallElements
+                    ElemLeftWallRightX = Nothing
                     encapW = New encapWall(arrayRefs.rWallSections(element.WallProperty(indx)), arrayRefs, element.WallProperty(indx), element, thisSection.MyWall(element.WallIndex), thisSection.WallResult(element.WallIndex))
                     If element.IsActive(indx) Then
                         If element.WallIndex = 0 And prj.settings.flagProfileRenderLeftWall Then
@@ -1213,7 +1214,7 @@ Friend Class encapDesignSection
         Dim TFBoring As MOD_BoringClass.Boring = arrayRefs.rBorings(thisSection.BoringIndex)
 
 
-        groundH.fillColor = getClosestDXFcolorByRGB(Me.arrayRefs.rSoils(TFBoring.MyLayers(0).LayerIndx).Color)
+        groundH.fillColor = getClosestDXFcolorByRGB(Me.arrayRefs.rSoils(TFBoring.MyLayers(Math.Min(1, TFBoring.Nlayers)).LayerIndx).Color)
         ' The emitted hatches take fillColor from the piece's color, so color must carry the fill
         ' here. Otherwise a single-layer boring would lose its colour.
         groundH.color = groundH.fillColor
