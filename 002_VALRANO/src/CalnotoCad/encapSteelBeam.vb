@@ -70,8 +70,8 @@ Partial Friend Class encapSteelBeam
             withEndCut = True
             endCutDistance = cutOffLength
             newEndCutAngle = endCutAngle
-            If endCutAngle <> 90 Then
-                ' A sloped end turns the cut-off depth into a length along the axis, e.g.
+            If startCutAngle <> 90 Then
+                ' A sloped start turns the cut-off depth into a length along the axis, e.g.
                 ' cutOffLength 3 with startCutAngle 30 gives 3 / 0.5 = 6.
                 endCutDistance = endCutDistance / (Math.Abs(Math.Sin(Math.PI * startCutAngle / 180)))
             End If
