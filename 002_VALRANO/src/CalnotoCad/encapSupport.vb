@@ -85,7 +85,7 @@ Friend Class encapSupport
                 Dim tieback As MOD_Tiebacks.Tieback
                 tieback = parentDS.arrayRefs.rTiebacks(thisSupport.Index)
                 getSupportHeight = parentDS.convDXtoBig(tieback.Dfix)
-            Case 1, 2, 6
+            Case 1, 2
                 Select Case thisSupport.StrutSectionType
                     Case 1
                         Dim theStrut = parentDS.arrayRefs.rHydraulicStruts(thisSupport.Index)
@@ -870,7 +870,7 @@ Friend Class encapSupport
         If Not isCut Then
             ' The end connector is drawn only when the strut is not cut. renderInside turns it
             ' 180° so that it faces back toward the strut.
-            Dim BlockA3 = renderConnectorBlock(insPt, parentDS, hydraulic.EndConnector, hydraulic.EndPlate, Lconnect, showConnectorNormal, True, layerName:=layername)
+            Dim BlockA3 = renderConnectorBlock(New sVertexType(0, 0), parentDS, hydraulic.EndConnector, hydraulic.EndPlate, Lconnect, showConnectorNormal, True, layerName:=layername)
             If showConnectorNormal Then
                 Dim blockNormal = renderConnectorBlock(ConnSecInsPt, parentDS, hydraulic.EndConnector, hydraulic.EndPlate, Lconnect, showConnectorNormal, False, layerName:=layername)
                 blockNormal.addEntity(New sCircleType(New sVertexType(0, ConnSecInsPt.y + Lconnect / 2), Lconnect / 10)).layer = layername
@@ -1335,6 +1335,7 @@ Friend Class encapSupport
                 Cclear = parentDS.convDXtoBig(ThisWaleSection.Cclear)
             Case 2
                 'hydraulic 3d
+                secType = -1
         End Select
         'check type
         Select Case secType
