@@ -368,6 +368,7 @@ Friend Class encapWall
 
                     Case 1
                         Dim Lagging As New sVertexType
+                        Lagging.y = INSpnt.y
                         Dim thisLagging As ConcreteLagging
                         Dim Tlag As Double
                         Dim Distance1 As Double
@@ -490,7 +491,7 @@ Friend Class encapWall
                         ' between boards.
                         Dim LaggingLine As Double = 0.95 * LagSpace
                         Dim INSpnt1 As New sVertexType(INSpnt.x + Wdth / 2, INSpnt.y, 0)
-                        Dim f2 As Boolean = thisWall.W > beamDepth Or thisWall.WallTypeClassIndex = 0 Or thisWall.WallTypeClassIndex = 0
+                        Dim f2 As Boolean = thisWall.W > beamDepth Or thisWall.WallTypeClassIndex = 0 Or thisWall.WallTypeClassIndex = 40
                         Dim x0 As Double
                         Select Case thisWall.LagPosition
                             Case -2 'Behind Lagging
@@ -1551,7 +1552,7 @@ Friend Class encapWall
                 Dim thisConcrete As ConcreteSection = rWall.Diaphragm(0)
                 Dim R As Rebar = thisConcrete.Rv
                 Dim Dr As Double = parentDS.convDXtoBig(R.D)
-                Dim ln As Double = thisWallInstance.L
+                Dim ln As Double = If(isElement, thisElement.L, thisWallInstance.L)
 
                 Dim INSpnt As New sVertexType(insertPnt.x + pileOff, insertPnt.y, 0)
                 Dim rr As ReinforcementSet = thisConcrete.RStop(0)
@@ -1566,7 +1567,7 @@ Friend Class encapWall
 
                 For ang As Double = 0 To 180 Step dAng
                     Dim xIns As Double = INSpnt.themA_deg(ang - 90, offIns).x
-                    Dim lVert As New slineType(xIns, INSpnt.y, xIns, INSpnt.y - thisWallInstance.L, layerName_Rebars, "ByLayer")
+                    Dim lVert As New slineType(xIns, INSpnt.y, xIns, INSpnt.y - ln, layerName_Rebars, "ByLayer")
                     Dim poly As sPolylineType = lVert.extrude(BarDiameterVert, True, False)
                     blck.addPolyline(poly)
                     blck.addHatch(New sHatchType(poly))
