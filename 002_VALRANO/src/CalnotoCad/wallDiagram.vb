@@ -272,7 +272,7 @@ Friend Class wallDiagram
             Loop
             minScale = s
             maxScale = e
-            If cnt > 10 Then
+            If cnt > 10 AndAlso j <> 1000 Then
                 i += 1
 
             End If
@@ -353,7 +353,7 @@ Friend Class wallDiagram
 
         If flagRenderAxis Then
             Dim bAxes As sSimpleBlock = renderHorizontalScaleAxis(insPntAxis, minScale, maxScale, stepScale, horScale, txtHt, axisLabel, "AXES", 0)
-            Dim line0 As New slineType(insPntCurve.x, topElevation - insPntCurve.y, insPntCurve.x, bottomElevation - insPntCurve.y)
+            Dim line0 As New slineType(insPntCurve.x, insPntCurve.y + topElevation, insPntCurve.x, insPntCurve.y + bottomElevation)
             bAxes.addEntity(line0)
             out.Add(bAxes)
         End If
@@ -446,7 +446,7 @@ Friend Class wallDiagram
 
             For i = 0 To endPart Step arPeriod
                 Dim endPnt As New sVertexType(insPntCurve.x + flagInvert * valuesList(i).value * horScale, insPntCurve.y + valuesList(i).elevation)
-                Dim lineSp As New slineType(endPnt, New sVertexType(insPntCurve.x, valuesList(i).elevation))
+                Dim lineSp As New slineType(endPnt, New sVertexType(insPntCurve.x, insPntCurve.y + valuesList(i).elevation))
                 Dim ca As sEntityGeneric = bDiagram.addEntity(lineSp)
                 ca.layer = layerName
                 ' Heads are drawn only on arrows longer than the text height.
