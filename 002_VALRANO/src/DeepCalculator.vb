@@ -134,14 +134,22 @@ Partial Module MOD_DeepCalculator
                 Next
 
 
-                For counter = 0 To MySurcList.Count - 1
-                    ' Strips with zero intensity at both ends are skipped.
-                    If MySurcList(counter).qZ(0, MyN) <> 0 Or MySurcList(counter).qZ(1, MyN) <> 0 Then
-                        ' A reset soil code and soil case 0 are used here, unlike the other
-                        ' branch, which passes the caller's code and case.
-                        Calculate_StripSurcharge(MyN, MyW, ST, Windex, DS, resetUserCode, 0, EchoString, DR_side, UseStandardFactorB, StandardFactor, False, False, False, False, tempResult, OptUseDistributionApproach, MyB, MySoils, DS.Staging(Windex).MYWALL, MySurcList(counter), counter, 1.0#, MyScratch, P3)
-                    End If
-                Next
+                Try
+                    For counter = 0 To MySurcList.Count - 1
+                        ' Strips with zero intensity at both ends are skipped.
+                        If MySurcList(counter).qZ(0, MyN) <> 0 Or MySurcList(counter).qZ(1, MyN) <> 0 Then
+                            ' A reset soil code and soil case 0 are used here, unlike the other
+                            ' branch, which passes the caller's code and case.
+                            Calculate_StripSurcharge(MyN, MyW, ST, Windex, DS, resetUserCode, 0, EchoString, DR_side, UseStandardFactorB, StandardFactor, False, False, False, False, tempResult, OptUseDistributionApproach, MyB, MySoils, DS.Staging(Windex).MYWALL, MySurcList(counter), counter, 1.0#, MyScratch, P3)
+                        End If
+                    Next
+                Catch
+                    For counter = 0 To MyW.Nd
+                        MyW.QpresI(counter, MyN) = tempresultsI(counter)
+                        MyW.QpresJ(counter, MyN) = tempresultsJ(counter)
+                    Next
+                    Throw
+                End Try
 
 
                 Dim tempresultsI_new(0 To MyW.Nd) As Double
@@ -298,11 +306,11 @@ Partial Module MOD_DeepCalculator
                             DS.Staging(0).S(i).FlowNetIsCalculated = False
                             If DS.UseRightWall = True Then
                                 DS.Staging(1).S(i).FlowNetIsCalculated = False
-                                Calculate_WaterPressures_2WALLS(i, DS.Staging(0).Wres, DS.Staging(0).S(i), DS.Staging(1).S(i), DS.Staging(0).S(i).Water, DS.Staging(1).S(i).Water, MyB, 0, tempPROJinfo, MySoils, UserSoilCodes(0), DS, tempUseCustomLineMode, False,
+                                Calculate_WaterPressures_2WALLS(i, DS.Staging(0).Wres, DS.Staging(0).S(i), DS.Staging(1).S(i), DS.Staging(0).S(i).Water, DS.Staging(1).S(i).Water, MyB, 0, tempPROJinfo, MySoils, tempUserCode, DS, tempUseCustomLineMode, False,
                                                                      MyScratch, P3)
                                 DS.Staging(1).S(i).FlowNetIsCalculated = DS.Staging(0).S(i).FlowNetIsCalculated
                             Else
-                                Calculate_WaterPressures(i, DS.Staging(0).Wres, DS.Staging(0).S(i), DS.Staging(0).S(i).Water, MyB, tempPROJinfo, MySoils, UserSoilCodes(0), DS, tempUseCustomLineMode, DS.Staging(0).MyWall, False,
+                                Calculate_WaterPressures(i, DS.Staging(0).Wres, DS.Staging(0).S(i), DS.Staging(0).S(i).Water, MyB, tempPROJinfo, MySoils, tempUserCode, DS, tempUseCustomLineMode, DS.Staging(0).MyWall, False,
                                                          MyScratch, P3)
                             End If
 
