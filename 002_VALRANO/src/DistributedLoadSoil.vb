@@ -121,7 +121,8 @@ Class DistributedLoadSoil
             Dim cycle1 As Double = Math.Sqrt((surc.X(1) - surc.X(0)) ^ 2 + (surc.Z(1, stg) - surc.Z(0, stg)) ^ 2)
             Dim q1, q2, f1, f2 As Double
             ' The load line is written as z = m0*x + s0. A triangle edge matches when its slope
-            ' and intercept agree within 1e-5 and its extent lies inside the load's box.
+            ' and intercept agree within 1e-5 and its extent lies inside the load's box. A
+            ' vertical load line instead matches edges whose two nodes lie on its X within 1e-5.
             Dim m0 As Double = (surc.Z(1, stg) - surc.Z(0, stg)) / (surc.X(1) - surc.X(0))
             Dim s0 As Double = surc.Z(0, stg) - (surc.Z(1, stg) - surc.Z(0, stg)) / (surc.X(1) - surc.X(0)) * surc.X(0)
 
@@ -138,7 +139,7 @@ Class DistributedLoadSoil
 
                     m1 = (z2 - z1) / (x2 - x1)
                     s1 = z1 - (z2 - z1) / (x2 - x1) * x1
-                    If Math.Abs(m1 - m0) <= 0.00001 And Math.Abs(s1 - s0) <= 0.00001 Then
+                    If (Math.Abs(m1 - m0) <= 0.00001 And Math.Abs(s1 - s0) <= 0.00001) Or (surc.X(1) = surc.X(0) And Math.Abs(x1 - surc.X(0)) <= 0.00001 And Math.Abs(x2 - surc.X(0)) <= 0.00001) Then
                         If Math.Min(x1, x2) - Math.Min(surc.X(0), surc.X(1)) >= -0.00001 And Math.Max(x1, x2) - Math.Max(surc.X(0), surc.X(1)) <= 0.00001 Then
                             If Math.Min(z1, z2) - Math.Min(surc.Z(0, stg), surc.Z(1, stg)) >= -0.00001 And Math.Max(z1, z2) - Math.Max(surc.Z(0, stg), surc.Z(1, stg)) <= 0.00001 Then
                                 ' Returns True only for an edge not yet written, so an edge shared
