@@ -86,8 +86,8 @@ Friend Class DistributedLoadWall
             Dim lA As Double
             Dim lB As Double
 
-            ymin = Math.Min(surc.Z(0, 0), surc.Z(1, 0))
-            ymax = Math.Max(surc.Z(0, 0), surc.Z(1, 0))
+            ymin = Math.Min(surc.Z(0, stg), surc.Z(1, stg))
+            ymax = Math.Max(surc.Z(0, stg), surc.Z(1, stg))
             If walls(fewid).HasWallElements = False Then
                 ' Beam i-1 runs from node i-1 to node i. It is loaded only when both of its nodes
                 ' lie inside [ymin, ymax], inclusive; a beam that only partly overlaps gets no
@@ -135,8 +135,8 @@ Friend Class DistributedLoadWall
                         If walls(fewid).wallelements(j).WallNodes(i - 1).y >= ymin And walls(fewid).wallelements(j).WallNodes(i - 1).y <= ymax Then
                             If walls(fewid).wallelements(j).WallNodes(i).y >= ymin And walls(fewid).wallelements(j).WallNodes(i).y <= ymax Then
                                 traction = Math.Sqrt((surc.Z(1, stg) - surc.Z(0, stg)) ^ 2)
-                                tractionA = Math.Sqrt((walls(fewid).WallNodes(i - 1).y - surc.Z(0, stg)) ^ 2)
-                                tractionB = Math.Sqrt((walls(fewid).WallNodes(i).y - surc.Z(0, stg)) ^ 2)
+                                tractionA = Math.Sqrt((walls(fewid).wallelements(j).WallNodes(i - 1).y - surc.Z(0, stg)) ^ 2)
+                                tractionB = Math.Sqrt((walls(fewid).wallelements(j).WallNodes(i).y - surc.Z(0, stg)) ^ 2)
                                 lA = factor * (tractionA / traction * (surc.qZ(1, stg) - surc.qZ(0, stg)) + surc.qZ(0, stg))
                                 lB = factor * (tractionB / traction * (surc.qZ(1, stg) - surc.qZ(0, stg)) + surc.qZ(0, stg))
 
@@ -234,11 +234,11 @@ Friend Class DistributedLoadWall
                                     lAx = factor * (tractionA / traction * (Me.surc.qX(1, stg) - Me.surc.qX(0, stg)) + Me.surc.qX(0, stg))
                                     lBx = factor * (tractionB / traction * (Me.surc.qX(1, stg) - Me.surc.qX(0, stg)) + Me.surc.qX(0, stg))
                                     If ii = 0 Then
-                                        outputFile.WriteLine("Traction " & i + 1 & " 0 0 " & lAx & " " & lBx & " 0 0  0 0 " & -lA & " " & -lB & " 0 0 ")
+                                        outputFile.WriteLine("Traction " & gravitywall.wallElements(i).eleId & " 0 0 " & lAx & " " & lBx & " 0 0  0 0 " & -lA & " " & -lB & " 0 0 ")
                                     ElseIf ii = 1 Then
-                                        outputFile.WriteLine("Traction " & i + 1 & " " & lBx & " " & lAx & " 0 0 0 0 " & -lB & " " & -lA & " 0 0 0 0 ")
+                                        outputFile.WriteLine("Traction " & gravitywall.wallElements(i).eleId & " " & lBx & " " & lAx & " 0 0 0 0 " & -lB & " " & -lA & " 0 0 0 0 ")
                                     Else
-                                        outputFile.WriteLine("Traction " & i + 1 & " 0 0 0 0 " & lBx & " " & lAx & " 0 0 0 0 " & -lB & " " & -lA)
+                                        outputFile.WriteLine("Traction " & gravitywall.wallElements(i).eleId & " 0 0 0 0 " & lBx & " " & lAx & " 0 0 0 0 " & -lB & " " & -lA)
                                     End If
                                     list.Add(New MeshSegment(New MeshNode(0, xA, yA, 0), New MeshNode(0, xB, yB, 0)))
                                     Exit For
