@@ -169,6 +169,7 @@ Public Class FEM_Plotter
         ' frame, labels, arrows or water line.
         If pt(0).X = pt(1).X And pt(0).Y = pt(1).Y Or pt(0).X = pt(2).X And pt(0).Y = pt(2).Y Or pt(2).X = pt(1).X And pt(2).Y = pt(1).Y Then
 
+            D2.Dispose()
             Exit Sub
         End If
         D2.AddLines(pt)
@@ -178,51 +179,56 @@ Public Class FEM_Plotter
             ' A failure leaves only this triangle unfilled; drawing carries on with the frame and
             ' overlays.
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                ' With reverse set, the lowest value is red and the highest is blue. The centre
-                ' colour uses the mean of the three corner values.
-                Dim colors() As System.Drawing.Color = {getColor(T.Sxx(0), SxxMin, SxxMax, True), getColor(T.Sxx(1), SxxMin, SxxMax, True), getColor(T.Sxx(2), SxxMin, SxxMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.Sxx(0) + T.Sxx(1) + T.Sxx(2)) / 3), SxxMin, SxxMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    ' With reverse set, the lowest value is red and the highest is blue. The centre
+                    ' colour uses the mean of the three corner values.
+                    Dim colors() As System.Drawing.Color = {getColor(T.Sxx(0), SxxMin, SxxMax, True), getColor(T.Sxx(1), SxxMin, SxxMax, True), getColor(T.Sxx(2), SxxMin, SxxMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.Sxx(0) + T.Sxx(1) + T.Sxx(2)) / 3), SxxMin, SxxMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_SIGMAZZ_EFF Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.Szz(0), SzzMin, SzzMax, True), getColor(T.Szz(1), SzzMin, SzzMax, True), getColor(T.Szz(2), SzzMin, SzzMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.Szz(0) + T.Szz(1) + T.Szz(2)) / 3), SzzMin, SzzMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.Szz(0), SzzMin, SzzMax, True), getColor(T.Szz(1), SzzMin, SzzMax, True), getColor(T.Szz(2), SzzMin, SzzMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.Szz(0) + T.Szz(1) + T.Szz(2)) / 3), SzzMin, SzzMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_SHEAR_T Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.Sxz(0), SxzMin, SxzMax, True), getColor(T.Sxz(1), SxzMin, SxzMax, True), getColor(T.Sxz(2), SxzMin, SxzMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.Sxz(0) + T.Sxz(1) + T.Sxz(2)) / 3), SxzMin, SxzMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.Sxz(0), SxzMin, SxzMax, True), getColor(T.Sxz(1), SxzMin, SxzMax, True), getColor(T.Sxz(2), SxzMin, SxzMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.Sxz(0) + T.Sxz(1) + T.Sxz(2)) / 3), SxzMin, SxzMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_DX Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                ' Horizontal displacement alone is not reversed: uxMin is blue and uxMax is red.
-                ' DrawShadeMeasur checks RES_DX so the legend matches.
-                Dim colors() As System.Drawing.Color = {getColor(T.ux(0), uxMin, uxMax), getColor(T.ux(1), uxMin, uxMax), getColor(T.ux(2), uxMin, uxMax)}
-                pthGrBrush.CenterColor = CType(getColor(((T.ux(0) + T.ux(1) + T.ux(2)) / 3), uxMin, uxMax), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    ' Horizontal displacement alone is not reversed: uxMin is blue and uxMax is red.
+                    ' DrawShadeMeasur checks RES_DX so the legend matches.
+                    Dim colors() As System.Drawing.Color = {getColor(T.ux(0), uxMin, uxMax), getColor(T.ux(1), uxMin, uxMax), getColor(T.ux(2), uxMin, uxMax)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.ux(0) + T.ux(1) + T.ux(2)) / 3), uxMin, uxMax), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_DZ Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.uz(0), uzMin, uzMax, True), getColor(T.uz(1), uzMin, uzMax, True), getColor(T.uz(2), uzMin, uzMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.uz(0) + T.uz(1) + T.uz(2)) / 3), uzMin, uzMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.uz(0), uzMin, uzMax, True), getColor(T.uz(1), uzMin, uzMax, True), getColor(T.uz(2), uzMin, uzMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.uz(0) + T.uz(1) + T.uz(2)) / 3), uzMin, uzMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_WATER_U Then
@@ -230,59 +236,65 @@ Public Class FEM_Plotter
                 ' Only triangles that took part in the water range are filled, so colours stay
                 ' within PressureMin..PressureMax.
                 If T.activeWater Then
-                    Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                    Dim colors() As System.Drawing.Color = {getColor(T.Pressure(0), PressureMin, PressureMax, True), getColor(T.Pressure(1), PressureMin, PressureMax, True), getColor(T.Pressure(2), PressureMin, PressureMax, True)}
-                    pthGrBrush.CenterColor = CType(getColor(((T.Pressure(0) + T.Pressure(1) + T.Pressure(2)) / 3), PressureMin, PressureMax, True), System.Drawing.Color)
-                    pthGrBrush.SurroundColors = colors
-                    g.FillPath(pthGrBrush, D2)
+                    Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                        Dim colors() As System.Drawing.Color = {getColor(T.Pressure(0), PressureMin, PressureMax, True), getColor(T.Pressure(1), PressureMin, PressureMax, True), getColor(T.Pressure(2), PressureMin, PressureMax, True)}
+                        pthGrBrush.CenterColor = CType(getColor(((T.Pressure(0) + T.Pressure(1) + T.Pressure(2)) / 3), PressureMin, PressureMax, True), System.Drawing.Color)
+                        pthGrBrush.SurroundColors = colors
+                        g.FillPath(pthGrBrush, D2)
+                    End Using
                 End If
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_WATER_H Then
             Try
                 If T.activeWater Then
-                    Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                    Dim colors() As System.Drawing.Color = {getColor(T.Head(0), HeadMin, HeadMax, True), getColor(T.Head(1), HeadMin, HeadMax, True), getColor(T.Head(2), HeadMin, HeadMax, True)}
-                    pthGrBrush.CenterColor = CType(getColor(((T.Head(0) + T.Head(1) + T.Head(2)) / 3), HeadMin, HeadMax, True), System.Drawing.Color)
-                    pthGrBrush.SurroundColors = colors
-                    g.FillPath(pthGrBrush, D2)
+                    Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                        Dim colors() As System.Drawing.Color = {getColor(T.Head(0), HeadMin, HeadMax, True), getColor(T.Head(1), HeadMin, HeadMax, True), getColor(T.Head(2), HeadMin, HeadMax, True)}
+                        pthGrBrush.CenterColor = CType(getColor(((T.Head(0) + T.Head(1) + T.Head(2)) / 3), HeadMin, HeadMax, True), System.Drawing.Color)
+                        pthGrBrush.SurroundColors = colors
+                        g.FillPath(pthGrBrush, D2)
+                    End Using
                 End If
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_SIGMAZZ_TOT Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.Szztot(0), SzztotMin, SzztotMax, True), getColor(T.Szztot(1), SzztotMin, SzztotMax, True), getColor(T.Szztot(2), SzztotMin, SzztotMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.Szztot(0) + T.Szztot(1) + T.Szztot(2)) / 3), SzztotMin, SzztotMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.Szztot(0), SzztotMin, SzztotMax, True), getColor(T.Szztot(1), SzztotMin, SzztotMax, True), getColor(T.Szztot(2), SzztotMin, SzztotMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.Szztot(0) + T.Szztot(1) + T.Szztot(2)) / 3), SzztotMin, SzztotMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_Qx Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.qx(0), qxMin, qxMax, True), getColor(T.qx(1), qxMin, qxMax, True), getColor(T.qx(2), qxMin, qxMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.qx(0) + T.qx(1) + T.qx(2)) / 3), qxMin, qxMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.qx(0), qxMin, qxMax, True), getColor(T.qx(1), qxMin, qxMax, True), getColor(T.qx(2), qxMin, qxMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.qx(0) + T.qx(1) + T.qx(2)) / 3), qxMin, qxMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_Qy Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.qy(0), qyMin, qyMax, True), getColor(T.qy(1), qyMin, qyMax, True), getColor(T.qy(2), qyMin, qyMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.qy(0) + T.qy(1) + T.qy(2)) / 3), qyMin, qyMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.qy(0), qyMin, qyMax, True), getColor(T.qy(1), qyMin, qyMax, True), getColor(T.qy(2), qyMin, qyMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.qy(0) + T.qy(1) + T.qy(2)) / 3), qyMin, qyMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_Qabs Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.qabs(0), qabsMin, qabsMax, True), getColor(T.qabs(1), qabsMin, qabsMax, True), getColor(T.qabs(2), qabsMin, qabsMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.qabs(0) + T.qabs(1) + T.qabs(2)) / 3), qabsMin, qabsMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.qabs(0), qabsMin, qabsMax, True), getColor(T.qabs(1), qabsMin, qabsMax, True), getColor(T.qabs(2), qabsMin, qabsMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.qabs(0) + T.qabs(1) + T.qabs(2)) / 3), qabsMin, qabsMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         ElseIf RESULT_VISIBLE = RES_DEFORMATION Then
@@ -330,11 +342,12 @@ Public Class FEM_Plotter
             End If
         ElseIf RESULT_VISIBLE = RES_WATER_EXCESPOREPRESSURE Then
             Try
-                Dim pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
-                Dim colors() As System.Drawing.Color = {getColor(T.Pexces(0), PexcesMin, PexcesMax, True), getColor(T.Pexces(1), PexcesMin, PexcesMax, True), getColor(T.Pexces(2), PexcesMin, PexcesMax, True)}
-                pthGrBrush.CenterColor = CType(getColor(((T.Pexces(0) + T.Pexces(1) + T.Pexces(2)) / 3), PexcesMin, PexcesMax, True), System.Drawing.Color)
-                pthGrBrush.SurroundColors = colors
-                g.FillPath(pthGrBrush, D2)
+                Using pthGrBrush As New System.Drawing.Drawing2D.PathGradientBrush(D2)
+                    Dim colors() As System.Drawing.Color = {getColor(T.Pexces(0), PexcesMin, PexcesMax, True), getColor(T.Pexces(1), PexcesMin, PexcesMax, True), getColor(T.Pexces(2), PexcesMin, PexcesMax, True)}
+                    pthGrBrush.CenterColor = CType(getColor(((T.Pexces(0) + T.Pexces(1) + T.Pexces(2)) / 3), PexcesMin, PexcesMax, True), System.Drawing.Color)
+                    pthGrBrush.SurroundColors = colors
+                    g.FillPath(pthGrBrush, D2)
+                End Using
             Catch ex As Exception
             End Try
         End If
@@ -347,6 +360,9 @@ Public Class FEM_Plotter
                 Dim ft As New System.Drawing.Font("Arial", 8)
                 Dim myBrush2 As New System.Drawing.SolidBrush(System.Drawing.Color.SlateGray)
                 g.DrawString(T.triangleid, ft, myBrush2, TriangleCenter.X, TriangleCenter.Y - 5)
+                myBrush.Dispose()
+                ft.Dispose()
+                myBrush2.Dispose()
             End If
             If NODEIDS_VISIBLE Then
                 Dim myBrush As New System.Drawing.SolidBrush(System.Drawing.Color.DarkGreen)
@@ -360,6 +376,9 @@ Public Class FEM_Plotter
                 g.DrawString(T.idl, ft, myBrush2, (pt(0).X + pt(1).X) / 2, (pt(0).Y + pt(1).Y) / 2 + 5)
                 g.DrawString(T.idm, ft, myBrush2, (pt(1).X + pt(2).X) / 2, (pt(1).Y + pt(2).Y) / 2 + 5)
                 g.DrawString(T.idn, ft, myBrush2, (pt(0).X + pt(2).X) / 2, (pt(2).Y + pt(0).Y) / 2 + 5)
+                myBrush.Dispose()
+                ft.Dispose()
+                myBrush2.Dispose()
 
             End If
         End If
@@ -462,6 +481,8 @@ Public Class FEM_Plotter
 
             End If
         End If
+        D2.Dispose()
+        mypath1.Dispose()
 
     End Sub
 
@@ -603,8 +624,6 @@ Public Class FEM_Plotter
             myyp = a * x1 + c
             ' A vertical edge keeps the point only if it lies within the edge's y range.
             If Math.Round(myyp, 8) >= Math.Round(Math.Min(y1, y2), 8) And Math.Round(myyp, 8) <= Math.Round(Math.Max(y1, y2), 8) Then
-                xi.Add(myxp)
-                yi.Add(myyp)
                 checkaddonlynewXY(xi, yi, myxp, myyp)
             End If
         Else
@@ -635,7 +654,7 @@ Public Class FEM_Plotter
                     myxp = (myintercFullLine - c) / (a - mypendFullLine)
                     myyp = a * (myintercFullLine - c) / (a - mypendFullLine) + c
                     ' The crossing is kept only if its x lies within the edge's x range.
-                    If Math.Round(myxp, 8) >= Math.Round(Math.Min(x1, x2), 8) And myxp <= Math.Round(Math.Max(x1, x2), 8) Then
+                    If Math.Round(myxp, 8) >= Math.Round(Math.Min(x1, x2), 8) And Math.Round(myxp, 8) <= Math.Round(Math.Max(x1, x2), 8) Then
 
                         checkaddonlynewXY(xi, yi, myxp, myyp)
 
@@ -751,6 +770,8 @@ Public Class FEM_Plotter
         D3.AddLines(pt)
         Dim myPen2 As New Drawing.Pen(Drawing.Color.LightGray, 4)
         g.DrawPath(myPen2, D3)
+        myPen2.Dispose()
+        D3.Dispose()
     End Sub
 
     ''' <summary>
@@ -951,6 +972,7 @@ End Function
 Friend Sub plotSectionResults(X As List(Of Double), Y As List(Of Double), c As Integer, ByRef g As System.Drawing.Graphics, ByRef MyG As GraphSetting, ByRef Xo As Integer, ByRef Yo As Integer)
 
     Dim vet As New List(Of Double)
+    Dim xs As New List(Of Double), ys As New List(Of Double)
     For IX As Integer = 0 To X.Count - 1
         For IT As Integer = 0 To TriangleList.Count - 1
             If TriangleList(IT).active = False Then Continue For
@@ -973,6 +995,10 @@ Friend Sub plotSectionResults(X As List(Of Double), Y As List(Of Double), c As I
                 ElseIf c = 4 Then
                     vet.Add(pressureP + SzzP)
                 End If
+                If vet.Count > xs.Count Then
+                    xs.Add(X(IX))
+                    ys.Add(Y(IX))
+                End If
                 Exit For
             End If
         Next IT
@@ -986,6 +1012,7 @@ Friend Sub plotSectionResults(X As List(Of Double), Y As List(Of Double), c As I
         ValMax = Math.Max(Math.Abs(vet(I)), ValMax)
     Next I
     If ValMax = 0 Then Exit Sub
+    X = xs : Y = ys
 
 
     If c = 0 Then
