@@ -757,8 +757,8 @@ Public Class FEwall
                     If BaseWallNodes(k - 1).y >= sTGROd_y And BaseWallNodes(k).y >= sTGROd_y Then
                         Dim sig_wnI As Object = rho_go * (WT_y - BaseWallNodes(k - 1).y) 'new snI sign inverted 21.4.2015
                         Dim sig_wnF As Object = rho_go * (WT_y - BaseWallNodes(k).y)
-                        ' In this branch left-side values are written with the sign as computed.
-                        outputfile.writeline("trapezoidload " & Elements(k - 1).eleid & " " & sig_wnI & " " & sig_wnF & " " & 0 & " " & 0)
+                        ' In this branch left-side values are written negated.
+                        outputfile.writeline("trapezoidload " & Elements(k - 1).eleid & " " & -sig_wnI & " " & -sig_wnF & " " & 0 & " " & 0)
                     End If
                 End If
             Next
@@ -768,7 +768,7 @@ Public Class FEwall
                         If CType(wallelements(j), FEWallElement).wallNodes(k - 1).y >= sTGROd_y And CType(wallelements(j), FEWallElement).wallNodes(k).y >= sTGROd_y Then
                             Dim sig_wnI As Object = rho_go * (WT_y - CType(wallelements(j), FEWallElement).wallNodes(k - 1).y) 'new snI sign inverted 21.4.2015
                             Dim sig_wnF As Object = rho_go * (WT_y - CType(wallelements(j), FEWallElement).wallNodes(k).y)
-                            outputfile.writeline("trapezoidload " & CType(wallelements(j), FEWallElement).Elements(k - 1).eleid & " " & sig_wnI & " " & sig_wnF & " " & 0 & " " & 0)
+                            outputfile.writeline("trapezoidload " & CType(wallelements(j), FEWallElement).Elements(k - 1).eleid & " " & -sig_wnI & " " & -sig_wnF & " " & 0 & " " & 0)
                         End If
                     End If
                 Next
@@ -858,9 +858,9 @@ Public Class FEwall
                 If wallNodes(k - 1).y <= WT_y Then 'both nodes pre aquifer level
                     Dim sig_wnI = rho_go * (WT_y - wallNodes(k - 1).y)
                     Dim sig_wnF = rho_go * (WT_y - wallNodes(k).y)
-                    ' Plain mode: left side keeps the computed sign; the right side below is
-                    ' negated.
-                    outputfile.writeline("trapezoidload " & Elements(k - 1).eleid & " " & sig_wnI & " " & sig_wnF & " " & 0 & " " & 0)
+                    ' Plain mode: left side is negated; the right side below keeps the
+                    ' computed sign.
+                    outputfile.writeline("trapezoidload " & Elements(k - 1).eleid & " " & -sig_wnI & " " & -sig_wnF & " " & 0 & " " & 0)
                 End If
             Next
 
@@ -870,7 +870,7 @@ Public Class FEwall
                 If wallNodes(k - 1).y <= WT_y Then 'both nodes pre aquifer level
                     Dim sig_wnI = rho_go * (WT_y - wallNodes(k - 1).y)
                     Dim sig_wnF = rho_go * (WT_y - wallNodes(k).y)
-                    outputfile.writeline("trapezoidload " & Elements(k - 1).eleid & " " & -sig_wnI & " " & -sig_wnF & " " & 0 & " " & 0) 'record pressure segment in dxa file
+                    outputfile.writeline("trapezoidload " & Elements(k - 1).eleid & " " & sig_wnI & " " & sig_wnF & " " & 0 & " " & 0) 'record pressure segment in dxa file
                 End If
             Next
 
@@ -1096,7 +1096,7 @@ Public Class FEwall
                 If str(1) <> "deactivate" Then
                 End If
             Next
-            For k = 0 To contactElementsLeft.Count - 1
+            For k = 0 To contactElementsRight.Count - 1
                 str = sr.ReadLine.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
                 If str(1) <> "deactivate" Then
                 End If
