@@ -85,7 +85,7 @@ Public Class FRM_3DPerimeters
                     Try
                         DGR.Item(0, n).Value = "F: " & P3.NODES(WP.N1(n)).Name
                     Catch ex As Exception
-                        DGR.Item(0, n).Value = "V: " & P3.NODES(0).Name
+                        DGR.Item(0, n).Value = "F: " & P3.NODES(0).Name
                     End Try
                 Else
                     Try
@@ -122,7 +122,11 @@ Public Class FRM_3DPerimeters
     Private Sub GetMyVALS(ByRef P As List(Of MOD_Perimeters3D.Perimeter3D))
         Dim P1 As MOD_Perimeters3D.Perimeter3D
         '----------------------------------------------------
-        P.Clear()
+        If P Is Nothing Then
+            P = New List(Of MOD_Perimeters3D.Perimeter3D)
+        Else
+            P.Clear()
+        End If
 
         For Each P1 In P3D
             P.Add(P1.Clone)
@@ -299,7 +303,7 @@ Public Class FRM_3DPerimeters
                     ' A name matching no node stays at fixed node 0, since ReDim leaves IsVAR
                     ' False.
                     nN = 0
-                    For N2 = 0 To Project3D.NODES.GetUpperBound(0)
+                    For N2 = 0 To If(Project3D.NODES Is Nothing, -1, Project3D.NODES.GetUpperBound(0))
                         If sName = "F: " & Project3D.NODES(N2).Name Then
                             nN = N2
                             P3D(nP).IsVAR(n) = False
@@ -307,7 +311,7 @@ Public Class FRM_3DPerimeters
                         End If
                     Next
 
-                    For N2 = 0 To Project3D.NODES_VAR.GetUpperBound(0)
+                    For N2 = 0 To If(Project3D.NODES_VAR Is Nothing, -1, Project3D.NODES_VAR.GetUpperBound(0))
                         If sName = "V: " & Project3D.NODES_VAR(N2).Name Then
                             nN = N2
                             P3D(nP).IsVAR(n) = True
