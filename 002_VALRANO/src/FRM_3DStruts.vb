@@ -302,9 +302,12 @@ Public Class FRM_3DStruts
             GRB_Mult.Enabled = True
         End If
 
-        ' Restores the value read on entry, after the radio handlers may have cleared it.
-        CHK_GenMult.Checked = TempBool
-        S.GenMultiple = TempBool
+        ' Restores the value read on entry, after the radio handlers may have cleared it, unless
+        ' an end is a general node.
+        If S.UseWaleN1 = True And S.UseWaleN2 = True Then
+            CHK_GenMult.Checked = TempBool
+            S.GenMultiple = TempBool
+        End If
 
         CHK_userAct.Checked = S.UserActive
 
@@ -540,7 +543,7 @@ Public Class FRM_3DStruts
                 GRB_Mult.Enabled = True
             Else
                 GRB_Mult.Enabled = False
-                STR3D(SEC).GenMultiple = False
+                If SEC >= 0 Then STR3D(SEC).GenMultiple = False
                 CHK_GenMult.Checked = False
             End If
         End If
@@ -1468,14 +1471,14 @@ Public Class FRM_3DStruts
                 Dim Retval As Boolean
 
                 Dim Sects As New List(Of Object)
-                For Each Tsec As TimberSection In MOD_3D_Project.Project3D.TimberWalerSections
+                For Each Tsec As TimberSection In MOD_3D_Project.Project3D.TimberStrutSections
                     Sects.Add(Tsec)
                 Next
                 Dim TM As New FRM_TimberSection(Sects, "Timber struts")
                 If TM.GetVals Then
 
                     If TM.GetVals Then
-                        TimberSection.PassFromObjectToList(Sects, MOD_3D_Project.Project3D.TimberWalerSections)
+                        TimberSection.PassFromObjectToList(Sects, MOD_3D_Project.Project3D.TimberStrutSections)
                     End If
 
                     CBX_SEC.Items.Clear()
@@ -1740,6 +1743,7 @@ Public Class FRM_3DStruts
     Private Sub CBX_StrutType_Value(sender As System.Object, e As System.EventArgs) Handles CBX_StrutType.Validated, CBX_StrutType.SelectionChangeCommitted
         Dim i As Integer, lngth As Integer
         i = LST_Struts.SelectedIndex
+        If i < 0 Then Exit Sub
         lngth = STR3D(i).StrutSectionType
         STR3D(i).StrutSectionType = CBX_StrutType.SelectedIndex
         Update_SECLIST(CBX_StrutType.SelectedIndex)
