@@ -122,6 +122,9 @@ Public Class FRM_3dWallSegment
                     Project3D.WaleSegments.RemoveAt(tempWS(k))
                 Next
             End If
+            For k As Integer = Project3D.Anchors3D.Count - 1 To tempInitCountAnch3d Step -1
+                Project3D.Anchors3D.RemoveAt(k)
+            Next
         End If
     End Sub
     ''' <summary>
@@ -263,6 +266,10 @@ Public Class FRM_3dWallSegment
     ''' constructor.
     ''' </summary>
     Private Sub BTNOk_Click(sender As Object, e As EventArgs) Handles BTNOk.Click
+        If Not (IsNumeric(TXT_ArchCenter.Text) AndAlso IsNumeric(TXT_ArchCorner.Text) AndAlso IsNumeric(TXT_Arch_aLbyH.Text)) Then
+            MessageBox.Show("Please enter numeric arching values.")
+            Exit Sub
+        End If
         GetVals = True
         Me.Hide()
 
@@ -348,6 +355,12 @@ Public Class FRM_3dWallSegment
                                                 , , MyFont10, False, Nothing, False, Project3D)
         Catch ex As Exception
 
+        Finally
+            gfx.Dispose()
+            BP.Dispose()
+            MyFont8.Dispose()
+            MyFont10.Dispose()
+            MyFont12.Dispose()
         End Try
     End Sub
 
@@ -432,6 +445,7 @@ Public Class FRM_3dWallSegment
     Private Sub BTNWallItems_Click(sender As Object, e As EventArgs) Handles BTNWallItems.Click
         Dim DSindex As Integer = Me.CBX_DS.SelectedIndex
         Dim WIndx As Integer = Me.CBX_WI.SelectedIndex
+        If DSindex < 0 OrElse WIndx < 0 Then Exit Sub
         Dim WallSecIndx As Integer = Project3D.DesignSections(DSindex).MyWallIndex(WIndx)
         Dim Wid As Integer = Project3D.WallSections(WallSecIndx).ID
 
