@@ -303,7 +303,8 @@ Partial Public Class FRM_ConcreteSectionsOld
 
             Case 0 ' Δοκός
 
-                Dim SecCount As Integer
+                Dim SecCount = Sections_Beams.GetUpperBound(0)
+                ReDim MyC1(SecCount)
                 For i = 0 To SecCount
                     MyC1(i) = New ConcreteSection(0)
                     CopySections(Sections_Beams(i), MyC1(i))
@@ -547,11 +548,11 @@ Partial Public Class FRM_ConcreteSectionsOld
 
         TXT_D.Text = W1.H
         TXT_Afix.Text = W1.A
-        ' Top, bottom and general cover all show the first top bar set's cover.
+        ' Top and general cover show the first top bar set's cover; bottom cover shows the first bottom bar set's cover.
         TXT_C.Text = W1.RStop(0).C
 
         TXT_Ctop.Text = W1.RStop(0).C
-        TXT_Cbot.Text = W1.RStop(0).C
+        TXT_Cbot.Text = W1.RSbot(0).C
 
         '' Column Reinfrocement
         TXT_R.Text = W1.H
