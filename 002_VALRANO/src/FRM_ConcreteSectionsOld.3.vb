@@ -213,7 +213,7 @@ Partial Public Class FRM_ConcreteSectionsOld
         idx = LST_ConcreteSections.SelectedIndex
         ' Deleting is allowed only when more than one section exists, so at least one always
         ' remains.
-        If Last > 0 Then
+        If Last > 0 AndAlso idx >= 0 Then
             For J = idx To Last - 1
                 MyC1(J + 1).Copy(MyC1(J))
             Next J
@@ -265,8 +265,8 @@ Partial Public Class FRM_ConcreteSectionsOld
             Throw New System.Exception("Enter a numeric value")
         End If
         If Not erro Then
-            ' CLng rounds to a whole number before the sign test.
-            Dim Value As Long = CLng(tb.Text)
+            ' CDbl keeps the fraction, so a small negative such as -0.4 fails the sign test.
+            Dim Value As Double = CDbl(tb.Text)
             If Value < 0 Then
                 Throw New System.Exception("Enter a positive value")
             End If
@@ -348,7 +348,7 @@ Partial Public Class FRM_ConcreteSectionsOld
             ErrorProvider1.SetError(sender, ex.Message)
         End Try
     End Sub
-    Private Sub TXT_Bf_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TXT_Bw.Validated
+    Private Sub TXT_Bf_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TXT_Bf.Validated
         Me.ErrorProvider1.SetError(sender, "")
         ResetDetailedSection(Me.LST_ConcreteSections.SelectedIndex)
 
@@ -461,7 +461,7 @@ Partial Public Class FRM_ConcreteSectionsOld
         MyC1(LST_ConcreteSections.SelectedIndex).RebarMatIndex = CBX_RebarMat.SelectedIndex
         CBX_fyRebar.Text = CStr(Project3D.RebarSteel(MyC1(LST_ConcreteSections.SelectedIndex).RebarMatIndex).Fb)
     End Sub
-    Private Sub CBX_RBot_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_Rtop.Validated
+    Private Sub CBX_RBot_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CBX_Rbot.Validated
         Me.ErrorProvider1.SetError(sender, "")
         Dim RText As String = sender.text
         Dim I As Integer = LST_ConcreteSections.SelectedIndex
@@ -472,6 +472,8 @@ Partial Public Class FRM_ConcreteSectionsOld
             ' GeneralInfo.RoundA decimals. For example, 4 bars of 3.14 give 12.56.
             MyC1(I).RSbot(0).Ast = Math.Round(MyC1(I).RSbot(0).N * MyC1(I).RSbot(0).R.Ast, GeneralInfo.RoundA)
         Catch ex As Exception
+            ErrorProvider1.SetError(sender, ex.Message)
+            Exit Sub
         End Try
         Me.ResetDetailedSection(Me.LST_ConcreteSections.SelectedIndex)
         Me.Invalidate()
