@@ -142,7 +142,7 @@ Partial Public Class FRM_DrawPlanNew
     End Sub
 
     Private Sub Handle_Optimize_Member(myXcur As Double, myYcur As Double, ByRef P3 As Project3D_Deep)
-        ' Any exception, e.g. an index into an empty detection list, ends the handler with no
+        ' Any exception, e.g. an index into an empty detection list, ends the handler with a
         ' message.
         Try
 
@@ -156,7 +156,7 @@ Partial Public Class FRM_DrawPlanNew
 
             P3.UpdateDetectedItems(TBC_Stages.SelectedIndex, myG, MouseCur, Detections, IsOnAnyWallPerimeter, WaleStruttTag, False)
 
-            If Detections.valDETwales3D IsNot Nothing Then
+            If Detections.valDETwales3D IsNot Nothing AndAlso Detections.valDETwales3D.Count > 0 Then
                 Dim MainIDX As Integer = Detections.valDETwales3D(0)
                 textmsg = textmsg & "Waler section properties will be replaced by optimization."
                 textmsg = textmsg & "Would you like to optimize waler " & P3.WaleSegments(MainIDX).Name & "?"
@@ -179,9 +179,9 @@ Partial Public Class FRM_DrawPlanNew
                     P3.UpdateWaleSectionsInModel()
                 End If
             End If
-            If Detections.valDETstr3D IsNot Nothing Then
+            If Detections.valDETstr3D IsNot Nothing AndAlso Detections.valDETstr3D.Count > 0 Then
                 Dim MainIDX As Integer = Detections.valDETstr3D(0)
-                textmsg = textmsg & "Strut section properties will be replaced by optimization."
+                textmsg = "Strut section properties will be replaced by optimization."
                 textmsg = textmsg & "Would you like to optimize strut " & P3.Struts3D(MainIDX).Name & "?"
                 If MsgBox(textmsg, MsgBoxStyle.YesNo, MyProgName & ":  Warning") = MsgBoxResult.Yes Then
                     Dim Predefined As Integer = 0
@@ -199,7 +199,8 @@ Partial Public Class FRM_DrawPlanNew
 
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            MsgBox("Optimization could not be completed. The model may be partly updated." & vbCrLf & ex.Message, , MyProgName & ":  Warning")
         End Try
 
     End Sub
@@ -259,7 +260,8 @@ Partial Public Class FRM_DrawPlanNew
             Else
 
             End If
-        Catch
+        Catch ex As Exception
+            MsgBox("Split could not be completed. The model may be partly updated." & vbCrLf & ex.Message, , MyProgName & ":  Warning")
         End Try
         ' ClickIs is reset here as well, so it is cleared even after an exception.
         ClickIs = 0
