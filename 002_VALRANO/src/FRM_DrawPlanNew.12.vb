@@ -73,14 +73,14 @@ Partial Public Class FRM_DrawPlanNew
                 Dim wallidx As Integer = Frm.WallIndex
                 Dim Si As Integer = Frm.CBX_StartPT.SelectedIndex
                 Dim Ei As Integer = Frm.CBX_EndPT.SelectedIndex
-                ' These text-to-number conversions run outside the Try below, so non-numeric form
-                ' input throws here and is not caught by the handler further down.
-                Dim El As Double = Frm.TXT_ELexc.Text
+                ' These text-to-number conversions run inside the Try below, so non-numeric form
+                ' input is reported by the handler further down.
+                Dim El As Double
 
                 Dim IndexOption As Integer = Frm.CBX_AnchorGenOptions.SelectedIndex
-                Dim ceilAnchors As Double = Frm.TXT_CantileverMax.Text
-                Dim St_ As Double = Frm.TXT_DSTEP.Text
-                Dim tMAxSupportHeightSpecified As Double = Frm.TXT_SupportVert.Text
+                Dim ceilAnchors As Double
+                Dim St_ As Double
+                Dim tMAxSupportHeightSpecified As Double
                 ' 0 opens the wall wizard, 1 adds a wall perimeter, 2 adds an excavation surface,
                 ' 3 adds wall perimeter, surface and anchors together.
                 If WHichIdx = 0 Then
@@ -128,6 +128,10 @@ Partial Public Class FRM_DrawPlanNew
                 ElseIf WHichIdx = 3 Then
 
                     Try
+                        El = Frm.TXT_ELexc.Text
+                        ceilAnchors = Frm.TXT_CantileverMax.Text
+                        St_ = Frm.TXT_DSTEP.Text
+                        tMAxSupportHeightSpecified = Frm.TXT_SupportVert.Text
                         Dim MinStage As Integer = P3.DesignSections(dsidx).GetNumberOfStages()
                         Dim Maxstage As Integer = TBC_Stages.SelectedIndex
                         Maxstage = Math.Max(Maxstage, 0)
@@ -237,11 +241,11 @@ Partial Public Class FRM_DrawPlanNew
             FRM = New FRM_3dWallSegment(P3.WallPerimeters(PerimeterIdx).SEGS(idx), PerimeterIdx, idx,
                                                                 TBC_Stages.SelectedIndex)
             If FRM.GetVals = True Then
-                For i = c1 + 1 To P3.WallPerimeters(PerimeterIdx).SEGS.Count - 1
-                    With P3.WallPerimeters(PerimeterIdx).SEGS(idx)
-                        .DSindex = P3.WallPerimeters(PerimeterIdx).SEGS(c1).DSindex
-                        .WallIndex = P3.WallPerimeters(PerimeterIdx).SEGS(c1).WallIndex
-                        .UseCustomDS = P3.WallPerimeters(PerimeterIdx).SEGS(c1).UseCustomDS
+                For i = idx + 1 To P3.WallPerimeters(PerimeterIdx).SEGS.Count - 1
+                    With P3.WallPerimeters(PerimeterIdx).SEGS(i)
+                        .DSindex = P3.WallPerimeters(PerimeterIdx).SEGS(idx).DSindex
+                        .WallIndex = P3.WallPerimeters(PerimeterIdx).SEGS(idx).WallIndex
+                        .UseCustomDS = P3.WallPerimeters(PerimeterIdx).SEGS(idx).UseCustomDS
                     End With
                 Next
             End If
@@ -353,6 +357,7 @@ Partial Public Class FRM_DrawPlanNew
 
             Me.Refresh()
         Catch ex As Exception
+            MsgBox(ex.ToString, vbOKOnly, MyProgName & ": Move Coordinates")
         End Try
         ' This is reached after a move or a caught error, but not when the first question is
         ' declined.
