@@ -214,7 +214,7 @@ Partial Public Class FRM_DrawPlanNew
         Dim HitAnWEB As Boolean
         N = P3.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, HitAnWEB, ItemTxt, False)
 
-        If N <> 0 Then
+        If N >= 0 Then
             ' The flag is cleared before anything is toggled, even when nothing picked matches a
             ' block below.
             P3.Frame3DisCalculated = False
@@ -431,7 +431,7 @@ Partial Public Class FRM_DrawPlanNew
         Dim CONNEMSG As String
         ' Connections take precedence. When detection returns a connection list, struts and walers
         ' are not optimized.
-        If Not myD.valConnections Is Nothing Then
+        If Not myD.valConnections Is Nothing AndAlso myD.valConnections.Count > 0 Then
             Dim ConIndx As Integer = myD.valConnections(0)
             Dim resultS As List(Of String) = MOD_SteelConnectionDeep.SteelConnectionDeepCalculator.OptimizeConnection(Project3D.SteelConnections(ConIndx), Project3D)
 
@@ -463,7 +463,7 @@ Partial Public Class FRM_DrawPlanNew
 
             If N = 0 Then
                 Dim MY3Dcalc As New MOD_3DCalculator.Calculator3D
-                If Not myD.valDETstr3D Is Nothing Then
+                If Not myD.valDETstr3D Is Nothing AndAlso myD.valDETstr3D.Count > 0 Then
                     Dim STRindex As Integer = myD.valDETstr3D(0)
 
                     ' An exception from the strut optimization is ignored, so the waler step still
@@ -475,7 +475,7 @@ Partial Public Class FRM_DrawPlanNew
 
                     End Try
                 End If
-                If Not myD.valDETwales3D Is Nothing Then
+                If Not myD.valDETwales3D Is Nothing AndAlso myD.valDETwales3D.Count > 0 Then
                     Dim WALLindex As Integer = myD.valDETwales3D(0)
                     MY3Dcalc.OptimizeWalerFromExistingSections(Project3D.WaleSegments(WALLindex), WALLindex, False, Project3D)
                 End If
@@ -516,13 +516,13 @@ Partial Public Class FRM_DrawPlanNew
                 Dim FILENAME As String = "calc.html"
 
                 ' A strut takes precedence over a wale when both are picked.
-                If Not myD.valDETstr3D Is Nothing Then
+                If Not myD.valDETstr3D Is Nothing AndAlso myD.valDETstr3D.Count > 0 Then
                     Dim upb As Integer = Project3D.Struts3D(myD.valDETstr3D(0)).IsActive.GetUpperBound(0)
                     ' The stage is capped at the strut's last stage, as in
                     ' Handle_Activate_Deactivate.
                     myStg = Math.Min(myStg, upb)
                     Dim myXML As FRM_XMLcalcReview = New FRM_XMLcalcReview(0, Project3D.Struts3D(myD.valDETstr3D(0)).MySupport.MyXML(myStg), foldername, FILENAME)
-                ElseIf Not myD.valDETwales3D Is Nothing Then
+                ElseIf Not myD.valDETwales3D Is Nothing AndAlso myD.valDETwales3D.Count > 0 Then
 
                     Dim upb As Integer = Project3D.WaleSegments(myD.valDETwales3D(0)).IsActive.GetUpperBound(0)
                     myStg = Math.Min(myStg, upb)
