@@ -61,8 +61,9 @@ Partial Public Class FRM_DrawPlanNew
             Project3D.BottomRightPointLatLong.X = GMP.FromLocalToLatLng(GMP.Width, GMP.Height).Lng
             Project3D.BottomRightPointLatLong.Y = GMP.FromLocalToLatLng(GMP.Width, GMP.Height).Lat
 
-            Dim DrawingPen As New Pen(Color.Red, 3)
-            Call DesignSection.DrawSectionsOnPlan(g, myG, DrawingPen, MyXo, MyYo, Project3D.DesignSections)
+            Using DrawingPen As New Pen(Color.Red, 3)
+                Call DesignSection.DrawSectionsOnPlan(g, myG, DrawingPen, MyXo, MyYo, Project3D.DesignSections)
+            End Using
             Call DrawSiteMasterPlan.DrawOnGMAP(g, GMP, MySite, True, myG, MyViewFltrs)
             ' Each graph family has its own Try, so a failure in one family still lets the others
             ' and the selected paths draw.
