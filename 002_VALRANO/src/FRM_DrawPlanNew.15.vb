@@ -53,6 +53,7 @@ Partial Public Class FRM_DrawPlanNew
             UpdateTBCStages()
             ParentForm.Invalidate()
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
@@ -67,6 +68,7 @@ Partial Public Class FRM_DrawPlanNew
             UpdateTBCStages()
             ParentForm.Invalidate()
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
