@@ -98,7 +98,8 @@ Partial Public Class FRM_DrawPlanNew
         ' The whole plan is drawn into an off-screen buffer and shown by the single Render call at
         ' the end, so partial drawing never reaches the screen.
         currentContext = BufferedGraphicsManager.Current
-        Dim myBuffer As BufferedGraphics = currentContext.Allocate(Me.CreateGraphics, _
+        Dim myScreenG As Graphics = Me.CreateGraphics
+        Dim myBuffer As BufferedGraphics = currentContext.Allocate(myScreenG, _
             Me.DisplayRectangle)
         Dim g As Graphics = myBuffer.Graphics
         g.Clear(Color.White)
@@ -116,7 +117,7 @@ Partial Public Class FRM_DrawPlanNew
                               D3_ShowBlackWhite, Project3D.DesignSections(nSectionCur).GetWallSection(0, Project3D), Project3D)
 
             Catch ex As Exception
-
+                System.Diagnostics.Trace.WriteLine(ex.ToString())
             End Try
         Else
             ' On the first project-plan draw only, the scale is fitted to the perimeters and the
@@ -139,18 +140,21 @@ Partial Public Class FRM_DrawPlanNew
                             Project3D.D3_CurrentLevel, False, DrawMyResults, D3_ShowBlackWhite, Show_Assumptions, _
                             Project3D_Deep.Show_3D_StructuralSections, SoilStatPlanView, Project3D, Width, Height)
 
-                Dim mypen1 As Pen = New Pen(Color.Red, 3)
-                Call DesignSection.DrawSectionsOnPlan(g, myG, mypen1, MyXo, MyYo, Project3D.DesignSections)
+                Using mypen1 As Pen = New Pen(Color.Red, 3)
+                    Call DesignSection.DrawSectionsOnPlan(g, myG, mypen1, MyXo, MyYo, Project3D.DesignSections)
+                End Using
                 Call DrawSelectedPaths_plan(g, Color.Cyan, Project3D)
 
             Catch ex As Exception
-
+                System.Diagnostics.Trace.WriteLine(ex.ToString())
             End Try
         End If
         ' Temporary items are drawn after the plan so they appear on top, and before Render so
         ' they are included.
         Call DrawTemporaryItems(g, Project3D.DesignSections(nSectionCur), iStage, myG, MyXo, MyYo, 1, 1, Project3D)
         myBuffer.Render()
+        myBuffer.Dispose()
+        myScreenG.Dispose()
     End Sub
 
     Private Sub TLB_Zoom_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
