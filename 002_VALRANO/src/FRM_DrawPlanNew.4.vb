@@ -88,6 +88,7 @@ Partial Public Class FRM_DrawPlanNew
             If DeepCommandManager.IsActive("PushAddFooting") Then
 
 
+                Dim nFootingsBefore As Integer = .Footings.Count
                 Try
                     .Footings.Add(New Footing(True))
                     ' Add appends, so the new footing is the last entry.
@@ -102,10 +103,12 @@ Partial Public Class FRM_DrawPlanNew
                     .Footings(dex).Y = Y
 
                     Dim frm As New FRM_Footing(0, dex, .DesignSections(nSectionCur).MyInfo.UnitSystem, .DesignSections(nSectionCur).StageCur, False, -1, -1, -1, nSectionCur)
-                    ' Reached only if every step above succeeded. On an exception the empty catch
+                    ' Reached only if every step above succeeded. On an exception the catch
                     ' leaves the command active.
                     DeepCommandManager.ResetAllCommand()
                 Catch ex As Exception
+                    If .Footings.Count > nFootingsBefore Then .Footings.RemoveAt(.Footings.Count - 1)
+                    MsgBox(ex.Message, MsgBoxStyle.Critical, MyProgName & ": Add Footing")
                 End Try
 
 
@@ -656,10 +659,12 @@ Partial Public Class FRM_DrawPlanNew
                                 Dim generic_input_interval As New FRM_GenericInput("Interval for generating 2D design sections", "Interval (" & MOD_3D_Project.Project3D.GeneralInfo.UnitL & ")", section_interval)
                                 generic_input_interval.ShowDialog()
                                 Dim interval As Double = generic_input_interval.getValue
+                                generic_input_interval.Dispose()
 
                                 Dim generic_input_sectionwidth As New FRM_GenericInput("Model width", "Interval (" & MOD_3D_Project.Project3D.GeneralInfo.UnitL & ")", section_width)
                                 generic_input_sectionwidth.ShowDialog()
                                 Dim sectionwidth As Double = generic_input_sectionwidth.getValue
+                                generic_input_sectionwidth.Dispose()
 
                                 Dim IsTunnelGenerated As Boolean = False
                                 ' TUN stays a new empty instance unless the wizard returns one.
@@ -680,6 +685,7 @@ Partial Public Class FRM_DrawPlanNew
                                         TUN = frmTunnel.tunnelinstanceref
 
                                     End If
+                                    frmTunnel.Dispose()
 
                                 End If
 
