@@ -31,6 +31,7 @@ Partial Public Class FRM_DrawPlanNew
                     Project3D.Buildings(SEL_N) _
                         _
                         .Foot(SEL_i, Sel_j).IsActive(Project3D.DesignSections(nSectionCur).StageCur) = True
+                    Project3D.Buildings(SEL_N).ShortVersion = False
                 Catch ex As Exception
 
                 End Try
@@ -145,10 +146,11 @@ Partial Public Class FRM_DrawPlanNew
             End With
             ' Passing True keeps the image on the clipboard after the application exits.
             Clipboard.SetDataObject(bmp, True)
-            graph_X.Dispose()
-            bmp.Dispose()
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            graph_X.Dispose()
+            bmp.Dispose()
         End Try
     End Sub
 
@@ -331,15 +333,19 @@ FINISH:
         Dim img As New Bitmap(75, 75)
         Dim g2 As Graphics = Graphics.FromImage(img)
         g2.Clear(Color.White)
-        g2.FillEllipse(New SolidBrush(Color.Red), 0, 0, img.Width, img.Width)
-        g2.DrawLine(New Pen(Color.White), 0, 0, img.Width, img.Width)
-        g2.DrawLine(New Pen(Color.White), img.Width, 0, 0, img.Width)
+        Using br As New SolidBrush(Color.Red), pn As New Pen(Color.White)
+            g2.FillEllipse(br, 0, 0, img.Width, img.Width)
+            g2.DrawLine(pn, 0, 0, img.Width, img.Width)
+            g2.DrawLine(pn, img.Width, 0, 0, img.Width)
+        End Using
         g2.Dispose()
         Dim ImageAttributes As New System.Drawing.Imaging.ImageAttributes()
         ImageAttributes.SetColorKey(Color.White, Color.White)
         Dim rt As New Rectangle(0, 0, img.Width, img.Height)
         g1.DrawImage(img, rt, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, _
          ImageAttributes)
+        ImageAttributes.Dispose()
+        img.Dispose()
     End Sub
 
     ''' <summary>
@@ -399,9 +405,10 @@ FINISH:
             DrawPlanTempWaleSeg(g, MyG, ClickIs, P3)
         ElseIf DeepCommandManager.IsActive("PushDrawPerimeter3D") Or DeepCommandManager.IsActive("PushAddTunnel3D") Or DeepCommandManager.IsActive("PushDrawWallSegment3D") Or DeepCommandManager.IsActive("PushDraw2DDesignsSection") Or DeepCommandManager.IsActive("PushMovePlan") Or DeepCommandManager.IsActive("PushDrawCrossSection") Or DeepCommandManager.IsActive("PushDrawEmbankmentAlignment") Then
             If ClickIs > 0 And tempLineIsVisible Then
-                Dim newPen As New Pen(Color.Red, 2)
-                newPen.DashStyle = Drawing2D.DashStyle.Dash
-                tempLINE.Draw(g, MyXo, MyYo, MyG, newPen)
+                Using newPen As New Pen(Color.Red, 2)
+                    newPen.DashStyle = Drawing2D.DashStyle.Dash
+                    tempLINE.Draw(g, MyXo, MyYo, MyG, newPen)
+                End Using
             End If
         ElseIf DeepCommandManager.IsActive("PushDrawSubwayAllignment") Or DeepCommandManager.IsActive("PushDrawUtilityAllignment") Then
             If ClickIs > 0 And tempSubwayLineIsVisible Then
@@ -423,9 +430,10 @@ FINISH:
                 ' also runs when Draw throws.
                 TempSubwayLine.AddPoint(mynode, alignmenttype)
                 Try
-                    Dim newPen As New Pen(Color.Red, 2)
-                    newPen.DashStyle = Drawing2D.DashStyle.Dash
-                    TempSubwayLine.Draw(g, MyG, newPen, selectedpoint, MyXo, MyYo)
+                    Using newPen As New Pen(Color.Red, 2)
+                        newPen.DashStyle = Drawing2D.DashStyle.Dash
+                        TempSubwayLine.Draw(g, MyG, newPen, selectedpoint, MyXo, MyYo)
+                    End Using
                 Catch ex As Exception
 
                 End Try
@@ -448,9 +456,10 @@ FINISH:
         ElseIf IsGMAP Then
             If DeepCommandManager.IsActive("PushDrawMapRegion") Then
                 If ClickIs > 0 And tempLineIsVisible Then
-                    Dim newPen As New Pen(Color.Red, 2)
-                    newPen.DashStyle = Drawing2D.DashStyle.Dash
-                    tempLINE.Draw(g, MyXo, MyYo, MyG, newPen)
+                    Using newPen As New Pen(Color.Red, 2)
+                        newPen.DashStyle = Drawing2D.DashStyle.Dash
+                        tempLINE.Draw(g, MyXo, MyYo, MyG, newPen)
+                    End Using
                 End If
             End If
         End If
