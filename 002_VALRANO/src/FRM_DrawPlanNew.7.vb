@@ -124,6 +124,7 @@ Partial Public Class FRM_DrawPlanNew
                         DrawPlan_ConcreteBeam(g, P3.WaleSections(MyWale).SL, MyXo, MyYo, MyG, SCLP, SCL, PointA, PointB, 90, 0, False, 0, 0, myStringPath, Brushes.Crimson)
 
                 End Select
+                myStringPath.Dispose()
                 '----------
             Case 1
                 Dim TempYn As Integer = 0
@@ -246,6 +247,7 @@ Partial Public Class FRM_DrawPlanNew
                 For MyP = 0 To nstr
                     DrawPlan_Beam(g, P3.Struts(MyWale).BM, MyXo, MyYo, MyG, SCLP, SCL, StrutPtsWale(MyP), StrutPtsWP(MyP), 90, 0, False, 0, 0, myStringPath, Brushes.Crimson, True)
                 Next
+                myStringPath.Dispose()
 
         End Select
     End Sub
