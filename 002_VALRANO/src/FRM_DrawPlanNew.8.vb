@@ -505,15 +505,24 @@ ShowDetectedText:
                     If Stn.MyDetect.IsSelected Then g.DrawPath(MyPen, Stn.MyDetect.GRP)
                 Next
             Next
+            P.Dispose()
 
         End If
         If Project3D.UtilityLines.Count > 0 Then
             Dim P As New Pen(Color.Blue, 3)
             P.DashStyle = DashStyle.Solid
-            For i = 0 To Project3D.BasementWalls.Count - 1
-                If Project3D.BasementWalls(i).MyDetect.IsSelected Then Project3D.BasementWalls(i).MyDetect.Draw(g, Color.Blue)
+            For i = 0 To Project3D.UtilityLines.Count - 1
+                If Project3D.UtilityLines(i).MyDetect.IsSelected Then
+                    Project3D.UtilityLines(i).Draw(g, myG, P, selectedpoint, MyXo, MyYo)
+                    g.DrawPath(MyPen, Project3D.UtilityLines(i).MyDetect.GRP)
+                End If
             Next
+            P.Dispose()
         End If
+        For i = 0 To Project3D.BasementWalls.Count - 1
+            If Project3D.BasementWalls(i).MyDetect.IsSelected Then Project3D.BasementWalls(i).MyDetect.Draw(g, Color.Blue)
+        Next
+        MyPen.Dispose()
 
     End Function
 
