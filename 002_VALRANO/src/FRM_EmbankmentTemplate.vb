@@ -107,10 +107,10 @@ Public Class FRM_EmbankmentTemplate
             UpdateWallList(CBX_WallSection, Project3D.WallSections)
             Dim N As Integer = Project3D.WallSections.GetUpperBound(0)
 
-            ' If the upper bound exceeds the old selection, the last section is selected. Old
-            ' index 2 with upper bound 4 selects 4. Otherwise the first is selected.
-            If N > TempWallIndex Then
-                CBX_WallSection.SelectedIndex = N
+            ' If the old selection is still within the upper bound, it stays selected. Old
+            ' index 2 with upper bound 4 selects 2. Otherwise the first is selected.
+            If N >= TempWallIndex Then
+                CBX_WallSection.SelectedIndex = TempWallIndex
             Else
                 CBX_WallSection.SelectedIndex = 0
             End If
