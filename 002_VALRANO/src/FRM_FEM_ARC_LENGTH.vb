@@ -127,6 +127,14 @@ Public Class FRM_FEM_ARC_LENGTH
     End Sub
 
     Private Sub BTNOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNOk.Click
+        For Each tb As TextBox In New TextBox() {TXT_SubstepRelativeTol, TXT_InitialSubstepIncrement, TXT_dynaDt, TXT_dynaN, TXT_consolidationDT}
+            Dim v As Double
+            If Not Double.TryParse(tb.Text, v) Then
+                tb.Focus()
+                tb.SelectAll()
+                Return
+            End If
+        Next
         GetVals = True
         ' Hiding a modal form ends ShowDialog, which lets the constructor read GetVals.
         Me.Hide()
