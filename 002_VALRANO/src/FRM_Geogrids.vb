@@ -68,14 +68,15 @@ Public Class FRM_Geogrids
 
             End Try
 
-            ' The first entry decides the starting picture and panel. ImageList2 image 1 is the
+            ' The selected entry, or the first when none is selected, decides the starting picture and panel. ImageList2 image 1 is the
             ' uniaxial picture and image 0 the SS picture. Panel2 holds the aperture and rib
             ' fields, and Panel3 holds roll weight and junction strength; only one of them is
             ' shown at a time.
             If MySS1 Is Nothing Then
             Else
-                Rbtn_Steel_Grid.Checked = MySS1(0).Is_Unixial
-                If MySS1(0).Is_Unixial Then
+                Dim kFirst As Integer = Math.Max(LST_Geosynthetics.SelectedIndex, 0)
+                If LST_Geosynthetics.SelectedIndex >= 0 Then Rbtn_Steel_Grid.Checked = MySS1(kFirst).Is_Unixial
+                If MySS1(kFirst).Is_Unixial Then
                     PictureBox1.Image = ImageList2.Images(1)
                     Panel2.Visible = False
                     Panel3.Visible = True
@@ -90,7 +91,7 @@ Public Class FRM_Geogrids
             ' which button closed it.
             Me.ShowDialog()
 
-            If GetValues = True Then
+            If GetValues = True AndAlso MySS1 IsNot Nothing Then
                 GetSteelStripValues()
                 ' GeoGrids has already been replaced by the working list at this point.
                 Call UpdateBitmapsNow(.DesignSections, True, 0)
@@ -389,9 +390,10 @@ Public Class FRM_Geogrids
         If MyForm.PassValues Then
             Dim msg As String = "Select YES to replace the current section with the imported section." & vbCrLf
             msg += "Select No to add the imported section as a new section." & vbCrLf
-            Dim kmax As Integer = MySS1.GetUpperBound(0)
+            Dim kmax As Integer = If(MySS1 Is Nothing, -1, MySS1.GetUpperBound(0))
             Dim Response As MsgBoxResult = MsgBox(msg, MsgBoxStyle.YesNo, "Warning: Replace section?")
-            If Response = MsgBoxResult.Yes Then
+            If Response = MsgBoxResult.Yes AndAlso LST_Geosynthetics.SelectedIndex >= 0 Then
+                kmax = LST_Geosynthetics.SelectedIndex
                 MyForm.PassToGeotextile(MySS1(kmax))
                 LST_Geosynthetics.Items(kmax) = MySS1(kmax).Name
             Else
@@ -402,30 +404,30 @@ Public Class FRM_Geogrids
                 MyForm.PassToGeotextile(MySS1(kmax))
                 LST_Geosynthetics.Items.Add(MySS1(kmax).Name)
             End If
-            Rbtn_Steel_Grid.Checked = MySS1(kmax).Is_Unixial
             ' Selecting the row reloads the fields from the imported values.
             LST_Geosynthetics.SelectedIndex = kmax
+            Call UpdateSSform(MySS1(kmax))
+            Rbtn_Steel_Grid.Checked = MySS1(kmax).Is_Unixial
 
         End If
 
     End Sub
     ''' <summary>
     ''' Empty, non-numeric and negative text all throw. The message is shown by the caller's
-    ''' ErrorProvider. Zero passes. CLng rounds before the sign check, so "12.7" is checked as 13,
-    ''' while the text itself is kept unchanged. Sender is late bound, so it needs any control with
+    ''' ErrorProvider. Zero passes. CDbl keeps the fraction, so "-0.4" fails the sign check. Sender is late bound, so it needs any control with
     ''' a Text property.
     ''' </summary>
     Private Sub ValidatePositiveNumber(sender As Object)
         If sender.Text.Length = 0 Then
             Throw New Exception("This is a required field")
         End If
-        Dim Num As Long
+        Dim Num As Double
         Dim sN As String = CStr(sender.Text)
         Dim TextIsNum As Boolean = IsNumeric(sN)
         If Not TextIsNum Then
             Throw New Exception("Enter a numeric value")
         Else
-            Num = CLng(sender.Text)
+            Num = CDbl(sender.Text)
             If Num < 0 Then
                 Throw New Exception("Enter a positive value")
             End If
@@ -455,7 +457,8 @@ Public Class FRM_Geogrids
         Try
 
             For k = 0 To LST_Geosynthetics.Items.Count - 1
-                If StrComp(s, Gname, vbTextCompare) = 0 Then
+                Gname = CStr(LST_Geosynthetics.Items(k))
+                If k <> nsIndex AndAlso StrComp(s, Gname, vbTextCompare) = 0 Then
                     Throw New Exception("This geogrid name already exists. Enter another name.")
                 End If
             Next
