@@ -222,6 +222,7 @@ Public Class FRM_Geotextiles
     Private Sub GetSteelStripValues()
         Dim nIndex As Integer
 
+        If MySS1 Is Nothing Then Exit Sub
         nIndex = MySS1.GetUpperBound(0)
         ReDim Preserve Geotextiles(nIndex)
         For i = 0 To nIndex
@@ -338,9 +339,10 @@ Public Class FRM_Geotextiles
 
             Msg = "Select YES to replace the current section with the imported section." & vbCrLf
             Msg &= "Select No to add the imported section as a new section." & vbCrLf
-            n = MySS1.GetUpperBound(0)
+            If MySS1 Is Nothing Then n = -1 Else n = MySS1.GetUpperBound(0)
             MyResponse = MsgBox(Msg, MsgBoxStyle.YesNo, "Warning: Replace section?")
-            If MyResponse = vbYes Then
+            If MyResponse = vbYes And LST_Geosynthetics.SelectedIndex >= 0 Then
+                n = LST_Geosynthetics.SelectedIndex
                 myFRM.PassToGeotextile(MySS1(n))
                 LST_Geosynthetics.Items(n) = MySS1(n).Name
             Else
@@ -368,9 +370,9 @@ Public Class FRM_Geotextiles
             Throw New Exception("Enter a numeric value")
         Else
             If Ty = True Then
-                ' Text too large for a Long throws on this conversion, and the Validating handler
+                ' Text that cannot be converted throws on this conversion, and the Validating handler
                 ' shows that exception's message.
-                Dim A As Long = sender.Text
+                Dim A As Double = sender.Text
                 ' Zero is accepted, because only values below zero are rejected.
                 If A < 0 Then Throw New Exception("Enter a positive value")
             End If
@@ -402,7 +404,8 @@ Public Class FRM_Geotextiles
         Try
             n = LST_Geosynthetics.Items.Count - 1
             For i = 0 To n
-                If StrComp(Txt, A, CompareMethod.Text) = 0 Then
+                A = LST_Geosynthetics.Items(i)
+                If StrComp(Txt, A, CompareMethod.Text) = 0 And i <> Index Then
                     Throw New Exception("This geotextile name already exists. Enter another name.")
                 End If
             Next
