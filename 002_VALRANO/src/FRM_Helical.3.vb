@@ -15,7 +15,8 @@ Partial Public Class FRM_Helical
         Dim AnchorName As String
         Try
             For J = 0 To LST_Tiebacks.Items.Count - 1
-                If StrComp(NewName, AnchorName, vbTextCompare) = 0 Then
+                AnchorName = LST_Tiebacks.Items(J)
+                If StrComp(NewName, AnchorName, vbTextCompare) = 0 And I <> J Then
                     Throw New Exception("This helical anchor name already exists. Enter another name.")
                 End If
             Next
@@ -198,9 +199,8 @@ Partial Public Class FRM_Helical
         Dim I As Integer
         Dim NewZ As String = sender.text
         I = LST_Tiebacks.SelectedIndex
-        ' TXT_Apipe_Validated also handles this same event and stores A again, then compares the
-        ' value against the one saved here.
-        Htemp(I).A = sender.Text
+        ' TXT_Apipe_Validated also handles this same event; it stores A and compares the new
+        ' value against the previous one.
     End Sub
 
     Private Sub TXT_A_Validating(sender As Object, e As CancelEventArgs) _
@@ -256,7 +256,7 @@ Partial Public Class FRM_Helical
                     Htemp(I).r = temp
                     TXT_rX.Text = Htemp(I).r
                     'Re-evaluate Sxx
-                    temp = Math.PI * (Htemp(I).Dp ^ 3 - (Htemp(I).Dp - 2 * Htemp(I).Tp) ^ 3) / 32
+                    temp = Math.PI * (Htemp(I).Dp ^ 4 - (Htemp(I).Dp - 2 * Htemp(I).Tp) ^ 4) / (32 * Htemp(I).Dp)
                     Htemp(I).Sxx = Math.Round(temp, Project3D.GeneralInfo.RoundIX)
                     TXT_Sxx.Text = Htemp(I).Sxx
                 Case MsgBoxResult.No
@@ -310,7 +310,7 @@ Partial Public Class FRM_Helical
                     Htemp(I).r = temp
                     TXT_rX.Text = Htemp(I).r
                     'Re-evaluate Sxx
-                    temp = Math.PI * (Htemp(I).Dp ^ 3 - (Htemp(I).Dp - 2 * Htemp(I).Tp) ^ 3) / 32
+                    temp = Math.PI * (Htemp(I).Dp ^ 4 - (Htemp(I).Dp - 2 * Htemp(I).Tp) ^ 4) / (32 * Htemp(I).Dp)
                     Htemp(I).Sxx = Math.Round(temp, Project3D.GeneralInfo.RoundIX)
                     TXT_Sxx.Text = Htemp(I).Sxx
                 Case MsgBoxResult.No
