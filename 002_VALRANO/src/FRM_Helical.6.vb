@@ -5,17 +5,17 @@ Partial Public Class FRM_Helical
 
     ''' <summary>
     ''' The helix count comes from the text box, and the plate list is grown or trimmed to match it.
-    ''' CInt runs outside the Try, so non-numeric text throws before any change is made.
+    ''' CInt runs first inside the Try, so non-numeric text throws before any change is made.
     ''' </summary>
     Private Sub CHK_UseDifferentPlates_Clicked(sender As Object, e As System.EventArgs) Handles CHK_UseDifferentPlates.Click
 
         Dim HelixCount As New Integer
 
 
-        HelixCount = CInt(TXT_Nhelix.Text)
         Dim nTie As Integer = LST_Tiebacks.SelectedIndex
 
         Try
+            HelixCount = CInt(TXT_Nhelix.Text)
 
             ' This turns the count into the last plate index. For example, 4 helices gives index
             ' 3.
@@ -57,7 +57,7 @@ Partial Public Class FRM_Helical
 
         End Try
 
-        UpdateHelicalForm(Htemp(nTie), 0)
+        If nTie >= 0 Then UpdateHelicalForm(Htemp(nTie), 0)
 
     End Sub
 
@@ -134,6 +134,11 @@ Partial Public Class FRM_Helical
 
 
             Dim NewPlates As Integer = DGV_Plates.Rows.Count
+            For row As Integer = 0 To NewPlates - 1
+                For col As Integer = 0 To 4
+                    ValidatePositiveNumber(CStr(DGV_Plates(col, row).Value))
+                Next
+            Next
             Htemp(nLST).Nhelix = NewPlates
             TXT_Nhelix.Text = NewPlates
 
@@ -223,7 +228,7 @@ Partial Public Class FRM_Helical
 
     Private Sub BTN_KT_EST_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_KT_EST.Click
         ' The menu is placed beside the button by adding the tab control and group box offsets.
-        Dim xpos As Integer = TabControl1.Location.X + sender.location.x + 2 + sender.width
+        Dim xpos As Integer = TabControl1.Location.X + GRB_Torque.Location.X + sender.location.x + 2 + sender.width
         Dim ypos As Integer = TabControl1.Location.Y + GRB_Torque.Location.Y + sender.location.y + 23
         Try
             CNTM_Kt.Show(Me, xpos, ypos)
