@@ -224,7 +224,7 @@ Public Class FRM_ItemStageProperties
             v = v - 1
             Me.L(i).StageActiveState = v
         Catch ex As Exception
-            Me.CBX_StageActivation.SelectedIndex = Math.Max((Me.L(i).StageActiveState - 1), 0)
+            Me.CBX_StageActivation.SelectedIndex = Math.Max((Me.L(i).StageActiveState + 1), 0)
         End Try
 
     End Sub
@@ -324,7 +324,7 @@ Public Class FRM_ItemStageProperties
             v = v - 1
             Me.L(i).DrainageMode = v
         Catch ex As Exception
-            Me.CBX_DrainageMode.SelectedIndex = Math.Max((Me.L(i).DrainageMode - 1), 0)
+            Me.CBX_DrainageMode.SelectedIndex = Math.Max((Me.L(i).DrainageMode + 1), 0)
         End Try
 
     End Sub
