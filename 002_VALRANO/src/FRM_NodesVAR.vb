@@ -290,7 +290,7 @@ Public Class FRM_NodesVAR
     End Sub
 
     ''' <summary>
-    ''' The removed index is taken from MyCellY, the last tracked row, not from the event arguments.
+    ''' The removed index is taken from the event arguments, once for each removed row.
     ''' Later nodes shift down one place and the array shrinks by one.
     ''' </summary>
     Private Sub DGR_DEL_ROW(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewRowsRemovedEventArgs) Handles DGR.RowsRemoved
@@ -301,7 +301,8 @@ Public Class FRM_NodesVAR
         Dim S1, s2 As String
 
         Try
-            iSel = MyCellY
+            For r As Integer = 1 To e.RowCount
+            iSel = e.RowIndex
             m = NDS_VAR.GetUpperBound(0)
             If iSel = m Then
 
@@ -315,6 +316,7 @@ Public Class FRM_NodesVAR
                     NDS_VAR(i).Y = NDS_VAR(i + 1).Y
                     ' Each Z array is copied element by element, so the shifted node gets its own
                     ' array rather than sharing its neighbour's.
+                    If NDS_VAR(i + 1).Z Is Nothing Then NDS_VAR(i).Z = Nothing : Continue For
                     j = NDS_VAR(i + 1).Z.GetUpperBound(0)
                     ReDim NDS_VAR(i).Z(j)
                     For k = 0 To j
@@ -326,6 +328,7 @@ Public Class FRM_NodesVAR
                 ReDim Preserve NDS_VAR(m - 1)
                 Mod_Math.Array_RemoveItem(iOriginalV, iSel)
             End If
+            Next
 
         Catch ex As Exception
 
