@@ -130,7 +130,7 @@ Public Class FRM_PileSettings
 
 
         If myNumberisValid Then
-            Dim MyNumber As Long
+            Dim MyNumber As Double
             MyNumber = sender.Text
 
             If MyNumber < 0 Then
@@ -460,6 +460,19 @@ Public Class FRM_PileSettings
 
             End If
 
+        Catch ex As Exception
+            e.Cancel = True
+            ErrorProvider1.SetError(sender, ex.Message)
+        End Try
+    End Sub
+
+    Private Sub TXT_Num_Validated(sender As Object, e As EventArgs) Handles TXT_DFRPconc.Validated, TXT_DFRPsteel.Validated, TXT_DepthIgnore.Validated
+        ErrorProvider1.SetError(sender, "")
+    End Sub
+
+    Private Sub TXT_Num_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TXT_DFRPconc.Validating, TXT_DFRPsteel.Validating, TXT_DepthIgnore.Validating
+        Try
+            ValidateNumber(sender)
         Catch ex As Exception
             e.Cancel = True
             ErrorProvider1.SetError(sender, ex.Message)
