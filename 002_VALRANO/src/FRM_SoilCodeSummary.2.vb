@@ -269,6 +269,7 @@ CONTINUEI:
             End If
             Dim nSCi As Integer = CBX_SoilCode.sELEcTEDiNdeX
             Dim nCSi As Integer = CBX_soilcodeCase.sELEcTEDiNdeX
+            If nSCi < 0 OrElse nCSi < 0 Then Exit Sub
 
             For sel = 0 To n
 
