@@ -479,6 +479,7 @@ Partial Public Class FRM_SoilCodeSummary
         Dim IndexCBXcase2 = CBX_SoilCodeCase2.SelectedIndex
         ' The imported case overwrites the grid row that holds the current cell. No new
         ' combination is created.
+        If DGR.CurrentCell Is Nothing Then Exit Sub
         Dim RINDEX As Integer = DGR.CurrentCell.RowIndex
 
         Try
