@@ -6,7 +6,7 @@ Partial Public Class FRM_SoilCodeSummary
     Private Sub DGR_UserDeletingRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DGR.UserDeletingRow
         Dim Row_y As Integer
         Try
-            Row_y = DGR.CurrentCell.RowIndex
+            Row_y = e.Row.Index
 
             Dim totalDataRows = DGR.Rows.Count - 1
             ' The last grid row is not counted. When the count comes to zero, the throw lands in
@@ -292,13 +292,13 @@ jump1:
                 Local_Count += 1
                 DataInLine = DataInLine & NextLine & vbCrLf
             Loop
-            ' Local_Count ends at the line count minus two. Since k starts at 1 and the loop stops
-            ' once k exceeds Local_Count, a file of N lines yields N - 2 grid rows. For example, 5
-            ' lines give 3 rows.
+            ' Local_Count ends at the line count minus two. Since k starts at 0 and the loop stops
+            ' once k exceeds Local_Count, a file of N lines yields N - 1 grid rows. For example, 5
+            ' lines give 4 rows.
             Local_Count += -1
             FileClose(6)
             AllFileText = DataInLine
-            k = 1
+            k = 0
             i = 0
             Dim j As Integer
 
@@ -544,7 +544,7 @@ jump2:
 
         Try
             Dim max_y = DGR.Rows.Count - 1
-            Dim max_x = DSuserCodeUsage.GetLength(0)
+            Dim max_x = DSuserCodeUsage.GetUpperBound(0)
             ReDim Preserve DSuserCodeUsage(max_x, max_y)
         Catch ex As Exception
 
@@ -577,14 +577,14 @@ jump1:
 
         End Try
 
-        ' The file is written only on OK. Any exception during the save is swallowed, so no
-        ' message reaches the user.
+        ' The file is written only on OK. If the save throws, the error message is shown to the
+        ' user.
         If proceed = MsgBoxResult.Ok Then
 
             Try
                 SaveExternalUserCodes(FinalFile)
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, MyProgName & ": WARNING")
             End Try
 
         End If
