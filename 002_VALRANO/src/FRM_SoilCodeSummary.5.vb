@@ -5,8 +5,8 @@ Partial Public Class FRM_SoilCodeSummary
 
     ''' <summary>
     ''' Builds the whole file text in memory first and opens the file only after every row has been
-    ''' read. A cell that fails to convert throws into the empty Catch before FileOpen, so the
-    ''' existing file is left as it was and no error is shown.
+    ''' read. A cell that fails to convert throws into the Catch before FileOpen, so the
+    ''' existing file is left as it was and the error is shown.
     ''' </summary>
     Private Sub SaveExternalUserCodes(ByVal FileLocation1 As String)
         Try
@@ -136,10 +136,14 @@ Partial Public Class FRM_SoilCodeSummary
             ' already be open elsewhere when this runs. PrintLine adds a line break after the
             ' final vbNewLine, so the file ends with an empty line.
             FileOpen(6, FileLocation1, OpenMode.Output)
-            PrintLine(6, A)
-            FileClose(6)
+            Try
+                PrintLine(6, A)
+            Finally
+                FileClose(6)
+            End Try
 
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
     End Sub
@@ -147,7 +151,7 @@ Partial Public Class FRM_SoilCodeSummary
     ''' <summary>
     ''' Rebuilds SL from the grid, then writes each code row's selection into every stage of every
     ''' section, and into the right-wall stages when a section has one. Any exception stops the work
-    ''' silently, leaving SL and DS partly updated.
+    ''' and is shown, leaving SL and DS partly updated.
     ''' </summary>
     Private Sub GetUserMultipleCodes(ByRef DS() As MOD_DesignSectionClass.DesignSection, ByRef SL() As General_SoilCode)
         Dim Area As Integer
@@ -286,14 +290,15 @@ Partial Public Class FRM_SoilCodeSummary
                 Next
             Next
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
     End Sub
 
     ''' <summary>
-    ''' Fills SL from the grid without touching any design section. It reads columns 0 to 44 only,
-    ''' so F_LVfavor and F_LPfavor are left at their defaults. A failure part way through leaves
-    ''' later rows unfilled, with no error shown.
+    ''' Fills SL from the grid without touching any design section. It reads columns 0 to 46,
+    ''' including F_LVfavor and F_LPfavor. A failure part way through leaves
+    ''' later rows unfilled, and the error is shown.
     ''' </summary>
     Private Sub GetUserMultipleCodesOnly(ByRef SL() As General_SoilCode)
         Dim Area As Integer
@@ -370,10 +375,13 @@ Partial Public Class FRM_SoilCodeSummary
                 End If
                 SL(Area).S(0).F_Bearing = DGR.Item(43, Area).Value
                 SL(Area).S(0).F_Sliding = DGR.Item(44, Area).Value
+                SL(Area).S(0).F_LVfavor = DGR.Item(45, Area).Value
+                SL(Area).S(0).F_LPfavor = DGR.Item(46, Area).Value
             Next
 
 
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
     End Sub
