@@ -5,7 +5,7 @@ Partial Public Class FRM_SoilCodeSummary
         ' Must be set before any cell is written, so CellValueChanged skips the refresh's own
         ' writes.
         DGVSareUpdating = True
-        Dim tDS As Integer
+        Dim tDS As Integer = DS.GetUpperBound(0)
         D.SuspendLayout()
         UpdateUserCombList(UC1)
         D.ResumeLayout()
@@ -14,7 +14,7 @@ Partial Public Class FRM_SoilCodeSummary
                 D.Rows.Clear()
             Catch ex As Exception
             End Try
-            ' When UpdateRowsNowB is False, tDS stays 0, so only row 0's code cell is refreshed
+            ' tDS is the last section index, used for both the rebuild and the refresh
             ' below.
             tDS = DS.GetUpperBound(0)
             For nD = 0 To tDS
@@ -148,6 +148,7 @@ nD:         Next
             Try
                 SaveExternalUserCodes(tfname)
             Catch ex As Exception
+                MessageBox.Show(Me, "The file could not be saved: " & ex.Message, saveD.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub
