@@ -192,10 +192,10 @@ Public Class FRM_SoilStatistics
         If sender.Text.Length = 0 Then
             Throw New Exception("This is a required field")
         End If
-        Dim MyValue As Long
+        Dim MyValue As Double
         Dim S As String
         S = sender.Text
-        ' IsNumeric must pass before the assignment to the Long, so the conversion does not throw
+        ' IsNumeric must pass before the assignment to the Double, so the conversion does not throw
         ' for text like "abc".
         If Not IsNumeric(S) Then
             Throw New Exception("Enter a numeric value")
@@ -749,9 +749,11 @@ Public Class FRM_SoilStatistics
     End Sub
 
     Private Sub CHK_PerCent_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CHK_PerCent.CheckedChanged
-        ' Only the "(%)" label follows this box. The Use_Percentages flag is not stored by this
-        ' handler.
+        ' The "(%)" label follows this box, and the Use_Percentages flag is stored on the
+        ' selected soil.
         If CHK_PerCent.Checked Then LAB_PER.Visible = True Else LAB_PER.Visible = False
+        Dim I As Integer = SoilsList.SelectedIndex + 1
+        MySoils(I).Use_Percentages = CHK_PerCent.Checked
 
     End Sub
 
@@ -786,7 +788,7 @@ Public Class FRM_SoilStatistics
 
         Dim MSG As String
         Dim AnswerMSG As Integer
-        Dim ANS As Boolean
+        Dim ANS As Boolean = True
 
         If SoilsNotChanged = False And ANS Then
 
@@ -796,9 +798,9 @@ Public Class FRM_SoilStatistics
             AnswerMSG = MsgBox(MSG, MsgBoxStyle.OkCancel)
             If AnswerMSG = MsgBoxResult.Ok Then
                 ANS = False
-                ' Accepting marks stage 0 of design section 0 as not calculated before the soils
-                ' are written back.
-                Project3D.DesignSections(0).Staging(0).S(0).IsCalculated = False
+                ' Accepting marks every stage of every design section as not calculated before the
+                ' soils are written back (a project without sections has none).
+                MOD_DesignSections.ResetCalculatedDesignSection(Project3D.DesignSections, False)
             Else
                 ' Choosing Cancel in the message box closes the form without calling GetSoilStats,
                 ' so no edits reach Project3D.
@@ -838,7 +840,7 @@ Public Class FRM_SoilStatistics
         Next
         ' Slot 0 is not filled by the loop: a new soil with the colour of soil 1.
         Project3D.Soils(0) = New MODsoils.Soil
-        Project3D.Soils(0).Color = Project3D.Soils(1).Color
+        If Nsoils > 0 Then Project3D.Soils(0).Color = Project3D.Soils(1).Color
 
     End Sub
 
