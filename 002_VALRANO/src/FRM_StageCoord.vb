@@ -311,7 +311,7 @@ Public Class FRM_StageCoord
     Private Sub DGR_L_UserDeletingRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DGR_L.UserDeletingRow
         'The first and the last row can not be deleted
 
-        Dim irowCur As Integer = DGR_L.CurrentCell.RowIndex
+        Dim irowCur As Integer = e.Row.Index
         Dim irowMAX As Integer = DGR_L.Rows.Count - 1
         Dim IRwnum As Integer     ' Row number of the deleted row
         Dim tstr As String
@@ -343,7 +343,7 @@ Public Class FRM_StageCoord
 
         Try
             Dim x0, Zup, Zdn As Double
-            x0 = DGR_L.Item(icol, irow).Value
+            x0 = CDbl(e.FormattedValue)
 
             'First Cell of First column is linked to the left edge
             If icol = 0 Then
@@ -434,7 +434,7 @@ Public Class FRM_StageCoord
         Try
 
             Dim y0, Y_up, Y_dn As Double
-            y0 = DGR_R.Item(icol, irow).Value
+            y0 = CDbl(e.FormattedValue)
             Dim dHeader_Pile As Double            ' distance from header to pile
             dHeader_Pile = Project3D.DesignSections(nSectionCur).GetWallSection(0, Project3D).GetPileOffsetBasedOnWallType()
 
@@ -548,7 +548,7 @@ Public Class FRM_StageCoord
     Private Sub DGR_R_UserDeletingRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DGR_R.UserDeletingRow
         'The first and the last row can not be deleted
 
-        Dim irowCur As Integer = DGR_R.CurrentCell.RowIndex
+        Dim irowCur As Integer = e.Row.Index
         Dim irowMAX As Integer = DGR_R.Rows.Count - 1
         Dim IRwnum As Integer     ' Row number of the deleted row
         Dim tstr As String
@@ -562,14 +562,14 @@ Public Class FRM_StageCoord
             e.Cancel = True
         Else
             IRwnum = e.Row.Index
-            ' The index for the second erase is counted back from the upper bound of the stage's
-            ' SurfaceL: bound 5 and row 2 give point 3. A failure there is swallowed, so the grid
+            ' The second erase uses the same index in the StagesR left surface, which mirrors the
+            ' center surface. A failure there is swallowed, so the grid
             ' row is still removed.
             irowMAX = project3D.DesignSections(nSectionCur).Stages(LST_ST.SelectedIndex).SurfaceL.GetUpperBound(0)
             Erase_SurfacePoint(project3D.DesignSections(nSectionCur).Stages(LST_ST.SelectedIndex), IRwnum, False)
             If project3D.DesignSections(nSectionCur).UseRightWall = True Then
                 Try
-                    Erase_SurfacePoint(project3D.DesignSections(nSectionCur).StagesR(LST_ST.SelectedIndex), irowMAX - IRwnum, True)
+                    Erase_SurfacePoint(project3D.DesignSections(nSectionCur).StagesR(LST_ST.SelectedIndex), IRwnum, True)
                 Catch ex As Exception
 
                 End Try
@@ -592,7 +592,7 @@ Public Class FRM_StageCoord
 
         Try
 
-            x0 = DGRRR.Item(icolcur, irowcur).Value
+            x0 = CDbl(e.FormattedValue)
 
             ' The first point uses the second wall's X and W but the pile offset of wall section
             ' 0.
@@ -684,7 +684,7 @@ Public Class FRM_StageCoord
     End Sub
     Private Sub DGR_RR_UserDeletingRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DGRRR.UserDeletingRow
         'The first and the last row can not be deleted
-        Dim irowcur As Integer = DGRRR.CurrentCell.RowIndex
+        Dim irowcur As Integer = e.Row.Index
         Dim irowMAX As Integer = DGRRR.Rows.Count - 1
         Dim IRwnum As Integer     ' Row number of the deleted row
         Dim tstr As String
@@ -698,12 +698,12 @@ Public Class FRM_StageCoord
             e.Cancel = True
         Else
             IRwnum = e.Row.Index
-            ' Here only the StagesR surface is erased, only with a right wall, using the same
-            ' back-counted index as the center grid. Failures are swallowed.
+            ' Here only the StagesR surface is erased, only with a right wall, using the grid row
+            ' as the index. Failures are swallowed.
             irowMAX = project3D.DesignSections(nSectionCur).Stages(LST_ST.SelectedIndex).SurfaceL.GetUpperBound(0)
             If project3D.DesignSections(nSectionCur).UseRightWall = True Then
                 Try
-                    Erase_SurfacePoint(project3D.DesignSections(nSectionCur).StagesR(LST_ST.SelectedIndex), irowMAX - IRwnum, False)
+                    Erase_SurfacePoint(project3D.DesignSections(nSectionCur).StagesR(LST_ST.SelectedIndex), IRwnum, False)
                 Catch ex As Exception
 
                 End Try
@@ -762,9 +762,10 @@ Public Class FRM_StageCoord
                 myY = 0.5 * (DGR_L.Item(1, irowcur - 1).Value + DGR_L.Item(1, irowcur).Value)
                 ' The stage array is split before the grid row is added. An exception skips both
                 ' silently.
+                Dim nOld As Integer = project3D.DesignSections(nSectionCur).Stages(i).SurfaceL.GetUpperBound(0)
                 Split_StageLine(i, myX, project3D.DesignSections(nSectionCur).Stages(i), irowcur - 1, True, project3D.DesignSections(nSectionCur).Staging(0).MyWall)
 
-                Add_PT_ToDGR(myX, myY, irowcur, DTB_L, DGR_L)
+                If project3D.DesignSections(nSectionCur).Stages(i).SurfaceL.GetUpperBound(0) > nOld Then Add_PT_ToDGR(myX, myY, irowcur, DTB_L, DGR_L)
 
             End If
 
@@ -785,8 +786,9 @@ Public Class FRM_StageCoord
                 Dim myX As Double = 0.5 * (DGR_R.Item(0, irowcur - 1).Value + DGR_R.Item(0, irowcur).Value)
                 Dim myY As Double = 0.5 * (DGR_R.Item(1, irowcur - 1).Value + DGR_R.Item(1, irowcur).Value)
                 Dim i As Integer = LST_ST.SelectedIndex
+                Dim nOld As Integer = project3D.DesignSections(nSectionCur).Stages(i).SurfaceR.GetUpperBound(0)
                 Split_StageLine(i, myX, project3D.DesignSections(nSectionCur).Stages(i), irowcur - 1, False, project3D.DesignSections(nSectionCur).Staging(0).MyWall)
-                Add_PT_ToDGR(myX, myY, irowcur, DTB_R, DGR_R)
+                If project3D.DesignSections(nSectionCur).Stages(i).SurfaceR.GetUpperBound(0) > nOld Then Add_PT_ToDGR(myX, myY, irowcur, DTB_R, DGR_R)
             End If
 
         Catch ex As Exception
@@ -806,8 +808,9 @@ Public Class FRM_StageCoord
                 Dim myX As Double = 0.5 * (DGRRR.Item(0, irowcur - 1).Value + DGRRR.Item(0, irowcur).Value)
                 Dim myY As Double = 0.5 * (DGRRR.Item(1, irowcur - 1).Value + DGRRR.Item(1, irowcur).Value)
                 Dim i As Integer = LST_ST.SelectedIndex
+                Dim nOld As Integer = project3D.DesignSections(nSectionCur).Staging(1).S(i).SurfaceR.GetUpperBound(0)
                 Split_StageLine(i, myX, project3D.DesignSections(nSectionCur).Staging(1).S(i), irowcur - 1, False, project3D.DesignSections(nSectionCur).Staging(1).MyWall)
-                Add_PT_ToDGR(myX, myY, irowcur, DTB_RR, DGRRR)
+                If project3D.DesignSections(nSectionCur).Staging(1).S(i).SurfaceR.GetUpperBound(0) > nOld Then Add_PT_ToDGR(myX, myY, irowcur, DTB_RR, DGRRR)
 
             End If
 
@@ -889,7 +892,7 @@ Public Class FRM_StageCoord
             ' With a right wall, the whole center surface is written over the left surface of
             ' StagesR for the selected stage. That surface is first resized to the same upper
             ' bound, so both sides keep the same length.
-            If (project3D.DesignSections(nSectionCur).UseRightWall = True) Then
+            If (project3D.DesignSections(nSectionCur).UseRightWall = True) AndAlso ST.SurfaceR Is project3D.DesignSections(nSectionCur).Stages(LST_ST.SelectedIndex).SurfaceR Then
                 ReDim Preserve project3D.DesignSections(nSectionCur).StagesR(LST_ST.SelectedIndex).SurfaceL(nToCopy + 1)
                 For i = 0 To nToCopy + 1
                     project3D.DesignSections(nSectionCur).StagesR(LST_ST.SelectedIndex).SurfaceL(i) = ST.SurfaceR(i)
@@ -933,6 +936,8 @@ Public Class FRM_StageCoord
                     IsCalculated = False
                     DeleteStage(ii, project3D.DesignSections(nSectionCur), Project3D)
                     project3D.DesignSections(nSectionCur).Nstages = project3D.DesignSections(nSectionCur).GetNumberOfStages
+                    LST_ST.Items.Clear()
+                    UpdateStageList(Min(ii, project3D.DesignSections(nSectionCur).GetNumberOfStages))
                 End If
 
             Else
@@ -975,19 +980,23 @@ Public Class FRM_StageCoord
 #End Region
 
     Private Sub BTN_Left_Duplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_Left_Duplicate.Click
-        ' CInt throws on text that is not a number, and nothing in this handler catches it.
-        Dim i1 As Integer = CInt(TXT_Stage1.Text)
-        Dim i2 As Integer = CInt(TXT_Stage2.Text)
-        Dim i As Integer = LST_ST.SelectedIndex
+        ' CInt throws on text that is not a number; the handler reports it.
+        Try
+            Dim i1 As Integer = CInt(TXT_Stage1.Text)
+            Dim i2 As Integer = CInt(TXT_Stage2.Text)
+            Dim i As Integer = LST_ST.SelectedIndex
 
-        With project3D.DesignSections(nSectionCur)
-            ' The range is inclusive and skips the selected stage: selected 2 with range 1 to 4
-            ' copies into 1, 3 and 4. A From value above To copies nothing.
-            For j As Integer = i1 To i2
-                If j <> i Then
-                    .Staging(0).S(i).CopyStage_SurfaceLeft(.Staging(0).S(j))
-                End If
-            Next
-        End With
+            With project3D.DesignSections(nSectionCur)
+                ' The range is inclusive and skips the selected stage: selected 2 with range 1 to 4
+                ' copies into 1, 3 and 4. A From value above To copies nothing.
+                For j As Integer = i1 To i2
+                    If j <> i Then
+                        .Staging(0).S(i).CopyStage_SurfaceLeft(.Staging(0).S(j))
+                    End If
+                Next
+            End With
+        Catch ex As Exception
+            MsgBox(ex.ToString, MsgBoxStyle.OkOnly, MyProgName & ": Error")
+        End Try
     End Sub
 End Class
