@@ -43,20 +43,16 @@ Public Class FRM_SubwayStationEditor
             d.Item(0, count).Value = pt.Point.X
             d.Item(1, count).Value = pt.Point.Y
             ' pt.Shape indexes the column items: 0 is Line, 1 is Arc.
-            d.Item(2, count).Value = Me.COL_SHAPE.Items(pt.Shape)
+            If pt.Shape >= 0 AndAlso pt.Shape < Me.COL_SHAPE.Items.Count Then d.Item(2, count).Value = Me.COL_SHAPE.Items(pt.Shape)
         Next
     End Sub
     Private Sub GetFRM(ByRef o As StationTemplate)
-        o.Name = TXT_Name.Text
-        o.width = CDbl(TXT_Width.Text)
-        o.Length = CDbl(TXT_Length.Text)
-        o.Radius = CDbl(TXT_R.Text)
-        o.GENERAL_SHAPE_TYPE = CBX_SHAPE.SelectedIndex
-        o.EL_BASE = CDbl(TXT_ELbase.Text)
-        ' Points are replaced only for User Defined (index 2); other shapes keep their stored
-        ' points.
-        If o.GENERAL_SHAPE_TYPE = 2 Then
-            o.Points.Clear()
+        Dim w As Double = CDbl(TXT_Width.Text)
+        Dim l As Double = CDbl(TXT_Length.Text)
+        Dim r As Double = CDbl(TXT_R.Text)
+        Dim el As Double = CDbl(TXT_ELbase.Text)
+        Dim pts As New System.Collections.Generic.List(Of AlignmentNode)
+        If CBX_SHAPE.SelectedIndex = 2 Then
             For i = 0 To DGV.Rows.Count - 1
                 ' Skips the empty row the grid keeps for adding entries.
                 If Not DGV.Rows(i).IsNewRow Then
@@ -65,8 +61,22 @@ Public Class FRM_SubwayStationEditor
                     an.Point.Y = CDbl(DGV.Item(1, i).Value)
                     ' An empty or unmatched cell gives -1.
                     an.Shape = COL_SHAPE.Items.IndexOf(DGV.Item(2, i).Value)
-                    o.Points.Add(an)
+                    pts.Add(an)
                 End If
+            Next
+        End If
+        o.Name = TXT_Name.Text
+        o.width = w
+        o.Length = l
+        o.Radius = r
+        o.GENERAL_SHAPE_TYPE = CBX_SHAPE.SelectedIndex
+        o.EL_BASE = el
+        ' Points are replaced only for User Defined (index 2); other shapes keep their stored
+        ' points.
+        If o.GENERAL_SHAPE_TYPE = 2 Then
+            o.Points.Clear()
+            For Each pt As AlignmentNode In pts
+                o.Points.Add(pt)
             Next
         Else
 
