@@ -477,7 +477,7 @@ Public Class FRM_Surcharges_Man
         Dim nR, nR_Max As Integer
 
         Try
-            nR = DGR.CurrentCell.RowIndex
+            nR = e.Row.Index
             nR_Max = DGR.Rows.Count - 1
             Erase_Surcharge(nR, Project3D.DesignSections(nSectionCur).Surcharges)
         Catch ex As Exception
@@ -689,7 +689,7 @@ Public Class FRM_Surcharges_Man
         Dim n As Integer
         Dim nStag As Integer
         nStag = LST_ST.SelectedIndex
-        If nStag >= 0 Then
+        If nStag >= 0 AndAlso DGR.CurrentCell IsNot Nothing Then
             Dim nLi As Integer
             nLi = DGR.CurrentCell.RowIndex
             If nLi >= 0 Then
