@@ -278,7 +278,7 @@ Partial Public Class FRM_TunnelSec
             ' in the box and the message is shown. The String to Double conversion follows the
             ' current culture.
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).r = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).r = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -290,7 +290,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).b = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).b = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -302,7 +302,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).H = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).H = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -316,7 +316,7 @@ Partial Public Class FRM_TunnelSec
             Dim val As Double = sender.Text
             ' Horseshoe and rectangle share the fields b and H, so switching between them keeps
             ' the values.
-            L(LST.SelectedIndex).b = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).b = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -328,7 +328,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).H = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).H = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -340,7 +340,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).r = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).r = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -352,7 +352,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).rH = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).rH = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -365,7 +365,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).rV = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).rV = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -377,7 +377,7 @@ Partial Public Class FRM_TunnelSec
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
-            L(LST.SelectedIndex).H = val
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).H = val
 
         Catch ex As Exception
             e.Cancel = True
@@ -488,6 +488,7 @@ Partial Public Class FRM_TunnelSec
         '' controllo non dia nothing
         Dim frm As New FRM_liningSections(I)
         frm.ShowDialog()
+        frm.Dispose()
 
         ' Linings may have been added or removed in the editor, so combos are rebuilt and stored
         ' ids reclamped.
@@ -496,10 +497,11 @@ Partial Public Class FRM_TunnelSec
     End Sub
 
     Private Sub BTN_Circ_edit_Final_L_Click(sender As Object, e As EventArgs) Handles BTN_Circ_edit_Final_L.Click
-        Dim I As Integer = Max(0, CBX_cirInitialLining.SelectedIndex)
+        Dim I As Integer = Max(0, CBX_cirFinalLining.SelectedIndex)
         '' controllo non dia nothing
         Dim frm As New FRM_liningSections(I)
         frm.ShowDialog()
+        frm.Dispose()
 
         updateLiningSectionCombos()
         NewComboboxUpdate()
@@ -510,7 +512,7 @@ Partial Public Class FRM_TunnelSec
     ''' have shrunk or grown: with 4 linings, id 6 becomes 3 and -1 becomes 0.
     ''' </summary>
     Public Sub NewComboboxUpdate()
-        If LST.SelectedIndex < 0 Then Return
+        If LST.SelectedIndex < 0 OrElse Project3D.Linings.Count = 0 Then Return
         L(LST.SelectedIndex).LiningId_Initial = Max(0, Min(L(LST.SelectedIndex).LiningId_Initial, Project3D.Linings.Count - 1))
         CBX_cirInitialLining.SelectedIndex = L(LST.SelectedIndex).LiningId_Initial
         L(LST.SelectedIndex).LiningId_final = Max(0, Min(L(LST.SelectedIndex).LiningId_final, Project3D.Linings.Count - 1))
