@@ -25,6 +25,7 @@ Partial Public Class FRM_TunnelSec
         ' A combo with no selection (-1) opens the editor at lining 0.
         m = New FRM_liningSections(Math.Max(0, CBX_RecLiningWall.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         ' Linings may have been added or changed in the modal editor, so the combos are rebuilt
         ' only after it closes.
         updateLiningSectionCombos()
@@ -35,6 +36,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_RecLiningRoof.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -43,6 +45,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_RecLiningBase.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -55,6 +58,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_HSLiningRoof.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -63,6 +67,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_HSLiningWall.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -71,6 +76,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_HSLiningBase.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -94,6 +100,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_OVALLiningWall.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -102,6 +109,7 @@ Partial Public Class FRM_TunnelSec
         Dim m As FRM_liningSections
         m = New FRM_liningSections(Math.Max(0, CBX_OVALLiningBase.SelectedIndex))
         m.ShowDialog()
+        m.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -177,7 +185,7 @@ Partial Public Class FRM_TunnelSec
 
             Dim Permeability As Double = sender.Text
 
-            L(LST.SelectedIndex).Permeability = Permeability
+            If LST.SelectedIndex > -1 Then L(LST.SelectedIndex).Permeability = Permeability
 
         Catch ex As Exception
             e.Cancel = True
@@ -236,11 +244,15 @@ Partial Public Class FRM_TunnelSec
 
             ' Drawing through CreateGraphics is not kept when the control repaints. The render
             ' timer calls drawCad again to restore it.
-            Cadwindow.draw(DrawWindow, DrawWindow.CreateGraphics)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                Cadwindow.draw(DrawWindow, g)
+            End Using
 
         Else
 
-            DrawWindow.CreateGraphics.Clear(DrawWindow.BackColor)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                g.Clear(DrawWindow.BackColor)
+            End Using
         End If
 
     End Sub
@@ -296,9 +308,13 @@ Partial Public Class FRM_TunnelSec
             Cadwindow.Dimensions.Clear()
 
             Cadwindow.Dimensions.Add(New CadDimension(0, 0, L(n).r, 0, "R=" & L(n).r & Project3D.GeneralInfo.UnitL))
-            Cadwindow.draw(DrawWindow, DrawWindow.CreateGraphics)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                Cadwindow.draw(DrawWindow, g)
+            End Using
         Else
-            DrawWindow.CreateGraphics.Clear(DrawWindow.BackColor)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                g.Clear(DrawWindow.BackColor)
+            End Using
         End If
 
     End Sub
@@ -393,9 +409,13 @@ Partial Public Class FRM_TunnelSec
             Cadwindow.Dimensions.Add(New CadDimension(-L(n).b / 2, -1.03 * (L(n).H - xcorret), L(n).b / 2, -1.03 * (L(n).H - xcorret), "B=" & L(n).b & Project3D.GeneralInfo.UnitL))
             Cadwindow.Dimensions.Add(New CadDimension(1.03 * L(n).b / 2, -L(n).H + xcorret, 1.03 * L(n).b / 2, xcorret, "Hw=" & L(n).H & Project3D.GeneralInfo.UnitL))
             Cadwindow.Dimensions.Add(New CadDimension(0, L(n).r + xcorret, 0, xcorret, "Hr=" & L(n).r & Project3D.GeneralInfo.UnitL))
-            Cadwindow.draw(DrawWindow, DrawWindow.CreateGraphics)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                Cadwindow.draw(DrawWindow, g)
+            End Using
         Else
-            DrawWindow.CreateGraphics.Clear(DrawWindow.BackColor)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                g.Clear(DrawWindow.BackColor)
+            End Using
         End If
 
     End Sub
@@ -449,9 +469,13 @@ Partial Public Class FRM_TunnelSec
             Cadwindow.Dimensions.Add(New CadDimension(-L(n).b / 2, -1.03 * (L(n).H / 2), L(n).b / 2, -1.03 * (L(n).H / 2), "B=" & L(n).b & Project3D.GeneralInfo.UnitL))
             Cadwindow.Dimensions.Add(New CadDimension(1.03 * L(n).b / 2, -L(n).H / 2, 1.03 * L(n).b / 2, L(n).H / 2, "H=" & L(n).H & Project3D.GeneralInfo.UnitL))
 
-            Cadwindow.draw(DrawWindow, DrawWindow.CreateGraphics)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                Cadwindow.draw(DrawWindow, g)
+            End Using
         Else
-            DrawWindow.CreateGraphics.Clear(DrawWindow.BackColor)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                g.Clear(DrawWindow.BackColor)
+            End Using
         End If
 
     End Sub
@@ -487,9 +511,13 @@ Partial Public Class FRM_TunnelSec
 
             Cadwindow.Dimensions.Add(New CadDimension(0, 0, L(n).rH, 0, "rH=" & L(n).rH & Project3D.GeneralInfo.UnitL))
             Cadwindow.Dimensions.Add(New CadDimension(0, 0, 0, L(n).rV, "rV=" & L(n).rV & Project3D.GeneralInfo.UnitL))
-            Cadwindow.draw(DrawWindow, DrawWindow.CreateGraphics)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                Cadwindow.draw(DrawWindow, g)
+            End Using
         Else
-            DrawWindow.CreateGraphics.Clear(DrawWindow.BackColor)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                g.Clear(DrawWindow.BackColor)
+            End Using
         End If
 
     End Sub
