@@ -52,7 +52,7 @@ Public Class FRM_WallPerimeter
 
         For i = 0 To Project3D.WallPerimeters.Count - 1
             LST_WP.Items.Add(Project3D.WallPerimeters(i).Name)
-            WPS.Add(Project3D.WallPerimeters(i))
+            WPS.Add(CopyWallPerimeter(Project3D.WallPerimeters(i)))
         Next
 
 
@@ -69,7 +69,11 @@ Public Class FRM_WallPerimeter
         DGR.Enabled = True
         GroupBox2.Enabled = True
 
+        Dim nodesBefore() As NODE = Project3D.NODES
+
         ShowDialog()
+
+        If GetValues = False Then Project3D.NODES = nodesBefore
 
         If GetValues = True Then
             GetMyVALS(Project3D.WallPerimeters, Project3D)
@@ -323,6 +327,11 @@ Public Class FRM_WallPerimeter
             ' Count - 2 leaves out the grid's empty new-row placeholder.
             j = DGR.Rows.Count - 2
 
+            ' rows deleted in the grid leave the perimeter
+            While WPS(indexWP).SEGS.Count > j + 1
+                WPS(indexWP).SEGS.RemoveAt(WPS(indexWP).SEGS.Count - 1)
+            End While
+
             If j >= 0 Then
                 ' The For limit is evaluated once, so reusing j as the inner counter below does
                 ' not change the number of rows processed.
@@ -367,7 +376,7 @@ ContinueHere2:
                     TempStr = DGR.Item(3, i).Value
                     ' Only the leading digit of the item text is used. "2: User L1-L2" gives toe
                     ' type 2.
-                    TempStr = TempStr.Substring(0, 1)
+                    If Not String.IsNullOrEmpty(TempStr) Then TempStr = TempStr.Substring(0, 1)
                     Select Case TempStr
                         Case "0"
                             WPS(indexWP).SEGS(i).ToeType = 0
@@ -507,6 +516,8 @@ ContinueHere2:
                 WP(i).SEGS(j).ToeType = WPS(i).SEGS(j).ToeType
                 WP(i).SEGS(j).N1 = WPS(i).SEGS(j).N1
                 WP(i).SEGS(j).N2 = WPS(i).SEGS(j).N2
+                WP(i).SEGS(j).IsVar1 = WPS(i).SEGS(j).IsVar1
+                WP(i).SEGS(j).IsVar2 = WPS(i).SEGS(j).IsVar2
                 WP(i).SEGS(j).UseCustomDS = WPS(i).SEGS(j).UseCustomDS
                 WP(i).SEGS(j).DSindex = WPS(i).SEGS(j).DSindex
                 WP(i).SEGS(j).WallIndex = WPS(i).SEGS(j).WallIndex
@@ -549,6 +560,8 @@ ContinueHere2:
                         WP(i).AddNewSegment()
                         WP(i).SEGS(k).N1 = P3.Perimeters3D(index).N1(k)
                         WP(i).SEGS(k).N2 = P3.Perimeters3D(index).N1(k + 1)
+                        WP(i).SEGS(k).IsVar1 = P3.Perimeters3D(index).IsVAR(k)
+                        WP(i).SEGS(k).IsVar2 = P3.Perimeters3D(index).IsVAR(k + 1)
                         WP(i).SEGS(k).ToeType = 0
                     Next
 
@@ -557,6 +570,8 @@ ContinueHere2:
                         WP(i).AddNewSegment()
                         WP(i).SEGS(k).N1 = P3.Perimeters3D(index).N1(n1)
                         WP(i).SEGS(k).N2 = P3.Perimeters3D(index).N1(0)
+                        WP(i).SEGS(k).IsVar1 = P3.Perimeters3D(index).IsVAR(n1)
+                        WP(i).SEGS(k).IsVar2 = P3.Perimeters3D(index).IsVAR(0)
                         WP(i).SEGS(k).ToeType = 0
                     End If
 
@@ -688,11 +703,12 @@ ContinueHere2:
                     Next
                 End If
 
-                Dim indexFirst As Integer, indexLast As Integer
+                Dim indexFirst As Integer, indexLast As Integer, indexNew As Integer
 
                 indexFirst = DGR.CurrentRow.Index
                 If indexFirst < 0 Then indexFirst = 0 'Nothing was selected
-                indexLast = indexFirst + Project3D.Perimeters3D(indexSEG).N1.GetUpperBound(0)
+                indexNew = WPS(indexPER).SEGS.Count
+                indexLast = indexNew + Project3D.Perimeters3D(indexSEG).N1.GetUpperBound(0)
                 If Project3D.Perimeters3D(indexSEG).IsOpen = True Then indexLast = indexLast - 1
 
                 Dim indexPERn1 As Integer
@@ -703,10 +719,9 @@ ContinueHere2:
                 ' copy.
                 indexMA = indexM
 
-                ' In Visual Basic True converts to -1, so an open perimeter gets one segment
-                ' fewer. With node upper bound 3, a closed perimeter runs i 0 to 3 (four segments)
-                ' and an open one runs i 0 to 2 (three).
-                For i = 0 To indexPERn1 + 1 * (Project3D.Perimeters3D(indexSEG).IsOpen = True)
+                ' One segment per consecutive node pair; a closed perimeter gets its closing
+                ' segment below. With node upper bound 3, i runs 0 to 2 (three segments).
+                For i = 0 To indexPERn1 - 1
                     indexPerNode = indexFirst + i
 
                     WPS(indexPER).AddNewSegment()
@@ -725,11 +740,12 @@ ContinueHere2:
                 Next
 
 
-                ' Restarting at indexM gives the N2 pass the same node indexes, in the same order,
-                ' as the N1 pass.
+                ' The N2 pass starts at node 1, so it skips the copy made for a variable node 0 and
+                ' gives each variable node the copy the N1 pass gave it.
                 indexMA = indexM
+                If Project3D.Perimeters3D(indexSEG).IsVAR(0) = True Then indexMA = indexM + 1
                 For i = 1 To Project3D.Perimeters3D(indexSEG).N1.GetUpperBound(0)
-                    indexPerNode = indexFirst + i - 1
+                    indexPerNode = indexNew + i - 1
 
                     If Project3D.Perimeters3D(indexSEG).IsVAR(i) = False Then
                         WPS(indexPER).SEGS(indexPerNode).N2 = Project3D.Perimeters3D(indexSEG).N1(i)
@@ -742,13 +758,13 @@ ContinueHere2:
                 If Project3D.Perimeters3D(indexSEG).IsOpen = False Then
 
                     WPS(indexPER).AddNewSegment()
-                    WPS(indexPER).SEGS(indexPerNode).Name = "WS" + indexLast.ToString()
-                    WPS(indexPER).SEGS(indexPerNode).ToeType = 0
-                    WPS(indexPER).SEGS(indexPerNode).L1 = WPS(indexPER).SEGS(indexFirst).L1
-                    WPS(indexPER).SEGS(indexPerNode).L2 = WPS(indexPER).SEGS(indexFirst).L2
+                    WPS(indexPER).SEGS(indexLast).Name = "WS" + indexLast.ToString()
+                    WPS(indexPER).SEGS(indexLast).ToeType = 0
+                    WPS(indexPER).SEGS(indexLast).L1 = WPS(indexPER).SEGS(indexFirst).L1
+                    WPS(indexPER).SEGS(indexLast).L2 = WPS(indexPER).SEGS(indexFirst).L2
 
 
-                    WPS(indexPER).SEGS(indexLast).N2 = WPS(indexPER).SEGS(indexFirst).N1
+                    WPS(indexPER).SEGS(indexLast).N2 = WPS(indexPER).SEGS(indexNew).N1
                     WPS(indexPER).SEGS(indexLast).N1 = WPS(indexPER).SEGS(indexLast - 1).N2
                 End If
 
@@ -808,6 +824,44 @@ DILTA:
         Catch ex As Exception
         End Try
     End Sub
+
+    Private Function CopyWallPerimeter(ByVal src As MOD_WallPerimeters.WallPerimeter) As MOD_WallPerimeters.WallPerimeter
+        Dim c As New MOD_WallPerimeters.WallPerimeter(False, Nothing)
+        Dim j As Integer
+
+        c.Name = src.Name
+        c.Tag = src.Tag
+        c.DS_Index = src.DS_Index
+        c.W_Index = src.W_Index
+        c.UserActive = src.UserActive
+        c.PER_Index = src.PER_Index
+        c.UsePerimeterOnly = src.UsePerimeterOnly
+
+        If src.IsActive IsNot Nothing Then
+            ReDim c.IsActive(src.IsActive.GetUpperBound(0))
+            For j = 0 To src.IsActive.GetUpperBound(0)
+                c.IsActive(j) = src.IsActive(j)
+            Next
+        End If
+
+        c.SEGS.Clear()
+        For j = 0 To src.SEGS.Count - 1
+            c.AddNewSegment()
+            c.SEGS(j).Name = src.SEGS(j).Name
+            c.SEGS(j).L1 = src.SEGS(j).L1
+            c.SEGS(j).L2 = src.SEGS(j).L2
+            c.SEGS(j).ToeType = src.SEGS(j).ToeType
+            c.SEGS(j).N1 = src.SEGS(j).N1
+            c.SEGS(j).N2 = src.SEGS(j).N2
+            c.SEGS(j).IsVar1 = src.SEGS(j).IsVar1
+            c.SEGS(j).IsVar2 = src.SEGS(j).IsVar2
+            c.SEGS(j).UseCustomDS = src.SEGS(j).UseCustomDS
+            c.SEGS(j).DSindex = src.SEGS(j).DSindex
+            c.SEGS(j).WallIndex = src.SEGS(j).WallIndex
+        Next
+
+        Return c
+    End Function
 
     Private Sub InitFormLocale()
         MOD_Localization.InitFormLocale(Me)
