@@ -128,6 +128,7 @@ Partial Public Class FRM_Wizard
                         SupLevels(l) = Top - FRM.DGR.Item(0, l).Value
                     Next
                 Catch ex As Exception
+                    Throw
                 End Try
             ElseIf FRM.RB_SegmentedWall.Checked = True Then
                 Try
@@ -135,7 +136,7 @@ Partial Public Class FRM_Wizard
                     Dw = CDbl(TXT_SEG_Dtie.Text)
                     ' CInt rounds to the nearest integer. With H = 10 and Di = 2.5, Ncap = 3,
                     ' giving four levels at Top - Dw, then 2.5 lower each time. The inner Catch
-                    ' hides any conversion error.
+                    ' passes any conversion error on to the wizard error box.
                     Ncap = CInt(H / Di - 1)
                     ' Ensures at least one level when H is smaller than Di.
                     Ncap = Math.Max(Ncap, 0)
@@ -144,6 +145,7 @@ Partial Public Class FRM_Wizard
                         SupLevels(l) = Top - Di * l - Dw
                     Next
                 Catch ex As Exception
+                    Throw
                 End Try
             ElseIf FRM.RB_TIERED.Checked = True Then
                 'Tiered
@@ -373,7 +375,7 @@ Partial Public Class FRM_Wizard
                             ' The index of the section is the last prestress level.
                             If Me.CBX_StrutType.SelectedIndex > 0 Then    ' Other cases
                                 ' For these strut types, the combo choice overrides Index.
-                                DS.Supports(l).Index = Me.CBX_Index.SelectedIndex
+                                DS.Supports(l).Index = Math.Max(0, Me.CBX_Index.SelectedIndex)
                             Else
                                 ' All supports use the same section type.
                             End If
@@ -396,8 +398,8 @@ Partial Public Class FRM_Wizard
                                     X1 = Z / Math.Abs(Math.Sin(Angle1 * 3.141592653589793 / 180))
                                     ' Limits rakers length to B
                                     Z = CDbl(FRM.TXT_B.Text)
-                                    If X1 * Math.Cos(Angle1 * 3.141592653589793 / 180) > Z Then
-                                        X1 = Z / Math.Cos(Angle1 * 3.141592653589793 / 180)
+                                    If X1 * Math.Abs(Math.Cos(Angle1 * 3.141592653589793 / 180)) > Z Then
+                                        X1 = Z / Math.Abs(Math.Cos(Angle1 * 3.141592653589793 / 180))
                                     End If
                                 Else
                                     ' A horizontal or vertical raker has no usable slope length,
