@@ -151,6 +151,7 @@ Partial Public Class FRM_Wizard
                 myWall.Diaphragm(0).Ixx = myWall.Diaphragm(0).Return_Ixx(True, Project3D.GeneralInfo)
                 ub += 1
                 CopyWallSection(myWall, P3.WallSections(ub), True, True, True)
+                MyW = ub
                 Dim FRMw As New FRM_Wall(False, ub, wallChanged)
             End If
         End If
@@ -238,12 +239,12 @@ UseMyWallIndex:
                         Dim dif As Double
                         dif = s1 - MyW.L
                         ' When s1 exceeds the wall length the band is cut at the wall bottom, and
-                        ' the top value is scaled by the share of s1 below it. For example q1 20,
+                        ' the bottom value is the top value scaled by the share of s1 below it. For example q1 20,
                         ' s1 10 and L 6 give q2 = 20 * 4 / 10 = 8.
                         q2 = q1 * dif / s1
                         DS.Surcharges(0).Z(1, i) = MyW.Top - MyW.L
-                        DS.Surcharges(0).qX(0, i) = q2
-                        DS.Surcharges(0).qX(1, i) = 0D
+                        DS.Surcharges(0).qX(0, i) = q1
+                        DS.Surcharges(0).qX(1, i) = q2
                         DS.Surcharges(0).qZ(0, i) = 0D
                         DS.Surcharges(0).qZ(1, i) = 0D
 
@@ -302,8 +303,9 @@ UseMyWallIndex:
                     ReDim DS.Surcharges(1).qX(1, nST)
                     ReDim DS.Surcharges(1).qZ(1, nST)
                     ReDim DS.Surcharges(1).Z(1, nST)
-                    DS.Surcharges(1).X(0) = MyW.X
-                    DS.Surcharges(1).X(1) = MyW.X
+                    DS.Surcharges(1).X(0) = DS.Surcharges(0).X(0)
+                    DS.Surcharges(1).X(1) = DS.Surcharges(0).X(1)
+                    DS.Surcharges(1).WallIndex = wID
                     DS.Surcharges(1).IsOnWall = True
                     DS.Surcharges(1).IsSurface = False
                     For i = 0 To nST
@@ -370,8 +372,7 @@ UseMyWallIndex:
 
             Try
                 wID = 0
-                ' Outside types 5 and 6 every surcharge is bound to wall 0, including a second
-                ' step added without a wall index.
+                ' Outside types 5 and 6 every surcharge is bound to wall 0.
                 If Not (MyProblemType = 5 Or MyProblemType = 6) Then
                     For i = 0 To DS.Surcharges.Count - 1
                         DS.Surcharges(i).WallIndex = 0
