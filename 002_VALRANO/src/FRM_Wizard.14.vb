@@ -101,11 +101,12 @@ Partial Public Class FRM_Wizard
             ' the water level.
             PR(i) += Av * (WLEFT + WRIGHT) * Math.Max(ZLEFT - ZRIGHT, 0) / 2
             PR(i) *= PS(i)
+            PR(i) *= 1 / Math.Abs(Math.Cos(PALFA(i)))
 
             ' With a single support only the top-support formula applies.
             If L <= 1 Then GoTo NEXTSTEP
             For i = 1 To L - 1
-                ZH = 0.5 * (PA1(i) - PA1(i + 1))
+                ZH = 0.5 * (PA1(i - 1) - PA1(i))
                 DZ = 0.5 * (PA1(i) - PA1(i + 1))
                 PR(i) = (DZ + ZH) * FOV1
 
@@ -290,7 +291,7 @@ WF1:    If AWC = False Then
                     SEC(Wi).SL.RSbot(0).C = SEC(Wi).SL.RStop(0).C
                     SEC(Wi).SL.Rv = MOD_Concrete.Rebars(1)
                     SEC(Wi).SL.Sh = 8 * MOD_UnitConversions.UnitConvert(0).Dx / MOD_UnitConversions.UnitConvert(Project3D.GeneralInfo.UnitSystem - 1).Dx
-                    SEC(Wi).SL.Sv = SEC(Wi).SL.Sv
+                    SEC(Wi).SL.Sv = SEC(Wi).SL.Sh
 
                 End If
                 w1 = W.Count
