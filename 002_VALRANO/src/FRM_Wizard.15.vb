@@ -454,6 +454,7 @@ Partial Public Class FRM_Wizard
             'CLEAR THE SEC IMAGE
             Dim g As Graphics = PIC_Draw1.CreateGraphics
             g.Clear(PIC_Draw1.BackColor)
+            g.Dispose()
 
             Try
 
@@ -475,6 +476,7 @@ Partial Public Class FRM_Wizard
 
                 Me.CBX_RT_WALL.SelectedIndex = nsec
 
+                .Dispose()
             End With
 
         End If
@@ -559,6 +561,7 @@ Partial Public Class FRM_Wizard
 
     Private Sub DrawWallSectionTemp(ByRef MyW As WallInstance, ByRef Wsec As Wall)
 
+        Dim oldImg As Image = Me.PIC_Draw1.Image
         bmpGEN = New Bitmap(Me.PIC_Draw1.Width, Me.PIC_Draw1.Height)
         Dim g As Graphics = Graphics.FromImage(bmpGEN)
         g.Clear(Me.PIC_Draw1.BackColor)
@@ -581,7 +584,9 @@ Partial Public Class FRM_Wizard
 
 
 
+        g.Dispose()
         Me.PIC_Draw1.Image = bmpGEN
+        If oldImg IsNot Nothing AndAlso oldImg IsNot bmpGEN Then oldImg.Dispose()
         Me.PIC_Draw1.Refresh()
 
     End Sub
