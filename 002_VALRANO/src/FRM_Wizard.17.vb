@@ -31,7 +31,7 @@ Partial Public Class FRM_Wizard
             Copy_RT_Wall(P3.RT_WallSections(IRT), RT)
             RT.Name = "Quaywall & " & P3.RT_WallSections.Count + 1
             P3.RT_WallSections.Add(RT)
-            IRT += 1
+            IRT = P3.RT_WallSections.Count - 1
         End If
 
         ' Implicit conversion from the text box; non-numeric input throws InvalidCastException.
