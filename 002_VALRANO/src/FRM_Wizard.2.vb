@@ -52,8 +52,7 @@ Partial Public Class FRM_Wizard
             InitFormLocale()
 
             nSectionCur = nsectionCur1
-            ' Resolves to the parent design section. Later reads through nsectionCur1 use the
-            ' index as passed, not this resolved one.
+            ' Resolves to the parent design section. Later reads use this resolved index.
             nSectionCur = GetMyDSparent(Project3D.DesignSections, nSectionCur)
 
             '----------------------Initializations
@@ -132,16 +131,16 @@ Partial Public Class FRM_Wizard
             Try
                 CBX_TiebackFreeLength.SelectedIndex = 0
                 ' AutoTiebackMethod 0 or 1 maps to item 1 or 2. Any other value leaves item 0.
-                If Project3D.DesignSections(nsectionCur1).AutoTiebackMethod = 0 Or
-                   Project3D.DesignSections(nsectionCur1).AutoTiebackMethod = 1 Then
-                    CBX_TiebackFreeLength.SelectedIndex = Project3D.DesignSections(nsectionCur1).AutoTiebackMethod + 1
+                If Project3D.DesignSections(nSectionCur).AutoTiebackMethod = 0 Or
+                   Project3D.DesignSections(nSectionCur).AutoTiebackMethod = 1 Then
+                    CBX_TiebackFreeLength.SelectedIndex = Project3D.DesignSections(nSectionCur).AutoTiebackMethod + 1
                 End If
             Catch ex As Exception
             End Try
 
-            CBX_DistributionApproach.SelectedIndex = Project3D.DesignSections(nsectionCur1).OptUseDistributionSurchargeApproachLEM
+            CBX_DistributionApproach.SelectedIndex = Project3D.DesignSections(nSectionCur).OptUseDistributionSurchargeApproachLEM
             ' Staging(0).S(0) must exist. Otherwise the outer Catch aborts the whole setup.
-            TXT_STRIP_BETA.Text = Project3D.DesignSections(nsectionCur1).Staging(0).S(0).STRIP_BETA
+            TXT_STRIP_BETA.Text = Project3D.DesignSections(nSectionCur).Staging(0).S(0).STRIP_BETA
 
             If UseCodeMode Then
                 EfgGroupBox4.Enabled = False
@@ -154,7 +153,7 @@ Partial Public Class FRM_Wizard
                 For i = 0 To nWallSections_UB
                     CBX_WallSections.Items.Add(Project3D.WallSections(i).Name)
                 Next
-                CBX_WallSections.SelectedIndex = Project3D.DesignSections(nsectionCur1).MyWallIndex(0)
+                CBX_WallSections.SelectedIndex = Project3D.DesignSections(nSectionCur).MyWallIndex(0)
             Catch ex As Exception
                 GRB_WallSections.Enabled = False
             End Try
