@@ -125,8 +125,8 @@ Partial Public Class FRM_Wizard
 
                 ' Method 0 or 1 maps to entries 1 or 2, and anything else keeps entry 0. The entry
                 ' is set again to 2 once FormIsUpdating is cleared.
-                If Project3D.DesignSections(nsectionCur1).AutoTiebackMethod = 0 Or Project3D.DesignSections(nsectionCur1).AutoTiebackMethod = 1 Then
-                    CBX_TiebackFreeLength.SelectedIndex = Project3D.DesignSections(nsectionCur1).AutoTiebackMethod + 1
+                If Project3D.DesignSections(nSectionCur).AutoTiebackMethod = 0 Or Project3D.DesignSections(nSectionCur).AutoTiebackMethod = 1 Then
+                    CBX_TiebackFreeLength.SelectedIndex = Project3D.DesignSections(nSectionCur).AutoTiebackMethod + 1
                 End If
 
             Catch ex As Exception
@@ -134,8 +134,8 @@ Partial Public Class FRM_Wizard
             End Try
 
             ' The stored option is used directly as the list index.
-            CBX_DistributionApproach.SelectedIndex = Project3D.DesignSections(nsectionCur1).OptUseDistributionSurchargeApproachLEM
-            TXT_STRIP_BETA.Text = Project3D.DesignSections(nsectionCur1).Staging(0).S(0).STRIP_BETA
+            CBX_DistributionApproach.SelectedIndex = Project3D.DesignSections(nSectionCur).OptUseDistributionSurchargeApproachLEM
+            TXT_STRIP_BETA.Text = Project3D.DesignSections(nSectionCur).Staging(0).S(0).STRIP_BETA
 
 
             If UseCodeMode = True Then
@@ -151,7 +151,7 @@ Partial Public Class FRM_Wizard
                 Next i
                 ' If the list cannot be filled or the index is out of range, the whole
                 ' wall-section group is disabled instead.
-                CBX_WallSections.SelectedIndex = Project3D.DesignSections(nsectionCur1).MyWallIndex()
+                CBX_WallSections.SelectedIndex = Project3D.DesignSections(nSectionCur).MyWallIndex()
 
             Catch ex As Exception
                 GRB_WallSections.Enabled = False
@@ -197,19 +197,20 @@ Partial Public Class FRM_Wizard
                     CBX_RING_SteelSection.SelectedIndex = 0
 
                     ' Picks the first type-0 wale whose designation matches a list entry, ignoring
-                    ' case. A match at entry 0 does not stop the loop, so a later wale can replace
-                    ' it.
+                    ' case. Any match, including one at entry 0, stops the loop.
+                    Dim RingFound As Boolean = False
                     For ws = 0 To Project3D.WaleSections.GetUpperBound(0)
                         If Project3D.WaleSections(ws).Type = 0 Then
                             Dim locvar As String = Project3D.WaleSections(ws).BM.DES.ToUpper
                             For i = 0 To CBX_RING_SteelSection.Items.Count - 1
                                 If CBX_RING_SteelSection.Items(i).ToString.ToUpper = locvar Then
                                     CBX_RING_SteelSection.SelectedIndex = i
+                                    RingFound = True
                                     Exit For
                                 End If
                             Next i
 
-                            If CBX_RING_SteelSection.SelectedIndex > 0 Then
+                            If RingFound Then
                                 Exit For
                             End If
                         End If
@@ -354,16 +355,16 @@ Partial Public Class FRM_Wizard
 
                 CBX_TiebackFreeLength.SelectedIndex = 0
 
-                If Project3D.DesignSections(nsectionCur1).AutoTiebackMethod = 0 Or Project3D.DesignSections(nsectionCur1).AutoTiebackMethod = 1 Then
-                    CBX_TiebackFreeLength.SelectedIndex = Project3D.DesignSections(nsectionCur1).AutoTiebackMethod + 1
+                If Project3D.DesignSections(nSectionCur).AutoTiebackMethod = 0 Or Project3D.DesignSections(nSectionCur).AutoTiebackMethod = 1 Then
+                    CBX_TiebackFreeLength.SelectedIndex = Project3D.DesignSections(nSectionCur).AutoTiebackMethod + 1
                 End If
 
             Catch ex As Exception
 
             End Try
 
-            CBX_DistributionApproach.SelectedIndex = Project3D.DesignSections(nsectionCur1).OptUseDistributionSurchargeApproachLEM
-            TXT_STRIP_BETA.Text = Project3D.DesignSections(nsectionCur1).Staging(0).S(0).STRIP_BETA
+            CBX_DistributionApproach.SelectedIndex = Project3D.DesignSections(nSectionCur).OptUseDistributionSurchargeApproachLEM
+            TXT_STRIP_BETA.Text = Project3D.DesignSections(nSectionCur).Staging(0).S(0).STRIP_BETA
 
 
             If UseCodeMode = True Then
@@ -376,7 +377,7 @@ Partial Public Class FRM_Wizard
                 For i = 0 To k
                     CBX_WallSections.Items.Add(Project3D.WallSections(i).Name)
                 Next i
-                CBX_WallSections.SelectedIndex = Project3D.DesignSections(nsectionCur1).MyWallIndex()
+                CBX_WallSections.SelectedIndex = Project3D.DesignSections(nSectionCur).MyWallIndex()
             Catch ex As Exception
                 GRB_WallSections.Enabled = False
             End Try
@@ -428,9 +429,12 @@ Partial Public Class FRM_Wizard
             End If
 
             TXT_D.Text = ELground - ELexc
-            ' The width is six times the depth, rounded, with a minimum of 8. A depth of 12 gives
+            ' Without an explicit width, the width is six times the depth, rounded, with a minimum of 8. A depth of 12 gives
             ' 72, and a depth of 1 gives 6, raised to 8.
             TXT_B.Text = Math.Max(Math.Round(6 * (ELground - ELexc), 0), 8)
+            If ExcWidth > 0 Then
+                TXT_B.Text = ExcWidth
+            End If
 
 
             CHK_EquallySpace.Checked = True
