@@ -348,7 +348,7 @@ Partial Public Class FRM_Wizard
         If RB_SecantPile.Checked = True Then W1.WallType = 2
         If RB_TangentPile.Checked = True Then W1.WallType = 3
         If RB_DiaphragmWall.Checked = True Then W1.WallType = 4
-        If RB_Custom.Checked = True Then W1.WallType = 5
+        If RB_SPTCWall.Checked = True Then W1.WallType = 5
         If RB_RT_Wall.Checked = True Then W1.WallType = 7
 
         W1.Sheet.Designation = CBX_SheetPile1.Text
