@@ -314,9 +314,9 @@ Partial Public Class FRM_Wizard
         Dim doD1 As Double = sender.text
 
         'Cross Check
-        Dim dD_Cant As Double = CDbl(TXT_D1.Text)
-        If (dD_Cant > doD1) Then
-            doD1 = Math.Round(0.9 * doD1, 2)
+        Dim dD_Cant As Double = CDbl(TXT_CantD.Text)
+        If (doD1 > dD_Cant) Then
+            doD1 = Math.Round(0.9 * dD_Cant, 2)
             TXT_D1.Text = CStr(doD1)
         End If
     End Sub
