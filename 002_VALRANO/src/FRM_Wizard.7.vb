@@ -433,9 +433,9 @@ Partial Public Class FRM_Wizard
             Throw New Exception("Enter a numeric value")
         End If
         If canConvert = True Then
-            ' CLng rounds before the sign test, so zero and small negatives such as -0.4 pass. A
-            ' number too large for Long throws, and its message goes to the error provider.
-            Dim myvalue As Long = CLng(sender.Text)
+            ' CDbl keeps the fraction, so small negatives such as -0.4 fail the sign test while
+            ' zero passes.
+            Dim myvalue As Double = CDbl(sender.Text)
             If myvalue < 0 Then
                 Throw New Exception("Enter a positive value")
             End If
@@ -544,10 +544,10 @@ Partial Public Class FRM_Wizard
             Else
                 ' Each new support goes 2 below the previous one, with H offset by h2B. A last
                 ' depth of 8 and h2B = 3 give D1 = 10 and H = 13.
-                ThisD1 = DGR.Item(0, i).Value + 2
+                ThisD1 = DGR.Item(0, Math.Max(e.Row.Index - 1, 0)).Value + 2
                 ThisH = ThisD1 + CDbl(TXT_h2B.Text)
             End If
-            i += 1
+            i = e.Row.Index
 
             Update_DGR_Row(ThisD1, ThisH, i)
         Catch ex As Exception
