@@ -26,7 +26,9 @@ Partial Public Class FRM_Wizard
             If GridsAreUpdatingB = True Then Exit Sub
 
 
-            S = sender(c, r).Value.ToString
+            c = e.ColumnIndex
+            r = e.RowIndex
+            S = e.FormattedValue.ToString
             Select Case c
                 'case of colum 1 (Hf)
                 Case 0
@@ -138,7 +140,7 @@ Partial Public Class FRM_Wizard
                     DGR(1, row).Value = A
 
                     'Output z0D
-                    A = S
+                    A = Math.Abs(CDbl(S))
                     DGR(2, row).Value = CDbl(TXT_Top.Text) - A
 
                 ' Case 2 - 1 evaluates to column 1, so an edit to h fills in no other column.
