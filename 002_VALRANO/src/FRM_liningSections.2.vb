@@ -310,7 +310,7 @@ Partial Class FRM_liningSections
         End Try
 
         Try
-            Dim objReader As New StreamReader(fname)
+            Using objReader As New StreamReader(fname)
 
             Do Until objReader.EndOfStream
                 If firstline Then
@@ -327,7 +327,7 @@ Partial Class FRM_liningSections
                 target.Items.add(values(0))
 
             Loop
-            objReader.Dispose()
+            End Using
         Catch ex As Exception
             ' A missing or unreadable file leaves the list empty or partly filled, with no error
             ' shown.
