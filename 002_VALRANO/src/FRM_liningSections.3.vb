@@ -219,7 +219,7 @@ Partial Friend Class FRM_liningSections
                 clearTabsUntilzero()
                 TABCL_options.TabPages.Add(tabDesign)
 
-                liningstemp.Item(LST.SelectedIndex) = New LiningSection
+                liningstemp.Item(LST.SelectedIndex) = New LiningSection(liningstemp.Item(LST.SelectedIndex).name)
 
             Case GAL_Linings.Items.Item(6).TooltipText.ToString 'user defined
                 TABCL_sections.SelectedIndex = 3
