@@ -185,11 +185,6 @@ Partial Class FRM_liningSections
             liningsec.hasLatticebeam = False
             liningsec.HasSprayin = True
         Else
-            ' A type 5 section is left unchanged here, so a steel-rib section keeps its type and
-            ' data. The other Change methods have no such guard and replace it.
-            If liningsec.type = 5 Then
-                Return
-            End If
             liningsec = New reinforcedConcreteLining(CStr(liningsec.name))
             liningsec.hasrib = True
             liningsec.hasLatticebeam = False
