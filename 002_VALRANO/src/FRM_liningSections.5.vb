@@ -96,7 +96,7 @@ Partial Class FRM_liningSections
             filecompleteName = ParentDirectory & "TXTdata\latticeGirders\4bar.txt"
         End If
         Try
-            Dim Read As New System.IO.StreamReader(filecompleteName)
+            Using Read As New System.IO.StreamReader(filecompleteName)
             Dim line As String
             Dim line_item() As String
             line = Read.ReadLine
@@ -129,7 +129,7 @@ Partial Class FRM_liningSections
                     Exit Do
                 End If
             Loop
-            Read.Dispose()
+            End Using
         Catch ex As Exception
             Exit Sub
         End Try
@@ -182,7 +182,7 @@ Partial Class FRM_liningSections
         TXT_RibS.Text = liningsectionew.Srib
         CBX_SteelSection.Text = liningsectionew.rib.BM.DES
         liningsectionew.calculateStyp()
-        CBX_ribMat.Text = liningsectionew.steelribid
+        CBX_ribMat.SelectedIndex = liningsectionew.steelribid
 
     End Sub
 
@@ -195,7 +195,7 @@ Partial Class FRM_liningSections
         liningsectionew.rib.BM.Rotation = CDbl(TXT_AngleRib.Text)
         liningsectionew.rib.x = CDbl(TXT_ribYc.Text)
         liningsectionew.Srib = CDbl(TXT_RibS.Text)
-        liningsectionew.steelribid = CInt(CBX_ribMat.Text)
+        If CBX_ribMat.SelectedIndex > -1 Then liningsectionew.steelribid = CBX_ribMat.SelectedIndex
 
     End Sub
 
@@ -277,7 +277,7 @@ Partial Class FRM_liningSections
             Dim tempsection As SteelBeam
             tempsection.E = MyBM.E
             tempsection.Fy = MyBM.Fy
-            Dim found As Boolean = HSS_Beam_FromDataBase(MyDes, tempsection, Project3D.DesignSections(0).SizeStandard, Project3D.GeneralInfo.UnitSystem)
+            Dim found As Boolean = HSS_Beam_FromDataBase(MyDes, tempsection, Project3D.DesignSections(nDesignSection).SizeStandard, Project3D.GeneralInfo.UnitSystem)
             If found Then
                 MyBM = tempsection
                 MyBM.Section = MyDes
@@ -299,9 +299,9 @@ Partial Class FRM_liningSections
         TXT_tfSP.Text = MyBM.tf
         TXT_TwSP.Text = MyBM.tw
         TXT_SxxSP.Text = MyBM.Sxx
-        TXT_SyySP.Text = MyBM.Sxx
+        TXT_SyySP.Text = MyBM.Syy
         TXT_IxxSP.Text = MyBM.Ixx
-        TXT_IyySP.Text = MyBM.Sxx
+        TXT_IyySP.Text = MyBM.Iyy
         TXT_kSP.Text = MyBM.k
         TXT_ZxxSP.Text = MyBM.Zxx
         TXT_ZyySP.Text = MyBM.Zyy
@@ -347,8 +347,8 @@ Partial Class FRM_liningSections
                     CBX_BEAM_TYPE.SelectedIndex = 0
                 End If
             Case 3
-                If CBX_BEAM_TYPE.SelectedIndex <> 1 Then
-                    CBX_BEAM_TYPE.SelectedIndex = 1
+                If CBX_BEAM_TYPE.SelectedIndex <> 3 Then
+                    CBX_BEAM_TYPE.SelectedIndex = 3
                 End If
             Case 2
                 If CBX_BEAM_TYPE.SelectedIndex <> 2 Then
