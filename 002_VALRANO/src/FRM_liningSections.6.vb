@@ -77,6 +77,11 @@ Partial Class FRM_liningSections
             Exit Sub
         End If
 
+        If LST.SelectedIndex < 0 Then
+            MsgBox("select a Lining to delete.")
+            Exit Sub
+        End If
+
         liningstemp.RemoveAt(LST.SelectedIndex)
 
         ' Selects the first entry after a delete, whichever section was removed.
@@ -130,7 +135,6 @@ Partial Class FRM_liningSections
         TXT_ribYc.Text = section.rib.x
         TXT_RibS.Text = section.Srib
         CBX_SteelSection.Text = section.rib.BM.DES
-        Me.CBX_ribMat.Text = section.steelribid
 
 
         section.calculateStyp()
@@ -167,7 +171,9 @@ Partial Class FRM_liningSections
 
         If LST.SelectedIndex > -1 Then
             ' Drawn straight onto the control and not kept; DrawWindow_Paint repaints it.
-            liningstemp(LST.SelectedIndex).draw2DSection(DrawWindow, DrawWindow.CreateGraphics)
+            Using g As System.Drawing.Graphics = DrawWindow.CreateGraphics
+                liningstemp(LST.SelectedIndex).draw2DSection(DrawWindow, g)
+            End Using
 
             TXT_EIlining.Text = liningstemp(LST.SelectedIndex).Eeq * liningstemp(LST.SelectedIndex).Ieq
             TXT_EAlining.Text = liningstemp(LST.SelectedIndex).Eeq * liningstemp(LST.SelectedIndex).Aeq
@@ -181,7 +187,9 @@ Partial Class FRM_liningSections
     Public Sub updateGraphicsRib()
 
         ' Needs a selected section; with SelectedIndex at -1 the list lookup throws.
-        liningstemp(LST.SelectedIndex).draw2DSectionRib(PCBX_rib, PCBX_rib.CreateGraphics)
+        Using g As System.Drawing.Graphics = PCBX_rib.CreateGraphics
+            liningstemp(LST.SelectedIndex).draw2DSectionRib(PCBX_rib, g)
+        End Using
 
     End Sub
 
