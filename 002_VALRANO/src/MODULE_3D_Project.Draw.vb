@@ -586,6 +586,8 @@ Partial Module MOD_3D_ProjectDraw
             End If
             g.FillEllipse(Rbrush, X1, Y1, w, w)
             g.DrawEllipse(Rpen, X1, Y1, w, w)
+            Rpen.Dispose()
+            Rbrush.Dispose()
 
 
         End Sub
