@@ -106,7 +106,8 @@ Module MOD_3DCalculator
                 Exit Sub
             End If
             If RequiredDScalculated(DS, P3.WallPerimeters) = False Then
-                MsgBox("Frame analysis cannot be performed because 2D design sections are not analyzed. Complete the 2D sections analysis first.",, MyProgName + ":  Warning") : Exit Sub
+                If RunInSilentMode = False Then MsgBox("Frame analysis cannot be performed because 2D design sections are not analyzed. Complete the 2D sections analysis first.",, MyProgName + ":  Warning")
+                Exit Sub
             End If
             ResetStruts(P3.Struts3D, P3)
             ResetAnchors(P3.Anchors3D, P3)
@@ -119,7 +120,7 @@ Module MOD_3DCalculator
             AnalyzeReEntrantCornersAllStages(P3.WaleSegments, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, P3)
             ' All waler checks use the design section of the first wall perimeter. The index is
             ' clamped into the DS array range.
-            IWSEC0z = P3.WallPerimeters(0).DS_Index
+            If P3.WallPerimeters.Count > 0 Then IWSEC0z = P3.WallPerimeters(0).DS_Index
             IWSEC0z = Max(Min(IWSEC0z, DS.GetUpperBound(0)), 0)
             CalculateStressChecksOnStruts(P3.Struts3D, P3.WaleSegments, DS, P3.WallPerimeters, P3)
             CalculateStressChecksOnWalers(P3.WaleSegments, DS(IWSEC0z), P3)
@@ -368,7 +369,7 @@ Module MOD_3DCalculator
                     For i = 0 To A3.Count - 1
                         iWSEC1z = Min(MyN, A3(i).IsActive.GetUpperBound(0))
                         If A3(i).IsActive(iWSEC1z) And A3(i).UseWale1() Then
-                            If W(A3(i).WS_Index1).IsActive(iWSEC1z) Then If VAL_IsWithinTolerance(W(A3(i).WS_Index1).Z, ZL, 0.5) Then Exit Function
+                            If W(A3(i).WS_Index1).IsActive(Min(MyN, W(A3(i).WS_Index1).IsActive.GetUpperBound(0))) Then If VAL_IsWithinTolerance(W(A3(i).WS_Index1).Z, ZL, 0.5) Then Exit Function
                         End If
                     Next
                 End If
@@ -377,10 +378,10 @@ Module MOD_3DCalculator
                         iWSEC1z = Min(MyN, S3(iST).IsActive.GetUpperBound(0))
                         If S3(iST).IsActive(iWSEC1z) Then
                             If S3(iST).UseWaleN1 Then
-                                If W(S3(iST).WL1_Index).IsActive(iWSEC1z) Then If VAL_IsWithinTolerance(W(S3(iST).WL1_Index).Z, ZL, 0.5) Then Exit Function
+                                If W(S3(iST).WL1_Index).IsActive(Min(MyN, W(S3(iST).WL1_Index).IsActive.GetUpperBound(0))) Then If VAL_IsWithinTolerance(W(S3(iST).WL1_Index).Z, ZL, 0.5) Then Exit Function
                             End If
                             If S3(iST).UseWaleN2 Then
-                                If W(S3(iST).WL2_Index).IsActive(iWSEC1z) Then If VAL_IsWithinTolerance(W(S3(iST).WL2_Index).Z, ZL, 0.5) Then Exit Function
+                                If W(S3(iST).WL2_Index).IsActive(Min(MyN, W(S3(iST).WL2_Index).IsActive.GetUpperBound(0))) Then If VAL_IsWithinTolerance(W(S3(iST).WL2_Index).Z, ZL, 0.5) Then Exit Function
                             End If
 
                         End If
