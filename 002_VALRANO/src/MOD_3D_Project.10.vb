@@ -419,7 +419,7 @@ Partial Module MOD_3D_Project
                 Dim iFile As Integer = 139
                 FileClose(139)
 
-                Dim nn As Integer = P3.NODES.GetUpperBound(0)
+                Dim nn As Integer = If(P3.NODES Is Nothing, -1, P3.NODES.GetUpperBound(0))
                 If ResetNodes = True Then
                     ' Discards all existing nodes, so imported nodes start at index 0.
                     P3.NODES = Nothing
@@ -430,6 +430,7 @@ Partial Module MOD_3D_Project
                 Dim NODES As New List(Of MOD_Draw2DPlan.NODE)
 
                 FileOpen(iFile, fname, OpenMode.Input)
+                Try
                 Dim line As String = LineInput(iFile)
                 Dim A1() As String = line.Split(vbTab.Chars(0))
                 Dim NewNode As MOD_Draw2DPlan.NODE
@@ -460,7 +461,9 @@ Partial Module MOD_3D_Project
 
 
                 End While
-                FileClose(139)
+                Finally
+                    FileClose(139)
+                End Try
                 If NODES.Count > 0 Then
                     Dim no As Integer = NODES.Count - 1
                     ' Equal first and last X and Y (Z ignored) mark a closed perimeter, and the
@@ -547,6 +550,8 @@ Partial Module MOD_3D_Project
                                 ReDim Preserve PER.OFF(Pno - 1)
 
 
+                            ElseIf N0 >= 0 Then
+                                PER.N1(i) = N0
                             Else 'i=pno
 
                                 Nno = Nno + 1
