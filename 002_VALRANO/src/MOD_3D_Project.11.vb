@@ -254,6 +254,7 @@ Partial Module MOD_3D_Project
                 Dim iWL2Added As Integer = GetMatchingIndexForWaler(tempLSTRUT.WaleIndex2, posL)
 
                 Dim bAdd0 As Boolean = posL(iWL2Added).InsertAtX(R2, Dclear)
+                If bAdd0 = False Then Return False
 
                 Dim R1 As New RelStrutPosition
                 R1.x = LposOnWale1
@@ -261,6 +262,8 @@ Partial Module MOD_3D_Project
                 R1.StrutIndexPos = STRpos.Count
 
                 Dim bAdd As Boolean = posL(iPOS).InsertAtX(R1, Dclear)
+                ' A marker R2 inserted is taken out again; an end marker it filled is freed.
+                If bAdd = False AndAlso Not posL(iWL2Added).R.Remove(R2) Then posL(iWL2Added).R.Find(Function(rp) rp.StrutIndexPos = R2.StrutIndexPos).StrutIndexPos = -1
                 ' STRpos is only extended when both insertions report success.
                 If bAdd = False Or bAdd0 = False Then Return False
 
@@ -385,7 +388,7 @@ Partial Module MOD_3D_Project
                             If WaleToStrutAngleOnWaler2IsAdequate(tempRPFS, nC, WL(tempRPFS.WaleIndex2), NN, NV, WP, DeflectXrad) Then
 
                                 'for confirmed struts; add waler index to 
-                                If LinterAt(iW) < LowTotDist Then
+                                If angLmin(iW) * WeightAng(iW) <= LowTotDist Then
 
                                     Dim iPosIndexForWaleValWLmin As Integer = -1
                                     For iP As Integer = 0 To PosL.Count - 1
