@@ -53,7 +53,7 @@ Partial Module MOD_3D_Project
 
                         ' n is recounted for the span between the two inner gaps. In the example
                         ' this is (10 - 1 - 6) / 3 = 1 step, which gives 0.5, 3.5, 6.5 and 9.5
-                        ' before the last position is added.
+                        ' with 9.5 as the last position.
                         n = Int((Lmax - 2 * MySel2 - 2 * sGap) / Shor)
                         For i As Integer = 1 To n
                             x += Shor
@@ -75,7 +75,9 @@ Partial Module MOD_3D_Project
 
                 '--------------------------------------------------
                 x = Lmax - MySel2
-                cand.Add(x)   ' add the last position
+                ' The far edge is not added again when the last position already lies on it (to
+                ' the 3 decimals sGap is rounded to).
+                If Math.Abs(x - cand(cand.Count - 1)) > 0.001 Then cand.Add(x)   ' add the last position
 
                 '-------------------------------------------------------------
                 If cand.Count > 0 Then
