@@ -629,9 +629,13 @@ Module MOD_3D_Project
                 k15 = ProjectFileName1.LastIndexOf("\")
                 k16 = ProjectFileName1.LastIndexOf(".")
                 Dim pathString As String
-                ' The project path is cut after its last dot and Extension is appended, so the
-                ' file sits beside the project with the project's base name.
-                pathString = ProjectFileName1.Substring(0, k16 + 1)
+                ' The project path is cut at its last dot and Extension is appended with a single
+                ' dot, so the file sits beside the project with the project's base name.
+                If k16 >= 0 AndAlso Extension IsNot Nothing AndAlso Extension.StartsWith(".") Then
+                    pathString = ProjectFileName1.Substring(0, k16)
+                Else
+                    pathString = ProjectFileName1.Substring(0, k16 + 1)
+                End If
                 pathString = pathString & Extension
 
                 Return pathString
