@@ -245,7 +245,7 @@ Partial Module MOD_3D_Project
                 Try
                     For i = 0 To iWallPerOriginal.GetUpperBound(0)
                         If WL.WP_Index = iWallPerOriginal(i) Then
-                            WL.WP_Index = iWallPerOriginal(i)
+                            WL.WP_Index = i
                             b = False
                             GoTo ENDSUB
                         End If
@@ -408,7 +408,7 @@ nextn:
                 Try
                     For i = 0 To iPerOriginal.GetUpperBound(0)
                         If A3D.PER_Index = iPerOriginal(i) Then
-                            A3D.PER_Index = iPerOriginal(i)
+                            A3D.PER_Index = i
                             b = False
                             GoTo ENDSUB
                         End If
@@ -422,7 +422,7 @@ nextn:
                 Try
                     For i = 0 To iSurOriginal.GetUpperBound(0)
                         If A3D.SUR_Index = iSurOriginal(i) Then
-                            A3D.SUR_Index = iSurOriginal(i)
+                            A3D.SUR_Index = i
                             b = False
                             GoTo ENDSUB
                         End If
