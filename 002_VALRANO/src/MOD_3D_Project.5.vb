@@ -234,12 +234,20 @@ Partial Module MOD_3D_Project
                         res += obj.valEmbank.Count
                     End If
 
-                    ' Inclinometer, sensor and topo hits are not added to res. They reach the text
-                    ' only when some other item is also hit.
+                    ' Inclinometer, sensor and topo hits are detected only when a site is loaded.
                     If MySite IsNot Nothing Then
                         obj.valINCL = MySite.DetectedInclinometerList(MyMouseCur.X, MyMouseCur.Y)
+                        If obj.valINCL IsNot Nothing Then
+                            res += obj.valINCL.Count
+                        End If
                         obj.valSens = MOD_TiltMeter.SensorCollection.DetectedList(MyMouseCur.X, MyMouseCur.Y, MySite.Sensors)
+                        If obj.valSens IsNot Nothing Then
+                            res += obj.valSens.Count
+                        End If
                         obj.valTopo = MOD_TopoMonitoringDrawing.TopoMeasurementSetDetectionPath.DetectedList(MyMouseCur.X, MyMouseCur.Y, MySite.TopoDetection)
+                        If obj.valTopo IsNot Nothing Then
+                            res += obj.valTopo.Count
+                        End If
                     End If
 
                     obj.valCrossSec = DetectCrossSections3D(Me.GeoSections, MyMouseCur.X, MyMouseCur.Y, SelectedItemChanged)
