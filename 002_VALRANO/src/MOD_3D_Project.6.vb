@@ -228,7 +228,8 @@ HANDLE_NEXT_ITEM:
 
             For i = 0 To MyMaxSel
 
-                If TempSelected(i) <> STR(i).DetectPath.IsSelected Then
+                If STR(i).DetectPath Is Nothing Then
+                ElseIf TempSelected(i) <> STR(i).DetectPath.IsSelected Then
                     ChangeHasOccured = True
                     Exit For
                 End If
