@@ -193,12 +193,12 @@ LH1:
                 ' T_NODE is moved that far along Theta.
                 XOFF = DS.Staging(iWall).S(0).SurfaceR(0).X - DS.Staging(iWall).MyWall.X
 
-                DT = DS.Staging(0).S(iWall).SurfaceR(0).X
+                DT = DS.Staging(iWall).S(0).SurfaceR(0).X
                 R_NODE = Nothing
 
                 ' DN is the distance from the first right point to the right X limit, so R_NODE
                 ' lands on the section's right edge. Example: limit 60 and first point 10 give 50.
-                DN = DS.Staging(iWall).S(0).GetRightXLimit - DS.Staging(0).S(0).SurfaceR(0).X
+                DN = DS.Staging(iWall).S(0).GetRightXLimit - DS.Staging(iWall).S(0).SurfaceR(0).X
                 '1.)
                 Mod_Math.OffSetNode(T_NODE, XOFF, Theta, 0)
                 MOD_Draw2DPlan.Copy_Node3D(T_NODE, R_NODE)
@@ -265,20 +265,20 @@ LH1:
                     ' Each later stage keeps its own level at the first right point as a ceiling.
                     ' Example: with a stage level of 98.0, terrain at 99.5 becomes 98.0 and
                     ' terrain at 97.2 stays 97.2.
-                    y = DS.Staging(0).S(iiStage).SurfaceR(0).Y
+                    y = DS.Staging(iWall).S(iiStage).SurfaceR(0).Y
                     For jj = 0 To T_List.Count - 1
                         sl.Add(New Dpoint With {.X = T_List(jj).X, .Y = Math.Min(T_List(jj).Y, y)})
                     Next
-                    SetSurfaceArrayFromList(DS.Staging(0).S(iiStage).SurfaceR, sl)
+                    SetSurfaceArrayFromList(DS.Staging(iWall).S(iiStage).SurfaceR, sl)
                 Next
             End If
             ' The first right point is forced to the stage 0 left elevation so the ground meets
             ' the wall at one level. Later stages take the lower of their own value and that
             ' level.
             Dim LL As Double = DS.Staging(0).S(0).GetSurfaceELleft
-            DS.Staging(0).S(0).SurfaceR(0).Y = LL
+            DS.Staging(iWall).S(0).SurfaceR(0).Y = LL
             For i = 1 To DS.GetNumberOfStages
-                DS.Staging(0).S(i).SurfaceR(0).Y = Math.Min(DS.Staging(0).S(i).SurfaceR(0).Y, LL)
+                DS.Staging(iWall).S(i).SurfaceR(0).Y = Math.Min(DS.Staging(iWall).S(i).SurfaceR(0).Y, LL)
             Next
         End Sub
 
@@ -317,10 +317,10 @@ LH1:
                 Theta = DS.AngleFromY
                 XOFF = DS.Staging(iWall).S(0).SurfaceR(0).X - DS.Staging(iWall).MyWall.X
 
-                DT = DS.Staging(0).S(iWall).SurfaceR(0).X
+                DT = DS.Staging(iWall).S(0).SurfaceR(0).X
                 R_NODE = Nothing
 
-                DN = DS.Staging(iWall).S(0).GetRightXLimit - DS.Staging(0).S(0).SurfaceR(0).X
+                DN = DS.Staging(iWall).S(0).GetRightXLimit - DS.Staging(iWall).S(0).SurfaceR(0).X
                 '1.)
                 Mod_Math.OffSetNode(T_NODE, XOFF, Theta, 0)
                 MOD_Draw2DPlan.Copy_Node3D(T_NODE, R_NODE)
@@ -645,7 +645,7 @@ LH1:
                 LD.Add(Math.Sqrt((x - Borings.Item(I).X) ^ 2 + (y - Borings.Item(I).Y) ^ 2))
                 L.Add(I)
             Next
-            Dmin = L.Item(0)
+            If L.Count > 0 Then Dmin = L.Item(0)
             For I = 0 To L.Count - 2
                 For J = I + 1 To L.Count - 1
                     If LD.Item(J) < LD.Item(I) Then
