@@ -196,4 +196,13 @@ Public Class PlanJobTests
         Assert.Equal(99.0, P3.NODES(n0 + 2).Z)
     End Sub
 
+    ' A strut of four stages on a waler of two, asked at its last stage for the waler's level: the
+    ' waler, inactive at its own last stage, makes no active item there.
+    <Fact>
+    Public Sub FrameItemOfAStrutWithMoreStagesThanItsWaler()
+        Dim W As New List(Of MOD_Wales3D.WaleSegment) From {New MOD_Wales3D.WaleSegment(False, 1, Nothing) With {.Z = 95}}
+        Dim S As New List(Of MOD_Struts3D.Strut3DD) From {New MOD_Struts3D.Strut3DD With {.UseWaleN1 = True, .WL1_Index = 0, .IsActive = {True, True, True, True}}}
+        Assert.False(New MOD_3DCalculator.Calculator3D().ItemIsActive(3, W, Nothing, S, False, 95.0))
+    End Sub
+
 End Class
