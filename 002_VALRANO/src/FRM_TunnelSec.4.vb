@@ -206,6 +206,7 @@ Partial Public Class FRM_TunnelSec
             ffff = Math.Max(0, DGV_USER_SECTION.Items.IndexOf(DGV_linings.Rows(e.RowIndex).Cells(1).Value))
             Dim farmTunnels As New FRM_liningSections(ffff)
             farmTunnels.ShowDialog()
+            farmTunnels.Dispose()
             ' Both sets of section combos are refreshed after the dialog closes, because the list
             ' of lining sections may have changed there.
             updateLiningSectionCombos()
