@@ -205,4 +205,26 @@ Public Class PlanJobTests
         Assert.False(New MOD_3DCalculator.Calculator3D().ItemIsActive(3, W, Nothing, S, False, 95.0))
     End Sub
 
+    ' Job: Project > Wall perimeters... The dialog edits copies of the project's wall perimeters: a
+    ' perimeter renamed and then Cancel leaves it as it was; renamed and OK, the project takes the name
+    ' and keeps the perimeter's segments and their nodes.
+    <Fact>
+    Public Sub WallPerimeterRenamedInItsDialogStaysOnCancel()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim Name0 As String = P3.WallPerimeters(0).Name
+        Dim Nodes = P3.WallPerimeters(0).SEGS.Select(Function(sg) sg.N1).ToArray
+        For Each Ok In {False, True}
+            FormTests.OnDialog(Of FRM_WallPerimeter)(Sub(F)
+                                                         F.TXT_Name.Focus()
+                                                         F.TXT_Name.Text = "Renamed"
+                                                         If Ok Then F.BTNok.Focus() : F.BTNok.PerformClick() Else F.BTNcancel.Focus() : F.BTNcancel.PerformClick()
+                                                     End Sub, Sub()
+                                                                  Dim D As New FRM_WallPerimeter(0)
+                                                              End Sub)
+            Assert.Equal(If(Ok, "Renamed", Name0), P3.WallPerimeters(0).Name)
+        Next
+        Assert.Equal(Nodes, P3.WallPerimeters(0).SEGS.Select(Function(sg) sg.N1).ToArray)
+    End Sub
+
 End Class
