@@ -443,12 +443,13 @@ jump1:
 
             Try
 
-                ' iPER is kept only if it appears in iPerOriginal. Otherwise, or when iPerOriginal
-                ' is Nothing, the perimeter is switched off and iPER is reset to 0.
+                ' iPER is kept only if it appears in iPerOriginal, and moves to its position there.
+                ' Otherwise, or when iPerOriginal is Nothing, the perimeter is switched off and iPER
+                ' is reset to 0.
                 j = iPER
                 For i = 0 To iPerOriginal.GetUpperBound(0)
                     If j = iPerOriginal(i) Then
-                        iPER = iPerOriginal(i)
+                        iPER = i
                         GoTo jump2
                     End If
                 Next
