@@ -227,4 +227,23 @@ Public Class PlanJobTests
         Assert.Equal(Nodes, P3.WallPerimeters(0).SEGS.Select(Function(sg) sg.N1).ToArray)
     End Sub
 
+    ' Job: Project > 3D perimeters... The first perimeter deleted and OK: the excavation surface, drawn on
+    ' the excavation perimeter (the second), follows it to its new place, the first.
+    <Fact>
+    Public Sub SurfaceFollowsItsPerimeterWhenAnEarlierOneIsDeleted()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim S As MOD_Surfaces3D.Surface3D = P3.Surfaces3D.First(Function(sf) sf.UsePerimeter AndAlso sf.iPER = 1)
+        FormTests.OnDialog(Of FRM_3DPerimeters)(Sub(F)
+                                                    F.LST.SelectedIndex = 0
+                                                    F.BTNdelete.PerformClick()
+                                                    F.BTNOk.PerformClick()
+                                                End Sub, Sub()
+                                                             Dim D As New FRM_3DPerimeters(0)
+                                                         End Sub)
+        Assert.Equal("Excavation Perimeter", P3.Perimeters3D(0).Name)
+        Assert.True(S.UsePerimeter)
+        Assert.Equal(0, S.iPER)
+    End Sub
+
 End Class
