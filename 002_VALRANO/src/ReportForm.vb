@@ -194,8 +194,8 @@ Public Class ReportForm
         s = REP(0).PrintSlopeDetail
     End Sub
     ''' <summary>
-    ''' Empty or non-numeric text throws. The text is converted to Long before the sign test, so
-    ''' "-0.4" becomes 0 and passes. Zero is accepted.
+    ''' Empty or non-numeric text throws. The text is converted to Double before the sign test, so
+    ''' "-0.4" fails it. Zero is accepted.
     ''' </summary>
     Private Sub ValidatePositiveNumber(ByVal sender As Object)
         If sender.Text.Length = 0 Then
@@ -209,7 +209,7 @@ Public Class ReportForm
         If Not IsNumber Then
             Throw New Exception("Enter a numeric value")
         Else
-            Dim temp As Long
+            Dim temp As Double
             temp = sender.Text
             If temp < 0 Then
                 Throw New Exception("Enter a positive value")
