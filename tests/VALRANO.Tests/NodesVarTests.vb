@@ -26,4 +26,22 @@ Public Class NodesVarTests
         Assert.Equal({0, 1, 2, 3}, P3.Perimeters3D(0).N1)
     End Sub
 
+    ' Job: the same dialog, two rows of the node grid deleted at once (the grid removes them one by
+    ' one) while the first row is current: the nodes of those rows go, the first and last stay.
+    <Fact>
+    Public Sub RowsDeletedTogetherRemoveTheirNodes()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim Names() As String = P3.NODES_VAR.Select(Function(N) N.Name).ToArray()
+        FormTests.OnDialog(Of FRM_NodesVAR)(Sub(D)
+                                                D.DGR.CurrentCell = D.DGR.Item(0, 0)
+                                                D.DGR.Rows.RemoveAt(2)
+                                                D.DGR.Rows.RemoveAt(1)
+                                                D.BTNOk.PerformClick()
+                                            End Sub, Sub()
+                                                         Dim F As New FRM_NodesVAR()
+                                                     End Sub)
+        Assert.Equal({Names(0), Names(3)}, P3.NODES_VAR.Select(Function(N) N.Name).ToArray())
+    End Sub
+
 End Class

@@ -153,6 +153,33 @@ Public Class SectionCommandTests
         Assert.Equal(3.5 * 2.54, H(3).Dp, 2)
     End Sub
 
+    ' Job: the helical-anchor screen, shaft thickness of a 10 cm pipe changed from 0.25 to 0.5 cm and
+    ' "Yes" to recalculating, then OK: the ring's section modulus pi (D^4 - d^4) / (32 D) with d = 9 is
+    ' pi 3439 / 320 = 33.8, shown to 0 decimals in SI.
+    <Fact>
+    Public Sub HelicalScreenRecalculatesTheShaftModulus()
+        Dim P3 = TestProjects.SandProject()
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor With {.Name = "H", .Dp = 10, .Tp = 0.25}
+        Dim Yes As New Timer With {.Interval = 100}
+        AddHandler Yes.Tick, Sub()
+                                 For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                     If F.Visible AndAlso F.GetType.Name.Contains("MessageBox") Then F.Controls.OfType(Of Button).First(Function(B) B.Text = "Yes" Or B.Text = "OK").PerformClick()
+                                 Next
+                             End Sub
+        FormTests.OnDialog(Of FRM_Helical)(Sub(D)
+                                               Yes.Start()
+                                               D.TXT_Tp.Focus()
+                                               D.TXT_Tp.Text = "0.5"
+                                               D.BTNOk.Focus()
+                                               D.BTNOk.PerformClick()
+                                           End Sub, Sub()
+                                                        Dim E As New FRM_Helical(0, 0)
+                                                    End Sub)
+        Yes.Dispose()
+        Assert.Equal(34.0, P3.HelicalAnchors(0).Sxx)
+    End Sub
+
     ' Job: an MSE wall added by text command and analysed. A 4 m block wall in the sand (phi 32,
     ' gamma 20) with L = 0.7 H: Ka = tan^2(29) = 0.3073, sliding 2 L tan(phi) / (Ka H) = 2.847,
     ' overturning 3 L^2 / (Ka H^2) = 4.784, bearing on B' = L - Ka H^2 / (3 L) with
