@@ -38,7 +38,7 @@ Public Class DataTableTests
     End Sub
 
     ' Presses the button of a message box on the way (Mono's message box is a form with buttons).
-    Private Shared Function Answer(ByVal Text As String) As Timer
+    Friend Shared Function Answer(ByVal Text As String) As Timer
         Dim Tm As New Timer With {.Interval = 100}
         AddHandler Tm.Tick, Sub()
                                 For Each F As Form In Application.OpenForms.Cast(Of Form).ToList

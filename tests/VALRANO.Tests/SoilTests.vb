@@ -159,4 +159,21 @@ Public Class SoilTests
         Assert.Equal(10.0, P3.Soils(3).STD_Su)
     End Sub
 
+    ' The percentage box ticked for the gravel is kept on OK, once the user accepts the reset of the
+    ' analysis results that the changed soils ask for (the project has no design section).
+    <Fact>
+    Public Sub SoilStatisticsDialogOkKeepsThePercentageChoice()
+        Dim P3 = ThreeSoilProject()
+        UseSoilStatisticsDialog(
+            Sub(C)
+                CType(C("SoilsList"), ListBox).SelectedIndex = 1
+                CType(C("CHK_PerCent"), CheckBox).Checked = True
+                Using DataTableTests.Answer("OK")
+                    CType(C("BTNOk"), Button).PerformClick()
+                End Using
+            End Sub)
+        Assert.True(P3.Soils(2).Use_Percentages)
+        Assert.False(P3.Soils(1).Use_Percentages)
+    End Sub
+
 End Class
