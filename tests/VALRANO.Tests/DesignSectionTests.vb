@@ -39,6 +39,36 @@ Public Class DesignSectionTests
         Assert.Equal("Sand", P3.Soils(Layer.LayerIndx).Name)
     End Sub
 
+    ' Job: the wizard's tieback prestress (water at 80, below the dig). Tiebacks at 97 and 93 under
+    ' ground 100, dug to 88, both at 20 degrees: the top one carries half the gap below it (2) and
+    ' three quarters of the 3 above it, 4.25 in all; the lower one half of the gaps above and below
+    ' it, 2 + 2.5. Both loads are taken along the anchor, so their prestresses stand as 4.5 to 4.25.
+    <Fact>
+    Public Sub WizardTiebackPrestressFollowsEachTiebacksShareOfTheWall()
+        Dim P3 = NewProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 80.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim P = DS.Supports.Select(Function(s) CDbl(s.Prestress(DS.GetSupportFirstStage(s)))).ToArray()
+        Assert.True(P(0) > 0)
+        Assert.Equal(4.5 / 4.25, P(1) / P(0), 2)
+    End Sub
+
+    ' Job: the wizard's triangular surcharge on the wall. 20 at the top fading to nothing 30 below
+    ' it, on a wall 18 long from 100: the load is cut at the wall bottom (82), where it is 20 * 12 / 30.
+    <Fact>
+    Public Sub WizardTriangularSurchargeLongerThanTheWallIsCutAtTheWallBottom()
+        Dim P3 = NewProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 93.0}, 2.5, 6.0)
+        Wiz.RB_Q_triangular.Checked = True
+        Wiz.TXT_LQ_Triang.Text = "30"
+        Wiz.TXT_Qtriang.Text = "20"
+        Wiz.GenerateMyWizardModel()
+        Dim Q = P3.DesignSections(0).Surcharges(0)
+        Assert.Equal(82.0, Q.Z(1, 1), 6)
+        Assert.Equal(20.0, Q.qX(0, 1), 6)
+        Assert.Equal(8.0, Q.qX(1, 1), 6)
+    End Sub
+
     ' Job: build a design section with FRM_Wizard's dialog, as Design section > Wizard... opens it:
     ' the user presses Next through its pages and OK on the last. The dialog's own entries (SI):
     ' ground at the wall top, excavation 20 deep, one support row 2 deep dug 2.5 deep: stage 0 is
