@@ -433,7 +433,7 @@ Partial Public Class FemSolver
 
             ' The check fails on the 61st iteration that has not converged. Active elements are
             ' still updated before returning.
-            If count > 60 Then
+            If count > 60 Or Double.IsNaN(tolerance) Then
                 ConsoleWrite("Stage failed to Converge after " & count & " iterations, with tolerance:" & tolerance / RelativeTolDenominator)
                 For k = 0 To elements.Count - 1
                     If elements(k).isElementOn Then elements(k).update()
