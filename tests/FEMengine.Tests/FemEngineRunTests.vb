@@ -85,6 +85,42 @@ Public Class FemEngineRunTests
     End Sub
 
     ''' <summary>
+    ''' The three-bar truss with a first substep of 0.3, which does not divide the stage: the last
+    ''' substep is cut to 0.1, so the full load is applied and the displacement is the hand value.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreeBarTruss_SubstepNotDividingTheStage_AppliesFullLoad()
+        Dim folder = NewReportDir()
+        For Each f In Directory.GetFiles(Model("truss"))
+            IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
+        Next
+        IO.File.WriteAllText(Path.Combine(folder, "stages.txt"),
+            "stage 0 tol 0.01 substeptol 0.01 substepdist 0.3" & vbLf & "Plastic" & vbLf & "pointload 3 0 -100" & vbLf)
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(folder, report, "0"))
+
+        Dim disp = ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))
+        Assert.Equal(-0.0001914, disp(2)(1), 7)
+    End Sub
+
+    ''' <summary>
+    ''' The three-bar truss with an empty line at the end of every model file, as editors leave
+    ''' them: the empty lines are skipped and the result is the hand value.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreeBarTruss_EmptyLastLines_AreSkipped()
+        Dim folder = NewReportDir()
+        For Each f In Directory.GetFiles(Model("truss"))
+            IO.File.WriteAllText(Path.Combine(folder, Path.GetFileName(f)), IO.File.ReadAllText(f).TrimEnd() & vbLf & vbLf)
+        Next
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(folder, report, "0"))
+
+        Dim disp = ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))
+        Assert.Equal(-0.0001914, disp(2)(1), 7)
+    End Sub
+
+    ''' <summary>
     ''' Truss and cable in parallel (EA/L = 5e4 each) hang from node 2, held by a node-to-node
     ''' spring (1000 each way), a one-way hinge (500 on rotation) and a multilinear spring (1000 up
     ''' to 0.1): Fx = 50 at node 3 and M = 15 at node 2 give u2 = 0.025, u3 = 0.0255, rotation 0.01.
