@@ -202,6 +202,19 @@ Public Class FemEngineRunTests
         Assert.Equal(0.3 * 1.3 * 10 / 20000, disp(2)(0), 9)
     End Sub
 
+    ''' <summary>
+    ''' A model folder without its files: the analysis stops, and the report names the missing file.
+    ''' </summary>
+    <Fact>
+    Public Sub MissingModelFiles_ReportNamesTheError()
+        Dim folder = NewReportDir()
+        Dim report = NewReportDir()
+        Dim code = RunExe(folder, report, "0")
+
+        Assert.False(code = 255 OrElse code = -1, "exit code " & code)
+        Assert.Contains("nodes.txt", IO.File.ReadAllText(Path.Combine(report, "AnalysisReport.txt")))
+    End Sub
+
     <Fact>
     Public Sub TooFewArguments_WritesMessageBesideExe()
         Dim reportFile = Path.Combine(BaseDir, "AnalysisReport.txt")
