@@ -106,6 +106,8 @@ Public Class DruckerPragerOpt
     Public Overrides Sub ModifyStrength(ByVal cN As Double, ByVal phiN As Double, ByVal psiN As Double)
 
         co = cN
+        ph = phiN
+        ps = psiN
         eta = 3 * Math.Tan(phiN) / Math.Sqrt(9 + 12 * (Math.Tan(phiN)) ^ 2)
         ksi = 3 / Math.Sqrt(9 + 12 * (Math.Tan(phiN)) ^ 2)
         etaBar = 3 * Math.Tan(psiN) / Math.Sqrt(9 + 12 * (Math.Tan(psiN)) ^ 2)
@@ -359,17 +361,18 @@ Public Class DruckerPragerOpt
                     ' the corner (3); otherwise it stays on the cutoff cone (4).
                     If Dgp + eta * P_trial - ksi * co > tol Then ' Return to fracture surface
                         RetrunSurface = 3
-                        If eta > 0 Then ' careful here
-                            Dim db As Double
-
-                            db = (ksi * (co - ct) + P_trial * (etat - eta)) / (K * etaBar * (etat - eta))
-
+                        If etat <> eta Then ' careful here
+                            ' Both cones are active: their two consistency conditions give dg and dgb.
+                            Dim a11 As Double = G + eta * K * etaBar
+                            Dim a12 As Double = G + eta * K * etat
+                            Dim a21 As Double = G + etat * K * etaBar
+                            Dim a22 As Double = G + etat * K * etat
+                            Dim r1 As Double = q_trial + eta * P_trial - ksi * co
+                            Dim r2 As Double = q_trial + etat * P_trial - ksi * ct
+                            Dim det As Double = a11 * a22 - a12 * a21
                             c2 = -etat / etaBar
-                            ' dgb then brings q onto the shear cone at that pressure. The eta·K
-                            ' terms in the denominator cancel, leaving G(1 + c2), so etat must
-                            ' differ from etaBar.
-                            dgb = (q_trial - G * db + eta * P_trial - eta * K * etaBar * db - ksi * co) / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
-                            dg = db + c2 * dgb
+                            dgb = (a11 * r2 - a21 * r1) / det
+                            dg = (r1 * a22 - a12 * r2) / det
                         Else
                             MsgBox("eta=0")
                         End If
@@ -544,15 +547,14 @@ Public Class DruckerPragerOpt
                     n_vec_N(i) = edev(i) * arati
                 Next
 
-                ' The corner tangent uses the same two-multiplier split as the corner return. c2
-                ' and dgb must therefore come from the same call.
-                dgd = 1 / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
+                ' On the corner p and q are fixed, so only the direction of the deviator changes;
+                ' the terms that divided by etaBar cancel to zero.
                 A1 = 2 * G * (1 - (dg + dgb) / (Math.Sqrt(2) * norm))
                 A2 = A1 / 3
-                B = 2 * G * (((dg + dgb) / (Math.Sqrt(2) * norm)) - G * dgd * (1 + c2))
-                C = -Math.Sqrt(2) * G * K * (-dgd * G / (K * etaBar) - c2 * G * dgd / (K * etaBar) + 1 / (K * etaBar))
-                D = -Math.Sqrt(2) * G * K * dgd * (etaBar * c2 + etat)
-                Ec = K * (1 - K * (etaBar * ((-c2 * G * dgd + 1) / (K * etaBar)) + etat * (-dgd * G / (K * etaBar))))
+                B = -A1
+                C = 0
+                D = 0
+                Ec = 0
 
                 For n = 0 To 2
                     For m = 0 To 2
@@ -784,14 +786,18 @@ Public Class DruckerPragerOpt
                 If Dgp >= 0 Then
                     If Dgp + eta * P_trial - ksi * co > tol Then ' Return to fracture surface
                         RetrunSurface = 3
-                        If eta > 0 Then ' careful here
-                            Dim db As Double
-
-                            db = (ksi * (co - ct) + P_trial * (etat - eta)) / (K * etaBar * (etat - eta))
-
+                        If etat <> eta Then ' careful here
+                            ' Both cones are active: their two consistency conditions give dg and dgb.
+                            Dim a11 As Double = G + eta * K * etaBar
+                            Dim a12 As Double = G + eta * K * etat
+                            Dim a21 As Double = G + etat * K * etaBar
+                            Dim a22 As Double = G + etat * K * etat
+                            Dim r1 As Double = q_trial + eta * P_trial - ksi * co
+                            Dim r2 As Double = q_trial + etat * P_trial - ksi * ct
+                            Dim det As Double = a11 * a22 - a12 * a21
                             c2 = -etat / etaBar
-                            dgb = (q_trial - G * db + eta * P_trial - eta * K * etaBar * db - ksi * co) / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
-                            dg = db + c2 * dgb
+                            dgb = (a11 * r2 - a21 * r1) / det
+                            dg = (r1 * a22 - a12 * r2) / det
                         Else
                             MsgBox("eta=0")
                         End If
@@ -981,13 +987,11 @@ Public Class DruckerPragerOpt
         Dim sig_trial(0 To 3) As Double
         Dim A As Double
 
-        sig_trial(0) = Sxx
-        sig_trial(1) = Syy
-        sig_trial(2) = Sxy
-        sig_trial(3) = Szz
-
-
         P_trial = (Sxx + Syy + Szz) / 3
+        sig_trial(0) = Sxx - P_trial
+        sig_trial(1) = Syy - P_trial
+        sig_trial(2) = Sxy
+        sig_trial(3) = Szz - P_trial
 
         Dim q_trial As Double   ' Deviator Stress
         q_trial = Math.Sqrt((sig_trial(2)) ^ 2 + 0.5 * ((sig_trial(0)) ^ 2 + (sig_trial(1)) ^ 2 + (sig_trial(3)) ^ 2))
@@ -1122,14 +1126,18 @@ Public Class DruckerPragerOpt
                 If Dgp >= 0 Then
                     If Dgp + eta * P_trial - ksi * co > tol Then ' Return to fracture surface
                         RetrunSurface = 3
-                        If eta > 0 Then ' careful here
-                            Dim db As Double
-
-                            db = (ksi * (co - ct) + P_trial * (etat - eta)) / (K * etaBar * (etat - eta))
-
+                        If etat <> eta Then ' careful here
+                            ' Both cones are active: their two consistency conditions give dg and dgb.
+                            Dim a11 As Double = G + eta * K * etaBar
+                            Dim a12 As Double = G + eta * K * etat
+                            Dim a21 As Double = G + etat * K * etaBar
+                            Dim a22 As Double = G + etat * K * etat
+                            Dim r1 As Double = q_trial + eta * P_trial - ksi * co
+                            Dim r2 As Double = q_trial + etat * P_trial - ksi * ct
+                            Dim det As Double = a11 * a22 - a12 * a21
                             c2 = -etat / etaBar
-                            dgb = (q_trial - G * db + eta * P_trial - eta * K * etaBar * db - ksi * co) / (G + G * c2 + eta * K * etat + eta * K * etaBar * c2)
-                            dg = db + c2 * dgb
+                            dgb = (a11 * r2 - a21 * r1) / det
+                            dg = (r1 * a22 - a12 * r2) / det
                         Else
                             MsgBox("eta=0")
                         End If
