@@ -129,4 +129,57 @@ Public Class FemEngineMaterialTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' The oedometer column loaded in a Mohr-Coulomb stage, then its elements change to a
+    ''' Drucker-Prager material under the same load: the new law takes over the stress unchanged
+    ''' (Sxx = -100 v/(1 - v) = -42.857).
+    ''' </summary>
+    <Fact>
+    Public Sub ChangeElementMaterial_KeepsTheStress()
+        Dim model = FemEngineRunTests.NewReportDir()
+        For Each f In Directory.GetFiles(FemEngineRunTests.Model("soil"))
+            IO.File.Copy(f, Path.Combine(model, Path.GetFileName(f)))
+        Next
+        IO.File.WriteAllText(Path.Combine(model, "materials.txt"), "MohrCoulombOpt 1 20000 0.3 10 30 0 drained" & vbLf & "DruckerPragerOpt 2 20000 0.3 10 30 0 drained" & vbLf)
+        Dim loads = IO.File.ReadAllLines(Path.Combine(model, "stages.txt")).Where(Function(l) l.StartsWith("pointload"))
+        IO.File.AppendAllText(Path.Combine(model, "stages.txt"), "stage 1" & vbLf & "Plastic" & vbLf & String.Join(vbLf, loads) & vbLf & "changeElementMaterial 1 2" & vbLf & "changeElementMaterial 2 2" & vbLf)
+        Dim report = FemEngineRunTests.NewReportDir()
+
+        FemEngineRunTests.AssertAllStagesConverged(FemEngineRunTests.RunExe(model, report, "0"))
+
+        Dim line = FemEngineRunTests.ReadNumbers(Path.Combine(report, "OUTstress1.txt"))(0)
+        Assert.Equal(-300 / 7.0, line(1), 6)
+        Assert.Equal(-100.0, line(2), 6)
+    End Sub
+
+    ''' <summary>
+    ''' Plane strain compression with equal normal strains (c = 0, phi = 30, v = 0.1) yields with
+    ''' the two in-plane principal stresses equal: they stay equal, with no shear, on
+    ''' Szz - Sxx + (Szz + Sxx) sin(phi) = 0.
+    ''' </summary>
+    <Fact>
+    Public Sub MohrCoulombOpt_EqualNormalStressesStayOnTheirAxes()
+        ConstantValues.parametrizeConstants()
+        Dim mc As New MohrCoulombOpt(1, 20000, 0.1, 0, Math.PI / 6, 0, 0)
+        Dim s(3) As Double
+        mc.CalculationSnPlaneStrain(New Double() {-0.001, -0.001, 0}, s)
+        Assert.Equal(s(0), s(1), 9)
+        Assert.Equal(0.0, s(2), 9)
+        Assert.Equal(0.0, s(3) - s(0) + (s(3) + s(0)) * 0.5, 9)
+    End Sub
+
+    ''' <summary>
+    ''' Hoek-Brown (a = 0.5, s = 0.1, mb = 4.7, sci = 25) compressed along z with the two lateral
+    ''' stresses nearly equal: the return to the edge where they meet ends on the criterion
+    ''' s1 - s3 = sci sqrt(-mb s1 / sci + s).
+    ''' </summary>
+    <Fact>
+    Public Sub HoekBrown_EdgeReturnEndsOnTheCriterion()
+        Dim hb As New HoekBrown(1, 20000, 0.3, 0.5, 0.1, 4.7, 25, Math.PI / 18, 0)
+        Dim p(2) As Double
+        hb.CalculationSnPrinc(New Double() {0.0001, 0, -0.006}, p)
+        Assert.Equal(p(0), p(1), 9)
+        Assert.Equal(0.0, p(0) - p(2) - 25 * Math.Sqrt(-4.7 * p(0) / 25 + 0.1), 6)
+    End Sub
+
 End Class
