@@ -146,6 +146,27 @@ Public Class FemEngineRunTests
     End Sub
 
     ''' <summary>
+    ''' The same chain pushed by 45 the other way, with the multilinear spring given for negative
+    ''' displacements (0, -20, -40 at 0, -0.02, -0.1): 1000 u - 20 + 250 (u + 0.02) = -45 gives
+    ''' u2 = -0.024, on the second segment.
+    ''' </summary>
+    <Fact>
+    Public Sub MultilinearSpring_NegativeCurve()
+        Dim model = NewReportDir()
+        For Each f In Directory.GetFiles(FemEngineRunTests.Model("springs"))
+            IO.File.Copy(f, Path.Combine(model, Path.GetFileName(f)))
+        Next
+        Dim elements = Path.Combine(model, "elements.txt")
+        IO.File.WriteAllText(elements, IO.File.ReadAllText(elements).Replace("multilinearspring2D 2 0 0 100 150 0 0.1 0.3", "multilinearspring2D 2 0 0 -20 -40 0 -0.02 -0.1"))
+        Dim stages = Path.Combine(model, "stages.txt")
+        IO.File.WriteAllText(stages, IO.File.ReadAllText(stages).Replace("pointload 3 50 0", "pointload 3 -45 0"))
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(model, report, "0"))
+
+        Assert.Equal(-0.024, ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))(1)(0), 9)
+    End Sub
+
+    ''' <summary>
     ''' One permeability interface with heads 10, 0, 10 at three nodes: the free node takes the
     ''' weighted mean (2e-6 * 10 + 1.25e-7 * 0) / 2.125e-6 = 9.41176.
     ''' </summary>
