@@ -127,6 +127,42 @@ Public Class PlanJobTests
         Assert.Equal({False, True, True, False, True, True}, P3.Struts3D(0).IsActive)
     End Sub
 
+    ' Job: "Draw Wall Segment3 D" on the plan, three points drawn (FRM_DrawPlanNew.Handle_WallSegment3DdrawCompleted):
+    ' the points are not edited, and in the dialog of the first new segment "Use a different design
+    ' section and wall from the wall perimeter" is unticked before OK; the second new segment follows it.
+    <Fact>
+    Public Sub WallSegmentsDrawnOnThePlanFollowTheDialogOfTheFirst()
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            Dim V As FRM_DrawPlanNew = Main.PlanView
+            Dim n As Integer = P3.WallPerimeters(0).SEGS.Count
+            Dim S As New ModBorings.SurfaceLine
+            S.PT = {New ModMain.Dpoint With {.X = 40, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 10}}
+            Dim Tm As New Timer With {.Interval = 100}
+            AddHandler Tm.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                        If F.GetType.Name.Contains("MessageBox") AndAlso F.Visible Then F.Close() : Exit For
+                                        Dim W = TryCast(F, FRM_3dWallSegment)
+                                        If W IsNot Nothing AndAlso W.Visible Then
+                                            Tm.Stop()
+                                            W.CHK_UseCustomDS.Checked = False
+                                            W.BTNOk.PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+            Tm.Start()
+            FormTests.OnDialog(Of Form)(Nothing, Sub()
+                                                     GetType(FRM_DrawPlanNew).GetMethod("Handle_WallSegment3DdrawCompleted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(V, {S, P3, True})
+                                                 End Sub)
+            Tm.Dispose()
+            Main.Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
+            Assert.Equal(n + 2, P3.WallPerimeters(0).SEGS.Count)
+            Assert.False(P3.WallPerimeters(0).SEGS(n).UseCustomDS)
+            Assert.False(P3.WallPerimeters(0).SEGS(n + 1).UseCustomDS)
+        End Sub)
+    End Sub
+
     ' Every design section analysed, then the 3D frame analysis behind its gate.
     Private Shared Sub AnalyzeSectionsAndFrame(ByVal P3 As MOD_3D_Project.Project3D_Deep)
         Dim Log As New TextBox With {.Multiline = True}
