@@ -68,15 +68,7 @@ Public Class PlanJobTests
     Public Sub StrutBetweenTwoWalersKeepsTheStagesTickedInItsDialog()
         Dim P3 = TestProjects.WizardProject()
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
-        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
-        For Each k In {0, 2}
-            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
-            With P3.WaleSegments.Last
-                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
-            End With
-        Next
-        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
-        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+        AddStrutBetweenTwoWalers(P3)
         Dim Ticked As Object() = Nothing
         FormTests.OnDialog(Of FRM_3DStruts)(Sub(F)
                                                 Dim G As DataGridView = F.DGR_ACT
@@ -100,6 +92,19 @@ Public Class PlanJobTests
         Assert.Equal(24.71 * q, P3.Struts3D(0).MySupport.FxST(3), 0.01 * 24.71 * q)
     End Sub
 
+    ' Walers at 97 on the wall segments 0 and 2 and a strut between them, 7 m along each, active from stage 1.
+    Private Shared Sub AddStrutBetweenTwoWalers(P3 As MOD_3D_Project.Project3D_Deep)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        For Each k In {0, 2}
+            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
+            With P3.WaleSegments.Last
+                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
+            End With
+        Next
+        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
+        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+    End Sub
+
     ' Job: the plan's context menu "Deactivate support" on a strut picked on the plan (FRM_DrawPlanNew.
     ' Handle_Activate_Deactivate): the strut between two walers, picked a third of the way along, is the
     ' one item hit, and it turns inactive in the plan's stage only.
@@ -107,15 +112,7 @@ Public Class PlanJobTests
     Public Sub StrutPickedOnThePlanIsDeactivatedInTheStage()
         Dim P3 = TestProjects.WizardProject()
         MainWindowTests.InMainWindow(P3, Sub(Main)
-            MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
-            For Each k In {0, 2}
-                P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
-                With P3.WaleSegments.Last
-                    .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
-                End With
-            Next
-            Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
-            T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+            AddStrutBetweenTwoWalers(P3)
             Dim V As FRM_DrawPlanNew = Main.PlanView
             V.TBC_Stages.SelectedIndex = 3
             V.Refresh()
