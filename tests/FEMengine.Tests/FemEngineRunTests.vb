@@ -85,6 +85,42 @@ Public Class FemEngineRunTests
     End Sub
 
     ''' <summary>
+    ''' The three-bar truss with a first substep of 0.3, which does not divide the stage: the last
+    ''' substep is cut to 0.1, so the full load is applied and the displacement is the hand value.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreeBarTruss_SubstepNotDividingTheStage_AppliesFullLoad()
+        Dim folder = NewReportDir()
+        For Each f In Directory.GetFiles(Model("truss"))
+            IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
+        Next
+        IO.File.WriteAllText(Path.Combine(folder, "stages.txt"),
+            "stage 0 tol 0.01 substeptol 0.01 substepdist 0.3" & vbLf & "Plastic" & vbLf & "pointload 3 0 -100" & vbLf)
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(folder, report, "0"))
+
+        Dim disp = ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))
+        Assert.Equal(-0.0001914, disp(2)(1), 7)
+    End Sub
+
+    ''' <summary>
+    ''' The three-bar truss with an empty line at the end of every model file, as editors leave
+    ''' them: the empty lines are skipped and the result is the hand value.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreeBarTruss_EmptyLastLines_AreSkipped()
+        Dim folder = NewReportDir()
+        For Each f In Directory.GetFiles(Model("truss"))
+            IO.File.WriteAllText(Path.Combine(folder, Path.GetFileName(f)), IO.File.ReadAllText(f).TrimEnd() & vbLf & vbLf)
+        Next
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(folder, report, "0"))
+
+        Dim disp = ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))
+        Assert.Equal(-0.0001914, disp(2)(1), 7)
+    End Sub
+
+    ''' <summary>
     ''' Truss and cable in parallel (EA/L = 5e4 each) hang from node 2, held by a node-to-node
     ''' spring (1000 each way), a one-way hinge (500 on rotation) and a multilinear spring (1000 up
     ''' to 0.1): Fx = 50 at node 3 and M = 15 at node 2 give u2 = 0.025, u3 = 0.0255, rotation 0.01.
@@ -107,6 +143,27 @@ Public Class FemEngineRunTests
         Dim forces = ReadNumbers(Path.Combine(report, "OUTstress0.txt"))
         Assert.Equal(25.0, forces(2)(1), 6)
         Assert.Equal(-5.0, forces(1)(3), 6)
+    End Sub
+
+    ''' <summary>
+    ''' The same chain pushed by 45 the other way, with the multilinear spring given for negative
+    ''' displacements (0, -20, -40 at 0, -0.02, -0.1): 1000 u - 20 + 250 (u + 0.02) = -45 gives
+    ''' u2 = -0.024, on the second segment.
+    ''' </summary>
+    <Fact>
+    Public Sub MultilinearSpring_NegativeCurve()
+        Dim model = NewReportDir()
+        For Each f In Directory.GetFiles(FemEngineRunTests.Model("springs"))
+            IO.File.Copy(f, Path.Combine(model, Path.GetFileName(f)))
+        Next
+        Dim elements = Path.Combine(model, "elements.txt")
+        IO.File.WriteAllText(elements, IO.File.ReadAllText(elements).Replace("multilinearspring2D 2 0 0 100 150 0 0.1 0.3", "multilinearspring2D 2 0 0 -20 -40 0 -0.02 -0.1"))
+        Dim stages = Path.Combine(model, "stages.txt")
+        IO.File.WriteAllText(stages, IO.File.ReadAllText(stages).Replace("pointload 3 50 0", "pointload 3 -45 0"))
+        Dim report = NewReportDir()
+        AssertAllStagesConverged(RunExe(model, report, "0"))
+
+        Assert.Equal(-0.024, ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))(1)(0), 9)
     End Sub
 
     ''' <summary>
@@ -164,6 +221,19 @@ Public Class FemEngineRunTests
         Dim disp = ReadNumbers(Path.Combine(report, "OUTdisp0.txt"))
         Assert.Equal(-10 * 0.91 / 20000, disp(2)(1), 9)
         Assert.Equal(0.3 * 1.3 * 10 / 20000, disp(2)(0), 9)
+    End Sub
+
+    ''' <summary>
+    ''' A model folder without its files: the analysis stops, and the report names the missing file.
+    ''' </summary>
+    <Fact>
+    Public Sub MissingModelFiles_ReportNamesTheError()
+        Dim folder = NewReportDir()
+        Dim report = NewReportDir()
+        Dim code = RunExe(folder, report, "0")
+
+        Assert.False(code = 255 OrElse code = -1, "exit code " & code)
+        Assert.Contains("nodes.txt", IO.File.ReadAllText(Path.Combine(report, "AnalysisReport.txt")))
     End Sub
 
     <Fact>

@@ -68,15 +68,7 @@ Public Class PlanJobTests
     Public Sub StrutBetweenTwoWalersKeepsTheStagesTickedInItsDialog()
         Dim P3 = TestProjects.WizardProject()
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
-        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
-        For Each k In {0, 2}
-            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
-            With P3.WaleSegments.Last
-                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
-            End With
-        Next
-        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
-        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+        AddStrutBetweenTwoWalers(P3)
         Dim Ticked As Object() = Nothing
         FormTests.OnDialog(Of FRM_3DStruts)(Sub(F)
                                                 Dim G As DataGridView = F.DGR_ACT
@@ -98,6 +90,74 @@ Public Class PlanJobTests
         Dim q As Double = SP.Fx(3) * Math.Cos(SP.Angle * Math.PI / 180) / SP.S
         Assert.Equal(0.0, P3.Struts3D(0).MySupport.FxST(2))
         Assert.Equal(24.71 * q, P3.Struts3D(0).MySupport.FxST(3), 0.01 * 24.71 * q)
+    End Sub
+
+    ' Walers at 97 on the wall segments 0 and 2 and a strut between them, 7 m along each, active from stage 1.
+    Private Shared Sub AddStrutBetweenTwoWalers(P3 As MOD_3D_Project.Project3D_Deep)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        For Each k In {0, 2}
+            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
+            With P3.WaleSegments.Last
+                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
+            End With
+        Next
+        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
+        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+    End Sub
+
+    ' Job: the plan's context menu "Deactivate support" on a strut picked on the plan (FRM_DrawPlanNew.
+    ' Handle_Activate_Deactivate): the strut between two walers, picked a third of the way along, is the
+    ' one item hit, and it turns inactive in the plan's stage only.
+    <Fact>
+    Public Sub StrutPickedOnThePlanIsDeactivatedInTheStage()
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            AddStrutBetweenTwoWalers(P3)
+            Dim V As FRM_DrawPlanNew = Main.PlanView
+            V.TBC_Stages.SelectedIndex = 3
+            V.Refresh()
+            Dim R = P3.Struts3D(0).DetectPath.GRP.GetBounds(), d = If(R.Width > R.Height, 3, 2)
+            Dim F = GetType(FRM_DrawPlanNew).GetField("MouseCurSelected", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            F.SetValue(V, New Point(CInt(R.X + R.Width / d), CInt(R.Y + R.Height / (5 - d))))
+            GetType(FRM_DrawPlanNew).GetMethod("DeactivateSupport_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(V, {Nothing, EventArgs.Empty})
+        End Sub)
+        Assert.Equal({False, True, True, False, True, True}, P3.Struts3D(0).IsActive)
+    End Sub
+
+    ' Job: "Draw Wall Segment3 D" on the plan, three points drawn (FRM_DrawPlanNew.Handle_WallSegment3DdrawCompleted):
+    ' the points are not edited, and in the dialog of the first new segment "Use a different design
+    ' section and wall from the wall perimeter" is unticked before OK; the second new segment follows it.
+    <Fact>
+    Public Sub WallSegmentsDrawnOnThePlanFollowTheDialogOfTheFirst()
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            Dim V As FRM_DrawPlanNew = Main.PlanView
+            Dim n As Integer = P3.WallPerimeters(0).SEGS.Count
+            Dim S As New ModBorings.SurfaceLine
+            S.PT = {New ModMain.Dpoint With {.X = 40, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 10}}
+            Dim Tm As New Timer With {.Interval = 100}
+            AddHandler Tm.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                                        If F.GetType.Name.Contains("MessageBox") AndAlso F.Visible Then F.Close() : Exit For
+                                        Dim W = TryCast(F, FRM_3dWallSegment)
+                                        If W IsNot Nothing AndAlso W.Visible Then
+                                            Tm.Stop()
+                                            W.CHK_UseCustomDS.Checked = False
+                                            W.BTNOk.PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+            Tm.Start()
+            FormTests.OnDialog(Of Form)(Nothing, Sub()
+                                                     GetType(FRM_DrawPlanNew).GetMethod("Handle_WallSegment3DdrawCompleted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(V, {S, P3, True})
+                                                 End Sub)
+            Tm.Dispose()
+            Main.Enabled = True ' Mono leaves the owner disabled after a dialog that hides itself
+            Assert.Equal(n + 2, P3.WallPerimeters(0).SEGS.Count)
+            Assert.False(P3.WallPerimeters(0).SEGS(n).UseCustomDS)
+            Assert.False(P3.WallPerimeters(0).SEGS(n + 1).UseCustomDS)
+        End Sub)
     End Sub
 
     ' Every design section analysed, then the 3D frame analysis behind its gate.
@@ -194,6 +254,56 @@ Public Class PlanJobTests
         Assert.Equal({n0, n0 + 1, n0 + 2}, PER.N1)
         Assert.Equal("C", P3.NODES(n0 + 2).Name)
         Assert.Equal(99.0, P3.NODES(n0 + 2).Z)
+    End Sub
+
+    ' A strut of four stages on a waler of two, asked at its last stage for the waler's level: the
+    ' waler, inactive at its own last stage, makes no active item there.
+    <Fact>
+    Public Sub FrameItemOfAStrutWithMoreStagesThanItsWaler()
+        Dim W As New List(Of MOD_Wales3D.WaleSegment) From {New MOD_Wales3D.WaleSegment(False, 1, Nothing) With {.Z = 95}}
+        Dim S As New List(Of MOD_Struts3D.Strut3DD) From {New MOD_Struts3D.Strut3DD With {.UseWaleN1 = True, .WL1_Index = 0, .IsActive = {True, True, True, True}}}
+        Assert.False(New MOD_3DCalculator.Calculator3D().ItemIsActive(3, W, Nothing, S, False, 95.0))
+    End Sub
+
+    ' Job: Project > Wall perimeters... The dialog edits copies of the project's wall perimeters: a
+    ' perimeter renamed and then Cancel leaves it as it was; renamed and OK, the project takes the name
+    ' and keeps the perimeter's segments and their nodes.
+    <Fact>
+    Public Sub WallPerimeterRenamedInItsDialogStaysOnCancel()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim Name0 As String = P3.WallPerimeters(0).Name
+        Dim Nodes = P3.WallPerimeters(0).SEGS.Select(Function(sg) sg.N1).ToArray
+        For Each Ok In {False, True}
+            FormTests.OnDialog(Of FRM_WallPerimeter)(Sub(F)
+                                                         F.TXT_Name.Focus()
+                                                         F.TXT_Name.Text = "Renamed"
+                                                         If Ok Then F.BTNok.Focus() : F.BTNok.PerformClick() Else F.BTNcancel.Focus() : F.BTNcancel.PerformClick()
+                                                     End Sub, Sub()
+                                                                  Dim D As New FRM_WallPerimeter(0)
+                                                              End Sub)
+            Assert.Equal(If(Ok, "Renamed", Name0), P3.WallPerimeters(0).Name)
+        Next
+        Assert.Equal(Nodes, P3.WallPerimeters(0).SEGS.Select(Function(sg) sg.N1).ToArray)
+    End Sub
+
+    ' Job: Project > 3D perimeters... The first perimeter deleted and OK: the excavation surface, drawn on
+    ' the excavation perimeter (the second), follows it to its new place, the first.
+    <Fact>
+    Public Sub SurfaceFollowsItsPerimeterWhenAnEarlierOneIsDeleted()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim S As MOD_Surfaces3D.Surface3D = P3.Surfaces3D.First(Function(sf) sf.UsePerimeter AndAlso sf.iPER = 1)
+        FormTests.OnDialog(Of FRM_3DPerimeters)(Sub(F)
+                                                    F.LST.SelectedIndex = 0
+                                                    F.BTNdelete.PerformClick()
+                                                    F.BTNOk.PerformClick()
+                                                End Sub, Sub()
+                                                             Dim D As New FRM_3DPerimeters(0)
+                                                         End Sub)
+        Assert.Equal("Excavation Perimeter", P3.Perimeters3D(0).Name)
+        Assert.True(S.UsePerimeter)
+        Assert.Equal(0, S.iPER)
     End Sub
 
 End Class
