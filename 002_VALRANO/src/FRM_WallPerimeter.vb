@@ -826,40 +826,12 @@ DILTA:
     End Sub
 
     Private Function CopyWallPerimeter(ByVal src As MOD_WallPerimeters.WallPerimeter) As MOD_WallPerimeters.WallPerimeter
-        Dim c As New MOD_WallPerimeters.WallPerimeter(False, Nothing)
-        Dim j As Integer
-
-        c.Name = src.Name
-        c.Tag = src.Tag
-        c.DS_Index = src.DS_Index
-        c.W_Index = src.W_Index
-        c.UserActive = src.UserActive
-        c.PER_Index = src.PER_Index
-        c.UsePerimeterOnly = src.UsePerimeterOnly
-
-        If src.IsActive IsNot Nothing Then
-            ReDim c.IsActive(src.IsActive.GetUpperBound(0))
-            For j = 0 To src.IsActive.GetUpperBound(0)
-                c.IsActive(j) = src.IsActive(j)
-            Next
-        End If
-
-        c.SEGS.Clear()
-        For j = 0 To src.SEGS.Count - 1
-            c.AddNewSegment()
-            c.SEGS(j).Name = src.SEGS(j).Name
-            c.SEGS(j).L1 = src.SEGS(j).L1
-            c.SEGS(j).L2 = src.SEGS(j).L2
-            c.SEGS(j).ToeType = src.SEGS(j).ToeType
-            c.SEGS(j).N1 = src.SEGS(j).N1
-            c.SEGS(j).N2 = src.SEGS(j).N2
-            c.SEGS(j).IsVar1 = src.SEGS(j).IsVar1
-            c.SEGS(j).IsVar2 = src.SEGS(j).IsVar2
-            c.SEGS(j).UseCustomDS = src.SEGS(j).UseCustomDS
-            c.SEGS(j).DSindex = src.SEGS(j).DSindex
-            c.SEGS(j).WallIndex = src.SEGS(j).WallIndex
+        ' The perimeter's own copy shares its segments, so each segment is copied too (tags kept).
+        Dim c As MOD_WallPerimeters.WallPerimeter = Nothing, nDS As Integer = src.DS_Index + 1
+        src.CopyTo(c, True, nDS, Project3D)
+        For j As Integer = 0 To c.SEGS.Count - 1
+            src.SEGS(j).Copy(c.SEGS(j), True, "", Project3D)
         Next
-
         Return c
     End Function
 
