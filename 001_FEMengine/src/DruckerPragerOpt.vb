@@ -363,16 +363,7 @@ Public Class DruckerPragerOpt
                         RetrunSurface = 3
                         If etat <> eta Then ' careful here
                             ' Both cones are active: their two consistency conditions give dg and dgb.
-                            Dim a11 As Double = G + eta * K * etaBar
-                            Dim a12 As Double = G + eta * K * etat
-                            Dim a21 As Double = G + etat * K * etaBar
-                            Dim a22 As Double = G + etat * K * etat
-                            Dim r1 As Double = q_trial + eta * P_trial - ksi * co
-                            Dim r2 As Double = q_trial + etat * P_trial - ksi * ct
-                            Dim det As Double = a11 * a22 - a12 * a21
-                            c2 = -etat / etaBar
-                            dgb = (a11 * r2 - a21 * r1) / det
-                            dg = (r1 * a22 - a12 * r2) / det
+                            CornerReturn(q_trial, P_trial)
                         Else
                             MsgBox("eta=0")
                         End If
@@ -788,16 +779,7 @@ Public Class DruckerPragerOpt
                         RetrunSurface = 3
                         If etat <> eta Then ' careful here
                             ' Both cones are active: their two consistency conditions give dg and dgb.
-                            Dim a11 As Double = G + eta * K * etaBar
-                            Dim a12 As Double = G + eta * K * etat
-                            Dim a21 As Double = G + etat * K * etaBar
-                            Dim a22 As Double = G + etat * K * etat
-                            Dim r1 As Double = q_trial + eta * P_trial - ksi * co
-                            Dim r2 As Double = q_trial + etat * P_trial - ksi * ct
-                            Dim det As Double = a11 * a22 - a12 * a21
-                            c2 = -etat / etaBar
-                            dgb = (a11 * r2 - a21 * r1) / det
-                            dg = (r1 * a22 - a12 * r2) / det
+                            CornerReturn(q_trial, P_trial)
                         Else
                             MsgBox("eta=0")
                         End If
@@ -1128,16 +1110,7 @@ Public Class DruckerPragerOpt
                         RetrunSurface = 3
                         If etat <> eta Then ' careful here
                             ' Both cones are active: their two consistency conditions give dg and dgb.
-                            Dim a11 As Double = G + eta * K * etaBar
-                            Dim a12 As Double = G + eta * K * etat
-                            Dim a21 As Double = G + etat * K * etaBar
-                            Dim a22 As Double = G + etat * K * etat
-                            Dim r1 As Double = q_trial + eta * P_trial - ksi * co
-                            Dim r2 As Double = q_trial + etat * P_trial - ksi * ct
-                            Dim det As Double = a11 * a22 - a12 * a21
-                            c2 = -etat / etaBar
-                            dgb = (a11 * r2 - a21 * r1) / det
-                            dg = (r1 * a22 - a12 * r2) / det
+                            CornerReturn(q_trial, P_trial)
                         Else
                             MsgBox("eta=0")
                         End If
@@ -1212,4 +1185,20 @@ Public Class DruckerPragerOpt
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' The corner of the shear cone and the tension cut-off cone: their two consistency conditions at
+    ''' deviator q and pressure p give the multipliers dg and dgb.
+    ''' </summary>
+    Private Sub CornerReturn(ByVal q As Double, ByVal p As Double)
+        Dim a11 As Double = G + eta * K * etaBar
+        Dim a12 As Double = G + eta * K * etat
+        Dim a21 As Double = G + etat * K * etaBar
+        Dim a22 As Double = G + etat * K * etat
+        Dim r1 As Double = q + eta * p - ksi * co
+        Dim r2 As Double = q + etat * p - ksi * ct
+        Dim det As Double = a11 * a22 - a12 * a21
+        c2 = -etat / etaBar
+        dgb = (a11 * r2 - a21 * r1) / det
+        dg = (r1 * a22 - a12 * r2) / det
+    End Sub
 End Class

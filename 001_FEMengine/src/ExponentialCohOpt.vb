@@ -276,16 +276,7 @@ Public Class ExponentialCohOpt
                     RetrunSurface = 3
                     If etat <> eta Then
                         'Non smooth portion, apex
-                        Dim a11 As Double = G + eta * K * etaBar
-                        Dim a12 As Double = G + eta * K * etat
-                        Dim a21 As Double = G + etat * K * etaBar
-                        Dim a22 As Double = G + etat * K * etat
-                        Dim r1 As Double = q + eta * dpress2 - ksi * co
-                        Dim r2 As Double = q + etat * dpress2 - ksi * ct
-                        Dim det As Double = a11 * a22 - a12 * a21
-                        c2 = -etat / etaBar
-                        dgb = (a11 * r2 - a21 * r1) / det
-                        dg = (r1 * a22 - a12 * r2) / det
+                        CornerReturn(q, dpress2)
 
                     Else
                         MsgBox("eta=0")
@@ -683,16 +674,7 @@ Public Class ExponentialCohOpt
                     RetrunSurface = 3
                     If etat <> eta Then
                         'Non smooth portion, apex
-                        Dim a11 As Double = G + eta * K * etaBar
-                        Dim a12 As Double = G + eta * K * etat
-                        Dim a21 As Double = G + etat * K * etaBar
-                        Dim a22 As Double = G + etat * K * etat
-                        Dim r1 As Double = q + eta * dpress2 - ksi * co
-                        Dim r2 As Double = q + etat * dpress2 - ksi * ct
-                        Dim det As Double = a11 * a22 - a12 * a21
-                        c2 = -etat / etaBar
-                        dgb = (a11 * r2 - a21 * r1) / det
-                        dg = (r1 * a22 - a12 * r2) / det
+                        CornerReturn(q, dpress2)
 
                     Else
                         MsgBox("eta=0")
@@ -747,4 +729,20 @@ Public Class ExponentialCohOpt
         End If
     End Sub
 
+    ''' <summary>
+    ''' The corner of the shear cone and the tension cut-off cone: their two consistency conditions at
+    ''' deviator q and pressure p give the multipliers dg and dgb.
+    ''' </summary>
+    Private Sub CornerReturn(ByVal q As Double, ByVal p As Double)
+        Dim a11 As Double = G + eta * K * etaBar
+        Dim a12 As Double = G + eta * K * etat
+        Dim a21 As Double = G + etat * K * etaBar
+        Dim a22 As Double = G + etat * K * etat
+        Dim r1 As Double = q + eta * p - ksi * co
+        Dim r2 As Double = q + etat * p - ksi * ct
+        Dim det As Double = a11 * a22 - a12 * a21
+        c2 = -etat / etaBar
+        dgb = (a11 * r2 - a21 * r1) / det
+        dg = (r1 * a22 - a12 * r2) / det
+    End Sub
 End Class
