@@ -207,9 +207,9 @@ Partial Module MOD_3D_Project
                 If P3.D3_Levels Is Nothing Then Exit Sub
                 Dim nm As String
                 Dim myD As New FRM_GenericInput("Specify elevation", "Enter new support elevation", nm)
-                ' Empty input cancels. CDbl reads the text in the current culture and throws on
-                ' non-numeric input.
+                ' Empty or non-numeric input cancels. CDbl reads the text in the current culture.
                 myD.ShowDialog() : If myD.getValue = "" Then Exit Sub
+                If Not IsNumeric(myD.getValue) Then Exit Sub
                 Dim myEL As Double = CDbl(myD.getValue)
                 Dim myBaseEL As Double
                 ' With no current level selected, the lowest level is copied instead.
@@ -237,8 +237,8 @@ Partial Module MOD_3D_Project
                     myWL.Z = TargetEL
                     ' Example: target 4.5 gives "WL4.5_0", "WL4.5_1" and so on.
                     myWL.Name = "WL" & TargetEL & "_" & i
-                    If W3(myListWL(i)).StartWalerIndex >= 0 Then myWL.StartWalerIndex = W3(myListWL(i)).StartWalerIndex + nWales
-                    If W3(myListWL(i)).EndWalerIndex >= 0 Then myWL.EndWalerIndex = W3(myListWL(i)).EndWalerIndex + nWales
+                    If W3(myListWL(i)).StartWalerIndex >= 0 AndAlso myListWL.Contains(W3(myListWL(i)).StartWalerIndex) Then myWL.StartWalerIndex = W3.Count - i + myListWL.IndexOf(W3(myListWL(i)).StartWalerIndex)
+                    If W3(myListWL(i)).EndWalerIndex >= 0 AndAlso myListWL.Contains(W3(myListWL(i)).EndWalerIndex) Then myWL.EndWalerIndex = W3.Count - i + myListWL.IndexOf(W3(myListWL(i)).EndWalerIndex)
                     W3.Add(myWL)
                 Next
                 Dim baseDES As String = "S"
