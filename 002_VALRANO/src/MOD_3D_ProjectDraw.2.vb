@@ -30,17 +30,17 @@ Partial Module MOD_3D_ProjectDraw
                 MyG.ScaleX = SCLP
                 MyG.ScaleY = MyG.ScaleX
                 'calculate new limits corresponding the zoom factor
-                Dim DX As Double = MyOrigin.X * SCLP
+                Dim DX As Double = MyOrigin.X / SCLP
                 MyG.Xmin = P3.MapRef.RefX - DX
                 ' Screen Y grows downward while plan Y grows upward, so the origin's pixel row is
                 ' negated before it is turned into an offset from RefY.
-                Dim DY As Double = (-1 * MyOrigin.Y) * SCLP
+                Dim DY As Double = (-1 * MyOrigin.Y) / SCLP
                 MyG.Ymax = P3.MapRef.RefY - DY
 
                 ' Extents follow from the control size in pixels and SCLP, so they change with
                 ' zoom and panning.
-                MyG.Xmax = MyG.Xmin + (GMP.Width * SCLP)
-                MyG.Ymin = MyG.Ymax - (GMP.Height * SCLP)
+                MyG.Xmax = MyG.Xmin + (GMP.Width / SCLP)
+                MyG.Ymin = MyG.Ymax - (GMP.Height / SCLP)
                 ' Converts the control centre from pixels to plan coordinates: pixel offset from
                 ' the reference point divided by pixels per meter. For example, centre at 400 px,
                 ' origin at 300 px and SCLP 2 puts XC 50 m east of RefX.
@@ -113,9 +113,10 @@ Partial Module MOD_3D_ProjectDraw
             ' dashed line.
             If a Is Nothing Then Exit Sub
             Try
-                Dim MyPen As New Pen(Color.Red)
-                MyPen.DashStyle = Drawing2D.DashStyle.Dash
-                a.DrawPlan(GMP, MyPen, g, MyG, MyXo, MyYo, Nothing)
+                Using MyPen As New Pen(Color.Red)
+                    MyPen.DashStyle = Drawing2D.DashStyle.Dash
+                    a.DrawPlan(GMP, MyPen, g, MyG, MyXo, MyYo, Nothing)
+                End Using
             Catch ex As Exception
 
             End Try
@@ -126,6 +127,7 @@ Partial Module MOD_3D_ProjectDraw
             Dim OptN As Integer = -1
             Dim MyC As New Pen(Color.Orange)
             MyC.DashStyle = Drawing2D.DashStyle.Dot
+            MyC.Dispose()
 
             For Each ES In EXTLIST
                 ' A negative Deactivate means the structure is never removed, so it is drawn at
