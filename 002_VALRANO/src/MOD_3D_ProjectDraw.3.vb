@@ -126,7 +126,11 @@ Partial Module MOD_3D_ProjectDraw
                 strcost = y2 - 10
                 sb_gr.Color = Color.Black
                 g.DrawString(TS, myFont, sb_gr, sf, strcost)
+                myFont.Dispose()
             End If
+            myPath.Dispose()
+            pn.Dispose()
+            sb_gr.Dispose()
 
         End Sub
 
@@ -274,6 +278,7 @@ Partial Module MOD_3D_ProjectDraw
                 g.DrawString(P3.WaleSegments(myL.Waler1).Name & ": " & Math.Round(myL.Offset1, 3), MOD_DrawDeepEX2D.MyFontLarge, Brushes.Red, X1, Y1 + 10)
                 g.DrawString(P3.WaleSegments(myL.Waler2).Name & ": " & Math.Round(myL.Offset2, 3), MOD_DrawDeepEX2D.MyFontLarge, Brushes.Red, X2, Y2 + 10)
             Next
+            myPen.Dispose()
 
             For Each myWL As MOD_3D_Wizard.WalerSupportPosList In P3.waleGenPOS
                 If myWL.POS IsNot Nothing Then
