@@ -126,7 +126,7 @@ Partial Module MOD_3D_ProjectDraw
                                 myWP = WS(MySP(i).WS_Index1).WP_Index
                                 MyDS = WP(myWP).DS_Index
                                 Ntb = WS(MySP(i).WS_Index1).SP_Index
-                                If Ntb >= 0 And DS(MyDS).Supports(Ntb).Type = 0 Then
+                                If Ntb >= 0 AndAlso DS(MyDS).Supports(Ntb).Type = 0 Then
 
 
                                     Spacing = DS(MyDS).Supports(Ntb).S
@@ -160,7 +160,7 @@ Partial Module MOD_3D_ProjectDraw
                                     End If
                                 Else
                                     ' Supports that are not type 0 get a single anchor at index 0.
-                                    Spacing = DS(MyDS).Supports(Ntb).S
+                                    If Ntb >= 0 Then Spacing = DS(MyDS).Supports(Ntb).S
                                     Nstart = 0
 
                                     MyDS = 0
@@ -220,7 +220,7 @@ Partial Module MOD_3D_ProjectDraw
                                         myWP = WS(Ns).WP_Index
                                         MyDS = WP(myWP).DS_Index
                                         Ntb = WS(Ns).SP_Index
-                                        If Ntb >= 0 And DS(MyDS).Supports(Ntb).Type = 0 Then
+                                        If Ntb >= 0 AndAlso DS(MyDS).Supports(Ntb).Type = 0 Then
 
                                             Spacing = DS(MyDS).Supports(Ntb).S
                                             Nstart = 0
@@ -257,7 +257,7 @@ Partial Module MOD_3D_ProjectDraw
 
                                             End If
                                         Else
-                                            Spacing = DS(MyDS).Supports(Ntb).S
+                                            If Ntb >= 0 Then Spacing = DS(MyDS).Supports(Ntb).S
                                             Nstart = 0
                                             MyDS = 0
                                         End If
@@ -356,6 +356,7 @@ Partial Module MOD_3D_ProjectDraw
             Next
 
 L0:
+            If myPen1 IsNot Nothing Then myPen1.Dispose()
 
         End Sub
 
@@ -411,10 +412,10 @@ L0:
                 Dim SCL5 As Double = MyG.ScaleX
                 Dim SCLYxx As Double = SCL5 * ux
 
-                MOD_Struts.Pass_Strut_To_Beam(P3.Struts(j), BM8)
-                Dim THETA As Double = P3.Struts(j).BM.Rotation
+                MOD_Struts.Pass_Strut_To_Beam(MyStrut, BM8)
+                Dim THETA As Double = MyStrut.BM.Rotation
 
-                If P3.Struts(j).IsDoubleMember = False Then
+                If MyStrut.IsDoubleMember = False Then
 
                     ' The far end lies along THETArad at the plan projection of Lfree.
                     a2.X = Xcoord + MySP.Lfree * Math.Cos(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180)
@@ -426,25 +427,25 @@ L0:
 
                     ' Each member of a double strut is offset Hspace / 2 to one side of the raker
                     ' axis, perpendicular to THETArad.
-                    A1.X = Xcoord + (P3.Struts(j).Hspace / 2) * Math.Sin(THETArad)
-                    A1.Y = Ycoord - (P3.Struts(j).Hspace / 2) * Math.Cos(THETArad)
+                    A1.X = Xcoord + (MyStrut.Hspace / 2) * Math.Sin(THETArad)
+                    A1.Y = Ycoord - (MyStrut.Hspace / 2) * Math.Cos(THETArad)
 
-                    a2.X = Xcoord + MySP.Lfree * Math.Cos(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) + (P3.Struts(j).Hspace / 2) * Math.Sin(THETArad)
-                    a2.Y = Ycoord + MySP.Lfree * Math.Sin(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) - (P3.Struts(j).Hspace / 2) * Math.Cos(THETArad)
+                    a2.X = Xcoord + MySP.Lfree * Math.Cos(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) + (MyStrut.Hspace / 2) * Math.Sin(THETArad)
+                    a2.Y = Ycoord + MySP.Lfree * Math.Sin(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) - (MyStrut.Hspace / 2) * Math.Cos(THETArad)
 
                     MOD_Draw2DPlan.DrawPlan_Beam(g, BM8, Xo, Yo, MyG, SCL5, SCLYxx, A1, a2, THETA, 0, False, 0, 0, Nothing, Brushes.Crimson, True)
 
-                    a3.X = Xcoord - (P3.Struts(j).Hspace / 2) * Math.Sin(THETArad)
-                    a3.Y = Ycoord + (P3.Struts(j).Hspace / 2) * Math.Cos(THETArad)
+                    a3.X = Xcoord - (MyStrut.Hspace / 2) * Math.Sin(THETArad)
+                    a3.Y = Ycoord + (MyStrut.Hspace / 2) * Math.Cos(THETArad)
 
-                    a4.X = Xcoord + MySP.Lfree * Math.Cos(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) - (P3.Struts(j).Hspace / 2) * Math.Sin(THETArad)
-                    a4.Y = Ycoord + MySP.Lfree * Math.Sin(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) + (P3.Struts(j).Hspace / 2) * Math.Cos(THETArad)
+                    a4.X = Xcoord + MySP.Lfree * Math.Cos(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) - (MyStrut.Hspace / 2) * Math.Sin(THETArad)
+                    a4.Y = Ycoord + MySP.Lfree * Math.Sin(THETArad) * Math.Cos(MySP.Angle * Math.PI / 180) + (MyStrut.Hspace / 2) * Math.Cos(THETArad)
 
                     MOD_Draw2DPlan.DrawPlan_Beam(g, BM8, Xo, Yo, MyG, SCL5, SCLYxx, a3, a4, THETA, 0, False, 0, 0, Nothing, Brushes.Crimson, True)
 
                     ' The flange brace routine receives SCL5 as its position scale and SCLYxx as
                     ' its width scale.
-                    DrawPlan_StrutFlangeBracesDoubleStrut(g, P3.Struts(j), Xo, Yo, MyG, SCL5, SCLYxx, A1, a2, a3, a4)
+                    DrawPlan_StrutFlangeBracesDoubleStrut(g, MyStrut, Xo, Yo, MyG, SCL5, SCLYxx, A1, a2, a3, a4)
 
                 End If
 
@@ -452,7 +453,12 @@ L0:
 
             ' When THETArad is exactly Pi, only the plan members above are drawn, with no side
             ' line, unbraced marks or prestress label.
-            If THETArad = Math.PI Then Exit Sub
+            If THETArad = Math.PI Then
+                MyPen1.Dispose()
+                MyPen2.Dispose()
+                grayBrush.Dispose()
+                Exit Sub
+            End If
 
             ' Beam type 0 uses D and D - 2tf when flat, otherwise bf and tw. Type 1 uses D and D -
             ' 2tP. Any other type leaves B1 and B2 at 0.
@@ -480,6 +486,7 @@ L0:
                 MyPen1.Color = Color.Black
                 MyPen2.Color = Color.Black
                 MyPen1.Width = CSng(B1)
+                g.DrawLine(MyPen1, X1, Y1, X2, Y2)
 
                 myD = CInt(B2 * ux / 2 * SCLy)
 
@@ -506,11 +513,11 @@ L0:
                     MyPen1.Width = 2
 
                     If X2 > X1 Then
-                        DV = Math.Max(MySP.LuV, 1) * SCL 'If this is zero, the loop below goes to infinity, hence making the application crash
-                        DP = Math.Max(MySP.LuH, 1) * SCL
+                        DV = Math.Max(Math.Max(MySP.LuV, 1) * SCL, 1) 'If this is zero, the loop below goes to infinity, hence making the application crash
+                        DP = Math.Max(Math.Max(MySP.LuH, 1) * SCL, 1)
                     Else
-                        DV = (-MySP.LuV * SCL) 'If this is zero, the loop below goes to infinity, hence making the application crash
-                        DP = (-MySP.LuH * SCL)
+                        DV = (-Math.Max(Math.Max(MySP.LuV, 1) * SCL, 1)) 'If this is zero, the loop below goes to infinity, hence making the application crash
+                        DP = (-Math.Max(Math.Max(MySP.LuH, 1) * SCL, 1))
                     End If
 
                     ' Ticks go 2 to 6 pixels above and below the line at each vertical unbraced
@@ -551,8 +558,14 @@ L0:
                 myW = CInt((Y1 + Y2) / 2 - 12)
 
                 g.DrawString(str1, drawFont, grayBrush, SS, myW)
+                drawFont.Dispose()
 
             End If
+
+            MyPen1.Dispose()
+            MyPen2.Dispose()
+            grayBrush.Dispose()
+            Circle1.Dispose()
 
         End Sub
 
