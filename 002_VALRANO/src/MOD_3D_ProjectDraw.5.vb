@@ -186,11 +186,11 @@ Partial Module MOD_3D_ProjectDraw
                         ' Max(...,1) keeps each spacing at one length unit or more before scaling,
                         ' so a zero unbraced length cannot give a zero step.
                         If LX2 > LX1 Then
-                            XV = Math.Max(MySP.LuV, 1) * ScaleX
-                            XH = Math.Max(MySP.LuH, 1) * ScaleX
+                            XV = Math.Max(Math.Max(MySP.LuV, 1) * ScaleX, 1)
+                            XH = Math.Max(Math.Max(MySP.LuH, 1) * ScaleX, 1)
                         Else
-                            XV = -Math.Max(MySP.LuV, 1) * ScaleX
-                            XH = -Math.Max(MySP.LuH, 1) * ScaleX
+                            XV = -Math.Max(Math.Max(MySP.LuV, 1) * ScaleX, 1)
+                            XH = -Math.Max(Math.Max(MySP.LuH, 1) * ScaleX, 1)
                         End If
                         Dim YY1 As Single
                         Dim YY2 As Single
@@ -233,12 +233,17 @@ Partial Module MOD_3D_ProjectDraw
                     Y = CInt((LY + ry1) / 2 - 12)
 
                     g.DrawString(Label, Lfont, LBrush, XLABEL, Y)
+                    Lfont.Dispose()
                 End If
 
 
                 MyPenPL.Width = 2
                 MyPenPL.Color = Color.DimGray
             End If
+            MyPenPL.Dispose()
+            MyPenCJ.Dispose()
+            LBrush.Dispose()
+            MyGP.Dispose()
         End Sub
 
         ''' <summary>
