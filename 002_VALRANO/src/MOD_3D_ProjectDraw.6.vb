@@ -327,9 +327,14 @@ Partial Module MOD_3D_ProjectDraw
                         YP(ii) = y1 - (Y(ii) * SCLP)
                         myPath0.AddLine(XP(ii - 1), YP(ii - 1), XP(ii), YP(ii))
                     Next
+                    myPath0.CloseFigure()
                     g.FillPath(br, myPath0)
                     g.DrawPath(pn1, myPath0)
             End Select
+            brCONC.Dispose()
+            br.Dispose()
+            pn1.Dispose()
+            myPath0.Dispose()
         End Sub
     End Class
 End Module
