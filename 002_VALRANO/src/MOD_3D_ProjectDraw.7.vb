@@ -148,6 +148,13 @@ Partial Module MOD_3D_ProjectDraw
 
 
             Call MOD_DrawSiteMasterPlan.DrawSiteMasterPlan.DrawOnGMAP(g, gmp, MySite, True, myG, ViewFiltrs)
+            DBpen.Dispose()
+            myG.MinorGridPenY.Dispose()
+            myG.MajorGridPenY.Dispose()
+            myG.MinorGridPenX.Dispose()
+            myG.MajorGridPenX.Dispose()
+            myG.XaxisPen.Dispose()
+            myG.YaxisPen.Dispose()
         End Sub
         Shared Sub DrawTotalCost3D(ByRef g As Graphics, ByRef MyN As Integer, ByRef P3 As Project3D_Deep, ByRef Xo As Integer, ByRef Yo As Integer, ByRef MyG As MODgraphs.GraphSetting)
 
@@ -172,6 +179,7 @@ Partial Module MOD_3D_ProjectDraw
             Dim xCenter As Single = Xo + ((MyG.ScaleX * (MyG.Xmax - MyG.Xmin)) / 2)
             Dim MyBrush = New SolidBrush(Color.FromArgb(235, System.Drawing.Color.LightGray))
             Call MODgraphs.DrawCenterTextAt(g, STR, MyFontLarge, System.Drawing.Brushes.Black, xCenter, Yo, MyBrush)
+            MyBrush.Dispose()
         End Sub
         Shared Sub DrawBasementWallsPlan(ByRef L As List(Of BasementWall), ByRef g As Graphics, ByRef MyN As Integer, ByRef MyG As MODgraphs.GraphSetting, ByRef xo As Integer, ByRef yo As Integer, OptLookLimits As Boolean)
 
@@ -215,6 +223,8 @@ Partial Module MOD_3D_ProjectDraw
             ' the dashed outline.
             If B.IsActive(MyN) Then Call g.FillPath(Brushes.DarkSlateGray, GP)
             Call g.DrawPath(MyPEN, GP)
+            MyPEN.Dispose()
+            GP.Dispose()
         End Sub
 
     End Class
