@@ -256,6 +256,7 @@ Partial Module MOD_3D_Wizard
                 Dim Frm As FRM_GenericInput = New FRM_GenericInput(TXT, "Thick (" & P3.GeneralInfo.UnitL & ")", V)
                 Frm.ShowDialog()
                 V = Frm.getValue()
+                Frm.Dispose()
                 NewWallThick = V
             End If
 
