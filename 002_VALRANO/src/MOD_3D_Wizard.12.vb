@@ -135,7 +135,7 @@ Partial Module MOD_3D_Wizard
         Dim POS = GenerateListOfAcceptablePositions(iWL1, iPOS1, WL, ExcludeAlreadyAssignedPTS, MyLineSegs, ExamineIntersectingAtCheck)
         If POS Is Nothing Then Return Nothing
         If POS.Count = 0 Then Return Nothing
-        If POS.Count = 1 Then Return POS(0)
+        If POS.Count = 1 AndAlso LimitLength < 0 Then Return POS(0)
         Dim L As Double = 0.0
         Dim Lcur As Double
         Dim Lmin As Double = 0.0
