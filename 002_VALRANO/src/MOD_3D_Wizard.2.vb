@@ -82,9 +82,9 @@ Partial Module MOD_3D_Wizard
                     End If
                 Next
                 If uN < 3 Then
-                    ReDim Preserve NN(3)
-                    For i = uN + 1 To 3
-                        j = i
+                    ReDim Preserve NN(uNN + 3 - uN)
+                    For i = uNN + 1 To uNN + 3 - uN
+                        j = i - uNN + uN
                         NN(i).Name = "NN" & i
                         NN(i).Index = i
                         NN(i).X = AX(j)
@@ -151,7 +151,7 @@ Partial Module MOD_3D_Wizard
                     PER.OFF(j) = 0.0#
                 Next
             Else
-                ReDim Preserve NN(uNN + N11 - uN)
+                ReDim Preserve NN(uNN + Math.Max(N11 - uN, 0))
                 For i = 0 To Math.Min(uN, N11)
                     If Not PER.IsVAR(i) Then
                         NN(PER.N1(i)).X = AX(i)
@@ -165,12 +165,11 @@ Partial Module MOD_3D_Wizard
                         PER.IsVAR(i) = 1
                     End If
                     PER.OFF(i) = 0.0#
-                    PER.N1(i) = Math.Max(uN, 0) + i
                 Next
                 If uN < N11 Then
-                    ReDim Preserve NN(N11)
-                    For i = uN + 1 To N11
-                        j = i
+                    ReDim Preserve NN(uNN + N11 - uN)
+                    For i = uNN + 1 To uNN + N11 - uN
+                        j = i - uNN + uN
                         NN(i).Name = "N" & i
                         NN(i).Index = i
                         NN(i).X = AX(j)
