@@ -36,7 +36,7 @@ Partial Friend Module MOD_3D_Wizard
                         N1 = PERS(iP1).N1.GetUpperBound(0)
                         If N1 > 0 Then
 
-                            For i = 1 To N1
+                            For i = 0 To N1
                                 Call WizardDeepEX3D.Gen3D_SetXYCoordFromPerimeterNode(i, PERS(iP1), NN, NV, xOUT, yOUT)
 
                                 xmin = Math.Min(xOUT, xmin)
