@@ -213,10 +213,9 @@ Partial Module MOD_3D_Wizard
                                 Dim EL_EXC_GENERAL = P3.DesignSections(nIndexDS).Staging(0).S(nIND).GetSurfaceELright
 
                                 SupportsWidth = EL_EXC_GENERAL - SupportsWidth
-                                ' When i2 is negative the range i1 to i2 is empty, so no item
-                                ' height changes.
+                                ' When i2 is negative only item i1 has its height changed.
                                 If i1 <= nID_MAX And i2 <= nID_MAX Then
-                                    For kk = i1 To i2
+                                    For kk = i1 To Math.Max(i1, i2)
                                         WSEGx.ItemList(kk).Dimension.z = SOE_SECS(kk).EL_GROUND - SOE_SECS(kk).EL_EXC + SupportsWidth
                                     Next
                                 End If
