@@ -22,6 +22,7 @@ Partial Module MOD_3D_Wizard
                     Dim ToPointAdjusted As Node3D
                     FromPointAdjusted = ProjectionPointAtPath(AlignPath, x1, y1, FromIndex)
                     ToPointAdjusted = ProjectionPointAtPath(AlignPath, x2, y2, FromIndex)
+                    If FromPointAdjusted Is Nothing OrElse ToPointAdjusted Is Nothing Then Exit Sub
 
                     ' The rectangle spans the plan distance between the two clicks after both are
                     ' projected onto the alignment.
@@ -49,6 +50,7 @@ Partial Module MOD_3D_Wizard
                     ' The radius point is the raw second click, not projected. Only the centre
                     ' snaps to the alignment.
                     ToPointAdjusted = New Node3D With {.X = x2, .Y = y2}
+                    If FromPointAdjusted Is Nothing Then Exit Sub
                     Dim newlength As Double = Node_DistancePlan(FromPointAdjusted, ToPointAdjusted)
                     Dim o1 As New StationTemplate With {.Length = newlength, .width = newlength, .Radius = newlength}
                     o1.PointOfRef = FromPointAdjusted.Clone()
@@ -74,6 +76,7 @@ Partial Module MOD_3D_Wizard
                         AlignPath = u.GenereratePathPointList()
                         Dim FromIndex As Integer = -1
                         Dim FromPointAdjusted As Node3D = ProjectionPointAtPath(AlignPath, x1, y1, FromIndex)
+                        If FromPointAdjusted Is Nothing Then Exit Sub
                         newc.PointOfRef = FromPointAdjusted.Clone()
                         Dim l As Double = 0
                         l = u.GetNodeStationAtProjection(newc.PointOfRef)
