@@ -90,6 +90,7 @@ Partial Module MOD_3D_Wizard
                     Dim ExcavationPoly = st.GenerateNodes()
                     If PointInPolygon(ExcavationPoly, Joint.X, Joint.Y) = True Then
                         ChainagePaths.RemoveAt(i)
+                        Exit For
                     End If
                 Next
             Next
@@ -423,6 +424,7 @@ Partial Module MOD_3D_Wizard
                     Dim ExcavationPoly = st.GenerateNodes()
                     If PointInPolygon(ExcavationPoly, Joint.X, Joint.Y) = True Then
                         ChainagePaths.RemoveAt(i)
+                        Exit For
                     End If
                 Next
             Next
@@ -550,6 +552,7 @@ Partial Module MOD_3D_Wizard
                                 Dim myLineCounter As Integer = -1
                                 For myk = s To last_s
                                     myLineCounter += 1
+                                    PatternNumber += 1
 
                                     ' Xpos holds the chainage, not the plan X, and stays parallel
                                     ' to MyLine, TOPZ and BOTZ.
