@@ -174,7 +174,7 @@ Partial Module MOD_3D_Wizard
                 ReDim Preserve SUR(iSur).Zuser(NL + MyN0)
 
                 If MyN0 > 0 Then
-                    For i = MyN0 To NL + MyN0
+                    For i = 0 To MyN0 - 1
                         SUR(iSur).IsActive(i) = False
                         SUR(iSur).Zuser(i) = DS.Staging(0).S(0).SurfaceR(0).Y
                     Next
@@ -247,15 +247,15 @@ Partial Module MOD_3D_Wizard
             iW = W2
 
             Dim ID() As Integer
-            ' An exception anywhere in this block abandons the remaining supports without notice.
+            ' An exception anywhere in this block abandons the remaining supports and is shown.
             ' The hydraulic and connection steps after SKIP_GEN still run.
             Try
                 NSP = DS.Supports.Count - 1
                 For i = 0 To NSP
-                    ' And binds tighter than Or here. A support is taken when it is a non-pile on
-                    ' iWall, or when its WallIndexEnd is iWall whatever IsPile is.
-                    If DS.Supports(i).IsPile = False And DS.Supports(i).WallIndex = iWall Or
-                        DS.Supports(i).WallIndexEnd = iWall Then
+                    ' A support is taken when it is a non-pile with either its WallIndex or its
+                    ' WallIndexEnd on iWall.
+                    If DS.Supports(i).IsPile = False And (DS.Supports(i).WallIndex = iWall Or
+                        DS.Supports(i).WallIndexEnd = iWall) Then
                         iA = iA + 1
                         ReDim Preserve ID(iA)
 
@@ -553,6 +553,7 @@ Partial Module MOD_3D_Wizard
                     Next
                 End If
             Catch ex As Exception
+                MsgBox(ex.ToString)
             End Try
 
             ' F is set once any support went through full-shape generation. Smart strut generation
