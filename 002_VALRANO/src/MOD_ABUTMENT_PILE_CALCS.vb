@@ -428,6 +428,7 @@ Module MOD_ABUTMENT_PILE_CALCS
             ' This global switch is off for the per-pile runs and turned back on after the loop.
             ' Any early exit added inside the loop has to restore it.
             EnableLateralPileAnalysis = False
+            Try
             For PCT = 0 To F.Piles.Count - 1
                 Dim nWB_RT As Integer = 0
                 Dim MYboring As Boring = DS.BoringAtX(F.Piles(PCT).Pile.X, nWB_RT, MySoils, P3.Borings, P3)
@@ -440,11 +441,13 @@ Module MOD_ABUTMENT_PILE_CALCS
                     PierCAPanal.SetPlatePYspringsHelicalTensionAllStages(MySoils, F.Piles(PCT).Pile, DS, AnalSetList(PCT), RES(PCT), P3.Borings, P3.HelicalAnchors)
                 End If
 
-                For iSTa = 0 To nStagesForSec - 1
+                For iSTa = 0 To nStagesForSec
                     RES(PCT).Redim_LateralStageResults(RES(PCT).LateralPY(iSTa), AnalSetList(PCT))
                 Next
             Next
-            EnableLateralPileAnalysis = True
+            Finally
+                EnableLateralPileAnalysis = True
+            End Try
 
 
             ' This must follow the per-pile runs, because the trap loads are built from their
@@ -478,7 +481,7 @@ Module MOD_ABUTMENT_PILE_CALCS
         End Sub
 
         ''' <summary>
-        ''' The X centroid is sum(force x localX) / sum(force x |sin|). It returns 0 when the first
+        ''' The X centroid is sum(force x |sin| x localX) / sum(force x |sin|). It returns 0 when the first
         ''' sum is 0, which includes a centroid truly at 0.
         ''' </summary>
         Function AbutmentFindPileLocalCentroidXX(ByRef F As RT_Wall, ByRef MyN As Integer, ReportedSettlY As Double) As Double
@@ -491,7 +494,7 @@ Module MOD_ABUTMENT_PILE_CALCS
                 For iP = 0 To F.Piles.Count - 1
                     ForceAt = HelicalPileResults.FindForceAtY(.MyResults.PileRES(iP).PYresponse(MyN), ReportedSettlY / Math.Abs(Math.Sin(RAD(.Piles(iP).Pile.Angle))))
                     SUMasd += ForceAt * Math.Abs(Math.Sin(RAD(.Piles(iP).Pile.Angle)))
-                    SUMzC += (ForceAt * F.Piles(iP).localX)
+                    SUMzC += (ForceAt * Math.Abs(Math.Sin(RAD(.Piles(iP).Pile.Angle))) * F.Piles(iP).localX)
                 Next
             End With
             If Not SUMzC = 0 Then
@@ -1032,7 +1035,7 @@ Module MOD_ABUTMENT_PILE_CALCS
 
                             ' Each end takes the SVE value at topValue, with the water pressure
                             ' found at that X.
-                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, BotVal, P1,
+                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, Water_EL(MyN, DXwaterDOWN, DS, asdf), P1,
                              ST, MyB, MyW, True, DS.ProjectInfo.UnitSystem, MySoils, DS, False, DS.UseCustomLineMode, SoilCodes(0), False, P3) - SUTwall
                             SUT2 = SVE(P3.Slabs, MyN, DXWaterUp, topValue, BotVal, P2,
                              ST, MyB, MyW, True, DS.ProjectInfo.UnitSystem, MySoils, DS, False, DS.UseCustomLineMode, SoilCodes(0), False, P3) - SUTwall
@@ -1066,7 +1069,7 @@ ENSE1:
                             BotVal = Water_EL(MyN, DXWaterUp, DS, asdf)
                             P2 = Water_UatXYZ(0, DS, DXWaterUp, BotVal, topValue, DS.ProjectInfo)
 
-                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, BotVal, P1,
+                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, Water_EL(MyN, DXwaterDOWN, DS, asdf), P1,
                              ST, MyB, MyW, True, DS.ProjectInfo.UnitSystem, MySoils, DS, False, DS.UseCustomLineMode, SoilCodes(0), False, P3)
 
                             SUT2 = SVE(P3.Slabs, MyN, DXWaterUp, topValue, BotVal, P2,
