@@ -201,7 +201,7 @@ Module MOD_Anchors3D
             SP_Index = P3.WaleSegments(WS_Index1).SP_Index
             ' The repeat spacing S applies only to a support of Type 0. Any other type adds no
             ' spacing offset.
-            If SP_Index >= 0 And DS(DS_Index).Supports(SP_Index).Type = 0 Then
+            If SP_Index >= 0 AndAlso DS(DS_Index).Supports(SP_Index).Type = 0 Then
                 SPACING = DS(DS_Index).Supports(SP_Index).S
             Else
                 SPACING = 0
@@ -218,7 +218,7 @@ Module MOD_Anchors3D
             WP_Index = P3.WaleSegments(WS_Index1).WP_Index
             DS_Index = P3.WallPerimeters(WP_Index).DS_Index
             SP_Index = P3.WaleSegments(WS_Index1).SP_Index
-            If SP_Index >= 0 And DS(DS_Index).Supports(SP_Index).Type = 0 Then
+            If SP_Index >= 0 AndAlso DS(DS_Index).Supports(SP_Index).Type = 0 Then
                 A2 = DS(DS_Index).Supports(SP_Index).Angle
             Else
                 A2 = Me.angleZ
@@ -260,6 +260,8 @@ Module MOD_Anchors3D
             ' Refresh the hit-test outline after drawing so that picking matches what is on
             ' screen.
             DeterminePath(XP_GEO, YP_GEO, XP_STR, YP_STR, XP, YP, MyTB(TB_Index), MyI, MyG.ScaleX)
+            P.Dispose()
+            SB.Dispose()
 
         End Sub
         Public Sub DrawPlan(ByRef g As Graphics, ByRef MyTB() As Tieback, ByRef DS() As DesignSection, ByRef NN() As NODE, ByRef iOFF As Integer, ByRef WS As List(Of WaleSegment), ByRef MyStage As Integer, ByRef Xo As Integer, ByRef Yo As Integer, ByRef MyG As GraphSetting, ByVal MyI As ProjectInformation, ByRef MyN As Integer, ByRef MyDrawResults() As Boolean, ByRef WP As List(Of WallPerimeter), ByRef P3 As Project3D_Deep)
@@ -332,6 +334,8 @@ Module MOD_Anchors3D
             P.Color = ReturnSTRcolor(MyN, MyTB(i), MyDrawResults, P3.Frame3DisCalculated)
             g.DrawLine(P, XP, YP, XP_GEO, YP_GEO)
             DeterminePath(XP_GEO, YP_GEO, XP_STR, YP_STR, XP, YP, MyTB(TB_Index), MyI, MyG.ScaleX)
+            P.Dispose()
+            SB.Dispose()
 
             Dim CutOffsize As Double = 3
             If MyI.UnitSystem = eUNIT_SYSTEM.US Then CutOffsize = 10
@@ -645,12 +649,12 @@ Module MOD_Anchors3D
 
                 Dim iSP As Integer = WS(WS_Index1).SP_Index
                 Dim mWP As Integer = WS(WS_Index1).WP_Index
-                ' The field N2 is overwritten here with the design-section index of the wale's
-                ' perimeter. Later code that reads N2 as an end node sees this value.
-                N2 = WP(mWP).DS_Index
+                ' The design-section index of the wale's perimeter is held in a local N2, so the
+                ' field N2 keeps the end node.
+                Dim N2 As Integer = WP(mWP).DS_Index
                 Dim SP_Index As Integer = WS(WS_Index1).SP_Index
                 Dim mySpacing As Double
-                If SP_Index >= 0 And DS(N2).Supports(SP_Index).Type = 0 Then
+                If SP_Index >= 0 AndAlso DS(N2).Supports(SP_Index).Type = 0 Then
                     mySpacing = DS(N2).Supports(SP_Index).S
                 Else
                     mySpacing = 0
@@ -747,14 +751,14 @@ Module MOD_Anchors3D
                         Dim SP_Index As Integer = WS(WS_Index1).SP_Index
                         ' For a support of Type 0, the inclination comes from the design-section
                         ' support, and angleZ is ignored.
-                        If SP_Index >= 0 And DS(Me.N2).Supports(SP_Index).Type = 0 Then
+                        If SP_Index >= 0 AndAlso DS(Me.N2).Supports(SP_Index).Type = 0 Then
                             FREEANGLE = DS(Me.N2).Supports(SP_Index).Angle
                         Else
                             FREEANGLE = Me.angleZ
                         End If
                         EN(1).X = MyNode0.X + Cos(FREEANGLE * PI / 180) * Lfree * Cos(THETArad)
                         EN(1).Y = MyNode0.Y + Cos(FREEANGLE * PI / 180) * Lfree * Sin(THETArad)
-                        EN(1).Z = MyNode0.Z - Tan(FREEANGLE * PI / 180) * Lfree
+                        EN(1).Z = MyNode0.Z - Sin(FREEANGLE * PI / 180) * Lfree
                         ' The far end lies (Lfree + Lfix) along the inclined axis. At 15° with
                         ' Lfree = 8 and Lfix = 6, that is 13.52 in plan and 3.62 lower.
                         EN(2).X = MyNode0.X + Cos(FREEANGLE * PI / 180) * (Lfree + Lfix) * Cos(THETArad)
@@ -774,7 +778,7 @@ Module MOD_Anchors3D
                             FREEANGLE = Me.angleZ
                             EN(1).X = MyNode0.X + Cos(FREEANGLE * PI / 180) * Lfree * Cos(THETArad)
                             EN(1).Y = MyNode0.Y + Cos(FREEANGLE * PI / 180) * Lfree * Sin(THETArad)
-                            EN(1).Z = MyNode0.Z - Tan(FREEANGLE * PI / 180) * Lfree
+                            EN(1).Z = MyNode0.Z - Sin(FREEANGLE * PI / 180) * Lfree
                             EN(2).X = MyNode0.X + Cos(FREEANGLE * PI / 180) * (Lfree + Lfix) * Cos(THETArad)
                             EN(2).Y = MyNode0.Y + Cos(FREEANGLE * PI / 180) * (Lfree + Lfix) * Sin(THETArad)
                             EN(2).Z = MyNode0.Z - Sin(FREEANGLE * PI / 180) * (Lfree + Lfix)
@@ -788,7 +792,7 @@ Module MOD_Anchors3D
                     ' angle relative to the wall.
                     EN(1).X = MyNode0.X + Cos(angleZ * PI / 180) * Lfree * Cos(angleB * PI / 180)
                     EN(1).Y = MyNode0.Y + Cos(angleZ * PI / 180) * Lfree * Sin(angleB * PI / 180)
-                    EN(1).Z = MyNode0.Z - Tan(angleZ * PI / 180) * Lfree
+                    EN(1).Z = MyNode0.Z - Sin(angleZ * PI / 180) * Lfree
                     EN(2).X = MyNode0.X + Cos(angleZ * PI / 180) * (Lfree + Lfix) * Cos(angleB * PI / 180)
                     EN(2).Y = MyNode0.Y + Cos(angleZ * PI / 180) * (Lfree + Lfix) * Sin(angleB * PI / 180)
                     EN(2).Z = MyNode0.Z - Sin(angleZ * PI / 180) * (Lfree + Lfix)
@@ -1112,6 +1116,7 @@ skip:
             SS = S.Substring(n, ik - n)
             Dim NewWale2 As Boolean = CBool(SS)
             n += SS.Length + 1
+            If NewWale2 Then ConnectedAtStartType = ConnectionType_Wale
             ik = S.IndexOf(DIVS, n)
             SS = S.Substring(n, ik - n)
             Dim NewWale1 As Boolean = CBool(SS)
@@ -1482,7 +1487,7 @@ skip:
             ' A failure while reading the soil-code resistance factors leaves FusLK and RstR at 1.
             Try
                 If DS.Staging(0).S(iStage).SoilCode_Use Then
-                    FusLK = SoilCodes(DS.Staging(0).S(iStage).SoilCode_Index).PileR(2).GammaB(SoilCodes(DS.Staging(0).S(MyN).SoilCode_Index).S(DS.Staging(0).S(iStage).SoilCode_Case).RcombPiles)
+                    FusLK = SoilCodes(DS.Staging(0).S(iStage).SoilCode_Index).PileR(2).GammaB(SoilCodes(DS.Staging(0).S(iStage).SoilCode_Index).S(DS.Staging(0).S(iStage).SoilCode_Case).RcombPiles)
                     RstR = SoilCodes(DS.Staging(0).S(iStage).SoilCode_Index).PileR(2).GammaST(SoilCodes(DS.Staging(0).S(iStage).SoilCode_Index).S(DS.Staging(0).S(iStage).SoilCode_Case).RcombPiles)
                 End If
                 If DS.Staging(0).S(iStage).UseMultipleCodes Then
@@ -1792,7 +1797,7 @@ skip:
 
                 MAT_COST = C.C_TB.Strand_MAT(mySCODE)
 
-                L += MAT_COST * Wsteel
+                L += Wsteel
                 STC.Ctb_MAT_Steel += L * MAT_COST * ROCK_DENSITY2
 
                 STC.Ctb_MAT_Grout += Vgrout * C.C_TB.grout_MAT
