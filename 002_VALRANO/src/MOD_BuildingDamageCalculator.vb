@@ -629,12 +629,13 @@ Module MOD_BuildingDamageCalculator
 
                     BuildDamageThreaders.Add(New BuildingDamageCalculatorWithThreads() With {.i1 = iEX1, .i2 = iEX2})
 
-                    mytreads.Add(New Threading.Thread(AddressOf CalculateExtrStructureForThread))
+                    Dim tFrom As Integer = iEX1
+                    Dim tTo As Integer = iEX2
+                    mytreads.Add(New Threading.Thread(Sub() CalculateExtrStructure(Project3D.ExtrudedStructures, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D, ndtmSETTL, tFrom, tTo)))
                     mytreads(i).Priority = System.Threading.ThreadPriority.Highest
                     mytreads(i).Start()
-                    ' Worker threads copy iEX1 and iEX2 when they start, and the next pass of this
-                    ' loop overwrites both. This pause gives the new thread time to read its range
-                    ' before the values change.
+                    ' Each worker thread gets its own copy of iEX1 and iEX2 before it is created,
+                    ' so the next pass of this loop can overwrite both.
                     wait(0.1)
                     iEX1 = iEX2 + 1
                 Next
@@ -703,7 +704,9 @@ Module MOD_BuildingDamageCalculator
                 End If
                 ' Every index handled is recorded here, including ones with DamageAnalysisMode 0.
                 ' The progress wait and the sequential catch-up below both rely on this list.
-                Calculated.Add(I)
+                SyncLock Calculated
+                    Calculated.Add(I)
+                End SyncLock
             Next
         End Sub
         Public Sub CheckForThreadCalcsToFinish()
@@ -951,7 +954,7 @@ Module MOD_BuildingDamageCalculator
                                 P3.BuildingDamageMaxForView.COST_AVERAGE = Max(B.WallDamageSummary.UnitAreaCostAverage, P3.BuildingDamageMaxForView.COST_AVERAGE)
                                 P3.BuildingDamageMaxForView.COST_95_PERCENT = Max(B.WallDamageSummary.UnitAreaCost95percent, P3.BuildingDamageMaxForView.COST_95_PERCENT)
                                 P3.BuildingDamageMaxForView.TOTAL_AVERAGE_COST = Max(B.WallDamageSummary.UnitAreaCostAverage, P3.BuildingDamageMaxForView.TOTAL_AVERAGE_COST)
-                                P3.BuildingDamageMaxForView.TOTAL_95_COST = Max(B.WallDamageSummary.UnitAreaCostAverage, P3.BuildingDamageMaxForView.TOTAL_95_COST)
+                                P3.BuildingDamageMaxForView.TOTAL_95_COST = Max(B.WallDamageSummary.UnitAreaCost95percent, P3.BuildingDamageMaxForView.TOTAL_95_COST)
                             End If
                         End If
                     End If
@@ -976,7 +979,7 @@ Module MOD_BuildingDamageCalculator
                                     With tempD
                                         .TotalCost95percentMax += B.DamageStageCosts(LastCostValue).TOTAL_95_COST
                                         .TotalCostAverageMax += B.DamageStageCosts(LastCostValue).TOTAL_AVERAGE_COST
-                                        If .TotalCostAverageMax > 0 Then
+                                        If B.DamageStageCosts(LastCostValue).TOTAL_AVERAGE_COST > 0 Then
                                             c += 1
                                             .UnitAreaCost95percent += B.DamageStageCosts(LastCostValue).COST_95_PERCENT
                                             .UnitAreaCostAverage += B.DamageStageCosts(LastCostValue).COST_AVERAGE
