@@ -17,9 +17,9 @@ Partial Public Class RCsolver
                 Av = PI * (C.H ^ 2) / 4
                 MyXML.Add_TwoParameterLastParenthesesPower("Area for shear A", "vc", "0.25 " & GREEK_PI, "", "Diam", "", "2", Math.Round(Av, MyI.RoundA), MyI.UnitA)
             Case Is = ConcreteSectionType.Round
-                ' The void diameter used is H − Dinside. With H = 20 and Dinside = 8, this gives
-                ' π(400 − 144)/4 ≈ 201.1.
-                Av = PI * (C.H ^ 2 - (C.H - C.Dinside) ^ 2) / 4
+                ' The void diameter used is Dinside. With H = 20 and Dinside = 8, this gives
+                ' π(400 − 64)/4 ≈ 263.9.
+                Av = PI * (C.H ^ 2 - C.Dinside ^ 2) / 4
                 MyXML.Add_TwoParameterLastParenthesesPower("Area for shear A", "vc", "0.25 " & GREEK_PI, "", "(Diam-Di)", "", "2", Math.Round(Av, MyI.RoundA), MyI.UnitA)
             Case Is = ConcreteSectionType.Octagon
                 ' Equals 4·H²·sin(π/8); H = 10 gives about 153.1.
@@ -52,7 +52,7 @@ Partial Public Class RCsolver
                 Av = PI * (C.H ^ 2) / 4
                 MyXML.Add_TwoParameterLastParenthesesPower("Area for shear A", "vc", "0.25 " & GREEK_PI, "", "Diam", "", "2", Math.Round(Av, MyI.RoundA), MyI.UnitA)
             Case 7
-                Av = PI * (C.H ^ 2 - (C.H - C.Dinside) ^ 2) / 4
+                Av = PI * (C.H ^ 2 - C.Dinside ^ 2) / 4
                 MyXML.Add_TwoParameterLastParenthesesPower("Area for shear A", "vc", "0.25 " & GREEK_PI, "", "(Diam-Di)", "", "2", Math.Round(Av, MyI.RoundA), MyI.UnitA)
             Case 8
                 Av = 8 * (1 * C.H * Math.Cos(PI / 16) * C.H * Math.Sin(PI / 16))
