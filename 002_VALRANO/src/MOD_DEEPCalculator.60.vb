@@ -106,7 +106,7 @@ Partial Module MOD_DeepCalculator
         If DR_Side = 1 Then
             For i = MyW.iExc(MyN) To N
                 If (VJ_lSHAPE(i) >= 0 And i < N) Then
-                    If Math.Abs(VJ_lSHAPE(i)) >= Math.Abs(VI_lshape(i - 1)) Then
+                    If Math.Abs(VJ_lSHAPE(i)) <= Math.Abs(VI_lshape(i - 1)) Then
                         iSTEMinc = i
                     Else
                         iSTEMinc = i - 1
@@ -151,14 +151,14 @@ Partial Module MOD_DeepCalculator
 
         Dim Dh(NTS) As Double, C_LMATRIX(Lowest_Tie) As Double, Theta(Lowest_Tie) As Double
         Dim M0_TOTAL(Lowest_Tie) As Double, M1_TIES_ONLY(Lowest_Tie) As Double
-        Dim ZSUP(Lowest_Tie) As Integer
+        Dim ZSUP(Lowest_Tie) As Double
         Dim M2_TOTAL(Lowest_Tie) As Double, M_RE_L(Lowest_Tie) As Double, M_RE_R(Lowest_Tie) As Double, X_Re_L(Lowest_Tie) As Double, X_re_MATCHSUP(Lowest_Tie) As Double
         Dim xi(Lowest_Tie) As Double, xj(Lowest_Tie) As Double, Reaction_No_CancelR(Lowest_Tie) As Double, Reaction_No_CancelL(Lowest_Tie) As Double
         Dim TestD As Double
         For i = 0 To Lowest_Tie
-            ' Support elevations are rounded to whole numbers, so span lengths Dh are whole
-            ' numbers too.
-            ZSUP(i) = CInt(MyW.EL(iTiedowns(i)))
+            ' Support elevations are taken exactly from the wall nodes, so span lengths Dh
+            ' match the elevations used for the moments.
+            ZSUP(i) = MyW.EL(iTiedowns(i))
         Next i
         For i = 1 To Lowest_Tie
             Dh(i - 1) = ZSUP(i - 1) - ZSUP(i)
@@ -197,7 +197,7 @@ Partial Module MOD_DeepCalculator
 
         'need to calculate the M(i) and M(i-1)
         If Not FixAtTop Then
-            For i = 0 To NTS
+            For i = 0 To Lowest_Tie - 1
                 Dim Ybelow As Double = MyW.EL(iTiedowns(i))
                 Dim Yabove As Double = MyW.EL(iTiedowns(i + 1))
                 Dim Vbelow As Double = VJ_lSHAPE(iTiedowns(i))
@@ -242,7 +242,7 @@ Partial Module MOD_DeepCalculator
         If Not FixAtTop Then
             j = 1
             Do
-                For i = 0 To NTS
+                For i = 0 To Lowest_Tie - 1
                     ' Carry-over of one half of each balancing moment to the far end of its span.
                     ' The rounds run a fixed 80 times with no convergence test, so the result
                     ' depends on that count.
@@ -329,7 +329,7 @@ Partial Module MOD_DeepCalculator
         'assume the C1mtrx is 0 and cl = 1
         'fixity M relief is done, determine remaining reaction, Reaction matching XSup(j) is done
         If Not FixAtTop Then
-            For i = 0 To NTS
+            For i = 0 To Lowest_Tie - 1
                 TestD = M1_TIES_ONLY(i) + M0_TOTAL(i + 1)
                 ' The end moments add an equal and opposite couple (M1+M0)/L at the two ends of
                 ' the span. This shifts load between the supports without changing the span total.
