@@ -30,7 +30,7 @@ Module MOD_DeepCalculationCenter
             'its purpose is to roll back the wall from its cantilever toe elevation, until the critical toe factor of safety equals the required value
             Dim MyI As ProjectInformation = DS.ProjectInfo
 
-            Dim ToeFS As Double
+            Dim ToeFS As Double = DS.DEEP_RED.Toe_FS_Cantilever
 
             Dim CriticalSTindex As Integer
             ' Index of the stage with the lowest toe FS. It also picks the entry of
@@ -158,7 +158,7 @@ Module MOD_DeepCalculationCenter
 
                 ' Rounded to 2 decimals so that repeated subtraction does not build up floating
                 ' error.
-                AL = Round(AL - WT, 2)
+                AL = Round(AL - If(WT > 0, Max(WT, arcinc), WT), 2)
 
                 MyW.L = Round((MyW.Top - AL), 3)
 
