@@ -20,9 +20,9 @@ Partial Module MOD_DeepCalculator
         Dim SumQC As Double
         Dim d As Double
         Dim MyDz As Double
-        ' A zero step returns 0 with MyDIR = 2 and skips the slice work, so callers can tell this
-        ' case from the others.
-        If DX = 0.0# Then
+        ' A zero step, or a target at the start X, returns 0 with MyDIR = 2 and skips the slice
+        ' work, so callers can tell this case from the others.
+        If DX = 0.0# OrElse PT.X = X0 Then
 
             DX = 0.1 'To avoid problems at vertical walls
             Rx_Pass_PT = 0.0#
@@ -102,7 +102,7 @@ Partial Module MOD_DeepCalculator
             MyCI(NI) = MySoil(NI).c / SUREL
             MyFR(NI) = MySoil(NI).FR * PI / 180.0#
             MyEL(NI) = Water_EL(MyN, GWT, MyXI(NI), MyW.x)
-            MyWI(NI) = SVE(P3.Slabs, MyN, MyXI(NI), MyYI(NI), MyYI(NI), 0.0#, MyST, MyB, MyWinst, False, UNITsystem, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
+            MyWI(NI) = SVE(P3.Slabs, MyN, MyXI(NI), MyYI(NI), MyEL(NI), 0.0#, MyST, MyB, MyWinst, False, UNITsystem, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
             Dim MaxPX As Double ' x-Coordinate of Stage-/ Revetment Change. (not discrete anymore, interpolated to bottom of elements)
             'Water_UatXYZ is problem here for GW above Stage on user lines
@@ -175,7 +175,7 @@ Partial Module MOD_DeepCalculator
                 MyFR(I) = MySoil(I).FR * PI / 180.0#
                 MyWI(I) = SVE(P3.Slabs, MyN, MyXI(I), MyYI(I), MyEL(I), 0.0#, MyST, MyB, MyWinst, False, UNITsystem, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
-                If PT.X >= 0.0# Then
+                If PT.X >= X0 Then
                     MyWL(I) = Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, Min(MyXI(I), MaxPX), MyYI(I), 0.0#, UNITsystem, DS.ProjectInfo, DS, MyW, P3)
                 Else
                     MyWL(I) = Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, Max(MyXI(I), MaxPX), MyYI(I), 0.0#, UNITsystem, DS.ProjectInfo, DS, MyW, P3)
@@ -191,7 +191,7 @@ Partial Module MOD_DeepCalculator
 
                 MyYSI(I) = Y_Surface(MyN, MyXI(I), MyST, MyWinst, P3, False)
 
-                If PT.X >= 0.0# Then
+                If PT.X >= X0 Then
                     MyUI(I) = Max(0.0#, Water_U(MyN, GWT, Min(MyXI(I), MaxPX), MyYSI(I), MyW.x, UNITsystem, DS.ProjectInfo, DS))
                 Else
                     MyUI(I) = Max(0.0#, Water_U(MyN, GWT, Max(MyXI(I), MaxPX), MyYSI(I), MyW.x, UNITsystem, DS.ProjectInfo, DS))
@@ -207,7 +207,7 @@ Partial Module MOD_DeepCalculator
 
                 MyWIncl(I - 1) = Atan((MyYSI(I) - MyYSI(I - 1)) / (dCPX))
 
-                If PT.X >= 0.0# Then
+                If PT.X >= X0 Then
 
                     MyWIF_L(I) = Water_LineF(MyN, GWT, MyWinst, MyST, Min(MyXI(I), MaxPX), MyYI(I), Min(MyXI(I), MaxPX), MyYSI(I), 1.0#, UNITsystem, DS.ProjectInfo, DS, MyW, P3, MySTF)
                 Else
@@ -381,6 +381,12 @@ Partial Module MOD_DeepCalculator
                             Dim PrevDpi = MyDP(I)
                             Dim largeC As Double = MyDP(I) / MySLI(I)
                             MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(MySoil(I), largeC, tempUserCode.S(0).F_Su, MySfi(I), MySfc(I))
+                            pEq1 = Cos(MySIncl(I)) - Tan(MySfi(I)) * Sin(MySIncl(I))
+                            If pEq1 < 0 Then
+                                MyDIR = -1
+                                Rx_Pass_PT = 0.0#
+                                Exit Function
+                            End If
                             Dim Eq1_1 = (MyUI_L(I) + MySW(I) _
                                            + MyQC(I) _
                                            - MyPY(I) * Abs(Cos(MySIncl(I))) + MyPX(I) * (Abs(Cos(MyWIncl(I)))) _
