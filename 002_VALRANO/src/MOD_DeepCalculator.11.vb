@@ -206,7 +206,7 @@ Partial Module MOD_DeepCalculator
                                     If Wtmax = myW.x Then Wtmax = myW.x - 0.01
                                     If Wtmin = myW.x Then Wtmax = myW.x - 0.05 * myW.L
                                 End If
-                                mac = myW.x - ((Wtmax + Wtmin) / 2)
+                                mac = (Wtmax + Wtmin) / 2
 
                                 ' On the left side, dw is an absolute X running toward the wall,
                                 ' and mac is its distance from the wall.
@@ -279,7 +279,7 @@ Partial Module MOD_DeepCalculator
                 ' When the active wall top is below the surface point, the level-ground force of
                 ' the soil above it is added to every cumulative force from iSur down.
                 If MyST.WallTopActive < High Then
-                    SvePrimeExtra = ActiveP_LevelGround(MyN, MyST.SurfaceL(MyST.SurfaceL.GetUpperBound(0)).X, High, MyST.WallTopActive, 0.25, DS, 0, 0, MyWinst, WR, MyB, MySoils, tempUserCode, UseCustomLineMode, MyST, P3)
+                    SvePrimeExtra = ActiveP_LevelGround(MyN, MyST.SurfaceL(MyST.SurfaceL.GetUpperBound(0)).X, High, MyST.WallTopActive, 0.25, DS, 0, 0, MyWinst, WLeft, MyB, MySoils, tempUserCode, UseCustomLineMode, MyST, P3)
                 End If
                 ' A flat copy of the surface at the wall-side elevation makes SVE return
                 ' level-ground stresses; the slope effect comes only from the wedge forces through
