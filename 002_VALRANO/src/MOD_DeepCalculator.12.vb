@@ -173,7 +173,7 @@ Partial Module MOD_DeepCalculator
             End If
 
             YY2(i) = Y_Surface(MyN, XX(i), MyST, MyWinst, P3, False)
-            If X1 >= 0 Then
+            If X1 >= X0 Then
                 Pass(i) = Max(0, MODwater.Water_U(MyN, GWT, Min(XX(i), SurfaceEL), YY2(i), MyW.x, MyU, DS.ProjectInfo, DS))
             Else
                 Pass(i) = Max(0, MODwater.Water_U(MyN, GWT, Max(XX(i), SurfaceEL), YY2(i), MyW.x, MyU, DS.ProjectInfo, DS))
