@@ -288,7 +288,7 @@ Partial Module MOD_DeepCalculator
                     Dim DZ_Surface As Double = 0.0
 
                     If L(i).IsSurface = False Then
-                        DZ_Surface = Y_SurfaceGeneral(MyN, L(i).X, DS, P3) - DS.LineLoads(i).Z(MyN)
+                        DZ_Surface = Y_SurfaceGeneral(MyN, L(i).X, DS, P3) - L(i).Z(MyN)
                     End If
 
 
