@@ -96,8 +96,8 @@ Partial Module MOD_DeepCalculator
             If m <= 0.4 Then
 
                 MyXML.Add_SimpleText("m is smaller equal than 0.4, thus:")
-                ' Example: MyPZ = 10, Hwall = 6 and n = 0.5 give 0.2·10/6·0.5/0.41³ ≈ 2.418.
-                SH_LineLoad = 0.2 * MyPZ / Hwall * n / (0.16 + n ^ 2) ^ 3
+                ' Example: MyPZ = 10, Hwall = 6 and n = 0.5 give 0.2·10/6·0.5/0.41² ≈ 0.991.
+                SH_LineLoad = 0.2 * MyPZ / Hwall * n / (0.16 + n ^ 2) ^ 2
 
                 ReDim Num(1), NumSub(1), NumSup(1), NumPre(1), Den(3), DenSub(3), DenSup(3), DenPre(3)
                 Num(0) = "2 P"
@@ -109,7 +109,7 @@ Partial Module MOD_DeepCalculator
                 Den(2) = "n"
                 DenSup(2) = "2"
                 Den(3) = ")"
-                DenSup(3) = "3"
+                DenSup(3) = "2"
 
                 MyXML.Add_FractionGeneric("Produced surcharge q", "h", NumPre, Num, NumSub, NumSup, DenPre, Den, DenSub, DenSup, Math.Round(SH_LineLoad, 3), MyI.UnitS)
             Else
@@ -387,7 +387,7 @@ Partial Module MOD_DeepCalculator
         If IsSurface = True Then
 
             Dim R As Double = (DX ^ 2 + DZ ^ 2) ^ 2
-            SZ_LineLoad = SZ_LineLoad + 2 * MyPX * DX ^ 3 / (Math.PI * R)
+            SZ_LineLoad = SZ_LineLoad + 2 * MyPX * DX * DZ ^ 2 / (Math.PI * R)
 
         Else '------------------------------------------------------------------------------------------------------------------
 
@@ -415,9 +415,8 @@ Partial Module MOD_DeepCalculator
             Dim r As Double = Math.Sqrt((z - d) ^ 2 + x ^ 2)
             Dim r4 As Double = Math.Sqrt((z + d) ^ 2 + x ^ 2)
 
-            ' d + z = 0 divides by zero here, but Double division gives infinity or NaN instead of
-            ' raising, so the Catch block is not reached.
-            r4 = 2 * d / (d + z) * r4
+            ' x = 0 with d + z = 0 makes r4 = 0 and divides by zero below, but Double division gives
+            ' infinity or NaN instead of raising, so the Catch block is not reached.
 
             Select Case Type
 
