@@ -268,7 +268,7 @@ Public Sub Calculate_StripSurcharge(ByVal MyN As Integer, ByRef MyW As WallResul
 
                 If OptRecordXML = True Then
                     If (mElasticTemp <> 1) Then MyXML.Add_SimpleEqual("Factor for elastic loads m", "LF.elastic", mElasticLoads0, " (by user to account for wall rigidity)")
-                    MyXML.Add_TwoParameterMultiply("m", "loads", "LF", "", "m", "LF.elastic", Math.Round(mFactor * mElasticLoads0, 3), " (combined load factor for surcharge)")
+                    MyXML.Add_TwoParameterMultiply("m", "loads", "LF", "", "m", "LF.elastic", Math.Round(mFactor * mElasticTemp, 3), " (combined load factor for surcharge)")
                 End If
 
 
