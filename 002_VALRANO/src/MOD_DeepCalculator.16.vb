@@ -214,7 +214,7 @@ Partial Module MOD_DeepCalculator
                         For tmpZ = MyS.Z(0, MyN) + dx To MyS.Z(1, MyN) Step dx
                             P1.X = P0.X
                             P1.Y = tmpZ
-                            ySUR = Y_Surface(MyN, tmpX, MyST, MyWinst, P3, False)
+                            ySUR = Y_Surface(MyN, P1.X, MyST, MyWinst, P3, False)
                             ' Only slices at or below the surface contribute. P0 and Q0 still
                             ' advance, so a skipped slice is not merged into the next one.
                             If Not (ySUR < P1.Y) Then
@@ -357,13 +357,13 @@ Partial Module MOD_DeepCalculator
                 ' and q2.X = 20, A_trap = 15 and the centroid is 10/15/2 + 10/15/3 = 0.556 from
                 ' P1. That equals (q1 + 2·q2) / (3·(q1 + q2)) = 50/90 of the length, so it sits
                 ' nearer the heavier end.
-                X_Cent = P1.X + q1.X * DeltaX / A_trap * DeltaX / 2 + (q2.X - q1.X) * DeltaX / A_trap * DeltaX / 3
+                X_Cent = P1.X + q1.X * DeltaL / A_trap * DeltaX / 2 + (q2.X - q1.X) * DeltaL / A_trap * DeltaX / 3
             End If
 
             If H_trap = 0 Then
                 Y_Cent = (P1.Y + P2.Y) / 2 'average in cases of zero H_trap
             Else
-                Y_Cent = P1.Y + q1.Y * DeltaY / H_trap * DeltaY / 2 + (q2.Y - q1.Y) * DeltaY / H_trap * DeltaY / 3
+                Y_Cent = P1.Y + q1.Y * DeltaL / H_trap * DeltaY / 2 + (q2.Y - q1.Y) * DeltaL / H_trap * DeltaY / 3
             End If
 
             Dim AbsHwall As Double = Math.Abs(Y_Cent - P.Y)
@@ -570,7 +570,7 @@ NextS:
                         SZ_StripLoad = qVerAvg * (P.X - P0.X) + MyS.qZ(0, MyN)
                         Exit Function
                     End If
-                    For tmpX = MyS.X(0) + dx To MyS.X(1) Step dx
+                    For tmpX = MyS.X(0) + dx To MyS.X(1) + dx / 2 Step dx
                         P0.X = tmpX - dx
                         P0.Y = Y_Surface(MyN, tmpX - dx, MyST, MyW, P3, False)
                         P1.X = tmpX
@@ -664,7 +664,7 @@ NextS:
                         For tmpZ = MyS.Z(0, MyN) + dx To MyS.Z(1, MyN) Step dx
                             P1.X = P0.X
                             P1.Y = tmpZ
-                            ySUR = Y_Surface(MyN, tmpX, MyST, MyW, P3, False)
+                            ySUR = Y_Surface(MyN, P1.X, MyST, MyW, P3, False)
                             If Not (ySUR < P1.Y) Then
                                 Q1.X = MyS.qX(0, MyN) + qLAvg * (tmpZ - MyS.Z(0, MyN))
                                 Q1.Y = MyS.qZ(0, MyN) + qVerAvg * (tmpZ - MyS.Z(0, MyN))
