@@ -24,12 +24,12 @@ Partial Module MOD_DeepCalculator
             If ResX = 0 Then
                 Xc = (P1.X + P2.X) / 2
             Else
-                Xc = P1.X + q1.X / ResX * DeltaX / 2 + (q2.X - q1.X) / ResX * DeltaX / 3
+                Xc = P1.X + q1.X / ResX * DeltaX * Length / 2 + (q2.X - q1.X) / ResX * DeltaX * Length / 3
             End If
             If ResY = 0 Then
                 Yc = (P1.Y + P2.Y) / 2
             Else
-                Yc = P1.Y + q1.Y / ResY * DeltaY / 2 + (q2.Y - q1.Y) / ResY * DeltaY / 3
+                Yc = P1.Y + q1.Y / ResY * DeltaY * Length / 2 + (q2.Y - q1.Y) / ResY * DeltaY * Length / 3
             End If
             DistV = Math.Abs(Yc - P.Y)
             DistH = Math.Abs(P.X - Xc)
@@ -81,9 +81,9 @@ Partial Module MOD_DeepCalculator
             If MyLF <> 1 Then MyXML.Add_SimpleEqual("q", "u.x.1", Math.Round(DS.Surcharges(g).qX(0, MyN) * MyLF, 3), DS.ProjectInfo.UnitS & " (factored horizontal surcharge on 1st point)")
             If MyLF <> 1 Then MyXML.Add_SimpleEqual("q", "u.x.2", Math.Round(DS.Surcharges(g).qX(1, MyN) * MyLF, 3), DS.ProjectInfo.UnitS & " (factored horizontal surcharge on 2nd point)")
 
-            ' If either elevation does not map to a wall node, the whole loop ends, and later
-            ' surcharges are not applied either.
-            If MyS1 = -1 Or MyS2 = -1 Then Exit For
+            ' If either elevation does not map to a wall node, this surcharge is skipped, and later
+            ' surcharges are still applied.
+            If MyS1 = -1 Or MyS2 = -1 Then GoTo Skip_Load
             If DS.Surcharges(g).Z(0, MyN) >= DS.Surcharges(g).Z(1, MyN) Then
                 UpperElLoad = 0
                 LowerElLoad = 1
@@ -107,7 +107,7 @@ Partial Module MOD_DeepCalculator
             ' at the lower end, with EL(MyS1)=5 and EL(MyS2)=3, then Mq = 10/2 = 5 and the
             ' pressure at EL 3 is 10+5*2 = 20.
             Mq = (DS.Surcharges(g).qX(LowerElLoad, MyN) - DS.Surcharges(g).qX(UpperElLoad, MyN)) / (MyW.EL(MyS1) - MyW.EL(MyS2))
-            If MyScratch IsNot Nothing Then MyScratch.WriteMSG(spacestr & "Pressure slope for load " & Ptemp & ": Mq" & Ptemp & "= " & Mq & vbNewLine)
+            If MyScratch IsNot Nothing Then MyScratch.WriteMSG(spacestr & "Pressure slope for load " & g & ": Mq" & g & "= " & Mq & vbNewLine)
             For Ptemp = MyS1 To MyS2
                 MyW.QpresI(Ptemp, MyN) = MyW.QpresI(Ptemp, MyN) + MyLF * (DS.Surcharges(g).qX(UpperElLoad, MyN) + Mq * (MyW.EL(MyS1) - MyW.EL(Ptemp)))
                 MyW.QpresJ(Ptemp, MyN) = MyW.QpresJ(Ptemp, MyN) + MyLF * (DS.Surcharges(g).qX(UpperElLoad, MyN) + Mq * (MyW.EL(MyS1) - MyW.EL(Ptemp)))
@@ -222,11 +222,12 @@ Skip_Load:
                 Next
             Next
             If DS.UseRightWall Then
-                ReDim DS.Staging(1).S(0).Mult_CodesIsIncluded(NumberOfBoolOptions)
-                For j = 0 To NumberOfBoolOptions
-                    ReDim DS.Staging(0).S(i).Mult_CodesIsIncluded(NumberOfUserDefinedCodes)
-                    If i < 1 Then Else ReDim DS.Staging(0).S(i).Mult_Codes(NumberOfBoolOptions)
-                    DS.Staging(1).S(i).Mult_Codes(j) = DS.Staging(0).S(0).Mult_Codes(j)
+                For i = 0 To NS
+                    ReDim DS.Staging(1).S(i).Mult_CodesIsIncluded(NumberOfUserDefinedCodes)
+                    ReDim DS.Staging(1).S(i).Mult_Codes(NumberOfBoolOptions)
+                    For j = 0 To NumberOfBoolOptions
+                        DS.Staging(1).S(i).Mult_Codes(j) = DS.Staging(0).S(0).Mult_Codes(j)
+                    Next
                 Next
             End If
         Catch ex As Exception
