@@ -363,13 +363,13 @@ SkipSeismic:
                     If S(II).Z(0, MyN) > S(II).Z(1, MyN) Then
                         qa = S(II).qZ(0, MyN) * MyW.S
                         qb = S(II).qZ(1, MyN) * MyW.S
-                        ' m is the change in load per unit of elevation. For example, qa 4 at Za
-                        ' 10 and qb 8 at Zb 6 give m = 4 / -4 = -1.
-                        m = (qb - qa) / (Zb - Za)
+                        ' m is the change in load per unit of depth below Za. For example, qa 4 at Za
+                        ' 10 and qb 8 at Zb 6 give m = 4 / 4 = 1.
+                        m = (qb - qa) / (Za - Zb)
                     ElseIf S(II).Z(0, MyN) < S(II).Z(1, MyN) Then
                         qa = S(II).qZ(1, MyN) * MyW.S
                         qb = S(II).qZ(0, MyN) * MyW.S
-                        m = (qb - qa) / (Zb - Za)
+                        m = (qb - qa) / (Za - Zb)
 
                     End If
                     ' Equal end elevations set neither m nor any load, so that surcharge adds
@@ -438,20 +438,20 @@ NextS:
         iBot = Find_iAtEL(MyW, Zbot)
 
         ' If the load reaches below the last node, the bottom is cut at the last node and qBot is
-        ' scaled down. For example, Ztop 10, Zbot 0, last EL 4 and qBot1 20 give qBot = 20 * 6 /
-        ' 10 = 12.
+        ' taken at the cut point. For example, Ztop 10, Zbot 0, last EL 4, qTop 0 and qBot1 20 give
+        ' qBot = 0 + 20 * 6 / 10 = 12.
         If iBot < 0 And iTop >= 0 Then
             Dim iLast As Integer = MyW.EL.GetUpperBound(0)
             If Zbot < MyW.EL(iLast) Then
-                qBot = qBot1 * (Ztop - MyW.EL(iLast)) / (Ztop - Zbot)
+                qBot = qTop + (qBot1 - qTop) * (Ztop - MyW.EL(iLast)) / (Ztop - Zbot)
                 iBot = iLast
             End If
         End If
 
         ' Find_iAtEL gives -1 when an elevation has no node, and the load is then dropped.
         If iTop = -1 Or iBot = -1 Then Exit Sub
-        ' A load that lands on a single node is spread over that node and the next one.
-        If iTop = iBot Then iBot = iTop + 1
+        ' A load that lands on a single node is spread over that node and the next one, if any.
+        If iTop = iBot And iTop < MyW.EL.GetUpperBound(0) Then iBot = iTop + 1
         If iTop > iBot Then
             i = iTop
             iTop = iBot
