@@ -1011,7 +1011,7 @@ APPLY_ACTIONS:
         Dim USE_TIEDOWN_SUPPORT_RT As Boolean = False
 
         If MyWinst.UseRT_Wall = True Then
-            Dim Y_El_pileTIP As Double = DS.Staging(Windex).RT_Wal.y(0) + Math.Min(DS.Staging(Windex).RT_Wal.Th, DS.Staging(0).RT_Wal.Tt)
+            Dim Y_El_pileTIP As Double = DS.Staging(Windex).RT_Wal.y(0) + Math.Min(DS.Staging(Windex).RT_Wal.Th, DS.Staging(Windex).RT_Wal.Tt)
             MyW.RT_Istem = Find_iAtEL(MyW, Y_El_pileTIP)
         End If
         Dim FLAG_SUPPORT_ACTIVE As Integer
@@ -1057,9 +1057,9 @@ NEXT_SUPPORT:
             Cantilever_Conventional(MyN, MyW, MyST, DS.Staging(0).S(MyN), MyGWTY, MyB, MyDrSide, DriveRES, MyI.UnitSystem, Windex, MySoils, tempUserCode, DS, False, 1.0#, EchoString, TXT_Up, UseCustomLineMode, TabIndent, True, MyXML, MyFRM, False, MyWinst, MyScratch, P3)
             If MyWinst.UseRT_Wall = True Then
                 For ss = Math.Min(MyW.RT_Istem + 1, MyW.Nd) To MyW.Nd
-                    MyW.M(ss, MyN) = MyW.M(MyW.RT_Istem, MyN)
-                    MyW.VI(ss, MyN) = MyW.VI(MyW.RT_Istem, MyN)
-                    MyW.VJ(ss, MyN) = MyW.VI(MyW.RT_Istem, MyN)
+                    MyW.M(ss, MyN) = MyW.M(Math.Max(MyW.RT_Istem, 0), MyN)
+                    MyW.VI(ss, MyN) = MyW.VI(Math.Max(MyW.RT_Istem, 0), MyN)
+                    MyW.VJ(ss, MyN) = MyW.VI(Math.Max(MyW.RT_Istem, 0), MyN)
                 Next
             End If
             GoTo SKIP_analysis_wall_SUPPORT
