@@ -91,7 +91,7 @@ Partial Module MOD_DeepCalculator
                                         MyXML.Add_TwoParameterMultiply(Mod_Math.GREEK_Sigma, "h.eff.R@EL(" & Math.Round(MyW.EL(i), 3) & ")", Mod_Math.GREEK_Sigma, "h.eff.unfactored", Math.Round(FSR, 3), "", Math.Round(MyW.SpRI(i).R(MyN), 3), MyI.UnitS & " (on left wall side)")
                                         iSoilR = MyW.SpRI(i).SoilIndex(MyN)
                                     End If
-                                    If MyW.SpRJ(i).SoilIndex(MyN) <> iSoilR And MyW.SvR(i, MyN) > 0 <> 1 Then
+                                    If MyW.SpRJ(i).SoilIndex(MyN) <> iSoilR And MyW.SvR(i, MyN) > 0 Then
                                         MyXML.Add_TwoParameterMultiply(Mod_Math.GREEK_Sigma, "h.eff.R@EL(" & Math.Round(MyW.EL(i), 3) & ")", Mod_Math.GREEK_Sigma, "h.eff.unfactored", Math.Round(FSR, 3), "", Math.Round(MyW.SpRJ(i).R(MyN), 3), MyI.UnitS & " (on left wall side)")
                                         iSoilR = MyW.SpRI(i).SoilIndex(MyN)
                                     End If
@@ -226,7 +226,7 @@ Partial Module MOD_DeepCalculator
                     If slope_y1 <> UL_EL Or slope_y2 <> UL_EL Then
                         If inslope Then
                             CloseToSlope = True
-                        ElseIf slope_X1 <= maxW + myW.L + slope_X2 <= maxW + myW.L Then
+                        ElseIf slope_X1 <= maxW + myW.L Or slope_X2 <= maxW + myW.L Then
                             CloseToSlope = True 'curved slope close to yes but no interstion with wall
                         End If
                     End If
@@ -499,24 +499,28 @@ Partial Module MOD_DeepCalculator
                         'use average stage EL
 
                     ElseIf Windex = 1 And MyN < DS.GetNumberOfStages() Then
-                        iSTART = DS.Staging(1).S(ist2).SurfaceL.GetUpperBound(0)
+                        For ist2 = MyN + 1 To DS.GetNumberOfStages
+                            iSTART = DS.Staging(1).S(ist2).SurfaceL.GetUpperBound(0)
 
-                        If DS.Staging(1).S(ist2).SurfaceL(iSTART).Y > DS.Staging(1).S(ist2).SurfaceR(0).Y Then
-                            DrivingSide = -1
-                            Exit Function
-                        ElseIf DS.Staging(1).S(ist2).SurfaceL(iSTART).Y < DS.Staging(1).S(ist2).SurfaceR(0).Y Then
-                            DrivingSide = 1
-                            Exit Function
-                        Else
-                            Dim elL As Double = AverageStageSurfaceEL(DS.Staging(1).S(ist2).SurfaceL)
-                            Dim elR As Double = AverageStageSurfaceEL(DS.Staging(1).S(ist2).SurfaceR)
-                            If elL > elR Then
+                            If DS.Staging(1).S(ist2).SurfaceL(iSTART).Y > DS.Staging(1).S(ist2).SurfaceR(0).Y Then
                                 DrivingSide = -1
-                            ElseIf elL < elR Then
+                                Exit Function
+                            ElseIf DS.Staging(1).S(ist2).SurfaceL(iSTART).Y < DS.Staging(1).S(ist2).SurfaceR(0).Y Then
                                 DrivingSide = 1
-                            End If
+                                Exit Function
+                            Else
+                                Dim elL As Double = AverageStageSurfaceEL(DS.Staging(1).S(ist2).SurfaceL)
+                                Dim elR As Double = AverageStageSurfaceEL(DS.Staging(1).S(ist2).SurfaceR)
+                                If elL > elR Then
+                                    DrivingSide = -1
+                                    Exit Function
+                                ElseIf elL < elR Then
+                                    DrivingSide = 1
+                                    Exit Function
+                                End If
 
-                        End If
+                            End If
+                        Next
                     Else
                         DrivingSide = -1 'arbitrary case
                         Dim elL As Double = AverageStageSurfaceEL(DS.Staging(0).S(ist2).SurfaceL)
