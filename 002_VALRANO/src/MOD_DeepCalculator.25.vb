@@ -166,7 +166,9 @@ Partial Module MOD_DeepCalculator
                     ' on the ratio > 4 branch.
                     If ApparentPressure < oClay * gH Then
                         ApparentPressure = oClay * gH
-                        MyXML.Add_SimpleEqual("Pressure smaller than stiff clay apparent earth pressure diagram not permitted p", "a.1", CStr(System.Math.Round(ApparentPressure, 3)), MyI.UnitS)
+                        If OptRecordXML = True Then
+                            MyXML.Add_SimpleEqual("Pressure smaller than stiff clay apparent earth pressure diagram not permitted p", "a.1", CStr(System.Math.Round(ApparentPressure, 3)), MyI.UnitS)
+                        End If
                     End If
 
                     ' Soft clay uses only a top triangle; below HtrTOP the pressure stays constant
@@ -338,7 +340,7 @@ fine:
                 MyO(4) = MyXML.Return_OneParameter(")", "", "")
                 MyXML.Add_GenericEquations("c", "corrected", MyO, CStr((System.Math.Round(addc, 3))), MyI.UnitS + " (adjustment for cohesion)")
 
-                MyXML.Add_OneParameterMergeTwoParameterFraction(Mod_Math.GREEK_Sigma, "h.a", "c", "corrected", "+", Mod_Math.GREEK_Sigma + "h.a K", "a.Coulomb", "K", "a.Rankine", CStr(Math.Round(SP.R(MyN), 3)), MyI.UnitS)
+                MyXML.Add_OneParameterMergeTwoParameterFraction(Mod_Math.GREEK_Sigma, "h.a", "c", "corrected", "+", Mod_Math.GREEK_Sigma + "h.a K", "a.Coulomb", "K", "a.Rankine", CStr(Math.Round(SP.Sa(MyN), 3)), MyI.UnitS)
 
 
             End If
