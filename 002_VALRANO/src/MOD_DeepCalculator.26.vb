@@ -211,6 +211,7 @@ Partial Module MOD_DeepCalculator
                         MyS = MyW.SpLJ(i).Sa(MyN)
                         If MyST.UseWallFRA Then
                             MyDFr = Return_ActiveWallFrictionDeltaRAD(Winst, MyFr)
+                            kh = Math.Sin(B - MyDFr)
                         Else
                             MyDFr = 0
                         End If
