@@ -140,6 +140,9 @@ Partial Module MOD_DeepCalculator
 
         Dim EnvP As ModMain.CustomPressureEnvelope
         Dim MyP As Double = ST.Drive_ActiveSlopeSettingsBelowGrade.PressureStart
+        If ST.Drive_ActiveSlopeSettingsBelowGrade.UseH = True Then
+            MyP = ST.Drive_ActiveSlopeSettingsBelowGrade.mH * Math.Max(Math.Max(ST.SurfaceL(ST.SurfaceL.GetUpperBound(0)).Y, ST.SurfaceR(0).Y) - ExcEL, 0.0)
+        End If
 
 
 
