@@ -157,7 +157,7 @@ Partial Module MOD_DeepCalculator
         ' the water pressure, and every node below the surface gets the weight of the water
         ' column. For example, 2.0 of water with g 9.81 and Pconv 1 adds 19.62.
         If waterleftzone > MyST.SurfaceL(lsj).Y Then
-            For i = 1 To MyW.EL.GetUpperBound(0)
+            For i = 0 To MyW.EL.GetUpperBound(0)
                 If MyW.EL(i) <= waterleftzone Then
                     addstress = (waterleftzone - MyST.SurfaceL(lsj).Y) * MyGWT.g / Pconv
                     For j = i To MyW.Nd
@@ -221,7 +221,7 @@ Partial Module MOD_DeepCalculator
         End Select
 
         ' This is the same ponded-water step for the right side. This search starts at node 0,
-        ' while the left one starts at node 1.
+        ' as the left one does.
         If waterrightzone > MyST.SurfaceR(rsj).Y Then
             For i = 0 To MyW.Nd
                 If MyW.EL(i) <= waterrightzone Then
@@ -445,7 +445,7 @@ Partial Module MOD_DeepCalculator
         ' Ponded water above the left surface is handled as in the two-sided routine: nodes in the
         ' water take the water pressure, and nodes below the surface take the water column weight.
         If waterleftzone > MyST.SurfaceL(lsj).Y Then
-            For i = 1 To MyW.EL.GetUpperBound(0)
+            For i = 0 To MyW.EL.GetUpperBound(0)
                 If MyW.EL(i) <= waterleftzone Then
                     addstress = (waterleftzone - MyST.SurfaceL(lsj).Y) * MyGWT.g / Pconv
                     For j = i To MyW.Nd
