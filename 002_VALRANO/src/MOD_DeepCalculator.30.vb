@@ -149,15 +149,15 @@ Partial Module MOD_DeepCalculator
                                     MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), MySoils(MyB.MyLayers(j).LayerIndx()).MinSh)
                                     sh = MyW.SvL(i, MyN) * MySoils(MyB.MyLayers(j).LayerIndx()).MinK
                                     MyW.SpLJ(i).R(MyN) = Math.Max(MyW.SpLJ(i).R(MyN), sh)
-                                    If PrevSoilIndex <> MyW.SpLJ(i).SoilIndex(MyN) Then
-                                        TempECHO &= MySpaceS & vbTab & "* Minimum Pressure for Clays: min sh' = " & Math.Round(MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinSh, 3) & MyI.UnitS & vbCrLf
-                                        TempECHO &= MySpaceS & vbTab & "* Minimum ka for Clays: ka = " & Math.Round(MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinK, 3) & vbCrLf
-                                        PrevSoilIndex = MyW.SpLJ(i).SoilIndex(MyN)
-                                        Call MyXML.Add_SimpleText("Minimum pressures for clays at El. " & Math.Round(MyW.EL(i), 3) & MyI.UnitL & ", soil type: " & MySoils(MyW.SpLJ(i).SoilIndex(MyN)).Name)
-                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure " & GREEK_Sigma, "min", CStr(Math.Round(MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinSh, 3)), MyI.UnitS)
-                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure K", "a.min", CStr(Math.Round(MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinK, 3)), " ")
-                                        Call MyXML.Add_TwoParameterMultiply("Thus from Ka.min " & GREEK_Sigma, "h.min", "K", "h.min", GREEK_Sigma, "v.eff", sh, MyI.UnitS, CStr(Math.Round(MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinK, 3)), Math.Round(MyW.SvL(i, MyN), 3) & MyI.UnitS)
-                                        If MyW.SpLJ(i).R(MyN) = sh Or MyW.SpLJ(i).R(MyN) = MySoils(MyW.SpLJ(i).SoilIndex(MyN)).MinSh Then
+                                    If PrevSoilIndex <> MyB.MyLayers(j).LayerIndx() Then
+                                        TempECHO &= MySpaceS & vbTab & "* Minimum Pressure for Clays: min sh' = " & Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinSh, 3) & MyI.UnitS & vbCrLf
+                                        TempECHO &= MySpaceS & vbTab & "* Minimum ka for Clays: ka = " & Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinK, 3) & vbCrLf
+                                        PrevSoilIndex = MyB.MyLayers(j).LayerIndx()
+                                        Call MyXML.Add_SimpleText("Minimum pressures for clays at El. " & Math.Round(MyW.EL(i), 3) & MyI.UnitL & ", soil type: " & MySoils(MyB.MyLayers(j).LayerIndx()).Name)
+                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure " & GREEK_Sigma, "min", CStr(Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinSh, 3)), MyI.UnitS)
+                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure K", "a.min", CStr(Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinK, 3)), " ")
+                                        Call MyXML.Add_TwoParameterMultiply("Thus from Ka.min " & GREEK_Sigma, "h.min", "K", "h.min", GREEK_Sigma, "v.eff", sh, MyI.UnitS, CStr(Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinK, 3)), Math.Round(MyW.SvL(i, MyN), 3) & MyI.UnitS)
+                                        If MyW.SpLJ(i).R(MyN) = sh Or MyW.SpLJ(i).R(MyN) = MySoils(MyB.MyLayers(j).LayerIndx()).MinSh Then
                                             Call MyXML.Add_SimpleEqual("Minimum lateral pressure controls " & GREEK_Sigma, "h", CStr(Math.Round(MyW.SpLJ(i).R(MyN), 3)), MyI.UnitS)
                                         Else
                                             Call MyXML.Add_SimpleEqual("Minimum lateral pressure does not control " & GREEK_Sigma, "h", CStr(Math.Round(MyW.SpLJ(i).R(MyN), 3)), MyI.UnitS)
@@ -281,15 +281,15 @@ Partial Module MOD_DeepCalculator
                                     MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), MySoils(MyB.MyLayers(j).LayerIndx()).MinSh)
                                     sh = MyW.SvR(i, MyN) * MySoils(MyB.MyLayers(j).LayerIndx()).MinK
                                     MyW.SpRJ(i).R(MyN) = Math.Max(MyW.SpRJ(i).R(MyN), sh)
-                                    If PrevSoilIndex <> MyW.SpRJ(i).SoilIndex(MyN) Then
-                                        TempECHO &= MySpaceS & vbTab & "* Minimum Pressure for Clays: min sh' = " & Math.Round(MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinSh, 3) & MyI.UnitS & vbCrLf
-                                        TempECHO &= MySpaceS & vbTab & "* Minimum ka for Clays: ka = " & Math.Round(MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinK, 3) & vbCrLf
-                                        PrevSoilIndex = MyW.SpRJ(i).SoilIndex(MyN)
-                                        Call MyXML.Add_SimpleText("Minimum pressures for clays at El. " & Math.Round(MyW.EL(i), 3) & MyI.UnitL & ", soil type: " & MySoils(MyW.SpRJ(i).SoilIndex(MyN)).Name)
-                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure " & GREEK_Sigma, "min", CStr(Math.Round(MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinSh, 3)), MyI.UnitS)
-                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure K", "a.min", CStr(Math.Round(MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinK, 3)), " ")
-                                        Call MyXML.Add_TwoParameterMultiply("Thus from Ka.min " & GREEK_Sigma, "h.min", "K", "h.min", GREEK_Sigma, "v.eff", sh, MyI.UnitS, CStr(Math.Round(MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinK, 3)), Math.Round(MyW.SvR(i, MyN), 3) & MyI.UnitS)
-                                        If MyW.SpRJ(i).R(MyN) = sh Or MyW.SpRJ(i).R(MyN) = MySoils(MyW.SpRJ(i).SoilIndex(MyN)).MinSh Then
+                                    If PrevSoilIndex <> MyB.MyLayers(j).LayerIndx() Then
+                                        TempECHO &= MySpaceS & vbTab & "* Minimum Pressure for Clays: min sh' = " & Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinSh, 3) & MyI.UnitS & vbCrLf
+                                        TempECHO &= MySpaceS & vbTab & "* Minimum ka for Clays: ka = " & Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinK, 3) & vbCrLf
+                                        PrevSoilIndex = MyB.MyLayers(j).LayerIndx()
+                                        Call MyXML.Add_SimpleText("Minimum pressures for clays at El. " & Math.Round(MyW.EL(i), 3) & MyI.UnitL & ", soil type: " & MySoils(MyB.MyLayers(j).LayerIndx()).Name)
+                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure " & GREEK_Sigma, "min", CStr(Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinSh, 3)), MyI.UnitS)
+                                        Call MyXML.Add_SimpleEqual("Minimum lateral pressure K", "a.min", CStr(Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinK, 3)), " ")
+                                        Call MyXML.Add_TwoParameterMultiply("Thus from Ka.min " & GREEK_Sigma, "h.min", "K", "h.min", GREEK_Sigma, "v.eff", sh, MyI.UnitS, CStr(Math.Round(MySoils(MyB.MyLayers(j).LayerIndx()).MinK, 3)), Math.Round(MyW.SvR(i, MyN), 3) & MyI.UnitS)
+                                        If MyW.SpRJ(i).R(MyN) = sh Or MyW.SpRJ(i).R(MyN) = MySoils(MyB.MyLayers(j).LayerIndx()).MinSh Then
                                             Call MyXML.Add_SimpleEqual("Minimum lateral pressure controls " & GREEK_Sigma, "h", CStr(Math.Round(MyW.SpRJ(i).R(MyN), 3)), MyI.UnitS)
                                         Else
                                             Call MyXML.Add_SimpleEqual("Minimum lateral pressure does not control " & GREEK_Sigma, "h", CStr(Math.Round(MyW.SpRJ(i).R(MyN), 3)), MyI.UnitS)
