@@ -25,7 +25,7 @@ Partial Module MOD_DeepCalculator
         Dim MyA As Double
         Dim MyKa As Double
         Dim MySoilIndex As Integer = -1
-        tempECHO = tempECHO + MySpaceS + "* Examine if at-rest earth pressures have to be readjusted for wedge solution"
+        tempECHO = tempECHO + MySpaceS + "* Examine if at-rest earth pressures have to be readjusted for wedge solution" & ControlChars.NewLine
         '***********************************************************************************************************
         'Active Pressures - Left Side
         If MySide = -1 Then
