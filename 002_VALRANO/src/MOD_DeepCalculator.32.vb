@@ -145,7 +145,7 @@ Partial Module MOD_DeepCalculator
                         MyXML.Add_SimpleEqual("K", "p.Rankine", Round(Kp, 3), " (zero surface inclination)")
                         ' This call runs only to write its steps to the report. Its return value
                         ' is discarded.
-                        Coulomb_Kp(FR, 0, Beta, DFR, True, True, 0, 0)
+                        Coulomb_Kp(FR, 0, Beta, DFR, True, True, 0, 0, MyXML)
                     End If
                 End If
         End Select
