@@ -73,7 +73,7 @@ Partial Module MOD_DeepCalculator
             ECHO_FR_Vert = ECHO_FR_Vert * tempUserCode.S(0).F_EQ
             If tempUserCode.S(0).F_EQ <> 1 Then
                 MyXML.Add_TwoParameterMultiply("Vertical acceleration " & GREEK_ALPHA, "y", CStr(Math.Round(-MyST.EQ_ay, 3)), "", CStr(Math.Round(tempUserCode.S(0).F_EQ, 3)), "", CStr(Math.Round(ECHO_FR_Vert, 3)), "g, + downwards.")
-                MyXML.Add_TwoParameterMultiply("Horizontal acceleration " & GREEK_ALPHA, "x", CStr(Math.Round(MyST.EQ_ax, 3)), "", CStr(Math.Round(tempUserCode.S(0).F_EQ, 3)), "", CStr(Math.Round(ECHO_FR_Horiz, 3)), "g, + rightwards.")
+                MyXML.Add_TwoParameterMultiply("Horizontal acceleration " & GREEK_ALPHA, "x", CStr(Math.Round(-MyST.EQ_ax * DR_Side, 3)), "", CStr(Math.Round(tempUserCode.S(0).F_EQ, 3)), "", CStr(Math.Round(ECHO_FR_Horiz, 3)), "g, + rightwards.")
             Else
                 MyXML.Add_SimpleEqual("Vertical acceleration " & GREEK_ALPHA, "y", CStr(Math.Round(ECHO_FR_Vert, 3)), "g, + downwards.")
                 MyXML.Add_SimpleEqual("Horizontal acceleration " & GREEK_ALPHA, "x", CStr(Math.Round(ECHO_FR_Horiz, 3)), "g, + rightwards.")
