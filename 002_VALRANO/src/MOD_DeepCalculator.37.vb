@@ -103,11 +103,13 @@ Partial Module MOD_DeepCalculator
                 Call Drive_TwoStepUser(MyN, DR_Side, MyW, MyST, MyGWTY, EXC_Depth, EXC_line, LineSKSE1, MyXML, P3.GeneralInfo)
 
             Case Is = 6
-                ' Cases 6, 14, 7 and 10 swallow any exception. Processing then goes on to the
-                ' below-subgrade step with whatever pressures were set before the failure.
+                ' Cases 14 and 7 swallow any exception, while 6 and 10 pass it on. After a
+                ' swallowed one, processing goes on to the below-subgrade step with whatever
+                ' pressures were set before the failure.
                 Try
                     Call FHWA_PRESSURES(MyN, DS, DS.ProjectInfo, MyW, MyST, MyGWTY, DS.Supports, MyB, MySoils, tempUserCode, Windex, SkipKaCalcs, UseCustomLineMode, MyXML, UseInverted, Main_SkSe_Mat, DR_Side, MyWinst, MyScratch, P3)
                 Catch ex As Exception
+                    Throw
                 End Try
 
             Case Is = 14
@@ -166,7 +168,7 @@ Partial Module MOD_DeepCalculator
                     EM.Analyze(MyW, Windex, DR_Side, MyN, DS, MyST, LineSKSE, UseInverted, Main_SkSe_Mat, MyXML, MySoils, MyWinst, P3.Soils, P3)
 
                 Catch ex As Exception
-
+                    Throw
 
                 End Try
             Case Is = 11
@@ -386,14 +388,14 @@ SKIP1FWHA:
                     KsM = 1.0#
                 End If
                 If Use50PercentLimit = True Then
-                    Dim H_2 As Double = H - 0.5 * H_4
+                    Dim H_2 As Double = H - H_4 / 3.0#
                     ' If the depth to excavation bottom (hy) is greater than 2/3 (H-Hy) use straight line to 0.5 (KsM) at H - (H-Hy)/3
                     If Hc >= H_2 Then
                         Dim m2 As Double
-                        ' m2 = (Hn/2) / (2*Hn/3) = 0.75 whatever Hn is.
+                        ' m2 = (Hn/3) / (2*Hn/3) = 0.5 whatever Hn is.
                         m2 = (H - H_2) / (2.0# * H_4 / 3.0#)
-                        ' Runs from 0.75 at H_2 to 1.0 at Hc = H. With H = 12 and Hn = 6, Hc =
-                        ' 10.5 gives 0.875.
+                        ' Runs from 0.5 at H_2 to 1.0 at Hc = H. With H = 12 and Hn = 6, Hc =
+                        ' 10.5 gives 0.625.
                         KsM = m2 + (1.0 - m2) * (Hc - H_2) / (H - H_2)
                     End If
                 End If
