@@ -549,7 +549,7 @@ Partial Module MOD_DeepCalculator
                     ' difference + 1), one layer further down than the uniformity check. Math.Tan
                     ' takes radians, so Fr is used as radians.
                     Select Case MyTopIndex
-                        Case Is < 0
+                        Case Is <= 0
                             ActiveCLayers2 = 0.0
                             ActiveFrLayers1 = 0.0
                             For II = MyLayersAboveIndex To MyFinishIndex
