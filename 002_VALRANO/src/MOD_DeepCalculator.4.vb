@@ -236,7 +236,7 @@ Partial Module MOD_DeepCalculator
             xstressC = MyW.x - xx + d / 2
             For i = 0 To k
                 r = Math.Abs(MyW.EL(i) - Y_Surface(MyN, xstressC, MyST, Winst, P3, False))
-                ls = r ^ 2 + xx ^ 2
+                ls = r ^ 2 + xstressC ^ 2
                 ' A zero strip load adds nothing, and the test keeps ls out of a zero divisor.
                 If ls > 0 And stemp <> 0 Then
                     ' With Poisson ratio 0.25, (3-2ksi)/2 is 1.25 and 2*Pi*(1-ksi) is about 4.71.
@@ -268,7 +268,7 @@ Partial Module MOD_DeepCalculator
             xstressC = xx - MyST.SurfaceR(0).X + d / 2
             For i = 0 To k
                 r = Math.Abs(MyW.EL(i) - Y_Surface(MyN, xstressC, MyST, Winst, P3, False))
-                ls = r ^ 2 + xx ^ 2
+                ls = r ^ 2 + xstressC ^ 2
                 If ls > 0 And stemp <> 0 Then
                     ls1 = ((3 - 2 * ksi) / 2 - xstressC ^ 2 / ls)
                     stot = stemp * r / (2 * Math.PI * (1 - ksi) * ls) * ls1
@@ -350,10 +350,10 @@ Partial Module MOD_DeepCalculator
         ' a positive surcharge.
         If Zsurf <= Zwall Then
 
-            If sup > k Then
+            If k > sup Then
                 sexc = Zwall
                 For i = sup To k - 1
-                    hs = -(sexc - MyB.MyLayers(i + 1).EL) * MySoils(MyB.MyLayers(i).LayerIndx).gt
+                    hs = hs - (sexc - MyB.MyLayers(i + 1).EL) * MySoils(MyB.MyLayers(i).LayerIndx).gt
                     sexc = MyB.MyLayers(i + 1).EL
                 Next
                 hs = hs - (sexc - Zsurf) * MySoils(MyB.MyLayers(i).LayerIndx).gt
@@ -363,8 +363,8 @@ Partial Module MOD_DeepCalculator
         Else
             If sup > k Then
                 sexc = Zsurf
-                For i = sup To k - 1
-                    hs = (sexc - MyB.MyLayers(i + 1).EL) * MySoils(MyB.MyLayers(i).LayerIndx).gt
+                For i = k To sup - 1
+                    hs = hs + (sexc - MyB.MyLayers(i + 1).EL) * MySoils(MyB.MyLayers(i).LayerIndx).gt
                     sexc = MyB.MyLayers(i + 1).EL
                 Next
                 hs = hs + (sexc - Zwall) * MySoils(MyB.MyLayers(i).LayerIndx).gt
@@ -411,7 +411,7 @@ Partial Module MOD_DeepCalculator
                         Return Y
                     Else
                         If MyST.SurfaceL(i).X = MyST.SurfaceL(i + 1).X And MyST.SurfaceL(i).X = X Then
-                            If MyST.SurfaceL(i).Y <> MyST.SurfaceL(i + 1).X Then
+                            If MyST.SurfaceL(i).Y <> MyST.SurfaceL(i + 1).Y Then
                                 ' On a vertical step at X, the higher point is returned.
                                 Y = Math.Max(MyST.SurfaceL(i).Y, MyST.SurfaceL(i + 1).Y)
                                 Return Y
@@ -431,7 +431,7 @@ Partial Module MOD_DeepCalculator
                         Return Y
                     Else
                         If MyST.SurfaceR(i).X = MyST.SurfaceR(i + 1).X And MyST.SurfaceR(i).X = X Then
-                            If MyST.SurfaceR(i).Y <> MyST.SurfaceR(i + 1).X Then
+                            If MyST.SurfaceR(i).Y <> MyST.SurfaceR(i + 1).Y Then
                                 Y = Math.Max(MyST.SurfaceR(i).Y, MyST.SurfaceR(i + 1).Y)
                                 Return Y
                             End If
