@@ -124,7 +124,7 @@ Partial Module MOD_DeepCalculator
             tmpStr = SpacingH + "AASHTO Trapezoidal earth pressure distribution for one support is applied." + vbCrLf
             tmpStr += SpacingH + "Support elevation ELsp1: " + CStr(ELsupTop) + vbCrLf
             MyXML.Add_SimpleText("AASHTO Trapezoidal earth pressure distribution for one supports is applied.")
-            MyXML.Add_SimpleEqual("Support elevation EL", "sp1", CStr(Math.Round(ELsupTop, 3)), P3.GeneralInfo.UnitS)
+            MyXML.Add_SimpleEqual("Support elevation EL", "sp1", CStr(Math.Round(ELsupTop, 3)), P3.GeneralInfo.UnitL)
         Else
             MyXML.Add_SimpleText("AASHTO Trapezoidal earth pressure distribution is assumed by user.")
             MyXML.Add_SimpleText("AASHTO approach though is not applicable because no support is active above excavation level.")
@@ -473,7 +473,7 @@ Partial Module MOD_DeepCalculator
                                           CStr(Math.Round(NsIndex, 3)),
                                           " typically indicates that basal stability is not an issue.")
                     tmpStr = SpacingH + "AASHTO: NsIndex = " + CStr(Math.Round(NsIndex, 3)) + " between 4 and 6, typically indicates that basal stability is not an issue" + vbCrLf
-                    tmpStr += SpacingH + "kA1 = 1 - 4 x Su / svtBOT = 1 - 4 x " + CStr(Math.Round(C, 3)) + "/" + CStr(Math.Round(sveBOT, 3)) + " = " + CStr(Math.Round(FAPressureMult, 3)) + vbCrLf
+                    tmpStr += SpacingH + "kA1 = 1 - 4 x Su / svtBOT = 1 - 4 x " + CStr(Math.Round(C, 3)) + "/" + CStr(Math.Round(svtBOT, 3)) + " = " + CStr(Math.Round(FAPressureMult, 3)) + vbCrLf
                     Try
                         ' The 0.875 factor follows the resultant location reasoning in the comment
                         ' above the matching line in the Ns > 6 branch. The result replaces the
@@ -596,13 +596,13 @@ Partial Module MOD_DeepCalculator
                 FAPressureMult = 4 / 3
                 tmpStr = SpacingH + "AASHTO Pressure multiplier for frictional soils kA= " + CStr(FAPressureMult)
                 MyXML.Add_SimpleEqual("Multiplication factor on active forces m",
-                                          "Ka.factor", CStr(Math.Round(ST.Drive_Ka_Mult, 3)),
+                                          "Ka.factor", CStr(Math.Round(FAPressureMult, 3)),
                                           " as deduced from Manual")
 
 
                 If NsIndex > 6 Then
 
-                    If Side < 0 Then
+                    If Side <= 0 Then
                         TFr = 0
                         Fr = 0
                         ' Cohesion and sv' x tan(phi) are averaged over the nodes isp1 to ispN
