@@ -300,7 +300,7 @@ Step_1a:
         If MyI.UnitSystem > 1 Then
             TheUnit1 = 1
             Dumy = DetermineUnitConvertorStress(TheUnit1, MyI.UnitSystem)
-            Dumy = Dumy * 0.3048
+            Dumy = Dumy / 0.3048
             Rapp = Rapp * Dumy
         End If
 
