@@ -326,12 +326,12 @@ Partial Module MOD_DeepCalculator
     Sub GetTopBottomSupportElevations(ByRef SP As List(Of Support), ByRef MyN As Integer, ByRef Windex As Integer, _
     ByRef ELsp1 As Double, ByRef ELspN As Double, ByRef ELexc As Double, ByRef ELtop As Double, ByRef nSP As Integer)
         'supports.
-        If SP.Count = 0 Then Exit Sub
         ' Defaults are the opposite levels. When no support qualifies, both support spans in the
         ' caller equal H.
         ELsp1 = ELexc
         ELspN = ELtop
         nSP = -1
+        If SP.Count = 0 Then Exit Sub
         Try
 
             Dim i As Integer
