@@ -130,6 +130,7 @@ Partial Module MOD_DeepCalculator
                     MyXML.Add_SimpleEqual("L", "toe.FS1", Math.Round(Mr2, 3), DS.ProjectInfo.UnitL & " (required wall embedment for moments to balance out)")
                 End If
                 Try
+                    If Mr2 = 0 Then Throw New DivideByZeroException()
                     EmbedFS1 = (MyW.EL(MyW.iExc(MyN)) - MyW.EL(MyW.Nd)) / Mr2
                     If OptRecordXML = True Then
                         MyXML.Add_SimpleEqual("L", "embedment", Math.Round(MyW.EL(MyW.iExc(MyN)) - MyW.EL(MyW.Nd), 3), DS.ProjectInfo.UnitL & " (available wall embedment)")
