@@ -171,15 +171,15 @@ Partial Module MOD_DeepCalculator
         For tempi = Max_Shear_1 To MyW.Nd() - 2
             Select Case Dr_Side
                 Case -1
-                    MyW.SpLI(tempi).R(MyN) = J_Li(i)
-                    MyW.SpLJ(tempi).R(MyN) = J_Lj(i)
-                    MyW.SpRI(tempi).R(MyN) = J_Ri(i)
-                    MyW.SpRJ(tempi).R(MyN) = J_Rj(i)
+                    MyW.SpLI(tempi).R(MyN) = J_Li(tempi)
+                    MyW.SpLJ(tempi).R(MyN) = J_Lj(tempi)
+                    MyW.SpRI(tempi).R(MyN) = J_Ri(tempi)
+                    MyW.SpRJ(tempi).R(MyN) = J_Rj(tempi)
                 Case 1
-                    MyW.SpLI(tempi).R(MyN) = IL_x(i)
-                    MyW.SpLJ(tempi).R(MyN) = IL_y(i)
-                    MyW.SpRI(tempi).R(MyN) = IR_x(i)
-                    MyW.SpRJ(tempi).R(MyN) = IR_y(i)
+                    MyW.SpLI(tempi).R(MyN) = IL_x(tempi)
+                    MyW.SpLJ(tempi).R(MyN) = IL_y(tempi)
+                    MyW.SpRI(tempi).R(MyN) = IR_x(tempi)
+                    MyW.SpRJ(tempi).R(MyN) = IR_y(tempi)
             End Select
 
             'FULLY FIXED
@@ -415,6 +415,7 @@ CantileverFullFixity:
                                     ' The load is scaled by MyW.S at or above ElPass and by
                                     ' MyW.Sact below it, then by the load factor.
                                     QL(tempi) = QL(tempi) + DS.LineLoads(ILL).Px(MyN) * KELEV * KaUsed
+                                    Exit For
                                 End If
                             End If
                         Next tempi
