@@ -379,10 +379,10 @@ Partial Module MOD_DeepCalculator
                 dEl = (MyW.EL(i - 1) - MyW.EL(i)) * fact1
                 M1(i) = M1(i - 1) - 0.5 * wj(i - 1) * dEl ^ 2 - (Wi(i) - Wj(i - 1)) * dEl ^ 2 / 6 - Vj(i - 1) * dEl
             Next i
-            Place_MomentFromNodeToNode = M1(MyW.Nd)
+            Place_MomentFromNodeToNode = M1(i2)
         Else
             For i = i1 - 1 To i2 Step -1
-                dEl = (MyW.EL(i) - MyW.EL(i - 1)) * fact1
+                dEl = (MyW.EL(i) - MyW.EL(i + 1)) * fact1
                 M1(i) = M1(i + 1) - 0.5 * wj(i) * dEl ^ 2 - (Wi(i + 1) - Wj(i)) * dEl ^ 2 / 6 + Vi(i + 1) * dEl
             Next i
             Place_MomentFromNodeToNode = M1(i2)
