@@ -34,9 +34,9 @@ Partial Module MOD_DeepCalculator
                 MyW.SpRJ(i2).R(MyN) = saRJ(i2) : MyW.SpLJ(i2).R(MyN) = spLJ(i2)
                 MyW.SpRI(i2).R(MyN) = saRI(i2) : MyW.SpLI(i2).R(MyN) = spLI(i2)
 
-                Call Place_SOILWAtI(MyN, MyW, i1, eL, ELi, MyW.iExc(MyN), DR_SIDE)
+                Call Place_SOILWAtI(MyN, MyW, i1, eL, ELi, MyW.EL(MyW.iExc(MyN)), DR_SIDE)
 
-                Call Place_SOILWAtI(MyN, MyW, i2, eR, ELj, MyW.iExc(MyN), 1) ' Dr_Side = 1 limits below Grnd level
+                Call Place_SOILWAtI(MyN, MyW, i2, eR, ELj, MyW.EL(MyW.iExc(MyN)), 1) ' Dr_Side = 1 limits below Grnd level
 
 
                 BwSlope = (eR - ELi) / Dh
@@ -60,12 +60,12 @@ Partial Module MOD_DeepCalculator
                     If BwL(i) <= 0 Then
 
                         wL(i) = saRI(i) : wR(i) = saRJ(i)
-                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.iExc(MyN), -1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
+                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.EL(MyW.iExc(MyN)), -1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
 
                     Else
 
                         wL(i) = spRI(i) : wR(i) = spRJ(i)
-                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.iExc(MyN), 1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
+                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.EL(MyW.iExc(MyN)), 1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
 
                     End If
 
@@ -81,9 +81,9 @@ Partial Module MOD_DeepCalculator
                 MyW.SpRJ(i2).R(MyN) = spRJ(i2) : MyW.SpLJ(i2).R(MyN) = saLJ(i2)
                 MyW.SpRI(i2).R(MyN) = spRI(i2) : MyW.SpLI(i2).R(MyN) = saLI(i2)
 
-                Call Place_SOILWAtI(MyN, MyW, i1, eL, ELi, MyW.iExc(MyN), DR_SIDE)
+                Call Place_SOILWAtI(MyN, MyW, i1, eL, ELi, MyW.EL(MyW.iExc(MyN)), DR_SIDE)
 
-                Call Place_SOILWAtI(MyN, MyW, i2, eR, ELj, MyW.iExc(MyN), -1) ' Dr_Side = -1 limits below Grnd level
+                Call Place_SOILWAtI(MyN, MyW, i2, eR, ELj, MyW.EL(MyW.iExc(MyN)), -1) ' Dr_Side = -1 limits below Grnd level
 
                 BwSlope = (eR - ELi) / Dh
 
@@ -103,12 +103,12 @@ Partial Module MOD_DeepCalculator
                     If BwL(i) < 0 Then ' only used pres c above
 
                         wL(i) = spLI(i) : wR(i) = spLJ(i)
-                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.iExc(MyN), -1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
+                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.EL(MyW.iExc(MyN)), -1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
 
                     Else
 
                         wL(i) = saLI(i) : wR(i) = saLJ(i)
-                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.iExc(MyN), 1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
+                        Call Place_RsoilAtIforW(MyN, MyW, i, wL(i), wR(i), MyW.EL(MyW.iExc(MyN)), 1, saLI, saLJ, spLI, spLJ, saRI, saRJ, spRI, spRJ)
 
                     End If
 
