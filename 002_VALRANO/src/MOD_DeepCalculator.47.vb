@@ -439,9 +439,9 @@ EndP:   Return RotFS
 
         Else
 
-            ' The upper bound never drops below iSP, so at least one segment is summed even when
-            ' the support sits at or below the excavation node.
-            For j = iSP To Math.Max(iExc - 1, iSP)
+            ' The loop stops above the excavation node, so no segment is summed here when the
+            ' support sits at or below the excavation node.
+            For j = iSP To iExc - 1
                 HL = MyW.EL(iSP) - MyW.EL(j)
                 ML = MyW.EL(j) - MyW.EL(j + 1)
                 Mj1 = Mi1
