@@ -74,7 +74,9 @@ Partial Module MOD_DeepCalculator
             '09.0.4.11
             'this factor was applied to support stiffness, now it is applied directly to the support reaction
             FXX = FXX * FSeffect
-            MyXML.Add_TwoParameterMultiply("Support reaction F", "support.El(" & Math.Round(MySP.Z, 3) & ")", "F", "original", Math.Round(FSeffect, 3), " ", Math.Round(FXX / MySP.S, MyI.RoundF), MyI.UnitF & " per " & MyI.UnitL)
+            If OptRecordXML Then
+                MyXML.Add_TwoParameterMultiply("Support reaction F", "support.El(" & Math.Round(MySP.Z, 3) & ")", "F", "original", Math.Round(FSeffect, 3), " ", Math.Round(FXX / MySP.S, MyI.RoundF), MyI.UnitF & " per " & MyI.UnitL)
+            End If
         End If
 
         ' A support spanning two walls is placed once per wall. Each call fills only the end that
