@@ -412,7 +412,6 @@ mainRestart:
                 For jj = Sp_i(k) To MyW.Nd - 1
                     Dxsph(k) += (ZZR(jj) + ZZL(jj + 1)) * inclinedSpanAxialWallLength * (MyW.EL(jj) - MyW.EL(jj + 1)) / 2 + ARM(jj)
                 Next
-                Dxsph(0) += ARM(Sp_i(k))
             Catch ex2 As Exception
             End Try
         End If
@@ -501,8 +500,8 @@ mainRestart:
         Else
             Place_CantSlope(MyN, MyW, DYcantWall, Moment, VSheara, VShearb, ZZL, ZZR, ARM, DS.ProjectInfo, Winst)
             Place_CantDeflections(MyN, MyW, DXcantWall, DTcantWall, DYcantWall, Moment, VSheara, VShearb, ZZL, ZZR, ARM, DS.ProjectInfo, Winst)
-            Reallign_DX(MyN, MyW, Sp_i(iSPbOTTOM), Sp_i(k - 1), DXcantWall, 0, 0, False, True, True)
-            If k - 1 > 1 Then
+            If k > 0 Then Reallign_DX(MyN, MyW, Sp_i(iSPbOTTOM), Sp_i(k - 1), DXcantWall, 0, 0, False, True, True)
+            If k - 1 >= 1 Then
                 For i = k - 1 To 1 Step -1
                     Try
                         Reallign_DX(MyN, MyW, Sp_i(i), Sp_i(i - 1), DXcantWall, 0, 0, False, True, False)
@@ -599,12 +598,14 @@ mainRestart:
         ' sharing it: Rsp = 90 with Sp_Count = 2 gives 30 each.
         If iSp > JJmax Then
             For i = 0 To JJmax
-                EL_AL_SUP = MyW.EL(Sp_i(i))
+                EL_AL_SUP = MyW.EL(SpXi(i))
+                Dim iR As Integer = Array.IndexOf(Sp_i, SpXi(i))
+                If iR < 0 Then Continue For
 
                 ' Sp_Count and IIsp are filled only when duplicates were found. Otherwise Sp_Count
                 ' stays -1 and this loop does not run.
                 For j = 0 To Sp_Count(i)
-                    WLF = Rsp(i) / (Sp_Count(i) + 1)
+                    WLF = Rsp(iR) / (Sp_Count(i) + 1)
 
                     Place_SupportReaction(MyN, MySP(CInt(IIsp(i, j))), MyW.S, WLF, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, Winst, DS.ProjectInfo)
                 Next
