@@ -39,8 +39,8 @@ Partial Module MOD_DeepCalculator
         If DS.Staging(sIndex).MyWall.UseRT_Wall = False Then
             Y_SurfaceGeneral = Y_Surface(MyN, X, DS.Staging(sIndex).S(MyN), DS.Staging(sIndex).MyWall, P3, False)
         Else
-            ' RT wall geometry is always read from staging 0, whichever stage was selected.
-            Y_SurfaceGeneral = Y_Surface(MyN, X, DS.Staging(sIndex).S(MyN), DS.Staging(sIndex).MyWall, DS.Staging(0).RT_Wal, P3)
+            ' RT wall geometry is read from the selected stage.
+            Y_SurfaceGeneral = Y_Surface(MyN, X, DS.Staging(sIndex).S(MyN), DS.Staging(sIndex).MyWall, DS.Staging(sIndex).RT_Wal, P3)
         End If
 
     End Function
@@ -648,7 +648,7 @@ Partial Module MOD_DeepCalculator
                 Next
                 MaxIteration = ST.SurfaceL.GetUpperBound(0) - 1
                 For I = 0 To MaxIteration
-                    If ST.SurfaceL(I).X < X And ST.SurfaceL(I + 1).X >= X Then
+                    If ST.SurfaceL(I).X <= X And ST.SurfaceL(I + 1).X > X Then
                         X2 = ST.SurfaceL(I + 1).X
                         Y2 = ST.SurfaceL(I + 1).Y
                         GoTo FoundIt
