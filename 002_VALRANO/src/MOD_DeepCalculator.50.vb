@@ -345,8 +345,8 @@ Loop_Dup:
                 ' 10, B = 20, 0.5 apart gives 7.5.
                 SUM(0) = SUM(0) + ((C(kk) + B(kk + 1)) * NodeToNodeYL * (MyW.El(kk) - MyW.El(kk + 1))) / 2 + A(kk)
             Next kk
-            ' The line load sitting exactly on the first support node also goes to that node.
-            SUM(0) = SUM(0) + A(Nodearray(0))
+            ' The line load sitting exactly on the first support node goes to that node when no span lies below it.
+            If Fbn = 0 Then SUM(0) = SUM(0) + A(Nodearray(0))
         Catch ex As Exception
             SUM(0) = 0
         End Try
@@ -446,10 +446,12 @@ Loop_Dup:
         Mi = Arr2(Nodearray(0))
         ' This call may overwrite the moment at the first support node. It is saved in Mi first
         ' and restored after.
-        Place_MomentFromNodeToNode(MyN, MyW, Arr2, VI, VJ, B, C, A, Nodearray(0), Nodearray(1), Winst)
-        ' The moment is forced to zero at the lower support of each span, matching the simply
-        ' supported spans.
-        Arr2(Nodearray(1)) = 0
+        If Nodearray.GetUpperBound(0) > 0 Then
+            Place_MomentFromNodeToNode(MyN, MyW, Arr2, VI, VJ, B, C, A, Nodearray(0), Nodearray(1), Winst)
+            ' The moment is forced to zero at the lower support of each span, matching the simply
+            ' supported spans.
+            Arr2(Nodearray(1)) = 0
+        End If
         Arr2(Nodearray(0)) = Mi
         If Nodearray.GetUpperBound(0) > 1 Then
             For kk = 1 To Nodearray.GetUpperBound(0) - 1
@@ -587,11 +589,12 @@ Loop_Dup:
         ' nodes. Each of the Kwindex + 1 supports at a node gets an equal share. Example: F = 90
         ' with Kwindex 2 gives 30 each.
         If NewI > By1 Then
-            For By2 = 0 To By1  '(57)
+            For By2 = 0 To NCount  '(57)
                 FindXXExcavation = MyW.El(Nodearray(By2))
-                For By3 = 0 To Kwindex(By2) '(58)
-                    Mi = F(By2) / (Kwindex(By2) + 1)
-                    Place_SupportReaction(MyN, MySP(CInt(ArrayII(By2, By3))), MyW.S, Mi, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, Winst, DS.ProjectInfo)
+                iTemp = Array.IndexOf(NodeWP, Nodearray(By2))
+                For By3 = 0 To Kwindex(iTemp) '(58)
+                    Mi = F(By2) / (Kwindex(iTemp) + 1)
+                    Place_SupportReaction(MyN, MySP(CInt(ArrayII(iTemp, By3))), MyW.S, Mi, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, Winst, DS.ProjectInfo)
                 Next
             Next
         End If
