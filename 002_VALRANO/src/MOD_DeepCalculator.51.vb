@@ -198,6 +198,8 @@ Rescan:
                     iMergeL = 1
                 Else
                     'we are only fixing at the base of the wall
+                    Y0 = iLastSupportARRAY
+                    iMergeL = 1
                 End If
             Else
                 Y0 = iLastSupportARRAY
@@ -305,7 +307,7 @@ Rescan:
             M2temp = FX_M2(MyN, MoveXtotal, MoveYtotal, MoveLine, FirstSupportNodeARRAY(I6 - 1), FirstSupportNodeARRAY(I6), MyW)
             M2(I6) = M2temp
         Next
-        M2(1) = 0
+        If Y0 > 0 Then M2(1) = 0
 
         'moment distribution
         For I6 = 0 To Y0
@@ -453,9 +455,11 @@ Rescan:
         ' Saved because the next span's pass starts at this node and would overwrite the
         ' cantilever moment there.
         dTemp = M(FirstSupportNodeARRAY(0))
-        Place_MomentFromNodeToNode(MyN, MyW, M, Xtotal, Xsolid, MoveXtotal, MoveYtotal, MoveLine, FirstSupportNodeARRAY(0), FirstSupportNodeARRAY(1), MyWinst)
-        ' Each lower support of a span is reset to zero moment, the hinge of a simple span.
-        M(FirstSupportNodeARRAY(1)) = 0
+        If FirstSupportNodeARRAY.GetUpperBound(0) > 0 Then
+            Place_MomentFromNodeToNode(MyN, MyW, M, Xtotal, Xsolid, MoveXtotal, MoveYtotal, MoveLine, FirstSupportNodeARRAY(0), FirstSupportNodeARRAY(1), MyWinst)
+            ' Each lower support of a span is reset to zero moment, the hinge of a simple span.
+            M(FirstSupportNodeARRAY(1)) = 0
+        End If
         M(FirstSupportNodeARRAY(0)) = dTemp
         If FirstSupportNodeARRAY.GetUpperBound(0) > 1 Then
             For I6 = 1 To FirstSupportNodeARRAY.GetUpperBound(0) - 1
@@ -508,7 +512,7 @@ Rescan:
 
             'now lets align the moment diagram.
             Dim AbsMax(iLastSupportARRAY), ReAlign(iLastSupportARRAY + 1) As Double
-            For I6 = iLastSupportARRAY To 0 Step -1
+            For I6 = Y0 - 1 To 0 Step -1
                 For j = FirstSupportNodeARRAY(I6 + 1) To FirstSupportNodeARRAY(I6) Step -1
                     ' Multiplying by DR_Side before the Max and again after keeps the largest
                     ' moment in the driving sense, never below zero in that sense. For example,
@@ -523,7 +527,7 @@ Rescan:
 
             Dim MomentCopy() As Double
             Array_Copy(M, MomentCopy, -1)
-            For I6 = iLastSupportARRAY To 0 Step -1
+            For I6 = Y0 - 1 To 0 Step -1
                 Reallign_M(MyN, MyW, FirstSupportNodeARRAY(I6 + 1), FirstSupportNodeARRAY(I6), MomentCopy, ReAlign(I6 + 1), ReAlign(I6))
                 For j = FirstSupportNodeARRAY(I6 + 1) To FirstSupportNodeARRAY(I6) Step -1
                     M(j) = MomentCopy(j)
@@ -663,8 +667,10 @@ Rescan:
         If iLastSupportARRAY > jCheck Then
             'then there are more than one internal support on the same element.. share the reaction between them
             For I6 = 0 To jCheck
+                k = Array.IndexOf(FirstSupportNodeARRAY, iFirstSupportNodeARRAY(I6))
+                If k < 0 Then Continue For
                 For j = 0 To NegativeMomentLengthL(I6)
-                    dTemp = Vk0(I6) / (NegativeMomentLengthL(I6) + 1)
+                    dTemp = Vk0(k) / (NegativeMomentLengthL(I6) + 1)
                     Place_SupportReaction(MyN, MySP(CInt(NewNegativeSupportAssociationARRAY(I6, j))), MyW.S, dTemp, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, MyWinst, DS.ProjectInfo)
 
                 Next
