@@ -59,10 +59,10 @@ Partial Module MOD_DeepCalculator
                         Exit Function
                     Else
                         iBase = Math.Min(j - 1, n)
-                        ELbase = MyW.EL(iBase)
                         If (iBase < n) Then
                             If wi(iBase + 1) = 0.0# Then iBase = iBase + 1
                         End If
+                        ELbase = MyW.EL(iBase)
                         If OptRecordXML Then MyXML.Add_SimpleEqual("EL", "base", Math.Round(ELbase, 3), MyI.UnitL & " (virtual fixity point)")
                         Find_VirtualBaseBelowExcavation = iBase
                         Exit Function
