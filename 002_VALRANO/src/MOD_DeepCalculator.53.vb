@@ -290,7 +290,7 @@ here1:
                 tempM = FX_M2(MyN, mEA, mEI, Temp_Q, Temp_El(i - 1), Temp_El(i), MyW)
                 M1p(i) = tempM
             Next i
-            M1p(1) = 0
+            If Slide_i > 0 Then M1p(1) = 0
             ' This is the initial balancing: the unbalanced moment at each node times its
             ' distribution factors.
             For i = 0 To Slide_i
@@ -449,9 +449,11 @@ here1:
             ' this value and is later passed to the toe checks, as is Mtemp, the load total of the
             ' last span. Moving the code between here and there changes what those checks receive.
             Mslope = mM0(Temp_El(0))
-            Place_MomentFromNodeToNode(MyN, MyW, mM0, mVI, mVJ, mEA, mEI, Temp_Q, Temp_El(0), Temp_El(1), MyWinst)
-            ' Moments at lower span ends are zeroed, which makes each span pinned at its supports.
-            mM0(Temp_El(1)) = 0
+            If Temp_El.GetUpperBound(0) > 0 Then
+                Place_MomentFromNodeToNode(MyN, MyW, mM0, mVI, mVJ, mEA, mEI, Temp_Q, Temp_El(0), Temp_El(1), MyWinst)
+                ' Moments at lower span ends are zeroed, which makes each span pinned at its supports.
+                mM0(Temp_El(1)) = 0
+            End If
             mM0(Temp_El(0)) = Mslope
             If Temp_El.GetUpperBound(0) > 1 Then
                 For i = 1 To Temp_El.GetUpperBound(0) - 1
@@ -515,7 +517,7 @@ here1:
                     Dim WL2(xx) As Double 'simple span max positive moment ft-k
                     Dim WL2_D(xx + 1) As Double
 
-                    For i = xx To 0 Step -1
+                    For i = Temp_El.GetUpperBound(0) - 1 To 0 Step -1
                         ' Takes the largest moment in each span in the driving-side sense. Because
                         ' WL2 starts at zero, a span with no such moment yields 0. The target at
                         ' the upper support is -percent * WL2 / 100. Example: 100 with 10% gives
@@ -531,7 +533,7 @@ here1:
                     WL2_D(0) = mM0(Temp_El(0))
                     Dim P0() As Double
                     Array_Copy(mM0, P0, -1)
-                    For i = xx To 0 Step -1
+                    For i = Temp_El.GetUpperBound(0) - 1 To 0 Step -1
                         Reallign_M(MyN, MyW, Temp_El(i + 1), Temp_El(i), P0, WL2_D(i + 1), WL2_D(i))
                         For j = Temp_El(i + 1) To Temp_El(i) Step -1
                             mM0(j) = P0(j)
@@ -545,7 +547,7 @@ here1:
                     If MyST.CALTRANS_Settings.WLbyVAL > 0 Then ValBottomVal = (1 / MyST.CALTRANS_Settings.WLbyVAL) / ValBottomVal
                     MyXML.Add_SimpleEqual("Simple span moments adjusted by val", "m", Math.Round(ValBottomVal, 4), " ")
                     MyXML.Add_FractionTwoByOne("CALTRANS advanced options M", "span", "w", "", "", "L", "", "2", Math.Round(MyST.CALTRANS_Settings.WLbyVAL, 3), "", "", " adjusted simple span bending", "")
-                    For i = xx To 1 Step -1
+                    For i = Temp_El.GetUpperBound(0) - 1 To 1 Step -1
                         For j = Temp_El(i + 1) To Temp_El(i) Step -1
                             mM0(j) *= ValBottomVal
                         Next j
@@ -556,10 +558,10 @@ here1:
                 Place_MomentFromNodeToNode(MyN, MyW, mM0, mVI, mVJ, mEA, mEI, Temp_Q, MyW.Nd(), Temp_El(xx), MyWinst)
                 Place_CantSlope(MyN, MyW, mL, mM0, mVI, mVJ, mEA, mEI, Temp_Q, DS.ProjectInfo, MyWinst)
                 Place_CantDeflections(MyN, MyW, mX0_old, mY0_old, mL, mM0, mVI, mVJ, mEA, mEI, Temp_Q, DS.ProjectInfo, MyWinst)
-                Reallign_DX(MyN, MyW, Temp_El(Slide_i), Temp_El(xx - 1), mX0_old, 0, 0, False, True, True)
+                If xx > 0 Then Reallign_DX(MyN, MyW, Temp_El(Slide_i), Temp_El(xx - 1), mX0_old, 0, 0, False, True, True)
                 ' Each span is realigned separately, and an error shows a message without stopping
                 ' the remaining spans.
-                If xx - 1 > 1 Then
+                If xx - 1 >= 1 Then
                     For i = xx - 1 To 1 Step -1
                         Try
                             Reallign_DX(MyN, MyW, Temp_El(i), Temp_El(i - 1), mX0_old, 0, 0, False, True, False)
@@ -653,16 +655,20 @@ here1:
             Next i
             If Supxx > n_SP Then
                 For i = 0 To n_SP
+                    k = Array.IndexOf(Temp_El, tempSPT(i))
+                    If k < 0 Then Continue For
                     For j = 0 To StSup_Count(i)
                         ' A shared node's reaction is split equally. Example: 30 over three
                         ' supports gives 10 each.
-                        Mslope = mYEP(i) / (StSup_Count(i) + 1)
+                        Mslope = mYEP(k) / (StSup_Count(i) + 1)
                         Place_SupportReaction(MyN, MySP(StSup(i, j)), MyW.S, Mslope, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, MyWinst, DS.ProjectInfo)
                     Next j
                 Next i
             End If
 
         Catch ex As Exception
+            MyST.ToeFS = 1
+            MyST.HasFailed = True
             Dim errorReport As String = ex.ToString
             MsgBox(errorReport, , lstr(5280))
         End Try
