@@ -137,7 +137,7 @@ nect2:
 
             ' Triangle
             XX3 = icosendX * (MyW.EL(nStart) - MyW.EL(i + 1))
-            XX1 = ZZ - XX1
+            XX1 = ZZ - XX3
             ' MOMENT SUM
             FMtemp = FMtemp + QL(i + 1) * XX1 * XX1 * XX3 / (ZZ ^ 2)
 
@@ -231,7 +231,7 @@ nect:
 
             ' Triangle
             XX3 = (MyW.EL(nStart) - MyW.EL(i + 1))
-            XX1 = ZZ2max - XX1
+            XX1 = ZZ2max - XX3
             ' MOMENT SUM
             FMtemp = FMtemp + QL(i + 1) * XX1 * XX3 * XX3 / (ZZ2max ^ 2)
 
