@@ -130,8 +130,8 @@ Partial Module MOD_DeepCalculator
                 wj(ii) = Sact * (Math.Abs(Math.Min(MyW.QpresJ(ii, MyN), 0)) + Math.Max(-MyW.EQJ(ii, MyN), 0)) + Math.Abs(MyW.SpRJ(ii).R(MyN)) * SpresO
 
                 If UseNetWaterPressureMethodB = False Then
-                    wi(ii) += Swater * (WF * MyW.WpresR(ii, MyN))
-                    wj(ii) += SwaterO * (WF * MyW.WpresR(ii, MyN))
+                    wi(ii) += Swater * (WFo * MyW.WpresR(ii, MyN))
+                    wj(ii) += SwaterO * (WFo * MyW.WpresR(ii, MyN))
                 Else
                     ' Mirror of the left net method: right minus left. The result is scaled by
                     ' WaterFDR when DR_Side > 0 and by WaterFRES otherwise, and a negative result
@@ -433,8 +433,8 @@ Partial Module MOD_DeepCalculator
                 End If
 
                 If UseNetWaterPressureMethodB = False Then
-                    wi(ii) += Swater * (WF * MyW.WpresR(ii, MyN))
-                    wj(ii) += SwaterO * (WF * MyW.WpresR(ii, MyN))
+                    wi(ii) += Swater * (WFo * MyW.WpresR(ii, MyN))
+                    wj(ii) += SwaterO * (WFo * MyW.WpresR(ii, MyN))
                 Else
                     ' Net water for the right: WaterFDR when DR_Side > 0, WaterFRES otherwise,
                     ' with a negative difference set to 0.
