@@ -57,9 +57,9 @@ Partial Module MOD_DeepCalculator
                 QLr(i) = MATH.Min(QL(i), 0)
             Next i
             'Summation of moments at lowest support / anchor (FS about rotation point or toe)
-            M1 = Mbot_about_iTOE(i_SP, Jnet, MyW, QLr, wdi, wdj, 0, +1, myWinst)
+            M1 = Mbot_about_iTOE(i_SP, Jnet, MyW, QLd, wdi, wdj, 0, -1, myWinst)
             M1 = Math.Abs(M1)
-            M2 = Mbot_about_iTOE(i_SP, Jnet, MyW, QLd, wwi, wwj, 0, -1, myWinst)
+            M2 = Mbot_about_iTOE(i_SP, Jnet, MyW, QLr, wwi, wwj, 0, +1, myWinst)
             M2 = Math.Abs(M2)
         End If
 
@@ -87,9 +87,9 @@ Partial Module MOD_DeepCalculator
                 End With
             End If
 
-            ' The test is on M1, the moment below the pivot, while the ratio divides by Mdrive.
+            ' The test is on Mdrive, the total driving moment that the ratio divides by.
             ' Example: M2=300, M1=150, MtopDR=50 gives Mdrive=200 and FS=1.5.
-            If M1 <> 0 Then
+            If Mdrive <> 0 Then
                 FSt = Math.Abs(M2 / Mdrive)
                 tempECHO = tempECHO & MySpaceS & "*    Moment based wall embedment safety factor FSrot.net = Mres/Mdr = " & Math.Round(FSt, 3) & vbCrLf
                 If OptReportXML Then
@@ -97,19 +97,23 @@ Partial Module MOD_DeepCalculator
                         temp7 = "FS" : temp6 = "rot.net" : temp5 = "M" : temp4 = "res" : temp2 = "M" : temp1 = "drive" : tempM = Math.Round(FSt, 3) : temp3 = " (rotational safety factor)" : .Add_TwoParameterFraction(temp7, temp6, temp5, temp4, temp2, temp1, tempM, temp3)
                     End With
                 End If
-            ElseIf M1 = 0 And M2 <> 0 Then
+            ElseIf Mdrive = 0 And M2 <> 0 Then
                 ' 1000 is a large factor, so this stage does not become the critical one.
                 FSt = 1000
                 tempECHO = tempECHO & MySpaceS & "*    Driving moment is zero set safety factor to 1000 so that this stage does not become critical." & vbCrLf
-                With MyXML
-                    tempM = "Set FS" : temp1 = "rot.net" : temp2 = "1000" : temp3 = " since driving moment is zero" : .Add_SimpleEqual(tempM, temp1, temp2, temp3)
-                End With
+                If OptReportXML Then
+                    With MyXML
+                        tempM = "Set FS" : temp1 = "rot.net" : temp2 = "1000" : temp3 = " since driving moment is zero" : .Add_SimpleEqual(tempM, temp1, temp2, temp3)
+                    End With
+                End If
             Else
                 FSt = 1000
                 tempECHO = tempECHO & MySpaceS & "*    Driving moment is zero and resisting moment is zero. Safety factor cannot be calculated." & vbCrLf
-                With MyXML
-                    tempM = "Set FS" : temp1 = "rot.net" : temp2 = "1000" : temp3 = " since driving and resisting moments are zero." : .Add_SimpleEqual(tempM, temp1, temp2, temp3)
-                End With
+                If OptReportXML Then
+                    With MyXML
+                        tempM = "Set FS" : temp1 = "rot.net" : temp2 = "1000" : temp3 = " since driving and resisting moments are zero." : .Add_SimpleEqual(tempM, temp1, temp2, temp3)
+                    End With
+                End If
             End If
         Catch ex As Exception
 
