@@ -197,7 +197,7 @@ Partial Module MOD_DeepCalculator
                     FX_PH_SumBelowiZero = 0
                     For I = iFXdrive + 1 To iPass
                         FX_PH(I) = FX_PH(I - 1) + ((SIGMA_AV(I) + SIGMA_PV(I - 1)) * CosT * (MyW.EL(I - 1) - MyW.EL(I)) / 2#)
-                        FX_PH_SumBelowiZero = FX_PH_SumBelowiZero + ((SIGMA_AH(I - 1) + SIGMA_PH(I - 1)) * CosT * (MyW.EL(I - 1) - MyW.EL(I))) / 2 + QL(I)
+                        FX_PH_SumBelowiZero = FX_PH_SumBelowiZero + ((SIGMA_AH(I) + SIGMA_PH(I - 1)) * CosT * (MyW.EL(I - 1) - MyW.EL(I))) / 2 + QL(I)
                         FX_PH_BELOW_TOE(I) = FX_PH_SumBelowiZero
                     Next
                     ' Without a positive driving total, FXRdrive stays 0 and the 1000 sentinel is
@@ -378,14 +378,14 @@ Partial Module MOD_DeepCalculator
                 ' threshold is zero, so the first node qualifies whenever its FX_PH is not
                 ' negative, and interpolation is skipped.
                 If FX_PH(I) >= FXdrive + FXdriveTop Then
-                    ReqToe = MyW.EL(MyW.iExc(MyN)) - MyW.EL(I)
+                    ReqToe = CosT * (MyW.EL(MyW.iExc(MyN)) - MyW.EL(I))
 
                     ' A zero threshold would divide by zero in the ratios, so interpolation is
-                    ' skipped and ReqToe stays the elevation difference.
+                    ' skipped and ReqToe stays the inclined length.
                     If Math.Abs(FXdrive + FXdriveTop) > 0 Then
                         ' When iExc(MyN) is 0 and node 0 already meets the threshold, there is no
-                        ' node above to interpolate from. ReqToe then stays the plain elevation
-                        ' difference, 0.
+                        ' node above to interpolate from. ReqToe then stays the plain inclined
+                        ' length, 0.
                         If I > 0 Then
                             MyEL_DELTA_L = (MyW.EL(MyW.iExc(MyN)) - MyW.EL(I - 1)) * CosT
                             FX_PH_L = Abs(FX_PH(I - 1) / (FXdrive + FXdriveTop))
