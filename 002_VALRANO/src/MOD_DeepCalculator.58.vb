@@ -53,8 +53,8 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
         If OptRecordXML = True Then MyXML.Add_SimpleText(" ")
         If OptRecordXML = True Then MyXML.Add_SimpleText("Wall embedment safety factor for passive resistance for stage: " & ST.Name)
         If OptRecordXML = True Then MyXML.Add_SimpleEqual("Calculations performed for wall spacing S", "wall", CStr(Math.Round(MyW.S, 3)), MyI.UnitL)
-        ' Both branches are the same except for the resisting side passed to Place_SidePresRES,
-        ' which is always the side opposite DR_Side.
+        ' The branches differ in the resisting side passed to Place_SidePresRES, which is always
+        ' the side opposite DR_Side, and in the direction of QL that drives.
         If DR_Side = -1 Then
             Call Place_SidePres(MyN, MyW, ADRIVE, ADRIVE2, ELpass, DR_Side, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalStressB)
             Call Place_SidePresRES(MyN, MyW, ARES, ARES2, ELpass, 1, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalStressB)
@@ -68,13 +68,13 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
             ' to 3 gives 30.
             For k = iFXdrive + 1 To cdist
                 FRES(k) = FRES(k - 1) + (ARES2(k) + ARES(k - 1)) * InclinedWallSine * (MyW.EL(k - 1) - MyW.EL(k)) / 2
-                ' QL is split by sign. Its positive part is added to the resisting sum, and its
-                ' negative part to the driving sum.
-                FRES(k) += Math.Max(QL(k), 0)
+                ' QL is split by sign. With the left side driving, its negative part is added to
+                ' the resisting sum, and its positive part to the driving sum.
+                FRES(k) -= Math.Min(QL(k), 0)
             Next
             For k = iFXdrive + 1 To cdist
                 FDRIVE(k) = FDRIVE(k - 1) + (ADRIVE2(k) + ADRIVE(k - 1)) * InclinedWallSine * (MyW.EL(k - 1) - MyW.EL(k)) / 2
-                FDRIVE(k) += Math.Min(QL(k), 0)
+                FDRIVE(k) += Math.Max(QL(k), 0)
             Next
 
         Else
@@ -90,7 +90,7 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
             Next
             For k = iFXdrive + 1 To cdist
                 FDRIVE(k) = FDRIVE(k - 1) + (ADRIVE2(k) + ADRIVE(k - 1)) * InclinedWallSine * (MyW.EL(k - 1) - MyW.EL(k)) / 2
-                FDRIVE(k) += Math.Min(QL(k), 0)
+                FDRIVE(k) -= Math.Min(QL(k), 0)
             Next
         End If
 
@@ -187,7 +187,8 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
         Else
 
         End If
-        ' The resisting side is always opposite DR_Side, and the branches differ only there.
+        ' The resisting side is always opposite DR_Side, and a load that points away from the
+        ' driving side drives.
         If DR_Side = -1 Then
             Call Place_SidePres(MyN, MyW, ADRIVE, ADRIVE2, ELpass, DR_Side, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalStressB)
             Call Place_SidePresRES(MyN, MyW, ARES, ARES2, ELpass, 1, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalStressB)
@@ -195,15 +196,15 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
                 FDRIVE2(k) = Math.Max(QL(k), 0)
                 FRES2(k) = Math.Min(QL(k), 0)
             Next
-            ' Trapezoid sums start after iFXdrive, whose entries stay 0. The positive part of QL
-            ' goes to resisting and the negative part to driving.
+            ' Trapezoid sums start after iFXdrive, whose entries stay 0. The negative part of QL
+            ' goes to resisting and the positive part to driving.
             For k = iFXdrive + 1 To iAtel
                 FRES(k) = FRES(k - 1) + (ARES2(k) + ARES(k - 1)) * InclinedWallSine * (MyW.EL(k - 1) - MyW.EL(k)) / 2
-                FRES(k) += Math.Max(QL(k), 0)
+                FRES(k) -= Math.Min(QL(k), 0)
             Next
             For k = iFXdrive + 1 To iAtel
                 FDRIVE(k) = FDRIVE(k - 1) + (ADRIVE2(k) + ADRIVE(k - 1)) * InclinedWallSine * (MyW.EL(k - 1) - MyW.EL(k)) / 2
-                FDRIVE(k) += Math.Min(QL(k), 0)
+                FDRIVE(k) += Math.Max(QL(k), 0)
             Next
 
         Else
@@ -219,7 +220,7 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
             Next
             For k = iFXdrive + 1 To iAtel
                 FDRIVE(k) = FDRIVE(k - 1) + (ADRIVE2(k) + ADRIVE(k - 1)) * InclinedWallSine * (MyW.EL(k - 1) - MyW.EL(k)) / 2
-                FDRIVE(k) += Math.Min(QL(k), 0)
+                FDRIVE(k) -= Math.Min(QL(k), 0)
             Next
         End If
 
@@ -230,11 +231,10 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
             FXRdrive = 0
             FXRresist = 0
             If (FDRIVE(iAtel)) <> 0 Then
-                ' The factor includes TipResFX, but FXRresist below does not, unlike the total
-                ' method. Callers reading FXRresist get only the base resistance.
+                ' The factor and FXRresist both include TipResFX, as in the total method.
                 FS_Toe_MULTI_PAS_DISTRIBUTED = (FRES(iAtel) + TipResFX) / FDRIVE(iAtel)
                 FXRdrive = FDRIVE(iAtel)
-                FXRresist = FRES(iAtel)
+                FXRresist = FRES(iAtel) + TipResFX
                 tempECHO = tempECHO & MySpaceS & "* Safety factor calculated at active wall bottom Elevation " & CStr(Math.Round(MyW.EL(iAtel), 3)) & vbCrLf
                 tempECHO = tempECHO & MySpaceS & "* FS.passive = Fres / FxDrive = " & CStr(Math.Round(FXRresist, 3)) & "/" & CStr(Math.Round(FXRdrive, 3)) & " = " & CStr(Math.Round(FS_Toe_MULTI_PAS_DISTRIBUTED, 3)) & vbCrLf
                 If OptRecordXML = True Then MyXML.Add_SimpleEqual("Loads calculated from " & CStr(Math.Round(MyW.EL(iFXdrive), 3)) & MyI.UnitL & " to El", "base", CStr(Math.Round(MyW.EL(iAtel), 3)), MyI.UnitL)
@@ -271,9 +271,9 @@ ByRef WaterFRES As Double, ByRef UseNetWaterMethodB As Boolean, ByRef FXRdrive A
 
 
         If FS_Toe_MULTI_PAS_DISTRIBUTED > 0 Then
-            ' If iExc(MyN) <= iFXdrive, both sums are 0 at the first node, so the test passes at
-            ' once and ReqToe is 0.
-            For k = MyW.iExc(MyN) To iAtel
+            ' The search starts no higher than the node below iFXdrive, since both sums are 0 at
+            ' and above iFXdrive.
+            For k = Math.Max(MyW.iExc(MyN), iFXdrive + 1) To iAtel
                 ' Compares the two sums at the same depth k, not against the bottom driving force
                 ' as the total method does.
                 If FRES(k) >= FDRIVE(k) Then
