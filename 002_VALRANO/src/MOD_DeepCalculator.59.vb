@@ -197,9 +197,9 @@ Partial Module MOD_DeepCalculator
             Next
         Next
 
-        ' Same trapezoid sum, run from the lowest support's upper zone boundary down to that
-        ' support's node.
-        For j = Ntribut_elevation(NSP_end) To I_sp_array_Index(NSP_end) - 1
+        ' Same trapezoid sum, run from the lowest support's lower zone boundary down to the
+        ' excavation node.
+        For j = Ntribut_elevation(NSP_end + 1) To MyW.iExc(MyN) - 1
             If DR_Side = -1 Then TempVal = 0.5 * ForceSign * (MyW.EL(j) - MyW.EL(j + 1)) * (MyW.EQI(j + 1, MyN) + MyW.EQJ(j, MyN) + MyW.SpLJ(j).R(MyN) + MyW.WpresL(j, MyN) - MyW.WpresR(j, MyN) + MyW.QpresJ(j, MyN) * (-DR_Side) + MyW.SpLI(j + 1).R(MyN) + MyW.WpresL(j + 1, MyN) - MyW.WpresR(j + 1, MyN) + MyW.QpresI(j + 1, MyN) * (-DR_Side))
             If DR_Side = 1 Then TempVal = 0.5 * ForceSign * (MyW.EL(j) - MyW.EL(j + 1)) * (MyW.EQI(j + 1, MyN) + MyW.EQJ(j, MyN) + MyW.SpRJ(j).R(MyN) + MyW.WpresR(j, MyN) - MyW.WpresL(j, MyN) + MyW.QpresJ(j, MyN) * (-DR_Side) + MyW.SpRI(j + 1).R(MyN) + MyW.WpresR(j + 1, MyN) - MyW.WpresL(j + 1, MyN) + MyW.QpresI(j + 1, MyN) * (-DR_Side))
             Freact_subgrade += TempVal
@@ -253,10 +253,10 @@ Partial Module MOD_DeepCalculator
                                         'Line loads in the top line
                                         Va1 = LoadFactor_LineLoad(MyN, MyL(j), j, DS, MyST, TempUserCode, SoilCase1, EchoString, DR_Side, UseStandardFactorB, StandardFactor, MySpaceS)
                                         ' A load on an interior boundary is split in halves
-                                        ' between supports i and i+1, so in total it is counted
+                                        ' between supports i-1 and i, so in total it is counted
                                         ' once.
-                                        Freact_array(i) += (-DR_Side * MyL(j).Px(MyN) / 2 * Va1)
-                                        Freact_array(i + 1) += (-DR_Side) * MyL(j).Px(MyN) / 2 * Va1
+                                        Freact_array(i - 1) += (-DR_Side * MyL(j).Px(MyN) / 2 * Va1)
+                                        Freact_array(i) += (-DR_Side) * MyL(j).Px(MyN) / 2 * Va1
                                     End If
                                 End If
                                 If Ntribut_elevation(i) > 0 And i = NSP_end Then 'This for line loads at the bottom of the wall
@@ -281,8 +281,8 @@ Partial Module MOD_DeepCalculator
                 For j = 0 To j_Exc
                     If (MyL(j).IsActive(MyN) And MyL(j).IsOnWall = True) Then
                         If MyL(j).WallIndex = Windex Then
-                            ' Line loads inside the lowest support's zone go to the subgrade sum.
-                            If MyL(j).Z(MyN) < MyW.EL(Ntribut_elevation(NSP_end)) And MyW.L >= MyW.EL(I_sp_array_Index(NSP_end)) Then
+                            ' Line loads below the lowest support's zone go to the subgrade sum.
+                            If MyL(j).Z(MyN) < MyW.EL(Ntribut_elevation(NSP_end + 1)) And MyW.L >= MyW.EL(I_sp_array_Index(NSP_end)) Then
                                 Va1 = LoadFactor_LineLoad(MyN, MyL(j), j, DS, MyST, TempUserCode, SoilCase1, EchoString, DR_Side, UseStandardFactorB, StandardFactor, MySpaceS)
                                 'Reaction due to line load below the lowest support
                                 Freact_subgrade += MyL(j).Px(MyN) * (-DR_Side) * Va1
@@ -353,15 +353,16 @@ Partial Module MOD_DeepCalculator
                 ' support already placed in the loop above. Three supports (NtSup_SP = 2) with F =
                 ' 90 give 30 each. When NtSup_SP is -1 this loop does not run, so N_SP_matrix is
                 ' not read.
-                For m = 0 To NtSup_SP(i)
-                    TempVal = Freact_array(i) / (NtSup_SP(i) + 1)
+                i_Exc = Array.IndexOf(N_SP, I_sp_array_Index(i))
+                For m = 0 To NtSup_SP(i_Exc)
+                    TempVal = Freact_array(i) / (NtSup_SP(i_Exc) + 1)
                     If OptRecordXML = True Then
-                        If NtSup_SP(i) > 0 Then
-                            MyXML.Add_SimpleText(CStr((NtSup_SP(i) + 1)) & " active supports are encountered at EL. " & Round(MyW.EL(I_sp_array_Index(i)), 3) & " " & P3.GeneralInfo.UnitL)
-                            MyXML.Add_TwoParameterFraction("Tributary load per support F", "h.trib." & N_SP_matrix(i, m), Round(Freact_array(i), P3.GeneralInfo.RoundF), "", CStr(NtSup_SP(i) + 1), "", Round(TempVal, P3.GeneralInfo.RoundF), P3.GeneralInfo.UnitF)
+                        If NtSup_SP(i_Exc) > 0 Then
+                            MyXML.Add_SimpleText(CStr((NtSup_SP(i_Exc) + 1)) & " active supports are encountered at EL. " & Round(MyW.EL(I_sp_array_Index(i)), 3) & " " & P3.GeneralInfo.UnitL)
+                            MyXML.Add_TwoParameterFraction("Tributary load per support F", "h.trib." & N_SP_matrix(i_Exc, m), Round(Freact_array(i), P3.GeneralInfo.RoundF), "", CStr(NtSup_SP(i_Exc) + 1), "", Round(TempVal, P3.GeneralInfo.RoundF), P3.GeneralInfo.UnitF)
                         End If
                     End If
-                    Call Place_SupportReaction(MyN, MySP(CInt(N_SP_matrix(i, m))), MyW.S, TempVal, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, MyWi, DS.ProjectInfo)
+                    Call Place_SupportReaction(MyN, MySP(CInt(N_SP_matrix(i_Exc, m))), MyW.S, TempVal, DR_Side, Windex, OptRecordXML, MyXML, FSeffectActions, MyWi, DS.ProjectInfo)
                 Next
             Next
         End If
