@@ -75,8 +75,8 @@ Partial Module MOD_DeepCalculator
                 ReDim y2(stI)
                 uI = tempX.GetUpperBound(0)
                 For passI = uI To tempBaseI + 1 Step -1
-                    x2(passI) = tempX(passI - 1)
-                    y2(passI) = tempY(passI - 1)
+                    x2(passI - tempBaseI) = tempX(passI)
+                    y2(passI - tempBaseI) = tempY(passI)
                 Next
 
                 ' Element 0 holds the point at Xbase, so the slope is measured from the base up
@@ -85,7 +85,7 @@ Partial Module MOD_DeepCalculator
                 y2(0) = tempYbase
 
                 'dtermine slope of points between top,bottom points on surface
-                AlphaRad = Math.Atan((y2(uI) - y2(0)) / Math.Abs(x2(uI) - x2(0)))
+                AlphaRad = Math.Atan((y2(stI) - y2(0)) / Math.Abs(x2(stI) - x2(0)))
 
                 'determine if slope points belong to selected surface
                 tempBool = PointsBelongToLine(ST.SurfaceR(0).X, ST.SurfaceR(0).Y, ST.SurfaceR(uI).X, ST.SurfaceR(uI).Y, x2, y2, cnt)
