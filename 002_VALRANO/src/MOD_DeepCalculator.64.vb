@@ -318,12 +318,12 @@ Partial Module MOD_DeepCalculator
                         MyW.SpLI(I).Ko(MyN) = MyB.MyLayers(JJ).Ko
 
                         MyW.SpLJ(I).SoilIndex(MyN) = MyB.MyLayers(JJ).LayerIndx
-                        MyW.SpLJ(I).gT = MyW.SpLI(I).gT
-                        MyW.SpLJ(I).gD = MyW.SpLI(I).gD
-                        MyW.SpLJ(I).e50 = MyW.SpLI(I).e50
-                        MyW.SpLJ(I).k = MyW.SpLI(I).k
+                        MyW.SpLJ(I).gT(MyN) = MyW.SpLI(I).gT(MyN)
+                        MyW.SpLJ(I).gD(MyN) = MyW.SpLI(I).gD(MyN)
+                        MyW.SpLJ(I).e50(MyN) = MyW.SpLI(I).e50(MyN)
+                        MyW.SpLJ(I).k(MyN) = MyW.SpLI(I).k(MyN)
                         MyW.SpLJ(I).OCR(0) = MyB.MyLayers(JJ).OCR
-                        MyW.SpLJ(I).Ko = MyW.SpLI(I).Ko
+                        MyW.SpLJ(I).Ko(MyN) = MyW.SpLI(I).Ko(MyN)
 
                         ' Poisson's ratio is stored per node, not per stage, so the last stage
                         ' processed sets it.
@@ -347,18 +347,18 @@ Partial Module MOD_DeepCalculator
                 JJ = 1
                 For I = 0 To MyW.Nd
 
-                    ' JJ only increases and moves at most one layer per node, so nodes must run
-                    ' from top to bottom and layer ELs must decrease with JJ. A layer thinner than
-                    ' the node spacing can be stepped over without any node taking it.
+                    ' JJ only increases, so nodes must run from top to bottom and layer ELs must
+                    ' decrease with JJ. A layer thinner than the node spacing can be stepped over
+                    ' without any node taking it.
                     If JJ + 1 <= Nwater Then
                         If MyW.EL(I) < MyB.MyLayers(JJ).EL And MyW.EL(I) > MyB.MyLayers(JJ + 1).EL Then
                             JJ = JJ
                         End If
 
 
-                        If MyW.EL(I) <= MyB.MyLayers(JJ + 1).EL Then
+                        Do While JJ + 1 <= Nwater AndAlso MyW.EL(I) <= MyB.MyLayers(JJ + 1).EL
                             JJ = JJ + 1
-                        End If
+                        Loop
 
                     End If
 
@@ -457,9 +457,9 @@ Partial Module MOD_DeepCalculator
 
                         ' Strict < here, unlike the J pass, so a node exactly on a layer top stays
                         ' with the layer above.
-                        If MyW.EL(I) < MyB.MyLayers(JJ + 1).EL Then
+                        Do While JJ + 1 <= Nwater AndAlso MyW.EL(I) < MyB.MyLayers(JJ + 1).EL
                             JJ = JJ + 1
-                        End If
+                        Loop
                     End If
 
                     JJ = Math.Min(JJ, Nwater)
