@@ -509,7 +509,7 @@ Partial Module MOD_DeepCalculator
                 X = New MyXML_Result
                 Dim fR2 As Double
                 MySP.OCR(MyN) = MySPT.SetOCRatElevation(TopEL, tempSoil, MySVE, fR2, MySVEcurrent, MyI)
-                MySP.Ko(MyN) = Ko_MayneKullhawy_1982_Sands(MySP.OCR(0), tempSoil.FR, True)
+                MySP.Ko(MyN) = Ko_MayneKullhawy_1982_Sands(MySP.OCR(MyN), tempSoil.FR, True)
             End If
         End If
 
