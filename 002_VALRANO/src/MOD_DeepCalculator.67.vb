@@ -111,8 +111,7 @@ Partial Module MOD_DeepCalculator
                     End Try
 
                 ' Layer search for several layers. cl only ever moves down, so nodes must run from
-                ' top to bottom and boring layers must be ordered by falling elevation. cl moves
-                ' at most one layer per node.
+                ' top to bottom and boring layers must be ordered by falling elevation.
                 Case Is > 1   '      Layer Number is greater than 1 (fairly normal)
 
                     ' Must restart at the top layer for each stage, because the previous stage
@@ -123,12 +122,12 @@ Partial Module MOD_DeepCalculator
                         '  Assign it to current layer
                         'if node el just at the boring el of the next layer assign it to the NEXT layer
                         'We run this cycle twice to ensure every nide gets assigned to a bori9ng layer
-                        If cl + 1 <= iBoring Then
+                        Do While cl + 1 <= iBoring
                             If MyW.EL(j) < MyB.MyLayers(cl).EL And MyW.EL(j) > MyB.MyLayers(cl + 1).EL Then cl = cl
                             ' For J springs, a node exactly at the top of the next layer already
                             ' belongs to that next layer.
-                            If MyW.EL(j) <= MyB.MyLayers(cl + 1).EL Then cl = cl + 1
-                        End If
+                            If MyW.EL(j) <= MyB.MyLayers(cl + 1).EL Then cl = cl + 1 Else Exit Do
+                        Loop
                         ' Keeps cl within the boring when the last layer has been reached.
                         cl = Math.Min(cl, iBoring)
 
@@ -180,10 +179,10 @@ Partial Module MOD_DeepCalculator
                         '  Assign it to current layer
                         'if node el just at the boring el of the next layer assign it to the NEXT layer
                         'We run this cycle twice to ensure every nide gets assigned to a boring layer
-                        If cl + 1 <= iBoring Then
+                        Do While cl + 1 <= iBoring
                             If MyW.EL(j) < MyB.MyLayers(cl).EL And MyW.EL(j) >= MyB.MyLayers(cl + 1).EL Then cl = cl
-                            If MyW.EL(j) < MyB.MyLayers(cl + 1).EL Then cl = cl + 1
-                        End If
+                            If MyW.EL(j) < MyB.MyLayers(cl + 1).EL Then cl = cl + 1 Else Exit Do
+                        Loop
 
                         cl = Math.Min(cl, iBoring)
 
