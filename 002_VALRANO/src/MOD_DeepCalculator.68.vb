@@ -193,7 +193,7 @@ Partial Module MOD_DeepCalculator
                         MyW.SpLJ(J).e50(MyN) = MyW.SpLI(J).e50(MyN)
                         MyW.SpLJ(J).k(MyN) = MyW.SpLI(J).k(MyN)
                         MyW.SpLJ(J).OCR(0) = MyB.MyLayers(kk1).OCR
-                        MyW.SpLJ(J).Ko = MyW.SpLI(J).Ko
+                        MyW.SpLJ(J).Ko(MyN) = MyW.SpLI(J).Ko(MyN)
                         'Poisson and other props
                         MyW.nPoissonI(J) = MySoils(MyB.MyLayers(kk1).LayerIndx).v
                         MyW.nPoissonJ(J) = MySoils(MyB.MyLayers(kk1).LayerIndx).v
