@@ -174,6 +174,8 @@ Partial Module MOD_DeepCalculator
                         MyW.SpLJ(ii).fDM7 = MySoils(MyB.MyLayers(jlay).LayerIndx).f
                         MyW.SpLI(ii).Kx(MyN) = MySoils(MyB.MyLayers(jlay).LayerIndx).Kx
                         MyW.SpLJ(ii).Kx(MyN) = MySoils(MyB.MyLayers(jlay).LayerIndx).Kx
+                        MyW.SpRI(ii).Kx(MyN) = MySoils(MyB.MyLayers(jlay).LayerIndx).Kx
+                        MyW.SpRJ(ii).Kx(MyN) = MySoils(MyB.MyLayers(jlay).LayerIndx).Kx
                     Next
 
                 Catch myError As Exception
@@ -189,7 +191,7 @@ Partial Module MOD_DeepCalculator
 
                 jlay = 1
                 ' J-spring pass. jlay only ever increases, so nodes must run from top to bottom.
-                ' jlay moves down at most one layer per node.
+                ' jlay may move down several layers at one node.
                 For ii = 0 To MyW.Nd
                     If (jlay + 1) <= LN Then
                         If MyW.EL(ii) < MyB.MyLayers(jlay).EL And MyW.EL(ii) > MyB.MyLayers(jlay + 1).EL Then
@@ -197,9 +199,9 @@ Partial Module MOD_DeepCalculator
                         End If
                         ' The test uses <=, so a node lying exactly on a layer boundary gives its
                         ' J springs the lower layer.
-                        If MyW.EL(ii) <= MyB.MyLayers(jlay + 1).EL Then
+                        Do While (jlay + 1) <= LN AndAlso MyW.EL(ii) <= MyB.MyLayers(jlay + 1).EL
                             jlay = jlay + 1
-                        End If
+                        Loop
                     End If
                     ' This keeps jlay within the layer array once the last boundary has been
                     ' passed.
@@ -288,9 +290,9 @@ Partial Module MOD_DeepCalculator
                         If MyW.EL(ii) < MyB.MyLayers(jlay).EL And MyW.EL(ii) >= MyB.MyLayers(jlay + 1).EL Then
                             jlay = jlay
                         End If
-                        If MyW.EL(ii) < MyB.MyLayers(jlay + 1).EL Then
+                        Do While (jlay + 1) <= LN AndAlso MyW.EL(ii) < MyB.MyLayers(jlay + 1).EL
                             jlay = jlay + 1
-                        End If
+                        Loop
                     End If
 
                     jlay = Min(jlay, LN)
