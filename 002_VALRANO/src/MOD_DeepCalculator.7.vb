@@ -416,12 +416,12 @@ Partial Module MOD_DeepCalculator
             End If
 
             'If the minimum is at the far end of the range, widen the range and search again
-            If ObjIND = LIST_PTmin.Count - 1 Then
+            If ObjIND = If(R_Side <= 0, 0, LIST_PTmin.Count - 1) Then
                 RMAX *= 1.5
                 CountOS += 1
                 FRadUse = False
                 If CountOS = 3 Then
-                    GoTo NOTVALID
+                    Exit Do
                 End If
             Else
                 Exit Do
@@ -429,16 +429,18 @@ Partial Module MOD_DeepCalculator
 
         Loop
 
-        ' RxJ0 starts at the first positive candidate. PTcrit is only moved when a later
-        ' nonnegative candidate is lower.
+        ' RxJ0 starts at the first positive candidate. PTcrit starts there and is moved when a
+        ' later nonnegative candidate is lower.
+        Dim Ind1 As Integer = 0
         For J As Integer = 0 To LIST_PTmin.Count - 1
             If LIST_Rx_Ka(J) > 0 Then
                 RxJ0 = LIST_Rx_Ka(J)
-
+                Ind1 = J
+                PTcrit.X = LIST_PTmin(J).X
+                PTcrit.Y = LIST_PTmin(J).Y
                 Exit For
             End If
         Next
-        Dim Ind1 As Integer = 0
         Dim Ind2 As Integer = Ind1 + 1
         For J As Integer = Ind2 To LIST_PTmin.Count - 1
             If LIST_Rx_Ka(J) >= 0 And LIST_Rx_Ka(J) < RxJ0 Then
