@@ -300,6 +300,7 @@ Partial Module MOD_DeepCalculator
         DS.LayerLines(0).GenerateEquivalentBoringAtX(MyN, MyST.SurfaceR(0).X, DS, MyB, MySoils, P3)
         ' NL must be read again because the boring was regenerated at the right-side x.
         NL = MyB.Nlayers()
+        N = 1
         Select Case NL
 
             Case 1
