@@ -108,9 +108,9 @@ Partial Module MOD_DeepCalculator
                                             MyW.SpLI(j).Fr(sig) = SL(i).VAL * PI / 180
                                             MyW.SpRI(j).Fr(sig) = SL(i).VAL * PI / 180
                                         ElseIf MiS(sig) = 1 Then
-                                            pom1 = MyW.SpLI(i).Fr(sig)
+                                            pom1 = MyW.SpLI(j).Fr(sig)
                                             MyW.SpRI(j).Fr(sig) = SL(i).VAL * PI / 180
-                                            MyW.SpLI(i).Fr(sig) = pom1
+                                            MyW.SpLI(j).Fr(sig) = pom1
                                         End If
                                     Case 0
                                         MyW.SpLI(j).Fr(sig) = SL(i).VAL * PI / 180
@@ -293,7 +293,7 @@ Partial Module MOD_DeepCalculator
                                 IsUnDrained_L1(j, r) = True
                                 IsUnDrained_R1(j, r) = True
                             Case 2
-                                IsUnDrained_L1(j, r) = MySoils(MyW.SpLI(j).SoilIndex(r)).IsUndrained
+                                IsUnDrained_L1(j, r) = MySoils(MyW.SpLJ(j).SoilIndex(r)).IsUndrained
                                 IsUnDrained_R1(j, r) = IsUnDrained_L1(j, r)
                         End Select
                     End If
@@ -548,6 +548,8 @@ Partial Module MOD_DeepCalculator
                             Dim MLT As Integer = Min(SL(i).nFIN, MaxU)
                             'Type
                             For sig As Integer = MGT To MLT
+                                Dim mL As Boolean = If(SL(i).IsAppliedToLayer, MyW.SpLI(j).LayerIndex(sig) = SL(i).nLayer, MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index)
+                                Dim mR As Boolean = If(SL(i).IsAppliedToLayer, MyW.SpLJ(j).LayerIndex(sig) = SL(i).nLayer, MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index)
                                 Select Case SL(i).TYPE
                                     Case -1
                                         Select Case MiS(sig)
@@ -556,48 +558,48 @@ Partial Module MOD_DeepCalculator
                                                 ' so they are written only to springs flagged
                                                 ' undrained. A spring flagged drained by a VAR 11
                                                 ' record keeps its drained values.
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                             Case 0
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_L(j, sig) And mL Then
                                                     If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
                                                     If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
                                                 End If
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_R(j, sig) And mR Then
                                                     If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                                     If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                                 End If
                                             Case 1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
 
                                         End Select
                                     Case 0
-                                        If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                        If U_L(j, sig) And mL Then
                                             If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
                                             If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
                                         End If
-                                        If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                        If U_R(j, sig) And mR Then
                                             If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                             If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                         End If
                                     Case 1
                                         Select Case MiS(sig)
                                             Case -1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                             Case 0
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_L(j, sig) And mL Then
                                                     If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
                                                     If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
                                                 End If
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_R(j, sig) And mR Then
                                                     If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                                     If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                                 End If
                                             Case 1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                         End Select
                                 End Select
                             Next sig
@@ -625,52 +627,54 @@ Partial Module MOD_DeepCalculator
                             Dim MLT As Integer = Min(SL(i).nFIN, MaxU)
                             'Type
                             For sig As Integer = MGT To MLT
+                                Dim mL As Boolean = If(SL(i).IsAppliedToLayer, MyW.SpLI(j).LayerIndex(sig) = SL(i).nLayer, MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index)
+                                Dim mR As Boolean = If(SL(i).IsAppliedToLayer, MyW.SpLJ(j).LayerIndex(sig) = SL(i).nLayer, MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index)
                                 Select Case SL(i).TYPE
                                     Case -1
                                         Select Case MiS(sig)
                                             Case -1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                             Case 0
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_L(j, sig) And mL Then
                                                     If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
                                                     If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
                                                 End If
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_R(j, sig) And mR Then
                                                     If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                                     If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                                 End If
                                             Case 1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
 
                                         End Select
                                     Case 0
-                                        If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                        If U_L(j, sig) And mL Then
                                             If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
                                             If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
                                         End If
-                                        If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                        If U_R(j, sig) And mR Then
                                             If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                             If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                         End If
                                     Case 1
                                         Select Case MiS(sig)
                                             Case -1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                             Case 0
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_L(j, sig) And mL Then
                                                     If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
                                                     If IsUnDrained_R(j, sig) Then MyW.SpRI(j).Fr(sig) = 0 : MyW.SpRI(j).c(sig) = su
                                                 End If
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then
+                                                If U_R(j, sig) And mR Then
                                                     If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                                     If IsUnDrained_R1(j, sig) Then MyW.SpRJ(j).Fr(sig) = 0 : MyW.SpRJ(j).c(sig) = su
                                                 End If
                                             Case 1
-                                                If U_L(j, sig) And MyW.SpLI(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
-                                                If U_R(j, sig) And MyW.SpLJ(j).SoilIndex(sig) = SL(i).Soil_Index Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
+                                                If U_L(j, sig) And mL Then If IsUnDrained_L(j, sig) Then MyW.SpLI(j).Fr(sig) = 0 : MyW.SpLI(j).c(sig) = su
+                                                If U_R(j, sig) And mR Then If IsUnDrained_L1(j, sig) Then MyW.SpLJ(j).Fr(sig) = 0 : MyW.SpLJ(j).c(sig) = su
                                         End Select
                                 End Select
                             Next sig
