@@ -185,7 +185,7 @@ nextone2:
         '   DEEPEX'----------------------------'
 
         Dim myKp As Boolean
-        If SL.Count - 1 <> 0 Then Exit Sub
+        If SL.Count = 0 Then Exit Sub
         '   DEEPEX'----------------------------'
         'now start with active condition and pass side'
         Dim ATropSL(MyW.Nd()) As Boolean
@@ -199,7 +199,7 @@ nextone2:
             Dim DL As Integer
             myKp = False
             For i = 0 To MAXchg
-                If SL(i).VAR = 6 Then
+                If SL(i).VAR = 5 Then
                     myKp = True
                     Exit For
                 End If
