@@ -108,7 +108,7 @@ Partial Module MOD_DeepCalculator
                 ' With no layer at the point, K=0 and the node adds no resistance. mpK_R=1 keeps
                 ' the exponent defined.
                 If CL >= 0 Then
-                    K(0) = tf_R(MyN, X(0), Y(0), Alpha_rad, R_T(0), MyST, GWT, myW, MyB, MyU, MySoils, tempUserCode, DS, False, UseSlopeCodeB, Slabs, Soils, P3)
+                    K(0) = tf_R(MyN, X(0), Y(0), MyTB.Angle, R_T(0), MyST, GWT, myW, MyB, MyU, MySoils, tempUserCode, DS, False, UseSlopeCodeB, Slabs, Soils, P3)
                     ' Shear modulus G = E/(2(1+v)). Example: E 20000 and v 0.3 give 7692.
                     mE_R(0) = MySoils(MyB.MyLayers(CL).LayerIndx).E / (2 * (1 + MySoils(MyB.MyLayers(CL).LayerIndx).v))
                     mpK_R(0) = MySoils(MyB.MyLayers(CL).LayerIndx).m
@@ -129,7 +129,7 @@ Partial Module MOD_DeepCalculator
                     CU = SoilAt_XYZ(MyN, X(b), Y(b), MyST, MyB, myW, MySoils, tempUserCode, False, DS, False, UseSlopeCodeB, False, Slabs, P3)
                     CL = LayerAt_XYZ(MyN, X(b), Y(b), MyST, MyB, myW, DS, False, Soils, P3)
                     If CL >= 0 Then
-                        K(b) = tf_R(MyN, X(b), Y(b), Alpha_rad, Tiebacks(MyTB.Index).Dfix, MyST, GWT, myW, MyB, MyU, MySoils, tempUserCode, DS, False, UseSlopeCodeB, Slabs, Soils, P3)
+                        K(b) = tf_R(MyN, X(b), Y(b), MyTB.Angle, Tiebacks(MyTB.Index).Dfix, MyST, GWT, myW, MyB, MyU, MySoils, tempUserCode, DS, False, UseSlopeCodeB, Slabs, Soils, P3)
 
                         mE_R(b) = MySoils(MyB.MyLayers(CL).LayerIndx).E / (2 * (1 + MySoils(MyB.MyLayers(CL).LayerIndx).v))
                         mpK_R(b) = MySoils(MyB.MyLayers(CL).LayerIndx).m
@@ -208,7 +208,7 @@ Partial Module MOD_DeepCalculator
 
                         ' Elastic shortening of one bonded segment under the tension at its start.
                         ' The displacement passed down the bond drops by this amount.
-                        x_string = Tension(b - 1) * dL * 12 / A_Treal
+                        x_string = Tension(b - 1) * dL * geomUnit / A_Treal
 
                         Disp(b) = Disp(b - 1) - x_string
 
@@ -241,7 +241,7 @@ Partial Module MOD_DeepCalculator
 
                             Try
 
-                                Tension(b - 1) = Tension(b - 1) * (Disp(b - 1) - Abs(Disp(b)) / Disp(b - 1))
+                                Tension(b - 1) = Tension(b - 1) * ((Disp(b - 1) - Abs(Disp(b))) / Disp(b - 1))
 
                             Catch ex As Exception
 
