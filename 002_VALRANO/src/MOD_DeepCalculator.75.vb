@@ -312,7 +312,7 @@ Partial Module MOD_DeepCalculator
             ' aC1 = 1, aC2 = 0.5 and c = 50 give 1 + 25·(−0.5)/50 = 0.75.
             If c > TB.Clim1 And c < TB.Clim2 Then myfactor = TB.aC1 + (c - TB.Clim1) * (TB.aC2 - TB.aC1) / (TB.Clim2 - TB.Clim1)
 
-            If c > TB.Clim2 Then myfactor = TB.aC2
+            If c >= TB.Clim2 Then myfactor = TB.aC2
         Else
             myfactor = 1
         End If
@@ -405,9 +405,9 @@ Partial Module MOD_DeepCalculator
                         Case eSupportType.PERM_BRACE
                             FS = tempCode.S(CaseIndex).F_ANCH_T
                         Case eSupportType.PERM_ANCHOR
-                            FS = tempCode.S(CaseIndex).F_ANCH_T
-                        Case eSupportType.TEMP_ANCHOR
                             FS = tempCode.S(CaseIndex).F_ANCH_P
+                        Case eSupportType.TEMP_ANCHOR
+                            FS = tempCode.S(CaseIndex).F_ANCH_T
                         Case eSupportType.ANCHOR_GROUP
                             FS = tempCode.S(CaseIndex).F_ANCH_T
                         Case eSupportType.ROW_PILES
