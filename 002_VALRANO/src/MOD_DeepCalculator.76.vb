@@ -438,8 +438,10 @@ Partial Module MOD_DeepCalculator
             Next i
             Dbest = 0.0#
             Mbest = 0.0#
-            check = Calculate_ConfidenceLevels(Vsort, Ndel, MyConf, Mbest, Dbest)
-            ST.STAT_ConfidenceParameters.Dvmax = Mbest
+            If ST.SETTL_Calc And ST.SETTL_Calculated Then
+                check = Calculate_ConfidenceLevels(Vsort, Ndel, MyConf, Mbest, Dbest)
+                ST.STAT_ConfidenceParameters.Dvmax = Mbest
+            End If
 
             '----------------------------------------------------------------
             '   FSemb
