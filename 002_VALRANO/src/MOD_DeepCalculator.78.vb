@@ -154,7 +154,11 @@ Partial Module MOD_DeepCalculator
                     Call MODIFY_WALLsprings_Change(Windex, DS.Staging(Windex).Wres, DS.Soil_Changes, DS.Staging(Windex).S, DS.ProjectInfo.UnitSystem, tempSoils, DS.ProjectInfo, P3.Soils)
                 End If
             Catch ex As Exception
-
+                Calc_Message = "Wall " & Windex & " change soil property commands were not applied: " & ex.Message
+                If (MyScratch Is Nothing) = False Then
+                    Call MyScratch.WriteMSG("    " & Calc_Message)
+                End If
+                Call MsgBox(Calc_Message, MsgBoxStyle.Exclamation)
             End Try
             ' The springs for stage 0 are reset to at-rest after the changes, so the stage loop
             ' starts from at-rest values.
