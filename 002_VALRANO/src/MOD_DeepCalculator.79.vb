@@ -71,9 +71,9 @@ Partial Module MOD_DeepCalculator
             Dim FS_Eq As Double = 1
             Dim LP_favor As Double = 1
             Dim LV_favor As Double = 1
-            ' The hydraulic destabilising factor is reset to 1 before any code is read, so an
-            ' earlier run cannot leave its value here.
-            tempUserCode.S(0).F_HYDgDST = 1.0#
+            ' Without multiple codes, the hydraulic destabilising factor is reset to 1 before any
+            ' code is read, so an earlier run cannot leave its value here.
+            If Not MyST.UseMultipleCodes Then tempUserCode.S(0).F_HYDgDST = 1.0#
 
             Dim CodeIsPresent As Boolean = False
             Dim CaseIndex As Integer
@@ -393,8 +393,8 @@ ExitPoint5:
                     ' replaced by the slope code below.
                     CopySoilCode(tempUserCode, cc)
 
-                    ' Checks stage 0 of the left wall, not stage MyN.
-                    If Not DS.Staging(0).S(0).UseMultipleCodes Then
+                    ' Checks stage MyN of the left wall.
+                    If Not DS.Staging(0).S(MyN).UseMultipleCodes Then
                         If DS.SlopeSR(0).UseCustomSoilCode Then
 
                             cc.S(0) = SoilCodes(DS.SlopeSR(0).SoilCode_Index).S(DS.SlopeSR(0).SoilCode_Case)
