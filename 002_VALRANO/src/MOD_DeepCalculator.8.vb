@@ -316,6 +316,9 @@ L0:
                     Else
                         MyW.SpRJ(i).Sp(MyN) *= (RPS(i) / RPSF(i))
                     End If
+                Else
+                    MyW.SpRI(i).Sp(MyN) = 0
+                    MyW.SpRJ(i).Sp(MyN) = 0
                 End If
             Next
 
@@ -395,6 +398,7 @@ L0:
             ' differ from DZ: 6 over DZ 1.6 gives 4 slices of 1.5. DZ of zero gives one slice
             ' using only the top and bottom values.
             Nslices = (ELtop - ELbot) / DZ
+            Nslices = Max(Nslices, 1)
         End If
 
         PassiveP_LevelGround = 0
@@ -439,6 +443,7 @@ L0:
             DZ = ELtop - ELbot
         Else
             Nslices = (ELtop - ELbot) / DZ
+            Nslices = Max(Nslices, 1)
         End If
 
         ActiveP_LevelGround = 0
