@@ -186,7 +186,7 @@ Partial Module MOD_DeepCalculator
                     tempECHO &= MySpaceS & "*     Impact factor x user factor  I * " & Math.Round(STL.DeadManInteractionFactor, 3) & " = " & Math.Round(SteppedWalls_ImpactFactor, 3) & vbCrLf
                 End If
 
-                If OptRecordXML = True Then
+                If OptRecordXML = True And STL.UsePassiveInteractionFactor = True Then
                     Call MyXML.Add_TwoParameterMultiply("User adjusted I=", "f", "I", "f", Math.Round(STL.DeadManInteractionFactor, 3), " ", Math.Round(SteppedWalls_ImpactFactor, 3), " ")
                 End If
 
@@ -303,7 +303,7 @@ Partial Module MOD_DeepCalculator
                                 F1 = qbot * (ELt - W2.EL(TopI))
                                 W2.SpLI(TopI).R(MyN) += F1
 
-                            ElseIf TopI < i1 And MyW.EL(TopI) >= ELt - ELb And W2.EL(TopI + 1) < ELt - ELb Then
+                            ElseIf TopI < i1 And W2.EL(TopI) >= ELt - ELb And W2.EL(TopI + 1) < ELt - ELb Then
                                 F1 = qbot * (ELt - W2.EL(TopI))
                                 W2.SpLI(TopI).R(MyN) += F1
                                 Exit Sub
@@ -342,7 +342,7 @@ Partial Module MOD_DeepCalculator
                                 F1 = qbot * (ELt - W2.EL(TopI))
                                 W2.SpRI(TopI).R(MyN) += F1
 
-                            ElseIf TopI < i1 And MyW.EL(TopI) >= ELt - ELb And W2.EL(TopI + 1) < ELt - ELb Then
+                            ElseIf TopI < i1 And W2.EL(TopI) >= ELt - ELb And W2.EL(TopI + 1) < ELt - ELb Then
                                 F1 = qbot * (ELt - W2.EL(TopI))
                                 W2.SpRI(TopI).R(MyN) += F1
 
