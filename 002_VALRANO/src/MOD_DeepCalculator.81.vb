@@ -144,7 +144,7 @@ Partial Module MOD_DeepCalculator
                                    tempInfo, d, tempSoils, tempUserCode, DS, TXT_Up, WindexR,
                                    DSindex,
                                    TXT_MSG, PBAR, PBARbase, UseCustomLineMode, MyFRM,
-                                   OptRecalcWaterAndSoilStressesB, DS.OptUseDistributionSurchargeApproachLEM,
+                                   OptRecalcWaterAndSoilStressesB, OptUseDistributionAngle,
                                    DS.Staging(WindexL).MyWall, DS.GetWallSection(WindexL, P3), MyScratch, P3)
                     If DS.Staging(WindexL).S(i).UseMultipleCodes = True Then
                         If DS.UseSprings Then
