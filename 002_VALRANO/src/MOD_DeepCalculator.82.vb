@@ -215,7 +215,7 @@ Partial Module MOD_DeepCalculator
 
 
                             MyW.PmaxST(il) = Math.Max(MyW.P(i, il), MyW.PmaxST(il))
-                            MyW.PminST(il) = Math.Max(MyW.P(i, il), MyW.PminST(il))
+                            MyW.PminST(il) = Math.Min(MyW.P(i, il), MyW.PminST(il))
 
 
                             MyW.HoopMax(il) = Math.Max(MyW.HoopI(i, il), MyW.HoopMax(il))
@@ -249,7 +249,7 @@ Partial Module MOD_DeepCalculator
                 ' Pmax and Pmin build up across stages, so the log shows the running envelope up
                 ' to this stage, not this stage's own value.
                 MyW.Pmax = Math.Max(MyW.Pmax, MyW.PmaxST(il))
-                MyW.Pmin = Math.Max(MyW.Pmin, MyW.PminST(il))
+                MyW.Pmin = Math.Min(MyW.Pmin, MyW.PminST(il))
                 If MyScratch IsNot Nothing Then MyScratch.WriteMSG("        Stage " & il & " : Pmax = " & MyW.Pmax)
                 If MyScratch IsNot Nothing Then MyScratch.WriteMSG("        Stage " & il & " : Pmin = " & MyW.Pmin)
                 If MyW.ServiceStressesExistB And ST(il).BaseWallIsActive Then
@@ -361,6 +361,7 @@ Partial Module MOD_DeepCalculator
                                 If MyW.StressCheck(i, il) > MyW.STRmax Then
                                     MyW.STRmax = Math.Max(MyW.StressCheck(i, il), MyW.STRmax)
                                     MyW.iST_STRmax = il
+                                    MyW.i_STRmax = i
                                 End If
 
                             Catch ex As Exception
@@ -414,12 +415,12 @@ Partial Module MOD_DeepCalculator
                             ' NaN shear after the clipping.
                             If Double.IsNaN(VP) Then
                                 VP = 0
-                                MyW.VI(i, il) = 0
+                                If Double.IsNaN(MyW.VI(i, il)) Then MyW.VI(i, il) = 0
                             End If
 
                             If Double.IsNaN(VN) Then
                                 VN = 0
-                                MyW.VI(i, il) = 0
+                                If Double.IsNaN(MyW.VJ(i, il)) Then MyW.VJ(i, il) = 0
                             End If
 
                             VcapL = MyW.VultL(i, il)
@@ -458,7 +459,7 @@ Partial Module MOD_DeepCalculator
                             End If
 
                             Try
-                                MyW.StressCheckV(i, il) = Math.Max(BaselineREDL, BaselineREDR)
+                                MyW.StressCheckV(i, il) = Math.Max(If(VP <> 0, BaselineREDL, 0), If(VN <> 0, BaselineREDR, 0))
                             Catch ex As Exception
                                 MyW.StressCheckV(i, il) = 100
                             End Try
