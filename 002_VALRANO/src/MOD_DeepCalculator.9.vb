@@ -224,7 +224,7 @@ Partial Module MOD_DeepCalculator
                 FR_Pn(i) = S_Pn(i).FR * PI / 180
                 Aw_Pn(i) = SVE(P3.Slabs, MyN, X_Pn(i), Y_Pn(i), Uw_Pn(i), 0, MyST, MyB, MyW, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
-                If X1 >= 0 Then
+                If X1 >= X0 Then
                     J_Pn(i) = Water_UatXYZ(MyN, GWT, MyW, MyST, MySTF, Min(X_Pn(i), MaxX), Y_Pn(i), 0, MyU, DS.ProjectInfo, DS, Wres, P3)
                 Else
                     J_Pn(i) = Water_UatXYZ(MyN, GWT, MyW, MyST, MySTF, Max(X_Pn(i), MaxX), Y_Pn(i), 0, MyU, DS.ProjectInfo, DS, Wres, P3)
@@ -243,7 +243,7 @@ Partial Module MOD_DeepCalculator
                 End If
 
                 Y_pd(i) = Y_Surface(MyN, X_Pn(i), MyST, MyW, P3, False)
-                If X1 >= 0 Then
+                If X1 >= X0 Then
                     B_Pn(i) = Max(0, Water_U(MyN, GWT, Min(X_Pn(i), MaxX), Y_pd(i), MyW.X, MyU, DS.ProjectInfo, DS))
                 Else
                     B_Pn(i) = Max(0, Water_U(MyN, GWT, Max(X_Pn(i), MaxX), Y_pd(i), MyW.X, MyU, DS.ProjectInfo, DS))
@@ -258,7 +258,7 @@ Partial Module MOD_DeepCalculator
                 DX_PN = X_Pn(i) - X_Pn(i - 1)
                 AS_rad(i - 1) = Atan((Y_Pn(i) - Y_Pn(i - 1)) / DX_PN)
                 AS_Beta(i - 1) = Atan((Y_pd(i) - Y_pd(i - 1)) / DX_PN)
-                If X1 >= 0 Then
+                If X1 >= X0 Then
                     Bw_Pn(i) = Water_LineF(MyN, GWT, MyW, MyST, Min(X_Pn(i), MaxX), Y_Pn(i), Min(X_Pn(i), MaxX), Y_pd(i), 1, MyU, DS.ProjectInfo, DS, Wres, P3, MySTF)
                 Else
                     Bw_Pn(i) = Water_LineF(MyN, GWT, MyW, MyST, Max(X_Pn(i), MaxX), Y_Pn(i), Max(X_Pn(i), MaxX), Y_pd(i), 1, MyU, DS.ProjectInfo, DS, Wres, P3, MySTF)
@@ -411,6 +411,7 @@ Partial Module MOD_DeepCalculator
                             ' This overwrites the segment's averaged friction and cohesion, and
                             ' the values used below are the ones from the last pass.
                             Call MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(S_Pn(i), tau, tempUserCode.S(0).F_Su, AS_Phi(i), AS_C(i))
+                            SS = (Cos(AS_rad(i)) - Tan(AS_Phi(i)) * Sin(AS_rad(i)))
 
                             AS_G = W_Pn(i) + AS_u(i) + AS_A(i) - AS_b(i) * Abs(Cos(AS_rad(i))) + AS_cg(i) * Abs(Cos(AS_Beta(i))) + qqw * AS_C(i) * AS_n(i) * Sin(AS_rad(i))
                             AS_T(i) = AS_G / SS
