@@ -55,7 +55,7 @@ Partial Module MOD_DeepCommandCenter
             ' face of the end wall, with no fixed length.
             If WindxEnd >= 0 And WindxEnd <> i Then
 
-                XW = DS.Stages(i).SurfaceL(DS.Stages(i).SurfaceL.GetUpperBound(0)).X
+                XW = DS.Stages(MyN).SurfaceL(DS.Stages(MyN).SurfaceL.GetUpperBound(0)).X
 
                 xL = DS.MyWall(WindxEnd).X + DS.GetWallSection(WindxEnd, P3).GetSectionWidth
                 H = yL
