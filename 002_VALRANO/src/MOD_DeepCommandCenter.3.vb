@@ -349,6 +349,7 @@ Partial Module MOD_DeepCommandCenter
                     Case Else
 
                 End Select
+                If MySEinstance Is Nothing Then Exit Sub
                 Select Case DesignSectionTagManager.ItemTypeFromTag(ItemTagConnectList.Item(1))
                     Case ItemTypes.Support
                         Dim ConnectIN As Support = DS.TagManager.ReturnSupportFromTag(DS, ItemTagConnectList.Item(1))
@@ -482,6 +483,7 @@ Partial Module MOD_DeepCommandCenter
                         MySEinstance.SetActive(MyN, DS.GetNumberOfStages, True)
                         MySEinstance.S = 1.0#
                 End Select
+                If MySEinstance Is Nothing Then Exit Sub
                 Select Case DesignSectionTagManager.ItemTypeFromTag(ItemTagConnectList.Item(1))
                     Case ItemTypes.Support
                         Dim ConnectIN As Support = DS.TagManager.ReturnSupportFromTag(DS, ItemTagConnectList.Item(1))
