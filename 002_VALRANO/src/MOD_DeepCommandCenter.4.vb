@@ -42,9 +42,12 @@ Partial Module MOD_DeepCommandCenter
                             Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
                             If DialogResul = vbYes Then
                                 MySupportElement.x2 = x(0)
+                                ' PI/2 * 180/PI is simply 90 degrees.
+                                MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
+                            Else
+                                MySupportElement.x2 = x(1)
+                                MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
                             End If
-                            ' PI/2 * 180/PI is simply 90 degrees.
-                            MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                         Else
                             MySupportElement.x2 = x(1)
                             ' The result of FindAnglefromX is turned into degrees and then reduced
@@ -131,8 +134,11 @@ Partial Module MOD_DeepCommandCenter
                                     Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
                                     If DialogResul = vbYes Then
                                         MySupportElement.x2 = x(0)
+                                        MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
+                                    Else
+                                        MySupportElement.x2 = x(1)
+                                        MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
                                     End If
-                                    MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                                 Else
                                     MySupportElement.x2 = x(1)
                                     MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
@@ -205,8 +211,11 @@ Partial Module MOD_DeepCommandCenter
                                 Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
                                 If DialogResul = vbYes Then
                                     MySupportElement.x2 = x(0)
+                                    MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
+                                Else
+                                    MySupportElement.x2 = x(1)
+                                    MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
                                 End If
-                                MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                             Else
                                 MySupportElement.x2 = x(1)
                                 MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
@@ -264,8 +273,11 @@ Partial Module MOD_DeepCommandCenter
                             Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
                             If DialogResul = vbYes Then
                                 MySupportElement.x2 = x(0)
+                                MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
+                            Else
+                                MySupportElement.x2 = x(1)
+                                MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
                             End If
-                            MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                         Else
                             MySupportElement.x2 = x(1)
                             MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
@@ -359,9 +371,10 @@ Partial Module MOD_DeepCommandCenter
                 Dim MyMessage As String = "Would you like to make the slab element horizontal?"
                 Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
                 If DialogResul = vbYes Then
-                    MySupportElement.x2 = x(0)
+                    MySupportElement.z2 = y(0)
                 End If
-                MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
+                MySupportElement.x2 = x(1)
+                MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
             Else
                 MySupportElement.x2 = x(1)
                 MySupportElement.Angle = FindAnglefromX(MySupportElement.x2, MySupportElement.z2, MySupportElement.x1, MySupportElement.z1) * 180 / Math.PI - 180 'in degrees
