@@ -164,7 +164,7 @@ Partial Module MOD_DeepCommandCenter
                     IsSide = Max(0, IsSide)
                     IsSide = Min(IsSide, DS(DSindex).Supports.Count - 1)
                     SupportIndexList = GenerateOrderedSupportList(DS(DSindex), IsSide, SType)
-                    If SupportIndexList.Count > 0 Then
+                    If PosInTheList >= 0 AndAlso PosInTheList < SupportIndexList.Count Then
                         RealSupportIndex = SupportIndexList(PosInTheList)
                     End If
                     If RealSupportIndex >= 0 Then
