@@ -15,16 +15,17 @@ Partial Module MOD_DeepCommandCenter
                 Dim A As Integer = ModBorings.LayerIndexAtEL(B, EL1)
                 Dim C As Integer = ModBorings.LayerIndexAtEL(B, EL2)
 
-                ' The elevations are compared with the layer elevation rounded to a whole number.
+                ' The elevations and the layer elevation are each rounded to a whole number before
+                ' they are compared.
                 ' After any insert the loop restarts, so both A and C are looked up again in the
                 ' changed layer list before anything is assigned.
-                If Not EL1 = Math.Round(B.MyLayers(A).EL) Then
+                If Not Math.Round(EL1) = Math.Round(B.MyLayers(A).EL) Then
                     B.BoringInsertLayer(A, EL1)
                     'A is now == EL1
                     Continue Do
                 End If
 
-                If Not EL2 = Math.Round(B.MyLayers(C).EL) Then
+                If Not Math.Round(EL2) = Math.Round(B.MyLayers(C).EL) Then
                     B.BoringInsertLayer(C, EL2)
                     'C is now == EL2
                     Continue Do
@@ -373,9 +374,9 @@ Partial Module MOD_DeepCommandCenter
                     DS.UseFE = False
 
                 Case 902
-                    DS.UseConventional = True
+                    DS.UseConventional = False
                     DS.UseSprings = False
-                    DS.UseFE = False
+                    DS.UseFE = True
 
             End Select
 
@@ -396,9 +397,9 @@ Partial Module MOD_DeepCommandCenter
                 End If
             End If
 
-            ' For these four methods, every stage in the range where ListOfSupportsAtWall(0, k, 0,
-            ' 0) is empty is reset to method 0. That check uses wall 0 even in the loop over all
-            ' walls.
+            ' For these four methods, every stage in the range where the wall's
+            ' ListOfSupportsAtWall entry is empty is reset to method 0. Each wall is checked
+            ' against its own supports.
             If MyChoice = 1002 Or MyChoice = 1006 Or MyChoice = 1003 Or MyChoice = 1060 Then
 
                 If Windex < 0 Then
@@ -406,14 +407,14 @@ Partial Module MOD_DeepCommandCenter
                     ' inclusively.
                     For j As Integer = 0 To DS.GetNumberOfWalls
                         For k As Integer = MyN1 To MyN2
-                            If DS.ListOfSupportsAtWall(0, k, 0, 0).Count = 0 Then
+                            If DS.ListOfSupportsAtWall(j, k, 0, 0).Count = 0 Then
                                 Apply_DrivingPressureMethods(DS.Staging(j).S(k), 1000) 'kirsch is for cohesive soils
                             End If
                         Next
                     Next
                 Else
                     For k As Integer = MyN1 To MyN2
-                        If DS.ListOfSupportsAtWall(0, k, 0, 0).Count = 0 Then
+                        If DS.ListOfSupportsAtWall(Windex, k, 0, 0).Count = 0 Then
                             Apply_DrivingPressureMethods(DS.Staging(Windex).S(k), 1000) 'kirsch is for cohesive soils
                         End If
                     Next
@@ -687,9 +688,8 @@ Partial Module MOD_DeepCommandCenter
                 If iC <> iParent Then
                     With DS(iC)
                         If .LinkToDesignSection Then
-                            ' Linked sections are matched on LinkIndex equal to DSindex, not
-                            ' iParent.
-                            If .LinkIndex = DSindex Then
+                            ' Linked sections are matched on LinkIndex equal to iParent.
+                            If .LinkIndex = iParent Then
                                 ApplyWaterTidalConditions(DS(iC), MyChoice, MyN1, MyN2)
                                 ResetCalculatedDesignSection(DS(iC), False)
                             End If
@@ -732,7 +732,7 @@ Partial Module MOD_DeepCommandCenter
                 If iC <> iParent Then
                     With DS(iC)
                         If .LinkToDesignSection Then
-                            If .LinkIndex = DSindex Then
+                            If .LinkIndex = iParent Then
                                 ApplyBearingCapEquation(DS(iC), MyChoice, MyN1, MyN2)
                                 ResetCalculatedDesignSection(DS(iC), False)
                             End If
@@ -774,7 +774,7 @@ Partial Module MOD_DeepCommandCenter
                 If iC <> iParent Then
                     With DS(iC)
                         If .LinkToDesignSection Then
-                            If .LinkIndex = DSindex Then
+                            If .LinkIndex = iParent Then
                                 ApplyPileFScustom(DS(iC), MyChoice, MyN1, MyN2)
                                 ResetCalculatedDesignSection(DS(iC), False)
                             End If
