@@ -7,7 +7,7 @@ Partial Module MOD_DeepCommandCenter
 
         ''' <summary>
         ''' APPLIES THE SHAFT SAFETY FACTOR TO THE PARENT OF THE SELECTED SECTION AND TO EVERY OTHER
-        ''' SECTION LINKED TO DSINDEX. THE STAGE RANGE STARTS AS THE SINGLE STAGE IST.
+        ''' SECTION LINKED TO THAT PARENT. THE STAGE RANGE STARTS AS THE SINGLE STAGE IST.
         ''' </summary>
         Sub ApplyPileFSshaft(ByRef DS() As DesignSection, ByRef DSindex As Integer, ByRef MyChoice As Double, ByRef iST As Integer, ByVal OptAskApplyToAllStages As Boolean)
             'APPLIES TO ALL BASED ON THE PARENT FOR WHICH THE SELECTED DESIGN SECTION IS LINKED TO:
@@ -27,10 +27,10 @@ Partial Module MOD_DeepCommandCenter
             ResetCalculatedDesignSection(DS(MyIndex), False)
             For i As Integer = 0 To DS.GetUpperBound(0)
                 ' THE PARENT IS SKIPPED HERE BECAUSE IT WAS ALREADY SET AND RESET ABOVE. LINKED
-                ' SECTIONS ARE MATCHED AGAINST DSINDEX AS PASSED IN, NOT AGAINST MYINDEX.
+                ' SECTIONS ARE MATCHED AGAINST MYINDEX, THE PARENT OF DSINDEX.
                 If i <> MyIndex Then
                     If DS(i).LinkToDesignSection = True Then
-                        If DS(i).LinkIndex = DSindex Then
+                        If DS(i).LinkIndex = MyIndex Then
                             ApplyPileFSshaft(DS(i), MyChoice, MyN1, MyN2)
                             ResetCalculatedDesignSection(DS(i), False)
                         End If
@@ -66,7 +66,7 @@ Partial Module MOD_DeepCommandCenter
             For i As Integer = 0 To DS.GetUpperBound(0)
                 If i <> MyIndex Then
                     If DS(i).LinkToDesignSection = True Then
-                        If DS(i).LinkIndex = DSindex Then
+                        If DS(i).LinkIndex = MyIndex Then
                             ApplyPileFSbearing(DS(i), MyChoice, MyN1, MyN2)
                             ResetCalculatedDesignSection(DS(i), False)
                         End If
@@ -113,7 +113,7 @@ Partial Module MOD_DeepCommandCenter
             For i As Integer = 0 To DS.GetUpperBound(0)
                 If i <> MyIndex Then
                     If DS(i).LinkToDesignSection = True Then
-                        If DS(i).LinkIndex = DSindex Then
+                        If DS(i).LinkIndex = MyIndex Then
                             ApplyPileSTRcode(DS(i), MyChoice, MyN1, MyN2)
                             ResetCalculatedDesignSection(DS(i), False)
                         End If
@@ -234,7 +234,7 @@ Partial Module MOD_DeepCommandCenter
                     If nB = 74 Then DS.Staging(0).S(i).RES_Use3D = VALID
                     If nB = 12 Then
                         DS.Staging(0).S(i).UseWallFRP = VALID
-                        If VALID = False Then DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 0
+                        If VALID = False Then DS.Staging(0).S(i).RESIST_KP_EQUATION_DFR = 0
                     End If
                     If (nB >= 13 And nB <= 16) Or nB = 72 Or nB = 76 Then
                         Select Case nB
@@ -289,16 +289,16 @@ Partial Module MOD_DeepCommandCenter
                     If nB = 39 Then DS.Staging(0).S(i).DriveType_PressuresBelowGrade = 3
                     If nB = 29 Then
                         If VALID = True Then
-                            DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 1
+                            DS.Staging(0).S(i).RESIST_KP_EQUATION_DFR = 1
                         Else
-                            DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 0
+                            DS.Staging(0).S(i).RESIST_KP_EQUATION_DFR = 0
                         End If
                     End If
                     If nB = 30 Then
                         If VALID = True Then
-                            DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 3
+                            DS.Staging(0).S(i).RESIST_KP_EQUATION_DFR = 3
                         Else
-                            DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 0
+                            DS.Staging(0).S(i).RESIST_KP_EQUATION_DFR = 0
                         End If
                     End If
                     If nB = 31 Then DS.Staging(0).S(i).Use_UserTiebackGEOFS = VALID
@@ -432,7 +432,7 @@ Partial Module MOD_DeepCommandCenter
                         If nB = 74 Then DS.Staging(1).S(i).RES_Use3D = VALID
                         If nB = 12 Then
                             DS.Staging(1).S(i).UseWallFRP = VALID
-                            If VALID = False Then DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 0
+                            If VALID = False Then DS.Staging(1).S(i).RESIST_KP_EQUATION_DFR = 0
                         End If
                         If (nB >= 13 And nB <= 16) Or nB = 72 Or nB = 76 Then
                             Select Case nB
@@ -485,16 +485,16 @@ Partial Module MOD_DeepCommandCenter
                         If nB = 39 Then DS.Staging(1).S(i).DriveType_PressuresBelowGrade = 3
                         If nB = 29 Then
                             If VALID = True Then
-                                DS.Staging(1).S(j).RESIST_KP_EQUATION_DFR = 1
+                                DS.Staging(1).S(i).RESIST_KP_EQUATION_DFR = 1
                             Else
-                                DS.Staging(1).S(j).RESIST_KP_EQUATION_DFR = 0
+                                DS.Staging(1).S(i).RESIST_KP_EQUATION_DFR = 0
                             End If
                         End If
                         If nB = 30 Then
                             If VALID = True Then
-                                DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 3
+                                DS.Staging(1).S(i).RESIST_KP_EQUATION_DFR = 3
                             Else
-                                DS.Staging(0).S(j).RESIST_KP_EQUATION_DFR = 0
+                                DS.Staging(1).S(i).RESIST_KP_EQUATION_DFR = 0
                             End If
                         End If
                         If nB = 31 Then DS.Staging(1).S(i).Use_UserTiebackGEOFS = VALID
