@@ -150,7 +150,11 @@ Partial Module MOD_DeepCommandCenter
             End If
 
             ' Stiffness and unit weights come from the blow count alone, by soil type.
-            If (SL_EQ.EstimateE_FromSPT) Then EstimateSoilE_GTfromSPT(mySL, SPTval, DS.ProjectInfo.UnitSystem)
+            If (SL_EQ.EstimateE_FromSPT) Then
+                Dim tOCR As Double = mySL.OCR
+                EstimateSoilE_GTfromSPT(mySL, SPTval, DS.ProjectInfo.UnitSystem)
+                If (SL_EQ.EstimateKoOCR_FromSPT And (SoilType = 0 Or SoilType = 3 Or SoilType = 2)) Then mySL.OCR = tOCR
+            End If
 
             Return mySL
 
@@ -229,8 +233,8 @@ Partial Module MOD_DeepCommandCenter
                     SL.gd = SL.gt
             End Select
             ' These two resets apply to every soil type, including types the Select does not
-            ' match. EstimateSoilFromSPT calls this after its OCR estimate, so when both options
-            ' are on, OCR ends as 1.0.
+            ' match. EstimateSoilFromSPT calls this after its OCR estimate and keeps that OCR
+            ' when both options are on.
             SL.rEur = 3.0
             SL.OCR = 1.0
 
@@ -283,7 +287,7 @@ Partial Module MOD_DeepCommandCenter
                     tcarr(i) = SL(i).c
                     tSuarr(i) = SL(i).Su
                     tgarr(i) = SL(i).gd
-                    TgTarr(i) = SL(i).gd
+                    TgTarr(i) = SL(i).gt
                 Next
                 mySL.FR = MOD_Statistics.GetAverage(tFRarr)
                 mySL.c = MOD_Statistics.GetAverage(tcarr)
@@ -308,8 +312,9 @@ Partial Module MOD_DeepCommandCenter
                 mySL.c = MOD_Statistics.xAtCumulativeDensityFunction(mySL.c, devc, zp)
                 mySL.c = Math.Max(mySL.c, 0)
                 If (SOILTYPE = 1) Then
+                    Dim avgSu As Double = mySL.Su
                     mySL.Su = MOD_Statistics.xAtCumulativeDensityFunction(mySL.Su, devSu, zp)
-                    mySL.Su = Math.Max(mySL.Su, mySL.Su / 3)
+                    mySL.Su = Math.Max(mySL.Su, avgSu / 3)
                 End If
                 mySL.E = MOD_Statistics.xAtCumulativeDensityFunction(mySL.E, devE, zp)
                 mySL.E = Math.Max(mySL.E, 0)
