@@ -333,7 +333,7 @@ Partial Module MOD_DeepCommandCenter
                     DS.Staging(k).S(o).Water.UseCustomSurface = DS.Staging(j).S(o).Water.UseCustomSurface
                     Try
                         DS.Staging(k).S(o).Water.CustomSurface = New SurfaceLine
-                        DS.Staging(k).S(o).Water.CustomSurface.Copy(DS.Staging(0).S(o).Water.CustomSurface, DS.Staging(k).S(o).Water.CustomSurface)
+                        DS.Staging(k).S(o).Water.CustomSurface.Copy(DS.Staging(j).S(o).Water.CustomSurface, DS.Staging(k).S(o).Water.CustomSurface)
 
                     Catch ex As Exception
 
@@ -461,7 +461,7 @@ Partial Module MOD_DeepCommandCenter
 
                 Next
 
-                If iW <= W Then
+                If iW > 0 AndAlso iW <= W Then
                     ' The wall that moved into slot iW passes its left-side water to the
                     ' right-side Zexc of the wall before it.
                     PassLeftZSideWaterToRightZexc(DS.Staging(iW).S, DS.Staging(iW - 1).S)
