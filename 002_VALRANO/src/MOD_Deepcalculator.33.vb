@@ -37,6 +37,7 @@ Partial Module MOD_DeepCalculator
             L = 0
             'eliminata la parte dell'else  relativa alle soil Springs non attivate ma restano solo quelle che potrebbero avere attivazione = -1
             Do While L <= NumLayers
+                Winclination = MyW.BL(L)
                 'potrebbero essere considerati solo quelli con menu carichi dot attivato
                 If ((MyW.SpLI(L).IsActive(MyN))) Then
                     ' Springs with zero soil friction are left untouched; their R and Sp keep
