@@ -181,7 +181,7 @@ Module MOD_DetectItems
             ' C1 = -5.
             C1 = X1 - L * Math.Cos(d)
             y1 = Y2 - L * Math.Sin(d)
-            DX = 0.5
+            DX = If(DS.MyInfo.UnitSystem = eUNIT_SYSTEM.SI, 0.15, 0.5)
 
             Select Case DS.Supports(i).Type
 
@@ -642,7 +642,11 @@ jumpout:
                 'test hypothetical surcharges
 
                 Try
-                    H1 = (YY(i + 1) - YY(i)) / (XX(i + 1) - XX(i))
+                    If XX(i + 1) <> XX(i) Then
+                        H1 = (YY(i + 1) - YY(i)) / (XX(i + 1) - XX(i))
+                    Else
+                        H1 = 0.0#
+                    End If
 
                 Catch ex As Exception
                     H1 = 0.0#
@@ -976,24 +980,28 @@ jumpout:
                         If IT1.GetValues Then
                             UpdateGenTreeNow = True
                         End If
+                        IT1.Dispose()
 
                     Case 1 'Vehicle
                         Dim nDSD1 As Integer
                         nDSD1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, nDSD1)
                         Dim VehF As New FRM_Vehicles(ItemIndex, MyN)
                         If VehF.GetVals Then UpdateGenTreeNow = True
+                        VehF.Dispose()
 
                     Case 2 'Uniform Area Surcharge
                         Dim nDSD1 As Integer
                         nDSD1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, nDSD1)
                         Dim ssF As New FRM_AreaSurcharge(ItemIndex, MyN)
                         If ssF.GetVals Then UpdateGenTreeNow = True
+                        ssF.Dispose()
 
                     Case 3 'Soil Nail
                         Dim ndsd1 As Integer
                         ndsd1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, ndsd1)
                         Dim snailF As New FRM_SoilNail(ItemIndex, MyN, nDesignSection, False)
                         If snailF.GetValues Then UpdateGenTreeNow = True
+                        snailF.Dispose()
 
                     Case 4 'Wall Element -- Beam Section
                         MOD_DeepCommandCenter.DeepCommandCenter.LaunchEditWallForm(MOD_3D_Project.Project3D, nDesignSection, P3.DesignSections, ItemIndex, UpdateGenTreeNow, True, True)
@@ -1006,14 +1014,14 @@ jumpout:
                         SCF.Dispose()
                     Case 6 ' Soil Facing
                         Dim ndsd1 As Integer
-                        ndsd1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, ndsd1)
+                        ndsd1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, nDesignSection)
                         Dim snailF As New FRM_SoilNailFacing(ItemIndex, MyN, ndsd1, False)
                         If snailF.GetVals Then UpdateGenTreeNow = True
                         snailF.Dispose()
 
                     Case 7
                         Dim ndsd1 As Integer
-                        ndsd1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, ndsd1)
+                        ndsd1 = MOD_DesignSections.GetMyDSparent(P3.DesignSections, nDesignSection)
                         Dim snailF As New FRM_Soil_Reinforcement(ItemIndex, MyN, ndsd1, False)
                         If snailF.GetValues Then UpdateGenTreeNow = True
                         snailF.Dispose()
