@@ -63,6 +63,7 @@ Module MOD_Draw2DPlan
         ' Inactive stages draw in gray. Of the two colours given to MySB, BlanchedAlmond is the
         ' one that applies.
         If S.IsActive(MyN) = False Then
+            MyBrush.Dispose()
             MyBrush = New System.Drawing.Drawing2D.HatchBrush(Drawing2D.HatchStyle.DiagonalCross, Color.LightGray, Color.Khaki)
             MySB.Color = Color.Black
             MyPen.Color = Color.LightGray
@@ -110,8 +111,10 @@ Module MOD_Draw2DPlan
         End If
 
         'REMOVE DRAWING IF WITHOUT VIEW LIMITS
-        If X(0) <= MyG.Xmin And X(1) <= MyG.Xmin Then Exit Sub
-        If X(0) >= MyG.Xmax And X(1) >= MyG.Xmax Then Exit Sub
+        If (X(0) <= MyG.Xmin And X(1) <= MyG.Xmin) Or (X(0) >= MyG.Xmax And X(1) >= MyG.Xmax) Then
+            MyBrush.Dispose() : MyPen.Dispose() : MyF.Dispose() : MySB.Dispose()
+            Exit Sub
+        End If
 
         Dim MyGRP As New Drawing2D.GraphicsPath
 
@@ -139,6 +142,7 @@ Module MOD_Draw2DPlan
 
         s1 = Math.Round(S.qZ(1, MyN), 2) & " " & MyI.UnitS
         g.DrawString(s1, MyF, MySB, xscr(2) - 20, Yscr(2) + 40)
+        MyBrush.Dispose() : MyPen.Dispose() : MyF.Dispose() : MySB.Dispose() : MyGRP.Dispose()
 
     End Sub
 
@@ -690,7 +694,7 @@ Module MOD_Draw2DPlan
         WPnew.SEGS(0).L1 = 1
         WPnew.SEGS(0).L2 = 1
 
-        WPnew.SEGS(1).Name = "WN1"
+        WPnew.SEGS(1).Name = "WN2"
         WPnew.SEGS(1).ToeType = WallTOE.Straight
         WPnew.SEGS(1).N1 = 1
         WPnew.SEGS(1).N2 = 2
@@ -698,7 +702,7 @@ Module MOD_Draw2DPlan
         WPnew.SEGS(1).L2 = 1
 
 
-        WPnew.SEGS(2).Name = "WN2"
+        WPnew.SEGS(2).Name = "WN3"
         WPnew.SEGS(2).ToeType = WallTOE.Straight
         WPnew.SEGS(2).N1 = 2
         WPnew.SEGS(2).N2 = 3
@@ -1071,9 +1075,10 @@ Module MOD_Draw2DPlan
         End If
         ' With ResetPath True, GRPD holds only this beam. With False, outlines accumulate, so one
         ' path can hit-test several beams.
-        If ResetPath Then GRPD = New System.Drawing.Drawing2D.GraphicsPath
+        If ResetPath Then GRPD.Reset()
 
         GRPD.AddPath(myGRP, False)
+        myGRP.Dispose() : MyPen.Dispose() : MyPen1.Dispose() : MyBrush.Dispose()
 
     End Sub
 
@@ -1237,7 +1242,7 @@ Module MOD_Draw2DPlan
         I = 0
         X0 = x(I)
         Y0 = y(I)
-        For I = 1 To N - 1
+        For I = 1 To N
             x1 = x(I)
             y1 = y(I)
             A = AreaUnderLineSegment(X0, Y0, x1, y1)
@@ -1246,7 +1251,8 @@ Module MOD_Draw2DPlan
             Y0 = y1
 
         Next I
-        If B >= 0 Then Path_IsClockWise = True
+        B = B + AreaUnderLineSegment(X0, Y0, x(0), y(0))
+        Path_IsClockWise = (B >= 0)
 
     End Function
 
@@ -2042,6 +2048,7 @@ L0:
                         'copying forward loop
                         For I = N To MyU - 1
                             Copy_Node3D(NN(I + 1), NN(I))
+                            NN(I).IsSurface = NN(I + 1).IsSurface
                         Next I
                         ReDim Preserve NN(MyU - 1)
 
