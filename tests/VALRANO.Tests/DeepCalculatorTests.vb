@@ -190,4 +190,29 @@ Public Class DeepCalculatorTests
         Assert.Equal(SI.Ixx, Back.Ixx, 9)
     End Sub
 
+    ' Job: surcharges on the wall in the analysis (DeepCalculator.CalculateALLnew). Two loads on
+    ' the wall of the section dug to 96: the first reaches from 100 down to 30, below the toe of the
+    ' wall (40), and finds no node there; the second pushes 10 kPa on the wall from 98 to 96. The
+    ' second one is on the wall whatever the first: 10 kPa at 97.
+    <Fact>
+    Public Sub WallSurchargeAfterOneBelowTheWallToeIsStillApplied()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19})
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 1, False)
+        Dim X As Double = DS.Staging(0).MyWall.X, One As Integer = 1
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewWallSurcharge(DS, One, X, 100.0, X, 30.0, 0.0, 5.0, 0)
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewWallSurcharge(DS, One, X, 98.0, X, 96.0, 0.0, 10.0, 0)
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 97.0) < 0.001)
+        Assert.Equal(10.0, R.QpresI(i, 1), 3)
+    End Sub
+
 End Class
