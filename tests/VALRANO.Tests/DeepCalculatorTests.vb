@@ -215,4 +215,29 @@ Public Class DeepCalculatorTests
         Assert.Equal(10.0, R.QpresI(i, 1), 3)
     End Sub
 
+    ' Job: the Schnabel (1982) apparent pressures of the analysis (Drive_PressureMethod 16) in an
+    ' SI project: the sand dug 4 m, the diagram's plateau between its 20 percent triangles is
+    ' 25 H psf with H in feet, 25 x 0.04788 kPa / 0.3048 m = 3.927 kPa per metre of height, so
+    ' 15.709 kPa at H = 4 on the driving (left) side.
+    <Fact>
+    Public Sub SchnabelApparentPressureIsTwentyFiveHpsfInSIUnits()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        DS.AddStage(P3)
+        For n As Integer = 1 To 2
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (2 * n)), P3.DesignSections, 0, n, False)
+        Next
+        For n As Integer = 0 To 2
+            DS.Staging(0).S(n).Drive_PressureMethod = 16
+        Next
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Enumerable.Range(0, R.Nd + 1).First(Function(j) Math.Abs(R.EL(j) - 98.2) < 0.001)
+        Dim q As Double = 25 * 0.04788026 / 0.3048 * 4
+        Assert.Equal(q, CDbl(R.SpLI(i).R(2)), 0.01)
+        Assert.Equal(q, CDbl(R.SpLJ(i).R(2)), 0.01)
+    End Sub
+
 End Class
