@@ -240,4 +240,28 @@ Public Class DeepCalculatorTests
         Assert.Equal(q, CDbl(R.SpLJ(i).R(2)), 0.01)
     End Sub
 
+    ' Job: a horizontal line load on the wall in the free earth cantilever (Place_LineLoadQ): 10
+    ' kN/m at El. 98.8, which is a wall node, on the sand dug 4 m to El. 96 adds its moment
+    ' 10 x 2.8 = 28 kN-m/m at the excavation level, once.
+    <Fact>
+    Public Sub WallLineLoadOnANodeActsOnce()
+        Dim Mexc(1) As Double
+        For k As Integer = 0 To 1
+            Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+            Dim DS As DesignSection = P3.DesignSections(0)
+            DS.AddStage(P3)
+            DS.AddStage(P3)
+            For n As Integer = 1 To 2
+                MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (2 * n)), P3.DesignSections, 0, n, False)
+            Next
+            If k = 1 Then DS.AddNewWallLineLoad(DS.Staging(0).Wres.x, 98.8, 0, 10.0, 2)
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Dim R = DS.Staging(0).Wres
+            Assert.Equal(96.0, R.EL(R.iExc(2)), 6)
+            Assert.Contains(98.8, Enumerable.Range(0, R.Nd + 1).Select(Function(j) Math.Round(R.EL(j), 6)))
+            Mexc(k) = R.M(R.iExc(2), 2)
+        Next
+        Assert.Equal(28.0, Mexc(1) - Mexc(0), 3)
+    End Sub
+
 End Class
