@@ -264,4 +264,23 @@ Public Class DeepCalculatorTests
         Assert.Equal(28.0, Mexc(1) - Mexc(0), 3)
     End Sub
 
+    ' A soil change of the active pressure (VAR 5: Ka set to 0.5 on the driving side, stage 0) on
+    ' the sand dug 4 m reaches the free-earth cantilever: Kp = tan^2(61) = 3.2546, y = 4 sqrt(Ka) /
+    ' (sqrt(Kp) - sqrt(Ka)) = 2.5785, Mmax = 19 (Ka (4 + y)^3 - Kp y^3) / 6 = 274.1 kN-m/m, against
+    ' 129.8 with the sand's own Ka 0.3073.
+    <Fact>
+    Public Sub ActivePressureSoilChangeReachesTheWallMoment()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+        DS.Soil_Changes.Add(New MOD_PARATIE.SOIL_CHANGE With {.Soil_Index = 1, .VAL = 0.5, .VAR = 5, .nACT = 0, .nFIN = 0, .Type = -1})
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        Dim Ka As Double = 0.5, Kp As Double = Math.Tan(61 * Math.PI / 180) ^ 2, H As Double = 4, g As Double = 19
+        Dim y As Double = H * Math.Sqrt(Ka) / (Math.Sqrt(Kp) - Math.Sqrt(Ka))
+        Dim Mmax As Double = g * (Ka * (H + y) ^ 3 - Kp * y ^ 3) / 6
+        Assert.Equal(Mmax, Enumerable.Range(0, R.Nd + 1).Max(Function(i) Math.Abs(R.M(i, 0))), Mmax * 0.01)
+    End Sub
+
 End Class
