@@ -174,4 +174,34 @@ Public Class PlanJobTests2
         Assert.False(P4.DesignSections(1).Stages.Any(Function(S) S.BaseWallIsActive))
     End Sub
 
+    ' Job: the elevation profile of a line 100 m long through two stations that overlap, 40 to 60 m and
+    ' 45 to 65 m: the tunnel runs in two stretches, 0 to 40 and 65 to 100, their points numbered on.
+    <Fact>
+    Public Sub SubwayLineElevationProfileRunsAroundOverlappingStations()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.UpdateAllInModel(True)
+        Dim U As New MOD_SubwayAlignment.SubwayAlignment("S1") With {.Name = "Line 1"}
+        U.AddPoint(New Node3D With {.X = 0, .Y = 0, .Z = 80}, 0)
+        U.AddPoint(New Node3D With {.X = 100, .Y = 0, .Z = 80}, 0)
+        U.ConstructionSections.Add(New MOD_SubwayAlignment.SubwayConstructionSection With {.StationFrom = 0, .StationTo = 100, .TUNNEL_SECTION_TAG = "T1"})
+        For Each X0 In {40.0, 45.0}
+            Dim St As New MOD_SubwayAlignment.StationTemplate(New Node3D With {.X = X0, .Y = 0, .Z = 80})
+            St.addRectangle(20, 10)
+            U.Stations.Add(St)
+        Next
+        P3.SubwayLines.Add(U)
+        Using Main As New FormMainNew
+            Main.AddSubwayLineCrossSectionTab(0)
+            Dim View As Form = Main.OwnedForms(0)
+            Dim V As List(Of MOD_SubwayAlignment.SubwayVerticalViewItem) = View.Tag
+            View.Dispose()
+            Dim T = V.Where(Function(I) I.TUNNEL_TAG = "T1").ToList
+            Assert.Equal(2, T.Count)
+            Assert.Equal({0.0, 40.0}, T(0).Xpos.ToArray)
+            Assert.Equal({65.0, 100.0}, T(1).Xpos.ToArray)
+            Assert.Equal({"P0, ST: 0", "P1, ST: 40", "P2, ST: 65", "P3, ST: 100"}, T.SelectMany(Function(I) I.MyLine.PT.Select(Function(N) N.Name)).ToArray)
+        End Using
+    End Sub
+
 End Class
