@@ -108,4 +108,19 @@ Public Class SectionCommandTests2
         Assert.NotEqual(Elastic, Wmata, 3)
     End Sub
 
+    ' Job: the abutment piles of AbutmentPilesAddedByCommandCarryTheWallsLoad, the second battered at
+    ' 60 degrees ("add abutment pile 1.5 12 60"). The piles still carry the block's weight 192 between
+    ' them: the vertical parts of their axial loads, P1 + P2 sin 60, add up to 192.
+    <Fact>
+    Public Sub BatteredAbutmentPilesCarryTheWallsWeight()
+        Dim P3 = TestProjects.GravityBlockProject()
+        ReDim P3.HelicalAnchors(0)
+        P3.HelicalAnchors(0) = New MOD_Helical.Helical_Anchor
+        Command(P3, "add abutment pile 0.5 12")
+        Command(P3, "add abutment pile 1.5 12 60")
+        Dim Log As String = GravityWallTests.Analyze(P3)
+        Dim Axial = Function(Name As String) CDbl(Log.Split({vbNewLine}, StringSplitOptions.None).First(Function(L) L.StartsWith(Name & vbTab)).Split(vbTab)(7))
+        Assert.Equal(192, Axial("P1") + Axial("P2") * Math.Sin(Math.PI / 3), 0)
+    End Sub
+
 End Class
