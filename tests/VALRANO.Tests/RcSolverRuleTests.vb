@@ -120,4 +120,28 @@ Public Class RcSolverRuleTests
         Assert.DoesNotContain("Eurocode", Rows)
     End Sub
 
+    ' The start's column made a hollow round section, 40 cm across with a 10 cm void, designed by ACI:
+    ' the shear design takes the ring's area, pi (40^2 - 10^2) / 4 = 1178.1 cm2.
+    <Fact>
+    Public Sub AciHollowRoundColumnShearTakesTheRingArea()
+        Dim P3 = NewRcProject()
+        MyRCsolver.Problem_Type = RCsolver.Problem_Type_Columns
+        Dim C As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Columns(0)
+        With MOD_ConcreteElements.Sections_Columns(C.Sec_Index)
+            Assert.Equal(40, .H, 6)
+            .Type = ConcreteSectionType.Round : .Dinside = 10
+        End With
+        For k As Integer = 0 To 2
+            C.Load_Max(k).N = 1500 : C.Load_Max(k).Mxx = 150 : C.Load_Max(k).Myy = 50 : C.Load_Max(k).Vxx = 200
+            C.Load_Min(k) = C.Load_Max(k)
+        Next
+        Dim X As New MOD_XmlResults.MyXML_Result, OK As Boolean
+
+        MyRCsolver.AnalyzeConcreteElementsForAllItems(False, True, OK, X, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Dim Row As String = X.MyRow.First(Function(R) R.Contains("'Area for shear A'"))
+        Assert.Contains("(Diam-Di)", Row)
+        Assert.Contains(" = 1178.1cm2", Row)
+    End Sub
+
 End Class
