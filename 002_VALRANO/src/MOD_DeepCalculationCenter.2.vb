@@ -51,7 +51,7 @@ Partial Module MOD_DeepCalculationCenter
             While ST(MyN).ToeFS < MyR.Toe_FS_Cantilever
                 iter += 1
                 If iter > MaxIter Then Exit While
-                AL = Round(AL - WT, 2)
+                AL = Round(AL - Max(WT, arcinc), 2)
                 MyW.L = Round(Int(Round(MyW.Top - AL, 3) / arcinc) * arcinc, 3)
                 AL = MyW.Top - MyW.L
                 ST(MyN).WallBottomActive = AL
