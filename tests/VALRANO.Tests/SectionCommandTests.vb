@@ -199,4 +199,18 @@ Public Class SectionCommandTests
         Assert.Equal(6.62, M.FS_Bearing(0), 2)
     End Sub
 
+    ' Job: a soil layer made by text command between the two elevations said. Its top at 95.5
+    ' splits the boring's sand there, and the new sand takes the boring from 95.5 down to 90; the
+    ' sand below 90 stays as it was.
+    <Fact>
+    Public Sub TextCommandMakesASoilLayerBetweenTwoElevations()
+        Dim P3 = TestProjects.WizardProject()
+        Dim B As MOD_BoringClass.Boring = P3.Borings(P3.DesignSections(0).BoringIndex)
+        Dim T = System.Threading.Tasks.Task.Run(Sub() Command(P3, "create dense sand layer top 95.5 bottom 90"))
+        Assert.True(T.Wait(60000), "the command did not end")
+        Dim iNew As Integer = P3.Soils.GetUpperBound(0)
+        Assert.Equal({100.0, 95.5, 90.0}, Enumerable.Range(1, B.Nlayers).Select(Function(i) B.MyLayers(i).EL).ToArray)
+        Assert.Equal({1, iNew, 1}, Enumerable.Range(1, B.Nlayers).Select(Function(i) B.MyLayers(i).LayerIndx).ToArray)
+    End Sub
+
 End Class
