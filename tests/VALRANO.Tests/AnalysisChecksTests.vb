@@ -157,4 +157,33 @@ Public Class AnalysisChecksTests
         Assert.Equal(96.0, CDbl(G(2, 0).Value), 6)
     End Sub
 
+    ' Job: the toe embedment search of the analysis, behind the demo gate (the licensed copy here).
+    ' The new section's cantilever sheet pile dug 4 below the ground at 100 must reach a toe factor
+    ' of safety of 1.5. Wall lengths go in steps of 0.25 (SI), so a toe step of 0.1 finds the same
+    ' wall as a step of 0.25, and that wall has the required factor.
+    <Fact>
+    Public Sub ToeSearchWithAStepBelowTheLengthIncrementFindsTheWall()
+        Dim Was As Boolean = ModMain.VersionDemo
+        Dim L As New List(Of Double), FS As New List(Of Double)
+        Try
+            ModMain.VersionDemo = False
+            For Each Dl In {0.25, 0.1}
+                Dim P3 = TestProjects.SandProject()
+                Dim DS As DesignSection = P3.DesignSections(0)
+                MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+                DS.DEEP_RED.Use_Toe_FS = True
+                DS.DEEP_RED.Toe_FS_Cantilever = 1.5
+                DS.DEEP_RED.Toe_DL = Dl
+                Analyze(P3)
+                L.Add(DS.Staging(0).MyWall.L)
+                FS.Add(DS.Staging(0).S(DS.GetNumberOfStages).ToeFS)
+            Next
+        Finally
+            ModMain.VersionDemo = Was
+        End Try
+        Assert.True(FS(0) >= 1.5, "toe FS " & FS(0))
+        Assert.Equal(L(0), L(1), 6)
+        Assert.Equal(FS(0), FS(1), 6)
+    End Sub
+
 End Class
