@@ -283,4 +283,27 @@ Public Class DeepCalculatorTests
         Assert.Equal(Mmax, Enumerable.Range(0, R.Nd + 1).Max(Function(i) Math.Abs(R.M(i, 0))), Mmax * 0.01)
     End Sub
 
+    ' Job: the analysis of a gravity wall with one support (FEM_Solution_Fixed_RT_wall), behind the
+    ' licence flag of gravity walls. The block of TestProjects (4 high, its stem the full height, so
+    ' the stem point is the wall's top node) dug 3 in front, with a strut added by text command at
+    ' the top, 100: the support sits on the stem point, and the stage is analysed to its end.
+    <Fact>
+    Public Sub GravityWallWithAStrutOnItsStemPointIsAnalysed()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("add strut at elevation 100"), P3.DesignSections, 0, 0, False)
+        Dim SP As MOD_Supports.Support = DS.Supports.Single
+        Assert.True(SP.IsActive(0))
+        Assert.Equal(100.0, SP.Z, 6)
+        Dim Log As New TextBox With {.Multiline = True}
+        ModMain.Enable_RT_Wall = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            ModMain.Enable_RT_Wall = False
+        End Try
+        Assert.Equal(0, DS.Staging(0).Wres.RT_Istem)
+        Assert.False(Double.IsNaN(CDbl(SP.Fx(0))))
+    End Sub
+
 End Class
