@@ -45,11 +45,11 @@ Module MOD_MapReferences
             If Math.Abs(c) < 0.000000001 Then Return 0.0#
             Return D * MetersPerUnit(MyI) / (EarthRadiusMeters * c) * 180 / Math.PI
         End Function
-        ''' <summary>Plan scale (pixels per length unit) of a web map at latitude Lat and zoom level.</summary>
+        ''' <summary>Plan scale (length units per pixel) of a web map at latitude Lat and zoom level.</summary>
         Public Shared Function PixelScaleGMAP(ByVal Lat As Double, ByVal Zoom As Double, ByRef MyI As ProjectInformation) As Double
             Dim MetersPerPixel As Double = 2 * Math.PI * EarthRadiusMeters * Math.Cos(Lat * Math.PI / 180) / (256 * 2 ^ Zoom)
             If MetersPerPixel <= 0 Then Return 1
-            Return MetersPerUnit(MyI) / MetersPerPixel
+            Return MetersPerPixel / MetersPerUnit(MyI)
         End Function
         ''' <summary>Viewing height (meters) that shows a plan at Scale pixels per length unit on a 1000 pixel wide view.</summary>
         Public Shared Function ReturnElevationMeters(ByVal Scale As Double, ByRef MyI As ProjectInformation) As Double
