@@ -306,4 +306,36 @@ Public Class PlanJobTests
         Assert.Equal(0, S.iPER)
     End Sub
 
+    ' Job: the plan over the map (FRM_DrawPlanNew in map view paints through DrawOnGMAPcontrol). With the
+    ' reference point (1000, 2000) at 40 N 20 E and the map at zoom 17 a little north-east of it, the
+    ' project region's corners, the reference point and a point 100 m east and 50 m north of it, are
+    ' drawn on the map's pixels of their lat/long.
+    <Fact>
+    Public Sub PlanOnTheMapLiesOnTheMapPixelsOfItsPoints()
+        Dim P3 = TestProjects.SandProject()
+        P3.MapRef.RefLatitude = 40.0 : P3.MapRef.RefLongitude = 20.0 : P3.MapRef.RefX = 1000.0 : P3.MapRef.RefY = 2000.0
+        P3.ProjectRegion.Perimeter.IsOpen = True
+        P3.ProjectRegion.Perimeter.PT.Add(New sNodeCl With {.x = 1000.0, .y = 2000.0})
+        P3.ProjectRegion.Perimeter.PT.Add(New sNodeCl With {.x = 1100.0, .y = 2050.0})
+        Using GMP As New GMap.NET.WindowsForms.GMapControl With {.Width = 800, .Height = 600}
+            GMP.Zoom = 17
+            GMP.Position = New GMap.NET.PointLatLng(40.001, 20.002)
+            Dim G As New MODgraphs.GraphSetting, W, H As Integer, SCLP, Xc, Yc As Double
+            Using Bmp As New Bitmap(800, 600), Gr As Graphics = Graphics.FromImage(Bmp)
+                MOD_3D_ProjectDraw.ProjectPlanDraw.DrawOnGMAPcontrol(0, Gr, GMP, P3, G, W, H, SCLP, Xc, Yc, False)
+            End Using
+            Dim Drawn() As PointF = P3.ProjectRegion.Perimeter.DetectPath.GRP.PathPoints
+            Dim DLat As Double = MOD_MapReferences.MapReference.DistanceToLongitudeDifferenceDegrees(0.0, 50.0, P3.GeneralInfo)
+            Dim DLong As Double = MOD_MapReferences.MapReference.DistanceToLongitudeDifferenceDegrees(40.0, 100.0, P3.GeneralInfo)
+            Dim OnMap() As GMap.NET.GPoint = {GMP.FromLatLngToLocal(New GMap.NET.PointLatLng(40.0, 20.0)), GMP.FromLatLngToLocal(New GMap.NET.PointLatLng(40.0 + DLat, 20.0 + DLong))}
+            For i As Integer = 0 To 1
+                Assert.InRange(Drawn(i).X, OnMap(i).X - 1.5, OnMap(i).X + 1.5)
+                Assert.InRange(Drawn(i).Y, OnMap(i).Y - 1.5, OnMap(i).Y + 1.5)
+                Dim Pt = P3.ProjectRegion.Perimeter.PT(i)
+                Assert.InRange((Pt.x - G.Xmin) * G.ScaleX, OnMap(i).X - 1.5, OnMap(i).X + 1.5)
+                Assert.InRange((G.Ymax - Pt.y) * G.ScaleY, OnMap(i).Y - 1.5, OnMap(i).Y + 1.5)
+            Next
+        End Using
+    End Sub
+
 End Class
