@@ -338,4 +338,21 @@ Public Class PlanJobTests
         End Using
     End Sub
 
+    ' Job: an anchor of the plan from a waler to a plan node (its end set on a node in its dialog): the
+    ' anchor, drawn or put in the 3D frame, ends on that node and keeps it.
+    <Fact>
+    Public Sub AnchorFromAWalerToANodeEndsOnThatNode()
+        Dim P3 = GeneratedProject(1)
+        Dim A = P3.Anchors3D(0)
+        Dim k As Integer = P3.NODES.GetUpperBound(0)
+        A.ConnectedAtEndType = MOD_Anchors3D.Anchor3D.ConnectionType_NODE
+        A.N2 = k
+        Dim E = A.GetStartEndNodes(P3.DesignSections, P3.NODES, 0, P3.WaleSegments, P3.WallPerimeters, False, P3)
+        Assert.True(A.UseWale1())
+        Assert.Equal(k, A.N2)
+        Assert.Equal(P3.NODES(k).X, E.Last.X, 9)
+        Assert.Equal(P3.NODES(k).Y, E.Last.Y, 9)
+        Assert.Equal(P3.NODES(k).Z, E.Last.Z, 9)
+    End Sub
+
 End Class
