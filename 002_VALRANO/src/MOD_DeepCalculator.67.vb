@@ -70,12 +70,12 @@ Partial Module MOD_DeepCalculator
 
 
                             MyW.SpRJ(j).SoilIndex(L) = MyB.MyLayers(cl).LayerIndx
-                            MyW.SpRJ(j).gT = MyW.SpLI(j).gT
-                            MyW.SpRJ(j).gD = MyW.SpLI(j).gD
-                            MyW.SpRJ(j).e50 = MyW.SpLI(j).e50
-                            MyW.SpRJ(j).k = MyW.SpLI(j).k
+                            MyW.SpRJ(j).gT(L) = MyW.SpLI(j).gT(L)
+                            MyW.SpRJ(j).gD(L) = MyW.SpLI(j).gD(L)
+                            MyW.SpRJ(j).e50(L) = MyW.SpLI(j).e50(L)
+                            MyW.SpRJ(j).k(L) = MyW.SpLI(j).k(L)
                             MyW.SpRJ(j).OCR(0) = MyB.MyLayers(cl).OCR
-                            MyW.SpRJ(j).Ko = MyW.SpLI(j).Ko
+                            MyW.SpRJ(j).Ko(L) = MyW.SpLI(j).Ko(L)
                             'CALC COEF OF LATERAL EARTH PRESSURE (K): 
 
 
@@ -88,7 +88,7 @@ Partial Module MOD_DeepCalculator
                             MyW.SpRI(j).e50(L) = MyW.SpLI(j).e50(L)
                             MyW.SpRI(j).k(L) = MyW.SpLI(j).k(L)
                             MyW.SpRI(j).OCR(0) = MyB.MyLayers(cl).OCR
-                            MyW.SpRI(j).Ko = MyW.SpLI(j).Ko
+                            MyW.SpRI(j).Ko(L) = MyW.SpLI(j).Ko(L)
 
                             'Calc Poisson's Ratios
                             MyW.nPoissonI(j) = MySoils(MyB.MyLayers(cl).LayerIndx).v
