@@ -171,9 +171,9 @@ Partial Module MOD_DeepCalculator
                         If MyW.EL(i) < MyB.MyLayers(bIndex).EL And MyW.EL(i) > MyB.MyLayers(bIndex + 1).EL Then
                             bIndex = bIndex
                         End If
-                        If MyW.EL(i) <= MyB.MyLayers(bIndex + 1).EL Then
+                        Do While bIndex + 1 <= nLayers AndAlso MyW.EL(i) <= MyB.MyLayers(bIndex + 1).EL
                             bIndex = bIndex + 1
-                        End If
+                        Loop
                     End If
                     ' Keeps bIndex within the boring's layers, which are numbered from 1.
                     bIndex = Math.Min(bIndex, nLayers)
@@ -269,9 +269,9 @@ Partial Module MOD_DeepCalculator
                             bIndex = bIndex
 
                         End If
-                        If MyW.EL(i) < MyB.MyLayers(bIndex + 1).EL Then
+                        Do While bIndex + 1 <= nLayers AndAlso MyW.EL(i) < MyB.MyLayers(bIndex + 1).EL
                             bIndex = bIndex + 1
-                        End If
+                        Loop
                     End If
                     bIndex = Math.Min(bIndex, nLayers)
                     MyW.SpRI(i).SoilIndex(MyN) = MyB.MyLayers(bIndex).LayerIndx
