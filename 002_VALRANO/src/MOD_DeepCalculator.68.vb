@@ -215,14 +215,14 @@ Partial Module MOD_DeepCalculator
                 'I connects to J i+1, the partner spring
                 For J = 0 To MyW.Nd
                     'Check for New Layer
-                    If kk1 + 1 <= NL Then
+                    Do While kk1 + 1 <= NL
                         If MyW.EL(J) < MyB.MyLayers(kk1).EL And MyW.EL(J) > MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1
 
                         ' The walk assumes nodes run top-down and layer tops fall as the index
-                        ' rises. kk1 moves down at most one layer per node and never moves back.
+                        ' rises. kk1 never moves back.
                         ' With <= here, a node on a boundary gives its J spring the layer below.
-                        If MyW.EL(J) <= MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1
-                    End If
+                        If MyW.EL(J) <= MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1 Else Exit Do
+                    Loop
                     ' Keeps kk1 within 1 to NL. Nodes above the top layer still get layer 1.
                     kk1 = Min(kk1, NL)
 
@@ -247,10 +247,10 @@ Partial Module MOD_DeepCalculator
                 Next
                 kk1 = 1
                 For J = 0 To MyW.Nd
-                    If kk1 + 1 <= NL Then
+                    Do While kk1 + 1 <= NL
                         If MyW.EL(J) < MyB.MyLayers(kk1).EL And MyW.EL(J) >= MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1
-                        If MyW.EL(J) < MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1
-                    End If
+                        If MyW.EL(J) < MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1 Else Exit Do
+                    Loop
                     kk1 = Min(kk1, NL)
 
                     MyW.SpLI(J).SoilIndex(MyN) = MyB.MyLayers(kk1).LayerIndx
@@ -334,13 +334,13 @@ Partial Module MOD_DeepCalculator
                 'J partner spring
                 For J = 0 To MyW.Nd
                     'Check for New Layer
-                    If kk1 + 1 <= NL Then
+                    Do While kk1 + 1 <= NL
                         If MyW.EL(J) < MyB.MyLayers(kk1).EL And MyW.EL(J) > MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1
 
                         ' The walk assumes nodes run top-down and layer tops fall as the index
                         ' rises. With <=, a node on a boundary gives its J spring the layer below.
-                        If MyW.EL(J) <= MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1
-                    End If
+                        If MyW.EL(J) <= MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1 Else Exit Do
+                    Loop
                     kk1 = Min(kk1, NL)
 
 
@@ -365,10 +365,10 @@ Partial Module MOD_DeepCalculator
                 'I connects to J+1, the partner spring
                 kk1 = 1
                 For J = 0 To MyW.Nd
-                    If kk1 + 1 <= NL Then
+                    Do While kk1 + 1 <= NL
                         If MyW.EL(J) < MyB.MyLayers(kk1).EL And MyW.EL(J) >= MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1
-                        If MyW.EL(J) < MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1
-                    End If
+                        If MyW.EL(J) < MyB.MyLayers(kk1 + 1).EL Then kk1 = kk1 + 1 Else Exit Do
+                    Loop
                     kk1 = Min(kk1, NL)
 
                     MyW.SpRI(J).SoilIndex(MyN) = MyB.MyLayers(kk1).LayerIndx
