@@ -151,15 +151,15 @@ Partial Module MOD_DeepCalculator
             Case Is > 1
                 N = 1
                 For Nb = 0 To MyW.Nd
-                    If N + 1 <= NL Then
-                        ' Layers are taken from the top down and N moves down at most one layer
-                        ' per node, so nodes must run from top to bottom. For J springs the test
+                    Do While N + 1 <= NL
+                        ' Layers are taken from the top down and N only moves down, so nodes
+                        ' must run from top to bottom. For J springs the test
                         ' is inclusive, so a node exactly at the next layer's EL moves into that
                         ' layer.
                         If MyW.EL(Nb) < MyB.MyLayers(N).EL And MyW.EL(Nb) > MyB.MyLayers(N + 1).EL Then N = N
-                        If MyW.EL(Nb) <= MyB.MyLayers(N + 1).EL Then N = N + 1
+                        If MyW.EL(Nb) <= MyB.MyLayers(N + 1).EL Then N = N + 1 Else Exit Do
 
-                    End If
+                    Loop
 
                     ' Keeps N within the layer count once the last layer has been reached.
                     N = Math.Min(N, NL)
@@ -229,10 +229,10 @@ Partial Module MOD_DeepCalculator
                 N = 1
 
                 For Nb = 0 To MyW.Nd
-                    If N + 1 <= NL Then
+                    Do While N + 1 <= NL
                         If MyW.EL(Nb) < MyB.MyLayers(N).EL And MyW.EL(Nb) >= MyB.MyLayers(N + 1).EL Then N = N
-                        If MyW.EL(Nb) < MyB.MyLayers(N + 1).EL Then N = N + 1
-                    End If
+                        If MyW.EL(Nb) < MyB.MyLayers(N + 1).EL Then N = N + 1 Else Exit Do
+                    Loop
                     N = Math.Min(N, NL)
                     F_C = 1.0
                     F_Su = 1.0
@@ -394,13 +394,13 @@ Partial Module MOD_DeepCalculator
             Case Is > 1
                 N = 1
                 For Nb = 0 To MyW.Nd
-                    If N + 1 <= NL Then
+                    Do While N + 1 <= NL
 
 
                         If MyW.EL(Nb) < MyB.MyLayers(N).EL And MyW.EL(Nb) > MyB.MyLayers(N + 1).EL Then N = N
-                        If MyW.EL(Nb) <= MyB.MyLayers(N + 1).EL Then N = N + 1
+                        If MyW.EL(Nb) <= MyB.MyLayers(N + 1).EL Then N = N + 1 Else Exit Do
 
-                    End If
+                    Loop
                     N = Math.Min(N, NL)
                     F_C = 1.0
                     F_Su = 1.0
@@ -462,11 +462,11 @@ Partial Module MOD_DeepCalculator
                 N = 1
                 For Nb = 0 To MyW.Nd
 
-                    If N + 1 <= NL Then
+                    Do While N + 1 <= NL
 
                         If MyW.EL(Nb) < MyB.MyLayers(N).EL And MyW.EL(Nb) >= MyB.MyLayers(N + 1).EL Then N = N
-                        If MyW.EL(Nb) < MyB.MyLayers(N + 1).EL Then N = N + 1
-                    End If
+                        If MyW.EL(Nb) < MyB.MyLayers(N + 1).EL Then N = N + 1 Else Exit Do
+                    Loop
                     N = Math.Min(N, NL)
                     F_C = 1.0
                     F_Su = 1.0
