@@ -46,15 +46,15 @@ Partial Module MOD_DeepCalculator
                 'MOVE ON LAYERS===============================================================================================
                 iCurrentL = 1
                 For i = 0 To NWP
-                    ' The layer index moves down by at most one per node and is capped at ib.
+                    ' The layer index only moves down and is capped at ib.
                     ' Layers are numbered from 1.
                     If iCurrentL + 1 <= ib Then
                         If MyW.EL(i) < MyB.MyLayers(iCurrentL).EL And MyW.EL(i) > MyB.MyLayers(iCurrentL + 1).EL Then
                             iCurrentL = iCurrentL
                         End If
-                        If MyW.EL(i) <= MyB.MyLayers(iCurrentL + 1).EL Then
+                        Do While iCurrentL + 1 <= ib AndAlso MyW.EL(i) <= MyB.MyLayers(iCurrentL + 1).EL
                             iCurrentL = iCurrentL + 1
-                        End If
+                        Loop
                     End If
                     iCurrentL = Math.Min(iCurrentL, ib)
                     MyW.nPoissonJ(i) = MySoils(MyB.MyLayers(iCurrentL).LayerIndx).v
@@ -65,9 +65,9 @@ Partial Module MOD_DeepCalculator
                         If MyW.EL(i) < MyB.MyLayers(iCurrentL).EL And MyW.EL(i) >= MyB.MyLayers(iCurrentL + 1).EL Then
                             iCurrentL = iCurrentL
                         End If
-                        If MyW.EL(i) < MyB.MyLayers(iCurrentL + 1).EL Then
+                        Do While iCurrentL + 1 <= ib AndAlso MyW.EL(i) < MyB.MyLayers(iCurrentL + 1).EL
                             iCurrentL = iCurrentL + 1
-                        End If
+                        Loop
                     End If
                     iCurrentL = Math.Min(iCurrentL, ib)
                     MyW.nPoissonI(i) = MySoils(MyB.MyLayers(iCurrentL).LayerIndx).v
