@@ -131,14 +131,11 @@ Partial Module MOD_DeepCalculator
 
                 For i = 1 To MyW.SvTL.GetUpperBound(0)
 
-                    ' The layer index moves down at most one layer per node and never past
-                    ' Nlayers. If one node step crosses two layer tops, the second change is only
-                    ' picked up at the next node.
-                    If sl + 1 <= MyB.Nlayers Then
-                        If MyW.EL(i) < MyB.MyLayers(sl + 1).EL Then
-                            sl = sl + 1
-                        End If
-                    End If
+                    ' The layer index moves down past every layer top above the node and never
+                    ' past Nlayers.
+                    Do While sl + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(sl + 1).EL
+                        sl = sl + 1
+                    Loop
                     sl = Min(sl, MyB.Nlayers)
 
                     If MyW.EL(i) <= waterleftzone Then
@@ -203,11 +200,9 @@ Partial Module MOD_DeepCalculator
 
                 For i = 1 To MyW.Nd
                     MyW.SvTR(i, MyN) = 0.0#
-                    If sl + 1 <= MyB.Nlayers Then
-                        If MyW.EL(i) < MyB.MyLayers(sl + 1).EL Then
-                            sl = sl + 1
-                        End If
-                    End If
+                    Do While sl + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(sl + 1).EL
+                        sl = sl + 1
+                    Loop
                     sl = Min(sl, MyB.Nlayers)
                     If MyW.EL(i) <= waterrightzone Then
                         gam = MySoils(MyB.MyLayers(sl).LayerIndx).gt / Pconv
@@ -418,14 +413,12 @@ Partial Module MOD_DeepCalculator
             Case Is > 1
                 sl = 1
 
-                ' The layer index advances at most one layer per node and is clamped at Nlayers.
+                ' The layer index only moves down and is clamped at Nlayers.
                 For i = 1 To MyW.SvTL.GetUpperBound(0)
 
-                    If sl + 1 <= MyB.Nlayers Then
-                        If MyW.EL(i) < MyB.MyLayers(sl + 1).EL Then
-                            sl = sl + 1
-                        End If
-                    End If
+                    Do While sl + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(sl + 1).EL
+                        sl = sl + 1
+                    Loop
                     sl = Min(sl, MyB.Nlayers)
 
                     If MyW.EL(i) <= waterleftzone Then
