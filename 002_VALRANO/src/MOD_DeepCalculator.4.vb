@@ -98,8 +98,10 @@ Partial Module MOD_DeepCalculator
                 s = 1
                 For i = 1 To MyW.Nd()
                     MyW.SvTR(i, MyN) = 0
-                    ' Moves down at most one layer per node, so elevations must fall with i.
-                    If s + 1 <= MyB.Nlayers Then If MyW.EL(i) < MyB.MyLayers(s + 1).EL Then s = s + 1
+                    ' Only moves down, so elevations must fall with i.
+                    Do While s + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(s + 1).EL
+                        s = s + 1
+                    Loop
                     ' Keeps s within the layer count.
                     s = Math.Min(s, MyB.Nlayers)
 
