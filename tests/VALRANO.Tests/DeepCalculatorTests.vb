@@ -306,4 +306,29 @@ Public Class DeepCalculatorTests
         Assert.False(Double.IsNaN(CDbl(SP.Fx(0))))
     End Sub
 
+    ' Job: support reactions by the tributary-area method (Multi_DistributeF, DeepCalculator.59).
+    ' The wizard's section (ground at 100, dig to 88, water at 95) with two supports at 97 and one
+    ' at 93, entered top down and then bottom up: each support carries the same reaction in the
+    ' last stage either way, the two at 97 sharing their level's load equally.
+    <Fact>
+    Public Sub TributaryReactionsDoNotDependOnTheOrderOfTheSupports()
+        Dim Fx As New List(Of Double())
+        For Each BottomUp In {False, True}
+            Dim P3 = TestProjects.SandProject()
+            Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 97.0, 93.0}, 2.5, 6.0)
+            Dim DS As DesignSection = P3.DesignSections(0), nS As Integer = DS.GetNumberOfStages()
+            For n As Integer = 0 To nS - 1
+                DS.Staging(0).S(n).Multi_DistributeF = True
+            Next
+            If BottomUp Then DS.Supports.Reverse()
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Fx.Add(DS.Supports.OrderBy(Function(SP) -SP.Z).Select(Function(SP) CDbl(SP.Fx(nS - 1))).ToArray())
+        Next
+        Assert.Equal(Fx(0)(0), Fx(0)(1), 6)
+        For k As Integer = 0 To 2
+            Assert.True(Math.Abs(Fx(0)(k)) > 1.0)
+            Assert.Equal(Fx(0)(k), Fx(1)(k), 6)
+        Next
+    End Sub
+
 End Class
