@@ -221,6 +221,9 @@ mainRestart:
                 If EL_i_AtSp < MyW.Nd Then              '# If not at the bottom of the Wall, 
                     iSPbOTTOM = k
                     It = 1
+                Else
+                    iSPbOTTOM = k
+                    It = 1
                 End If
             Else
                 iSPbOTTOM = k
@@ -402,7 +405,7 @@ mainRestart:
                 ' counts.
                 DxT(0) += (ZZR(jj) + ZZL(jj + 1)) * inclinedSpanAxialWallLength * (MyW.EL(jj) - MyW.EL(jj + 1)) / 2 + ARM(jj)
             Next
-            DxT(0) += ARM(Sp_i(0))
+            If iSPbOTTOM = 0 And Not VirtualBaseBelowExcavationFound Then DxT(0) += ARM(Sp_i(0))
         Catch exN As Exception
             DxT(0) = 0
         End Try
