@@ -199,6 +199,9 @@ Loop_Dup:
                 If iiN < MyW.Nd Then
                     Fbn = NCount
                     FirstBotNode = 1
+                Else
+                    Fbn = NCount
+                    FirstBotNode = 1
                 End If
             Else
                 Fbn = NCount
