@@ -364,7 +364,7 @@ Rescan:
                 ' length, plus its line load. For example, 10 and 14 over 0.5 m give 6.
                 Vk1(0) = Vk1(0) + (MoveYtotal(I6) + MoveXtotal(I6 + 1)) * InclineFactor * (MyW.EL(I6) - MyW.EL(I6 + 1)) / 2 + MoveLine(I6)
             Next
-            Vk1(0) = Vk1(0) + MoveLine(FirstSupportNodeARRAY(0))
+            If Y0 = 0 And Not UnevenWall Then Vk1(0) = Vk1(0) + MoveLine(FirstSupportNodeARRAY(0))
         Catch ex As Exception
             Vk1(0) = 0
         End Try
@@ -374,7 +374,6 @@ Rescan:
                 For I6 = FirstSupportNodeARRAY(iLastSupportARRAY) To MyW.Nd - 1
                     Vk2(iLastSupportARRAY) = Vk2(iLastSupportARRAY) + (MoveYtotal(I6) + MoveXtotal(I6 + 1)) * InclineFactor * (MyW.EL(I6) - MyW.EL(I6 + 1)) / 2 + MoveLine(I6)
                 Next
-                Vk2(0) = Vk2(0) + MoveLine(FirstSupportNodeARRAY(iLastSupportARRAY))
             Catch ex As Exception
             End Try
         End If
@@ -547,9 +546,9 @@ Rescan:
 
             Place_CantDeflections(MyN, MyW, Dx, MoveAtotal, CantSlope, M, Xtotal, Xsolid, MoveXtotal, MoveYtotal, MoveLine, DS.ProjectInfo, MyWinst)
 
-            Reallign_DX(MyN, MyW, FirstSupportNodeARRAY(Y0), FirstSupportNodeARRAY(iLastSupportARRAY - 1), Dx, 0, 0, False, True, True)
+            If iLastSupportARRAY > 0 Then Reallign_DX(MyN, MyW, FirstSupportNodeARRAY(Y0), FirstSupportNodeARRAY(iLastSupportARRAY - 1), Dx, 0, 0, False, True, True)
 
-            If iLastSupportARRAY - 1 > 1 Then
+            If iLastSupportARRAY - 1 >= 1 Then
                 'subsequent fixed points
                 For I6 = iLastSupportARRAY - 1 To 1 Step -1
                     'let's try a check here.  that should keep the
