@@ -348,7 +348,7 @@ here1:
                 For i = 0 To Temp_El(0) - 1
                     M3p(0) = M3p(0) + (mEI(i) + mEA(i + 1)) * RSR * (MyW.EL(i) - MyW.EL(i + 1)) / 2 + Temp_Q(i)
                 Next i
-                M3p(0) = M3p(0) + Temp_Q(Temp_El(0))
+                If Slide_i = 0 And Not Fixed_at_Slide Then M3p(0) = M3p(0) + Temp_Q(Temp_El(0))
             Catch ex As Exception
                 M3p(0) = 0
             End Try
@@ -357,7 +357,6 @@ here1:
                     For i = Temp_El(xx) To MyW.Nd() - 1
                         M3n(xx) = M3n(xx) + (mEI(i) + mEA(i + 1)) * RSR * (MyW.EL(i) - MyW.EL(i + 1)) / 2 + Temp_Q(i)
                     Next i
-                    M3n(0) = M3n(0) + Temp_Q(Temp_El(xx))
                 Catch ex As Exception
 
                 End Try
