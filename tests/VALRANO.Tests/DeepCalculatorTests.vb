@@ -331,4 +331,26 @@ Public Class DeepCalculatorTests
         Next
     End Sub
 
+    ' Job: the support reactions of a wall with several supports (Blum beam analysis,
+    ' FEM_Solution_Fixed). Two tiebacks at the same level share that level's reaction; with the
+    ' supports listed from the bottom up, the tieback at 98 still takes the reaction at 98 and the
+    ' pair at 95 half each of the reaction at 95, as the same wall with one tieback at 95 gives.
+    <Fact>
+    Public Sub TiebacksSharingALevelSplitThatLevelsReaction()
+        Dim F As New List(Of Double())
+        For Each Els In {New List(Of Double) From {98.0, 95.0}, New List(Of Double) From {98.0, 95.0, 95.0}}
+            Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+            Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 80.0, Els, 2.5, 4.0)
+            Dim DS As DesignSection = P3.DesignSections(0)
+            DS.Supports.Sort(Function(a, b) a.Z.CompareTo(b.Z))
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Dim n As Integer = DS.GetNumberOfStages()
+            F.Add(DS.Supports.Select(Function(SP) CDbl(SP.Fx(n))).ToArray())
+        Next
+        Assert.True(F(0)(1) > 1.0 And F(0)(0) > 1.0)
+        Assert.Equal(F(0)(1), F(1)(2), 6)
+        Assert.Equal(F(0)(0) / 2, F(1)(0), 6)
+        Assert.Equal(F(0)(0) / 2, F(1)(1), 6)
+    End Sub
+
 End Class
