@@ -131,14 +131,11 @@ Partial Module MOD_DeepCalculator
 
                 For i = 1 To MyW.SvTL.GetUpperBound(0)
 
-                    ' The layer index moves down at most one layer per node and never past
-                    ' Nlayers. If one node step crosses two layer tops, the second change is only
-                    ' picked up at the next node.
-                    If sl + 1 <= MyB.Nlayers Then
-                        If MyW.EL(i) < MyB.MyLayers(sl + 1).EL Then
-                            sl = sl + 1
-                        End If
-                    End If
+                    ' The layer index moves down past every layer top above the node and never
+                    ' past Nlayers.
+                    Do While sl + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(sl + 1).EL
+                        sl = sl + 1
+                    Loop
                     sl = Min(sl, MyB.Nlayers)
 
                     If MyW.EL(i) <= waterleftzone Then
@@ -157,7 +154,7 @@ Partial Module MOD_DeepCalculator
         ' the water pressure, and every node below the surface gets the weight of the water
         ' column. For example, 2.0 of water with g 9.81 and Pconv 1 adds 19.62.
         If waterleftzone > MyST.SurfaceL(lsj).Y Then
-            For i = 1 To MyW.EL.GetUpperBound(0)
+            For i = 0 To MyW.EL.GetUpperBound(0)
                 If MyW.EL(i) <= waterleftzone Then
                     addstress = (waterleftzone - MyST.SurfaceL(lsj).Y) * MyGWT.g / Pconv
                     For j = i To MyW.Nd
@@ -203,11 +200,9 @@ Partial Module MOD_DeepCalculator
 
                 For i = 1 To MyW.Nd
                     MyW.SvTR(i, MyN) = 0.0#
-                    If sl + 1 <= MyB.Nlayers Then
-                        If MyW.EL(i) < MyB.MyLayers(sl + 1).EL Then
-                            sl = sl + 1
-                        End If
-                    End If
+                    Do While sl + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(sl + 1).EL
+                        sl = sl + 1
+                    Loop
                     sl = Min(sl, MyB.Nlayers)
                     If MyW.EL(i) <= waterrightzone Then
                         gam = MySoils(MyB.MyLayers(sl).LayerIndx).gt / Pconv
@@ -221,7 +216,7 @@ Partial Module MOD_DeepCalculator
         End Select
 
         ' This is the same ponded-water step for the right side. This search starts at node 0,
-        ' while the left one starts at node 1.
+        ' as the left one does.
         If waterrightzone > MyST.SurfaceR(rsj).Y Then
             For i = 0 To MyW.Nd
                 If MyW.EL(i) <= waterrightzone Then
@@ -418,14 +413,12 @@ Partial Module MOD_DeepCalculator
             Case Is > 1
                 sl = 1
 
-                ' The layer index advances at most one layer per node and is clamped at Nlayers.
+                ' The layer index only moves down and is clamped at Nlayers.
                 For i = 1 To MyW.SvTL.GetUpperBound(0)
 
-                    If sl + 1 <= MyB.Nlayers Then
-                        If MyW.EL(i) < MyB.MyLayers(sl + 1).EL Then
-                            sl = sl + 1
-                        End If
-                    End If
+                    Do While sl + 1 <= MyB.Nlayers AndAlso MyW.EL(i) < MyB.MyLayers(sl + 1).EL
+                        sl = sl + 1
+                    Loop
                     sl = Min(sl, MyB.Nlayers)
 
                     If MyW.EL(i) <= waterleftzone Then
@@ -445,7 +438,7 @@ Partial Module MOD_DeepCalculator
         ' Ponded water above the left surface is handled as in the two-sided routine: nodes in the
         ' water take the water pressure, and nodes below the surface take the water column weight.
         If waterleftzone > MyST.SurfaceL(lsj).Y Then
-            For i = 1 To MyW.EL.GetUpperBound(0)
+            For i = 0 To MyW.EL.GetUpperBound(0)
                 If MyW.EL(i) <= waterleftzone Then
                     addstress = (waterleftzone - MyST.SurfaceL(lsj).Y) * MyGWT.g / Pconv
                     For j = i To MyW.Nd

@@ -70,12 +70,12 @@ Partial Module MOD_DeepCalculator
 
 
                             MyW.SpRJ(j).SoilIndex(L) = MyB.MyLayers(cl).LayerIndx
-                            MyW.SpRJ(j).gT = MyW.SpLI(j).gT
-                            MyW.SpRJ(j).gD = MyW.SpLI(j).gD
-                            MyW.SpRJ(j).e50 = MyW.SpLI(j).e50
-                            MyW.SpRJ(j).k = MyW.SpLI(j).k
+                            MyW.SpRJ(j).gT(L) = MyW.SpLI(j).gT(L)
+                            MyW.SpRJ(j).gD(L) = MyW.SpLI(j).gD(L)
+                            MyW.SpRJ(j).e50(L) = MyW.SpLI(j).e50(L)
+                            MyW.SpRJ(j).k(L) = MyW.SpLI(j).k(L)
                             MyW.SpRJ(j).OCR(0) = MyB.MyLayers(cl).OCR
-                            MyW.SpRJ(j).Ko = MyW.SpLI(j).Ko
+                            MyW.SpRJ(j).Ko(L) = MyW.SpLI(j).Ko(L)
                             'CALC COEF OF LATERAL EARTH PRESSURE (K): 
 
 
@@ -88,7 +88,7 @@ Partial Module MOD_DeepCalculator
                             MyW.SpRI(j).e50(L) = MyW.SpLI(j).e50(L)
                             MyW.SpRI(j).k(L) = MyW.SpLI(j).k(L)
                             MyW.SpRI(j).OCR(0) = MyB.MyLayers(cl).OCR
-                            MyW.SpRI(j).Ko = MyW.SpLI(j).Ko
+                            MyW.SpRI(j).Ko(L) = MyW.SpLI(j).Ko(L)
 
                             'Calc Poisson's Ratios
                             MyW.nPoissonI(j) = MySoils(MyB.MyLayers(cl).LayerIndx).v
@@ -111,8 +111,7 @@ Partial Module MOD_DeepCalculator
                     End Try
 
                 ' Layer search for several layers. cl only ever moves down, so nodes must run from
-                ' top to bottom and boring layers must be ordered by falling elevation. cl moves
-                ' at most one layer per node.
+                ' top to bottom and boring layers must be ordered by falling elevation.
                 Case Is > 1   '      Layer Number is greater than 1 (fairly normal)
 
                     ' Must restart at the top layer for each stage, because the previous stage
@@ -123,12 +122,12 @@ Partial Module MOD_DeepCalculator
                         '  Assign it to current layer
                         'if node el just at the boring el of the next layer assign it to the NEXT layer
                         'We run this cycle twice to ensure every nide gets assigned to a bori9ng layer
-                        If cl + 1 <= iBoring Then
+                        Do While cl + 1 <= iBoring
                             If MyW.EL(j) < MyB.MyLayers(cl).EL And MyW.EL(j) > MyB.MyLayers(cl + 1).EL Then cl = cl
                             ' For J springs, a node exactly at the top of the next layer already
                             ' belongs to that next layer.
-                            If MyW.EL(j) <= MyB.MyLayers(cl + 1).EL Then cl = cl + 1
-                        End If
+                            If MyW.EL(j) <= MyB.MyLayers(cl + 1).EL Then cl = cl + 1 Else Exit Do
+                        Loop
                         ' Keeps cl within the boring when the last layer has been reached.
                         cl = Math.Min(cl, iBoring)
 
@@ -180,10 +179,10 @@ Partial Module MOD_DeepCalculator
                         '  Assign it to current layer
                         'if node el just at the boring el of the next layer assign it to the NEXT layer
                         'We run this cycle twice to ensure every nide gets assigned to a boring layer
-                        If cl + 1 <= iBoring Then
+                        Do While cl + 1 <= iBoring
                             If MyW.EL(j) < MyB.MyLayers(cl).EL And MyW.EL(j) >= MyB.MyLayers(cl + 1).EL Then cl = cl
-                            If MyW.EL(j) < MyB.MyLayers(cl + 1).EL Then cl = cl + 1
-                        End If
+                            If MyW.EL(j) < MyB.MyLayers(cl + 1).EL Then cl = cl + 1 Else Exit Do
+                        Loop
 
                         cl = Math.Min(cl, iBoring)
 

@@ -190,4 +190,167 @@ Public Class DeepCalculatorTests
         Assert.Equal(SI.Ixx, Back.Ixx, 9)
     End Sub
 
+    ' Job: surcharges on the wall in the analysis (DeepCalculator.CalculateALLnew). Two loads on
+    ' the wall of the section dug to 96: the first reaches from 100 down to 30, below the toe of the
+    ' wall (40), and finds no node there; the second pushes 10 kPa on the wall from 98 to 96. The
+    ' second one is on the wall whatever the first: 10 kPa at 97.
+    <Fact>
+    Public Sub WallSurchargeAfterOneBelowTheWallToeIsStillApplied()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19})
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 1, False)
+        Dim X As Double = DS.Staging(0).MyWall.X, One As Integer = 1
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewWallSurcharge(DS, One, X, 100.0, X, 30.0, 0.0, 5.0, 0)
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewWallSurcharge(DS, One, X, 98.0, X, 96.0, 0.0, 10.0, 0)
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 97.0) < 0.001)
+        Assert.Equal(10.0, R.QpresI(i, 1), 3)
+    End Sub
+
+    ' Job: the Schnabel (1982) apparent pressures of the analysis (Drive_PressureMethod 16) in an
+    ' SI project: the sand dug 4 m, the diagram's plateau between its 20 percent triangles is
+    ' 25 H psf with H in feet, 25 x 0.04788 kPa / 0.3048 m = 3.927 kPa per metre of height, so
+    ' 15.709 kPa at H = 4 on the driving (left) side.
+    <Fact>
+    Public Sub SchnabelApparentPressureIsTwentyFiveHpsfInSIUnits()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        DS.AddStage(P3)
+        For n As Integer = 1 To 2
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (2 * n)), P3.DesignSections, 0, n, False)
+        Next
+        For n As Integer = 0 To 2
+            DS.Staging(0).S(n).Drive_PressureMethod = 16
+        Next
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Enumerable.Range(0, R.Nd + 1).First(Function(j) Math.Abs(R.EL(j) - 98.2) < 0.001)
+        Dim q As Double = 25 * 0.04788026 / 0.3048 * 4
+        Assert.Equal(q, CDbl(R.SpLI(i).R(2)), 0.01)
+        Assert.Equal(q, CDbl(R.SpLJ(i).R(2)), 0.01)
+    End Sub
+
+    ' Job: a horizontal line load on the wall in the free earth cantilever (Place_LineLoadQ): 10
+    ' kN/m at El. 98.8, which is a wall node, on the sand dug 4 m to El. 96 adds its moment
+    ' 10 x 2.8 = 28 kN-m/m at the excavation level, once.
+    <Fact>
+    Public Sub WallLineLoadOnANodeActsOnce()
+        Dim Mexc(1) As Double
+        For k As Integer = 0 To 1
+            Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+            Dim DS As DesignSection = P3.DesignSections(0)
+            DS.AddStage(P3)
+            DS.AddStage(P3)
+            For n As Integer = 1 To 2
+                MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right " & (2 * n)), P3.DesignSections, 0, n, False)
+            Next
+            If k = 1 Then DS.AddNewWallLineLoad(DS.Staging(0).Wres.x, 98.8, 0, 10.0, 2)
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Dim R = DS.Staging(0).Wres
+            Assert.Equal(96.0, R.EL(R.iExc(2)), 6)
+            Assert.Contains(98.8, Enumerable.Range(0, R.Nd + 1).Select(Function(j) Math.Round(R.EL(j), 6)))
+            Mexc(k) = R.M(R.iExc(2), 2)
+        Next
+        Assert.Equal(28.0, Mexc(1) - Mexc(0), 3)
+    End Sub
+
+    ' A soil change of the active pressure (VAR 5: Ka set to 0.5 on the driving side, stage 0) on
+    ' the sand dug 4 m reaches the free-earth cantilever: Kp = tan^2(61) = 3.2546, y = 4 sqrt(Ka) /
+    ' (sqrt(Kp) - sqrt(Ka)) = 2.5785, Mmax = 19 (Ka (4 + y)^3 - Kp y^3) / 6 = 274.1 kN-m/m, against
+    ' 129.8 with the sand's own Ka 0.3073.
+    <Fact>
+    Public Sub ActivePressureSoilChangeReachesTheWallMoment()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+        DS.Soil_Changes.Add(New MOD_PARATIE.SOIL_CHANGE With {.Soil_Index = 1, .VAL = 0.5, .VAR = 5, .nACT = 0, .nFIN = 0, .Type = -1})
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        Dim Ka As Double = 0.5, Kp As Double = Math.Tan(61 * Math.PI / 180) ^ 2, H As Double = 4, g As Double = 19
+        Dim y As Double = H * Math.Sqrt(Ka) / (Math.Sqrt(Kp) - Math.Sqrt(Ka))
+        Dim Mmax As Double = g * (Ka * (H + y) ^ 3 - Kp * y ^ 3) / 6
+        Assert.Equal(Mmax, Enumerable.Range(0, R.Nd + 1).Max(Function(i) Math.Abs(R.M(i, 0))), Mmax * 0.01)
+    End Sub
+
+    ' Job: the analysis of a gravity wall with one support (FEM_Solution_Fixed_RT_wall), behind the
+    ' licence flag of gravity walls. The block of TestProjects (4 high, its stem the full height, so
+    ' the stem point is the wall's top node) dug 3 in front, with a strut added by text command at
+    ' the top, 100: the support sits on the stem point, and the stage is analysed to its end.
+    <Fact>
+    Public Sub GravityWallWithAStrutOnItsStemPointIsAnalysed()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("add strut at elevation 100"), P3.DesignSections, 0, 0, False)
+        Dim SP As MOD_Supports.Support = DS.Supports.Single
+        Assert.True(SP.IsActive(0))
+        Assert.Equal(100.0, SP.Z, 6)
+        Dim Log As New TextBox With {.Multiline = True}
+        ModMain.Enable_RT_Wall = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            ModMain.Enable_RT_Wall = False
+        End Try
+        Assert.Equal(0, DS.Staging(0).Wres.RT_Istem)
+        Assert.False(Double.IsNaN(CDbl(SP.Fx(0))))
+    End Sub
+
+    ' Job: support reactions by the tributary-area method (Multi_DistributeF, DeepCalculator.59).
+    ' The wizard's section (ground at 100, dig to 88, water at 95) with two supports at 97 and one
+    ' at 93, entered top down and then bottom up: each support carries the same reaction in the
+    ' last stage either way, the two at 97 sharing their level's load equally.
+    <Fact>
+    Public Sub TributaryReactionsDoNotDependOnTheOrderOfTheSupports()
+        Dim Fx As New List(Of Double())
+        For Each BottomUp In {False, True}
+            Dim P3 = TestProjects.SandProject()
+            Dim Wiz As New FRM_Wizard(0, 100.0, 88.0, 95.0, New List(Of Double) From {97.0, 97.0, 93.0}, 2.5, 6.0)
+            Dim DS As DesignSection = P3.DesignSections(0), nS As Integer = DS.GetNumberOfStages()
+            For n As Integer = 0 To nS - 1
+                DS.Staging(0).S(n).Multi_DistributeF = True
+            Next
+            If BottomUp Then DS.Supports.Reverse()
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Fx.Add(DS.Supports.OrderBy(Function(SP) -SP.Z).Select(Function(SP) CDbl(SP.Fx(nS - 1))).ToArray())
+        Next
+        Assert.Equal(Fx(0)(0), Fx(0)(1), 6)
+        For k As Integer = 0 To 2
+            Assert.True(Math.Abs(Fx(0)(k)) > 1.0)
+            Assert.Equal(Fx(0)(k), Fx(1)(k), 6)
+        Next
+    End Sub
+
+    ' Job: the support reactions of a wall with several supports (Blum beam analysis,
+    ' FEM_Solution_Fixed). Two tiebacks at the same level share that level's reaction; with the
+    ' supports listed from the bottom up, the tieback at 98 still takes the reaction at 98 and the
+    ' pair at 95 half each of the reaction at 95, as the same wall with one tieback at 95 gives.
+    <Fact>
+    Public Sub TiebacksSharingALevelSplitThatLevelsReaction()
+        Dim F As New List(Of Double())
+        For Each Els In {New List(Of Double) From {98.0, 95.0}, New List(Of Double) From {98.0, 95.0, 95.0}}
+            Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+            Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 80.0, Els, 2.5, 4.0)
+            Dim DS As DesignSection = P3.DesignSections(0)
+            DS.Supports.Sort(Function(a, b) a.Z.CompareTo(b.Z))
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Dim n As Integer = DS.GetNumberOfStages()
+            F.Add(DS.Supports.Select(Function(SP) CDbl(SP.Fx(n))).ToArray())
+        Next
+        Assert.True(F(0)(1) > 1.0 And F(0)(0) > 1.0)
+        Assert.Equal(F(0)(1), F(1)(2), 6)
+        Assert.Equal(F(0)(0) / 2, F(1)(0), 6)
+        Assert.Equal(F(0)(0) / 2, F(1)(1), 6)
+    End Sub
+
 End Class
