@@ -609,8 +609,6 @@ Module MOD_DrawHelicalPileResults
                     MySP.drawdimensionsNH(g, NonHelicalSections, StageCur, MyXo, MyYo, MyG, MyI, ShowTransparentB, ShowTransparentLevel, ShowStressCheckB, ResultOptionB, MyFont)
                 End If
 
-                MySP.DrawDimensions(g, HelicalAnchors(MySP.Index), StageCur, MyXo, MyYo, MyG, MyI, ShowTransparentB, ShowTransparentLevel, ShowStressCheckB, ResultOptionB, MyFont)
-
             End If
 
         End Sub
@@ -665,7 +663,8 @@ Module MOD_DrawHelicalPileResults
         Public Shared Sub DrawDepthCapGraph(ByRef MyN As Integer, ByRef g As System.Drawing.Graphics, ByVal MyInfo As ProjectInformation, ByRef SCLy As Double, ByRef Ymax As Double, ByRef Xo As Integer, ByRef Yo As Integer, ByRef MyFontTitle As Font, ByRef MyFont As Font, ByRef MyWidth As Integer, ByRef MyGS As GraphSetting,
                              ByRef DS As DesignSection, ByRef HP As Helical_Pile, ByRef RES As HelicalPileResults)
 
-            ' Any run-time error jumps to L0, where the constant load lines are still attempted. A
+            ' Any run-time error jumps to L0, where the constant load lines are still attempted once the
+            ' depth array is set. A
             ' further error after that jump is not caught here and passes to the caller. Without
             ' an error the code falls through to L0.
             On Error GoTo L0
@@ -847,8 +846,9 @@ Module MOD_DrawHelicalPileResults
 
 
 ' L0 is reached both normally and from the error handler. The lines below read ZadjustX and
-' Xstart, which are set above.
+' Xstart, which are set above; nothing is drawn here if ZadjustX was never set.
 L0:
+            If ZadjustX Is Nothing Then Exit Sub
             'draw Fx horizontal force as line
             '--------------------------------
             Dim YDx(1), XDx(1) As Double
@@ -1496,6 +1496,7 @@ L0:
             '-----------------------------------------------------------------------------------------
 
 L0:
+            If newPen IsNot Nothing Then newPen.Dispose()
         End Sub
 
         Public Shared Sub Draw_PileCap_Moment(ByRef g As System.Drawing.Graphics, ByVal MyN As Integer, ByRef W As StressPoint, ByVal MyG As GraphSetting, ByVal SCLDraw As Double, ByVal Xo As Double, ByVal Yo As Double, ByRef MyFillBrush As SolidBrush, ByRef Offset As Double, ByRef Hspace As Double, ByRef MyI As ProjectInformation)
@@ -1526,6 +1527,7 @@ L0:
             '-----------------------------------------------------------------------------------------
 
 L0:
+            If newPen IsNot Nothing Then newPen.Dispose()
         End Sub
 
 
@@ -1567,6 +1569,7 @@ L0:
             End If
 
 L0:
+            If newPen IsNot Nothing Then newPen.Dispose()
         End Sub
 
         Public Shared Sub Draw_Pile_LateralSoilReactions(ByRef g As System.Drawing.Graphics, ByVal MyN As Integer, ByRef W As StressPoint, ByVal MyG As GraphSetting, ByVal SCLDraw As Double, ByVal Xo As Double, ByVal Yo As Double, ByRef MyFillBrush As SolidBrush, ByRef Offset As Double, ByRef MyI As ProjectInformation)
@@ -1609,6 +1612,7 @@ L0:
 
 
                 Draw_Along_Points(g, W, MyG, SCLDraw, Xo, Yo, System.Drawing.Brushes.Orange, newPen, Offset, TempsngArray1, TempsngArray2, MyI.RoundF, MyI.UnitF, False, True)
+                newPen.Dispose()
             End If
 
             ' Paxial is VALI and PaxialBot is VALJ, so a change between them at a point draws as a
@@ -1759,6 +1763,10 @@ L0:
             Catch exc As Exception
 
             End Try
+            myPath1.Dispose()
+            BlackBrush.Dispose()
+            MyBrush.Dispose()
+            MyFont.Dispose()
 
             'show max and min if requested
             If Show_MinMaxB = True Then
@@ -1844,6 +1852,10 @@ L0:
 
             Catch exc As Exception
             End Try
+            myPath1.Dispose()
+            BlackBrush.Dispose()
+            MyBrush.Dispose()
+            MyFont.Dispose()
 
             'show max and min if requested
             If Show_MinMaxB = True Then
@@ -2015,6 +2027,7 @@ L0:
                 End If
 
             Next
+            myPenDraw.Dispose()
 
         End Sub
 
