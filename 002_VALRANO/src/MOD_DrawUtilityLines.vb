@@ -38,6 +38,7 @@ Module MOD_DrawUtilityLines
                     Dim NewColor As Color = GetTransparentColor(transp, i.MyColor)
                     Dim NewBrush As SolidBrush = New SolidBrush(NewColor)
                     DrawUtilityLinePlan(g, i, MyG, xo, yo, NewBrush, MyN)
+                    NewBrush.Dispose()
                 Next
             End If
 
@@ -63,6 +64,7 @@ Module MOD_DrawUtilityLines
             Dim myP4(3) As Point
             ' The stored path is reset on every draw, so it holds only the outlines drawn this
             ' time.
+            If U.MyDP.GRP IsNot Nothing Then U.MyDP.GRP.Dispose()
             U.MyDP.GRP = New Drawing2D.GraphicsPath
             Dim myPlinksec As New Pen(Color.Yellow, 10)
             For k = 0 To U.Items.Count - 2
@@ -131,11 +133,15 @@ Module MOD_DrawUtilityLines
                             ' Passing False keeps each outline a separate figure instead of
                             ' joining it to the previous one.
                             U.MyDP.GRP.AddPath(GRP, False)
+                            GRP.Dispose()
                         End If
 
                     Next
                 End If
             Next
+            myP.Dispose()
+            myPnoActive.Dispose()
+            myPlinksec.Dispose()
 
         End Sub
 
@@ -148,8 +154,8 @@ Module MOD_DrawUtilityLines
             Dim myPnoActive As Pen = New Pen(Color.Black)
             myPnoActive.DashStyle = Drawing.Drawing2D.DashStyle.Dash
             ' An empty or missing list leaves the stored section paths untouched.
-            If L Is Nothing Then Exit Sub
-            If L.Count = 0 Then Exit Sub
+            If L Is Nothing Then myP.Dispose() : myPnoActive.Dispose() : Exit Sub
+            If L.Count = 0 Then myP.Dispose() : myPnoActive.Dispose() : Exit Sub
             Dim x1 As Double = XposStart
             Dim myP4(3) As Point
             Dim scaleMax As Double = 3
@@ -165,6 +171,7 @@ Module MOD_DrawUtilityLines
                 ' segments is added to the chainage. Example: XposStart 10 and NodeStart 5 away
                 ' from the first point give x1 = 15; points 3 then 4 apart give mydist 15, 18, 22.
                 mydist.Add(x1 + Mod_Math.Node_DistancePlan(n0, i.Items(0).N1))
+                If i.MyDPsection.GRP IsNot Nothing Then i.MyDPsection.GRP.Dispose()
                 i.MyDPsection.GRP = New Drawing2D.GraphicsPath
                 For k = 1 To i.Items.Count - 1
                     myd = Mod_Math.Node_DistancePlan(i.Items(k - 1).N1, i.Items(k).N1)
@@ -218,6 +225,7 @@ Module MOD_DrawUtilityLines
 
                             ' Passing False keeps each outline a separate figure.
                             i.MyDPsection.GRP.AddPath(GRP, False)
+                            GRP.Dispose()
                         End If
                     Next
                 Next
@@ -225,6 +233,8 @@ Module MOD_DrawUtilityLines
                 n0 = i.Items(i.Items.Count - 1).N1.clone
                 x1 = mydist(mydist.Count - 1)
             Next
+            myP.Dispose()
+            myPnoActive.Dispose()
 
 
         End Sub
