@@ -143,7 +143,7 @@ Module MOD_ExtrudedStructure
                 Dim IsDuplicate() As Integer = MarkDuplicateTriangles(Triangles)
                 Dim lstTr As New List(Of MeshTriangle)
                 For k = 0 To Triangles.Count - 1
-                    If IsDuplicate(k) <= 0 Then lstTr.Add(Triangles(k))
+                    If IsDuplicate(k) < 0 OrElse (IsDuplicate(k) = 0 AndAlso Not (k > 0 AndAlso IsDuplicate(0) = -1 AndAlso SameTriangleNodes(Triangles(0), Triangles(k)))) Then lstTr.Add(Triangles(k))
                 Next
                 Triangles = lstTr
 
@@ -243,16 +243,17 @@ Module MOD_ExtrudedStructure
                     nd.Z = words(2)
                     R.Add(nd)
                 Loop
-                ' With UnitSystem 1, elevations are divided by 0.3048, which turns metres into
-                ' feet. Example: 30.48 becomes 100. The conversion is skipped if reading failed.
-                If MyI.UnitSystem = 1 Then
-                    For ik = 0 To R.Count - 1
-                        SetNodeZ(R(ik), R(ik).Z / 0.3048)
-                    Next
-                End If
             Catch ex As Exception
 
             End Try
+            ' With UnitSystem 1, elevations are divided by 0.3048, which turns metres into
+            ' feet. Example: 30.48 becomes 100. The conversion also applies to the vertices read
+            ' before a failed line.
+            If MyI.UnitSystem = 1 Then
+                For ik = 0 To R.Count - 1
+                    SetNodeZ(R(ik), R(ik).Z / 0.3048)
+                Next
+            End If
             ' BaseEL and TopEL come from the lowest and highest vertex. An empty file leaves them
             ' unchanged.
             If R.Count > 0 Then
@@ -292,7 +293,7 @@ Module MOD_ExtrudedStructure
         ''' <summary>
         ''' Picks the basement depth for the first height band containing TopEL − BaseEL. Example:
         ''' height 60 gives 10, and height 15 gives 0. Heights above the last band use the last
-        ''' value. With UnitSystem &gt; 1 both columns are multiplied by 3.2808, the feet-per-metre
+        ''' value. With UnitSystem &gt; 1 both columns are divided by 3.2808, the feet-per-metre
         ''' factor.
         ''' </summary>
         Public Function SuggestedBasementHeight(ByRef MyI As MODprojectInfo.ProjectInformation) As Double
@@ -308,8 +309,8 @@ Module MOD_ExtrudedStructure
             HBasement(3) = 35.0
             If MyI.UnitSystem > 1 Then
                 For k = 0 To HBuilding.GetUpperBound(0)
-                    HBuilding(k) *= 3.280839895013123
-                    HBasement(k) *= 3.280839895013123
+                    HBuilding(k) /= 3.280839895013123
+                    HBasement(k) /= 3.280839895013123
                 Next
             End If
             Dim H As Double = Me.TopEL - Me.BaseEL
@@ -335,8 +336,8 @@ Module MOD_ExtrudedStructure
             TS(3) = 5.0
             If MyI.UnitSystem > 1 Then
                 For k = 0 To Hbuilding.GetUpperBound(0)
-                    Hbuilding(k) *= 3.280839895013123
-                    TS(k) *= 3.280839895013123
+                    Hbuilding(k) /= 3.280839895013123
+                    TS(k) /= 3.280839895013123
                     TS(k) = Math.Round(TS(k), 1)
                 Next
             End If
@@ -363,7 +364,7 @@ Module MOD_ExtrudedStructure
         End Function
         Public Shared Sub SaveXMLlist(ByRef w As XmlWriter, ByRef L As List(Of ExtrudedStructure), ByRef GENNAME As String)
             w.WriteStartElement(GENNAME)
-            w.WriteStartAttribute("ID", GENNAME)
+            w.WriteAttributeString("ID", GENNAME)
             Dim N As Integer = -1
             For Each MyBuilding As MOD_ExtrudedStructure.ExtrudedStructure In L
                 N = N + 1
@@ -397,7 +398,7 @@ Module MOD_ExtrudedStructure
         End Sub
         Public Sub SaveToXML(ByRef w As XmlWriter, ByRef ID As String)
             w.WriteStartElement("ExtrudedStructure")
-            w.WriteStartAttribute("ID", ID)
+            w.WriteAttributeString("ID", ID)
             w.WriteElementString("Name", Me.Name)
             w.WriteElementString("GoogleID", Me.GoogleID)
             w.WriteElementString("BaseEL", Me.BaseEL)
@@ -588,6 +589,7 @@ Module MOD_ExtrudedStructure
                 t.Color3 = MT.Color3
                 ' Add additional properties to sDtmTriangleL
                 t.id = triangleId
+                triangleId += 1
                 t.Type = MT.TYPE
                 t.Normal = N
                 mesh.triangleList.Add(t)
@@ -1011,6 +1013,8 @@ JPOINT:
                                         R.Add(WL(k))
                                     ElseIf Math.Abs(THmax - Math.PI - THmin) <= P Then
                                         R.Add(WL(k))
+                                    ElseIf THmax - THmin >= 2 * Math.PI - P Then
+                                        R.Add(WL(k))
                                     End If
                                 End If
                             End If
@@ -1189,6 +1193,13 @@ JPOINT:
                 If w = -1 Then nDup = nDup + 1
             Next
             Return ii
+        End Function
+        Private Shared Function SameTriangleNodes(ByRef a As MeshTriangle, ByRef b As MeshTriangle) As Boolean
+            Dim x() As Integer = {a.N1, a.N2, a.N3}
+            Dim y() As Integer = {b.N1, b.N2, b.N3}
+            Array.Sort(x)
+            Array.Sort(y)
+            Return x(0) = y(0) And x(1) = y(1) And x(2) = y(2)
         End Function
         Public Function CloneTriangle(ByRef t As MeshTriangle) As MeshTriangle
             Dim R As New MeshTriangle
@@ -1593,7 +1604,7 @@ JPOINT:
             ' The per-stage load lists are sized before any structure adds to them.
             Extrudedloads.redimStgs(DS.GetNumberOfStages)
             For Each EXT1 As MOD_ExtrudedStructure.ExtrudedStructure In EXT
-                If EXT1.IntersectsWithCrossSection(Xint, Yint, THETAdeg, DS.ProjectInfo.Left, DS.ProjectInfo.Right) Then
+                If EXT1.IntersectsWithCrossSection(Xint, Yint, Mod_Math.RAD(THETAdeg), DS.ProjectInfo.Left, DS.ProjectInfo.Right) Then
                     EXT1.FEM_PLace_2D_Loads_AllStages(DS, Extrudedloads)
                 End If
             Next
@@ -1760,7 +1771,7 @@ JPOINT:
             If DS.UseRightWall Then
                 GetExtXcoord = AveLocation.X
                 Dim Ydum As Double = AveLocation.Y
-                If DS.AngleFromY = 0 Then
+                If DS.AngleFromY <> 0 Then
                     Rotate_Coordinates(GetExtXcoord, Ydum, DS.Staging(0).MyWall.X, DS.Staging(0).MyWall.Y, -RAD(DS.AngleFromY))
                 End If
                 If GetExtXcoord < DS.Staging(0).MyWall.X Then
@@ -1778,7 +1789,7 @@ JPOINT:
             Dim GetExtXcoord As Double
             GetExtXcoord = AveLocation.X
             Dim Ydum As Double = AveLocation.Y
-            If DS.AngleFromY = 0 Then
+            If DS.AngleFromY <> 0 Then
                 Rotate_Coordinates(GetExtXcoord, Ydum, DS.Staging(0).MyWall.X, DS.Staging(0).MyWall.Y, -RAD(DS.AngleFromY))
             End If
             If GetExtXcoord <= MyW.X Then WallSide = -1
@@ -1889,6 +1900,9 @@ JPOINT:
             gWall *= u.g
             TopEL *= u.L
             Tslab *= u.L
+            Hfloor *= u.L
+            tWall *= u.L
+            Radius *= u.L
             If DoRound Then
                 BaseEL = Math.Round(BaseEL, u.rL)
                 BasementH = Math.Round(BasementH, u.rL)
@@ -2133,7 +2147,7 @@ JPOINT:
             'seort descending
             If L.Count > 1 Then
                 For k = 0 To L.Count - 2
-                    For k2 = 0 To L.Count - 1
+                    For k2 = k + 1 To L.Count - 1
                         If C(k) < C(k2) Then
                             SwapValues(C(k), C(k2))
                             SwapValues(R(k), R(k2))
@@ -2485,7 +2499,7 @@ JPOINT:
         End Sub
         Public Shared Sub WriteListToXML(ByRef w As XmlWriter, ByRef L As List(Of ExtrudedWall), Optional ByRef GENNAME As String = "ExtrudedWalls")
             w.WriteStartElement(GENNAME)
-            w.WriteStartAttribute("ID", GENNAME)
+            w.WriteAttributeString("ID", GENNAME)
             Dim N As Integer = -1
             For Each MyBuilding As MOD_ExtrudedStructure.ExtrudedWall In L
                 N = N + 1
@@ -2507,7 +2521,7 @@ JPOINT:
         End Sub
         Public Sub WriteToXML(ByRef w As XmlWriter, ByRef ID As String)
             w.WriteStartElement("ExtrudedWall")
-            w.WriteStartAttribute("ID", ID)
+            w.WriteAttributeString("ID", ID)
             w.WriteElementString("Name", Me.Name)
             w.WriteElementString("BaseEL", Me.BaseEL)
             w.WriteElementString("TopEL", Me.TopEL)
@@ -2689,7 +2703,7 @@ JPOINT:
             If DS.UseRightWall Then
                 GetExtXcoord = Me.Foot.x
                 Dim Ydum As Double = Me.Foot.y
-                If DS.AngleFromY = 0 Then
+                If DS.AngleFromY <> 0 Then
                     Rotate_Coordinates(GetExtXcoord, Ydum, DS.Staging(0).MyWall.X, DS.Staging(0).MyWall.Y, -RAD(DS.AngleFromY))
                 End If
                 If GetExtXcoord < DS.Staging(0).MyWall.X Then
@@ -2710,7 +2724,7 @@ JPOINT:
             Dim GetExtXcoord As Double  'x midwall of structure
             GetExtXcoord = Me.Foot.x
             Dim Ydum As Double = Me.Foot.y
-            If DS.AngleFromY = 0 Then
+            If DS.AngleFromY <> 0 Then
                 Rotate_Coordinates(GetExtXcoord, Ydum, DS.Staging(0).MyWall.X, DS.Staging(0).MyWall.Y, -RAD(DS.AngleFromY))
             End If
             If GetExtXcoord <= MyW.X Then WallSide = -1
