@@ -324,6 +324,8 @@ Module MOD_Geogrids
             If DoRound Then
                 S.R.D = Math.Round(S.R.D, U.rD)
                 S.St = Math.Round(S.St, U.rD)
+                S.b = Math.Round(S.b, U.rD)
+                S.Ec = Math.Round(S.Ec, U.rD)
                 S.Ac = Math.Round(S.Ac, U.rA)
                 S.Anet = Math.Round(S.Anet, U.rA)
                 S.E = Math.Round(S.E, U.rE)
