@@ -242,9 +242,10 @@ Module MOD_GermanEAB
             ' before.
             If iFirstSupportToMeasure < 0 Then Exit Sub
 
-            ' The result is always the last entry of LSUP, for both 3 and 4 supports.
+            ' For four supports this is the second-to-last entry of LSUP. For three it is the last
+            ' entry.
             Dim i_sp_t As Integer = LSUP.Count - 1
-            If LSUP.Count = 4 Then i_sp_t = 3
+            If LSUP.Count = 4 Then i_sp_t = 2
             Dim Z_LOW_SP As Double = DS.Supports(LSUP(i_sp_t)).Z
             Dim i_SP_TB As Integer = Find_iAtEL(MyW, DS.Supports(iFirstSupportToMeasure).Z)
             Dim i_sp_2 As Integer = Find_iAtEL(MyW, Z_LOW_SP)
@@ -629,10 +630,10 @@ Module MOD_GermanEAB
                 Next i
                 MyW.SpLI(i2).R(MyN) *= LF
             Else
-                MyW.SpLJ(i1).R(MyN) *= LF
+                MyW.SpRJ(i1).R(MyN) *= LF
                 For i = i1 + 1 To i2 - 1
                     MyW.SpRI(i).R(MyN) *= LF
-                    MyW.SpLJ(i).R(MyN) *= LF
+                    MyW.SpRJ(i).R(MyN) *= LF
                 Next i
                 MyW.SpRI(i2).R(MyN) *= LF
             End If
