@@ -2,11 +2,11 @@ Module MOD_HSsmall
     Public Class HSsmall_Calculator
 
         ''' <summary>
-        ''' Shear modulus drops with strain as Go/(1 + 0.375*gStrain/g70), then E = 2G(1+v). At
-        ''' gStrain = g70, G = Go/1.375. Strain and g70 must be in the same units.
+        ''' Shear modulus drops with strain as Go/(1 + 0.385*gStrain/g70), then E = 2G(1+v). At
+        ''' gStrain = g70, G = Go/1.385. Strain and g70 must be in the same units.
         ''' </summary>
         Public Function HSsmall_EatShearStrain(ByRef gStrain As Double, ByRef S As MODsoils.Soil) As Double
-            Dim Ge As Double = S.Go / (1.0# + 0.375 * gStrain / S.g70)
+            Dim Ge As Double = S.Go / (1.0# + 0.385 * gStrain / S.g70)
             HSsmall_EatShearStrain = 2.0# * Ge * (1.0# + S.v)
         End Function
 
