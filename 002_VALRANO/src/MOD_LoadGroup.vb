@@ -496,6 +496,7 @@ Done:
                 DrawLeader(g, xx, zz, RES * Scale, ANG, LeadL, 0, RES & " " & MyI.UnitF, P, MyFont)
             Else
                 ANG = FindAnglefromX(0, TotalLoadZcomp(MyStage), 0, 0)
+                RES = Math.Round(Math.Abs(TotalLoadZcomp(MyStage)), 3)
                 DrawLeader(g, xx, zz, RES * Scale, ANG, LeadL, 0, RES & " " & MyI.UnitF, P, MyFont)
                 ANG = 0
                 If TotalLoadXmax(MyStage) <> 0 Or TotalLoadXmin(MyStage) <> 0 Then
@@ -513,6 +514,8 @@ Done:
             End If
 
             DrawMark(g, xx, zz, MyDS)
+            P.Dispose()
+            B.Dispose()
         End Sub
 
         'if is helical then we need to draw differently
@@ -1151,6 +1154,8 @@ Done:
             ' The label is the rounded resultant without units.
             DrawLeader(g, xx, zz, RES * Scale, ANG, LeadL, 0, RES, P, MyFont)
             DrawMark(g, xx, zz, DS)
+            P.Dispose()
+            B.Dispose()
         End Sub
 
         Public Sub GenerateTable(ByRef s(,) As String, ByRef MyI As ProjectInformation)
