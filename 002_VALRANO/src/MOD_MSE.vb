@@ -420,7 +420,10 @@ Module MOD_MSE
                     MyBlockRows(L).Blocks(0).X(3) = X4(L) - BB.Width
                     MyBlockRows(L).Blocks(0).Y(3) = Y4(L)
 
-                    MyBlockRows(L).RefPoint.X = X2(L)
+                    MyBlockRows(L).Blocks(0).Width = BB.Width
+                    MyBlockRows(L).Blocks(0).Height = BB.Height
+
+                    MyBlockRows(L).RefPoint.X = X2(L) - BB.Width
                     MyBlockRows(L).RefPoint.Y = Y2(L)
 
                 Next
@@ -548,18 +551,18 @@ Module MOD_MSE
             Dim DeltaY As Double
             Dim DeltaX4 As Double
             If ReinforcementIsR = False Then
-                DeltaY = System.Math.Abs(P1.Y - Y4(UBB))
+                DeltaY = Y4(UBB) - P1.Y
                 ' Lowering the top corners by DeltaY along a side tilted by Angle moves them
                 ' DeltaY·tan(Angle) in X, which keeps them on the tilted sides. Example: Angle 10°
                 ' and DeltaY 1 give 0.176.
-                DeltaX4 = Math.Abs(DeltaY * System.Math.Tan(Angle))
+                DeltaX4 = DeltaY * Math.Abs(System.Math.Tan(Angle))
                 X3(UBB) = X3(UBB) + DeltaX4
                 X4(UBB) = X4(UBB) + DeltaX4
                 Y3(UBB) = Y3(UBB) - DeltaY
                 Y4(UBB) = Y4(UBB) - DeltaY
             Else
-                DeltaY = System.Math.Abs(P1.Y - Y4(UBB))
-                DeltaX4 = Math.Abs(DeltaY * System.Math.Tan(Angle))
+                DeltaY = Y4(UBB) - P1.Y
+                DeltaX4 = DeltaY * Math.Abs(System.Math.Tan(Angle))
                 X3(UBB) = X3(UBB) - DeltaX4
                 X4(UBB) = X4(UBB) - DeltaX4
                 Y3(UBB) = Y3(UBB) - DeltaY
@@ -758,15 +761,15 @@ Module MOD_MSE
             Dim DeltaX4 As Double
             Dim DeltaY As Double
             If ReinforcementIsR = False Then
-                DeltaY = System.Math.Abs(P1.Y - Y4(UBB))
-                DeltaX4 = Math.Abs(DeltaY * System.Math.Tan(Angle))
+                DeltaY = Y4(UBB) - P1.Y
+                DeltaX4 = DeltaY * Math.Abs(System.Math.Tan(Angle))
                 X3(UBB) = X3(UBB) + DeltaX4
                 X4(UBB) = X4(UBB) + DeltaX4
                 Y3(UBB) = Y3(UBB) - DeltaY
                 Y4(UBB) = Y4(UBB) - DeltaY
             Else
-                DeltaY = System.Math.Abs(P1.Y - Y4(UBB))
-                DeltaX4 = Math.Abs(DeltaY * System.Math.Tan(Angle))
+                DeltaY = Y4(UBB) - P1.Y
+                DeltaX4 = DeltaY * Math.Abs(System.Math.Tan(Angle))
                 X3(UBB) = X3(UBB) - DeltaX4
                 X4(UBB) = X4(UBB) - DeltaX4
                 Y3(UBB) = Y3(UBB) - DeltaY
@@ -889,6 +892,8 @@ Module MOD_MSE
                     For i = 0 To UBB
                         Me.MyBlockRows(i).Blocks(0).Draw_Blockbox(g, MyG, Xo, Yo, ScaleX, ScaleY, Color.Black, BrBlock, HatchBrsh, MyI)
                     Next i
+                    BrBlock.Dispose()
+                    HatchBrsh.Dispose()
 
                 Case 2
                     Dim BrBlock As New SolidBrush(Color.Black)
@@ -897,7 +902,10 @@ Module MOD_MSE
                     For i = 0 To UBB
                         Me.MyBlockRows(i).Blocks(0).Draw_Blockbox(g, MyG, Xo, Yo, ScaleX, ScaleY, Color.Black, BrBlock, HatchBrsh, MyI)
                     Next i
+                    BrBlock.Dispose()
+                    HatchBrsh.Dispose()
             End Select
+            MyPen.Dispose()
         End Sub
 
         Public Sub RedimInputParameters(ByVal nST As Integer)
@@ -1126,6 +1134,8 @@ Module MOD_MSE
             MyPath.AddLine(Xs2, Ys2, XX2(0), YY2(0))
             g.FillPath(MyB2, MyPath)
             g.DrawPath(MyPen, MyPath)
+            MyPath.Dispose()
+            MyPen.Dispose()
 
 
         End Sub
