@@ -395,7 +395,7 @@ Module MOD_Perimeters3D
                             ByRef SCLP As Double, ByRef MyColor As Color, ByRef MyOffset As Double)
 
             Dim iLEN As Integer = N1.GetUpperBound(0)
-            Dim GRP As New GraphicsPath
+            Dim GRP As GraphicsPath = Nothing
             Dim Bsolid As New SolidBrush(MyColor)
 
 
@@ -407,6 +407,9 @@ Module MOD_Perimeters3D
 
             Catch ex As Exception
 
+            Finally
+                If GRP IsNot Nothing Then GRP.Dispose()
+                Bsolid.Dispose()
             End Try
 
         End Sub
