@@ -377,6 +377,7 @@ Error_Handle:
                 ' Example: rEur*E = 20000 at depth 4 gives 5000.
                 If t0 > 0 Then FR(i) = (TempS.rEur * TempS.E) / Max(1, dZ * i)  'Clay = E/x
             ElseIf TempS.Model = 1 Then  'NON-CLAY--may use formula based on SVE
+                t0 = TempS.gt * bg
                 UatXYZ = Water_UatXYZ(MyN, GWT, MyW, ST, ST, X, MyEL, 0.0#, MyU, DS.ProjectInfo, DS, Wres, P3)
                 If X <= MyW.X Then
                     EXCAV_EL = GWT.Z
@@ -556,7 +557,7 @@ Error_Handle:
                 dM = Mo / Msteps
                 For jj = 1 To Msteps
                     M1 = dM * jj
-                    P1 = PileStressCheck_STR(MyN, SP, M0, P, DS, MyU, False, iSP, P3)
+                    P1 = PileStressCheck_STR(MyN, SP, M1, P, DS, MyU, False, iSP, P3)
                     If P1 >= 1.0 Then
                         PileStressCheck_FindMallow = Find_VALinBetweenX(1.0#, P0, M0, P1, M1)
                         Exit For
@@ -750,8 +751,8 @@ Error_Handle:
             cU(jj) = COHhs * Cmult * tempS2.c / convC     '[Geo Code]
 
             ' Trapezoidal mean of unit resistance times perimeter at the two ends of segment jj,
-            ' multiplied by DL and pi.
-            WatU = PI * DL * ((iSkin(jj - 1) + cU(jj - 1)) * SVE(jj - 1) + (iSkin(jj) + cU(jj)) * SVE(jj)) / 2.0
+            ' multiplied by DL.
+            WatU = DL * ((iSkin(jj - 1) + cU(jj - 1)) * SVE(jj - 1) + (iSkin(jj) + cU(jj)) * SVE(jj)) / 2.0
 
             If LimitSkinB Then
                 ' Caps each segment at the resistance of the same length at the unit value found
@@ -814,7 +815,7 @@ Error_Handle:
             Case -1 '----Vesic
                 TempFoot = New Footing(False)
                 dCalc = TempFoot.FOOT_Nq(FR)
-                PILE_Nc = (dCalc - 1.0#) * Math.Cos(RFR) / Math.Sin(RFR)
+                If FR <> 0.0# Then PILE_Nc = (dCalc - 1.0#) * Math.Cos(RFR) / Math.Sin(RFR)
             Case 0 '----OLD DEEPEX
             Case 1 '----ELM
         End Select
@@ -830,8 +831,8 @@ Error_Handle:
         ReDim A(DS.Staging(Windex).Wres.Nd)
         ReDim b(DS.Staging(Windex).Wres.Nd)
         If DS.Staging(0).S(MyN).UseWallAxial Then
-            calc_total_pile_axial(DS, A, tempC, MyN, Windex, check_uplift, P3)
-            calc_total_pile_axial(DS, b, tempC, MyN, Windex, check_uplift, P3)
+            calc_total_pile_axial(DS, A, tempC, MyN, Windex, False, P3)
+            calc_total_pile_axial(DS, b, tempC, MyN, Windex, True, P3)
 
             For ii = 0 To DS.Staging(Windex).Wres.Nd
                 DS.Staging(Windex).Wres.PdesignComp(ii, MyN) = A(ii)
@@ -886,6 +887,7 @@ Error_Handle:
         For j = 0 To jj
             If MySP(j).IsActive(MyN) Then
                 If (Windex = MySP(j).WallIndex) Or (Windex = MySP(j).WallIndexEnd) Then
+                    For i = 0 To MyW.Nd
                     If MyW.EL(i) <= MySP(j).Z Then
                         Select Case MySP(j).Type
                             Case 0 'tieback
@@ -934,6 +936,7 @@ Error_Handle:
                                 End If
                         End Select
                     End If
+                    Next
                 End If
             End If
         Next
@@ -977,9 +980,9 @@ Error_Handle:
                     If ELbot <> ELtop Then  'vertical strip
                         For j = 1 To MyW.Nd()
                             If MyW.EL(j) < ELtop And MyW.EL(j) >= ELbot Then
-                                P(i) += TempFactor * (MyW.EL(j + 1) - MyW.EL(j)) * (2.0 * V1 + dP1 * (ELtop - MyW.EL(j))) / 2.0
+                                P(j) += TempFactor * (MyW.EL(j + 1) - MyW.EL(j)) * (2.0 * V1 + dP1 * (ELtop - MyW.EL(j))) / 2.0
                             ElseIf MyW.EL(j) < ELbot Then
-                                P(i) += V2 * TempFactor
+                                P(j) += V2 * TempFactor
                             End If
                         Next
                     End If
@@ -1009,7 +1012,7 @@ Error_Handle:
                         If V1 < 0.0# Then TempF = FZzN Else TempF = FZzP
                     End If
                     For i = 0 To MyW.Nd
-                        If MyW.EL(i) <= L(j).Z(MyN) Then P(j) += (L(j).Pz(MyN) * MyW.S * TempF)
+                        If MyW.EL(i) <= L(j).Z(MyN) Then P(i) += (L(j).Pz(MyN) * MyW.S * TempF)
                     Next
                 End If
             Next
@@ -1382,7 +1385,7 @@ Error_Handle:
         Public Function AdhesionFactor(ByRef TB As PileSetting, ByVal c As Double) As Double
             If TB.UseAdhesionFactors Then
                 If c <= TB.Clim1 Then AdhesionFactor = TB.aC1
-                If c > TB.Clim1 And c < TB.Clim2 Then AdhesionFactor = TB.aC1 + (c - TB.Clim1) * (TB.aC2 - TB.aC1) / (TB.Clim2 - TB.Clim1)
+                If c > TB.Clim1 And c <= TB.Clim2 Then AdhesionFactor = TB.aC1 + (c - TB.Clim1) * (TB.aC2 - TB.aC1) / (TB.Clim2 - TB.Clim1)
                 If c > TB.Clim2 Then AdhesionFactor = TB.aC2
             Else
                 AdhesionFactor = 1.0#
@@ -1687,7 +1690,7 @@ Error_Handle:
                         ' When the base wall covers the node, the element loop is skipped and the
                         ' base wall index is used for the segment above.
                         If Math.Round(el, 5) < (Math.Round(DS.Staging(Windex).MyWall.Top, 5)) And Math.Round(el, 5) >= Math.Round(DS.Staging(Windex).MyWall.Top - DS.Staging(Windex).MyWall.L, 5) Then
-                            MyValI = DS.MyWallIndex(MyN)
+                            MyValI = DS.MyWallIndex(Windex)
                             GoTo Extra_Spring_Above_1
                         End If
                     End If
@@ -1708,7 +1711,7 @@ Error_Handle:
 Extra_Spring_Above_1:
                     If DS.BaseWallIsActive(Windex, MyN) Then
                         If Math.Round(el, 5) <= (Math.Round(DS.Staging(Windex).MyWall.Top, 5)) And Math.Round(el, 5) > Math.Round(DS.Staging(Windex).MyWall.Top - DS.Staging(Windex).MyWall.L, 5) Then
-                            MyValJ = DS.MyWallIndex(MyN)
+                            MyValJ = DS.MyWallIndex(Windex)
                             GoTo Extra_Spring_1
                         End If
                     End If
@@ -1794,7 +1797,7 @@ Extra_Spring_1:
                     KO = MyW.SpRI(i).Ko(MyN)
                     If MyW.SpRI(i).IsActive(MyN) Then
                         If MyW.SpRI(i).c(MyN) > 0.0# Then COHhs_REL = MyPS.AdhesionFactor(MyPS, MyW.SpRI(i).c(MyN)) Else COHhs_REL = 0.0#
-                        MyW.SpRI(i).tf(MyN) = KO * MyW.SvL(i, MyN) * Math.Tan(MyW.SpRI(i).Fr(MyN) * DFR) + MyW.SpRI(i).c(MyN) * COHhs_REL
+                        MyW.SpRI(i).tf(MyN) = KO * MyW.SvR(i, MyN) * Math.Tan(MyW.SpRI(i).Fr(MyN) * DFR) + MyW.SpRI(i).c(MyN) * COHhs_REL
                         MyW.SpRI(i).tfDES(MyN) = MyW.SpRI(i).tf(MyN) / GammaS_Axial
                         MyW.SpRI(i).tfTension(MyN) = MyW.SpRI(i).tf(MyN) * DFRPtension
                         MyW.SpRI(i).tfTensionDES(MyN) = MyW.SpRI(i).tf(MyN) / GammaST_Axial
@@ -1802,7 +1805,7 @@ Extra_Spring_1:
                     KO = MyW.SpRJ(i).Ko(MyN)
                     If MyW.SpRJ(i).IsActive(MyN) Then
                         If MyW.SpRJ(i).c(MyN) > 0.0# Then COHhs_REL = MyPS.AdhesionFactor(MyPS, MyW.SpRJ(i).c(MyN)) Else COHhs_REL = 0.0#
-                        MyW.SpRJ(i).tf(MyN) = KO * MyW.SvL(i, MyN) * Math.Tan(MyW.SpRJ(i).Fr(MyN) * DFR) + MyW.SpRJ(i).c(MyN) * COHhs_REL
+                        MyW.SpRJ(i).tf(MyN) = KO * MyW.SvR(i, MyN) * Math.Tan(MyW.SpRJ(i).Fr(MyN) * DFR) + MyW.SpRJ(i).c(MyN) * COHhs_REL
                         MyW.SpRJ(i).tfDES(MyN) = MyW.SpRJ(i).tf(MyN) / GammaS_Axial
                         MyW.SpRJ(i).tfTension(MyN) = MyW.SpRJ(i).tf(MyN) * DFRPtension
                         MyW.SpRJ(i).tfTensionDES(MyN) = MyW.SpRJ(i).tf(MyN) / GammaST_Axial
@@ -1924,7 +1927,7 @@ Extra_Spring_1:
                         If UseBondsB Then
                             MyW.SpRI(i).tf(MyN) = MyW.SpRI(i).Bond(MyN) * Bond_CONV
                         Else
-                            MyW.SpRI(i).tf(MyN) = KO * MyW.SvL(i, MyN) * Math.Tan(MyW.SpRI(i).Fr(MyN) * DFR) + MyW.SpRI(i).c(MyN) * COHhs_REL
+                            MyW.SpRI(i).tf(MyN) = KO * MyW.SvR(i, MyN) * Math.Tan(MyW.SpRI(i).Fr(MyN) * DFR) + MyW.SpRI(i).c(MyN) * COHhs_REL
                         End If
                         MyW.SpRI(i).tfDES(MyN) = MyW.SpRI(i).tf(MyN) / GammaS_Axial
                         MyW.SpRI(i).tfTension(MyN) = MyW.SpRI(i).tf(MyN) * DFRPtension
@@ -1936,7 +1939,7 @@ Extra_Spring_1:
                         If UseBondsB Then
                             MyW.SpRJ(i).tf(MyN) = MyW.SpRJ(i).Bond(MyN) * Bond_CONV
                         Else
-                            MyW.SpRJ(i).tf(MyN) = KO * MyW.SvL(i, MyN) * Math.Tan(MyW.SpRJ(i).Fr(MyN) * DFR) + MyW.SpRJ(i).c(MyN) * COHhs_REL
+                            MyW.SpRJ(i).tf(MyN) = KO * MyW.SvR(i, MyN) * Math.Tan(MyW.SpRJ(i).Fr(MyN) * DFR) + MyW.SpRJ(i).c(MyN) * COHhs_REL
                         End If
                         MyW.SpRJ(i).tfDES(MyN) = MyW.SpRJ(i).tf(MyN) / GammaS_Axial
                         MyW.SpRJ(i).tfTension(MyN) = MyW.SpRJ(i).tf(MyN) * DFRPtension
@@ -2030,8 +2033,8 @@ Extra_Spring_1:
             End If
             If W.WallType = 2 Then  '-----steel sheet pile soldier
                 ' A soldier at least half the spacing wide counts as continuous. Otherwise half
-                ' its circumference is used, capped at S/2. Example: W = 2 and S = 3 give 1.5.
-                If W.W * 2.0 <= W.S Then
+                ' its circumference is used, capped at S/2. Example: W = 1 and S = 3 give 1.5.
+                If W.W * 2.0 >= W.S Then
                     IsContinuousB = True
                     GoTo Continuous
                 End If
@@ -2233,7 +2236,7 @@ Sections:
             Dim dL, RL As Double
             Dim qNP, RNP, FS0, FTi, D1, DT As Double
 
-            Dim EXCAV_EL As Double = Min(DS.Staging(Windex).S(MyN).SurfaceR(0).Y, DS.Staging(Windex).S(MyN).SurfaceL(DS.Staging(Windex).S(MyN).SurfaceL.GetUpperBound(0)).X)
+            Dim EXCAV_EL As Double = Min(DS.Staging(Windex).S(MyN).SurfaceR(0).Y, DS.Staging(Windex).S(MyN).SurfaceL(DS.Staging(Windex).S(MyN).SurfaceL.GetUpperBound(0)).Y)
             Dim L2 As Double = DS.Staging(Windex).S(MyN).SurfaceR(0).X
             Dim BottomWall As Double = DS.Staging(Windex).S(MyN).WallBottomActive
 
@@ -2367,7 +2370,7 @@ Sections:
         ''' running totals, so those nodes carry skin plus tip.
         ''' </summary>
         Public Sub WallAxial_PlaceBearing(ByRef MyN As Integer, ByRef MyW As WallResults, ByRef ST As Stage)
-            Dim i As Integer, j As Integer, PHCt As Integer
+            Dim i As Integer, j As Integer, PHCt As Double
             PHCt = ST.WallBottomActive
             Try
                 j = MyW.EL.GetUpperBound(0)
@@ -2410,8 +2413,8 @@ Sections:
                 c2 *= UnitConvert(1).S / UnitConvert(MyU - 1).S
             End If
             If c <= c1 Then API_Approach_2 = 1.0
-            If c > c1 And c < c2 Then API_Approach_2 = 1.0 + (c - c1) * (0.5) / (c2 - c1)
-            If c > c2 Then API_Approach_2 = 0.5
+            If c > c1 And c < c2 Then API_Approach_2 = 1.0 - (c - c1) * (0.5) / (c2 - c1)
+            If c >= c2 Then API_Approach_2 = 0.5
         End Function
     End Class
 End Module
