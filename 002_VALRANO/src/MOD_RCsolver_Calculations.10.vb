@@ -223,6 +223,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim MEdY_i As Double
             Dim MEdZ_i As Double
             Dim str As Double
+            Dim Top_Resulted As Boolean
             With MyCE
                 ' False selects the stand-alone layout, which includes the code header, partial
                 ' factors and closing line written by that routine.
@@ -253,7 +254,7 @@ Partial Module MOD_RCsolver_Calculations
                 ' The top of the column uses Sections(1) and load index 1, and its result is
                 ' stored in As_required_start. The bottom uses Sections(0) and index 0, and its
                 ' result goes to As_required_End.
-                Calc_As_col_req(MyCE.Sections(1), MyCE.As_required_start, Calc_progress_S_Column_top, MyI, MyCode, Calcs_Resulted, MyXML, NED_s, MEdY_s, MEdZ_s, MyCE.Column_Reinf_Type)
+                Calc_As_col_req(MyCE.Sections(1), MyCE.As_required_start, Calc_progress_S_Column_top, MyI, MyCode, Top_Resulted, MyXML, NED_s, MEdY_s, MEdZ_s, MyCE.Column_Reinf_Type)
 
                 ' Plain assignment starts the bottom log fresh, so it never contains the top log
                 ' text.
@@ -271,9 +272,10 @@ Partial Module MOD_RCsolver_Calculations
                 MEdY_i = Return_MedY(MyCE, 0)
                 MEdZ_i = Return_MedZ(MyCE, 0)
 
-                ' Calcs_Resulted is passed to both calls, so after this line it holds only the
-                ' outcome of the bottom calculation.
+                ' Calcs_Resulted is combined with the top outcome, so it is True only when both
+                ' calculations succeed.
                 Calc_As_col_req(MyCE.Sections(0), MyCE.As_required_End, Calc_progress_S_Column_bot, MyI, MyCode, Calcs_Resulted, MyXML, NED_i, MEdY_i, MEdZ_i, MyCE.Column_Reinf_Type)
+                Calcs_Resulted = Calcs_Resulted And Top_Resulted
                 ' Both sections are given bars for the larger of the two requirements, so the top
                 ' and bottom get the same layout. For example, start = 12.0 and end = 9.5 means
                 ' both are designed for 12.0.
