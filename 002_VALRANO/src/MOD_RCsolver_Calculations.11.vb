@@ -127,7 +127,7 @@ Partial Module MOD_RCsolver_Calculations
             VE1 = Return_VE1(MyCE, 0)
             VE2 = Return_VE2(MyCE, 0)
             Naxial = Return_Ned(MyCE, 0)
-            MEdy = Return_MedZ(MyCE, 0)
+            MEdy = Return_MedY(MyCE, 0)
 
             Calculate_Shear_Reinforcement_for_Column_Section(MyCE.Sections(0), Calc_progress_S_Column_Shear_Bot, MyXML, MyCode, MyI, Using_code_formula_for_shear_forces(1), VE2, VE1, Naxial, 1, MEdy)
 
@@ -190,7 +190,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim VRD_max As Double
             Dim Asw As Double
             Dim VR_steel_Calc As Double
-            Dim Fywd As Double = 0
+            Dim Fywd As Double = MyCE.Fy / MyCode.gSteel
             Dim pwmin As Double
             ' The concrete factor passed to Return_CRDC is fixed at 1.5 here, while the column
             ' routines pass MyCode.gConc.
@@ -223,11 +223,11 @@ Partial Module MOD_RCsolver_Calculations
 
 
             ' With stirrups present, the result is replaced by the larger of the steel capacity
-            ' and VRD_C, so the VRD_max limit taken above no longer applies.
+            ' and VRD_C, still limited by VRD_max.
             If Asw > 0 Then
                 VR_steel_Calc = VR_Steel(Asw, Fywd, MyCE.Sh, D, MyI)
                 pwmin = Return_pw_min(MyCE, TempS, MyI, MyXML)
-                Calculate_Shear_CAP_Section_EC2 = Math.Max(VR_steel_Calc, VRD_C)
+                Calculate_Shear_CAP_Section_EC2 = Math.Min(Math.Max(VR_steel_Calc, VRD_C), VRD_max)
             End If
 
 
@@ -237,7 +237,7 @@ Partial Module MOD_RCsolver_Calculations
         Public Function VR_Steel(ByRef Asw As Double, ByRef Fyd As Double, ByRef s As Double, ByRef d As Double, ByRef MyI As ProjectInformation) As Double
             If s > 0 Then
                 ' A zero or negative spacing leaves the result at 0 instead of dividing by it.
-                VR_Steel = Asw * MyI.ConvFY * d / s
+                VR_Steel = Asw * Fyd * MyI.ConvFY * d / s
             End If
         End Function
 
@@ -327,7 +327,7 @@ Partial Module MOD_RCsolver_Calculations
             If OptTreatAsSlab = False Then
                 Asw = Return_Asw(MyCE, String_Temp_place, MyI, MyXML)
             Else
-                If MyCE.Sh > 0 Or MyCE.Sv > 0 Then
+                If MyCE.Sh > 0 And MyCE.Sv > 0 Then
                     Asw = MyCE.Rv.Ast * MyCE.Bf / MyCE.Sv
                 End If
             End If
@@ -504,7 +504,7 @@ Partial Module MOD_RCsolver_Calculations
         Public Function Return_K_Slab(ByRef MyCE As Slab_RC, ByRef Section_index As Integer, ByRef Msd As Double, ByRef d As Double, ByRef TempCode_g As Double, ByRef MyI As ProjectInformation) As Double
             Dim fcd As Double
             Dim mulx As Double
-            fcd = Return_Fcd_Slab(MyCE, Section_index, TempCode_g, ConcreteCodes(CurrentConcreteCode).acc, ConcreteCodes(CurrentConcreteCode).kt)
+            fcd = Return_Fcd_Slab(MyCE, Section_index, TempCode_g, ConcreteCodes(CurrentConcreteCode).kt, ConcreteCodes(CurrentConcreteCode).acc)
             mulx = MyI.ConvLD
 
             ' mulx equals ConvLD, so the two ConvLD factors cancel and K = |Msd| / (d² · fcd ·
@@ -621,7 +621,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(301) & "'/></c></row>")
                 Dim Test As Object = "<row>" &
 "<c><x v='A'/><s v='s,min,calc'/><x v=' = 0.26 · F'/><s v='ctm'/><x v=' · b · '/></c>" &
-"<f v='0'><n><x v='d'/></n><d><x v='f'/><s v='yd'/><x v=' · x'/></d></f>" &
+"<f v='0'><n><x v='d'/></n><d><x v='f'/><s v='yk'/></d></f>" &
 "<c><x v=' = " & Return_As_min_calc & " cm'/><e v='2'/></c>" &
 "</row>"
                 MyXML.MyRow.Add(Test)
