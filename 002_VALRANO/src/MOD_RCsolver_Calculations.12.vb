@@ -197,7 +197,7 @@ Partial Module MOD_RCsolver_Calculations
         ''' ConvLD / Smax is the number of bars per width ConvLD, so Smax must be nonzero.
         ''' </summary>
         Sub Calc_Final_Slab_Reinf(ByRef Myce As Slab_RC, ByRef Section_Index As Integer, ByRef Smax As Double, ByRef Asreq As Double, ByRef Asprov As Double, ByRef Reb As Rebar, ByRef MyI As ProjectInformation)
-            Asprov = MyI.ConvLD / Smax * Reb.D
+            Asprov = MyI.ConvLD / Smax * Reb.Ast
 
         End Sub
         ''' <summary>
@@ -259,12 +259,12 @@ Partial Module MOD_RCsolver_Calculations
                     ' Main x direction uses depth Dy and moment Myy(1); main y direction below
                     ' uses Dx and Mx(1).
                     Asreq = Slab_Return_As_min(MyCE, Section_index, As_min_nom_slab, As_min_calc_slab, DY1, TempS, MyI, MyXML, MyCode, TempUserCode_g)
-                    Smax1 = Return_Smax_slab_Place(MyCE, Section_index, MyCE.Sections(Section_index).Rx(0), MyCE.Myy(1), Asreq, Asreq1_Top, TempS, MyI, MyCode, MyXML, Ast_Slab, RebarSteel)
+                    Smax1 = Return_Smax_slab_Place(MyCE, Section_index, MyCE.Sections(Section_index).Ry(0), MyCE.Myy(1), Asreq, Asreq1_Top, TempS, MyI, MyCode, MyXML, Ast_Slab, RebarSteel)
 
                     ' Int floors, so the provided spacing never exceeds Smax1 for positive values.
                     ' Example: Smax1 237 with UnitFactor 10 gives Int(23.7)·10 = 230.
                     MyCE.Sections(Section_index).S_y(0) = Int(Smax1 / UnitFactor) * UnitFactor
-                    VarFinal = MyCE.Sections(Section_index).S_y(0) * UnitFactor
+                    VarFinal = MyCE.Sections(Section_index).S_y(0)
                     TempS = TempS & "Provided Reinforcement: " & MyCE.Sections(0).Ry(0).Name & " / " & VarFinal
                     MyXML.MyRow.Add("<row><c><x v='" & (lstr(307)) & "'/></c><f v='0'><n><x v='" & MyCE.Sections(Section_index).Ry(0).Name & "'/></n><d><x v='" & VarFinal & "'/></d></f></row>")
                     TempS = TempS & vbNewLine
@@ -287,7 +287,7 @@ Partial Module MOD_RCsolver_Calculations
                     MyXML.MyRow.Add("<row><c><x v='******************************'/></c></row>")
                     MyXML.MyRow.Add("<row><c><x v='" & (lstr(309)) & "'/></c></row>")
                     MyXML.MyRow.Add("<row><c><x v='-------------'/></c></row>")
-                    VarFinal = MyCE.Sections(Section_index).S_x(0) * UnitFactor
+                    VarFinal = MyCE.Sections(Section_index).S_x(0)
                     MyXML.MyRow.Add("<row><c><x v='Provided Reinforcement: '/></c><f v='0'><n><x v='" & MyCE.Sections(Section_index).Rx(0).Name & "'/></n><d><x v='" & VarFinal & "'/></d></f></row>")
 
                 Case 1
@@ -304,7 +304,7 @@ Partial Module MOD_RCsolver_Calculations
                     ' Same floor to a multiple of UnitFactor as in the x case, which keeps the
                     ' spacing at or under Smax2.
                     MyCE.Sections(Section_index).S_x(0) = Int(Smax2 / UnitFactor) * UnitFactor
-                    VarFinal = MyCE.Sections(Section_index).S_x(0) * UnitFactor
+                    VarFinal = MyCE.Sections(Section_index).S_x(0)
 
                     TempS = TempS & "Provided Reinforcement: " & MyCE.Sections(Section_index).Rx(0).Name & " / " & VarFinal & vbNewLine
                     MyXML.MyRow.Add("<row><c><x v='" & (lstr(307)) & "'/></c><f v='0'><n><x v='" & MyCE.Sections(Section_index).Rx(0).Name & "'/></n><d><x v='" & VarFinal & "'/></d></f></row>")
@@ -327,7 +327,7 @@ Partial Module MOD_RCsolver_Calculations
                     MyXML.MyRow.Add("<row><c><x v='" & (lstr(309)) & "'/></c></row>")
                     MyXML.MyRow.Add("<row><c><x v='-------------'/></c></row>")
 
-                    VarFinal = MyCE.Sections(Section_index).S_y(0) * UnitFactor
+                    VarFinal = MyCE.Sections(Section_index).S_y(0)
                     MyXML.MyRow.Add("<row><c><x v='" & (lstr(307)) & "'/></c><f v='0'><n><x v='" & MyCE.Sections(Section_index).Ry(0).Name & "'/></n><d><x v='" & VarFinal & "'/></d></f></row>")
 
             End Select
