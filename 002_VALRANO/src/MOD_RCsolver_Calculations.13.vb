@@ -97,7 +97,7 @@ Partial Module MOD_RCsolver_Calculations
             MyXML.MyRow.Add("<row><c><x v='-----------'/></c></row>")
             MyCE.Sections(Section_index).Direction = eSlabDirection.x_x_top
             TempB = Slab_Return_As_min(MyCE, Section_index, As_min_y, As_use_y_top, TempA(1), TempS, MyI, MyXML, MyCode, TempUserCode_g)
-            S_max_y = Return_Smax_slab_Place(MyCE, Section_index, MyCE.Sections(Section_index).Rx(0), MyCE.Mx(1), TempB, As_use_y_bot, TempS, MyI, MyCode, MyXML, dTop_Y, RebarSteel)
+            S_max_y = Return_Smax_slab_Place(MyCE, Section_index, MyCE.Sections(Section_index).Ry(0), MyCE.Mx(1), TempB, As_use_y_bot, TempS, MyI, MyCode, MyXML, dTop_Y, RebarSteel)
             MyCE.Sections(Section_index).S_y(0) = Int(S_max_y / ConvS) * ConvS
             If dTop_Y > 0.0# Then
                 MyXML.Add_SimpleText("*** WARNING : SLAB NOT ADEQUATE")
@@ -154,8 +154,8 @@ Partial Module MOD_RCsolver_Calculations
             MyXML.MyRow.Add("<row><c><x v='" & lstr(315) & "'/></c></row>")
             MyXML.MyRow.Add("<row><c><x v='" & lstr(316) & "M'/><s v='y'/><x v=' = " & MyCe.Myy(0) & " " & MyI.UnitM & " , V'/><s v='y'/><x v=' = " & MyCe.Vy(0) & " " & MyI.UnitF & "'/></c></row>")
             MyXML.MyRow.Add("<row><c><x v='" & lstr(317) & "M'/><s v='y'/><x v=' = " & MyCe.Myy(2) & " " & MyI.UnitM & " , V'/><s v='y'/><x v=' = " & MyCe.Vy(2) & " " & MyI.UnitF & "'/></c></row>")
-            MyXML.MyRow.Add("<row><c><x v='" & lstr(318) & "M'/><s v='y'/><x v=' = " & MyCe.Mx(0) & " " & MyI.UnitM & " , V'/><s v='y'/><x v=' = " & MyCe.Vx(0) & " " & MyI.UnitF & "'/></c></row>")
-            MyXML.MyRow.Add("<row><c><x v='" & lstr(319) & "M'/><s v='y'/><x v=' = " & MyCe.Mx(2) & " " & MyI.UnitM & " , V'/><s v='y'/><x v=' = " & MyCe.Vx(2) & " " & MyI.UnitF & "'/></c></row>")
+            MyXML.MyRow.Add("<row><c><x v='" & lstr(318) & "M'/><s v='x'/><x v=' = " & MyCe.Mx(0) & " " & MyI.UnitM & " , V'/><s v='x'/><x v=' = " & MyCe.Vx(0) & " " & MyI.UnitF & "'/></c></row>")
+            MyXML.MyRow.Add("<row><c><x v='" & lstr(319) & "M'/><s v='x'/><x v=' = " & MyCe.Mx(2) & " " & MyI.UnitM & " , V'/><s v='x'/><x v=' = " & MyCe.Vx(2) & " " & MyI.UnitF & "'/></c></row>")
             MyXML.MyRow.Add("<row><c><x v='" & lstr(320) & "M'/><s v='y'/><x v=' = " & MyCe.Myy(1) & " " & MyI.UnitM & " , M'/><s v='x'/><x v=' = " & MyCe.Mx(1) & " " & MyI.UnitM & "'/></c></row>")
             If MyCode.IsEC2 Then
                 MyXML.MyRow.Add("<row><c><x v=' fck = " & MyCe.Sections(0).Fc & " " & MyI.UnitFy & "'/></c></row>")
