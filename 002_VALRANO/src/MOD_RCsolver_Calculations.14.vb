@@ -185,7 +185,7 @@ Partial Module MOD_RCsolver_Calculations
         ''' Capacity comes from ACI_Slab_ShearCap on Sections(0) whatever the selected code.
         ''' </summary>
         Public Sub Slab_Examine_Shear(ByRef MyCE As Slab_RC, ByRef MyI As ProjectInformation, ByRef MyXML As MyXML_Result, ByRef MyCode As ConcreteCode)
-            ' MaxV starts at 0. If both arrays are Nothing or hold only negative values, it stays
+            ' MaxV starts at 0. If both arrays are Nothing or hold only zero values, it stays
             ' 0 and the check passes.
             Dim DeltaV As Double, MaxV As Double
             Dim i As Integer
@@ -193,15 +193,15 @@ Partial Module MOD_RCsolver_Calculations
             DeltaV = ACI_Slab_ShearCap(MyCE.Sections(0), MyCode, False, MyI, MyXML)
             'Calculate Maximum Shear from joints:
             If Not MyCE.Vx Is Nothing Then
-                ' Vx and Vy are scanned together, so the larger positive value from either
+                ' Vx and Vy are scanned together, so the larger magnitude from either
                 ' direction governs.
                 For i = 0 To MyCE.Vx.GetUpperBound(0)
-                    MaxV = Math.Max(MaxV, MyCE.Vx(i))
+                    MaxV = Math.Max(MaxV, Math.Abs(MyCE.Vx(i)))
                 Next
             End If
             If Not MyCE.Vy Is Nothing Then
                 For i = 0 To MyCE.Vy.GetUpperBound(0)
-                    MaxV = Math.Max(MaxV, MyCE.Vy(i))
+                    MaxV = Math.Max(MaxV, Math.Abs(MyCE.Vy(i)))
                 Next
             End If
             MyXML.Add_SimpleEqual("Maximum shear force on slab, V", "max", Math.Round(MaxV, MyI.RoundF), MyI.UnitF & "/" & MyI.UnitL)
@@ -227,9 +227,9 @@ Partial Module MOD_RCsolver_Calculations
             ' Fctm and Fy must be in the same units so the ratio is dimensionless.
             pmin = 0.5 * Fctma / FyKa
 
-            ' Rounding to three decimals moves the ratio noticeably. For example, Fctm = 2.6 and
-            ' Fyk = 500 give 0.0026, which becomes 0.003.
-            pmin = Math.Round(pmin, 3)
+            ' Rounding to seven decimals keeps the ratio. For example, Fctm = 2.6 and
+            ' Fyk = 500 give 0.0026.
+            pmin = Math.Round(pmin, 7)
             TempS = TempS & "Minimum geometric reinforcement ratio:" & vbCrLf
             TempS = TempS & "pmin = 0.5 * Fctm / Fyk= " & pmin & vbCrLf
             If Version_Show_Equations = True Then
@@ -256,7 +256,7 @@ Partial Module MOD_RCsolver_Calculations
             TempS = TempS & "As_min_calc = pmin * b * d = " & As_min_calc & " " & MyI.UnitA & vbCrLf
             If Version_Show_Equations = True Then
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(101) & "'/></c></row>")
-                MyXML.MyRow.Add("<row><c><x v='A'/><s v='s,min,calc'/><x v=' = pmin · b · d'/></c><c><x v=' = " & As_min_calc & " cm'/><e v='2'/></c></row>")
+                MyXML.MyRow.Add("<row><c><x v='A'/><s v='s,min,calc'/><x v=' = pmin · b · d'/></c><c><x v=' = " & As_min_calc & " " & MyI.UnitD & "'/><e v='2'/></c></row>")
             End If
             If IsMiddlePoint = True Then Exit Function
             ' Only DCM gets the fixed floor. DCL and any other class keep the calculated value.
@@ -290,7 +290,7 @@ Partial Module MOD_RCsolver_Calculations
             D = Return_D(MyCE)
             pmin = Asmin / (B * D)
             If Version_Show_Equations = True Then
-                MyXML.MyRow.Add("<row><c><x v='p'/><s v='min'/><x v=' = " & Math.Round(pmin, 7) & " %'/></c></row>")
+                MyXML.MyRow.Add("<row><c><x v='p'/><s v='min'/><x v=' = " & Math.Round(pmin, 7) & "'/></c></row>")
             End If
         End Sub
 
