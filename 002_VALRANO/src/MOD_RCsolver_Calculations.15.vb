@@ -42,7 +42,7 @@ Partial Module MOD_RCsolver_Calculations
             ' the first column in MyCols and are reused for every column checked in the loop.
             Dim Fcd = Return_Fcd(MyCols(cnt).Sections(0), MyCode.GConc, MyCode.acc, Kt)
             Dim Fcm = Return_Fcm(MyBeam.Sections(0), MyI)
-            Dim Fyd = Return_Fyd(MyCode, MyBeam.Sections(0), MyCode.GConc, MyI)
+            Dim Fyd = Return_Fyd(MyCode, MyBeam.Sections(0), MyCode.gSteel, MyI)
 
             ' For a circular column both dimensions are set to H/2, the radius, before they go to
             ' Return_v_col.
@@ -108,7 +108,7 @@ Partial Module MOD_RCsolver_Calculations
             Next
 
             ' choose the smallest!!!
-            Lmax = Min(NDMD1, NDMD2)
+            Lmax = If(NDMD1 = 0, NDMD2, If(NDMD2 = 0, NDMD1, Min(NDMD1, NDMD2)))
 
             If Version_Show_Equations Then MyXML.MyRow.Add("<row><c><x v='d'/><s v='DL,max'/><x v=' = " & Lmax & "'/></c></row>")
 
@@ -147,7 +147,7 @@ Partial Module MOD_RCsolver_Calculations
 
             Dim Fcd = Return_Fcd(MyCols(cnt).Sections(0), MyCode.GConc, MyCode.acc, Kt)
             Dim Fcm = Return_Fcm(MyBeam.Sections(0), MyI)
-            Dim Fyd = Return_Fyd(MyCode, MyBeam.Sections(0), MyCode.GConc, MyI)
+            Dim Fyd = Return_Fyd(MyCode, MyBeam.Sections(0), MyCode.gSteel, MyI)
 
             If MyCols(cnt).Sections(0).Type = ConcreteSectionType.Circular Then
                 dimen1 = MyCols(cnt).Sections(0).H / 2
@@ -201,7 +201,7 @@ Partial Module MOD_RCsolver_Calculations
                     If Version_Show_Equations Then MyXML.MyRow.Add("<row><c><x v='d'/><s v='DL,right'/><x v=' = '/></c><f v='0'><n><x v='7.5'/></n><d><x v='γ'/><s v='RD'/></d></f><c><x v=' · '/></c><f v='0'><n><x v='h'/><s v='c'/></n><d><x v='K'/><s v='2'/></d></f><c><x v=' · (1 + 0.8 · v'/><s v='d'/><x v=') · '/></c><f v='0'><n><x v='f'/><s v='ctm'/></n><d><x v='f'/><s v='yd'/></d></f><c><x v=' = " & NDMD2 & "'/></c></row>")
                 End If
                 ' choose the smallest!!!
-                Lmax = Min(NDMD1, NDMD2)
+                Lmax = If(NDMD1 = 0, NDMD2, If(NDMD2 = 0, NDMD1, Min(NDMD1, NDMD2)))
 
                 If Version_Show_Equations Then MyXML.MyRow.Add("<row><c><x v='d'/><s v='DL,max'/><x v=' = " & Lmax & "'/></c></row>")
             Next
