@@ -109,7 +109,7 @@ Partial Module MOD_RCsolver_Calculations
             If Joints(MyBeam.Node_index1).Column_indexes Is Nothing Then Exit Sub
 
             N_top1 = Joints(MyBeam.Node_index1).Column_indexes.GetUpperBound(0)
-            N_top2 = Joints(MyBeam.Node_index2).Column_indexes.GetUpperBound(0)
+            N_top2 = If(Joints(MyBeam.Node_index2).Column_indexes Is Nothing, -1, Joints(MyBeam.Node_index2).Column_indexes.GetUpperBound(0))
 
             For I = 0 To J
                 For K = 0 To N_top1
@@ -126,19 +126,19 @@ Partial Module MOD_RCsolver_Calculations
                             Elements_Columns(I).ReturnBendingCapacity_XX_YY(Elements_Columns(I).Sections(0), Elements_Columns(I).Load_Max(0).N, False, Mr1_side1, Mr_side_X, Mr3_side1, Mr_side_Y, GeneralMode, CurrentConcreteCode, MCONC, MREB, MyGeneralInfo)
 
                         End If
-                    End If
-                    ' These sums are formed on every pass, matched or not, and the Mr values are
-                    ' never reset. V_i_left therefore keeps the value from the last pass over all
-                    ' columns.
-                    sum_Mr1 = Math.Abs(Mr1_side1) + Math.Abs(Mr2_side1)
-                    sum_Mr1_Y = Math.Abs(Mr3_side1) + Math.Abs(Mr4_side1)
+                        ' These sums are formed after each matched column, and the Mr values are
+                        ' never reset. V_i_left therefore keeps the value from the last matched
+                        ' column.
+                        sum_Mr1 = Math.Abs(Mr1_side1) + Math.Abs(Mr2_side1)
+                        sum_Mr1_Y = Math.Abs(Mr3_side1) + Math.Abs(Mr4_side1)
 
-                    ' A column rotated like the beam, compared to 4 decimals, uses the X-axis
-                    ' capacities; any other rotation uses the Y-axis ones.
-                    If Math.Round(Elements_Columns(I).Rotation, 4) = Math.Round(Temp_rot, 4) Then
-                        V_i_left = sum_Mr1
-                    Else
-                        V_i_left = sum_Mr1_Y
+                        ' A column rotated like the beam, compared to 4 decimals, uses the X-axis
+                        ' capacities; any other rotation uses the Y-axis ones.
+                        If Math.Round(Elements_Columns(I).Rotation, 4) = Math.Round(Temp_rot, 4) Then
+                            V_i_left = sum_Mr1
+                        Else
+                            V_i_left = sum_Mr1_Y
+                        End If
                     End If
                 Next
                 For L = 0 To N_top2
@@ -151,13 +151,13 @@ Partial Module MOD_RCsolver_Calculations
                             Elements_Columns(I).ReturnBendingCapacity_XX_YY(Elements_Columns(I).Sections(0), Elements_Columns(I).Load_Max(0).N, False, Mr1_side2, Mr_side_X, Mr3_side2, Mr_side_Y, GeneralMode, CurrentConcreteCode, MCONC, MREB, MyGeneralInfo)
 
                         End If
-                    End If
-                    sum_Mr2 = Math.Abs(Mr1_side2) + Math.Abs(Mr2_side2)
-                    sum_Mr2_Y = Math.Abs(Mr3_side2) + Math.Abs(Mr4_side2)
-                    If Math.Round(Elements_Columns(I).Rotation, 4) = Math.Round(Temp_rot, 4) Then
-                        V_i_rigth = sum_Mr2
-                    Else
-                        V_i_rigth = sum_Mr2_Y
+                        sum_Mr2 = Math.Abs(Mr1_side2) + Math.Abs(Mr2_side2)
+                        sum_Mr2_Y = Math.Abs(Mr3_side2) + Math.Abs(Mr4_side2)
+                        If Math.Round(Elements_Columns(I).Rotation, 4) = Math.Round(Temp_rot, 4) Then
+                            V_i_rigth = sum_Mr2
+                        Else
+                            V_i_rigth = sum_Mr2_Y
+                        End If
                     End If
                 Next
             Next
@@ -391,7 +391,7 @@ Partial Module MOD_RCsolver_Calculations
             For B = 1 To Nri - 1
                 MyBeam.ShearReinfPosition(B) = MyBeam.ShearReinfPosition(B - 1) + Si
             Next
-            For B = Nri To Nri + N - 1
+            For B = Math.Max(Nri, 1) To Nri + N - 1
                 MyBeam.ShearReinfPosition(B) = MyBeam.ShearReinfPosition(B - 1) + L_between_j
             Next
             For B = Nri + N To Ns
@@ -516,7 +516,7 @@ Partial Module MOD_RCsolver_Calculations
                     ' DCH tightens this to 6 bar diameters and 17.5. Any other Ductility value
                     ' leaves Smax_crit as the caller passed it.
                     Smax_crit = Math.Min(6 * db, bw / 4)
-                    Smax_crit = Math.Min(Smax_crit, 24 * Asw)
+                    Smax_crit = Math.Min(Smax_crit, 24 * d_bl)
                     Smax_crit = Math.Min(Smax_crit, 17.5 * Conv_UnitSystemFactor)
             End Select
             S_max = S_max
