@@ -405,9 +405,8 @@ Partial Module MOD_RCsolver_Calculations
                 End If
             End If
 
-            ' Math.Round rounds to the nearest whole unit, ties to even, so Sx can lie up to 0.5
-            ' above the root.
-            Sx = Math.Round(Sx, 0)
+            ' Int truncates to the whole unit below, so Sx never lies above the root.
+            Sx = Int(Sx)
             Sx0 = Sx
 
             '15- Calculate Smax
@@ -450,7 +449,7 @@ Partial Module MOD_RCsolver_Calculations
             MyCols(Column_Index).Sections(0).Sh_crit = Ssh_crit
 
             If Version_Show_Equations = True Then
-                MyXML.MyRow.Add("<row><c><x v='" & lstr(141) & MyCols(Column_Index).Sections(0).Rv.Name & "/" & MyCols(Column_Index).Sections(0).Sh_crit & " '/></c></row>")
+                MyXML.MyRow.Add("<row><c><x v='" & lstr(141) & MyCols(Column_Index).Sections(0).Rv.Name & "/" & MyCols(Column_Index).Sections(0).Sh_crit * 10.0# & " '/></c></row>")
             End If
             pw_calc = Return_pw(MyCols(Column_Index).Sections(0), Asw, MyCols(Column_Index).Sections(0).Sh_crit, bc, Z, TEMP_String, MyI, MyXML)
             If Version_Show_Equations = True Then
@@ -682,9 +681,9 @@ Partial Module MOD_RCsolver_Calculations
 
         Public Function Return_Temp_A1_parameter_shear_EC8(ByRef b0 As Double, ByRef h0 As Double, ByRef nn As Double, ByRef nb As Double) As Double
 
-            ' Operator precedence makes b0 / (nn − 1) * h0 equal b0·h0 / (nn − 1). One stirrup leg
+            ' Each term is a side ratio divided by the number of leg gaps. One stirrup leg
             ' gives a zero divisor.
-            Return_Temp_A1_parameter_shear_EC8 = 1.0# - (b0 / (nn - 1) * h0 + h0 / (nb - 1.0#) * b0) / 3.0#
+            Return_Temp_A1_parameter_shear_EC8 = 1.0# - (b0 / ((nn - 1) * h0) + h0 / ((nb - 1.0#) * b0)) / 3.0#
         End Function
 
         Public Function Return_temp_A2_parameter_Shear_EC8(ByRef MyCol As ConcreteElement, ByRef Lwd As Double, ByRef Aswd As Double, ByRef fyd As Double, ByRef b0 As Double, ByRef h0 As Double, ByRef fcd As Double) As Double
@@ -735,10 +734,10 @@ Partial Module MOD_RCsolver_Calculations
 
         Public Function Return_mf_EC8(ByRef TC As Double) As Double
 
-            ' Example: q = 3, T = 0.4, Tc = 0.6 give 1 + 5·1.5 = 8.5. When T ≥ Tc the result is 5.
+            ' Example: q = 3, T = 0.4, Tc = 0.6 give 1 + 4·1.5 = 7. When T ≥ Tc the result is 5.
             ' T_in_Frame_plane must be set and nonzero beforehand.
             If TC > T_in_Frame_plane Then
-                Return_mf_EC8 = 1 + (2 * q_behavior - 1) * TC / T_in_Frame_plane
+                Return_mf_EC8 = 1 + 2 * (q_behavior - 1) * TC / T_in_Frame_plane
             Else
                 Return_mf_EC8 = 2 * q_behavior - 1
             End If
