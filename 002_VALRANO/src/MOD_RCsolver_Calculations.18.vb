@@ -212,7 +212,7 @@ Partial Module MOD_RCsolver_Calculations
                 beam_Coupon_Factor_Y = 1
 
                 If Sum_MRD_beam_X <> 0 Then beam_Coupon_Factor_d = Math.Min(1, Math.Abs(MRD_col_Bot_X / Sum_MRD_beam_X)) Else beam_Coupon_Factor_d = 1
-                If Sum_MRD_beam_Y <> 0 Then beam_Coupon_Factor_Y_d = Math.Min(1, MRD_col_Bot_Y / Sum_MRD_beam_Y) Else beam_Coupon_Factor_Y_d = 1
+                If Sum_MRD_beam_Y <> 0 Then beam_Coupon_Factor_Y_d = Math.Min(1, Math.Abs(MRD_col_Bot_Y / Sum_MRD_beam_Y)) Else beam_Coupon_Factor_Y_d = 1
             End If
             V_X = GRD * (beam_Coupon_Factor * MRD_col_Top_X + beam_Coupon_Factor_d * MRD_col_Bot_X) / L_clear
             V_Y = GRD * (beam_Coupon_Factor_Y * MRD_col_Top_Y + beam_Coupon_Factor_Y_d * MRD_col_Bot_Y) / L_clear
@@ -356,7 +356,7 @@ Partial Module MOD_RCsolver_Calculations
                 Calc_MSDy_for_each_column(NEdd, NEdu, MSdx_down(2), MSdx_up(2), MRD_Db, Beam_Angle_Rot, True)
                 Calc_MSDy_for_each_column(NEdd, NEdu, MSdy_up(2), MSdy_down(2), MRD_Db, Beam_Angle_Rot, False)
                 Calc_MSDy_for_each_column(NEdd, NEdu, MSdy_up(3), MSdy_down(3), MRD_Dt, Beam_Angle_Rot, True)
-                Calc_MSDy_for_each_column(NEdd, NEdu, MSdx_down(3), MSdx_up(3), MRD_Db, Beam_Angle_Rot, False)
+                Calc_MSDy_for_each_column(NEdd, NEdu, MSdx_down(3), MSdx_up(3), MRD_Dt, Beam_Angle_Rot, False)
                 Calc_MSDy_for_each_column(NEdd, NEdu, MSdy_up(4), MSdy_down(4), MRD_Db, Beam_Angle_Rot, True)
                 Calc_MSDy_for_each_column(NEdd, NEdu, MSdx_down(4), MSdx_up(4), MRD_Db, Beam_Angle_Rot, False)
                 '## Proceed to omega_up Dimension as max
@@ -404,7 +404,7 @@ Partial Module MOD_RCsolver_Calculations
                             ElseIf Elements_Columns(J).Node_index2 = NodeIndex Then
                                 No_Of_columns = TempCapacity_up.GetUpperBound(0)
                                 If Version_Show_Equations Then MyXML.MyRow.Add("<row><c><x v='" & lstr(423) & Elements_Columns(J).Name_Elem & "'/></c></row>")
-                                Calculate_omega_for_top_and_bot_all_combinations(Elements_Columns(J).Sections(1), TempCapacity_up, MSdx_up, MSdy_down, NEdu, Resulted, Fyd_down, Fck_down, Fy_Down, Fcd_down, MyXML, 1, MyI)
+                                Calculate_omega_for_top_and_bot_all_combinations(Elements_Columns(J).Sections(1), TempCapacity_up, MSdx_up, MSdy_down, NEdu, Resulted, Fyd_down, Fck_down, Fy_Down, Fcd_down, MyXML, Elements_Columns(J).Column_Reinf_Type, MyI)
                                 For iz = 0 To No_Of_columns
                                     If Version_Show_Equations Then
                                         Select Case iz
@@ -419,7 +419,7 @@ Partial Module MOD_RCsolver_Calculations
                                             Case 4
                                                 MyXML.MyRow.Add("<row><c><x v='" & lstr(420) & " (-)" & "'/></c></row>")
                                         End Select
-                                        MyXML.MyRow.Add("<row><c><x v='M'/><s v='sd,y'/><x v=' = " & MSdy_down(iz) & " ,M'/><s v='sd,x'/><x v=' = " & MSdx_up(iz) & " ,N =" & NEdd & " ,omega =" & Math.Round(TempCapacity_up(iz), 4) & "'/></c></row>")
+                                        MyXML.MyRow.Add("<row><c><x v='M'/><s v='sd,y'/><x v=' = " & MSdy_down(iz) & " ,M'/><s v='sd,x'/><x v=' = " & MSdx_up(iz) & " ,N =" & NEdu & " ,omega =" & Math.Round(TempCapacity_up(iz), 4) & "'/></c></row>")
                                     End If
                                     omega_down = Math.Max(omega_down, TempCapacity_up(iz))
                                 Next
