@@ -36,6 +36,7 @@ Partial Module MOD_RCsolver_Calculations
                 pass_reinf_to_compressed_section(MyCe)
                 Recheck_All_Sections_And_Pass_Minimum_Diameter_if_less_than_Minimum(MyCe)
             Catch ex As Exception
+                calcs_resulted = False
                 MsgBox(ex.ToString)
             End Try
         End Sub
