@@ -57,7 +57,7 @@ Partial Module MOD_RCsolver_Calculations
                 ReDim CE(i).Sections(1)
                 CE(i).Sections(0) = New ConcreteSection(1)
                 CE(i).Sections(1) = New ConcreteSection(1)
-                ReDim CE(0).LocalAxes(0, 0)
+                ReDim CE(i).LocalAxes(0, 0)
 
                 CE(i).IsCalculated = False
             Next
@@ -139,9 +139,9 @@ Partial Module MOD_RCsolver_Calculations
                 ' Without minimum reinforcement the limit is the smaller of half the depth term
                 ' and 30 × unm3. With it, the limit is the smaller of 0.75 of the depth term and
                 ' 50 × unm3.
-                Return Math.Min(0.5 * (C.H - -(C.RStop(0).C)) * MyI.ConvFY, 30 * unm3)
+                Return Math.Min(0.5 * (C.H - C.RStop(0).C) * MyI.ConvFY, 30 * unm3)
             Else
-                Return Math.Min(0.75 * (C.H - -(C.RStop(0).C)) * MyI.ConvFY, 50 * unm3)
+                Return Math.Min(0.75 * (C.H - C.RStop(0).C) * MyI.ConvFY, 50 * unm3)
             End If
         End Function
 
@@ -202,11 +202,13 @@ Partial Module MOD_RCsolver_Calculations
                 Bd = 0.25 * Math.PI * (C.H - C.RStop(0).C) ^ 2
                 b1 = 1.1 * (1.6 - (C.H - C.RStop(0).C) * Um * MyI.ConvDX)
                 d1 = C.H - C.RStop(0).C
-                ' The value is not used here, but the call always writes the shear-area step to
-                ' the report, even when OptionWriteXML is False.
-                Dim Asv As Double = AS_ReturnConcreteShearArea(C, False, MyXML, MyI)
+                ' The value is not used here; the call writes the shear-area step to the report
+                ' only when OptionWriteXML is True.
+                Dim Asv As Double
+                If OptionWriteXML Then Asv = AS_ReturnConcreteShearArea(C, False, MyXML, MyI)
             Else
-                Dim Asv As Double = AS_ReturnConcreteShearArea(C, OptLookAtBot, MyXML, MyI)
+                Dim Asv As Double
+                If OptionWriteXML Then Asv = AS_ReturnConcreteShearArea(C, OptLookAtBot, MyXML, MyI)
                 If OptLookAtBot = False Then
                     Bd = C.Tw * (C.H - C.RStop(0).C)
                     b1 = 1.1 * (1.6 - (C.H - C.RStop(0).C) * Um * MyI.ConvDX)
