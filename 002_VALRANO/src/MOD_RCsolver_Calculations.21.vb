@@ -201,10 +201,10 @@ Partial Module MOD_RCsolver_Calculations
             'lamda
             Dim d2 As Double = d
             If MyI.UnitSystem > 1 Then
-                d2 *= UnitConvert(0).Dx / UnitConvert(MyI.UnitSystem - 1).Dx
+                d2 *= UnitConvert(MyI.UnitSystem - 1).D / UnitConvert(0).D
             End If
-            ' Here lamda_s = 2/(1 + d/10) with d in inches, e.g. d 20 gives 0.667.
-            Dim lamda_s As Double = 2 / (1 + d2 / 10)
+            ' Here lamda_s = (2/(1 + d/10))^0.5 with d in inches, e.g. d 20 gives 0.816.
+            Dim lamda_s As Double = Math.Sqrt(2 / (1 + d2 / 10))
             MyXML.Add_TwoParameterFractionExtendedWithRoot(Mod_Math.GREEK_Lamda, "s", "2", "", "", "1+ 0.1 d (inches)", "", "", Math.Round(lamda_s, 3), " size effect factor", 2, 1, 1, 1 + 0.1 * d2, 1)
 
             ' Depths under 10 give a factor above 1, so it is capped at 1.
