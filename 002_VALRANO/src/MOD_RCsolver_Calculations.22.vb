@@ -4,9 +4,8 @@ Partial Module MOD_RCsolver_Calculations
         Public Sub AnalyzeConcreteElementsForAllItems(ByRef OptResclice As Boolean, ByRef OptCalculate As Boolean, ByRef MyXML As MOD_XmlResults.MyXML_Result,
                                                       ByRef MyCode As MOD_Concrete.ConcreteCode, ByRef MCONC() As MOD_Materials.StructuralMaterial,
                                                       ByRef MREB() As MOD_Materials.StructuralMaterial, ByRef MyGeneralInfo As MODprojectInfo.ProjectInformation)
-            ' Runtime errors inside this routine do not reach the caller: execution resumes at the
-            ' next statement, so a failed step leaves the loop running on partial data.
-            On Error Resume Next
+            ' Runtime errors inside this routine reach the caller, so a failed step stops the run.
+            On Error GoTo 0
             Dim I As Integer, K As Integer, J As Integer, jj As Integer, isOK As Boolean
             Dim nB As Integer, nC As Integer
             isOK = False
@@ -154,16 +153,16 @@ Partial Module MOD_RCsolver_Calculations
 
                     If OptCalculate = True Then
 
-                        ' The isOK value returned here is not checked; every beam and column below
-                        ' is marked calculated.
+                        ' The isOK value returned here sets the calculated state of every beam
+                        ' and column below.
                         Calculate_Frame_EC8(isOK, OptResclice, MyXML, MCONC, MREB, MyGeneralInfo)
 
                         For I = 0 To nB
-                            Elements_Beams(I).IsCalculated = True
+                            Elements_Beams(I).IsCalculated = isOK
                         Next
 
                         For I = 0 To nC
-                            Elements_Columns(I).IsCalculated = True
+                            Elements_Columns(I).IsCalculated = isOK
                         Next
 
 
