@@ -238,7 +238,7 @@ Partial Module MOD_RCsolver_Calculations
                         If Stie > Smax_hoop Then
                             V_RebarIsGood = False
                             MeetsSmax = False
-                            Vu_Total = Vs + Vcs_max / 2
+                            Vu_Total = 0
                             OUTtext = OUTtext & "Shear reinf. spacing greater than d/2." & vbCrLf
                             MyXML.Add_SimpleText("Shear spacing is greater than 0.5d or 24inches, does not meet ACI requirements.")
                             MyXML.Add_SimpleText("Shear capacity strength set to zero.")
@@ -250,7 +250,7 @@ Partial Module MOD_RCsolver_Calculations
                         If Stie > Smax_hoop Then
                             V_RebarIsGood = False
                             MeetsSmax = False
-                            Vu_Total = Vs + Vcs_max / 2
+                            Vu_Total = 0
 
                             OUTtext = "Shear reinf. spacing greater than d/4." & vbCrLf
                             MyXML.Add_SimpleText("Shear spacing is greater than 0.25d or 12inches, does not meet ACI requirements.")
@@ -282,7 +282,7 @@ Partial Module MOD_RCsolver_Calculations
             If MyU >= 2 Then
                 Vu_Total = Vu_Total * (1 / MyUC.F)
                 Smax1 = Smax1 * (1 / MyUC.Dx)
-                MyXML.Add_SimpleEqual("Max. shear reinforcement spacing S", "max", Math.Round(Smax_hoop, MyI.RoundDX), MyI.UnitD)
+                MyXML.Add_SimpleEqual("Max. shear reinforcement spacing S", "max", Math.Round(Smax1, MyI.RoundDX), MyI.UnitD)
                 MyXML.Add_SimpleEqual(GREEK_PHI & "V", "n", Math.Round(Vu_Total, 3), MyI.UnitF)
             End If
             ACI_Vu_CIRCOL = Vu_Total
