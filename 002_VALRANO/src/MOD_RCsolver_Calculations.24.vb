@@ -136,7 +136,7 @@ Partial Module MOD_RCsolver_Calculations
             Vc_Max = phi_v * 8 * Math.Sqrt(Temp_CSRC.Fc * 1000) * Avc / 1000
             MyXML.Add_ThreeParameterMerge("V", "2", GREEK_PHI & "v 8", "", "", "", "", "f", "c", "0.5", "", "A", "vc", "", "", CStr(Math.Round(Vc_Max, 2)), "k")
 
-            Vmax = Vc + Vc_Max
+            Vmax = Vcap + Vc_Max
 
 
             MyXML.Add_TwoParameterAdd("V", "cap", GREEK_PHI & "V", "c", "V", "2", CStr(Math.Round(Vmax, 2)), "k")
@@ -231,7 +231,7 @@ Partial Module MOD_RCsolver_Calculations
             If MyU >= 2 Then
                 InAcurateNumber = InAcurateNumber * (1 / K.F)
                 Smax1 = Smax1 * (1 / K.Dx)
-                MyXML.Add_SimpleEqual("Max. shear reinforcement spacing S", "max", CStr(Math.Round(Smax, MyGeneralInfo.RoundDX)), MyGeneralInfo.UnitD)
+                MyXML.Add_SimpleEqual("Max. shear reinforcement spacing S", "max", CStr(Math.Round(Smax1, MyGeneralInfo.RoundDX)), MyGeneralInfo.UnitD)
                 MyXML.Add_SimpleEqual(GREEK_PHI & "V", "n", CStr(Math.Round(InAcurateNumber, 3)), MyGeneralInfo.UnitF)
             End If
 
@@ -314,7 +314,7 @@ Partial Module MOD_RCsolver_Calculations
                 ' Example: S = 4 and d = 20 give atan(0.1) = 5.71 degrees. Then sin + cos =
                 ' 1.0945, so Vs is 9.45 percent above the tie formula.
                 theta = Math.Atan((0.5 * S / d))
-                MyXML.Add_TwoParameterFraction("Spiral reinfocement step v", "", "0.5 S", "v", "d", "", CStr(Math.Round(0.5 * S / d)), " ")
+                MyXML.Add_TwoParameterFraction("Spiral reinfocement step v", "", "0.5 S", "v", "d", "", CStr(Math.Round(0.5 * S / d, 3)), " ")
                 MyXML.Add_SimpleEqual(GREEK_THETA, "", "atan(v)", Math.Round(theta * 180 / Math.PI, 3) & " degrees")
 
 
@@ -420,7 +420,7 @@ Partial Module MOD_RCsolver_Calculations
 
             Dim Vc2 As Double = Vc * BigVc * CC.Fv * MyI.ConvFY
             MyXML.Add_TwoParameterMultiply("V", "c2", GREEK_PHI & "A", "c", "f", "vc2", CStr(Math.Round(Vc2, 2)), MyI.UnitF)
-            Dim Umax As Double = Vcmax + Vc2
+            Dim Umax As Double = fvc + Vc2
             MyXML.Add_TwoParameterAdd("V", "u.max", GREEK_PHI & "V", "c", "V", "c2", CStr(Math.Round(Umax, MyI.RoundF + 1)), MyI.UnitF)
 
             Vcap = Vs + fvc
