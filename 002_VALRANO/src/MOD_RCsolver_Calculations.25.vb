@@ -63,7 +63,7 @@ Partial Module MOD_RCsolver_Calculations
             MyXML.Add_TwoParameterAdd(GREEK_PHI & "V", "n.x", GREEK_PHI & " V", "r.st", GREEK_PHI & " V", "c", Math.Round(ACI_Vcap_Rect_Slab, MyI.RoundF), MyI.UnitF)
 
         End Function
-        Function GFRP_LRFD_ShearCapacity(ByRef C As MOD_ConcreteSections.ConcreteSection, ByRef M As MOD_GFRP_Material.GFRP_Material, ByRef CC As MOD_Concrete.ConcreteCode, ByRef MyXML As MyXML_Result, ByRef MyL As BeamLoad, ByRef OptIncludeAxial As Boolean, ByRef V_RebarIsGood As Boolean, ByRef Smax As Double, MeetsSmax As Boolean, ByRef MyI As ProjectInformation, ByRef OptTreatAsSlab As Boolean, ByRef LookAtX As Boolean, ByRef OptLookAtBot As Boolean, ByRef PHI_MAT As Double) As Double
+        Function GFRP_LRFD_ShearCapacity(ByRef C As MOD_ConcreteSections.ConcreteSection, ByRef M As MOD_GFRP_Material.GFRP_Material, ByRef CC As MOD_Concrete.ConcreteCode, ByRef MyXML As MyXML_Result, ByRef MyL As BeamLoad, ByRef OptIncludeAxial As Boolean, ByRef V_RebarIsGood As Boolean, ByRef Smax As Double, ByRef MeetsSmax As Boolean, ByRef MyI As ProjectInformation, ByRef OptTreatAsSlab As Boolean, ByRef LookAtX As Boolean, ByRef OptLookAtBot As Boolean, ByRef PHI_MAT As Double) As Double
             'It wil also verify that the reinforcing is good for the strength I calculate.   It will be good if I use the minimum reinforcing.  if not
 
             Dim Av As Double
