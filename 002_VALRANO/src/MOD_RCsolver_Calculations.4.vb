@@ -97,13 +97,15 @@ Partial Module MOD_RCsolver_Calculations
 
                         As_min_tension = ACI_BeamMinReinforcement(As_max, As_min_calc, MyCE.Sections(Section_index).Fc, MyCE.Sections(Section_index).Fy, MyCE.Sections(Section_index), MyXML, IsSagging, MyCode, MyI)
 
-                        If As_min_tension < As_min_calc Then
+                        If As_min_tension > As_min_calc Then
 
                             As_min_calc = As_min_tension
 
                         End If
 
                 End Select
+
+                As_req = As_min_calc
 
                 ' The XML row writes the unit as cm followed by the element e with value 2, while
                 ' the text report uses MyI.UnitA.
@@ -131,7 +133,7 @@ Partial Module MOD_RCsolver_Calculations
 
                 Select Case Code_Selected
 
-                    Case 0
+                    Case 0, 2
 
                         'ACI
 
@@ -139,9 +141,9 @@ Partial Module MOD_RCsolver_Calculations
 
                         As_min_calc = Return_As_calc(MyCE.Sections(Section_index), TempS, MyI, MyCode, Calc_resulted, MyXML, MyCE.Load_Min(Section_index).Mxx, IsSagging)
 
-                        Calc_resulted = True
+                        If Calc_resulted = False Then Exit Sub
 
-                        As_req = Math.Min(As_min_calc, As_max)
+                        As_req = As_min_calc
 
                         As_req = Math.Max(As_req, As_min_ACI)
 
@@ -272,10 +274,9 @@ Partial Module MOD_RCsolver_Calculations
                 ' both sides. Example: Tw 30, cc1 4, sb_max 10 gives (30 − 2·4) / 10 = 2.2.
                 Dim N_bars2 As Double = (MyCE.Sections(Section_index).Tw - 2 * cc1) / sb_max
 
-                ' A non-whole value gains one, e.g. 2.2 becomes 3.2. It stays a Double through
-                ' Math.Max, and assigning to the Integer N_bars rounds to the nearest whole
-                ' number.
-                If Int(N_bars2) <> N_bars2 Then N_bars2 = N_bars2 + 1
+                ' A non-whole value is rounded up, e.g. 2.2 becomes 3, so assigning to the
+                ' Integer N_bars through Math.Max keeps the whole number.
+                If Int(N_bars2) <> N_bars2 Then N_bars2 = Int(N_bars2) + 1
 
                 N_bars = Math.Max(N_bars, N_bars2)
 
@@ -369,7 +370,7 @@ Partial Module MOD_RCsolver_Calculations
 
                 Dim N_bars2 As Double = (MySEC.Tw - 2 * cc1) / sb_max
 
-                If Int(N_bars2) <> N_bars2 Then N_bars2 = N_bars2 + 1
+                If Int(N_bars2) <> N_bars2 Then N_bars2 = Int(N_bars2) + 1
 
                 N_bars = Math.Max(N_bars, N_bars2)
 
@@ -600,8 +601,10 @@ Partial Module MOD_RCsolver_Calculations
 
             Catch ex As Exception
 
-                ' Exceptions are shown in a message box and not rethrown; Calcs_Resulted keeps
-                ' whatever value it last had.
+                ' Exceptions are shown in a message box and not rethrown; Calcs_Resulted is set
+                ' to False.
+                Calcs_Resulted = False
+
                 MsgBox(ex.ToString)
 
             End Try
