@@ -298,9 +298,9 @@ Partial Module MOD_RCsolver_Calculations
                 Next
 
 
-                ' The search stops only when both the top and the bottom calculations have failed
-                ' a section.
-                If selP = False And sel = False Then
+                ' The search stops when either the top or the bottom calculation has failed a
+                ' section.
+                If selP = False Or sel = False Then
                     iThicknessOK = -1
                     GoTo L0
                 End If
