@@ -101,7 +101,7 @@ Partial Module MOD_RCsolver_Calculations
                             Temp = MyCE.Load_Min(2).Vyy
                     End Select
                 Case CE_Type.Surface
-                    Temp = Max(MyCE.Load_Max(1).Vxx, MyCE.Load_Max(1).Vyy)
+                    Temp = Max(Abs(MyCE.Load_Max(1).Vxx), Abs(MyCE.Load_Max(1).Vyy))
                     ' Circular surface sections replace the larger component with the resultant.
                     ' Example: Vxx = 30 and Vyy = 40 give 50 instead of 40.
                     If MyCE.Sections(0).Type = ConcreteSectionType.Circular Then
@@ -122,7 +122,7 @@ Partial Module MOD_RCsolver_Calculations
                             Temp = Abs(MyCE.Load_Max(2).Vyy)
                     End Select
                 Case CE_Type.Surface
-                    Temp = Max(MyCE.Load_Max(1).Vxx, MyCE.Load_Max(1).Vyy)
+                    Temp = Max(Abs(MyCE.Load_Max(1).Vxx), Abs(MyCE.Load_Max(1).Vyy))
             End Select
             Return Temp
 
