@@ -304,7 +304,7 @@ Partial Module MOD_RCsolver_Calculations
                 V_center = Beam_ShearForce_AtCenter(MyCE)
                 IsTop_Middle = False
                 Ned_Middle = Return_Ned(MyCE, 1)
-                Ved = Return_VED(MyCE, 1)
+                Ved_Middle = V_center
                 MyCE.Load_Min(1).Vyy = V_center
                 Calculate_Shear_Reinforcement_for_Beam_Section(MyCE.Sections(1), Calc_progress_S_Beam_Shear_Middle, MyI, MyCode, MyXML, SectionIsAdequate(1), IsTop_Middle, Ned_Middle, Ved_Middle, 0.0, MyCE.Type, Med_Right)
                 MyCE.Sections(1).Shear_Spacing = Int(MyCE.Sections(1).Sv)
