@@ -60,11 +60,12 @@ Partial Module MOD_RCsolver_Calculations
                     MyCE.Sv = Sreq
                     MyCE.Sv_crit = Sreq
                 Else
-                    ' Smax_h only adds a report row when it is smaller. The stored spacing stays
-                    ' Sreq either way.
+                    ' When Smax_h is smaller it adds a report row and becomes the stored
+                    ' spacing.
                     Smax_h = ACI_Column_ShearTies_MaxSpacing(MyCE, MyCE.Rv, MyXML, MyI) 'MIN SPACING IS Smax
                     If Smax_h < Sreq Then
                         MyXML.Add_SimpleEqual("Set shear reinforcement spacing to S", "max", Math.Round(Smax_h, MyI.RoundDX), MyI.UnitD)
+                        Sreq = Smax_h
                     End If
                     MyCE.Sh = Sreq
                     MyCE.Sh_crit = Sreq
@@ -84,11 +85,12 @@ Partial Module MOD_RCsolver_Calculations
                 ' 5-16 6-6
                 Sreq = ACI_ShearReinforcementSpacing(Vs, D, As_shear, fy, MyXML, MyI)
                 If IsColumnB Then '3-9-14
-                    ' As in the branch above, a smaller Smax_v is reported but the stored spacing
-                    ' stays Sreq.
+                    ' As in the branch above, a smaller Smax_v is reported and becomes the
+                    ' stored spacing.
                     Smax_v = ACI_Column_ShearTies_MaxSpacing(MyCE, MyCE.Rv, MyXML, MyI) 'MIN SPACING IS Smax
                     If Smax_v < Sreq Then
                         MyXML.Add_SimpleEqual("Set shear reinforcement spacing to S", "max", Math.Round(Smax_v, MyI.RoundDX), MyI.UnitD)
+                        Sreq = Smax_v
                     End If
                 End If
                 ' Rounds to a whole unit with .NET's default banker's rounding, e.g. 152.7 gives
@@ -168,6 +170,7 @@ Partial Module MOD_RCsolver_Calculations
                     Smax_h = ACI_Column_ShearTies_MaxSpacing(MyCE, MyCE.Rv, MyXML, MyI) 'MIN SPACING IS Smax
                     If Smax_h < Sreq Then
                         MyXML.Add_SimpleEqual("Set shear reinforcement spacing to S", "max", Math.Round(Smax_h, MyI.RoundDX), MyI.UnitD)
+                        Sreq = Smax_h
                     End If
                     MyCE.Sh = Sreq
                     MyCE.Sh_crit = Sreq
@@ -189,6 +192,7 @@ Partial Module MOD_RCsolver_Calculations
                     Smax_v = ACI_Column_ShearTies_MaxSpacing(MyCE, MyCE.Rv, MyXML, MyI) 'MIN SPACING IS Smax
                     If Smax_v < Sreq Then
                         MyXML.Add_SimpleEqual("Set shear reinforcement spacing to S", "max", Math.Round(Smax_v, MyI.RoundDX), MyI.UnitD)
+                        Sreq = Smax_v
                     End If
                 End If
                 Sreq = Math.Round(Sreq, 0)
