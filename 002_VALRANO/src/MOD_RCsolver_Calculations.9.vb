@@ -99,9 +99,9 @@ Partial Module MOD_RCsolver_Calculations
 				Case Is < 0.45
 					If omega < 0.4 Then TEMPrtrn = 0.89 Else TEMPrtrn = 0.94
 				Case Is <= 0.55
-					If omega < 0.1 Then TEMPrtrn = 0.79 Else If v < 0.3 Then TEMPrtrn = 0.84 Else If v < 0.6 Then TEMPrtrn = 0.89 Else TEMPrtrn = 0.94
+					If omega < 0.1 Then TEMPrtrn = 0.79 Else If omega < 0.3 Then TEMPrtrn = 0.84 Else If omega < 0.6 Then TEMPrtrn = 0.89 Else TEMPrtrn = 0.94
 				Case Is > 0.55
-					If omega < 0.2 Then TEMPrtrn = 0.75 Else If v < 0.3 Then TEMPrtrn = 0.79 Else If v < 0.4 Then TEMPrtrn = 0.84 Else If v < 0.8 Then TEMPrtrn = 0.89 Else TEMPrtrn = 0.94
+					If omega < 0.2 Then TEMPrtrn = 0.75 Else If omega < 0.3 Then TEMPrtrn = 0.79 Else If omega < 0.4 Then TEMPrtrn = 0.84 Else If omega < 0.8 Then TEMPrtrn = 0.89 Else TEMPrtrn = 0.94
 			End Select
 
 			Return TEMPrtrn
@@ -377,6 +377,8 @@ Partial Module MOD_RCsolver_Calculations
 				'----------------------------------------------
 			End If
 
+			TEMPgraph.Dispose()
+
 			' False means the point lies outside the diagram, so Omega is not reported.
 			If TEMPrtrn = True Then
 				tempS += "Omega = " & CStr(Math.Round(Omega, 4)) & vbCrLf
@@ -422,7 +424,7 @@ Partial Module MOD_RCsolver_Calculations
 			TEMPrtrn = b * h * fcd * MyI.ConvFY + As_prov * fyd * MyI.ConvFY
 
 			tempS += "Design strength to axial force:" & vbCrLf
-			tempS += "N'/><s v='s,rot,req'/><x v=' = Ac*fcd + As*fyd = " & Math.Round(TEMPrtrn, 3) & " " & MyI.UnitF & vbCrLf
+			tempS += "NRd = Ac*fcd + As*fyd = " & Math.Round(TEMPrtrn, 3) & " " & MyI.UnitF & vbCrLf
 
 			If Version_Show_Equations = True Then
 				MyXML.MyRow.Add("<row><c><x v='" & lstr(208) & "'/></c></row>")
