@@ -157,7 +157,7 @@ Partial Public Class RCsolver
 
         MyXML.Add_TwoParameterFractionMergeOneParameter("Max. tension reinforcement spacing s", "", "15 x 40000", "", "f", "s.psi", "-", "2.5 c", "c", Math.Round(As_Sp, 3) & "in", " Eq. 10-4")
 
-        As_Sp = Math.Max(As_Sp, 480 / as_fs) 'from Eq.4 stays that As_Sp should be greater than 480/fs
+        As_Sp = Math.Min(As_Sp, 480 / as_fs) 'from Eq.4 stays that As_Sp should not be greater than 480/fs
         MyXML.Add_TwoParameterFraction("Max. tension reinforcement spacing greater than s", "", "12 x 40000", "", "f", "s.psi", Math.Round(As_Sp, 3) & "in", " Eq. 10-4")
 
         ' Converts back to project length units. The factor is inverted relative to the earlier
@@ -310,9 +310,9 @@ Partial Public Class RCsolver
                 fs = Math.Max(Math.Min(fs, Fy), 0)
 
                 ' The fs − 0.85·fc term deducts the concrete displaced by the compression bars.
-                Dim Ac As Double = Mu_steel * MyI.ConvLD / (MyI.ConvFY * (fs - 0.85 * Fc) * (d - dc) * MyC.Fb)
-                Dim At As Double = Mu_steel * MyI.ConvLD / (Fy * MyI.ConvFY * (d - alpha_max / 2) * MyC.Fb)
-                Dim Ac2 As Double = Mu_steel * MyI.ConvLD / (Fy * MyI.ConvFY * (d - dc) * MyC.Fb)
+                Dim Ac As Double = Mu_steel / (MyI.ConvFY * (fs - 0.85 * Fc) * (d - dc) * MyC.Fb)
+                Dim At As Double = Mu_conc / (Fy * MyI.ConvFY * (d - alpha_max / 2) * MyC.Fb)
+                Dim Ac2 As Double = Mu_steel / (Fy * MyI.ConvFY * (d - dc) * MyC.Fb)
 
                 ACI_RECT_TensileArea = At + Ac2
                 ' The compression area is returned through the ByRef argument, and the tension
