@@ -49,7 +49,7 @@ Partial Module MOD_RT_WALL
                     If R.RL(iEq).xp(0) = x2 Then
                         ' Pressures are sampled 0.01 beyond the base end, so the soil lookup lands
                         ' just outside the wall section rather than on its edge.
-                        idxEnd += 0.01
+                        idxEnd = R.x(0) + R.B + 0.01
 
                         ' In custom line mode the boring at the sample x must be regenerated
                         ' before SVE and SoilAt_XYZ read it, so this call has to come first.
@@ -128,13 +128,13 @@ Partial Module MOD_RT_WALL
                             sxb = SVE(P3.Slabs, MyN, x1, R.RL(iEq).yp(i), GWT.Z, Z, ST, MyB, MyW, True,
                                       MyU, MySoils, DS, R, False, tempusercode, True, P3)
 
-                            ' Nodes right of x1 keep only the vertical stress in excess of the
+                            ' Nodes at or right of x1 keep only the vertical stress in excess of the
                             ' key-top value h, so the driving pressure grows from the key top
                             ' downward.
-                            If R.RL(iEq).xp(i) > x1 Then
+                            If Math.Round(R.RL(iEq).xp(i), 3) >= Math.Round(x1, 3) Then
                                 sxb = sxb - h
                             End If
-                            MysS = SoilAt_XYZ(MyN, idxEnd, R.RL(iEq).yp(i), ST, MyB, MyW, MySoils, tempusercode,
+                            MysS = SoilAt_XYZ(MyN, x1, R.RL(iEq).yp(i), ST, MyB, MyW, MySoils, tempusercode,
                                               False, DS, False, False, False, P3.Slabs, P3)
                             MysS.c *= cF2
                             ' Stage Settings, Drive --------
@@ -160,7 +160,7 @@ Partial Module MOD_RT_WALL
 
                     End If
                 ElseIf R.RL(iEq).xp(0) = x1 Then
-                    idxStart -= 0.01
+                    idxStart = R.x(0) - 0.01
                     If UseCustomLineMode = True Then DS.LayerLines(0).GenerateEquivalentBoringAtX(MyN, idxStart,
                                 DS, MyB, MySoils, P3)
 
@@ -171,7 +171,7 @@ Partial Module MOD_RT_WALL
                         MysS = SoilAt_XYZ(MyN, idxStart, R.RL(iEq).yp(i), ST, MyB, MyW, MySoils, tempusercode,
                                           False, DS, False, False, False, P3.Slabs, P3)
                         alpha_m = 1.0 - Math.Sin(MysS.FR * Math.PI / 180)
-                        MysS.c *= 1 / cF2
+                        MysS.c *= cF2
 
                         'Stage Settings, resist --------
                         If ST.Resist_PressureMethod = 1 Or ST.Resist_PressureMethod = 3 Then
@@ -204,15 +204,15 @@ Partial Module MOD_RT_WALL
                 ElseIf (R.RL(iEq).xp(0) = x2) Then
 
 
-                    Z = R.RL(iEq).up(i, MyN)
+                    Z = R.RL(iEq).up(If(R.RL(iEq).yp(0) < R.RL(iEq).yp(J), J, 0), MyN)
 
                     'This line only prepare boring for other calculations.
                     If UseCustomLineMode = True Then
                         idxEnd = idxEnd
-                        DS.LayerLines(0).GenerateEquivalentBoringAtX(MyN, idxEnd + 0.01, DS, MyB, MySoils, P3)
+                        DS.LayerLines(0).GenerateEquivalentBoringAtX(MyN, x2, DS, MyB, MySoils, P3)
                     End If
 
-                    sxb = SVE(P3.Slabs, MyN, idxEnd, Math.Max(R.RL(iEq).yp(0), R.RL(iEq).yp(J)), GWT.Z,
+                    sxb = SVE(P3.Slabs, MyN, x2, Math.Max(R.RL(iEq).yp(0), R.RL(iEq).yp(J)), GWT.Zexc,
                               Z, ST, MyB, MyW, True, MyU, MySoils, DS, R, False, tempusercode, False, P3)
                     h = sxb
 
@@ -226,7 +226,7 @@ Partial Module MOD_RT_WALL
                             sxb = sxb - h
                         End If
                         MysS = SoilAt_XYZ(MyN, x2, R.RL(iEq).yp(i), ST, MyB, MyW, MySoils, tempusercode, False, DS, False, False, False, P3.Slabs, P3)
-                        MysS.c *= (1.0 / cF2)
+                        MysS.c *= cF2
                         ' Stage Settings, Drive --------
                         If ST.Drive_PressureMethod = 1 Then
                             Kae = 1.0 - Math.Sin(MysS.FR * Math.PI / 180)
