@@ -75,7 +75,7 @@ Partial Module MOD_RT_WALL
         ' exception.
         Dim Sact_F As Double = R.Sact / R.SpaceH
         Dim Spass_F As Double = R.Spass / R.SpaceH
-        Dim Width_F As Double = R.WidthH / R.WidthH
+        Dim Width_F As Double = R.WidthH / R.SpaceH
 
         Try
 
@@ -262,8 +262,8 @@ Partial Module MOD_RT_WALL
                                         End If
                                     Else  'restoring to the left
 
-                                        ' A segment starting exactly at HH is scaled here too.
-                                        If R.RL(s).yp(i) <= HH Then b = b * Spass_F
+                                        ' A segment starting exactly at HH is not scaled here either.
+                                        If R.RL(s).yp(i) < HH Then b = b * Spass_F
 
                                         FXres_t = FXres_t + b
                                         Mres_t = Mres_t + b * (Ypr - Yc)
