@@ -145,7 +145,8 @@ Partial Module MOD_RT_WALL
                 DpX = DY * (VER_Ps + VER_Pe) / 2
                 VER_qs2 = Calculate_SX3D_AtPoint(MyN, P3.Buildings, P3.Footings, DS.LineLoads, DS.Surcharges, xs, MyW.Y, Ylev(i + 1), Nu(i + 1), ST, MyW, DS, DirB, THETArad, tempUserCode, DR_Side, SoilCase1, UseStandardFactorB, StandardFactor, False, ProblemB, P3)
                 VER_qs2 = Math.Max(-VER_qs2 * SignK, 0)
-                RB.qx(i, 0) = VER_qs2
+                RB.qx(i, 0) = VER_qs1
+                RB.qx(i2, 0) = VER_qs2
                 ' Wall friction uses soil plus water pressure before surcharge is added, and is
                 ' not scaled by FSDRIVEACT.
                 FZfriction1 += (VER_Ps * Math.Tan(DeltaRad(i)) + VER_Pe * Math.Tan(DeltaRad(i2))) * DY / 2
@@ -158,7 +159,7 @@ Partial Module MOD_RT_WALL
                 VER_Ps += VER_qs1
                 VER_Pe += VER_qs2
                 VER_Y = 0
-                If DpX <> 0 Then
+                If VER_DP <> 0 Then
                     VER_Y = TrapezoidRight_Center(DY, VER_Ps, VER_Pe)
                     VER_Ycenter_acumm += VER_DP * (Ylev(i) - VER_Y)
                 End If
@@ -168,7 +169,7 @@ Partial Module MOD_RT_WALL
             If Ftotal <> 0 Then
                 Ycenter = VER_Ycenter_acumm / Ftotal
             Else
-                Ycenter = yt + (yt - ys) / 2
+                Ycenter = ys + (yt - ys) / 2
             End If
             FZfriction = FZfriction1
         Else
@@ -253,12 +254,13 @@ Partial Module MOD_RT_WALL
         Dim xx As Double = xs + 0.001 * DR_Side
         Dim yy As Double = ys + 0.001
         TSOIL = SoilAt_XYZ_BASE(MyN, xx, yy, DS, MyB, MySoils, tempUserCode, True, False, False, P3)
+        Dim FrRad As Double = TSOIL.FR * Math.PI / 180
         IsLeftGs = False
 
         If DR_Side <= 0 Then
             If BmWedging Then
-                ArmWedgeAn = 3 * Math.PI / 4 - TSOIL.FR / 2
-                VER_Twedge = Math.PI / 4 - TSOIL.FR / 2
+                ArmWedgeAn = 3 * Math.PI / 4 - FrRad / 2
+                VER_Twedge = Math.PI / 4 - FrRad / 2
                 ' The bounds scale tan(VER_Twedge) by Wedge_ACTmin and Wedge_ACTmax and are
                 ' measured from vertical: the left side adds to 90°, the right side subtracts.
                 ' Example: VER_Twedge 30° with factor 0.5 gives 16.1°, so 106.1° on the left and
@@ -268,8 +270,8 @@ Partial Module MOD_RT_WALL
                 VER_Twedge_min = Math.PI * 0.5 + VER_Twedge_min
                 VER_Twedge_max = Math.PI * 0.5 + VER_Twedge_max
             Else
-                ArmWedgeAn = 3 * Math.PI / 4 + TSOIL.FR / 2
-                VER_Twedge = Math.PI / 4 + TSOIL.FR / 2
+                ArmWedgeAn = 3 * Math.PI / 4 + FrRad / 2
+                VER_Twedge = Math.PI / 4 + FrRad / 2
                 VER_Twedge_min = Math.Atan(DS.Staging(0).S(MyN).WedgeSettings.Wedge_ACTmin * Math.Tan(VER_Twedge))
                 VER_Twedge_max = Math.Atan(DS.Staging(0).S(MyN).WedgeSettings.Wedge_ACTmax * Math.Tan(VER_Twedge))
                 VER_Twedge_min = Math.PI * 0.5 + VER_Twedge_min
@@ -277,15 +279,15 @@ Partial Module MOD_RT_WALL
             End If
         Else
             If BmWedging Then
-                ArmWedgeAn = Math.PI / 4 + TSOIL.FR / 2
-                VER_Twedge = Math.PI / 4 - TSOIL.FR / 2
+                ArmWedgeAn = Math.PI / 4 + FrRad / 2
+                VER_Twedge = Math.PI / 4 - FrRad / 2
                 VER_Twedge_min = Math.Atan(DS.Staging(0).S(MyN).WedgeSettings.Wedge_ACTmin * Math.Tan(VER_Twedge))
                 VER_Twedge_max = Math.Atan(DS.Staging(0).S(MyN).WedgeSettings.Wedge_ACTmax * Math.Tan(VER_Twedge))
                 VER_Twedge_min = Math.PI * 0.5 - VER_Twedge_min
                 VER_Twedge_max = Math.PI * 0.5 - VER_Twedge_max
             Else
-                ArmWedgeAn = Math.PI / 4 - TSOIL.FR / 2
-                VER_Twedge = Math.PI / 4 + TSOIL.FR / 2
+                ArmWedgeAn = Math.PI / 4 - FrRad / 2
+                VER_Twedge = Math.PI / 4 + FrRad / 2
                 IsLeftGs = True
                 VER_Twedge_min = Math.Atan(DS.Staging(0).S(MyN).WedgeSettings.Wedge_ACTmin * Math.Tan(VER_Twedge))
                 VER_Twedge_max = Math.Atan(DS.Staging(0).S(MyN).WedgeSettings.Wedge_ACTmax * Math.Tan(VER_Twedge))
