@@ -48,6 +48,7 @@ Partial Module MOD_RT_WALL
 
         Y_SurfaceAtXs = Y_SurfaceGeneral(MyN, xs, DS, P3)
         Yd = Water_EL(MyN, xs, DS, WaterIndex)
+        ELwater = Yd
 
         If Nlayers = 1 Then
             If (Yd < EL(1)) Then
@@ -402,6 +403,7 @@ Partial Module MOD_RT_WALL
                     theta = ASin(1)
                 End Try
                 For j = 0 To W.Nd
+                    If (W.EL(j) > Max(Ykp, Ypp) Or W.EL(j) < Min(Ykp, Ypp)) Then Continue For
                     If Xp_p <> Xpm Then
                         xp(j) = Xpm + (W.EL(j) - Ykp) / atANm
                     Else
@@ -564,7 +566,7 @@ Partial Module MOD_RT_WALL
                     SVE_RTneutral -= (yGS - ELW) * (MySoils(MyB.MyLayers(1).LayerIndx).gt - MySoils(MyB.MyLayers(1).LayerIndx).gd) / factor
                 End If
                 If ELW < Y Then
-                    SVE_RTneutral -= (Y - ELW) * (MySoils(MyB.MyLayers(1).LayerIndx).gt - MySoils(MyB.MyLayers(1).LayerIndx).gd) / factor
+                    SVE_RTneutral -= (yGS - Y) * (MySoils(MyB.MyLayers(1).LayerIndx).gt - MySoils(MyB.MyLayers(1).LayerIndx).gd) / factor
                 End If
                 SVE_RTneutral -= u
             Else
