@@ -270,8 +270,8 @@ Nye:
         ' A false return leaves every pile reaction untouched for this stage.
         If Not AverageXA(A_Angle0, SPx, X0) Then Exit Sub
         A_Total = MomentInertia_Agroup(A_Angle0, SPx, X0)
-        L = DR_Side
         If DR_Side = 0 Then DR_Side = -1
+        L = DR_Side
         For i = 0 To NpL
             Fx(i) = (-L) * Mnet * A_Angle0(i) * (SPx(i) - X0) / A_Total
             A_Sum += A_Angle0(i)
