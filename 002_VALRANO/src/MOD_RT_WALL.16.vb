@@ -100,7 +100,7 @@ Partial Module MOD_RT_WALL
                     prevY = Math.Min(STemp.SurfaceL(jAtSurface).Y, R.RL(iDiv).yp(0))
                     STemp.SurfaceL(jAtSurface).Y = prevY
                     iWx = 1
-                ElseIf temp_S.X(0) >= CInt(MyWi.X = MyWi.W()) Then 'back of wall = right wall
+                ElseIf temp_S.X(0) >= MyWi.X + MyWi.W() Then 'back of wall = right wall
                     prevX = MyWi.X + MyWi.W()
                     jAtSurface = 0
                     prevY = Math.Min(STemp.SurfaceR(0).Y, R.RL(iDiv).yp(0))
@@ -157,7 +157,7 @@ Partial Module MOD_RT_WALL
             prevY = STemp.SurfaceL(jAtSurface).Y
             iWx = 1
             qSurcharge = qSurcharge * 1.0
-        ElseIf SBase >= CInt(MyWi.X = MyWi.W()) Then 'back of wall = right wall
+        ElseIf SBase >= MyWi.X + MyWi.W() Then 'back of wall = right wall
             prevX = MyWi.X + MyWi.W()
             jAtSurface = 0
             prevY = STemp.SurfaceR(0).Y
@@ -374,7 +374,8 @@ Partial Module MOD_RT_WALL
         SBase = temp_S.X(0)
 
         If SBase <= MyWi.X Then 'back of wall = left wall
-            prevX = CDbl(jAtSurface = STemp.SurfaceL.GetUpperBound(0))
+            prevX = MyWi.X
+            jAtSurface = STemp.SurfaceL.GetUpperBound(0)
             prevY = STemp.SurfaceL(jAtSurface).Y
             iWx = 1
             qSurcharge = qSurcharge * 1.0
