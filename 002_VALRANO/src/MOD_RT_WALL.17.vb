@@ -603,6 +603,10 @@ Partial Module MOD_RT_WALL
             End If
 
         End If
+        MyPen.Dispose()
+        footFont.Dispose()
+        myRectangleFill.Dispose()
+        MyPath.Dispose()
     End Sub
 
     ''' <summary>
@@ -718,9 +722,9 @@ Partial Module MOD_RT_WALL
 
                         g.DrawRectangle(Pens.Black, Zrect)
                         If DS IsNot Nothing Then
-                            If DS.Staging(0).S(MyN).Water.UseCustomSurface Then
+                            If DS.Staging(Windex).S(MyN).Water.UseCustomSurface Then
                                 ' A custom water surface is evaluated at the middle of each span.
-                                ZwaterCenter = Y_water(MyN, DS.Staging(0).S(MyN).Water, ((XLINE(i) + XLINE(i + 1)) / 2), DS.Staging(Windex).MyWall.X)
+                                ZwaterCenter = Y_water(MyN, DS.Staging(Windex).S(MyN).Water, ((XLINE(i) + XLINE(i + 1)) / 2), DS.Staging(Windex).MyWall.X)
                             End If
 
                             ' The water line is drawn only when it is at or below ElExFrom and
@@ -958,13 +962,14 @@ Partial Module MOD_RT_WALL
                 For i = 0 To r1 - 1
                     XX = CInt(Xo + ((R.x(i) - MyG.Xmin) * ScaleX))
                     YY = CInt(Yo + ((MyG.Ymax - R.y(i)) * ScaleY))
-                    ' Labels run A, B, C and so on from vertex 0. The last vertex gets no label.
+                    ' Labels run A, B, C and so on from vertex 0. The last vertex repeats vertex 0
+                    ' and has no RL side of its own, so it gets no label.
                     ch = Chr(i + 65)
                     j = i - 1
                     If i = 0 Then j = m1
                     ' The previous side for vertex 0 is the last RL entry. For vertex r1 - 1 the
-                    ' side used is 0 instead.
-                    If i = r1 - 1 Then j = 0
+                    ' side used is r1 - 2.
+                    If i = r1 - 1 And i > 0 Then j = r1 - 2
                     ' The label is pushed along the mean direction of the two side angles, by up
                     ' to 5 px across and 10 px up. Math.Cos and Math.Sin take the angles in
                     ' radians.
