@@ -65,9 +65,9 @@ Partial Module MOD_RT_WALL
                         j = CInt(Yo + (MyG.Ymax - R.RL(nL).yp(k)) * Ysgr)
                         ' Wall face x minus |value| * SCLDraw * xDir, so arrows point toward the
                         ' wall along xDir; e.g. wall at 250 px, value -40, SCLDraw 0.5, xDir 1
-                        ' gives 250 - 20 = 230, and xDir -1 gives 270. Only the first point uses
-                        ' the larger of sxi and sxj.
-                        i = CInt(Xo + (R.RL(nL).xp(k) - MyG.Xmin) * Xsgr - Math.Abs(Math.Max(R.RL(nL).sxi(k, MyN), R.RL(nL).sxj(k, MyN))) * SCLDraw * R.RL(nL).xDir(k))
+                        ' gives 250 - 20 = 230, and xDir -1 gives 270. The first point uses
+                        ' sxi, the value of its label.
+                        i = CInt(Xo + (R.RL(nL).xp(k) - MyG.Xmin) * Xsgr - Math.Abs(R.RL(nL).sxi(k, MyN)) * SCLDraw * R.RL(nL).xDir(k))
                         count = 0
 
                         If R.RL(nL).xDir(k) <> 0 Then
@@ -256,6 +256,10 @@ Partial Module MOD_RT_WALL
 
         End If
 
+        MyPen.Dispose()
+        MyFont.Dispose()
+        solidBrushGray1.Dispose()
+        solidBrushBlack.Dispose()
 
     End Sub
 
@@ -302,7 +306,9 @@ Partial Module MOD_RT_WALL
             j = jj
 
             For nL = 0 To R.RL.GetUpperBound(0)
-
+                If R.RL(nL).xDir Is Nothing Then
+                    Continue For
+                End If
 
                 ' Both branches draw alike; the side comes from xDir(k) in each offset. A layer
                 ' with xDir(0) = 0 is skipped.
@@ -473,6 +479,10 @@ Partial Module MOD_RT_WALL
 
         End Try
 
+        MyPen.Dispose()
+        MyFont.Dispose()
+        solidBrushGray1.Dispose()
+        solidBrushBlack.Dispose()
 
     End Sub
 
