@@ -221,9 +221,9 @@ Partial Module MOD_RT_WALL
                         j = R.RL(iL).np
                         If ((R.RL(iL).yDir(j) <> 0)) Then
 
-                            ' Here yDir(np) <> 0, so the loop has just drawn node np and xTn
+                            ' Here yDir(np) <> 0, so node np was the last drawn and xTn2
                             ' is its x.
-                            xc = xTn       ' return this point to xc 
+                            xc = xTn2       ' return this point to xc 
                             yc = Yo + (MyG.Ymax - R.RL(iL).yp(j)) * ScaleY
                             Call Draw_Arrow_FromTo(g, xTn2, yTn2, xc, yc, Math.Round(R.RL(iL).sy(j, MyN), 3), False, Color.Black, MyF, myBrush2)
 
@@ -243,6 +243,11 @@ Partial Module MOD_RT_WALL
             End Try
 
         End If
+
+        p.Dispose()
+        MyF.Dispose()
+        myBrush.Dispose()
+        myBrush2.Dispose()
 
     End Sub
 
@@ -365,6 +370,11 @@ Partial Module MOD_RT_WALL
 
         End If
 
+        p.Dispose()
+        MyF.Dispose()
+        myBrush.Dispose()
+        myBrush2.Dispose()
+
     End Sub
 
 
@@ -474,9 +484,9 @@ Partial Module MOD_RT_WALL
 
         End If
 
-        ' Unlike the water routine, this sits outside the ReverseY block. Labels are drawn
-        ' even when the curve is not.
-        If Show_MinMax Then
+        ' Unlike the water routine, this sits outside the ReverseY block, so it checks
+        ' ReverseY itself.
+        If Show_MinMax And MyG.ReverseY Then
 
             Try
                 For j = 0 To R.RL.GetUpperBound(0)
@@ -486,6 +496,11 @@ Partial Module MOD_RT_WALL
             End Try
 
         End If
+
+        p.Dispose()
+        MyF.Dispose()
+        myBrush.Dispose()
+        myBrush2.Dispose()
 
     End Sub
 
