@@ -58,9 +58,9 @@ Partial Module MOD_RT_WALL
         Dim B2 As Double = Math.Sqrt((R.x(n - 1) - R.x(0)) ^ 2 + (R.y(n - 1) - R.y(0)) ^ 2)
 
         R.B = Math.Round(B2, 5)
-        ' A closing copy of vertex 0 is appended only when the last vertex differs from it in both
-        ' x and y.
-        If R.x(n) <> R.x(0) And R.y(n) <> R.y(0) Then
+        ' A closing copy of vertex 0 is appended only when the last vertex differs from it in x or
+        ' y.
+        If R.x(n) <> R.x(0) Or R.y(n) <> R.y(0) Then
             n = n + 1
             ReDim Preserve R.x(n), R.y(n)
             R.x(n) = R.x(0)
@@ -457,8 +457,8 @@ FindL:
 
         iTop = 0
         For i = 0 To R.x.GetUpperBound(0)
-            ' W.Top is rounded to whole units here, with halves going to even.
-            If Math.Round(R.y(i), 3) >= Math.Round(W.Top, 0) Then
+            ' W.Top is rounded to 3 decimals here, with halves going to even.
+            If Math.Round(R.y(i), 3) >= Math.Round(W.Top, 3) Then
                 xTop = i
                 Exit For
             End If
