@@ -117,6 +117,11 @@ Partial Module MOD_RT_WALL
             End Try
         End If
 
+        pn.Dispose()
+        Fwall.Dispose()
+        MyBrush.Dispose()
+        LabelBrush.Dispose()
+
     End Sub
 
     ''' <summary>
@@ -230,7 +235,7 @@ Partial Module MOD_RT_WALL
             ' each measured to the nearer of the surface end and the project edge. Example: xi=10,
             ' left limit 0, xf=14, right limit 30 gives min(10,16)=10; with ScaleX=20 and
             ' RatioMax=0.5 that is 100 px, and qMax=50 then gives 2 px per unit.
-            MyDX = xi - Math.Min(ST.SurfaceL(0).X, MyI.Left)
+            MyDX = xi - Math.Max(ST.SurfaceL(0).X, MyI.Left)
             MyDX = Math.Min(MyDX, Math.Min(ST.SurfaceR(ST.SurfaceR.GetUpperBound(0)).X, MyI.Right) - xf)
             MyDX = MyDX * ScaleX * RatioMax
 
@@ -416,8 +421,10 @@ Partial Module MOD_RT_WALL
 
                 ' The dashed light grey chord joins the first and last points and marks the zero
                 ' line of the diagram.
-                g.DrawLine(New System.Drawing.Pen(Color.LightGray, 1) With {
-                           .DashStyle = Drawing.Drawing2D.DashStyle.Dash}, x1, y1, x2, y2)
+                Using ChordPen As New System.Drawing.Pen(Color.LightGray, 1) With {
+                           .DashStyle = Drawing.Drawing2D.DashStyle.Dash}
+                    g.DrawLine(ChordPen, x1, y1, x2, y2)
+                End Using
                 x1 = x2
                 y1 = y2
 
@@ -441,9 +448,8 @@ Partial Module MOD_RT_WALL
                         Draw_Arrow_FromTo(g, x1, y1, x2, y2, Math.Round(R.MyResults.BackRT(MyN).qx(i, 0), 3), False, Color.Red, Fwall, LabelBrush)
 
                         If Show_MinMax = True Then
-                            ' This label takes its value from QLx, while the arrow value comes
-                            ' from qx.
-                            Mystr = Math.Round(R.MyResults.BackRT(MyN).QLx(i, 0), 3)
+                            ' This label takes its value from qx, as the arrow value does.
+                            Mystr = Math.Round(R.MyResults.BackRT(MyN).qx(i, 0), 3)
                             g.DrawString(Mystr, Fwall, MyBrush, x1, y1)
                         End If
                     End If
@@ -542,7 +548,7 @@ Partial Module MOD_RT_WALL
                     If R.MyResults.BackRT(MyN).xDir(i) <> 0 Then
                         x2 = Xo + (R.MyResults.BackRT(MyN).xp(i) - MyG.Xmin) * ScaleX                      ' CALCULATE COORDINATES ABOUT ZERO
                         y2 = y1
-                        Draw_Arrow_FromTo(g, x1, y1, x2, y2, Math.Round(R.MyResults.BackRT(MyN).qx(i, 0), 3), False, Color.Black, Fwall, LabelBrush)
+                        Draw_Arrow_FromTo(g, x1, y1, x2, y2, Math.Round(R.MyResults.BackRT(MyN).qx(i, 0), 3), False, Color.Red, Fwall, LabelBrush)
 
                         If Show_MinMax = True Then
                             Mystr = Math.Round(R.MyResults.BackRT(MyN).qx(i, 0), 3)
@@ -556,6 +562,11 @@ Partial Module MOD_RT_WALL
 
             End Try
         End If
+
+        pn.Dispose()
+        Fwall.Dispose()
+        MyBrush.Dispose()
+        LabelBrush.Dispose()
 
     End Sub
 
