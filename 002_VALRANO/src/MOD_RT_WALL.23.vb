@@ -257,7 +257,8 @@ Partial Module MOD_RT_WALL
                 ' An empty or single-entry R.RL still yields one bar slot.
                 If Nl <= 0 Then Nl = 0
 
-                ' ReDim without Preserve clears every entry, so REB_N(i) is 0 in the loop below.
+                ' ReDim without Preserve clears every entry, so each bar is filled in the loop below
+                ' from the first diaphragm's bottom reinforcement.
                 ReDim R.REB(Nl)
                 ReDim R.REB_C(Nl)
                 ReDim R.REB_S(Nl)
@@ -270,6 +271,14 @@ Partial Module MOD_RT_WALL
 
                 For i = 0 To Nl
                     R.REB_Use(i) = True
+                    R.REB(i) = Wsec.Diaphragm(0).RSbot(0).R
+                    R.REB_C(i) = Wsec.Diaphragm(0).RSbot(0).C
+                    R.REB_N(i) = 1
+                    If Wsec.Diaphragm(0).RSbot(0).N >= 1 Then
+                        R.REB_S(i) = Math.Round(Wsec.Diaphragm(0).Bf / Wsec.Diaphragm(0).RSbot(0).N, 2)
+                    Else
+                        R.REB_S(i) = 12
+                    End If
                     R.REB_Ast(i) = R.REB_N(i) * R.REB(i).Ast
 
                 Next
