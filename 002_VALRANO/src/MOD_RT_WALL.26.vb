@@ -109,7 +109,7 @@ Partial Module MOD_RT_WALL
                                     nReb += 1
                                     For Each xNL3 As XmlNode In xNL2.ChildNodes
                                         Select Case xNL3.LocalName
-                                            Case "Rebar_Steel" : ReadRebarXML(xNL3, REB(nReb))
+                                            Case "Rebar_Steel", "Rebar_steel" : ReadRebarXML(xNL3, REB(nReb))
                                             Case "REB_C" : REB_C(nReb) = CDbl(xNL3.InnerText)
                                             Case "REB_N" : REB_N(nReb) = CDbl(xNL3.InnerText)
                                             Case "REB_S" : REB_S(nReb) = CDbl(xNL3.InnerText)
