@@ -179,6 +179,7 @@ Partial Module MOD_RT_WALL
                     myColor = Soils(MyZone.MATindex).Color
                     BR = New System.Drawing.SolidBrush(myColor)
                     DrawFillPath(g, xS, yS, MyG, Xo, Yo, BR, Pens.Black)
+                    BR.Dispose()
 
                 End If
             Next
@@ -584,7 +585,7 @@ Partial Module MOD_RT_WALL
                 Else
                     If MyL.IsAtBot(0) Then
                         Dim X1 As Double = x(0)
-                        Dim X2 As Double = X1 + MyL.xp(0)
+                        Dim X2 As Double = X1 + B
                         For k = 0 To j1
                             MyL.uWave(k, MyN) = Find_VALinBetweenX(MyL.xp(k), X1, uBotL, X2, uBotR)
                         Next
