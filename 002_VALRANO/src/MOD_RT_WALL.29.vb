@@ -15,7 +15,7 @@ Partial Module MOD_RT_WALL
             For i = nD To 0 Step -1
                 If u1(i, MyN) <> 0 Then
                     EL = MyW.EL(i)
-                    Return FindBaseWavePressure
+                    Return u1(i, MyN)
                 End If
             Next
 
@@ -350,7 +350,7 @@ Partial Module MOD_RT_WALL
 
             'assign wave pressures
             xi = result.x(0)
-            xj = xi + result.RL(nResult).xp(0)
+            xj = result.RL(nResult).xp(0)
 
             UWaveWiTmp = result.RL(0).uWave(0, MyN)
             UWaveWjTmp = result.RL(nResult - 1).uWave(result.RL(nResult - 1).np, MyN)
