@@ -23,12 +23,12 @@ Partial Module MOD_RT_WALL
         'Added 21-04-21
         Dim gconc As Double = P3.Concrete(R.ConcMatIndex).g
         Dim gconc_units As Double
-        ' MyU 1 keeps SI density and 2 or above converts with ConvG. Any other value leaves
-        ' gconc_units at 0.
+        ' Every unit system converts with ConvG, as the soil and water densities are (MyU 1, US,
+        ' goes from pcf to kcf). Any other value leaves gconc_units at 0.
         Select Case MyU
-            Case 1 'SI-units
-                gconc_units = gconc 'density of concrete in SI units (kN/m3)
-            Case Is >= 2 'Imperial units...convert
+            Case 1 'US units
+                gconc_units = gconc * DS.ProjectInfo.ConvG 'pcf to kcf
+            Case Is >= 2 'metric units...convert
                 gconc_units = gconc * DS.ProjectInfo.ConvG
         End Select
 
@@ -512,7 +512,7 @@ Partial Module MOD_RT_WALL
                 W_wall_infill = iZ.WeightAndCentroidEL(yTop, yIT, yb, yt, yWater, y_infill, x_infill, MyW.X, gw)
                 Dim W_infill_Conc As Double
                 Dim y_infill_conc As Double
-                W_infill_Conc = iZ.ConcreteWeightAndCentroid(MyW.Top, yIT, P3.Concrete(R.ConcMatIndex).g, y_infill_conc)
+                W_infill_Conc = iZ.ConcreteWeightAndCentroid(MyW.Top, yIT, gconc_units, y_infill_conc)
                 Dim W_infill_delta As Double = W_wall_infill - W_infill_Conc
 
                 FY_INFILL_WEIGHT_TOTAL += W_infill_delta 'this applies downward force from infill weight difference
@@ -531,6 +531,8 @@ Partial Module MOD_RT_WALL
                 End If
 
             Next
+            Ws += FY_INFILL_WEIGHT_TOTAL
+            Fbase += FY_INFILL_WEIGHT_TOTAL * F_Wwall_Sliding
             If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    Adjust EQ uplift load for infill FY_EQwall = " & Round(FY_EQ_INFILL_QUAy, 3) & DS.ProjectInfo.UnitF)
             ' The infill seismic uplift is added after the scaling by width, so it is not
             ' multiplied by R.AbutmentWidth.
@@ -823,6 +825,7 @@ Partial Module MOD_RT_WALL
             Mdr_FL_SURCHARGE_U *= R.AbutmentWidth
             Mdr_LL_SURCHARGE_U *= R.AbutmentWidth
             Mdr_LP_SURCHARGE_U *= R.AbutmentWidth
+            Mdr_SUP *= R.AbutmentWidth
 
         End If
 
@@ -849,13 +852,13 @@ Partial Module MOD_RT_WALL
             tempMdrive += Mdrive_WaterY - Mres_WaterY
         End If
 
-        tempMdrive += (M_FX_DR_Wave + Mdr_WaveY + M_FX_DR_Wave - Mres_WaveY) * F_WaterDR_Bearing
+        tempMdrive += (M_FX_DR_Wave + Mdr_WaveY - Mres_WaveY) * F_WaterDR_Bearing
         tempMdrive += MY_EQsoil * F_Wbackfill_Sliding * TempUserCode_Send.S(0).F_EQ
         tempMdrive += MY_EQwall * F_Wwall_Sliding * TempUserCode_Send.S(0).F_EQ
         tempMdrive += MY_EQbackface * TempUserCode_Send.S(0).F_EQ
-        tempMdrive += Mdr_FL_SURCHARGE
-        tempMdrive += Mdr_LL_SURCHARGE
-        tempMdrive += Mdr_LP_SURCHARGE
+        tempMdrive += Mdr_FL_SURCHARGE_U
+        tempMdrive += Mdr_LL_SURCHARGE_U
+        tempMdrive += Mdr_LP_SURCHARGE_U
         tempMdrive += (Mdrive_LoadsX + Mdrive_LoadsY) * TempUserCode_Send.S(0).F_LV
         tempMdrive += Med_Edge
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    *Total driving moment: Mdr = Mdr_SoilX + Mdrive_WaterX + Mdrive_WaterY - Mres_WaterX - Mres_WaterY +")
@@ -1064,7 +1067,6 @@ Partial Module MOD_RT_WALL
             Fbase_BearingCapacity += -FYupLL_SURCHARGE_U
             Fbase_BearingCapacity += FYdLP_SURCHARGE_U
             Fbase_BearingCapacity += -FYupLP_SURCHARGE_U
-            Fbase_BearingCapacity += FYdFL_SURCHARGE_U
             Fbase_BearingCapacity += -FY_EQwall * TempUserCode_Send.S(0).F_EQ
             Fbase_BearingCapacity += -FY_EQsoil * TempUserCode_Send.S(0).F_EQ
             Fbase_BearingCapacity += FYdFL_SURCHARGE_U * TempUserCode_Send.S(0).F_LP 'Add favorable footing reactions
@@ -1088,7 +1090,6 @@ Partial Module MOD_RT_WALL
             Fres_total_BearingCapacity += Mres_LL_SURCHARGE_U
             Fres_total_BearingCapacity += Mres_LP_SURCHARGE_U
             Fres_total_BearingCapacity += Mres_SUP
-            Fres_total_BearingCapacity += Mres_SoilXY * (F_Backfill_Bearing / F_Dr_active_bearing)
 
             If TempUserCode.S(0).UseCustomFS_DriveActive Then
                 Fres_total_BearingCapacity += MRes_Zfriction * TempUserCode.S(0).FS_DriveActive
@@ -1294,7 +1295,7 @@ Partial Module MOD_RT_WALL
                 ReDim Preserve R.Vheel(MyN)
                 R.Mheel(MyN) = 0.0
                 R.Vheel(MyN) = 0.0
-                Dim CalcHeelMV As Boolean = Calc_RT_HeelMV(MyN, R, gconc, M_heel_net, FY_heel_net, FY_EDGE, False, MyU, DS.Supports, Windex, P3.GeneralInfo)
+                Dim CalcHeelMV As Boolean = Calc_RT_HeelMV(MyN, R, gconc_units, M_heel_net, FY_heel_net, FY_EDGE, False, MyU, DS.Supports, Windex, P3.GeneralInfo)
                 If CalcHeelMV Then
                     R.Mheel(MyN) = M_heel_net
                     R.Vheel(MyN) = FY_heel_net
@@ -1315,7 +1316,7 @@ Partial Module MOD_RT_WALL
                 R.Vtoe(MyN) = 0.0
 
                 Dim CalcToeMV As Boolean = False
-                CalcToeMV = Calc_RT_ToeMV(MyN, R, gconc, M_TOEasXX, FY_toe, 0.0, False, MyU, DS.Supports, Windex, P3.GeneralInfo)
+                CalcToeMV = Calc_RT_ToeMV(MyN, R, gconc_units, M_TOEasXX, FY_toe, 0.0, False, MyU, DS.Supports, Windex, P3.GeneralInfo)
                 If CalcToeMV Then
                     R.Mtoe(MyN) = M_TOEasXX
                     R.Vtoe(MyN) = FY_toe
