@@ -62,11 +62,11 @@ Partial Module MOD_RT_WALL
         R.SetXcYc(DR_Side, Xc, Yc)
 
         Dim Gconc As Double = P3.Concrete(R.ConcMatIndex).g
-        ' Concrete unit weight is used as stored for MyU = 1 and converted with ConvG for MyU
-        ' >= 2. Any other MyU leaves Dgrid at 0.
+        ' Concrete unit weight is converted with ConvG, as the soil densities are (MyU = 1 goes
+        ' from pcf to kcf). Any other MyU leaves Dgrid at 0.
         Select Case MyU
             Case 1
-                Dgrid = Gconc
+                Dgrid = Gconc * DS.ProjectInfo.ConvG
             Case Is >= 2
                 Dgrid = Gconc * DS.ProjectInfo.ConvG
         End Select
@@ -380,7 +380,7 @@ Partial Module MOD_RT_WALL
                 Dim GammaDry As Double = MySoils(Zone.MATindex).gd * DS.ProjectInfo.ConvG
                 ' This returns the infill weight and sets its centroid by reference.
                 Dim WeightCBlock As Double = Zone.WeightAndCentroidEL(MoffSet, Rtop, GammaDry, GammaTemp, WaterLevel, YcgInfill, XcgInfill, MyW.X, GammaW)
-                Dim CbaseBlock As Double = Zone.ConcreteWeightAndCentroid(MyW.Top, Rtop, P3.Concrete(R.ConcMatIndex).g, YcgConcrete)
+                Dim CbaseBlock As Double = Zone.ConcreteWeightAndCentroid(MyW.Top, Rtop, P3.Concrete(R.ConcMatIndex).g * DS.ProjectInfo.ConvG, YcgConcrete)
 
                 ' DeltaW is the net weight change where infill replaces concrete. Example:
                 ' infill 80 against concrete 96 gives -16, which lowers the resisting moment.
@@ -880,7 +880,7 @@ Partial Module MOD_RT_WALL
         R.MyResults.Nbase_BC(MyN) = Nbase_BC
         R.MyResults.MresTotal_BC(MyN) = MresTotal_BC
         R.MyResults.Mdr_BC(MyN) = Mdr_BC
-        qMax_BC = Calc_RT_Wall_BaseStresses(MyN, R, ST, DR_Side, Mdr, MresTotal_BC, Nbase_BC, Xresultant_BC, Xc, Yc, Xmin_BC, Xmax_BC, qMin_BC, BaseLength, MyScratch, P3.GeneralInfo)
+        qMax_BC = Calc_RT_Wall_BaseStresses(MyN, R, ST, DR_Side, Mdr_BC, MresTotal_BC, Nbase_BC, Xresultant_BC, Xc, Yc, Xmin_BC, Xmax_BC, qMin_BC, BaseLength, MyScratch, P3.GeneralInfo)
         R.MyResults.qMax_BC(MyN) = qMax_BC
 
         FSbear_FU = 0
@@ -927,7 +927,7 @@ Partial Module MOD_RT_WALL
             End Try
 
             R.MyResults.eXX_BC(MyN) = Ecc_BC
-            R.MyResults.qMax_BC(MyN) = Btotal_BC
+            R.MyResults.qMax_BC(MyN) = qMax_BC
             R.MyResults.Qu_BC(MyN) = Qu_FU
             R.MyResults.FSbear_BC(MyN) = FSbear_FU
 
@@ -940,7 +940,7 @@ Partial Module MOD_RT_WALL
                 Btotal_OT = Math.Abs(Xmax_OT - Xmin_OT)
                 Ecc_OT = Btotal_OT / 2 - (MresTotal - Mdr) / Nbase
                 Beff_OT = Btotal_OT - 2 * Ecc_OT
-                If Beff_BC <= 0 Then Throw New Exception()
+                If Beff_OT <= 0 Then Throw New Exception()
 
                 If Not Nbase = 0 Then LoadAngle_OT = Math.Atan(Math.Abs(FxDR / Nbase)) * 180 / Math.PI Else LoadAngle_OT = 0
                 LdepthQmax_OT = Math.Abs(FxDR - FXres)
