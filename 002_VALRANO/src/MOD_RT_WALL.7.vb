@@ -309,8 +309,8 @@ Partial Module MOD_RT_WALL
                     If R.RL(iLine).xp Is Nothing Then Continue For
                     If R.RL(iLine).IsAtBot Is Nothing Then Continue For
                     ' The base inclination is taken from point 0 to the second-last point of the
-                    ' line.
-                    Imin = R.RL(iLine).xp.GetUpperBound(0) - 1
+                    ' line, or to the last point when the line has a single segment.
+                    Imin = Math.Max(1, R.RL(iLine).xp.GetUpperBound(0) - 1)
                     TetaI = FindAnglefromX(R.RL(iLine).xp(Imin), R.RL(iLine).yp(Imin), R.RL(iLine).xp(0), R.RL(iLine).yp(0))
                     COS_TETA = Math.Abs(Math.Cos(TetaI))
                     tb = R.RL(iLine).xp.GetUpperBound(0) - 1
@@ -444,9 +444,8 @@ Partial Module MOD_RT_WALL
             iend = R.RL.GetUpperBound(0)
             For i = 0 To iend
                 ' Bottom lines are skipped, since their stresses are base reactions rather than
-                ' retained soil. If IsAtBot is Nothing, the resulting exception ends the whole
-                ' sum.
-                If R.RL(i).IsAtBot(0) Then Continue For
+                ' retained soil. A line with no IsAtBot flags is treated as retained soil.
+                If R.RL(i).IsAtBot IsNot Nothing AndAlso R.RL(i).IsAtBot(0) Then Continue For
                 If R.RL(i).xp Is Nothing Then Continue For
                 jend = R.RL(i).xp.GetUpperBound(0)
                 For j = 0 To jend - 1
