@@ -101,6 +101,7 @@ Partial Module MOD_RT_WALL
 
                 For L = 0 To R.RL.GetUpperBound(0)
 
+                    If R.RL(L).xp Is Nothing Then Continue For
                     I = R.RL(L).xp.GetUpperBound(0)
 
 
@@ -219,7 +220,7 @@ Partial Module MOD_RT_WALL
                                     ByRef gConc As Double, ByRef M As Double, ByRef V As Double, ByRef FZend As Double, ByRef LookV_Dhalf As Boolean, ByRef MyU As Integer, ByRef SP As List(Of Support), ByRef Windex As Integer, ByRef MyI As ProjectInformation) As Boolean
 
         Dim X1, X2, L, I As Integer
-        Dim IRL As Integer
+        Dim IRL As Integer = -1
 
         Dim R_Force As Double
         Dim R_ForceDhalf As Double
@@ -247,13 +248,13 @@ Partial Module MOD_RT_WALL
                 ' x0 is the inner edge of the toe, found as the footing end R.x(0) + R.B minus Xt.
                 x0 = R.x(0) + R.B - R.Xt
 
-                ' The toe line must lie on the footing top at both ends (y = R.y(0) + R.Th) and
+                ' The toe line must lie on the footing top at both ends (y = R.y(0) + R.Tt) and
                 ' run from x0 to R.x(0) + R.B. X is compared after rounding to 3 decimals so that
-                ' small floating-point differences still match. If no line matches, L and IRL keep
-                ' their default of 0.
+                ' small floating-point differences still match. If no line matches, the routine
+                ' returns False.
                 For X1 = 0 To R.RL.GetUpperBound(0)
                     If Not (R.RL(X1).yp Is Nothing) Then
-                        If R.RL(X1).yp(0) = R.y(0) + R.Th And R.RL(X1).yp(R.RL(X1).yp.GetUpperBound(0)) = R.y(0) + R.Th Then
+                        If R.RL(X1).yp(0) = R.y(0) + R.Tt And R.RL(X1).yp(R.RL(X1).yp.GetUpperBound(0)) = R.y(0) + R.Tt Then
 
                             If Round(R.RL(X1).xp(0), 3) = Round(x0, 3) And Round(R.RL(X1).xp(R.RL(X1).xp.GetUpperBound(0)), 3) = Round(R.x(0) + R.B, 3) Then
 
@@ -268,6 +269,7 @@ Partial Module MOD_RT_WALL
                     End If
                 Next
 
+                If IRL < 0 Then GoTo NEXT_UP_RT
 
                 ' Jumping to the label returns False, with M and V set to 0.
                 If R.RL(L).xp Is Nothing Then GoTo NEXT_UP_RT
@@ -312,6 +314,8 @@ Partial Module MOD_RT_WALL
 
                 For L = 0 To R.RL.GetUpperBound(0)
 
+                    If R.RL(L).xp Is Nothing Then Continue For
+                    If R.RL(L).IsAtBot Is Nothing Then Continue For
                     I = R.RL(L).xp.GetUpperBound(0)
                     If R.RL(L).IsAtBot(0) Then
                         If Not (R.RL(L).xp(0) = R.RL(L).xp(R.RL(L).xp.GetUpperBound(0))) Then
@@ -358,9 +362,9 @@ Partial Module MOD_RT_WALL
 
 
                 'Self weight
-                R_Force = R.Th * Abs(x0 - R.x(0)) * gConc
-                R_Overturning = R_Overturning + R_Force * (Abs(x0 - R.x(0))) / 2
-                R_Force = R.Th * Abs(dDPE - R.x(0)) * gConc
+                R_Force = R.Tt * Abs(R.x(0) + R.B - x0) * gConc
+                R_Overturning = R_Overturning + R_Force * (Abs(R.x(0) + R.B - x0)) / 2
+                R_Force = R.Tt * Abs(R.x(0) + R.B - dDPE) * gConc
                 R_Stabilizing = R_Stabilizing + R_Force
 
                 'FZend
