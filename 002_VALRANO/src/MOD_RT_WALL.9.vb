@@ -453,6 +453,7 @@ Partial Module MOD_RT_WALL
 
       '----------------------------------------------
       M2 = Mn_Conc_Rect(CS, IsTP, ConcreteCodes(DS.ConcCodeIndex).Fb, MyU)
+      M2 *= (1.0# / FS)
       '----------------------------------------------
       R.McapHeel(MyN) = M2
 
