@@ -297,10 +297,12 @@ Partial Module MOD_RT_WALL
                                 Rmin = -DS.Staging(j).Wres.MmaxP / DS.Staging(j).Wres.S
                                 Rmax = -DS.Staging(j).Wres.MmaxN / DS.Staging(j).Wres.S
                             End If
-                            If LangNumber <> 1 Then
-                                Temp = "Moment " & Temp
-                            Else
-                                Temp = "Momento " & Temp
+                            If Not DoneResAx(i) Then
+                                If LangNumber <> 1 Then
+                                    Temp = "Moment " & Temp
+                                Else
+                                    Temp = "Momento " & Temp
+                                End If
                             End If
 
                         Case 2 'shear
@@ -351,10 +353,12 @@ Partial Module MOD_RT_WALL
                             End If
 
 
-                            If LangNumber <> 1 Then
-                                Temp = "Shear " & Temp
-                            Else
-                                Temp = "Taglio " & Temp
+                            If Not DoneResAx(i) Then
+                                If LangNumber <> 1 Then
+                                    Temp = "Shear " & Temp
+                                Else
+                                    Temp = "Taglio " & Temp
+                                End If
                             End If
 
                         Case 3 'deformation
@@ -572,7 +576,7 @@ Partial Module MOD_RT_WALL
                     .ScaleX = Math.Min(SVi, SVf) * 0.75
 
                     ' The pressure axis is further limited by the cap returned for RT walls.
-                    If AxType(i) = 0 Then
+                    If AxType(i) = 0 And DS.Staging(j).MyWall.UseRT_Wall Then
                         .ScaleX = Math.Min(.ScaleX, Xmax)
                     End If
                     DoneResAx(i) = True
@@ -694,6 +698,8 @@ NEXTJ:
                 End If
             End If
         Next
+        BrushB.Dispose()
+        MyPen.Dispose()
 
     End Sub
 
