@@ -147,6 +147,7 @@ Partial Module MOD_RT_WALL
         ' Points are laid out along an unrotated horizontal line, then turned about (X1, Y1) to
         ' follow the line direction.
         If AngFI <> 0 Then Rotate_CoordinatesMult(XP, YP, X1, Y1, AngFI)
+        MyP.Dispose()
     End Sub
 
     Public Sub Set_RT_WallBaseUserLines(ByRef R As RT_Wall)
@@ -276,10 +277,10 @@ RecheckRight:
         Dim NodeSoil As Soil
         Dim MyB As Boring
         Dim NLayerchanged As Integer
-        ' Cohesion is divided by 1000 unless units are 2 or more, where the project ConvC is used
+        ' Cohesion is divided by 1000 unless units are 2 or more, where 1 / ConvC is used
         ' instead.
         Dim MyConv As Double = 1000.0#
-        If MyU >= 2 Then MyConv = P3.GeneralInfo.ConvC
+        If MyU >= 2 Then MyConv = 1 / P3.GeneralInfo.ConvC
         Dim UseUniqueId1 As Boolean = True
         ' The boring is worked on as a copy, so equivalent borings generated per node in custom
         ' line mode do not alter the caller's boring.
@@ -308,8 +309,8 @@ RecheckRight:
                         '@---------------------------------------------------------
                         '@if new layer cause UCS change above
                         '@------------------------------------------
-                        R.RL(j1).ci(i1) = NodeSoil.c * DS.ProjectInfo.ConvC
-                        R.RL(j1).cj(i1) = NodeSoil.c * DS.ProjectInfo.ConvC
+                        R.RL(j1).ci(i1) = NodeSoil.c / MyConv
+                        R.RL(j1).cj(i1) = NodeSoil.c / MyConv
                         R.RL(j1).fri(i1) = RAD(NodeSoil.FR)
                         R.RL(j1).frj(i1) = RAD(NodeSoil.FR)
                         If NLayerchanged > 1 Then
