@@ -203,9 +203,8 @@ Module MOD_SensorSupportCalculator
                             Dim Mall As Double
                             Dim C As New MOD_SteelBeamCalculator.SteelBeamCalculator
                             Dim R_Cec1993_SteelBeam As New MyXML_Result
-                            ' The axial force and shear are scaled by FS(iAt), but MyL.Mx is
-                            ' passed unscaled.
-                            Mall = C.Mall_SteelBeam(ws.BM, SteelCodes(P3.DesignSections(0).MySteelCode), MyC, MyWale.MyWaler.RES(istage).FS(iAt) * MyL.P, P3.GeneralInfo.UnitSystem, MyL.Mx, Nothing, False, ws.SteelMatIndex, R_Cec1993_SteelBeam, MyWale.MyWaler.RES(istage).FS(iAt) * MyL.Vx, P3.GeneralInfo)
+                            ' The axial force, moment and shear are all scaled by FS(iAt).
+                            Mall = C.Mall_SteelBeam(ws.BM, SteelCodes(P3.DesignSections(0).MySteelCode), MyC, MyWale.MyWaler.RES(istage).FS(iAt) * MyL.P, P3.GeneralInfo.UnitSystem, MyWale.MyWaler.RES(istage).FS(iAt) * MyL.Mx, Nothing, False, ws.SteelMatIndex, R_Cec1993_SteelBeam, MyWale.MyWaler.RES(istage).FS(iAt) * MyL.Vx, P3.GeneralInfo)
 
                             Dim NodeStartEnd = MyWale.GetStartEndNodes(P3.NODES, P3.NODES_VAR, P3.WallPerimeters)
                             Dim DXTOT As Double = Node_Distance(NodeStartEnd(0), NodeStartEnd(1))
