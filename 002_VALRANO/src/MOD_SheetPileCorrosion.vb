@@ -403,7 +403,7 @@ Module MOD_SheetPileCorrosion
                     Dim TfR As Double = Math.Max(BM.tf - tlossR * 2, 0.0)
 
                     Dim tw As Double = Math.Max(BM.tw - 2 * tlossL, 0.0)
-                    If ST.DR_Side > 0 Then tw = 2 * tlossR
+                    If ST.DR_Side > 0 Then tw = Math.Max(BM.tw - 2 * tlossR, 0.0)
                     Dim D As Double = ReturnValue.D - 2 * BM.tf
                     Dim bF As Double = BM.bf - 2 * Math.Max(tlossL, tlossR)
 
@@ -424,7 +424,7 @@ Module MOD_SheetPileCorrosion
                     Dim Yt As Double = (Db * bF * 0.5 * Db - D * (bF - tw) * (0.5 * D + TfL)) / A 'Location of centroid from the top of yhe cross section
                     ReturnValue.Ixx = bF * Math.Pow(TfR, 3.0) / 12.0 + TfR * bF * Math.Pow((Db - 0.5 * TfR) - Yt, 2.0) +
                                     bF * Math.Pow(TfL, 3.0) / 12.0 + TfL * bF * Math.Pow(Yt - 0.5 * TfL, 2.0) +
-                                    tw * Math.Pow(D, 3.0) / 12.0 + Math.Pow(Yt - 0.5 * Db, 2.0) * tw * D
+                                    tw * Math.Pow(D, 3.0) / 12.0 + Math.Pow(Yt - (TfL + 0.5 * D), 2.0) * tw * D
                     ReturnValue.Sxx = Math.Min(ReturnValue.Ixx / (Db - Yt), ReturnValue.Ixx / Yt)
                     ' Plastic moduli are not recomputed. They are scaled by the same ratio as the
                     ' elastic modulus, which needs a nonzero original Sxx and Syy.
@@ -457,7 +457,7 @@ Module MOD_SheetPileCorrosion
                     ReturnValue.J = PipeJ(Db, tP, 12)
                 Case 5
                     Dim tP As Double = Math.Max(BM.tP - 0.5 * (tlossL + tlossR), 0.0)
-                    Dim Db As Double = ReturnValue.D - tP * 2
+                    Dim Db As Double = Math.Max(ReturnValue.D - (tlossL + tlossR), 0.0)
                     tP = Db / 2
                     ReturnValue.Ixx = PipeI(Db, tP, 12)
                     ReturnValue.Iyy = ReturnValue.Ixx
