@@ -1176,7 +1176,9 @@ Module MOD_SheetPiles
         BM.rT = BM.rX
         BM.Sxx = SH.Sxx * Lz
         BM.Syy = SH.Sxx * Lz
-        BM.tf = SH.Tf
+        If SH.Tf <> 0 Then
+            BM.tf = SH.Tf
+        End If
 
         BM.tw = SH.Tw
         If BM.tw = 0 Then
@@ -1457,6 +1459,13 @@ Module MOD_SheetPiles
 
         g.DrawPath(MyPen, myPath)
 
+        aFont.Dispose()
+        MyPen.Dispose()
+        Myhatch.Dispose()
+        MyhatchIN.Dispose()
+        myPath.Dispose()
+        myPath1.Dispose()
+
     End Sub
 
 
@@ -1674,7 +1683,7 @@ Module MOD_SheetPiles
                 ManufacturerIndex = 38
             Case 28
                 DATABASEFILE = ParentDirectory + "TXTdata\CombinedSheetPipePileData.txt"
-                ManufacturerIndex = 2
+                ManufacturerIndex = 9
         End Select
 
 
@@ -1773,8 +1782,8 @@ L1:
                         End Select
 
                         CS.Designation = DES
-                        CS.Shape = LNT(33)
-                        CS.Country = LNT(32)
+                        CS.Shape = DES
+                        CS.Country = LNT(37)
                         CD.SystemWidth = LNT(5)
                         CD.v = LNT(6)
                         CD.v1 = LNT(7)
