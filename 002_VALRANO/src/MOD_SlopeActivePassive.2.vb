@@ -304,7 +304,7 @@ Partial Module MOD_SlopeActivePassive
                         End If
                     Next ldir
                 Else
-                    cutLineK.Copy(cutLineK, CriticalCutLine)
+                    CriticalCutLine.Copy(CriticalCutLine, cutLineK)
                 End If
                 ' Without a start surface the routine returns before FX is set and before
                 ' ThrustIsCalculated is set.
@@ -508,9 +508,9 @@ SKIP_MOVEPOINT:
                             If StepNumber < 8 Then GoTo SKIP_MOVEPOINT 'allow repeated movements of this point until testing is complete
                             Select Case DR_Side
                                 Case -1
-                                    If istart = NofPointsK Then Continue For
-                                Case 1
                                     If istart = 0 Then Continue For
+                                Case 1
+                                    If istart = NofPointsK Then Continue For
                             End Select
                             GoTo NEXTPOINT
                         End If
@@ -522,12 +522,15 @@ MaxFcalcSection:
                         ' evaluations without a gain end the search and accept Ax, the best thrust
                         ' so far, as the result.
                         If SuccessStreak >= RequiredSuccessStreak Then
+                            'restore the point and re-evaluate the critical surface
+                            CriticalCutLine.PT(istart) = InitialDelta
+                            maxF = CustomSurface_HorizontalForce(DirRight, True, VEz, MyN, DS, tempUserCode, MyB, MySoils, SL, SLP, FSr, Windex, UserSoilCase1, Xground, Zground, UseCustomLineMode, CriticalCutLine, UseSlopeCodeB, y3Dmin, y3Dmax, OptUseEQK, False, False, 0.0, 0.0, 0.0, AllowTensionCrack, True, Is3D, Width3D, UseSVE3DLimit, SVE3Dmax, RC_Factor, IncludeNailsInRes, P3)
                             MaxAllow = Ax
                             Me.Copy(Me, SF)
                             Me.CopySlices(Me, SF)
                             Me.SlopeStabIsCalculated = True
                             If OptUseEQK Then
-                                Me.FXnoEQ = CustomSurface_HorizontalForce(DirRight, True, VEz, MyN, DS, tempUserCode, MyB, MySoils, SL, SLP, FSr, Windex, UserSoilCase1, Xground, Zground, UseCustomLineMode, cutLineK, UseSlopeCodeB, y3Dmin, y3Dmax, False, False, False, 0.0, 0.0, 0.0, AllowTensionCrack, True, Is3D, Width3D, UseSVE3DLimit, SVE3Dmax, RC_Factor, IncludeNailsInRes, P3)
+                                Me.FXnoEQ = CustomSurface_HorizontalForce(DirRight, True, VEz, MyN, DS, tempUserCode, MyB, MySoils, SL, SLP, FSr, Windex, UserSoilCase1, Xground, Zground, UseCustomLineMode, CriticalCutLine, UseSlopeCodeB, y3Dmin, y3Dmax, False, False, False, 0.0, 0.0, 0.0, AllowTensionCrack, True, Is3D, Width3D, UseSVE3DLimit, SVE3Dmax, RC_Factor, IncludeNailsInRes, P3)
 
                                 ' The seismic part is the total thrust minus the thrust recomputed
                                 ' with earthquake loading off.
@@ -574,7 +577,7 @@ MaxFcalcSection:
                                 SF.DR_Side = DR_Side
                             End If
 
-                            If IterNum = 0 Then Continue For
+                            If IterNum = 0 Then Ax = maxF : Continue For
 
                             ' iFmin is the relative gain of this step. For example, Ax = 100 and
                             ' maxF = 100.05 give 0.0005, which is below the 0.001 damping factor.
@@ -599,10 +602,10 @@ MaxFcalcSection:
                                     If DS.ProjectInfo.UnitSystem > 1 Then DL = 3.0
                                     Select Case DR_Side
                                         Case -1
-                                            DS.Staging(0).S(MyN).SLPcrit.X = Slices(Slices.GetUpperBound(0)).Xs2 - 0.25 * (Slices(Slices.GetUpperBound(0)).Xs2 - -(Slices(0).Xs1))
+                                            DS.Staging(0).S(MyN).SLPcrit.X = Slices(Slices.GetUpperBound(0)).Xs2 - 0.25 * (Slices(Slices.GetUpperBound(0)).Xs2 - Slices(0).Xs1)
                                             DS.Staging(0).S(MyN).SLPcrit.Y = Max(Slices(Slices.GetUpperBound(0)).ZT2, Slices(0).ZT1) + DL
                                         Case 1
-                                            DS.Staging(0).S(MyN).SLPcrit.X = Slices(0).Xs1 + 0.25 * (Slices(Slices.GetUpperBound(0)).Xs2 - -(Slices(0).Xs1))
+                                            DS.Staging(0).S(MyN).SLPcrit.X = Slices(0).Xs1 + 0.25 * (Slices(Slices.GetUpperBound(0)).Xs2 - Slices(0).Xs1)
                                             DS.Staging(0).S(MyN).SLPcrit.Y = Max(Slices(Slices.GetUpperBound(0)).ZT2, Slices(0).ZT1) + DL
                                     End Select
 
@@ -686,8 +689,8 @@ MaxFcalcSection:
                                     ExtrapF = CustomSurface_HorizontalForce(DirRight, True, VEz, MyN, DS, tempUserCode, MyB, MySoils, SL, SLP, FSr, Windex, UserSoilCase1, Xground, Zground, UseCustomLineMode, CutLineP, UseSlopeCodeB, y3Dmin, y3Dmax, OptUseEQK, False, False, 0.0, 0.0, 0.0, AllowTensionCrack, True, Is3D, Width3D, UseSVE3DLimit, SVE3Dmax, RC_Factor, IncludeNailsInRes, P3)
 
                                     ' The extrapolated surface replaces the critical line only if
-                                    ' its thrust beats the last evaluated maxF.
-                                    If ExtrapF > maxF Then
+                                    ' its thrust beats the best thrust Ax so far.
+                                    If ExtrapF > Ax Then
                                         Ax = ExtrapF
                                         Me.Copy(Me, SF)
                                         Me.CopySlices(Me, SF)
@@ -706,6 +709,7 @@ MaxFcalcSection:
                             GoTo SKIP_MOVEPOINT
                         End If
                     Catch ex As Exception
+                        If IterNum > 0 Then CriticalCutLine.PT(istart) = InitialDelta
                     End Try
                 Next IterNum
             End If
