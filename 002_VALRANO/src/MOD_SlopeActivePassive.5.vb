@@ -92,6 +92,10 @@ Partial Module MOD_SlopeActivePassive
 
             'arbitrary push down the ground to invoke some of the tension crack limitation concept, even though that is entirely
             'handled externally to this function (as it should be
+            j = 0
+            For i = 1 To nP
+                If GZt(i) > GZt(j) Then j = i
+            Next i
             Dy = GZt(j) - GZt(0)
             ' Taking Ycen minus the root keeps the lower half of the arc. Interior x values lie
             ' between the two ends, so |xTemp(i) - Xcen| never exceeds Rtrial and the root stays
