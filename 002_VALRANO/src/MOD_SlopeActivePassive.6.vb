@@ -104,7 +104,7 @@ Partial Module MOD_SlopeActivePassive
         End Function
         Public Sub CopySlicesToCriticalStageSurface(ByRef MySL As MOD_SlopeStabl.SlidingSurface)
 
-            Call Me.CopySlicesToCriticalStageSurface(MySL)
+            Call Me.CopySlices(Me, MySL)
         End Sub
     End Class
     Partial Public Class ActivePassivePressureCalculator
@@ -370,21 +370,25 @@ Partial Module MOD_SlopeActivePassive
             N = EL.GetUpperBound(0)
             Dim TempT As Double
 
-            For i = 0 To Math.Max(N - 1, 0) Step 1
+            i = 0
+            Do While i <= Math.Max(N - 1, 0)
 
                 ' The first gap is measured from the top elevation, not between two entries.
                 If i = 0 Then
                     TempT = Eltop
                     DZ = TempT - EL(i)
                     If DZ > DZmax Then Call InsertPointsEL(EL, TempT, DZmax, i)
-
-                Else
+                    N = EL.GetUpperBound(0)
+                End If
+                If i < N Then
                     TempT = EL(i)
                     DZ = EL(i) - EL(i + 1)
 
                     If DZ > DZmax Then Call InsertPointsEL(EL, TempT, DZmax, CInt(i + 1))
+                    N = EL.GetUpperBound(0)
                 End If
-            Next
+                i += 1
+            Loop
         End Sub
 
         Private Sub InsertPointsEL(ByRef EL() As Double, ByRef TopEL As Double, ByRef DZZ As Double, ByRef iIns As Integer)
@@ -397,7 +401,7 @@ Partial Module MOD_SlopeActivePassive
 
 
             Dim dz As Double = (TopEL - EL(iIns)) / Nins
-            If dz < DZZ Then
+            If dz > DZZ Then
                 Nins += 1
                 dz = (TopEL - EL(iIns)) / Nins
             End If
