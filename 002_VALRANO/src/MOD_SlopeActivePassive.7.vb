@@ -507,14 +507,16 @@ Partial Module MOD_SlopeActivePassive
             H3Dwall = TopofStructureEL - ST.WallBottomActive
 
             Dim LengthConsider As Double
+            Dim W3D As Double = Width3D
+            If W3D = 0 Then W3D = 10000
 
             If UseHwall3D = True Then
                 ' Example: H 8 and Limit3DHP 1.5 give 12, which is capped at a Width3D of 10 to
                 ' give 10.
                 LengthConsider = H3Dwall * Limit3DHP
-                LengthConsider = Math.Min(LengthConsider, Width3D)
+                LengthConsider = Math.Min(LengthConsider, W3D)
             Else
-                LengthConsider = Width3D
+                LengthConsider = W3D
             End If
             Dim ELROUT As Double 'elevation that represents the limiting surcharge
             ELROUT = TopofStructureEL - LengthConsider
