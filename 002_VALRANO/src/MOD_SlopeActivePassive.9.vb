@@ -427,10 +427,10 @@ Partial Module MOD_SlopeActivePassive
                             'next slice
                             i = k
                             ' SVLN_1 starts at 0, so the first active slice uses its full SVBaudL
-                            ' and later slices use the difference from the previous dSVL. A zero
-                            ' dSVL skips the spreading but still moves i to k and sets SVLN_1 to
-                            ' 0.
-                            SVLN_1 = dSVL
+                            ' and later slices use the difference from the previous slice's SVBaudL.
+                            ' A zero dSVL skips the spreading but still moves i to k and sets
+                            ' SVLN_1 to this slice's SVBaudL.
+                            SVLN_1 = SVBaudL(j)
                         End If
                     Next j
                 Case 1
@@ -518,7 +518,7 @@ Partial Module MOD_SlopeActivePassive
                             End If
                             'next slice
                             i = k
-                            SVLN_1 = dSVL
+                            SVLN_1 = SVBaudL(j)
                         End If
                     Next j
 
