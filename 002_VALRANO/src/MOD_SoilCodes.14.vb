@@ -83,8 +83,8 @@ Partial Module MOD_SoilCodes
 
     ''' <summary>
     ''' Resets a single code in place. ReDim Preserve trims S to its first case and keeps that
-    ''' case's existing values, so fields not assigned below (such as UseOnlyInSlope,
-    ''' UseFS_STR_Nails and DoNotUseNetWaterMethod) keep their old values.
+    ''' case's existing values, so fields not assigned below (such as DoNotUseNetWaterMethod)
+    ''' keep their old values.
     ''' </summary>
     Public Sub Reset_SoilCode(ByRef S1 As General_SoilCode)
         ReDim Preserve S1.S(0)
@@ -125,6 +125,9 @@ Partial Module MOD_SoilCodes
         S1.S(0).F_Bearing = 1.0#
         S1.S(0).F_Sliding = 1.0#
         S1.S(0).F_QskinNailsTests = 1.0#
+        S1.S(0).UseFS_STR_Nails = False
+        S1.S(0).FS_STR_NAILS = 1.0#
+        S1.S(0).UseOnlyInSlope = False
         S1.S(0).UseCustomFS_DriveActive = False
         S1.S(0).FS_DriveActive = 1.0#
         S1.S(0).UseCustomFS_DriveAtRest = False
