@@ -204,7 +204,14 @@ Partial Module MOD_SoilCodes
             ReDim UC2.PileR(nlayer1)
             For ii = 0 To nlayer1
                 UC2.PileR(ii) = New PileResistanceFactors(UC1.PileR(ii).GammaB.GetUpperBound(0))
-                UC2.PileR(ii) = UC1.PileR(ii)
+                UC2.PileR(ii).Name = UC1.PileR(ii).Name
+                UC2.PileR(ii).NameR = UC1.PileR(ii).NameR.Clone()
+                UC2.PileR(ii).GammaB = UC1.PileR(ii).GammaB.Clone()
+                UC2.PileR(ii).GammaS = UC1.PileR(ii).GammaS.Clone()
+                UC2.PileR(ii).GammaT = UC1.PileR(ii).GammaT.Clone()
+                UC2.PileR(ii).GammaST = UC1.PileR(ii).GammaST.Clone()
+                UC2.PileR(ii).OptionUseSoilTypeSet = UC1.PileR(ii).OptionUseSoilTypeSet
+                UC2.PileR(ii).PileType = UC1.PileR(ii).PileType
             Next
 
         Catch ex As Exception
