@@ -403,7 +403,7 @@ nexti_I:
                 stage = 0
                 i = 0
                 For idss = 0 To DS.GetUpperBound(0)
-                    For iU = 0 To DS.GetUpperBound(0)
+                    For iU = 0 To DS(idss).GetNumberOfStages()
                         ReDim DS(idss).Staging(0).S(iU).Mult_Codes(0)
                         ReDim DS(idss).Staging(0).S(iU).Mult_CodesIsIncluded(0)
                         If DS(idss).UseRightWall = True Then
@@ -434,7 +434,7 @@ nexti_I:
 
                     If UseCombB(idss) = False Then
                         'disable user comb, no factor in this case
-                        Call UserSoilCodeApplyIndexToDesignSection(DS(itemp(idss)), 0, True)
+                        Call UserSoilCodeApplyIndexToDesignSection(DS(idss), 0, True)
                     End If
                 Next iU
 
