@@ -565,16 +565,18 @@ Partial Module MOD_SoilCodes
         S.UseCustomFS_DriveAtRest = False  ' this is to force the found to use this value instead to load the value from the book
         S.UseGlobalMultiplierInParatie = True
 
-        S.FS_DeadLoad.ValMax = ImaxPRE_SNOW_ICE_CT : S.FS_DeadLoad.ValMin = IminPRE_SNOW_ICE_CT
-        S.FS_CR.ValMax = 1.0# : S.FS_CR.ValMin = 0.0#
-        S.FS_DW.ValMax = ImaxPRE_SNOW_ICE_CT : S.FS_DW.ValMin = IminPRE_SNOW_ICE_CT
-        S.FS_DDRAG.ValMax = ImaxPRE_SNOW_ICE_CT : S.FS_DDRAG.ValMin = 0.0#
-        S.FS_EH.ValMax = 1.5 : S.FS_EH.ValMin = 0.9
-        S.FS_EL.ValMax = 1.0# : S.FS_EL.ValMin = 1.0#
-        S.FS_ES.ValMax = 1.5 : S.FS_ES.ValMin = 0.9
-        S.FS_EV.ValMax = 1.5 : S.FS_EV.ValMin = 0.9
-        S.FS_PS.ValMax = 1.0# : S.FS_PS.ValMin = 1.0#
-        S.FS_SH.ValMax = 1.0# : S.FS_SH.ValMin = 1.0#
+        If Not permanentToValue Then
+            S.FS_DeadLoad.ValMax = ImaxPRE_SNOW_ICE_CT : S.FS_DeadLoad.ValMin = IminPRE_SNOW_ICE_CT
+            S.FS_CR.ValMax = 1.0# : S.FS_CR.ValMin = 0.0#
+            S.FS_DW.ValMax = ImaxPRE_SNOW_ICE_CT : S.FS_DW.ValMin = IminPRE_SNOW_ICE_CT
+            S.FS_DDRAG.ValMax = ImaxPRE_SNOW_ICE_CT : S.FS_DDRAG.ValMin = 0.0#
+            S.FS_EH.ValMax = 1.5 : S.FS_EH.ValMin = 0.9
+            S.FS_EL.ValMax = 1.0# : S.FS_EL.ValMin = 1.0#
+            S.FS_ES.ValMax = 1.5 : S.FS_ES.ValMin = 0.9
+            S.FS_EV.ValMax = 1.5 : S.FS_EV.ValMin = 0.9
+            S.FS_PS.ValMax = 1.0# : S.FS_PS.ValMin = 1.0#
+            S.FS_SH.ValMax = 1.0# : S.FS_SH.ValMin = 1.0#
+        End If
         ' Gives crane, snow and the marine transient pairs ImaxCRANE as max and 0 as min. EQ,
         ' snow, WL and WS are then replaced on the next lines.
         SetAASHTO_TransientLoads(S, ImaxCRANE, 0)
