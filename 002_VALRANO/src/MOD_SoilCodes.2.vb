@@ -480,8 +480,8 @@ Partial Module MOD_SoilCodes
         S1(I1).S(j1).F_Fr = 1.25
         S1(I1).S(j1).F_Su = 1.4
         S1(I1).S(j1).F_EQ = 0
-        S1(I1).S(j1).F_LP = 1.5
-        S1(I1).S(j1).F_LV = 1.35
+        S1(I1).S(j1).F_LP = 1.35
+        S1(I1).S(j1).F_LV = 1.5
         S1(I1).S(j1).F_ANCH_P = 1
         S1(I1).S(j1).F_ANCH_T = 1
         S1(I1).S(j1).F_Wall = 1
@@ -2057,8 +2057,8 @@ Partial Module MOD_SoilCodes
         S1(I1).S(j1).AllowFSgeoUSER = False
         S1(I1).S(j1).IsService = False
 
-        S1(I1).S(j1).F_Qskin = S1(I1).S(1).F_Su
-        S1(I1).S(j1).F_QskinNails = S1(I1).S(1).F_Qskin
+        S1(I1).S(j1).F_Qskin = S1(I1).S(j1).F_Su
+        S1(I1).S(j1).F_QskinNails = S1(I1).S(j1).F_Qskin
 
         S1(I1).S(j1).RcombPiles = 0
         S1(I1).S(j1).RcombHelical = 0
@@ -3617,6 +3617,7 @@ Partial Module MOD_SoilCodes
         ' F_Qskin must be set before F_QskinNails copies it. With F_Su = 1 both are 1.
         S1(I1).S(0).F_Qskin = S1(I1).S(0).F_Su
         S1(I1).S(0).F_QskinNails = S1(I1).S(0).F_Qskin
+        S1(I1).S(0).F_QskinNailsTests = S1(I1).S(0).F_QskinNails
 
         S1(I1).S(j1).F_CnailM = 1
         S1(I1).S(j1).F_FrNailM = 1
@@ -3722,6 +3723,7 @@ Partial Module MOD_SoilCodes
         S1(I1).S(j1).F_PL = 1
         S1(I1).S(j1).F_EksB = 1
         S1(I1).S(j1).F_QskinNails = S1(I1).S(j1).F_Qskin
+        S1(I1).S(j1).F_QskinNailsTests = S1(I1).S(j1).F_QskinNails
 
         S1(I1).S(j1).RcombPiles = 3
         S1(I1).S(j1).RcombHelical = 3
