@@ -196,7 +196,7 @@ Partial Module MOD_SoilCodes
 
         WriteFSoptionToXML(w, FS.FS_toe_Passive, "FS_toe_Passive")
         WriteFSoptionToXML(w, FS.FS_toe_Cantilever, "FS_toe_Cantilever")
-        WriteFSoptionToXML(w, FS.FS_toe_Cantilever_L, "FS_toe_Cantilever")
+        WriteFSoptionToXML(w, FS.FS_toe_Cantilever_L, "FS_toe_Cantilever_L")
         WriteFSoptionToXML(w, FS.FS_toe_Circular, "FS_toe_Circular")
 
         WriteFSoptionToXML(w, FS.FS_Basal, "FS_Basal")
