@@ -294,6 +294,10 @@ Partial Module MOD_SoilCodes
                 End If
                 ExamineDSconsistentWithCodeMode = True
             End If
+            If ECHO <> "" Then
+                tempECHO &= ECHO
+            End If
+            ECHO = ""
             If DS.MySupportSteelCodeULT <> CodeIndex_SupportULT_STEEL Then
                 ECHO = "Ultimate capacity structural steel code for supports must be changed to " & SteelCodes(CodeIndex_SupportULT_STEEL).Name & vbNewLine
                 If LangNumber = 1 Then
@@ -354,7 +358,8 @@ Partial Module MOD_SoilCodes
                 ' Only the left wall stages are compared.
                 For i = 0 To DS.GetNumberOfStages
                     ECHO = ""
-                    If DS.Staging(0).S(i).FS_STR_Wall <> FS_ULTservice Then
+                    Dim useCaseFS As Boolean = DS.Staging(0).S(i).SoilCode_Use AndAlso SoilCodes(DS.Staging(0).S(i).SoilCode_Index).S(DS.Staging(0).S(i).SoilCode_Case).UseWallFS
+                    If DS.Staging(0).S(i).FS_STR_Wall <> If(useCaseFS, SoilCodes(DS.Staging(0).S(i).SoilCode_Index).S(DS.Staging(0).S(i).SoilCode_Case).F_Wall, FS_ULTservice) Then
                         ' FS marks that a mismatch was already reported, so the wall factor
                         ' message is appended once and not once per stage.
                         If FS = False Then
