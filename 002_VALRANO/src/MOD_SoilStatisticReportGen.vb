@@ -8,8 +8,8 @@ Module MOD_SoilStatisticReportGen
         End Function
 
         ''' <summary>
-        ''' With an empty list the generic wording is used and no count is given. Otherwise a line
-        ''' break comes first and the count is stated, so 3 sets give "Estimation is examined for 3
+        ''' With an empty list the generic wording is used and no count is given. In both cases a line
+        ''' break comes first, and otherwise the count is stated, so 3 sets give "Estimation is examined for 3
         ''' different statistical analysis set definitions."
         ''' </summary>
         Public Function GenerateReportIntro(ByRef v As List(Of SoilEstimationSet)) As String
@@ -23,7 +23,7 @@ Module MOD_SoilStatisticReportGen
                 s &= "Estimation is examined for " & v.Count & " different statistical analysis set definitions." & vbCrLf
                 s &= "Assumptions, references, and results for each different set are presented in the following sections." & vbCrLf
             Else
-                s &= "Assumptions, references, and results for each " & vbCrLf & "parameter are presented in the following sections." & vbCrLf
+                s &= vbCrLf & "Assumptions, references, and results for each " & vbCrLf & "parameter are presented in the following sections." & vbCrLf
             End If
 
             Return s
