@@ -261,6 +261,7 @@ FOUNDIT:
                     Dim MyPen2 As New Pen(Color.LightGray)
                     MyPen2.DashStyle = Drawing2D.DashStyle.Dash
                     Call g.DrawPath(MyPen2, GPP)
+                    MyPen2.Dispose()
                     ' Filling needs at least three vertices and a valid soil index.
                     If Mx.Count > 2 And MySoilIndex >= 0 Then
                         Dim GPPL As New GraphicsPath
@@ -286,9 +287,11 @@ FOUNDIT:
                             Dim MySB As New SolidBrush(cc)
                             Call g.FillPath(MySB, GPPL)
                             Call g.DrawPath(MyPen, GPPL)
+                            MySB.Dispose()
                         Catch ex As Exception
 
                         End Try
+                        GPPL.Dispose()
                     End If
 
 
@@ -297,6 +300,8 @@ FOUNDIT:
                 ' is rebuilt on every draw.
                 Call MyDetect.GRP.ClearMarkers()
                 Call MyDetect.GRP.AddPath(GPP, False)
+                MyPen.Dispose()
+                GPP.Dispose()
 
             End If
 
@@ -552,7 +557,7 @@ FOUNDIT:
                     Dim j1 As Integer
                     Dim E1 As Double = MyB.MyLayers(0).EL
                     Dim j2, j As Integer
-                    For I = 0 To y.GetUpperBound(0) Step 2
+                    For I = 0 To y.GetUpperBound(0) - 1 Step 2
                         j1 = LayerIndexAtEL(MyB, y(I))
                         j2 = LayerIndexAtEL(MyB, y(I + 1))
                         ' Zone top lies before layer 1. The zone layer goes in right after layer
@@ -621,13 +626,13 @@ FOUNDIT:
                                 MyB.MyLayers(j1) = MyL
                                 j = j2
                             End If
-                            If y(I) < MyB.MyLayers(j2).EL Then
-                                MyB.MyLayers.Insert(j2, MyL2)
+                            If y(I) < MyB.MyLayers(j).EL Then
+                                MyB.MyLayers.Insert(j, MyL2)
                             Else
-                                MyB.MyLayers(j2) = MyL2
+                                MyB.MyLayers(j) = MyL2
                             End If
 
-                            For K = j2 - 1 To j1 Step -1
+                            For K = j - 1 To j1 Step -1
                                 If MyB.MyLayers(K).EL > y(I + 1) And MyB.MyLayers(K).EL < y(I) Then MyB.MyLayers.RemoveAt(K)
 
                             Next
