@@ -130,7 +130,7 @@ Module MOD_SpringMethods
 
                 ' frozen range in ACTIVE mode
 
-                dxD = -R0 / SP.kLinA(MyN)
+                dxD = -(SP.So(MyN) - R0 / (LY * SP.bA(MyN))) / SP.kLinA(MyN)
 
             ElseIf R0 >= YA And R0 <= RP Then             ' LINEAR POINT
 
@@ -152,7 +152,7 @@ Module MOD_SpringMethods
                 ' dxD = dx - dx0
                 If HasRoots = True Then dxD = Math.Max(x1, x2)
 
-            ElseIf R >= RP Then
+            ElseIf R0 >= RP Then
 
                 ' fully mobilized state
 
