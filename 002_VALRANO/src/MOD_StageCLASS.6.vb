@@ -315,7 +315,7 @@ Partial Module MOD_StageClass
                         ' from its InnerText.
                         ReadBooleanArrayFromXML(xn, Mult_Codes)
                     Case "Mult_CodesIsIncluded"
-                        ReadBooleanArrayFromXML(xn, Mult_Codes)
+                        ReadBooleanArrayFromXML(xn, Mult_CodesIsIncluded)
 
                     Case "mElasticLoads"
                         mElasticLoads = CDbl(xn.InnerText)
