@@ -1673,7 +1673,7 @@ Partial Module MOD_StageClass
                 Dim endIndex As Integer
                 Dim carrotIndex As Integer = e.IndexOf(DAGGER_SYMBOL, startIndex)
                 If carrotIndex < 0 Then
-                    carrotIndex = e.IndexOf("</WaveAnalysisOptions>", iFind)
+                    carrotIndex = e.IndexOf("</WaveAnalysisOptions>", startIndex)
                     carrotIndex += "</WaveAnalysisOptions>".Length
                     endIndex = carrotIndex
                 Else
