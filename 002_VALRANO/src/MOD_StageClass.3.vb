@@ -36,8 +36,9 @@ Partial Module MOD_StageClass
         End Sub
 
         ''' <summary>
-        ''' Scalar settings are always copied. The flags only decide whether soil-code selections,
-        ''' custom pressure profiles and custom slope surfaces are copied as well.
+        ''' Scalar settings are always copied, except the analysis type when DoNotCopyAnalysisType
+        ''' is set. The other flags decide whether soil-code selections, custom pressure profiles
+        ''' and custom slope surfaces are copied as well.
         ''' </summary>
         Public Sub Copy_Methods(ByRef ST2 As Stage, ByRef CopySoilCodeOptionsB As Boolean, ByRef CopyCustomPressuresB As Boolean, ByRef CopyCustomSlopeSurfaces As Boolean, ByRef DoNotCopyAnalysisType As Boolean)
             Dim n As Integer
@@ -185,7 +186,7 @@ Partial Module MOD_StageClass
                     ' entries were already copied into ST2 before the failure.
                     n = MOD_SoilCodes.UserSoilCodes.GetUpperBound(0)
                     ReDim Preserve ST2.Mult_Codes(n)
-                    ReDim Preserve Me.Mult_CodesIsIncluded(n)
+                    ReDim Preserve ST2.Mult_CodesIsIncluded(n)
                 End Try
             Else
                 Try
@@ -193,7 +194,7 @@ Partial Module MOD_StageClass
                     ' ST2 keeps its own selections but is resized to the user soil code list.
                     ' Entries past that list are dropped and new ones take default values.
                     ReDim Preserve ST2.Mult_Codes(n)
-                    ReDim Preserve Me.Mult_Codes(n)
+                    ReDim Preserve ST2.Mult_CodesIsIncluded(n)
                 Catch ex As Exception
 
                 End Try
@@ -456,7 +457,9 @@ Partial Module MOD_StageClass
             ST2.FE_InitialSubStepIncrement = Me.FE_InitialSubStepIncrement
             ST2.FE_SubStepRelativeTolerance = Me.FE_SubStepRelativeTolerance
 
-            ST2.AnalysisType = Me.AnalysisType
+            If DoNotCopyAnalysisType = False Then
+                ST2.AnalysisType = Me.AnalysisType
+            End If
             ST2.dynaDt = Me.dynaDt
             ST2.dynaN = Me.dynaN
 
