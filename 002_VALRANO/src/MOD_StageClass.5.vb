@@ -148,9 +148,9 @@ Partial Module MOD_StageClass
             Else
                 up = -1
             End If
-            ' Both array calls use the same up, so they always emit the same number of entries.
+            ' Each array is written in full; up only goes into the ID attribute.
             WriteBooleanArrayToXM(W, "Mult_Codes", Me.Mult_Codes, up)
-            WriteBooleanArrayToXM(W, "Mult_CodesIsIncluded", Me.Mult_Codes, up)
+            WriteBooleanArrayToXM(W, "Mult_CodesIsIncluded", Me.Mult_CodesIsIncluded, up)
             W.WriteElementString("mElasticLoads", Me.mElasticLoads)
 
             W.WriteElementString("UsePassiveInteractionFactor", Me.UsePassiveInteractionFactor)
