@@ -63,7 +63,7 @@ Partial Module MOD_StageClass
                         If PointELisWithin(EL, S(i), S(i + 1)) Then
                             PTint.X = Find_xVALinBetweenY(EL, S(i), S(i + 1))
                             PTint.Y = EL
-                            iNext = 2
+                            iNext = i + 1
                             Return True
                         End If
                     End If
