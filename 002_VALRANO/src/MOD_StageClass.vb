@@ -173,6 +173,7 @@ Partial Module MOD_StageClass
             Try
                 count = S.DR_PRESS.Y.GetUpperBound(0)
                 If count < 0 Then GoTo jumpDR
+                If S.DR_PRESS.P.GetUpperBound(0) < count Then GoTo jumpDR
                 e = e & count & vbNewLine
                 For k = 0 To count
                     e = e & S.DR_PRESS.Y(k) & DIVS & S.DR_PRESS.P(k) & vbNewLine
@@ -210,6 +211,7 @@ jumpDRout:
             Try
                 count = S.UPRESSL.Y.GetUpperBound(0)
                 If count < 0 Then GoTo jump_soa
+                If S.UPRESSL.P.GetUpperBound(0) < count Then GoTo jump_soa
                 e = e & count & vbNewLine
                 For k = 0 To count
                     e = e & S.UPRESSL.Y(k) & DIVS & S.UPRESSL.P(k) & vbNewLine
@@ -229,6 +231,7 @@ jump_soaout:
             Try
                 count = S.UPRESSR.Y.GetUpperBound(0)
                 If count < 0 Then GoTo jump_sor
+                If S.UPRESSR.P.GetUpperBound(0) < count Then GoTo jump_sor
                 e = e & count & vbNewLine
                 For k = 0 To count
                     e = e & S.UPRESSR.Y(k) & DIVS & S.UPRESSR.P(k) & vbNewLine
@@ -416,6 +419,7 @@ jump_sorout:
                 Try
                     count = S.RES_PRESS.Y.GetUpperBound(0)
                     If count < 0 Then GoTo jump_RestPress
+                    If S.RES_PRESS.P.GetUpperBound(0) < count Then GoTo jump_RestPress
                     e = e & count & vbNewLine
                     For k = 0 To count
                         e = e & S.RES_PRESS.Y(k) & DIVS & S.RES_PRESS.P(k) & vbNewLine
@@ -509,6 +513,7 @@ jump_RestPressOut:
                 Try
                     count = S.EQ_Press.Y.GetUpperBound(0)
                     If count < 0 Then GoTo jump_EqPress
+                    If S.EQ_Press.P.GetUpperBound(0) < count Then GoTo jump_EqPress
                     e = e & count & vbNewLine
                     For k = 0 To count
                         e = e & S.EQ_Press.Y(k) & DIVS & S.EQ_Press.P(k) & vbNewLine
