@@ -16,15 +16,15 @@ Module MOD_SteelConnectionDeep
         ''' <remarks></remarks>
         Public Shared MinBasePlateWeldSizeInches As Double = 0.1875
         ''' <summary>
-        ''' The three sizes are Shared, so they apply to every connection. CStr writes them with the
-        ''' current culture's decimal separator.
+        ''' The three sizes are Shared, so they apply to every connection. They are written with the
+        ''' invariant culture's decimal separator.
         ''' </summary>
         Public Shared Sub SaveToXML(ByRef w As Xml.XmlWriter, ByRef ID As String)
             w.WriteStartElement("SteelConnectionDeepOptimization")
             w.WriteAttributeString("ID", ID)
-            w.WriteElementString("MinStrutWeldSizeInches", CStr(MinStrutWeldSizeInches))
-            w.WriteElementString("MinConnectorWeldSizeInches", CStr(MinConnectorWeldSizeInches))
-            w.WriteElementString("MinBasePlateWeldSizeInches", CStr(MinBasePlateWeldSizeInches))
+            w.WriteElementString("MinStrutWeldSizeInches", MinStrutWeldSizeInches.ToString(Globalization.CultureInfo.InvariantCulture))
+            w.WriteElementString("MinConnectorWeldSizeInches", MinConnectorWeldSizeInches.ToString(Globalization.CultureInfo.InvariantCulture))
+            w.WriteElementString("MinBasePlateWeldSizeInches", MinBasePlateWeldSizeInches.ToString(Globalization.CultureInfo.InvariantCulture))
             w.WriteEndElement()
         End Sub
         Public Shared Sub ReadXML(ByRef wl As System.Xml.XmlNodeList)
@@ -34,18 +34,23 @@ Module MOD_SteelConnectionDeep
                 Select Case wn.LocalName
 
                     Case "MinStrutWeldSizeInches"
-                        ' CDbl parses with the current culture, so a file must be read under the
-                        ' same decimal separator it was written with. Elements that are absent
+                        ' Values are parsed with the invariant culture first, then with the
+                        ' current culture. Elements that are absent
                         ' keep their current values, and unknown names are ignored.
-                        MinStrutWeldSizeInches = CDbl(wn.InnerText)
+                        MinStrutWeldSizeInches = ReadWeldSize(wn.InnerText)
                     Case "MinConnectorWeldSizeInches"
-                        MinConnectorWeldSizeInches = CDbl(wn.InnerText)
+                        MinConnectorWeldSizeInches = ReadWeldSize(wn.InnerText)
                     Case "MinBasePlateWeldSizeInches"
-                        MinBasePlateWeldSizeInches = CDbl(wn.InnerText)
+                        MinBasePlateWeldSizeInches = ReadWeldSize(wn.InnerText)
                 End Select
             Next
 
         End Sub
+        Private Shared Function ReadWeldSize(ByVal s As String) As Double
+            Dim v As Double
+            If Double.TryParse(s, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) Then Return v
+            Return CDbl(s)
+        End Function
         ''' <summary>
         ''' Skipped entirely when steel connections are disabled; stored results then stay as they
         ''' were.
@@ -238,10 +243,11 @@ Module MOD_SteelConnectionDeep
         Public Shared Function OptimizeAllConnections(ByRef CL As List(Of MOD_SteelConnectionInstance.SteelConnectionInstance), ByRef P3 As Project3D_Deep) As List(Of String)
             Dim outList As New List(Of String)
             For Each ci In CL
-                ' AddRange throws on Nothing, and OptimizeConnection returns Nothing when
+                ' OptimizeConnection returns Nothing when
                 ' connections are disabled, the type is neither 0 nor 1, or a wale or strut tag is
-                ' not found. Every connection passed here must avoid those cases.
-                outList.AddRange(OptimizeConnection(ci, P3))
+                ' not found. Such connections add no messages.
+                Dim ciOut As List(Of String) = OptimizeConnection(ci, P3)
+                If ciOut IsNot Nothing Then outList.AddRange(ciOut)
             Next
             Return outList
         End Function
@@ -346,7 +352,7 @@ Module MOD_SteelConnectionDeep
                 For iStage = 0 To nStageMax
                     If WL.IsActive(iStage) = True And S3.IsActive(iStage) = True Then
                         Dim RES As SteelConnectionDeepResults = SteelConnectionDeepResults.ReturnBasedOnStageNumber(CI.RES, iStage)
-                        If RES.RES.StiffStageSummary.StressCheckPlates > MaxLoadRatioStiffAtConnection Then
+                        If RES IsNot Nothing AndAlso RES.RES.StiffStageSummary.StressCheckPlates > MaxLoadRatioStiffAtConnection Then
                             iMyStageMaxLoadStiffeners = iStage
                             MaxLoadRatioStiffAtConnection = RES.RES.StiffStageSummary.StressCheckPlates
                         End If
@@ -438,8 +444,8 @@ Module MOD_SteelConnectionDeep
         Public Shared Function OptimizeConnectionWalerToWaler(ByRef CI As MOD_SteelConnectionInstance.SteelConnectionInstance, ByRef P3 As Project3D_Deep) As List(Of String)
 
             ' Expects CI.RES to be filled already by PerformCalculationsForAllStagesWaler for
-            ' every stage active on both wales; this function neither computes results nor checks
-            ' for missing ones.
+            ' every stage active on both wales; this function does not compute results, and
+            ' stages without one are skipped.
             Dim WL As WaleSegment = WaleSegment.ReturnFromTag(P3.WaleSegments, CI.WALER_TAG)
             Dim S3 As WaleSegment = WaleSegment.ReturnFromTag(P3.WaleSegments, CI.STRUT_TAG)
             If WL Is Nothing = True Then Return Nothing
@@ -460,7 +466,7 @@ Module MOD_SteelConnectionDeep
             For iStage = 0 To nStageMax
                 If WL.IsActive(iStage) = True And S3.IsActive(iStage) = True Then
                     Dim RES As SteelConnectionDeepResults = SteelConnectionDeepResults.ReturnBasedOnStageNumber(CI.RES, iStage)
-                    If RES.RES.WeldsStressRatio > MaxLoadRatioAtConnection Then
+                    If RES IsNot Nothing AndAlso RES.RES.WeldsStressRatio > MaxLoadRatioAtConnection Then
                         iMyStageMaxLoad = iStage
                         MaxLoadRatioAtConnection = RES.RES.WeldsStressRatio
                         MaxWeldSize = Math.Max(MaxWeldSize, RES.RES.TweldsMin)
@@ -488,7 +494,7 @@ Module MOD_SteelConnectionDeep
                 For iStage = 0 To nStageMax
                     If WL.IsActive(iStage) = True And S3.IsActive(iStage) = True Then
                         Dim RES As SteelConnectionDeepResults = SteelConnectionDeepResults.ReturnBasedOnStageNumber(CI.RES, iStage)
-                        If RES.RES.StiffStageSummary.StressCheckPlates > MaxLoadRatioStiffAtConnection Then
+                        If RES IsNot Nothing AndAlso RES.RES.StiffStageSummary.StressCheckPlates > MaxLoadRatioStiffAtConnection Then
                             iMyStageMaxLoadStiffeners = iStage
                             MaxLoadRatioStiffAtConnection = RES.RES.StiffStageSummary.StressCheckPlates
                         End If
@@ -693,7 +699,7 @@ Module MOD_SteelConnectionDeep
             SCC.WeldDesignMode = 2
             SCC.DesignCode = CodeIndex
             RES.RES.F_Normal = wL.P
-            RES.RES.Vx = wL.Vx * FS
+            RES.RES.Vx = wL.Vx
             RES.RES.Vy = wL.Vy * FS
             RES.RES.P_axial = AxialStrut * FS
             RES.RES.FS_LOADS = FS
@@ -751,14 +757,14 @@ Module MOD_SteelConnectionDeep
                 ' the end, of the last element.
                 AxialStrut = S3.MyWaler.RES(MyN).PI(0)
                 AxialStrut = Math.Max(AxialStrut, S3.MyWaler.RES(MyN).PJ(0))
-                MyWaleIa = W.Find_iAtX(myClearance)
+                MyWaleIa = S3.Find_iAtX(myClearance)
                 MyWaleIB = Math.Max(0, MyWaleIa - 1)
 
             Else
                 Dim ib As Integer = S3.MyWaler.RES(MyN).PI.GetUpperBound(0)
                 AxialStrut = S3.MyWaler.RES(MyN).PI(ib)
                 AxialStrut = Math.Max(AxialStrut, S3.MyWaler.RES(MyN).PJ(ib))
-                MyWaleIa = W.Find_iAtX(L2 - myClearance)
+                MyWaleIa = S3.Find_iAtX(L2 - myClearance)
                 ' A negative index from Find_iAtX becomes the last element at the end; at the
                 ' start it is raised to 0 below.
                 If MyWaleIa < 0 Then
@@ -827,7 +833,7 @@ Module MOD_SteelConnectionDeep
             SCC.WeldDesignMode = 2
             SCC.DesignCode = CodeIndex
             RES.RES.F_Normal = wL.P
-            RES.RES.Vx = wL.Vx * FS
+            RES.RES.Vx = wL.Vx
             RES.RES.Vy = wL.Vy * FS
             RES.RES.P_axial = AxialStrut * FS
             RES.RES.FS_LOADS = FS
