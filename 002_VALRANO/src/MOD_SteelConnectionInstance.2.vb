@@ -325,7 +325,7 @@ Partial Module MOD_SteelConnectionInstance
                   B.Zxx = D ^ 2 * tw / 4
                   B.Zyy = D * tw ^ 2 / 4
                   B.A = D * tw
-                  B.J = Math.Sqrt(B.Ixx ^ 2 + B.Iyy ^ 2)
+                  B.J = D * tw ^ 3 / 3
                   B.D = D
                   B.tw = tw
                   B.rX = Sqrt(B.Ixx / B.A)
