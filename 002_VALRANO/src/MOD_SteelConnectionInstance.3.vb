@@ -348,7 +348,7 @@ Partial Module MOD_SteelConnectionInstance
                 StiffenerNumber2 = v.Stiffeners.Count - 1
                 v.Stiffeners.RemoveRange(NeededStiffenersCount + 1, StiffenerNumber2 - NeededStiffenersCount)
             End If
-            StiffenerNumber2 = v.Stiffeners.Count - 1
+            StiffenerNumber2 = v.Stiffeners.Count \ 2 - 1
 
             Dim HA As Double = AngleS - PI / 2
             Dim ZFT As Double = WSfT * MyI.ConvDX
@@ -543,7 +543,7 @@ Partial Module MOD_SteelConnectionInstance
                 StiffenerNumber2 = v.Stiffeners.Count - 1
                 v.Stiffeners.RemoveRange(NeededStiffenersCount + 1, StiffenerNumber2 - NeededStiffenersCount)
             End If
-            StiffenerNumber2 = v.Stiffeners.Count - 1
+            StiffenerNumber2 = v.Stiffeners.Count \ 2 - 1
 
             Dim HA As Double = AngleS - PI / 2
             Dim ZFT As Double = WaleSection.tf * MyI.ConvDX
