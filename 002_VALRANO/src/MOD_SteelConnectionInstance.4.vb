@@ -44,10 +44,10 @@ Partial Module MOD_SteelConnectionInstance
                                 ' this gives 0.7.
                                 If w3.UseMultipleBeams = True Then ww = w3.BM.bf * w3.nBeams + w3.Cclear * (w3.nBeams - 1)
                                 If ww < bem.D Then
-                                    Dim chordAngle As Double = Math.Abs(Math.Atan(ww / bem.D))
-                                    ' Four arcs of radius D/2, each spanning atan(ww/D). For ww =
-                                    ' 0.3 and D = 0.4: atan(0.75) = 0.6435, so 4 × 0.6435 × 0.2 =
-                                    ' 0.515 before the skew factor.
+                                    Dim chordAngle As Double = Math.Abs(Math.Asin(ww / bem.D))
+                                    ' Four arcs of radius D/2, each spanning asin(ww/D). For ww =
+                                    ' 0.3 and D = 0.4: asin(0.75) = 0.8481, so 4 × 0.8481 × 0.2 =
+                                    ' 0.678 before the skew factor.
                                     Dim Len As Double = 4 * chordAngle * bem.D / 2 / Math.Abs(Math.Cos(angDIF))
                                     ' This is set whatever the SideIndex, unlike the full
                                     ' circumference above, which is only set for side 0.
@@ -55,21 +55,24 @@ Partial Module MOD_SteelConnectionInstance
                                 End If
                             End If
                         Case 2 'plate girder
+                            Dim pgCos As Double = Math.Abs(Math.Cos(angDIF))
+                            Dim pgFlat As Boolean = P3.Struts(S3.SP_Index).BM.IsFlat
                             Select Case v.SideIndex
                                 Case 7
-                                    ' Plate girder flange sides 7 and 1 use bf less 6·tP, skewed
-                                    ' and capped by Hmax. Web sides 4 and 10 are neither skewed
-                                    ' nor capped. Any other side leaves wl at 0, and v.L is then
+                                    ' Plate girder flange sides 7 and 1 use bf less 6·tP, capped
+                                    ' by Hmax. Flanges are skewed and web sides 4 and 10 are not,
+                                    ' except on a flat strut, where webs are skewed and flanges
+                                    ' are not. Any other side leaves wl at 0, and v.L is then
                                     ' set to 0.
-                                    wl = (P3.Struts(S3.SP_Index).BM.bf - 6 * P3.Struts(S3.SP_Index).BM.tP) / Math.Abs(Math.Cos(angDIF))
+                                    wl = (P3.Struts(S3.SP_Index).BM.bf - 6 * P3.Struts(S3.SP_Index).BM.tP) / If(pgFlat, 1, pgCos)
                                     wl = Math.Min(wl, Hmax)
                                 Case 1
-                                    wl = (P3.Struts(S3.SP_Index).BM.bf - 6 * P3.Struts(S3.SP_Index).BM.tP) / Math.Abs(Math.Cos(angDIF))
+                                    wl = (P3.Struts(S3.SP_Index).BM.bf - 6 * P3.Struts(S3.SP_Index).BM.tP) / If(pgFlat, 1, pgCos)
                                     wl = Math.Min(wl, Hmax)
                                 Case 4
-                                    wl = P3.Struts(S3.SP_Index).BM.D - 6 * P3.Struts(S3.SP_Index).BM.tP
+                                    wl = (P3.Struts(S3.SP_Index).BM.D - 6 * P3.Struts(S3.SP_Index).BM.tP) / If(pgFlat, pgCos, 1)
                                 Case 10
-                                    wl = P3.Struts(S3.SP_Index).BM.D - 6 * P3.Struts(S3.SP_Index).BM.tP
+                                    wl = (P3.Struts(S3.SP_Index).BM.D - 6 * P3.Struts(S3.SP_Index).BM.tP) / If(pgFlat, pgCos, 1)
                             End Select
                             v.L = wl
                         Case Else 'HEA HEB IPE UPN
@@ -181,7 +184,7 @@ Partial Module MOD_SteelConnectionInstance
                     Case 3
                         wl = (bms.bf / 2 - bms.k) / Math.Abs(Math.Cos(angDIF))
                     Case 4
-                        wl = bms.D / Math.Abs(Math.Cos(angDIF))
+                        wl = bms.T
                     Case 5
                         wl = (bms.bf / 2 - bms.k) / Math.Abs(Math.Cos(angDIF))
                     Case 6
@@ -252,7 +255,7 @@ Partial Module MOD_SteelConnectionInstance
                             Dim ww = w3.BM.bf
                             If w3.UseMultipleBeams = True Then ww = w3.BM.bf * w3.nBeams + w3.Cclear * (w3.nBeams - 1)
                             If ww < Bems1.D Then
-                                Dim chordAngle As Double = Math.Abs(Math.Atan(ww / Bems1.D))
+                                Dim chordAngle As Double = Math.Abs(Math.Asin(ww / Bems1.D))
                                 Dim Len As Double = 4 * chordAngle * Bems1.D / 2 / Math.Abs(Math.Cos(AngDIF))
                                 wlength = Len
                             End If
