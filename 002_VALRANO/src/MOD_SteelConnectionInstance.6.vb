@@ -386,7 +386,7 @@ Partial Module MOD_SteelConnectionInstance
             PCRN.Y += L1 / Math.Abs(Math.Cos(theta)) * Math.Sin(Ang2)
             'DEFAULT COORDINATES
             '==========================================================================
-            o1.Add(New Node3D With {.X = 0 + e * Math.Sin(theta), .Y = 0 - e, .Z = W1.Z})
+            o1.Add(New Node3D With {.X = 0 + e / Math.Abs(Math.Cos(theta)) * Math.Sin(theta), .Y = 0 - e / Math.Abs(Math.Cos(theta)) * Math.Cos(theta), .Z = W1.Z})
             ' o1(0) sits at flange depth e, o1(1) at depth ebot along the skewed line. The next
             ' two points repeat them shifted by e2, so o1(1) and o1(0) must exist first.
             o1.Add(New Node3D With {.X = 0 + ebot * Math.Sin(theta), .Y = 0 - ebot * Math.Cos(theta), .Z = W1.Z})
@@ -460,11 +460,11 @@ Partial Module MOD_SteelConnectionInstance
                             Case 2
                                 .Path.AddRange(Node3D.CloneList(o1))
                                 .LocationType = 0
-                                Node3D.SetZ(.Path, zi)
+                                Node3D.SetZ(.Path, zf)
                             Case 3
                                 .Path.AddRange(Node3D.CloneList(o2))
                                 .LocationType = 0
-                                Node3D.SetZ(.Path, zi)
+                                Node3D.SetZ(.Path, zf)
                         End Select
 
                     End With
