@@ -235,30 +235,30 @@ Partial Module MOD_SteelConnectionInstance
                 If J > iCount Then v.Stiffeners.Add(New SteelStiffener With {.Name = "PL" & J, .T = tStiff, .Height = BAR, .Width = BB, .Weld = tBaseWeld})
                 With v.Stiffeners(J)
                     .Path.Clear()
-                    .N1 = MOD_RC_Slab.Node3D.NodeMiddle(PathA(0), PathA(3))
-                    .N2 = MOD_RC_Slab.Node3D.NodeMiddle(PathA(1), PathA(2))
+                    .N1 = MOD_RC_Slab.Node3D.NodeMiddle(If(J Mod 2 = 1, PathAB(0), PathA(0)), If(J Mod 2 = 1, PathAB(3), PathA(3)))
+                    .N2 = MOD_RC_Slab.Node3D.NodeMiddle(If(J Mod 2 = 1, PathAB(1), PathA(1)), If(J Mod 2 = 1, PathAB(2), PathA(2)))
                     .Width = BB
                     .Height = BAR
                     Select Case J
                         Case 0
                             ' Plates 0 and 2 share the PathA outline and plates 1 and 3 share
                             ' PathAB. LocationType 1 or 0 separates the pairs, and every path is
-                            ' set to IZW.
+                            ' set to its plate's ZH.
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathA))
                             .LocationType = 1
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                         Case 1
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathAB))
                             .LocationType = 1
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                         Case 2
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathA))
                             .LocationType = 0
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                         Case 3
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathAB))
                             .LocationType = 0
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                     End Select
                 End With
             Next
