@@ -343,9 +343,15 @@ Partial Module MOD_SteelConnectionInstance
                         'stubs!
                         If s.HasStubConnection(P3) = True Then
                             T(11, ic) = s.ReturnStubConnectorDescription(MyI)
-                            T(12, ic) = CStr(Math.Round(s.ConnectorWeld, MyI.RoundDX + 1))
-                            T(13, ic) = CStr(Math.Round(s.ConnectorWeldStressCheckMax, 3))
-                            T(14, ic) = CStr(Math.Round(s.ConnectorAxialShearStressCheckMax, 3))
+                            If s.ConnectionBeamType = 3 Then
+                                T(12, ic) = "N/A"
+                                T(13, ic) = "N/A"
+                                T(14, ic) = "N/A"
+                            Else
+                                T(12, ic) = CStr(Math.Round(s.ConnectorWeld, MyI.RoundDX + 1))
+                                T(13, ic) = CStr(Math.Round(s.ConnectorWeldStressCheckMax, 3))
+                                T(14, ic) = CStr(Math.Round(s.ConnectorAxialShearStressCheckMax, 3))
+                            End If
                             T(15, ic) = CStr(Math.Round(s.ConnectorAxialMemberStressCheckMax, 3))
                         Else
                             T(11, ic) = "N/A"
