@@ -48,6 +48,7 @@ Module MOD_StripSurcharges 'surcharges
                 S2.WallIndex = WallIndex
                 S2.XkeepBack = XkeepBack
                 S2.Type = Type
+                S2.CutOffAboveElevation = CutOffAboveElevation
                 ReDim S2.X(1)
                 S2.X(0) = X(0)
                 S2.X(1) = X(1)
@@ -169,11 +170,11 @@ Module MOD_StripSurcharges 'surcharges
             Type = 1
             If MyVER >= 8.08 Then
                 X0 = GetTextToChar(e, N, Nmax, vbCrLf, True)
-                ' From 8.08 through 20.12 this field holds a Boolean. True sets Type to 0 and
-                ' False keeps the default 1. Later files store Type itself, and files before 8.08
+                ' From 8.08 through 20.12 this field holds a Boolean. True keeps the default 1 and
+                ' False sets Type to 0. Later files store Type itself, and files before 8.08
                 ' keep 1.
                 If MyVER <= 20.12 Then
-                    Dim IsAreaLoad As Boolean = CBool(X0) : If IsAreaLoad = True Then Type = 0
+                    Dim IsAreaLoad As Boolean = CBool(X0) : If IsAreaLoad = False Then Type = 0
                 Else
                     Type = CInt(X0)
                 End If
@@ -186,8 +187,8 @@ Module MOD_StripSurcharges 'surcharges
             Else
                 IsFieldSurcharge = False
             End If
-            ' This field is read only from 8.176 onward. Earlier files load with the cutoff off.
-            If MyVER >= 8.176 Then
+            ' This field is read only from 8.172 onward. Earlier files load with the cutoff off.
+            If MyVER >= 8.172 Then
                 X0 = GetTextToChar(e, N, Nmax, vbCrLf, True)
                 CutOffAboveElevation = CBool(X0)
                 N += X0.Length + 2
