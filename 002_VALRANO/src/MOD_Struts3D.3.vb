@@ -41,6 +41,8 @@ L1:         If Me.MySupport.FxEND(mIndex) = 0 Then GoTo L0
             MyText = Math.Round(Me.MySupport.FxEND(mIndex), 3) & P3.GeneralInfo.UnitF
             DrawLeaderTo(g, XT, YT, mValue, Angle2, 20, 0, MyText, MyPenReactions, MyFontMedium, 0)
 L0:
+            MyPenReactions.Dispose()
+            BB.Dispose()
 
         End Sub
         '''' the function used to draw the plan for each perimeter section 
@@ -523,7 +525,7 @@ L0:
                 For i = 0 To MaxNodes
                     ''get the points
                     Xi = CInt(Xo + (NN1A.X + (Xhb * i) - MyG.Xmin) * MyG.ScaleX)
-                    Yi = CInt(Yo + (MyG.Ymax - (NN1A.Y + Yhb * i)) * MyG.ScaleX)
+                    Yi = CInt(Yo + (MyG.Ymax - (NN1A.Y + Yhb * i)) * MyG.ScaleY)
 
 
                     XA1 = CInt(Xi + (Hspace * Math.Cos(BETA1)))
@@ -546,7 +548,7 @@ L0:
 
 
                     XA2 = CInt(Xo + (NN1B.X + (Xhb1 * i) - MyG.Xmin) * MyG.ScaleX)
-                    YA2 = CInt(Yo + (MyG.Ymax - (NN1B.Y + Yhb1 * i)) * MyG.ScaleX)
+                    YA2 = CInt(Yo + (MyG.Ymax - (NN1B.Y + Yhb1 * i)) * MyG.ScaleY)
                     XA1 = CInt(XA2 - (Hspace * Math.Cos(BETA1)))
                     YA1 = CInt(YA2 + (Hspace * Math.Sin(BETA1)))
 
@@ -556,6 +558,7 @@ L0:
 
                 Next
             End If
+            MyPen.Dispose()
 
         End Sub
 #End Region
