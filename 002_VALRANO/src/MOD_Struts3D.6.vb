@@ -27,7 +27,7 @@ Partial Module MOD_Struts3D
             Dim MyStage_S As Integer = Math.Min(MyN, DS.GetNumberOfStages)
 
             If DS.Staging(0).S(MyStage_S).UseWallFS = True Then
-                FS_STR = DS.Staging(0).S(MyN).FS_STR_Wall
+                FS_STR = DS.Staging(0).S(MyStage_S).FS_STR_Wall
             End If
 
             '
@@ -307,18 +307,18 @@ Partial Module MOD_Struts3D
 
                 MassB(i) = MassB(i) + V(i) * MyP * B / DistanceFromNodes
                 '
-                For ii = i To MyNloads - 1
+                For ii = 1 To MyNloads - 1
                     '
                     If i <> ii Then
                         '
                         If POfLoads(ii) <= POfLoads(i) Then
                             '
-                            MassB(i) = MassB(i) + V(i) * POfLoads(ii) * B / DistanceFromNodes
+                            MassB(i) = MassB(i) + V(ii) * POfLoads(ii) * B / DistanceFromNodes
                             '
                         Else
                             '
                             Dim Def As Double = DistanceFromNodes - POfLoads(ii)
-                            MassB(i) = MassB(i) + V(i) * Def * A / DistanceFromNodes
+                            MassB(i) = MassB(i) + V(ii) * Def * A / DistanceFromNodes
                             '
                         End If
                         '
@@ -735,8 +735,8 @@ Partial Module MOD_Struts3D
                 Row = 1
                 S(0, Row) = "Number"
                 S(1, Row) = "(" & MyI.UnitL & ")"
-                S(2, Row) = "(" & MyI.UnitM & ")"
-                S(3, Row) = "(" & MyI.UnitF & ")"
+                S(2, Row) = "(" & MyI.UnitF & ")"
+                S(3, Row) = "(" & MyI.UnitM & ")"
                 S(4, Row) = "-"
 
             End If
@@ -1017,7 +1017,7 @@ Partial Module MOD_Struts3D
                         Case 0
                             GenHYDcomponentsLengthString = GenHYDcomponentsLengthString & "M: " & Math.Round(HYDcomponents(p).Length, 3) & MyI.UnitL & ", "
                         Case 1
-                            GenHYDcomponentsLengthString = GenHYDcomponentsLengthString & ", JACK: " & Math.Round(HYDcomponents(p).Length, 3) & MyI.UnitL & ", "
+                            GenHYDcomponentsLengthString = GenHYDcomponentsLengthString & "JACK: " & Math.Round(HYDcomponents(p).Length, 3) & MyI.UnitL & ", "
                     End Select
 
                 Next
