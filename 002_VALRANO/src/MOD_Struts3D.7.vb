@@ -647,16 +647,16 @@ Partial Module MOD_Struts3D
 
             Dim BaseID As String = "Optimize strut " & Name & " at El. " & Math.Round(ReturnMyElevation(P3.NODES, P3.WaleSegments), 3) & P3.GeneralInfo.UnitL
             Dim MYTSTR As New MOD_TimberDesign.TimberPileSTRdesign
-            IBEST = MYTSTR.Optimize(P3.TimberWalerSections, WLS, MyLoad, Mybc, P3.GeneralInfo, MyC, MyFS, "Timber strut optimization from existing sections", True, True, True, P3.Timber)
+            IBEST = MYTSTR.Optimize(P3.TimberStrutSections, WLS, MyLoad, Mybc, P3.GeneralInfo, MyC, MyFS, "Timber strut optimization from existing sections", True, True, True, P3.Timber)
 
 
-            ' SP_Index changes only for a positive IBEST.
-            If IBEST > 0 Then
+            ' SP_Index changes only for a non-negative IBEST.
+            If IBEST >= 0 Then
                 SP_Index = IBEST
             End If
-            ' Not applies to the whole comparison, so any IBEST other than 0 is reported as
+            ' Any IBEST of 0 or more is reported as
             ' success.
-            Return Not IBEST = 0
+            Return IBEST >= 0
         End Function
 
         '############################ SUPPORTING SUBs AND FUNCTIONS #########################
@@ -805,7 +805,7 @@ L0:
         End Function
         Public Function ReturnDescription(ByRef P3 As Project3D_Deep) As String
             On Error GoTo L0
-            ' Type 0 reads from Struts, and every other type reads from HydraulicStruts. On error
+            ' Each type reads from its own section table. On error
             ' the result is Nothing.
             If StrutSectionType = 0 Then
                 ReturnDescription = P3.Struts(Me.SP_Index).Name
@@ -817,6 +817,10 @@ L0:
 
                 ' Fy is taken from the first Ft value of the strut's steel material.
                 ReturnDescription = ReturnDescription & "/Fy= " & Math.Round(P3.Steel(P3.Struts(Me.SP_Index).SteelMatIndex).Ft(0), 3) & P3.GeneralInfo.UnitFy
+            ElseIf StrutSectionType = 2 Then
+                ReturnDescription = P3.TimberStrutSections(Me.SP_Index).Name
+            ElseIf StrutSectionType = 3 Then
+                ReturnDescription = P3.Slabs(Me.SP_Index).Name
             Else
                 ReturnDescription = P3.HydraulicStruts(Me.SP_Index).Name
             End If
@@ -856,8 +860,8 @@ L0:
             Dim MIND As Boolean = False
             If WL3 Is Nothing Then Exit Function
             For i As Integer = 0 To WL3.Count - 1
-                ' Any type other than 0 counts, timber and slab included.
-                If WL3(i).StrutSectionType <> 0 Then
+                ' Only hydraulic struts (type 1) count.
+                If WL3(i).StrutSectionType = 1 Then
                     MIND = True
                     Exit For
                 End If
@@ -874,11 +878,11 @@ L0:
 
             For iStrut As Integer = 0 To S3.Count - 1
 
-                If S3(iStrut).StrutSectionType <> 0 Then
+                If S3(iStrut).StrutSectionType = 1 Then
                     ' Half the connection length is passed on to the net-length calculation.
                     Dim G1 As Double = P3.HydraulicStruts(S3(iStrut).SP_Index).Lconnect * 0.5
 
-                    ' Every non-steel strut is looked up in HydraulicStruts by its SP_Index.
+                    ' Only hydraulic struts are looked up in HydraulicStruts by their SP_Index.
                     S3(iStrut).HYDcomponents = S3(iStrut).autoCompleteHydWale(S3(iStrut).Return_NetLengthMinusWalersAndConnectors(P3.Nodes, P3.GeneralInfo, 0, 0, False, P3.WaleSegments, G1, P3), P3.HydraulicStruts(S3(iStrut).SP_Index))
                 End If
             Next
