@@ -72,23 +72,25 @@ Partial Module MOD_Struts3D
 
             ' The free length is shared equally among the jacks. For example, total 10, other
             ' segments 7 and two jacks with rangeMin 0.5 give remaining 2 and len 1. With HYD_Lmin
-            ' 0.8 and HYD_Lmax 1.2, each jack becomes 1.0 and the function returns True.
+            ' 0.8 and HYD_Lmax 1.2, each jack becomes 1.5 (rangeMin plus len) and the function
+            ' returns True.
             Dim remaining = getRemainingLength(totalLength, segList, True)
             Dim len = remaining / count
 
             For Each seg In segList
                 If seg.Type = 1 Then
-                    ' Each jack is held within [HYD_Lmin, HYD_Lmax]. False means at least one jack
-                    ' was clamped, so the segments no longer add up to totalLength.
+                    ' Each jack's extension beyond its rangeMin is held within [HYD_Lmin, HYD_Lmax].
+                    ' False means at least one jack was clamped, so the segments no longer add up
+                    ' to totalLength.
                     If len >= hydLMin Then
-                        seg.Length = Math.Min(len, hydLMax)
+                        seg.Length = seg.rangeMin + Math.Min(len, hydLMax)
                         If len > hydLMax Then
-                            seg.Length = hydLMax
+                            seg.Length = seg.rangeMin + hydLMax
                             retVal = False
                         End If
                     Else
                         retVal = False
-                        seg.Length = hydLMin
+                        seg.Length = seg.rangeMin + hydLMin
                     End If
                 End If
             Next
