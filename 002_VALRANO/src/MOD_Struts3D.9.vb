@@ -284,8 +284,8 @@ Partial Module MOD_Struts3D
         Public rangeMax As Double
 
 
-        Function clone() As MOD_Wales3D.HYDwaleComponent
-            Dim ret As New MOD_Wales3D.HYDwaleComponent
+        Function clone() As HYDstrutComponent
+            Dim ret As New HYDstrutComponent
             ret.Type = Me.Type
             ret.Length = Me.Length
             ret.LengthOut = Me.LengthOut
