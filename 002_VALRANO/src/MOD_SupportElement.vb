@@ -265,6 +265,8 @@ Module MOD_SupportElement
             Dim X = MySP.X
             MyX1 = Xo + ((X) - Xstart) * iX * ScaleX
             MyY1 = Yo + (MySP.Z - ystart) * iY * ScaleY
+            MyX3 = MyX1
+            MyY4 = MyY1
             ' The second end lies Lfree back from the support head along its angle.
             MyX2 = Xo + (((X) - MySP.Lfree * Math.Cos(MySP.Angle * PI / 180)) - Xstart) * iX * ScaleX
             MyY2 = Yo + (MySP.Z - MySP.Lfree * Math.Sin(MySP.Angle * PI / 180) - ystart) * iY * ScaleY
@@ -378,6 +380,9 @@ Module MOD_SupportElement
 
             End Try
 
+            MyPen.Dispose()
+            MyBrush.Dispose()
+            GPath.Dispose()
 
         End Sub
         ''' <summary>
@@ -506,6 +511,8 @@ Module MOD_SupportElement
                 End If
             End If
 
+            MyPen.Dispose()
+            MyBrush.Dispose()
         End Sub
 
         ''' <summary>
@@ -821,9 +828,14 @@ Module MOD_SupportElement
 
                         End If
                         If ConnectEndItemTag.StartsWith("SUP_") Then
-                            ' Length follows the vertical drop to the end depth z2. Example: z1
+                            ' Length follows the vertical drop to the end depth z2, or the level
+                            ' distance to x2 when the element is level. Example: z1
                             ' -2, z2 -5 and Angle 30 give Lfree 3 / 0.5 = 6 and x2 = x1 - 5.196.
-                            Lfree = (Math.Abs(z1 - z2) / Math.Abs(Math.Sin(RAD(Angle))))
+                            If Math.Abs(Math.Sin(RAD(Angle))) < 0.000001 Then
+                                Lfree = Math.Abs(x1 - x2)
+                            Else
+                                Lfree = (Math.Abs(z1 - z2) / Math.Abs(Math.Sin(RAD(Angle))))
+                            End If
                             x2 = Math.Round(x1 - Lfree * Math.Cos(RAD(Angle)), 6)
                             MySupport.Lfree = Lfree
                             LOff2 += dx
@@ -839,7 +851,7 @@ Module MOD_SupportElement
                             If VectorLineSegmentIntersect(P_new, ang1, P_l1, P_l2, Pres, True) Then
                                 z2 = Pres.Y : x2 = Pres.X
                                 Lfree = Math.Sqrt((x1 - x2) ^ 2 + (z1 - z2) ^ 2)
-                                LOff2 = Node_DistancePlan(EndNode(), Pres)
+                                LOff2 = Node_DistancePlan(P_l1, Pres)
                                 Angle = FindAnglefromX(StartNode, EndNode)
                                 MySupport.Angle = Angle
                             Else
