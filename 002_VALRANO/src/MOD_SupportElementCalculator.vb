@@ -69,11 +69,11 @@ Module MOD_SupportElementCalculator
             Dim PP As New PYred
             PP.Pred.Add(1.0)
 
-            ' If the analysis throws, F.MyRes keeps whatever state it has, and that state is still
-            ' copied to the support below.
+            ' If the analysis throws, nothing is copied to the support below.
             Try
                 A.Analyze(P3, MySoils, DS, F.MyPile.Pile, LatProf.H, F.MyRes, b, loads, trapload, True, False, Nothing)
             Catch ex As Exception
+                Exit Sub
             End Try
 
 
@@ -258,6 +258,7 @@ Module MOD_SupportElementCalculator
             Try
                 A.AnalyzeOneStage(P3, MyN, MySoils, DS, F.MyPile.Pile, LatProf.H, results, b, loads, trapload, True, False, Nothing)
             Catch ex As Exception
+                Throw
             End Try
 
             Return results
@@ -361,6 +362,7 @@ Module MOD_SupportElementCalculator
                 F.MyPile.Pile.Li(0).NonHelicalIndex = F.Index
                 A.AnalyzeOneStage(P3, MyN, MySoils, DS, F.MyPile.Pile, LatProf.H, results, b, loads, trapload, True, False, Nothing)
             Catch ex As Exception
+                Throw
             End Try
 
             Return results
@@ -413,6 +415,7 @@ Module MOD_SupportElementCalculator
 
             Dim A As New PileAnalysisCalculator
             A.OptpasfromFEM = UseFem
+            A.femresults = F.FEMres
 
             Dim DiamAbove As Double = F.MyPile.Pile.GetDiameterBasic(0, DS.ProjectInfo, P3.HelicalAnchors, P3.NonHelicalSections)
 
@@ -454,6 +457,7 @@ Module MOD_SupportElementCalculator
                     Try
                         A.AnalyzeOneStage(P3, i, MySoils, DS, F.MyPile.Pile, LatProf.H, results, b, loads, trapload, True, False, Nothing)
                     Catch ex As Exception
+                        Throw
                     End Try
 
                 End If
