@@ -84,12 +84,18 @@ Partial Module MOD_Surcharges
             ReDim Preserve Z(nST)
             ReDim Preserve THETA(nST)
 
-            ' ReDim Preserve on a multidimensional array may change only its last bound. The axle
-            ' count can change here only while xA, yA and zA are still Nothing; otherwise the
-            ' stage count is the only bound that may differ.
-            ReDim Preserve xA(ii, 1, nST)
-            ReDim Preserve yA(ii, 1, nST)
-            ReDim Preserve zA(ii, 1, nST)
+            ' ReDim Preserve on a multidimensional array may change only its last bound. When the
+            ' axle count changes, the wheel points are reallocated empty and must be rebuilt by
+            ' GenerateCoordinates.
+            If xA Is Nothing OrElse xA.GetUpperBound(0) = ii Then
+                ReDim Preserve xA(ii, 1, nST)
+                ReDim Preserve yA(ii, 1, nST)
+                ReDim Preserve zA(ii, 1, nST)
+            Else
+                ReDim xA(ii, 1, nST)
+                ReDim yA(ii, 1, nST)
+                ReDim zA(ii, 1, nST)
+            End If
         End Sub
         Public Sub GenerateCoordinates()
             Dim jA As Integer
@@ -306,6 +312,7 @@ Partial Module MOD_Surcharges
             ii = Math.Min(MyN, S.IsActive.GetUpperBound(0))
             ' this revision represents a check if the variable is active
             If S.IsActive(ii) = False Then
+                aa.Dispose()
                 aa = New System.Drawing.Drawing2D.HatchBrush(System.Drawing.Drawing2D.HatchStyle.DottedDiamond, System.Drawing.Color.LightGray, System.Drawing.Color.Empty)
                 SBR.Color = System.Drawing.Color.Black
                 bb.Color = System.Drawing.Color.LightGray
@@ -453,6 +460,12 @@ Partial Module MOD_Surcharges
                     Next
                 End If
             Next
+            aa.Dispose()
+            bb.Dispose()
+            fo.Dispose()
+            SBR.Dispose()
+            p1.Dispose()
+            p2.Dispose()
         End Sub
     End Class
 
