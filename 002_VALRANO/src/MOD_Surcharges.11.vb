@@ -26,6 +26,7 @@ Partial Module MOD_Surcharges
             ' Index N is clamped to the last IsActive entry. For example, MyN=5 with three states
             ' draws state 2. The inactive state swaps in grey hatching and pen.
             If S.IsActive(N) = False Then
+                myHatchB.Dispose()
                 myHatchB = New System.Drawing.Drawing2D.HatchBrush(System.Drawing.Drawing2D.HatchStyle.DottedDiamond, Color.LightGray, Color.Empty)
                 myBrush.Color = Color.Black
                 myPen.Color = Color.LightGray
@@ -259,6 +260,12 @@ Partial Module MOD_Surcharges
                     Next
                 End If
             Next
+            myHatchB.Dispose()
+            myPen.Dispose()
+            myStrFont.Dispose()
+            myBrush.Dispose()
+            myGraphPath.Dispose()
+            tB.Dispose()
         End Sub
 
         Public Sub ModifyUnits(ByRef U As UnitConversion, ByRef DoRound As Boolean)
@@ -300,19 +307,19 @@ Partial Module MOD_Surcharges
             End Try
 
             If DoRound Then
-                Math.Round(WheelDiameter, U.rL)
-                Math.Round(WheelThick, U.rL)
-                Math.Round(Width, U.rL)
-                Math.Round(Height, U.rL)
-                Math.Round(Lend, U.rL)
-                Math.Round(Lstart, U.rL)
-                Math.Round(Ltract, U.rL)
-                Math.Round(Lfront, U.rL)
+                WheelDiameter = Math.Round(WheelDiameter, U.rL)
+                WheelThick = Math.Round(WheelThick, U.rL)
+                Width = Math.Round(Width, U.rL)
+                Height = Math.Round(Height, U.rL)
+                Lend = Math.Round(Lend, U.rL)
+                Lstart = Math.Round(Lstart, U.rL)
+                Ltract = Math.Round(Ltract, U.rL)
+                Lfront = Math.Round(Lfront, U.rL)
                 Try
                     For KK = 0 To AxleLoad.GetUpperBound(0)
-                        Math.Round(AxleLoad(KK), U.rF)
-                        Math.Round(AxleWidth(KK), U.rL)
-                        Math.Round(AxleOffset(KK), U.rL)
+                        AxleLoad(KK) = Math.Round(AxleLoad(KK), U.rF)
+                        AxleWidth(KK) = Math.Round(AxleWidth(KK), U.rL)
+                        AxleOffset(KK) = Math.Round(AxleOffset(KK), U.rL)
                     Next
                 Catch ex As Exception
 
@@ -321,9 +328,9 @@ Partial Module MOD_Surcharges
 
                 Try
                     For KK = 0 To X.GetUpperBound(0)
-                        Math.Round(X(KK), U.rL)
-                        Math.Round(Y(KK), U.rL)
-                        Math.Round(Z(KK), U.rL)
+                        X(KK) = Math.Round(X(KK), U.rL)
+                        Y(KK) = Math.Round(Y(KK), U.rL)
+                        Z(KK) = Math.Round(Z(KK), U.rL)
                     Next
                 Catch ex As Exception
 
