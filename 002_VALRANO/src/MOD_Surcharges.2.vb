@@ -25,8 +25,8 @@ Partial Module MOD_Surcharges
         Dim qSCL As Double
         Dim LBL$()
         Dim LBLindex As Integer
-        Dim MyF As New Pen(Color.DimGray)
-        Dim Redbrush As New SolidBrush(Color.Red)
+        Dim MyF As Pen
+        Dim Redbrush As SolidBrush
         Dim ScaleX As Double
         Dim ScaleY As Double
 
@@ -90,6 +90,8 @@ Partial Module MOD_Surcharges
             YaxisO = MyG.Ymax
         End If
 
+        MyF = New Pen(Color.DimGray)
+        Redbrush = New SolidBrush(Color.Red)
         MyF.Width = 1.0!
 
         ' This maps model X to screen X from the graph origin. For example, Xmin = 0, ScaleX = 20,
@@ -141,6 +143,8 @@ Partial Module MOD_Surcharges
             g.DrawLine(MyF, n, Q, K, Q)
             g.DrawLine(MyF, n, ScrnY, K, ScrnY)
         Next
+        MyF.Dispose()
+        Redbrush.Dispose()
     End Sub
 
     Sub UniformSurcharge_PlaceToWall(ByRef MyN1 As Integer, ByRef U As UniformAreaSurcharge, ByRef ST As Stage, ByRef MyW As WallResults, ByRef Windex As Integer, ByRef MyU As Integer, ByRef tempUserCode As General_SoilCode, ByRef SoilCase1 As Integer, ByRef MyIndex As Integer, ByRef DS As DesignSection, ByRef DR_Side As Integer, ByRef EchoString As String, ByRef UseStandardFactorB As Boolean, ByRef StandardFactor As Double, ByRef P3 As Project3D_Deep)
@@ -233,7 +237,7 @@ Partial Module MOD_Surcharges
                 'find surcharges closest to the wall
                 'find the wall elevation just below eliw = 0.0
                 i3 = Find_iAtEL(MyW, ElevationL)
-                xSect = MyW.x
+                xSect = xWall
                 DRsign = -1
             Else
                 'the uniform load covers the backfill, find elev where iw force = 0.0
@@ -268,7 +272,7 @@ Partial Module MOD_Surcharges
                 'graph coordinates for this one stage
                 i1 = I + i3
                 EL(I) = MyW.EL(i1)
-                Xproject(I) = xWall
+                Xproject(I) = xSect
                 Yproject(I) = yWall
                 NU(I) = MyW.nPoissonI(i1)
                 NV(I) = MyW.nPoissonJ(i1)
@@ -374,8 +378,6 @@ Partial Module MOD_Surcharges
                 XoffsetToPlace = XU(0)
             End If
 
-            If i1 >= MyW.QpresI.GetUpperBound(0) Then Exit Sub
-
             If XoffsetToPlace <= MyW.x Then
                 'the uniform load covers the wall, find elev where iw force = 0.0
                 'find surcharges closest to the wall
@@ -392,6 +394,8 @@ Partial Module MOD_Surcharges
                 xSect = MyWi.X + MyWi.W() 'herewe pick up the X coordinate along the BLDG.
                 DRsign = +1
             End If
+
+            If i1 >= MyW.QpresI.GetUpperBound(0) Then Exit Sub
 
 
             Dim THeTArdn As Double
