@@ -76,6 +76,8 @@ Partial Module MOD_Surcharges
         DrawLeader(g, CDbl(Xm), CDbl(Ym), Lenght1 * TLength1, Math.PI / 2 - AngleRadT, CDbl(TitleDist), 0,
                    TEXT1, PenLine, MyFont)
         DrawMark(g, Xm, Ym, MARK1)
+        PenLine.Dispose()
+        BrushLine.Dispose()
     End Sub
     Public Sub Pointloads_Draw(ByRef g As Graphics, ByRef MyL() As PointLoad, ByRef MyN1 As Integer, ByVal Xo As Integer, ByVal Yo As Integer, ByRef MyG As GraphSetting,
                                ByRef MyI As ProjectInformation, ByVal SCLLOAD As Double, ByVal Ymin As Double, ByVal Ymax As Double, ByRef MyFont As Font)
@@ -340,7 +342,7 @@ Partial Module MOD_Surcharges
                 ' clamped separately for the staging data.
                 nSti = Math.Min(nSt, DS.GetNumberOfStages)
                 If FT(I).IsActive(nSt) Then
-                    ReDim SProf(N11, N12)
+                    ReDim Preserve SProf(N11, N12)
                     For J = 0 To N11
                         For K = 0 To N12
 
@@ -425,13 +427,13 @@ Partial Module MOD_Surcharges
         Dim M1 As Integer = X.GetUpperBound(1)
         Dim IMS As Double, IMMS As Double
         Dim Vmi As Double = 100000
-        ' InStep is always reset here, to 1/4, or to 5 when MyU = 2, whatever value the caller
-        ' passed in.
-        InStep = 1 / 4
+        ' When the intervals are checked here, InStep starts from 1/4, or from 5 when MyU = 2;
+        ' otherwise the caller's value is kept.
+        If CheckIntervalsB Then InStep = 1 / 4
         Dim IC1 As Double = 10
         Dim NMin As Integer = 20
         Dim NM As Integer = 4
-        If MyU = 2 Then
+        If MyU = 2 And CheckIntervalsB Then
             InStep = 5
         End If
         Dim XX(), YY(), VV() As Double
