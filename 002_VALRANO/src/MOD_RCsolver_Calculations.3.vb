@@ -153,7 +153,7 @@ Partial Module MOD_RCsolver_Calculations
                         As_min = ACI_BeamMinReinforcement(A_temp, As_calc, MyCE.Sections(Section_index).Fc, MyCE.Sections(Section_index).Fy, MyCE.Sections(Section_index), MyXML, Is_A, MyCode, MyI)
                         As_calc = Return_As_calc(MyCE.Sections(Section_index), TempS, MyI, MyCode, Calc_resulted, MyXML, MyCE.Load_Min(Section_index).Mxx, Is_A)
                         As_max = EC2_Return_As_max(MyCE.Sections(Section_index), TempS, MyI, MyXML, Is_A)
-                        Calc_resulted = True
+                        If Not Calc_resulted Then Exit Sub
                         As_req = Math.Min(As_calc, As_max)
                         As_req = Math.Max(As_req, As_min)
                         ' Rounded to three decimals before placing bars, e.g. 12.34567 becomes
