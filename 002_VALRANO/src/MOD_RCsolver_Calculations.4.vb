@@ -531,6 +531,7 @@ Partial Module MOD_RCsolver_Calculations
                                               ByRef MyCode As ConcreteCode,
                                               ByRef MyI As ProjectInformation)
 
+            Dim Left_Resulted, Right_Resulted As Boolean
             Try
 
 
@@ -559,7 +560,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='" & Reports.lstr(123) & "'/></c></row>")
                 MyXML.MyRow.Add("<row><c><x v='-----------------------------------------'/></c></row>")
 
-                Beams_Calculate_As_req(MyCE, 0, MyCE.As_required_start, Calc_progress_S_Beam_Left, MyI, MyCode, Calcs_Resulted, MyXML)
+                Beams_Calculate_As_req(MyCE, 0, MyCE.As_required_start, Calc_progress_S_Beam_Left, MyI, MyCode, Left_Resulted, MyXML)
 
                 Calc_progress_S_Beam_Right = " " & vbNewLine
 
@@ -574,7 +575,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='" & Reports.lstr(124) & "'/></c></row>")
                 MyXML.MyRow.Add("<row><c><x v='-----------------------------------------'/></c></row>")
 
-                Beams_Calculate_As_req(MyCE, 2, MyCE.As_required_End, Calc_progress_S_Beam_Right, MyI, MyCode, Calcs_Resulted, MyXML)
+                Beams_Calculate_As_req(MyCE, 2, MyCE.As_required_End, Calc_progress_S_Beam_Right, MyI, MyCode, Right_Resulted, MyXML)
 
                 Calc_progress_S_Beam_Middle = " " & vbNewLine
 
@@ -590,6 +591,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='---------------------------------'/></c></row>")
 
                 Beams_Calculate_As_req(MyCE, 1, MyCE.As_required_middle, Calc_progress_S_Beam_Middle, MyI, MyCode, Calcs_Resulted, MyXML)
+                Calcs_Resulted = Calcs_Resulted And Left_Resulted And Right_Resulted
 
                 ' Order matters: Rmax and Rmin are found first, then bar sizes are passed to every
                 ' section, and only then are sizes below Rmin raised.
