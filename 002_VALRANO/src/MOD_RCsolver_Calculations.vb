@@ -639,7 +639,7 @@ Partial Module MOD_RCsolver_Calculations
                 Copy_Slab_Sections(SlabSections(Section_index), MyCE.Sections(i))
                 ' The Fcd and Fyd helpers read the element's own copied section i, so they must
                 ' run after Copy_Slab_Sections.
-                MyCE.Sections(i).Fcd = Return_Fcd_Slab(MyCE, i, gc, acc, kt)
+                MyCE.Sections(i).Fcd = Return_Fcd_Slab(MyCE, i, gc, kt, acc)
                 MyCE.Sections(i).Fyd = Return_Fyd_slab(MyCE, i, gs, MyXML)
 
             Next
