@@ -30,4 +30,30 @@ Public Class RcDesignTests
         Assert.Equal(17.7, B.As_required_End, 1)
     End Sub
 
+    <Fact>
+    Public Sub AciBeamBeyondTheBalancedBlockTakesTheSteelCoupleArea()
+        ' The same beam under 650 kNm (K = 0.27, within the section's limit): a = 20.7 cm exceeds
+        ' a_max = beta1 0.375 d = 0.836 * 21 = 17.55 cm, so the block 0.85 fc b a_max = 1342.6 kN
+        ' (At = 1342.6 / 500 MPa = 26.85 cm2) carries phi Mc = 570.6 kNm and the steel couple the
+        ' other 79.4 kNm: Ac2 = 79.4 / (0.9 * 500 MPa * (56 - 4) cm) = 3.39 cm2, As = 30.24 cm2.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        For k As Integer = 0 To 2
+            B.Load_Min(k).Mxx = 650
+            B.Load_Max(k).Mxx = 650
+        Next
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(B.IsCalculated)
+        Assert.InRange(B.As_required_middle, 30.1, 30.4)
+        Assert.InRange(B.As_required_start, 30.1, 30.4)
+    End Sub
+
 End Class
