@@ -56,4 +56,28 @@ Public Class RcDesignTests
         Assert.InRange(B.As_required_start, 30.1, 30.4)
     End Sub
 
+    <Fact>
+    Public Sub AciBeamWhoseEndCannotCarryItsMomentIsNotDesigned()
+        ' The same beam with 800 kNm at both ends (K = 800 / (0.30 * 0.56^2 * 25500) = 0.33, over
+        ' the 0.28 the section can take) and 100 kNm at midspan: the ends fail, so the beam is not
+        ' designed, though midspan alone would pass.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        For k As Integer = 0 To 2
+            B.Load_Min(k).Mxx = If(k = 1, 100, 800)
+            B.Load_Max(k).Mxx = B.Load_Min(k).Mxx
+        Next
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(B.As_required_middle > 0)
+        Assert.False(B.IsCalculated)
+    End Sub
+
 End Class
