@@ -80,4 +80,29 @@ Public Class RcDesignTests
         Assert.False(B.IsCalculated)
     End Sub
 
+    <Fact>
+    Public Sub AciBeamMidspanIsDesignedForItsShear()
+        ' The same beam under 200 kNm with a constant 300 kN shear along it: the midspan takes the
+        ' shear at the centre, so its stirrups are spaced as the ends' are (7 cm), not at the d/2 =
+        ' 28 cm of a section without shear.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        For k As Integer = 0 To 2
+            B.Load_Min(k).Mxx = 200 : B.Load_Max(k).Mxx = 200
+            B.Load_Min(k).Vyy = 300 : B.Load_Max(k).Vyy = 300
+        Next
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(B.IsCalculated)
+        Assert.True(B.Sections(0).Sv < 28)
+        Assert.Equal(B.Sections(0).Sv, B.Sections(1).Sv, 6)
+    End Sub
+
 End Class
