@@ -144,4 +144,30 @@ Public Class RcSolverRuleTests
         Assert.Contains(" = 1178.1cm2", Row)
     End Sub
 
+    ' The start's column widened to 80 x 80 cm under ACI: d/2 = 38 cm, but its ties may be no farther
+    ' apart than 16 longitudinal bar diameters (16 x 1.6 = 25.6 cm), so both ends take that spacing.
+    <Fact>
+    Public Sub AciWideColumnTiesKeepTheTieSpacingLimit()
+        Dim P3 = NewRcProject()
+        MyRCsolver.Problem_Type = RCsolver.Problem_Type_Columns
+        Dim C As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Columns(0)
+        With MOD_ConcreteElements.Sections_Columns(C.Sec_Index)
+            .H = 80 : .Tw = 80 : .Bf = 80 : .A = 6400
+        End With
+        For k As Integer = 0 To 2
+            C.Load_Max(k).N = 1500 : C.Load_Max(k).Mxx = 150 : C.Load_Max(k).Myy = 50 : C.Load_Max(k).Vxx = 200
+            C.Load_Min(k) = C.Load_Max(k)
+        Next
+        Dim X As New MOD_XmlResults.MyXML_Result, OK As Boolean
+
+        MyRCsolver.AnalyzeConcreteElementsForAllItems(False, True, OK, X, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        For k As Integer = 0 To 1
+            Dim S As ConcreteSection = C.Sections(k)
+            Dim Smax As Double = MyRCsolver.ACI_Column_ShearTies_MaxSpacing(S, S.Rv, New MOD_XmlResults.MyXML_Result, P3.GeneralInfo)
+            Assert.True(Smax < 38)
+            Assert.True(S.Sh <= Smax, S.Sh & " > " & Smax)
+        Next
+    End Sub
+
 End Class
