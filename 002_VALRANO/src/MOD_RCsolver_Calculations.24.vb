@@ -175,7 +175,7 @@ Partial Module MOD_RCsolver_Calculations
                         If Temp > Smax Then
                             V_RebarIsGood = False
                             MeetsSmax = False
-                            InAcurateNumber = Vs + Vcap / 2
+                            InAcurateNumber = 0
                             OUTtext = OUTtext & "Shear reinf. spacing greater than d/2." & vbCrLf
 
                             MyXML.Add_SimpleText("Shear spacing is greater than 0.5d or 24inches, does not meet ACI requirements.")
@@ -192,7 +192,7 @@ Partial Module MOD_RCsolver_Calculations
                         If Temp > Smax Then
                             V_RebarIsGood = False
                             MeetsSmax = False
-                            InAcurateNumber = Vs + Vcap
+                            InAcurateNumber = 0
                             OUTtext = OUTtext & "Shear reinf. spacing greater than d/4." & vbCrLf
 
                             MyXML.Add_SimpleText("Shear spacing is greater than 0.25d or 12inches, does not meet ACI requirements.")
