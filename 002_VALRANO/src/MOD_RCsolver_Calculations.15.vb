@@ -597,7 +597,7 @@ Partial Module MOD_RCsolver_Calculations
                 ' content.
                 TempS = TempS + "The required Reinforcement is As_req = " & Round(AS_FINAL, 2) & " " & MyI.UnitA & vbCrLf
 
-                Dim xmlTemp As Object = "<row><c><x v='" & lstr(217) & "A'/><s v='s,req'/><x v=' = " & Round(AS_FINAL, 2) & " cm'/><e v='2'/></c></row>"
+                Dim xmlTemp As Object = "<row><c><x v='" & lstr(217) & "A'/><s v='s,req'/><x v=' = " & Round(AS_FINAL, 2) & " " & MyI.UnitD & "'/><e v='2'/></c></row>"
                 MyXML.MyRow.Add(xmlTemp)
                 ' Code from here below was copied from Calc_sub_Beams_Column () at Reinf stage
 
