@@ -170,4 +170,19 @@ Public Class RcSolverRuleTests
         Next
     End Sub
 
+    ' The start's 20 cm two-way slab (ACI 318-11, f'c 30: capacity 105.7 kN/m in the report) with a
+    ' shear of -300 kN/m at the x start: the shear check takes its size and finds the slab short.
+    <Fact>
+    Public Sub AciSlabShearCheckTakesTheSizeOfANegativeShear()
+        Dim P3 = NewRcProject()
+        MyRCsolver.Problem_Type = RCsolver.Problem_Type_Slabs
+        MOD_ConcreteElements.Elements_Slabs(0).Vx(0) = -300
+        Dim X As New MOD_XmlResults.MyXML_Result, OK As Boolean
+
+        MyRCsolver.AnalyzeConcreteElementsForAllItems(False, True, OK, X, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Dim Rows As String = String.Join(vbLf, X.MyRow)
+        Assert.Contains("Slab is not adequate for shear.", Rows)
+    End Sub
+
 End Class
