@@ -123,4 +123,25 @@ Public Class ConcreteTests
         Assert.Equal(12.87, B.As_required_start, 2)
     End Sub
 
+    <Fact>
+    Public Sub CircularColumnShearWithTooWideHoopsHasNoCapacity()
+        ' A 24 in round column (cover 2.5 in, so d = max(19, 0.8 * 24) = 19.2 in), f'c 4 ksi, #4 ties
+        ' at 14 in, Vu 60 kip, ACI 318-11: Vu exceeds 0.5 phi Vc and the spacing exceeds
+        ' min(d/2, 24 in) = 9.6 in, so the report sets the shear capacity to zero and so must the result.
+        MOD_Concrete.SetDefaultConcreteCodes()
+        Dim CC As MOD_Concrete.ConcreteCode = MOD_Concrete.ConcreteCodes(MOD_RCsolver_Calculations.RCsolver.Code_ACI_318)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        Dim MyXML As New MOD_XmlResults.MyXML_Result
+        Dim S As ConcreteSection = Beam()
+        S.Type = ConcreteSectionType.Circular
+        S.Sv = 14
+        Dim Good As Boolean = True, MeetsSmax As Boolean = True, Smax As Double, Txt As String = ""
+
+        Dim phiVn As Double = RC.ACI_Vu_CIRCOL(S, 0, 60, False, Good, Txt, 1, Smax, MeetsSmax, CC, 0, False, MyXML, US())
+
+        Assert.Contains(MyXML.MyRow, Function(R) R.Contains("Shear capacity strength set to zero."))
+        Assert.False(Good)
+        Assert.Equal(0.0, phiVn)
+    End Sub
+
 End Class
