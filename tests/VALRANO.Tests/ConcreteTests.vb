@@ -144,4 +144,25 @@ Public Class ConcreteTests
         Assert.Equal(0.0, phiVn)
     End Sub
 
+    <Fact>
+    Public Sub CircularColumnShearSteelAboveTheAci318_19LimitHasNoCapacity()
+        ' The same 24 in round column (d 19.2 in, shear area 452.4 in2) with #4 ties at 1.9 in, ACI
+        ' 318-19: phi Vc = 0.75 * 57.22 = 42.92 kip, phi 8 sqrt(f'c) A = 171.67 kip, so the limit is
+        ' 214.59 kip; phi Vs = 0.75 * 0.4 * 60 * 19.2 / 1.9 = 181.9 kip puts phi Vn at 224.8 kip, above
+        ' it, so the capacity is set to zero.
+        MOD_Concrete.SetDefaultConcreteCodes()
+        Dim CC As MOD_Concrete.ConcreteCode = MOD_Concrete.ConcreteCodes(MOD_RCsolver_Calculations.RCsolver.Code_ACI_318_2019)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        Dim MyXML As New MOD_XmlResults.MyXML_Result
+        Dim S As ConcreteSection = Beam()
+        S.Type = ConcreteSectionType.Circular
+        S.Sv = 1.9
+        Dim Good As Boolean = True, MeetsSmax As Boolean = True, Smax As Double, Txt As String = ""
+
+        Dim phiVn As Double = RC.ACI_Vu_CIRCOL_19(S, 0, 10, False, Good, Txt, 1, Smax, MeetsSmax, CC, 0, False, MyXML, US())
+
+        Assert.False(Good)
+        Assert.Equal(0.0, phiVn)
+    End Sub
+
 End Class
