@@ -100,4 +100,27 @@ Public Class GravityWallTests
         Assert.Contains("  Gravity wall 0: weight 192 kN/m, driving force 46.7 kN/m, resisting force 30.92 kN/m, overturning safety factor 3.249, sliding safety factor 2.25, bearing safety factor 2.552, base pressures 173.94 / 18.06 kPa", Log)
     End Sub
 
+    ' Job: the stability of a gravity wall in a US project. The block of TestProjects in feet, 12 high
+    ' and 6 wide, of the project's concrete (150 pcf), retains sand phi 32, gamma 120 pcf, dug 9 in
+    ' front. The unit weights go to kcf alike (the concrete's stayed in pcf: weight 10800 kip/ft and
+    ' factors in the thousands). By hand: weight 0.15 x 72 = 10.8; active thrust 0.5 x 0.12 x 12^2 x
+    ' tan^2(29) = 2.65 at 4; passive 0.5 x 0.12 x 3^2 x tan^2(61) = 1.76 at 1; overturning (10.8 x 3 +
+    ' 1.76) / (2.65 x 4) = 3.217; sliding (10.8 tan(0.66 x 32) + 1.76) / 2.65 = 2.23.
+    <Fact>
+    Public Sub GravityBlockInUsUnitsAgreesWithTheHandFigures()
+        Dim P3 = TestProjects.SandProject(1, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 120, .gd = 120})
+        Dim DS = P3.DesignSections(0), W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 9"), P3.DesignSections, 0, 0, False)
+        W.UseRT_Wall = True : W.BaseDeltaPercent = 66 : W.L = 12.0
+        Dim R As New MOD_RT_WALL.RT_Wall With {.Name = "Block"}
+        MOD_RT_WALL.Set_Default_RTwall(R, W, DS.ProjectInfo, P3)
+        R.H = 12.0 : R.B = 6.0 : R.Xs = 0 : R.Th = 12.0 : R.Ts = 6.0 : R.Tt = 12.0 : R.Xt = 0
+        R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
+        P3.RT_WallSections.Add(R)
+        MOD_RT_WALL.Copy_RT_Wall(R, DS.Staging(0).RT_Wal)
+        MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, W, DS.ProjectInfo, P3)
+        Dim Log As String = Analyze(P3)
+        Assert.Contains("  Gravity wall 0: weight 10.8 kip/ft, driving force 2.65 kip/ft, resisting force 1.76 kip/ft, overturning safety factor 3.217, sliding safety factor 2.23", Log)
+    End Sub
+
 End Class
