@@ -123,4 +123,24 @@ Public Class GravityWallTests
         Assert.Contains("  Gravity wall 0: weight 10.8 kip/ft, driving force 2.65 kip/ft, resisting force 1.76 kip/ft, overturning safety factor 3.217, sliding safety factor 2.23", Log)
     End Sub
 
+    ' Job: the heel and toe checks of a gravity wall under a structural factor. The wizard's
+    ' "Caisson walls" (tile 14), height 10, sized by Yes, has heel and toe slabs 1.5 thick with the
+    ' same bars; with the stages' wall factor 1.5 both moment capacities are the section's
+    ' capacity / 1.5, so they are equal (the heel's was left undivided, 1.5 times the toe's).
+    <Fact>
+    Public Sub HeelAndToeMomentCapacitiesTakeTheStructuralFactor()
+        Dim P3 = WizardWall(14, True, "10")
+        Dim DS As DesignSection = P3.DesignSections(0)
+        For n As Integer = 0 To DS.GetNumberOfStages()
+            DS.Staging(0).S(n).UseWallFS = True : DS.Staging(0).S(n).FS_STR_Wall = 1.5
+        Next
+        Analyze(P3)
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        Assert.Equal(R.Th, R.Tt)
+        For n As Integer = 0 To DS.GetNumberOfStages()
+            Assert.True(R.McapToe(n) > 0)
+            Assert.Equal(R.McapToe(n), R.McapHeel(n), 6)
+        Next
+    End Sub
+
 End Class
