@@ -143,4 +143,18 @@ Public Class GravityWallTests
         Next
     End Sub
 
+    ' Job: the stiffness of a gravity wall. The wizard's "Caisson walls" (tile 14), height 10, sized
+    ' by Yes: a stem 5 wide on a base 8 wide. Each elevation's EI is that of the section's width
+    ' there, so the stem's is (5 / 8)^3 of the base's (the toe's end face set the front for every
+    ' elevation: 6.5 wide in the stem).
+    <Fact>
+    Public Sub CaissonStemStiffnessIsThatOfItsOwnWidth()
+        Dim P3 = WizardWall(14, True, "10")
+        Analyze(P3)
+        Dim R = P3.DesignSections(0).Staging(0).RT_Wal, W = P3.DesignSections(0).Staging(0).Wres
+        Dim Stem As Integer = Array.FindIndex(W.EL, Function(e) Math.Abs(e - (R.y(0) + 5)) < 0.001)
+        Dim Base As Integer = Array.FindIndex(W.EL, Function(e) Math.Abs(e - (R.y(0) + 0.5)) < 0.001)
+        Assert.Equal((5.0 / 8.0) ^ 3, W.EI(Stem, 1) / W.EI(Base, 1), 6)
+    End Sub
+
 End Class
