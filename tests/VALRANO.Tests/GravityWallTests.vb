@@ -157,4 +157,26 @@ Public Class GravityWallTests
         Assert.Equal((5.0 / 8.0) ^ 3, W.EI(Stem, 1) / W.EI(Base, 1), 6)
     End Sub
 
+    ' Job: a shear key under a gravity wall. The block of TestProjects with a key 0.5 wide and 0.5
+    ' deep from 0.75 to 1.25 under its base at 96; the sand (phi 32, gamma 19) drives from the
+    ' left. The base carries the soil above the key top, so the key's driving face at 0.75 takes the
+    ' active pressure of the sand below it alone: Ka gamma z = tan^2(29) x 19 x z, 0 at its top and
+    ' 2.92 at its foot (it took the whole vertical stress there, 32.4 at the top).
+    <Fact>
+    Public Sub ShearKeyDrivingFaceTakesTheSoilBelowTheKeyTop()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        For Each K As MOD_RT_WALL.RT_Wall In {P3.RT_WallSections(0), DS.Staging(0).RT_Wal}
+            K.UseKey = True : K.Xk = 0.75 : K.Tk = 0.5 : K.Yk = 0.5
+        Next
+        MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, DS.Staging(0).MyWall, DS.ProjectInfo, P3)
+        Analyze(P3)
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal, n As Integer = DS.GetNumberOfStages()
+        Dim L = R.RL.First(Function(k) k.IsKey IsNot Nothing AndAlso k.IsKey(0) AndAlso k.xp(0) = 0.75 AndAlso k.xp(k.xp.GetUpperBound(0)) = 0.75)
+        Dim Ka As Double = Math.Tan(29.0 * Math.PI / 180) ^ 2
+        For i As Integer = 0 To L.yp.GetUpperBound(0)
+            Assert.Equal(Ka * 19.0 * (96.0 - L.yp(i)), L.sxi(i, n), 3)
+        Next
+    End Sub
+
 End Class
