@@ -179,4 +179,24 @@ Public Class GravityWallTests
         Next
     End Sub
 
+    ' Job: each upper block of the wizard's "Quay wall with slanted base blocks" (tile 16), sized by Yes, with
+    ' Sainflou wave pressures in the wave stage (2), is checked in Analyze on the wall cut at its base
+    ' (GenerateFromBlockNumberAndAbove, as Calc_RT_Wall_AllBlocks calls it). The cut's base line runs from the
+    ' last point of the cut outline back to its first, so the wave pressure along it runs from the pressure
+    ' at that last point (-53.94, the end of the line before it) to the one at the first point (0); its end x
+    ' was taken as x(0) plus that x, which gave -36.54 at its start.
+    <Fact>
+    Public Sub CutBlockWallBaseTakesTheWavePressureOfItsEnds()
+        Dim P3 = WizardWall(16, True)
+        P3.DesignSections(0).Staging(0).S(2).WaveSettings.DesignMethod = 1
+        Analyze(P3)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim C As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal.GenerateFromBlockNumberAndAbove(1, DS.ProjectInfo, 2, DS.Staging(0).MyWall, DS.GetNumberOfStages)
+        Dim nB As Integer = C.RL.GetUpperBound(0)
+        Dim L As MOD_RT_WALL.RT_Line = C.RL(nB - 1)
+        Assert.True(L.uWave(L.np, 2) < -1)
+        Assert.Equal(L.uWave(L.np, 2), C.RL(nB).uWave(0, 2), 6)
+        Assert.Equal(C.RL(0).uWave(0, 2), C.RL(nB).uWave(C.RL(nB).np, 2), 6)
+    End Sub
+
 End Class
