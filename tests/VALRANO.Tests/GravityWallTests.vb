@@ -199,4 +199,29 @@ Public Class GravityWallTests
         Assert.Equal(C.RL(0).uWave(0, 2), C.RL(nB).uWave(C.RL(nB).np, 2), 6)
     End Sub
 
+    ' Job: the wizard's "Caisson walls" (tile 14), height 10, sized by Yes, given a shear key 1 wide and 1 deep
+    ' 3 from the heel edge, with Sainflou wave pressures in the wave stage (2), then Analyze. Under the base
+    ' the wave pressure runs straight from the base pressure at the heel edge x(0) = -1.5 (0) to the one at
+    ' the toe edge x(0) + B = 6.5 (-78.32), the key's sides included: the sides at x = 1.5 and 2.5 take
+    ' 3/8 and 4/8 of it (-29.37 and -39.16; the sides' interpolation ended at x(0) plus the side's own x,
+    ' which gave -78.32 and -125.3).
+    <Fact>
+    Public Sub CaissonKeySidesTakeTheBaseWavePressureAtTheirPlace()
+        Dim P3 = WizardWall(14, True, "10")
+        Dim S = P3.DesignSections(0).Staging(0), R As MOD_RT_WALL.RT_Wall = S.RT_Wal
+        S.S(2).WaveSettings.DesignMethod = 1
+        R.UseKey = True : R.Xk = 3 : R.Tk = 1 : R.Yk = 1
+        MOD_RT_WALL.Set_RT_WallPath(R, S.MyWall, P3.DesignSections(0).ProjectInfo, P3)
+        Analyze(P3)
+        Dim uL As Double = S.Wres.pu_wave_baseL(2), uR As Double = S.Wres.pu_wave_baseR(2)
+        Assert.True(uR < -1)
+        Dim Sides = R.RL.Where(Function(L) L.xp IsNot Nothing AndAlso L.IsAtBot(0) AndAlso L.xp(0) = L.xp(L.np)).ToList
+        Assert.Equal(2, Sides.Count)
+        For Each L In Sides
+            For k As Integer = 0 To L.np
+                Assert.Equal(uL + (L.xp(k) - R.x(0)) / R.B * (uR - uL), L.uWave(k, 2), 6)
+            Next
+        Next
+    End Sub
+
 End Class
