@@ -500,7 +500,7 @@ JUMP2:
                                 SF.DR_Side = DR_Side
                             End If
 
-                            If IterateCount = 0 Then Continue For
+                            If IterateCount = 0 Then h = TrialF : Continue For
 
                             If h > 0.0# Then
                                 ' RefSearchCrit is the relative gain of this step. For example, h
@@ -614,14 +614,14 @@ JUMP2:
                             End Select
 
                             ' At the end of a sweep, the routine tries an extrapolated surface. It
-                            ' is kept only if its force is below the last trial force, and the
+                            ' is kept only if its force is below the best force h, and the
                             ' sweep then restarts at iiStart.
                             If SwitchAdjustment = True Then
                                 If AUTO_ExtrapolateSurface(InitialSurface, AutoPassiveSlidingSurface, BestsurfaceS, Xground, Zground) = True Then
 
                                     BestF = Me.CustomSurface_HorizontalForce(RefinedSearchAboutMinF, False, c, MyN, DS, tempUserCode, MyB, MySoils, SL, SLPnew, WT, Windex, UserSoilCase1, Xground, Zground, UseCustomLineMode, BestsurfaceS, UseSlopeCodeB, y3Dmin, y3Dmax, OptUseEQK, False, False, 0, 0, 0, CalcOption, True, Is3D, Width3D, UseSVE3DLimit, SVE3Dmax, RC, IncludeNailsInRes, P3)
 
-                                    If BestF < TrialF Then
+                                    If BestF < h Then
 
                                         h = BestF
                                         Me.Copy(Me, SF)
