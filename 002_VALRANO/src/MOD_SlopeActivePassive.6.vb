@@ -506,7 +506,7 @@ Partial Module MOD_SlopeActivePassive
 
             ' Example: wall height 20 with Limit3DHP 0.5 gives a depth of 10 below the surface,
             ' unless Width3D is smaller.
-            yyy = Math.Min(yyy, Width3D)
+            yyy = Math.Min(yyy, If(Width3D = 0, 10000.0#, Width3D))
 
             Dim ELw As Double = ELsurfaceActive - yyy
 
