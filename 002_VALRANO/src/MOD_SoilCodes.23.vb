@@ -38,6 +38,8 @@ Partial Module MOD_SoilCodes
                     ReadFSoptionXML(M, FS.FS_toe_Passive)
                 Case "FS_toe_Cantilever"
                     ReadFSoptionXML(M, FS.FS_toe_Cantilever)
+                Case "FS_toe_Cantilever_L"
+                    ReadFSoptionXML(M, FS.FS_toe_Cantilever_L)
                 Case "FS_toe_Circular"
                     ReadFSoptionXML(M, FS.FS_toe_Circular)
                 Case "FS_Basal"
