@@ -103,4 +103,24 @@ Public Class XmlTests
         Assert.Equal("Empty", P2.Name)
     End Sub
 
+    ' Job: saving the soil codes (a code case in the project file and the code library). A case that
+    ' asks a toe safety factor of 1.5 for a cantilever (FS_toe_Cantilever) and 1.4 on its length
+    ' (FS_toe_Cantilever_L) reads back with both.
+    <Fact>
+    Public Sub SoilCodeCaseKeepsBothCantileverToeRequirements()
+        Dim S As New MOD_SoilCodes.SoilCodeCase
+        S.FSrecommend.FS_toe_Cantilever = New MOD_SoilCodes.FS_option With {.IsAvailable = True, .FSval = 1.5}
+        S.FSrecommend.FS_toe_Cantilever_L = New MOD_SoilCodes.FS_option With {.IsAvailable = True, .FSval = 1.4}
+        Dim sb As New Text.StringBuilder
+        Using w = XmlWriter.Create(sb)
+            MOD_SoilCodes.WriteSoilCodeCaseToXML(w, S, "0")
+        End Using
+        Dim doc As New XmlDocument
+        doc.LoadXml(sb.ToString)
+        Dim S2 As New MOD_SoilCodes.SoilCodeCase
+        MOD_SoilCodes.ReadSoilCodeCaseXML(doc.DocumentElement, S2)
+        Assert.Equal(1.5, S2.FSrecommend.FS_toe_Cantilever.FSval)
+        Assert.Equal(1.4, S2.FSrecommend.FS_toe_Cantilever_L.FSval)
+    End Sub
+
 End Class
