@@ -186,4 +186,32 @@ Public Class WedgeTests
         Assert.Equal(-30.0, G.TotalLoadXmin(0), 9)
     End Sub
 
+    ' Job: the active wedge searches down a wall (ActivePassivePressureCalculator
+    ' .AnalyzeWallThrustsActive, the analysis's own sliding-surface search on a stage): the wall of
+    ' the section dug to 94 in one sand layer gets a search base at least every DZ (5) from the
+    ' ground at 100 down to the bottom of the active wall.
+    <Fact>
+    Public Sub ActiveWedgeSearchBasesAreNoFartherApartThanDZ()
+        Dim P3 = NewProject(94.0)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim MyN As Integer = DS.GetNumberOfStages()
+        Dim Log As New TextBox With {.Multiline = True}
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
+        Dim ST = DS.Staging(0).S(MyN)
+        Dim AP As New MOD_SlopeActivePassive.ActivePassivePressureCalculator(DS.ProjectInfo)
+        AP.AnalyzeWallThrustsActive(MyN, DS.Staging(0).Wres, -1, ST, DS, P3.Borings(DS.BoringIndex), P3.Soils, Nothing, Nothing, False, False, False, False, Nothing, False, P3, 0)
+
+        Dim EL As New List(Of Double) From {100.0}
+        EL.AddRange(AP.MyCFS.Select(Function(C) C.PTbase.Y))
+        Assert.Equal(ST.WallBottomActive, EL.Last, 6)
+        For i As Integer = 1 To EL.Count - 1
+            Assert.InRange(EL(i - 1) - EL(i), 0.0, AP.DZ + 0.000001)
+        Next
+    End Sub
+
 End Class
