@@ -123,4 +123,22 @@ Public Class XmlTests
         Assert.Equal(1.4, S2.FSrecommend.FS_toe_Cantilever_L.FSval)
     End Sub
 
+    ' Job: File > Save and File > Open of a section whose stage uses several soil codes: the codes
+    ' chosen for the stage and those included in its results come back as they were saved.
+    <Fact>
+    Public Sub ReopenedStageKeepsItsCodesAndIncludedCodes()
+        Dim P3 = TestProjects.SandProject()
+        Dim ST = P3.DesignSections(0).Staging(0).S(0)
+        ST.UseMultipleCodes = True
+        ST.Mult_Codes = {True, True, False}
+        ST.Mult_CodesIsIncluded = {False, True, True}
+        Dim F As String = IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_XmlTests_codes.xml")
+        ModMain.SaveProjectFile(P3, F)
+        Dim P2 = ModMain.OpenProjectFile(F)
+        IO.File.Delete(F)
+        Dim S2 = P2.DesignSections(0).Staging(0).S(0)
+        Assert.Equal({True, True, False}, S2.Mult_Codes)
+        Assert.Equal({False, True, True}, S2.Mult_CodesIsIncluded)
+    End Sub
+
 End Class
