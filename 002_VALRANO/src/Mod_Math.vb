@@ -292,11 +292,11 @@ Module Mod_Math
         Array.Reverse(A)
     End Sub
 
-    ''' <summary>Sorts A, ascending unless Ascending is False.</summary>
-    Public Sub Array_Sort(ByRef A() As Double, Optional ByVal Ascending As Boolean = True)
+    ''' <summary>Sorts A ascending, or descending when Descending (the callers that pass True read levels top down).</summary>
+    Public Sub Array_Sort(ByRef A() As Double, Optional ByVal Descending As Boolean = False)
         If A Is Nothing Then Exit Sub
         Array.Sort(A)
-        If Not Ascending Then Array.Reverse(A)
+        If Descending Then Array.Reverse(A)
     End Sub
 
     ''' <summary>Removes repeated values of A, keeping the first of each in its order.</summary>
