@@ -176,4 +176,23 @@ Public Class SoilTests
         Assert.False(P3.Soils(1).Use_Percentages)
     End Sub
 
+    ' Job: a soil zone (soil 2) drawn from El. 98 down to 93 in the sand from 100 takes that band of
+    ' the boring at its offset: the section's boring there reads sand to 98, the zone's soil to 93,
+    ' and sand again below.
+    <Fact>
+    Public Sub SoilZoneTakesItsBandOfTheBoring()
+        Dim P3 = TestProjects.SandProject()
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Clay", .FR = 25, .Gt = 18, .Gd = 18}
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim Z As New MOD_SoilZone.SoilZone
+        Z.SetFromLine({0.0, 10.0, 10.0, 0.0}, {98.0, 98.0, 93.0, 93.0}, 0, DS.GetNumberOfStages(), 2)
+        DS.SoilZones.Add(Z)
+
+        Dim B = ModMain.BoringAtX(0, 5.0, Nothing, DS, False, P3.Soils, P3)
+
+        Dim Layers = B.MyLayers.Skip(1).Select(Function(L) L.EL & ":" & L.LayerIndx).ToArray()
+        Assert.Equal({"100:1", "98:2", "93:1"}, Layers)
+    End Sub
+
 End Class
