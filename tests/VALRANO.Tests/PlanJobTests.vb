@@ -355,4 +355,43 @@ Public Class PlanJobTests
         Assert.Equal(P3.NODES(k).Z, E.Last.Z, 9)
     End Sub
 
+    ' Job: the 3D structural check of a strut with two splays ending on it (Strut3DD.PerformStructuralChecks
+    ' -> SetupSplayedStrutBeamChecksCompleteLoad). Each splay hangs half its weight on the strut where it
+    ' ends, a third and two thirds along, and the moment at each is that of the simply supported strut
+    ' under both point loads and its own weight w: V a (L - x) / L for a <= x, V (L - a) x / L for a > x,
+    ' plus w x (L - x) / 2.
+    <Fact>
+    Public Sub StrutWithTwoSplaysTakesTheMomentOfBothSplays()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        AddStrutBetweenTwoWalers(P3)
+        Dim M = P3.Struts3D(0), n As Integer = P3.DesignSections(0).GetNumberOfStages
+        Dim E = M.GetStartEndNodes(0, P3.NODES, P3.GeneralInfo, P3.WaleSegments, False, P3)
+        Dim Lm As Double = Mod_Math.Node_DistancePlan(E(0), E(1))
+        Dim X() As Double = {Lm / 3, 2 * Lm / 3}
+        P3.Struts(M.SP_Index).BM.W = 0.5
+        M.Reset_Support_Results(n)
+        For k As Integer = 0 To 1
+            M.Add_NewStrutSplay3D(P3.Struts3D, 1, n, M.Tag, P3)
+            With P3.Struts3D.Last
+                .OFFset1 = 3 + 6 * k
+                .OFFset2 = X(k)
+                .Reset_Support_Results(n)
+                .MySupport.Lfree = 4.0 * (k + 1)
+            End With
+        Next
+        Dim B As New List(Of MOD_TimberSections.Beam_Check), L As New List(Of MOD_Loads.BeamLoad)
+        M.SetupSplayedStrutBeamChecksCompleteLoad(3, P3.Struts3D, P3.NODES, P3.GeneralInfo, P3.WallPerimeters, P3.WaleSegments, B, L, P3)
+        Dim V() As Double = {P3.Struts3D(1).Return_Weight_ForceUnits(P3) / 2, P3.Struts3D(2).Return_Weight_ForceUnits(P3) / 2}
+        Dim w As Double = M.Return_Weight_ForceUnits(P3) / Lm
+        Assert.True(V(0) > 0 And V(1) > V(0))
+        For i As Integer = 0 To 1
+            Dim Mx As Double = w * X(i) * (Lm - X(i)) / 2
+            For k As Integer = 0 To 1
+                Mx += V(k) * If(X(k) <= X(i), X(k) * (Lm - X(i)), (Lm - X(k)) * X(i)) / Lm
+            Next
+            Assert.Equal(Mx, L(i).Mx, 6)
+        Next
+    End Sub
+
 End Class
