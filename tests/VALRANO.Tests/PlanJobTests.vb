@@ -394,4 +394,20 @@ Public Class PlanJobTests
         Next
     End Sub
 
+    ' Job: a plan node moved with struts on the plan (FRM_DrawPlanNew: "hydraulic struts exist ...
+    ' regenerate?" and Yes, Strut3DD.AutocompleteHydStruts): a timber strut is no hydraulic strut, so
+    ' the plan does not ask, and the regeneration passes over it without looking it up among the
+    ' hydraulic struts.
+    <Fact>
+    Public Sub HydraulicStrutRegenerationPassesOverATimberStrut()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        AddStrutBetweenTwoWalers(P3)
+        P3.Struts3D(0).StrutSectionType = 2
+        Assert.Empty(P3.HydraulicStruts)
+        Assert.False(MOD_Struts3D.Strut3DD.HYDstrutExist(P3.Struts3D))
+        MOD_Struts3D.Strut3DD.AutocompleteHydStruts(P3.Struts3D, P3)
+        Assert.Empty(P3.Struts3D(0).HYDcomponents)
+    End Sub
+
 End Class
