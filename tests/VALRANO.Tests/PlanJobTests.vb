@@ -410,4 +410,18 @@ Public Class PlanJobTests
         Assert.Empty(P3.Struts3D(0).HYDcomponents)
     End Sub
 
+    ' Job: "Optimize" of a 3D strut (Strut3DD.OptimizeStrut3D) scales its load by the wall factor of
+    ' its critical stage (Return_STR_SafetyFactor). A strut with more stages than its design section
+    ' takes the section's last stage, and its factor, for the stages past it.
+    <Fact>
+    Public Sub StrutPastTheLastStageOfItsSectionTakesTheLastWallFactor()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As MOD_DesignSectionClass.DesignSection = P3.DesignSections(0)
+        Dim n As Integer = DS.GetNumberOfStages
+        DS.Staging(0).S(n).UseWallFS = True
+        DS.Staging(0).S(n).FS_STR_Wall = 1.3
+        Dim T As New MOD_Struts3D.Strut3DD(True, P3)
+        Assert.Equal(1.3, T.Return_STR_SafetyFactor(n + 1, DS, MOD_SteelCodes.SteelCodes(MOD_SteelCodes.SteelCodesListSelectable.AISC_360_16)))
+    End Sub
+
 End Class
