@@ -441,9 +441,9 @@ Partial Module MOD_SteelConnectionInstance
                     End If
                     With v.Stiffeners(i)
                         .Path.Clear()
-                        ' All four stiffeners take N1 and N2 from the midpoints of o1's edges.
-                        .N1 = Node3D.NodeMiddle(o1(0), o1(3))
-                        .N2 = Node3D.NodeMiddle(o1(1), o1(2))
+                        ' N1 and N2 are the midpoints of the edges of the stiffener's own outline, o1 or o2.
+                        .N1 = Node3D.NodeMiddle(If(i Mod 2 = 1, o2(0), o1(0)), If(i Mod 2 = 1, o2(3), o1(3)))
+                        .N2 = Node3D.NodeMiddle(If(i Mod 2 = 1, o2(1), o1(1)), If(i Mod 2 = 1, o2(2), o1(2)))
                         .Width = hpl
                         .Height = wpl
                         ' Stiffeners 0 and 1 take LocationType 1 and stiffeners 2 and 3 take 0.
