@@ -172,11 +172,11 @@ Partial Module MOD_SteelConnectionInstance
             ReferenceNode.X += MyPlanWidthW1 / Math.Abs(Math.Cos(ABR)) * Math.Cos(AngB)
             ReferenceNode.Y += MyPlanWidthW1 / Math.Abs(Math.Cos(ABR)) * Math.Sin(AngB)
 
-            ' In the local frame X runs along W1. Point 0 is one flange thickness from the origin
-            ' and point 1 is at D - tf, both shifted in X by the skew. With D=300, tf=14,
+            ' In the local frame X runs along W1. Point 0 is one flange thickness below the origin
+            ' and point 1 is at D - tf, both on the line skewed by ABR. With D=300, tf=14,
             ' ConvDX=0.001 and ABR=0 the points are (0, -0.014) and (0, -0.286).
-            PathA.Add(New MOD_RC_Slab.Node3D With {.X = 0 + (ASteelBeamBottomFlangeThickness) * Math.Sin(ABR),
-                                                  .Y = 0 - (ASteelBeamBottomFlangeThickness),
+            PathA.Add(New MOD_RC_Slab.Node3D With {.X = 0 + (ASteelBeamBottomFlangeThickness) / Math.Abs(Math.Cos(ABR)) * Math.Sin(ABR),
+                                                  .Y = 0 - (ASteelBeamBottomFlangeThickness) / Math.Abs(Math.Cos(ABR)) * Math.Cos(ABR),
                                                   .Z = W1.Z})
 
             PathA.Add(New MOD_RC_Slab.Node3D With {.X = 0 + (NL0CB_EXA) * Math.Sin(ABR),
