@@ -37,4 +37,17 @@ Public Class Plan3DTests
         Assert.Equal(WaterZ, S0.Water.Z, 9)
     End Sub
 
+    ' Job: the suggested slab and basement of an imported building (metric project). The tables
+    ' are in feet (slab 1.5, 2, 3, 5 ft up to 50, 90, 150, 250 ft high; basement 0, 10, 24, 35 ft
+    ' up to 20, 90, 150, 250 ft), so in metres they are divided by 3.2808: a 30 m high building
+    ' (98 ft) gets a 0.9 m slab and a 7.32 m (24 ft) basement.
+    <Fact>
+    Public Sub SuggestedSlabAndBasementOfAMetricBuildingAreInMetres()
+        Dim MyI As MODprojectInfo.ProjectInformation
+        ModMain.ResetProjectInfo(MyI, 2)
+        Dim B As New MOD_ExtrudedStructure.ExtrudedStructure With {.BaseEL = 100, .TopEL = 130}
+        Assert.Equal(0.9, B.SuggestedSlabThickness(MyI), 9)
+        Assert.Equal(24.0 / 3.280839895013123, B.SuggestedBasementHeight(MyI), 9)
+    End Sub
+
 End Class
