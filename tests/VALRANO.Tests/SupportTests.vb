@@ -61,4 +61,13 @@ Public Class SupportTests
         Assert.StartsWith("OK", LL)
     End Sub
 
+    ' Job: skin friction of a wall used as a pile in clay (metric defaults: adhesion 1.0 up to
+    ' c = 80 kPa, falling to 0.5 at 160 kPa and staying there). A clay of exactly 160 kPa takes the
+    ' factor 0.5, not 0, so its cohesive skin friction is kept.
+    <Fact>
+    Public Sub AdhesionAtTheUpperCohesionLimitIsTheUpperFactor()
+        Dim PS As New MOD_Piles.PileSetting(2)
+        Assert.Equal(PS.aC2, PS.AdhesionFactor(PS, PS.Clim2), 9)
+    End Sub
+
 End Class
