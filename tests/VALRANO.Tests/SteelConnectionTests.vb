@@ -26,4 +26,15 @@ Public Class SteelConnectionTests
         Assert.Equal(222.705, RES.Stub_WeldResistanceProvided, 6)
     End Sub
 
+    ' Job: weld lengths of a strut welded to a waler at a skew of 30 degrees. For a strut whose web is
+    ' upright (not flat) the two web welds (sides 4 and 10) run the clear web depth T unskewed, here
+    ' 11.25 in, and not the full depth 14 / cos 30 = 16.17 in.
+    <Fact>
+    Public Sub WebWeldsOfAnUprightStrutRunTheClearWebDepth()
+        Dim B As New MOD_SteelBeams.SteelBeam With {.D = 14.0, .bf = 14.5, .tf = 0.71, .tw = 0.44, .k = 1.31, .T = 11.25, .IsFlat = False}
+        Dim Ang As Double = 30 * Math.PI / 180, Hmax As Double = 100
+        Assert.Equal(11.25, MOD_SteelConnectionInstance.SteelConnectionGenerator.GetWeldLengthHbeam(B, 4, Ang, Hmax), 9)
+        Assert.Equal(11.25, MOD_SteelConnectionInstance.SteelConnectionGenerator.GetWeldLengthHbeam(B, 10, Ang, Hmax), 9)
+    End Sub
+
 End Class
