@@ -37,4 +37,32 @@ Public Class SteelConnectionTests
         Assert.Equal(11.25, MOD_SteelConnectionInstance.SteelConnectionGenerator.GetWeldLengthHbeam(B, 10, Ang, Hmax), 9)
     End Sub
 
+    ' Job: the strut-to-waler connection set up again after the strut (W14X48 between walers at 97
+    ' on wall segments 0 and 2) is turned flat. Upright, one stiffener pair sits at the strut's web;
+    ' flat, a pair sits under each flange, so the existing pair is moved and a second pair added.
+    <Fact>
+    Public Sub ConnectionOfAStrutTurnedFlatGetsAStiffenerPairPerFlange()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        For Each k In {0, 2}
+            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
+            With P3.WaleSegments.Last
+                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
+            End With
+        Next
+        Dim T As New MOD_Struts3D.Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
+        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+        Dim S As MOD_Struts3D.Strut3DD = P3.Struts3D(0)
+        MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W14X48", P3.Struts(S.SP_Index).BM, False, 2, False)
+        P3.Struts(S.SP_Index).BM.IsFlat = False
+        MOD_SteelConnectionInstance.SteelConnectionGenerator.SetStartStrutConnection(P3.SteelConnections, P3.WaleSegments, S, P3.WallPerimeters, P3.GeneralInfo, P3.NODES, P3.NODES_VAR, True, P3)
+        Assert.Equal(2, P3.SteelConnections(0).Stiffeners.Count)
+
+        P3.Struts(S.SP_Index).BM.IsFlat = True
+        MOD_SteelConnectionInstance.SteelConnectionGenerator.SetStartStrutConnection(P3.SteelConnections, P3.WaleSegments, S, P3.WallPerimeters, P3.GeneralInfo, P3.NODES, P3.NODES_VAR, True, P3)
+        Assert.Equal(1, P3.SteelConnections.Count)
+        Assert.Equal(4, P3.SteelConnections(0).Stiffeners.Count)
+    End Sub
+
 End Class
