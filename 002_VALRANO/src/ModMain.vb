@@ -823,12 +823,12 @@ Partial Module ModMain
 
     Public Function LoadFactor_UniformAreaSurcharge(ByVal MyN As Integer, ByRef U As Object, ByVal MyIndex As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                                     ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double) As Double
-        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X, U.Y), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Area surcharge " & MyIndex)
+        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X(0), U.Y(0)), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Area surcharge " & MyIndex)
     End Function
 
     Public Function LoadFactor_Vehicle(ByVal MyN As Integer, ByRef U As Object, ByVal MyIndex As Integer, ByRef DS As DesignSection, ByRef ST As Object, ByRef TempUserCode As Object,
                                        ByVal SoilCase1 As Integer, ByRef EchoString As String, ByVal DR_Side As Integer, ByVal UseStandardFactorB As Boolean, ByVal StandardFactor As Double) As Double
-        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X, U.Y), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Vehicle " & MyIndex)
+        Return SurchargeLoadFactor(DS.GetProjectedXCoordinateToDSlocalXaxis(U.X(MyN), U.Y(MyN)), ST, TempUserCode, DR_Side, UseStandardFactorB, StandardFactor, EchoString, "", "Vehicle " & MyIndex)
     End Function
 
 End Module
