@@ -1305,7 +1305,7 @@ Module Mod_Math
 
     ''' <summary>
     ''' The Y values at which the vertical line at Xv crosses the closed path (X, Y) (its last point
-    ''' joined back to its first), in ascending order. With IncludeVertices every side whose X range
+    ''' joined back to its first), in descending order. With IncludeVertices every side whose X range
     ''' holds Xv counts, ends included, so a crossing at a vertex appears once for each of its two
     ''' sides and a side lying on the line gives both its ends; without it each side counts from its
     ''' start up to but not including its end and sides on the line are skipped, so the crossings
@@ -1337,6 +1337,7 @@ Module Mod_Math
         Next
         If R.Count = 0 Then Return False
         R.Sort()
+        R.Reverse()
         If RemoveDuplicates Then R = R.Distinct.ToList
         YatX = R.ToArray
         Return True
@@ -1351,8 +1352,8 @@ Module Mod_Math
     Public Function Inter_ClosedPath_X(ByRef X() As Double, ByRef Y() As Double, ByRef Ytop As Double, ByRef Ybot As Double, ByVal Xv As Double) As Boolean
         Dim V() As Double = Nothing
         If Not Inter_ClosedPath_MultiYatX(X, Y, V, Xv, True) Then Return False
-        Ytop = V(V.GetUpperBound(0))
-        Ybot = V(0)
+        Ytop = V(0)
+        Ybot = V(V.GetUpperBound(0))
         Return True
     End Function
 
@@ -1360,8 +1361,8 @@ Module Mod_Math
     Public Function Inter_ClosedPath_Y(ByRef X() As Double, ByRef Y() As Double, ByRef Xleft As Double, ByRef Xright As Double, ByVal Yv As Double) As Boolean
         Dim V() As Double = Nothing
         If Not Inter_ClosedPath_MultiYatX(Y, X, V, Yv, True) Then Return False
-        Xleft = V(0)
-        Xright = V(V.GetUpperBound(0))
+        Xleft = V(V.GetUpperBound(0))
+        Xright = V(0)
         Return True
     End Function
 
