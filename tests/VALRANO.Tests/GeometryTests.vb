@@ -35,7 +35,7 @@ Public Class GeometryTests
         ' Crossings of the outline pair up as entry and exit: at x = 1.25 the wall runs 0..6.
         Dim Y() As Double = Nothing
         Assert.True(Mod_Math.Inter_ClosedPath_MultiYatX(R.x, R.y, Y, 1.25, False))
-        Assert.Equal(New Double() {0.0, 6.0}, Y)
+        Assert.Equal(New Double() {6.0, 0.0}, Y)
         ' Cut at the level of a horizontal edge, every touching side counts (vertices included).
         Assert.True(Mod_Math.Inter_ClosedPath_MultiYatX(R.y, R.x, Y, 1.0, True))
         Assert.Equal(0.0, Y.Min, 9) : Assert.Equal(4.0, Y.Max, 9)
