@@ -353,4 +353,25 @@ Public Class DeepCalculatorTests
         Assert.Equal(F(0)(0) / 2, F(1)(1), 6)
     End Sub
 
+    ' Job: a uniform area surcharge behind the wall in the analysis (UniformSurcharge_PlaceToWall,
+    ' CALC_UniformAreaSurchargeQx). 10 kPa at the ground (100) on a 60 x 60 square whose right edge
+    ' is the wall line, the sand behind on the left, dug 4 m in front, Poisson's ratio 0.5 (so
+    ' Boussinesq's horizontal stress is 3 P x^2 z / (2 pi R^5)). On the edge of a half-plane load this
+    ' integrates to the Flamant value q / 2 = 5 kPa at every depth; the square's finite size takes
+    ' under 2 percent off at El. 99.4.
+    <Fact>
+    Public Sub AreaSurchargeBehindTheWallPushesHalfItsPressureOnTheWall()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .C = 0, .gt = 19, .gd = 19, .v = 0.5})
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 1, False)
+        Dim W = DS.Staging(0).MyWall
+        P3.UniformAreaSurcharges = {New MOD_Surcharges.UniformAreaSurcharge(0, 1, W.X - 30.0, W.Y, New Double() {100.0, 100.0}, 10.0, 60.0, "Area surcharge 0")}
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 99.4) < 0.001)
+        Assert.Equal(5.0, R.QpresI(i, 1), 0.1)
+    End Sub
+
 End Class
