@@ -48,15 +48,16 @@ Public Class GravityWallTests
     ' the sizing's plain section, with no key or slopes left from the default gravity wall (its outline
     ' crossed itself: weight 3252, sliding factor 1.1e16): B 8, toe and heel 1.5, stem 5, weight
     ' (8 x 1.5 + 5 x 8.5) x 24 = 1308 in each of the four stages. Stage 1: earth 183.32 (Coulomb, delta 16,
-    ' Ka cos 16 = 0.2674 on 2.5 dry and 7.5 submerged) + water 292.5 - 187.2 = 288.62; overturning
-    ' 6463.6 / 2625.2 = 2.462; sliding 1080.05 tan(0.66 x 32) / 288.62 = 1.445.
+    ' Ka cos 16 = 0.2674 on 2.5 dry and 7.5 submerged) + water 292.5 - 187.2 + the wizard's mooring load
+    ' 80 (0.02 below the top, 9.98 above the base) = 368.62; overturning 6463.6 / (2625.2 + 80 x 9.98)
+    ' = 1.888; sliding 1080.05 tan(0.66 x 32) / 368.62 = 1.132.
     <Fact>
     Public Sub WizardCaissonWallIsAnalysedAndItsStabilityShown()
         Dim P3 = WizardWall(14, True, "10")
         Dim Log As String = Analyze(P3)
         Assert.Equal(8.0, P3.DesignSections(0).Staging(0).RT_Wal.B)
         Assert.Equal(4, Split(Log, "  Gravity wall 0: weight 1308 kN/m, ").Length - 1)
-        Assert.Contains("  Gravity wall 0: weight 1308 kN/m, driving force 288.62 kN/m, resisting force 0 kN/m, overturning safety factor 2.462, sliding safety factor 1.445, ", Log)
+        Assert.Contains("  Gravity wall 0: weight 1308 kN/m, driving force 368.62 kN/m, resisting force 0 kN/m, overturning safety factor 1.888, sliding safety factor 1.132, ", Log)
     End Sub
 
     ' Job: the wizard's block walls. "Slanted segmental block wall" (tile 15) and "Quay wall with slanted
@@ -66,7 +67,8 @@ Public Class GravityWallTests
     ' away from the fill). Each dug stage drives the stack's retained face, fill 2.5 over water at 0 down
     ' to the base at -17.5, by hand 0.2674 (Coulomb, phi 32, delta 16, horizontal) x (19 x 2.5^2 / 2 +
     ' 19 x 2.5 x 17.5 + 9.6 x 17.5^2 / 2) = 631.3 kN/m (the faces set back right of the wall's X took
-    ' the dredged side's ground: 0.08 kN/m, sliding factor 12711), and sliding follows from it.
+    ' the dredged side's ground: 0.08 kN/m, sliding factor 12711), and sliding follows from it. The
+    ' wizard's mooring load at the top (80, 60, 40 kN/m) drives too.
     ' "Quay wall with slanted base blocks" answered No keeps the project's gravity wall, which has no
     ' blocks, and the wizard builds its section (it ended on the first block's offset).
     <Fact>
@@ -80,7 +82,8 @@ Public Class GravityWallTests
             For n As Integer = 1 To 3
                 Assert.InRange(R.MyResults.FXdr_SoilX(n), 630.0, 632.6)
                 Assert.Equal((R.MyResults.Nbase(n) * Math.Tan(0.66 * 32 * Math.PI / 180) + R.MyResults.FXres(n)) / R.MyResults.FxDR(n), S.S(n).ToeFSpas, 2)
-                Assert.InRange(S.S(n).ToeFSrot, 2.0, 3.5)
+                Assert.Equal(R.MyResults.FXdr_SoilX(n) + P3.DesignSections(0).LineLoads(0).Px(n), R.MyResults.FxDR(n), 6)
+                Assert.InRange(S.S(n).ToeFSrot, 1.9, 3.5)
             Next
         Next
         Dim DS As DesignSection = WizardWall(16, False).DesignSections(0)
