@@ -97,13 +97,15 @@ Partial Module MOD_RCsolver_Calculations
 
                         As_min_tension = ACI_BeamMinReinforcement(As_max, As_min_calc, MyCE.Sections(Section_index).Fc, MyCE.Sections(Section_index).Fy, MyCE.Sections(Section_index), MyXML, IsSagging, MyCode, MyI)
 
-                        If As_min_tension < As_min_calc Then
+                        If As_min_tension > As_min_calc Then
 
                             As_min_calc = As_min_tension
 
                         End If
 
                 End Select
+
+                As_req = As_min_calc
 
                 ' The XML row writes the unit as cm followed by the element e with value 2, while
                 ' the text report uses MyI.UnitA.
@@ -131,7 +133,7 @@ Partial Module MOD_RCsolver_Calculations
 
                 Select Case Code_Selected
 
-                    Case 0
+                    Case 0, 2
 
                         'ACI
 
@@ -139,9 +141,9 @@ Partial Module MOD_RCsolver_Calculations
 
                         As_min_calc = Return_As_calc(MyCE.Sections(Section_index), TempS, MyI, MyCode, Calc_resulted, MyXML, MyCE.Load_Min(Section_index).Mxx, IsSagging)
 
-                        Calc_resulted = True
+                        If Calc_resulted = False Then Exit Sub
 
-                        As_req = Math.Min(As_min_calc, As_max)
+                        As_req = As_min_calc
 
                         As_req = Math.Max(As_req, As_min_ACI)
 
@@ -272,10 +274,9 @@ Partial Module MOD_RCsolver_Calculations
                 ' both sides. Example: Tw 30, cc1 4, sb_max 10 gives (30 − 2·4) / 10 = 2.2.
                 Dim N_bars2 As Double = (MyCE.Sections(Section_index).Tw - 2 * cc1) / sb_max
 
-                ' A non-whole value gains one, e.g. 2.2 becomes 3.2. It stays a Double through
-                ' Math.Max, and assigning to the Integer N_bars rounds to the nearest whole
-                ' number.
-                If Int(N_bars2) <> N_bars2 Then N_bars2 = N_bars2 + 1
+                ' A non-whole value is rounded up, e.g. 2.2 becomes 3, so assigning to the
+                ' Integer N_bars through Math.Max keeps the whole number.
+                If Int(N_bars2) <> N_bars2 Then N_bars2 = Int(N_bars2) + 1
 
                 N_bars = Math.Max(N_bars, N_bars2)
 
@@ -369,7 +370,7 @@ Partial Module MOD_RCsolver_Calculations
 
                 Dim N_bars2 As Double = (MySEC.Tw - 2 * cc1) / sb_max
 
-                If Int(N_bars2) <> N_bars2 Then N_bars2 = N_bars2 + 1
+                If Int(N_bars2) <> N_bars2 Then N_bars2 = Int(N_bars2) + 1
 
                 N_bars = Math.Max(N_bars, N_bars2)
 
@@ -530,6 +531,7 @@ Partial Module MOD_RCsolver_Calculations
                                               ByRef MyCode As ConcreteCode,
                                               ByRef MyI As ProjectInformation)
 
+            Dim Left_Resulted, Right_Resulted As Boolean
             Try
 
 
@@ -558,7 +560,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='" & Reports.lstr(123) & "'/></c></row>")
                 MyXML.MyRow.Add("<row><c><x v='-----------------------------------------'/></c></row>")
 
-                Beams_Calculate_As_req(MyCE, 0, MyCE.As_required_start, Calc_progress_S_Beam_Left, MyI, MyCode, Calcs_Resulted, MyXML)
+                Beams_Calculate_As_req(MyCE, 0, MyCE.As_required_start, Calc_progress_S_Beam_Left, MyI, MyCode, Left_Resulted, MyXML)
 
                 Calc_progress_S_Beam_Right = " " & vbNewLine
 
@@ -573,7 +575,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='" & Reports.lstr(124) & "'/></c></row>")
                 MyXML.MyRow.Add("<row><c><x v='-----------------------------------------'/></c></row>")
 
-                Beams_Calculate_As_req(MyCE, 2, MyCE.As_required_End, Calc_progress_S_Beam_Right, MyI, MyCode, Calcs_Resulted, MyXML)
+                Beams_Calculate_As_req(MyCE, 2, MyCE.As_required_End, Calc_progress_S_Beam_Right, MyI, MyCode, Right_Resulted, MyXML)
 
                 Calc_progress_S_Beam_Middle = " " & vbNewLine
 
@@ -589,6 +591,7 @@ Partial Module MOD_RCsolver_Calculations
                 MyXML.MyRow.Add("<row><c><x v='---------------------------------'/></c></row>")
 
                 Beams_Calculate_As_req(MyCE, 1, MyCE.As_required_middle, Calc_progress_S_Beam_Middle, MyI, MyCode, Calcs_Resulted, MyXML)
+                Calcs_Resulted = Calcs_Resulted And Left_Resulted And Right_Resulted
 
                 ' Order matters: Rmax and Rmin are found first, then bar sizes are passed to every
                 ' section, and only then are sizes below Rmin raised.
@@ -600,8 +603,10 @@ Partial Module MOD_RCsolver_Calculations
 
             Catch ex As Exception
 
-                ' Exceptions are shown in a message box and not rethrown; Calcs_Resulted keeps
-                ' whatever value it last had.
+                ' Exceptions are shown in a message box and not rethrown; Calcs_Resulted is set
+                ' to False.
+                Calcs_Resulted = False
+
                 MsgBox(ex.ToString)
 
             End Try

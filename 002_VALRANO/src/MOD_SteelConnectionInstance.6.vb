@@ -386,7 +386,7 @@ Partial Module MOD_SteelConnectionInstance
             PCRN.Y += L1 / Math.Abs(Math.Cos(theta)) * Math.Sin(Ang2)
             'DEFAULT COORDINATES
             '==========================================================================
-            o1.Add(New Node3D With {.X = 0 + e * Math.Sin(theta), .Y = 0 - e, .Z = W1.Z})
+            o1.Add(New Node3D With {.X = 0 + e / Math.Abs(Math.Cos(theta)) * Math.Sin(theta), .Y = 0 - e / Math.Abs(Math.Cos(theta)) * Math.Cos(theta), .Z = W1.Z})
             ' o1(0) sits at flange depth e, o1(1) at depth ebot along the skewed line. The next
             ' two points repeat them shifted by e2, so o1(1) and o1(0) must exist first.
             o1.Add(New Node3D With {.X = 0 + ebot * Math.Sin(theta), .Y = 0 - ebot * Math.Cos(theta), .Z = W1.Z})
@@ -441,9 +441,9 @@ Partial Module MOD_SteelConnectionInstance
                     End If
                     With v.Stiffeners(i)
                         .Path.Clear()
-                        ' All four stiffeners take N1 and N2 from the midpoints of o1's edges.
-                        .N1 = Node3D.NodeMiddle(o1(0), o1(3))
-                        .N2 = Node3D.NodeMiddle(o1(1), o1(2))
+                        ' N1 and N2 are the midpoints of the edges of the stiffener's own outline, o1 or o2.
+                        .N1 = Node3D.NodeMiddle(If(i Mod 2 = 1, o2(0), o1(0)), If(i Mod 2 = 1, o2(3), o1(3)))
+                        .N2 = Node3D.NodeMiddle(If(i Mod 2 = 1, o2(1), o1(1)), If(i Mod 2 = 1, o2(2), o1(2)))
                         .Width = hpl
                         .Height = wpl
                         ' Stiffeners 0 and 1 take LocationType 1 and stiffeners 2 and 3 take 0.
@@ -460,11 +460,11 @@ Partial Module MOD_SteelConnectionInstance
                             Case 2
                                 .Path.AddRange(Node3D.CloneList(o1))
                                 .LocationType = 0
-                                Node3D.SetZ(.Path, zi)
+                                Node3D.SetZ(.Path, zf)
                             Case 3
                                 .Path.AddRange(Node3D.CloneList(o2))
                                 .LocationType = 0
-                                Node3D.SetZ(.Path, zi)
+                                Node3D.SetZ(.Path, zf)
                         End Select
 
                     End With

@@ -172,11 +172,11 @@ Partial Module MOD_SteelConnectionInstance
             ReferenceNode.X += MyPlanWidthW1 / Math.Abs(Math.Cos(ABR)) * Math.Cos(AngB)
             ReferenceNode.Y += MyPlanWidthW1 / Math.Abs(Math.Cos(ABR)) * Math.Sin(AngB)
 
-            ' In the local frame X runs along W1. Point 0 is one flange thickness from the origin
-            ' and point 1 is at D - tf, both shifted in X by the skew. With D=300, tf=14,
+            ' In the local frame X runs along W1. Point 0 is one flange thickness below the origin
+            ' and point 1 is at D - tf, both on the line skewed by ABR. With D=300, tf=14,
             ' ConvDX=0.001 and ABR=0 the points are (0, -0.014) and (0, -0.286).
-            PathA.Add(New MOD_RC_Slab.Node3D With {.X = 0 + (ASteelBeamBottomFlangeThickness) * Math.Sin(ABR),
-                                                  .Y = 0 - (ASteelBeamBottomFlangeThickness),
+            PathA.Add(New MOD_RC_Slab.Node3D With {.X = 0 + (ASteelBeamBottomFlangeThickness) / Math.Abs(Math.Cos(ABR)) * Math.Sin(ABR),
+                                                  .Y = 0 - (ASteelBeamBottomFlangeThickness) / Math.Abs(Math.Cos(ABR)) * Math.Cos(ABR),
                                                   .Z = W1.Z})
 
             PathA.Add(New MOD_RC_Slab.Node3D With {.X = 0 + (NL0CB_EXA) * Math.Sin(ABR),
@@ -235,30 +235,30 @@ Partial Module MOD_SteelConnectionInstance
                 If J > iCount Then v.Stiffeners.Add(New SteelStiffener With {.Name = "PL" & J, .T = tStiff, .Height = BAR, .Width = BB, .Weld = tBaseWeld})
                 With v.Stiffeners(J)
                     .Path.Clear()
-                    .N1 = MOD_RC_Slab.Node3D.NodeMiddle(PathA(0), PathA(3))
-                    .N2 = MOD_RC_Slab.Node3D.NodeMiddle(PathA(1), PathA(2))
+                    .N1 = MOD_RC_Slab.Node3D.NodeMiddle(If(J Mod 2 = 1, PathAB(0), PathA(0)), If(J Mod 2 = 1, PathAB(3), PathA(3)))
+                    .N2 = MOD_RC_Slab.Node3D.NodeMiddle(If(J Mod 2 = 1, PathAB(1), PathA(1)), If(J Mod 2 = 1, PathAB(2), PathA(2)))
                     .Width = BB
                     .Height = BAR
                     Select Case J
                         Case 0
                             ' Plates 0 and 2 share the PathA outline and plates 1 and 3 share
                             ' PathAB. LocationType 1 or 0 separates the pairs, and every path is
-                            ' set to IZW.
+                            ' set to its plate's ZH.
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathA))
                             .LocationType = 1
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                         Case 1
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathAB))
                             .LocationType = 1
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                         Case 2
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathA))
                             .LocationType = 0
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                         Case 3
                             .Path.AddRange(MOD_RC_Slab.Node3D.CloneList(PathAB))
                             .LocationType = 0
-                            Call MOD_RC_Slab.Node3D.SetZ(.Path, IZW)
+                            Call MOD_RC_Slab.Node3D.SetZ(.Path, ZH)
                     End Select
                 End With
             Next

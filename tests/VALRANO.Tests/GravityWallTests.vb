@@ -48,15 +48,16 @@ Public Class GravityWallTests
     ' the sizing's plain section, with no key or slopes left from the default gravity wall (its outline
     ' crossed itself: weight 3252, sliding factor 1.1e16): B 8, toe and heel 1.5, stem 5, weight
     ' (8 x 1.5 + 5 x 8.5) x 24 = 1308 in each of the four stages. Stage 1: earth 183.32 (Coulomb, delta 16,
-    ' Ka cos 16 = 0.2674 on 2.5 dry and 7.5 submerged) + water 292.5 - 187.2 = 288.62; overturning
-    ' 6463.6 / 2625.2 = 2.462; sliding 1080.05 tan(0.66 x 32) / 288.62 = 1.445.
+    ' Ka cos 16 = 0.2674 on 2.5 dry and 7.5 submerged) + water 292.5 - 187.2 + the wizard's mooring load
+    ' 80 (0.02 below the top, 9.98 above the base) = 368.62; overturning 6463.6 / (2625.2 + 80 x 9.98)
+    ' = 1.888; sliding 1080.05 tan(0.66 x 32) / 368.62 = 1.132.
     <Fact>
     Public Sub WizardCaissonWallIsAnalysedAndItsStabilityShown()
         Dim P3 = WizardWall(14, True, "10")
         Dim Log As String = Analyze(P3)
         Assert.Equal(8.0, P3.DesignSections(0).Staging(0).RT_Wal.B)
         Assert.Equal(4, Split(Log, "  Gravity wall 0: weight 1308 kN/m, ").Length - 1)
-        Assert.Contains("  Gravity wall 0: weight 1308 kN/m, driving force 288.62 kN/m, resisting force 0 kN/m, overturning safety factor 2.462, sliding safety factor 1.445, ", Log)
+        Assert.Contains("  Gravity wall 0: weight 1308 kN/m, driving force 368.62 kN/m, resisting force 0 kN/m, overturning safety factor 1.888, sliding safety factor 1.132, ", Log)
     End Sub
 
     ' Job: the wizard's block walls. "Slanted segmental block wall" (tile 15) and "Quay wall with slanted
@@ -66,7 +67,8 @@ Public Class GravityWallTests
     ' away from the fill). Each dug stage drives the stack's retained face, fill 2.5 over water at 0 down
     ' to the base at -17.5, by hand 0.2674 (Coulomb, phi 32, delta 16, horizontal) x (19 x 2.5^2 / 2 +
     ' 19 x 2.5 x 17.5 + 9.6 x 17.5^2 / 2) = 631.3 kN/m (the faces set back right of the wall's X took
-    ' the dredged side's ground: 0.08 kN/m, sliding factor 12711), and sliding follows from it.
+    ' the dredged side's ground: 0.08 kN/m, sliding factor 12711), and sliding follows from it. The
+    ' wizard's mooring load at the top (80, 60, 40 kN/m) drives too.
     ' "Quay wall with slanted base blocks" answered No keeps the project's gravity wall, which has no
     ' blocks, and the wizard builds its section (it ended on the first block's offset).
     <Fact>
@@ -80,7 +82,8 @@ Public Class GravityWallTests
             For n As Integer = 1 To 3
                 Assert.InRange(R.MyResults.FXdr_SoilX(n), 630.0, 632.6)
                 Assert.Equal((R.MyResults.Nbase(n) * Math.Tan(0.66 * 32 * Math.PI / 180) + R.MyResults.FXres(n)) / R.MyResults.FxDR(n), S.S(n).ToeFSpas, 2)
-                Assert.InRange(S.S(n).ToeFSrot, 2.0, 3.5)
+                Assert.Equal(R.MyResults.FXdr_SoilX(n) + P3.DesignSections(0).LineLoads(0).Px(n), R.MyResults.FxDR(n), 6)
+                Assert.InRange(S.S(n).ToeFSrot, 1.9, 3.5)
             Next
         Next
         Dim DS As DesignSection = WizardWall(16, False).DesignSections(0)
@@ -98,6 +101,130 @@ Public Class GravityWallTests
     Public Sub GravityBlockStabilityAgreesWithTheHandFigures()
         Dim Log As String = Analyze(TestProjects.GravityBlockProject())
         Assert.Contains("  Gravity wall 0: weight 192 kN/m, driving force 46.7 kN/m, resisting force 30.92 kN/m, overturning safety factor 3.249, sliding safety factor 2.25, bearing safety factor 2.552, base pressures 173.94 / 18.06 kPa", Log)
+    End Sub
+
+    ' Job: the stability of a gravity wall in a US project. The block of TestProjects in feet, 12 high
+    ' and 6 wide, of the project's concrete (150 pcf), retains sand phi 32, gamma 120 pcf, dug 9 in
+    ' front. The unit weights go to kcf alike (the concrete's stayed in pcf: weight 10800 kip/ft and
+    ' factors in the thousands). By hand: weight 0.15 x 72 = 10.8; active thrust 0.5 x 0.12 x 12^2 x
+    ' tan^2(29) = 2.65 at 4; passive 0.5 x 0.12 x 3^2 x tan^2(61) = 1.76 at 1; overturning (10.8 x 3 +
+    ' 1.76) / (2.65 x 4) = 3.217; sliding (10.8 tan(0.66 x 32) + 1.76) / 2.65 = 2.23.
+    <Fact>
+    Public Sub GravityBlockInUsUnitsAgreesWithTheHandFigures()
+        Dim P3 = TestProjects.SandProject(1, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 120, .gd = 120})
+        Dim DS = P3.DesignSections(0), W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 9"), P3.DesignSections, 0, 0, False)
+        W.UseRT_Wall = True : W.BaseDeltaPercent = 66 : W.L = 12.0
+        Dim R As New MOD_RT_WALL.RT_Wall With {.Name = "Block"}
+        MOD_RT_WALL.Set_Default_RTwall(R, W, DS.ProjectInfo, P3)
+        R.H = 12.0 : R.B = 6.0 : R.Xs = 0 : R.Th = 12.0 : R.Ts = 6.0 : R.Tt = 12.0 : R.Xt = 0
+        R.UseKey = False : R.UseBackSlope = False : R.UseFrontSlope = False
+        P3.RT_WallSections.Add(R)
+        MOD_RT_WALL.Copy_RT_Wall(R, DS.Staging(0).RT_Wal)
+        MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, W, DS.ProjectInfo, P3)
+        Dim Log As String = Analyze(P3)
+        Assert.Contains("  Gravity wall 0: weight 10.8 kip/ft, driving force 2.65 kip/ft, resisting force 1.76 kip/ft, overturning safety factor 3.217, sliding safety factor 2.23", Log)
+    End Sub
+
+    ' Job: the heel and toe checks of a gravity wall under a structural factor. The wizard's
+    ' "Caisson walls" (tile 14), height 10, sized by Yes, has heel and toe slabs 1.5 thick with the
+    ' same bars; with the stages' wall factor 1.5 both moment capacities are the section's
+    ' capacity / 1.5, so they are equal (the heel's was left undivided, 1.5 times the toe's).
+    <Fact>
+    Public Sub HeelAndToeMomentCapacitiesTakeTheStructuralFactor()
+        Dim P3 = WizardWall(14, True, "10")
+        Dim DS As DesignSection = P3.DesignSections(0)
+        For n As Integer = 0 To DS.GetNumberOfStages()
+            DS.Staging(0).S(n).UseWallFS = True : DS.Staging(0).S(n).FS_STR_Wall = 1.5
+        Next
+        Analyze(P3)
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        Assert.Equal(R.Th, R.Tt)
+        For n As Integer = 0 To DS.GetNumberOfStages()
+            Assert.True(R.McapToe(n) > 0)
+            Assert.Equal(R.McapToe(n), R.McapHeel(n), 6)
+        Next
+    End Sub
+
+    ' Job: the stiffness of a gravity wall. The wizard's "Caisson walls" (tile 14), height 10, sized
+    ' by Yes: a stem 5 wide on a base 8 wide. Each elevation's EI is that of the section's width
+    ' there, so the stem's is (5 / 8)^3 of the base's (the toe's end face set the front for every
+    ' elevation: 6.5 wide in the stem).
+    <Fact>
+    Public Sub CaissonStemStiffnessIsThatOfItsOwnWidth()
+        Dim P3 = WizardWall(14, True, "10")
+        Analyze(P3)
+        Dim R = P3.DesignSections(0).Staging(0).RT_Wal, W = P3.DesignSections(0).Staging(0).Wres
+        Dim Stem As Integer = Array.FindIndex(W.EL, Function(e) Math.Abs(e - (R.y(0) + 5)) < 0.001)
+        Dim Base As Integer = Array.FindIndex(W.EL, Function(e) Math.Abs(e - (R.y(0) + 0.5)) < 0.001)
+        Assert.Equal((5.0 / 8.0) ^ 3, W.EI(Stem, 1) / W.EI(Base, 1), 6)
+    End Sub
+
+    ' Job: a shear key under a gravity wall. The block of TestProjects with a key 0.5 wide and 0.5
+    ' deep from 0.75 to 1.25 under its base at 96; the sand (phi 32, gamma 19) drives from the
+    ' left. The base carries the soil above the key top, so the key's driving face at 0.75 takes the
+    ' active pressure of the sand below it alone: Ka gamma z = tan^2(29) x 19 x z, 0 at its top and
+    ' 2.92 at its foot (it took the whole vertical stress there, 32.4 at the top).
+    <Fact>
+    Public Sub ShearKeyDrivingFaceTakesTheSoilBelowTheKeyTop()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        For Each K As MOD_RT_WALL.RT_Wall In {P3.RT_WallSections(0), DS.Staging(0).RT_Wal}
+            K.UseKey = True : K.Xk = 0.75 : K.Tk = 0.5 : K.Yk = 0.5
+        Next
+        MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, DS.Staging(0).MyWall, DS.ProjectInfo, P3)
+        Analyze(P3)
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal, n As Integer = DS.GetNumberOfStages()
+        Dim L = R.RL.First(Function(k) k.IsKey IsNot Nothing AndAlso k.IsKey(0) AndAlso k.xp(0) = 0.75 AndAlso k.xp(k.xp.GetUpperBound(0)) = 0.75)
+        Dim Ka As Double = Math.Tan(29.0 * Math.PI / 180) ^ 2
+        For i As Integer = 0 To L.yp.GetUpperBound(0)
+            Assert.Equal(Ka * 19.0 * (96.0 - L.yp(i)), L.sxi(i, n), 3)
+        Next
+    End Sub
+
+    ' Job: each upper block of the wizard's "Quay wall with slanted base blocks" (tile 16), sized by Yes, with
+    ' Sainflou wave pressures in the wave stage (2), is checked in Analyze on the wall cut at its base
+    ' (GenerateFromBlockNumberAndAbove, as Calc_RT_Wall_AllBlocks calls it). The cut's base line runs from the
+    ' last point of the cut outline back to its first, so the wave pressure along it runs from the pressure
+    ' at that last point (-53.94, the end of the line before it) to the one at the first point (0); its end x
+    ' was taken as x(0) plus that x, which gave -36.54 at its start.
+    <Fact>
+    Public Sub CutBlockWallBaseTakesTheWavePressureOfItsEnds()
+        Dim P3 = WizardWall(16, True)
+        P3.DesignSections(0).Staging(0).S(2).WaveSettings.DesignMethod = 1
+        Analyze(P3)
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Dim C As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal.GenerateFromBlockNumberAndAbove(1, DS.ProjectInfo, 2, DS.Staging(0).MyWall, DS.GetNumberOfStages)
+        Dim nB As Integer = C.RL.GetUpperBound(0)
+        Dim L As MOD_RT_WALL.RT_Line = C.RL(nB - 1)
+        Assert.True(L.uWave(L.np, 2) < -1)
+        Assert.Equal(L.uWave(L.np, 2), C.RL(nB).uWave(0, 2), 6)
+        Assert.Equal(C.RL(0).uWave(0, 2), C.RL(nB).uWave(C.RL(nB).np, 2), 6)
+    End Sub
+
+    ' Job: the wizard's "Caisson walls" (tile 14), height 10, sized by Yes, given a shear key 1 wide and 1 deep
+    ' 3 from the heel edge, with Sainflou wave pressures in the wave stage (2), then Analyze. Under the base
+    ' the wave pressure runs straight from the base pressure at the heel edge x(0) = -1.5 (0) to the one at
+    ' the toe edge x(0) + B = 6.5 (-78.32), the key's sides included: the sides at x = 1.5 and 2.5 take
+    ' 3/8 and 4/8 of it (-29.37 and -39.16; the sides' interpolation ended at x(0) plus the side's own x,
+    ' which gave -78.32 and -125.3).
+    <Fact>
+    Public Sub CaissonKeySidesTakeTheBaseWavePressureAtTheirPlace()
+        Dim P3 = WizardWall(14, True, "10")
+        Dim S = P3.DesignSections(0).Staging(0), R As MOD_RT_WALL.RT_Wall = S.RT_Wal
+        S.S(2).WaveSettings.DesignMethod = 1
+        R.UseKey = True : R.Xk = 3 : R.Tk = 1 : R.Yk = 1
+        MOD_RT_WALL.Set_RT_WallPath(R, S.MyWall, P3.DesignSections(0).ProjectInfo, P3)
+        Analyze(P3)
+        Dim uL As Double = S.Wres.pu_wave_baseL(2), uR As Double = S.Wres.pu_wave_baseR(2)
+        Assert.True(uR < -1)
+        Dim Sides = R.RL.Where(Function(L) L.xp IsNot Nothing AndAlso L.IsAtBot(0) AndAlso L.xp(0) = L.xp(L.np)).ToList
+        Assert.Equal(2, Sides.Count)
+        For Each L In Sides
+            For k As Integer = 0 To L.np
+                Assert.Equal(uL + (L.xp(k) - R.x(0)) / R.B * (uR - uL), L.uWave(k, 2), 6)
+            Next
+        Next
     End Sub
 
 End Class

@@ -26,4 +26,43 @@ Public Class SteelConnectionTests
         Assert.Equal(222.705, RES.Stub_WeldResistanceProvided, 6)
     End Sub
 
+    ' Job: weld lengths of a strut welded to a waler at a skew of 30 degrees. For a strut whose web is
+    ' upright (not flat) the two web welds (sides 4 and 10) run the clear web depth T unskewed, here
+    ' 11.25 in, and not the full depth 14 / cos 30 = 16.17 in.
+    <Fact>
+    Public Sub WebWeldsOfAnUprightStrutRunTheClearWebDepth()
+        Dim B As New MOD_SteelBeams.SteelBeam With {.D = 14.0, .bf = 14.5, .tf = 0.71, .tw = 0.44, .k = 1.31, .T = 11.25, .IsFlat = False}
+        Dim Ang As Double = 30 * Math.PI / 180, Hmax As Double = 100
+        Assert.Equal(11.25, MOD_SteelConnectionInstance.SteelConnectionGenerator.GetWeldLengthHbeam(B, 4, Ang, Hmax), 9)
+        Assert.Equal(11.25, MOD_SteelConnectionInstance.SteelConnectionGenerator.GetWeldLengthHbeam(B, 10, Ang, Hmax), 9)
+    End Sub
+
+    ' Job: the strut-to-waler connection set up again after the strut (W14X48 between walers at 97
+    ' on wall segments 0 and 2) is turned flat. Upright, one stiffener pair sits at the strut's web;
+    ' flat, a pair sits under each flange, so the existing pair is moved and a second pair added.
+    <Fact>
+    Public Sub ConnectionOfAStrutTurnedFlatGetsAStiffenerPairPerFlange()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        For Each k In {0, 2}
+            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
+            With P3.WaleSegments.Last
+                .Name = "W" & k : .WS_Index = k : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
+            End With
+        Next
+        Dim T As New MOD_Struts3D.Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
+        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+        Dim S As MOD_Struts3D.Strut3DD = P3.Struts3D(0)
+        MOD_SteelBeams.GetSteelBeamFromDataBaseNew("W14X48", P3.Struts(S.SP_Index).BM, False, 2, False)
+        P3.Struts(S.SP_Index).BM.IsFlat = False
+        MOD_SteelConnectionInstance.SteelConnectionGenerator.SetStartStrutConnection(P3.SteelConnections, P3.WaleSegments, S, P3.WallPerimeters, P3.GeneralInfo, P3.NODES, P3.NODES_VAR, True, P3)
+        Assert.Equal(2, P3.SteelConnections(0).Stiffeners.Count)
+
+        P3.Struts(S.SP_Index).BM.IsFlat = True
+        MOD_SteelConnectionInstance.SteelConnectionGenerator.SetStartStrutConnection(P3.SteelConnections, P3.WaleSegments, S, P3.WallPerimeters, P3.GeneralInfo, P3.NODES, P3.NODES_VAR, True, P3)
+        Assert.Equal(1, P3.SteelConnections.Count)
+        Assert.Equal(4, P3.SteelConnections(0).Stiffeners.Count)
+    End Sub
+
 End Class
