@@ -34,7 +34,7 @@ Partial Module MOD_Surcharges
                     Next i
                 End With
             Catch ex As Exception
-
+                Throw
             End Try
 
         End If
@@ -83,12 +83,12 @@ Partial Module MOD_Surcharges
             Try
                 For i = 0 To MyUB
                     ' Grid FromString takes (MyVER, DIVS, e, n), while Vehicle FromString takes
-                    ' (e, n, DIVS, MyVER). A failing entry stops reading the rest and leaves n
-                    ' where it stopped.
+                    ' (e, n, DIVS, MyVER). A failing entry stops reading the rest and its
+                    ' exception is passed on.
                     U(i).FromString(MyVER, DIVS, e, n)
                 Next i
             Catch ex As Exception
-
+                Throw
             End Try
 
         End If
@@ -358,7 +358,7 @@ Finished:
                     U(i).FromString(e, n, DIVS, MyVER)
                 Next i
             Catch ex As Exception
-
+                Throw
             End Try
 
         End If
@@ -648,8 +648,8 @@ Finished:
         'THIS ROUTINE SWAPS THE TWO POINTS OF THE SURCHARGE
         Dim i As Integer
         ' The two end values of Z, qX and qZ are swapped for every stage index.
+        SwapValues(S1.X(0), S1.X(1))
         For i = 0 To S1.IsActive.GetUpperBound(0)
-            SwapValues(S1.X(0), S1.X(1))
             SwapValues(S1.Z(0, i), S1.Z(1, i))
             SwapValues(S1.qX(0, i), S1.qX(1, i))
             SwapValues(S1.qZ(0, i), S1.qZ(1, i))
