@@ -355,7 +355,7 @@ Partial Module MOD_Surcharges
             Zsi = Zb - Tg * (x - xL)
             If Z > Zsi Then Exit Function
             'calc x1 on the right
-            xp = xR + (xL - xR)
+            xp = xR + (xL - x)
             xp = Math.Min(xp, xLimR)
             EffectiveLengthAtElevationRestricted = xp - x
         Else
@@ -550,6 +550,7 @@ Partial Module MOD_Surcharges
                 End If
             End If
         End If
+        m = -Math.Tan(THETAxRad)
 
         ' ss stays 0 only for a non-surface strip of zero width, which then always goes to
         ' integration.
