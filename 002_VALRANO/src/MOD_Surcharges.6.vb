@@ -87,7 +87,7 @@ Partial Module MOD_Surcharges
 
                 LoadVert = S1.qZ(0, MyN) + (OutX - S1.X(0)) * Load_Slope
 
-                I1 = XLI
+                I1 = XLI - 1
 
                 ' This is the elevation where the ray from this surface point meets the wall line.
                 ' Example: a point at Z 0, 5 from the wall, with THETA 45 deg, gives -5.
@@ -182,7 +182,7 @@ Partial Module MOD_Surcharges
                     If XA(jN) >= OutX Then XLI = jN + 1 : Exit For
                 Next
 
-                n = XLI
+                n = nWt
                 UPPERLAYER = EL(nWt)
 
                 LoadVert = S1.qZ(0, MyN) + (OutX - S1.X(0)) * Load_Slope
@@ -331,7 +331,7 @@ Partial Module MOD_Surcharges
         H2 = ZBL - ZBR
         ZBL = Math.Min(ZBL, Surf_Y)
         'Increase H if larger than difference between bottom and top of wedge mixing surface
-        If ZBR >= ZBL Then ZBL = ZBR - H2
+        If ZBR >= ZBL Then ZBR = ZBL - H2
         ' H2 is taken before capping; a band of zero or negative height carries no load.
         If H2 <= 0 Then Exit Sub
 
@@ -547,7 +547,7 @@ Partial Module MOD_Surcharges
                 MyW.QpresI(i, MyN) += SurchargeOnSpringFromKoSV(MyW.SpLI(i), MyN, SVLI(i), MyWi)
                 MyW.QpresJ(i, MyN) += SurchargeOnSpringFromKoSV(MyW.SpLJ(i), MyN, SVL(i), MyWi)
                 MyW.QpresI(i, MyN) += -SurchargeOnSpringFromKoSV(MyW.SpRI(i), MyN, SVRI(i), MyWi)
-                MyW.QpresJ(i, MyN) += -SurchargeOnSpringFromKoSV(MyW.SpRI(i), MyN, SVR(i), MyWi)
+                MyW.QpresJ(i, MyN) += -SurchargeOnSpringFromKoSV(MyW.SpRJ(i), MyN, SVR(i), MyWi)
             Next
         ElseIf MyST.Drive_PressureMethod = 8 Then
             'USE VERTICAL TO LAT PRESSURES Ka then Ko
@@ -555,7 +555,7 @@ Partial Module MOD_Surcharges
                 MyW.QpresI(i, MyN) += SurchargeOnSpringFromKaKoSV(MyW.SpLI(i), MyN, SVLI(i), MyWi, MyST)
                 MyW.QpresJ(i, MyN) += SurchargeOnSpringFromKaKoSV(MyW.SpLJ(i), MyN, SVL(i), MyWi, MyST)
                 MyW.QpresI(i, MyN) += -SurchargeOnSpringFromKaKoSV(MyW.SpRI(i), MyN, SVRI(i), MyWi, MyST)
-                MyW.QpresJ(i, MyN) += -SurchargeOnSpringFromKaKoSV(MyW.SpRI(i), MyN, SVR(i), MyWi, MyST)
+                MyW.QpresJ(i, MyN) += -SurchargeOnSpringFromKaKoSV(MyW.SpRJ(i), MyN, SVR(i), MyWi, MyST)
             Next
 
         Else
@@ -563,7 +563,7 @@ Partial Module MOD_Surcharges
                 MyW.QpresI(i, MyN) += SurchargeOnSpringFromKaSV(MyW.SpLI(i), MyN, SVLI(i), MyWi)
                 MyW.QpresJ(i, MyN) += SurchargeOnSpringFromKaSV(MyW.SpLJ(i), MyN, SVL(i), MyWi)
                 MyW.QpresI(i, MyN) += -SurchargeOnSpringFromKaSV(MyW.SpRI(i), MyN, SVRI(i), MyWi)
-                MyW.QpresJ(i, MyN) += -SurchargeOnSpringFromKaSV(MyW.SpRI(i), MyN, SVR(i), MyWi)
+                MyW.QpresJ(i, MyN) += -SurchargeOnSpringFromKaSV(MyW.SpRJ(i), MyN, SVR(i), MyWi)
             Next
         End If
     End Sub
@@ -601,6 +601,7 @@ Partial Module MOD_Surcharges
 
         Delta = Math.Abs(S.X(1) - S.X(0))
         Side = -1
+        XW = MyW.x
         qBL = S.qZ(1, MyN)
 
         If (S.X(0) > MyW.x) Then
@@ -717,7 +718,7 @@ Partial Module MOD_Surcharges
                     MyW.QpresI(iSur, MyN) = Math.Max(MyW.QpresI(iSur, MyN), SurchargeOnSpringFromKaSV(MyW.SpLI(iSur), MyN, SVL, MyWi))
                     MyW.QpresJ(iSur, MyN) = Math.Max(MyW.QpresJ(iSur, MyN), SurchargeOnSpringFromKaSV(MyW.SpLJ(iSur), MyN, SVL, MyWi))
                 Next
-                MyW.QpresI(iExc, MyN) = Math.Max(MyW.QpresI(iExc, MyN), SurchargeOnSpringFromKaSV(MyW.SpLJ(iExc), MyN, SVL, MyWi))
+                MyW.QpresI(iExc, MyN) = Math.Max(MyW.QpresI(iExc, MyN), SurchargeOnSpringFromKaSV(MyW.SpLI(iExc), MyN, SVL, MyWi))
             Else
                 ' lateral Right
 
