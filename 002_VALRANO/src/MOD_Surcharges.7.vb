@@ -482,6 +482,7 @@ Partial Module MOD_Surcharges
                 s = Me.Name & " q=" & Math.Round(qZ([iS]), 2) & " " & MyI.UnitS
                 g.DrawString(s, F, b, ixx(0) - 20, iyy(0))
             End If
+            pp.Dispose() : F.Dispose() : b.Dispose() : DirectCast(myBrush, Brush).Dispose() : path.Dispose()
         End Sub
 
         Public Sub DrawPlan(ByRef g As Graphics, ByRef MyN As Integer, ByRef MyG As MODgraphs.GraphSetting, ByRef MyXo As Integer, ByRef MyYo As Integer, ByRef MyI As MODprojectInfo.ProjectInformation, ByRef GRPB As GraphicsPath, ByRef MyColorUser As Color)
@@ -532,6 +533,7 @@ Partial Module MOD_Surcharges
                 s = Me.Name & " q=" & Math.Round(qZ([iS]), 2) & " " & MyI.UnitS
                 g.DrawString(s, F, b, ixx(0) - 20, iyy(0))
             End If
+            pp.Dispose() : F.Dispose() : b.Dispose() : DirectCast(myBrush, Brush).Dispose() : path.Dispose()
         End Sub
 
     End Class
