@@ -394,6 +394,7 @@ FinishSub:
             i = Math.Min(MyN, S.IsActive.GetUpperBound(0))
             ' Inactive loads are drawn in grey.
             If S.IsActive(i) = False Then
+                SF1.Dispose()
                 SF1 = New System.Drawing.Drawing2D.HatchBrush(Drawing.Drawing2D.HatchStyle.Percent50, Color.LightGray, Color.Empty)
                 SB1.Color = Color.Black
                 P1.Color = Color.LightGray
@@ -417,8 +418,13 @@ FinishSub:
             FRect.AddLine(myX, myy - 4, myX, myy + 4)
             g.FillPath(SF1, FRect)
             g.DrawPath(P1, FRect)
-            MyTEXT = S.Name & " P=" & Math.Round(S.Pz(MyN), 2) & " " & MyI.UnitF
+            MyTEXT = S.Name & " P=" & Math.Round(S.Pz(i), 2) & " " & MyI.UnitF
             g.DrawString(MyTEXT, myFont1, SB1, myX + 1, myy + 4)
+            FRect.Dispose()
+            SF1.Dispose()
+            P1.Dispose()
+            myFont1.Dispose()
+            SB1.Dispose()
         End Sub
         ' change units according to conversion xm
 
@@ -542,8 +548,10 @@ FinishSub:
         Sub New(ByVal tempS As String, ByVal MyN As Integer, ByVal nST As Integer, ByVal nX As Integer, ByVal ny As Integer, ByVal X1 As Double, ByVal Y1 As Double,
                 ByVal Z1 As Double, ByVal DX1 As Double, ByVal DY1 As Double, ByVal THETA1 As Double, ByVal GeneratePointsB As Boolean)
             Name = tempS
-            nX = nX
-            ny = ny
+            Me.nX = nX
+            Me.nY = ny
+            DX = DX1
+            DY = DY1
             Xo = X1
             Yo = Y1
             Zo = Z1
