@@ -251,8 +251,8 @@ Partial Module MOD_Surcharges
                             qJ = 0
                             ' Point offsets are taken from the first point, the same origin used
                             ' for the polygon transform.
-                            Xc = (X(i) - X(0)) * Cos(THETArad)
-                            Yc = (Y(i) - Y(0)) * Sin(THETArad)
+                            Xc = (X(i) - X(0)) * Cos(THETArad) + (Y(i) - Y(0)) * Sin(THETArad)
+                            Yc = -(X(i) - X(0)) * Sin(THETArad) + (Y(i) - Y(0)) * Cos(THETArad)
                             qJ = Point_Load_Boussinesq_Sx_3D(qx1, DX1, DY1, U.Z(Nz1), Xc, Yc, Z(i), v(i), 0)
                         Catch ex As Exception
                             ' A point whose evaluation throws gets no contribution from this cell.
@@ -346,7 +346,7 @@ NextDX:
                             ' The Y band is open below and closed above, so a point on the edge
                             ' between two rows falls in just one of them.
                             If Y(i) <= (DY1 + DY / 2) And Y(i) > (DY1 - DY / 2) Then
-                                If X(i) >= (DX1 - dxs / 2) And X(i) <= (DX1 + dxs / 2) Then
+                                If X(i) > (DX1 - dxs / 2) And X(i) <= (DX1 + dxs / 2) Then
                                     qJ = U.qZ(Nz1)
                                 End If
                             End If
@@ -449,7 +449,7 @@ NextDX:
                             ' the cell containing the node, and no point load is summed.
                             If Z(i, ju) = U.Z(Nz1) Then
                                 If Y(i, ju) <= (DY1 + DY / 2) And Y(i, ju) > (DY1 - DY / 2) Then
-                                    If X(i, ju) >= (DX1 - dxs / 2) And X(i, ju) <= (DX1 + dxs / 2) Then
+                                    If X(i, ju) > (DX1 - dxs / 2) And X(i, ju) <= (DX1 + dxs / 2) Then
                                         qJ = U.qZ(Nz1)
                                     End If
                                 End If
@@ -488,6 +488,7 @@ NextDX:
 
         ' Inactive surcharges are drawn in gray in the current stage.
         If S.IsActive(N1z) = False Then
+            MyHatch.Dispose()
             MyHatch = New HatchBrush(HatchStyle.DottedDiamond, Color.LightGray, Color.Empty)
             blackBr.Color = Color.Black
             myPen.Color = Color.LightGray
@@ -524,6 +525,12 @@ NextDX:
         MyText = S.Name + " q=" + CStr(Round(S.qZ(N1z), 2)) + " " + MyI.UnitS
         ' The label is placed at the first vertex.
         g.DrawString(MyText, fontZ, blackBr, CSng(X(0) - 20), CSng(Y(0)))
+
+        MyHatch.Dispose()
+        myPen.Dispose()
+        fontZ.Dispose()
+        blackBr.Dispose()
+        MyPath.Dispose()
 
 
     End Sub
@@ -591,8 +598,8 @@ NextDX:
 
 
                 Dim vertices As List(Of calnotoCad.sVertexType) = polyUs.calcIntersectPointsWithLine(IntersectionLine)
-                If vertices Is Nothing Then Return False
-                If vertices.Count = 0 Then Return False
+                If vertices Is Nothing Then myPen.Dispose() : MyHatch.Dispose() : Return False
+                If vertices.Count = 0 Then myPen.Dispose() : MyHatch.Dispose() : Return False
                 ReDim X(vertices.Count - 1)
                 For ii = 0 To vertices.Count - 1
                     ' Crossing points are rotated about (Xint, Yint) so their x gives the position
@@ -626,6 +633,8 @@ NextDX:
         ' False is returned only when no intersection could be found. Otherwise the result is
         ' True, even when nothing is drawn because the surcharge is out of view.
         If Not B Then
+            myPen.Dispose()
+            MyHatch.Dispose()
             UniformSurcharge_Draw = False
             Exit Function
         End If
@@ -717,6 +726,8 @@ NextDX:
 
 NOINT:
 
+        myPen.Dispose()
+        MyHatch.Dispose()
         UniformSurcharge_Draw = True
     End Function
 
