@@ -156,7 +156,7 @@ Module MOD_TimberDesign
         End Function
         Public Function AASHTO_MnB_Rect(ByRef Selastic As Double, ByRef fb As Double, ByRef d As Double, ByRef b As Double, ByRef LeFeetOrM As Double, ByRef E As Double, ByRef MyI As ProjectInformation, Optional ByRef Kbe As Double = 0.76) As Double
             ' Slenderness is capped at 50, here and in AASHTO_Rbx and AASHTO_Rby.
-            Dim Rb As Double = Math.Min((Math.Sqrt(LeFeetOrM * MyI.ConvLD * d / (b))), 50)
+            Dim Rb As Double = Math.Min((Math.Sqrt(LeFeetOrM * MyI.ConvLD * d / (b ^ 2))), 50)
             Dim FbE As Double = Kbe * E / (Rb ^ 2)
             Dim Bb As Double = FbE / fb
             ' (1+Bb)^2/3.61 equals ((1+Bb)/1.9)^2, so CL uses the same quadratic form as Cp with c
@@ -164,7 +164,7 @@ Module MOD_TimberDesign
             Dim CL As Double = (1 + Bb) / 1.9 - Math.Sqrt((1 + Bb) ^ 2 / 3.61 - Bb / 0.95)
             ' A section no deeper than it is wide gets no lateral-stability reduction.
             If d <= b Then CL = 1
-            AASHTO_MnB_Rect = FbE * Selastic * CL * MyI.ConvFY / MyI.ConvLD
+            AASHTO_MnB_Rect = fb * Selastic * CL * MyI.ConvFY / MyI.ConvLD
         End Function
         Public Function PnRect(ByRef Asection As Double, ByRef Fc As Double, ByRef E As Double, ByRef d As Double, ByVal Le As Double, ByRef MyI As ProjectInformation, ByRef kCE As Double, ByRef c As Double) As Double
             Dim Cp As Double = AASHTO_Cp(Fc, kCE, E, d, Le, MyI, c)
@@ -364,7 +364,7 @@ Module MOD_TimberDesign
                 If MyL.P < 0 Then
                     StrCapacity = AASHTO_STR_CHECK_TENSION(d, MyL.P, Mu, Pr, Mr1, Mr2, MyI, Mcap)
                 Else
-                    Dim FcE As Double = AASHTO_FcE(KcE, E, d, LeX, MyI)
+                    Dim FcE As Double = AASHTO_FcE(KcE, E, d, Math.Max(LeX, LeY), MyI)
                     StrCapacity = AASHTO_STR_CHECK_COMP(MyL.P, Mu, Pr, Mr1, FcE, Asection, MyI, Mcap)
                 End If
 
@@ -476,8 +476,8 @@ Module MOD_TimberDesign
             ' The axial term is split between the two axes by the direction of the resultant
             ' moment.
             Dim Mcap1 As Double = Math.Abs(MuX) / MrrX + Math.Abs(MuY) / MrrY - MyI.ConvDX * Pu * (d * Math.Abs(Math.Cos(Ang)) / 6 / MrrX + b * Math.Abs(Math.Sin(Ang)) / 6 / MrrY)
-            Dim Mcap2 As Double = MrrX * ((1 - Math.Abs(MuY) / MrrY - MyI.ConvDX * Pu * (d * Math.Abs(Math.Cos(Ang)) / 6 / MrrX + b * Math.Abs(Math.Sin(Ang)) / 6 / MrrY)))
-            Dim Mcap2Y As Double = MrrY * ((1 - Math.Abs(MuX) / MrrX - MyI.ConvDX * Pu * (d * Math.Abs(Math.Cos(Ang)) / 6 / MrrX + b * Math.Abs(Math.Sin(Ang)) / 6 / MrrY)))
+            Dim Mcap2 As Double = MrrX * ((1 - Math.Abs(MuY) / MrrY + MyI.ConvDX * Pu * (d * Math.Abs(Math.Cos(Ang)) / 6 / MrrX + b * Math.Abs(Math.Sin(Ang)) / 6 / MrrY)))
+            Dim Mcap2Y As Double = MrrY * ((1 - Math.Abs(MuX) / MrrX + MyI.ConvDX * Pu * (d * Math.Abs(Math.Cos(Ang)) / 6 / MrrX + b * Math.Abs(Math.Sin(Ang)) / 6 / MrrY)))
 
             AASHTO_STR_CHECK_TENSION_RECT = Math.Max(IC, Mcap1)
             McapX = IC2
