@@ -248,8 +248,8 @@ Module MOD_TrainLoadCalculator
                     ' Worked example: a rail at y = 10 with ground points at 7 (left) and 9
                     ' (right) gives yC = 8. Then qLz = g * 2 / 3 and qRz = g * 2 / 1 = 2g, so the
                     ' deeper side is lighter. With both sides at the same depth, qLz = qRz = g.
-                    Dim qLz As Double = g * (LineGroundY(Lindex) - yC) / (LineGroundY(Lindex) - BBleft.Y)
-                    Dim qRz As Double = g * (LineGroundY(Lindex) - yC) / (LineGroundY(Lindex) - BBright.Y)
+                    Dim qLz As Double = If(LineGroundY(Lindex) = BBleft.Y, g, g * (LineGroundY(Lindex) - yC) / (LineGroundY(Lindex) - BBleft.Y))
+                    Dim qRz As Double = If(LineGroundY(Lindex) = BBright.Y, g, g * (LineGroundY(Lindex) - yC) / (LineGroundY(Lindex) - BBright.Y))
 
                     Dim MyS As New Surcharge
                     MyS.Type = 1        'linearly distributed
