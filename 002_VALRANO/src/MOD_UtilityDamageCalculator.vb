@@ -248,7 +248,9 @@ Module MOD_UtilityDamageCalculator
                                 R = MyF * RES.RES(i).Dxy
                                 ''Alternation
                                 Al = 5
-                                Draw_Arrow_From(g, Al, FX, FY, R, RES.RES(i).DIR, Math.Round(RES.RES(i).Dxy, 3), True, New System.Drawing.Pen(A), MyFontSmall)
+                                Using ArrowPen As New System.Drawing.Pen(A)
+                                    Draw_Arrow_From(g, Al, FX, FY, R, RES.RES(i).DIR, Math.Round(RES.RES(i).Dxy, 3), True, ArrowPen, MyFontSmall)
+                                End Using
                             End If
                         End If
                     Next
@@ -268,7 +270,9 @@ Module MOD_UtilityDamageCalculator
                                 ''Alternation
                                 Al = 5
 
-                                Draw_Arrow_From(g, Al, FX, FY, R, RES.RES(i).DIR, Math.Round(RES.RES(i).Dxy, 3), True, New System.Drawing.Pen(A), MyFontSmall)
+                                Using ArrowPen As New System.Drawing.Pen(A)
+                                    Draw_Arrow_From(g, Al, FX, FY, R, RES.RES(i).DIR, Math.Round(RES.RES(i).Dxy, 3), True, ArrowPen, MyFontSmall)
+                                End Using
                             End If
                         End If
                     Next
@@ -326,7 +330,7 @@ Module MOD_UtilityDamageCalculator
                     ' The start point moves only when a point is drawn. Points outside the window
                     ' or below the threshold are bridged by one line from the last drawn point.
                     ' The colour comes from the end point's vertical value.
-                    If RES.RES(j).Dxy > 0.01 Then
+                    If RES.RES(j).Dxyz > 0.01 Then
                         FX2 = MyXo + (RES.RES(j).POS.X - MyG.Xmin) * MyG.ScaleX
                         FY2 = MyYo + (MyG.Ymax - RES.RES(j).POS.Y) * MyG.ScaleY
 
@@ -334,6 +338,7 @@ Module MOD_UtilityDamageCalculator
                         A = interpolatedColor(myscalar)
                         MyP = New System.Drawing.Pen(A, 2)
                         g.DrawLine(MyP, FX, FY, FX2, FY2)
+                        MyP.Dispose()
                         FX = FX2
                         FY = FY2
                     End If
@@ -362,6 +367,7 @@ Module MOD_UtilityDamageCalculator
                     A = interpolatedColor(myscalar)
                     Dim MyBr = New SolidBrush(A)
                     g.DrawString(Math.Round(RES.RES(j).Displacement.Z, Project3D.GeneralInfo.RoundDX), MyFontSmall, MyBr, FX2, FY2)
+                    MyBr.Dispose()
                 Next
             End If
 
