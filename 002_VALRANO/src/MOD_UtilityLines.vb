@@ -211,7 +211,7 @@ Module MOD_UtilityLines
             MyClone.IncludeInCostEstimation = Me.IncludeInCostEstimation
 
             For Each MyItem In Items
-                MyClone.Items.Add(MyItem.Clone(True))
+                MyClone.Items.Add(MyItem.Clone(CopyTag))
             Next
             Return MyClone
         End Function
