@@ -62,6 +62,10 @@ Module MOD_WMATA
             Dim H As Double, YK As Double, Yb As Double, P_Max As Double, Pact As Double, P_ActMax As Double
             Dim Ysep As String = vbTab & vbTab
 
+            ' This sets H, ELgr, ELexc, iExc and Ystep. The trapezoid geometry and the integration
+            ' below depend on these values.
+            SetExcavationLevelsAndIndexes(ST, MyW, ELexc, ELgr, H, DRSide, iExc, Ystep)
+
             If DRSide <= 0 Then
                 Pact = MyW.SvL(Ystep, MyN)
             Else
@@ -84,10 +88,6 @@ Module MOD_WMATA
             MyXML.Add_SimpleEqual("Effective vertical stress " & GREEK_Sigma, "ve.Bot", Round(Pact, 3), MyI.UnitS & " at excavation level.")
 
             MyXML.Add_SimpleEqual("Apparent pressures set as trapezoid, max. pressure from 0.2H to 0.8H and stiffness factor m", "", Round(StiffFactor, 2), " ")
-
-            ' This sets H, ELgr, ELexc, iExc and Ystep. The trapezoid geometry and the integration
-            ' below depend on these values.
-            SetExcavationLevelsAndIndexes(ST, MyW, ELexc, ELgr, H, DRSide, iExc, Ystep)
 
             '*Set Max and Min pressures
             Dim CalcQMAX As Boolean = True, Pmax_Top As Double, Pmax_Bot As Double, Yone As Double, Ydelta As Double
@@ -216,13 +216,14 @@ Module MOD_WMATA
             Dim DeltaPt As Double
             ' This is the horizontal offset used for the limit when the ray finds no surface
             ' intersection.
-            DeltaPt = GL - EL - DeltaH
+            DeltaPt = GL - EL + DeltaH
 
             Dim XY1 As Double
 
             ' With a uniform surface starting at the wall, the ground level and MaxH stay as they
             ' are. Only the horizontal limit is found.
             If hasUniformSurface And Round(XOrigin, 2) = 0 Then
+                ptN.Y = EL - DeltaH
                 If DR_SIDE <= 0 Then
                     Dim Lnx As Integer = ST.SurfaceL.GetUpperBound(0)
                     ptN.X = ST.SurfaceL(Lnx).X
@@ -238,7 +239,7 @@ Module MOD_WMATA
                     XY1 = ST.SurfaceR(0).X + DeltaPt
                     ptN.X = ST.SurfaceR(0).X
                     ptAXIS = PI / 4
-                    ptList = VectorSurfaceLineIntersect(ptN, ptAXIS, ST.SurfaceL, False)
+                    ptList = VectorSurfaceLineIntersect(ptN, ptAXIS, ST.SurfaceR, False)
                     If ptList.Count > 0 Then
                         XY1 = ptList(0).X
                     End If
@@ -270,7 +271,7 @@ Module MOD_WMATA
                     XY1 = ST.SurfaceR(0).X + DeltaPt
                     ptN.X = ST.SurfaceR(0).X
                     ptAXIS = PI / 4
-                    ptList = VectorSurfaceLineIntersect(ptN, ptAXIS, ST.SurfaceL, False)
+                    ptList = VectorSurfaceLineIntersect(ptN, ptAXIS, ST.SurfaceR, False)
                     If ptList.Count > 0 Then
                         XY1 = ptList(0).X
                     End If
