@@ -201,8 +201,7 @@ Module MOD_Wales
         W(0).SL.RStop(0).C = 5
         ' 40 * 40 = 1600, set before the unit conversion below.
         W(0).SL.A = W(0).SL.H * W(0).SL.Bf
-        ' upright, as a section read back from a file has it (a stored 90 reads as 0); the 3D
-        ' waler's load factor 1 / cos(Beta) has no value at 90
+        ' upright; the 3D waler's load factor 1 / cos(Beta) has no value at 90
         W(0).Beta = 0
         W(0).Auto_Internal = True
         ' The converter goes from UnitConvert(1) to the project's system, UnitConvert(UnitSystem -
@@ -289,9 +288,6 @@ Module MOD_Wales
         ip = e.IndexOf(DIVS, n)
         SX = e.Substring(n, ip - n)
         P.Beta = CDbl(SX) : n = n + SX.Length + 1
-        ' A stored Beta of exactly 90 is loaded as 0, so a section written with the default angle
-        ' of 90 comes back with 0.
-        If P.Beta = 90 Then P.Beta = 0
 
         ip = e.IndexOf(DIVS, n)
         SX = e.Substring(n, ip - n)
