@@ -19,9 +19,9 @@ Partial Module MOD_Wales3D
             If Me.WalerSectionType = 1 Then
                 MC_L = HYDpinJointLocations()
             Else
-                ' This assigns the field's list itself, not a copy, so the points added below also
+                ' This takes a copy of the field's list, so the points added below do not
                 ' land in Me.MC_L.
-                MC_L = Me.MC_L
+                MC_L = New List(Of Double)(Me.MC_L)
                 'add nonlinear model point markers
             End If
             Dim MC_L_duplicate As List(Of Double)
@@ -36,6 +36,7 @@ Partial Module MOD_Wales3D
                 For dc = 0 To MC_L_duplicate.Count - 1
                     MC_L.Add(MC_L_duplicate(dc))
                 Next
+                MC_L.Sort()
                 ' The sorted list is matched later against element start positions to pick which
                 ' pin-joint elements get the plastic flag.
                 MC_L_duplicate.Sort()
@@ -134,10 +135,12 @@ Jump21:
                     If iSection(i) > Ms1 Then Ms1 = iSection(i)
                 Next
                 ReDim pC(It, Ms1), pII(It, Ms1), pA(It, Ms1)
+                Dim lPr(It) As Double
                 For i = 0 To It
                     T = 0
                     For i2 = 0 To K
                         If iReduced(i) = iV(i2) Then
+                            If T = 0 Then lPr(i) = lP(i2)
                             pC(i, T) = C(i2) : pII(i, T) = II(i2) : pA(i, T) = A(i2)
                             T = T + 1
                         End If
@@ -152,6 +155,7 @@ Jump21:
                 Next
                 ' From here on there is one support per station, and M = K counts the reactions
                 ' read back.
+                lP = lPr
                 K = It
             End If
             Dim lV() As Double
@@ -191,9 +195,10 @@ Jump21:
             Dim ML_reducedboundary As New List(Of Boolean) ' yield point at connection
             Dim MLU_reducedboundary As New List(Of Boolean)  ' yield point at connection
             Dim bpinjointelements As New List(Of Boolean)
-            ' The beam start is always a fixed node at x = 0. Supports are then taken from lP(1)
-            ' on, using the full lP list rather than the reduced one.
-            ML.Add(0) : ML_reducedboundary.Add(True) : bnewboundary.Add(False) ' yield point at connection
+            ' The beam start is a node at x = 0, fixed only when the first support lies there.
+            ' Supports are then taken from the reduced lP list.
+            ML.Add(0) : ML_reducedboundary.Add(lP(0) = 0) : bnewboundary.Add(False) ' yield point at connection
+            If lP(0) > 0 Then ML.Add(lP(0)) : ML_reducedboundary.Add(True) : bnewboundary.Add(MC_L.Contains(lP(0)))
             For i = 1 To lP.Length - 1
                 FlagWale = False
                 For TT = 1 To MC_L.Count
@@ -285,7 +290,7 @@ Jump21:
                     End If
                 Next
             Next
-            For i = 0 To Me.MyWaler.l.GetUpperBound(0) - 1
+            For i = 0 To Me.MyWaler.l.GetUpperBound(0)
                 For TT = 1 To MLU.Count - 1
                     ' A point load sitting exactly on a node goes to the element on its left,
                     ' which is the first match. Zero loads are skipped.
