@@ -234,7 +234,7 @@ Lo:
             Hstart = 0 : If WaleNodesCoor(0) = 0 Then Hstart = 1
             VV1.Add(False)
             For i = Hstart To WaleNodesCoor.Length - 1
-                HA.Add(WaleNodesCoor(i)) : VH1.Add(True) : VV1.Add(False)
+                If Math.Round(WaleNodesCoor(i), 6) <> Math.Round(HA(HA.Count - 1), 6) Then HA.Add(WaleNodesCoor(i)) : VH1.Add(True) : VV1.Add(False)
             Next
             ' A free end with no support at the last station becomes an unpinned model node
             ' and also adds to BB.
@@ -270,7 +270,7 @@ Lo:
                     If Math.Round(MyWaler.l(i), 5) >= Math.Round(HB(jjA - 1), 5) And Math.Round(MyWaler.l(i + 1), 5) <= Math.Round(HB(jjA), 5) Then
                         FE_MODEL.elementlist(jjA - 1).inputDistributedLoad(MyWaler.l(i) - HB(jjA - 1), MyWaler.l(i + 1) - HB(jjA - 1), -RES_MyN.wi(i), -RES_MyN.wj(i + 1))
                         Exit For
-                    ElseIf Math.Round(MyWaler.l(i), 5) > Math.Round(HB(jjA - 1), 5) And Math.Round(MyWaler.l(i), 5) < Math.Round(HB(jjA), 5) And Math.Round(MyWaler.l(i + 1), 5) > Math.Round(HB(jjA), 5) Then
+                    ElseIf Math.Round(MyWaler.l(i), 5) >= Math.Round(HB(jjA - 1), 5) And Math.Round(MyWaler.l(i), 5) < Math.Round(HB(jjA), 5) And Math.Round(MyWaler.l(i + 1), 5) > Math.Round(HB(jjA), 5) Then
                         ' The trapezoidal load is split where the station interval crosses an
                         ' element end, and the load there is found by linear interpolation.
                         ' For example, wi = 10 and wj = 20 over 3 to 5 with a boundary at 4
