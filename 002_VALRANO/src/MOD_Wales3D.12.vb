@@ -224,19 +224,21 @@ L0:
             IDPT = New List(Of Boolean)
             IDRPT = New List(Of Boolean)
 
-            ' The first support position is always 0.0, and the last is NewArr1(ArrLast_Index).
-            ' Inner positions are taken from NewArr1(1) up to its second-to-last entry.
+            ' The first support position is always 0.0, and the last is the final entry of NewArr1.
+            ' Inner positions are taken from NewArr1(1) up to its second-to-last entry, skipping those on a node already taken.
             WX.Add(0.0)
             ID.Add(True)
             IDR.Add(False)                                              'assume released end = False
 
             For i = 1 To NewArr1.Length - 2
-                WX.Add(NewArr1(i))
-                ID.Add(True)
-                IDR.Add(False)                                          'assume released end = False
+                If Find_iAtX(NewArr1(i)) <> Find_iAtX(WX(WX.Count - 1)) And Find_iAtX(NewArr1(i)) <> Find_iAtX(NewArr1(NewArr1.GetUpperBound(0))) Then
+                    WX.Add(NewArr1(i))
+                    ID.Add(True)
+                    IDR.Add(False)                                          'assume released end = False
+                End If
             Next
 
-            WX.Add(NewArr1(ArrLast_Index))
+            WX.Add(NewArr1(NewArr1.GetUpperBound(0)))
             ID.Add(True)
             IDR.Add(False)                                              'assume released end = False
 
@@ -351,8 +353,8 @@ L0:
                 Dim w1, w2 As Double
                 xele1 = MyWaler.l(i)
                 xele2 = MyWaler.l(i + 1)
-                w1 = MyWaler.RES(MyN).wi(i)
-                w2 = MyWaler.RES(MyN).wj(i + 1)
+                w1 = MyWaler.RES(MyN).wj(i)
+                w2 = MyWaler.RES(MyN).wi(i + 1)
 
                 For iPointReset = 1 To checkPoint.Count - 1                 'check each point
 
@@ -373,7 +375,7 @@ L0:
 
                         Exit For                                                        'if the loading is already acting within the segment, exit for and check next element.
 
-                    ElseIf Round(xele1, 5) > Round(xunique1, 5) And Round(xele1, 5) < Round(xunique2, 5) And Round(xele2, 5) > Round(xunique2, 5) Then
+                    ElseIf Round(xele1, 5) >= Round(xunique1, 5) And Round(xele1, 5) < Round(xunique2, 5) And Round(xele2, 5) > Round(xunique2, 5) Then
                         'xele1 is inside one element, and xele2 is either in another element or at beyond the last point
 
                         Dim w2Alt As Object = w1 + (w2 - w1) * (xunique2 - xele1) / (xele2 - xele1)
@@ -407,7 +409,7 @@ L0:
 
             Next
 
-            For i = 0 To MyWaler.l.GetUpperBound(0) - 1                    'Add Anchor Point Load each strut
+            For i = 0 To MyWaler.l.GetUpperBound(0)                    'Add Anchor Point Load each strut
 
                 For iPointReset = 1 To checkPoint.Count - 1
                     ' Both bounds are inclusive, so a load sitting on a check point goes to the
@@ -609,8 +611,8 @@ L0:
         End Function
 
         ''' <summary>
-        ''' Sums the loads on nodes iSP to i0-1 with the same increment as Mtop_about_i, with each
-        ''' arm measured to the segment's right node. It returns Mtop when i0 &lt;= iSP.
+        ''' Sums the loads on nodes iSP to i0-1 and the segments to their right, with each arm
+        ''' measured from node iSP to the load's position. It returns Mtop when i0 &lt;= iSP.
         ''' </summary>
         Public Function Mbot_about_i(ByVal iSP As Integer, ByVal i0 As Integer, ByRef QL() As Double, ByRef wi() As Double, ByVal wj() As Double, ByVal Mtop As Double, ByVal DR_Side As Integer) As Double
             Dim i, ni As Integer
@@ -623,10 +625,10 @@ L0:
                 ''     Moment effect of Point Load on left of Pile
                 dx = MyWaler.l(i + 1) - MyWaler.l(iSP)                                    'moment arm  (+ve)
                 wL = MyWaler.l(i + 1) - MyWaler.l(i)           'length of segment
-                dMtop = wL * wj(i) * (dx - wL / 2) + (1 / 2) * (wi(i + 1) - wj(i)) * wL * (dx - 2 * wL / 3)
+                dMtop = wL * wj(i) * (dx - wL / 2) + (1 / 2) * (wi(i + 1) - wj(i)) * wL * (dx - wL / 3)
                 Mbot_about_i = Mbot_about_i + dMtop
 
-                Mbot_about_i = Mbot_about_i + QL(i) * dx
+                Mbot_about_i = Mbot_about_i + QL(i) * (MyWaler.l(i) - MyWaler.l(iSP))
                 'Moment due to lateral point loads (+ve)
             Next
         End Function
