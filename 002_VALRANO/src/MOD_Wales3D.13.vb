@@ -59,7 +59,7 @@ Partial Module MOD_Wales3D
                         Fsup = S3(II(i)).MySupport.Fx(iiMN) 'here we need to consider Az angle
                         ' Abs keeps only the magnitude of the Az alignment factor, so the sign of
                         ' the result comes from the Sin term alone.
-                        Fsup *= Abs(Cos(MySupportAngle - TheAngleZ))
+                        Fsup *= Abs(Cos(Mod_Math.RAD(MySupportAngle) - TheAngleZ))
 
                         ' Mode 1 passes only the friction part, force × tan(delta), into the waler
                         ' axial.
@@ -115,8 +115,8 @@ Partial Module MOD_Wales3D
                         Fsup = S3(II(i)).MySupport.Fx(iiMN)
 
                         ' angleZ is stored in degrees and converted with RAD here. MySupportAngle
-                        ' is used as returned.
-                        Fsup *= Abs(Cos(MySupportAngle - Mod_Math.RAD(S3(II(i)).angleZ)))
+                        ' is converted with RAD as well.
+                        Fsup *= Abs(Cos(Mod_Math.RAD(MySupportAngle) - Mod_Math.RAD(S3(II(i)).angleZ)))
 
                         If FrictionReductionMode = 1 Then
                             Fsup *= Tan(deltaInterface * PI / 180)
@@ -188,7 +188,7 @@ Partial Module MOD_Wales3D
                     xPin = W3(OtherBeam).ReturnCornerPointPinDistanceEndFromStart(W3(OtherBeam).EndFixPointType, W3(OtherBeam), P3)
                     iPin = W3(OtherBeam).Find_iAtX(xPin)
                     iLeftP = iPin + 1
-                    Fend = W3(OtherBeam).MyWaler.RES(iiMN).VJ(iLeftP) - W3(OtherBeam).MyWaler.RES(iiMN).VI(iPin)
+                    Fend = W3(OtherBeam).MyWaler.RES(iiMN).VI(iLeftP) - W3(OtherBeam).MyWaler.RES(iiMN).VJ(iPin)
                 End If
 
                 Fsup = Abs(Fend * Cos(BeamWebAngle - OtherWebAngle))
