@@ -310,16 +310,16 @@ Partial Module MOD_Wales3D
                                        False, -1, MyWaler.RES(MyN).MyXML(i), Vdem, DS.ProjectInfo)
 
                     Case 2
-                        ' myCheck is shared by all points, and IncludeWeight is never set back to
-                        ' True in the loop. After the first type 2 point, the weight stays off for
-                        ' every later point of this stage. Lx, Ly and Lb are reassigned at the top
-                        ' of each pass, so they do not carry over.
+                        ' myCheck is shared by all points, so IncludeWeight is set back to True
+                        ' right after this check and the weight stays on for later points. Lx, Ly
+                        ' and Lb are reassigned at the top of each pass, so they do not carry over.
                         myCheck.IncludeWeight = False
                         myCheck.Ly = 0.5
                         myCheck.Lx = 0.5
                         myCheck.Lb = 0.5
                         McapC = myBBeamDesign.Mall_SteelBeam(WLS.HYDinn, SteelCodes(DS.MySteelCode), myCheck, FscapF * MyWaler.RES(MyN).PJ(i), DS.ProjectInfo.UnitSystem, FscapF * MyWaler.RES(MyN).MI(i), 0,
                                        False, -1, MyWaler.RES(MyN).MyXML(i), Vdem, DS.ProjectInfo)
+                        myCheck.IncludeWeight = True
                     Case 3
                         McapC = myBBeamDesign.Mall_SteelBeam(WLS.TRANS, SteelCodes(DS.MySteelCode), myCheck, FscapF * MyWaler.RES(MyN).PJ(i), DS.ProjectInfo.UnitSystem, FscapF * MyWaler.RES(MyN).MI(i), 0,
                                        False, -1, MyWaler.RES(MyN).MyXML(i), Vdem, DS.ProjectInfo)
