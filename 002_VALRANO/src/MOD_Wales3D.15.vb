@@ -331,7 +331,9 @@ Partial Module MOD_Wales3D
                         S(7, j) = Math.Round(W.Item(i).MyWaler.StressCheckMaxV, 3)
                         S(8, j) = Math.Round(W.Item(i).ReturnLength(P3.NODES, P3.NODES_VAR, P3.WallPerimeters), 3)
                         S(9, j) = Math.Round(W.Item(i).TotalWeight(P3.NODES, P3.NODES_VAR, P3.WallPerimeters, P3.WaleSections, P3.Timber, P3.HydraulicWalers, P3.TimberWalerSections, P3.GeneralInfo) * CDbl(P3.GeneralInfo.ConvWLtoF), P3.GeneralInfo.RoundF + 2) 'Alias F = kb...F*WL
-                        If W.Item(i).WalerSectionType <> 0 Then
+                        If W.Item(i).WalerSectionType = 2 Then
+                            S(10, j) = P3.TimberWalerSections(W.Item(i).WL_Index).Name
+                        ElseIf W.Item(i).WalerSectionType <> 0 Then
                             S(10, j) = P3.HydraulicWalers(W.Item(i).WL_Index).Name
                         Else
                             S(10, j) = P3.WaleSections(W.Item(i).WL_Index).Name
@@ -380,7 +382,14 @@ Partial Module MOD_Wales3D
                 With W.Item(i)
                     S(0, 2 + i) = .Name
                     S(1, 2 + i) = Math.Round(.Z, 3)
-                    S(2, 2 + i) = P3.WaleSections(.WL_Index).Name
+                    Select Case .WalerSectionType
+                        Case 1
+                            S(2, 2 + i) = P3.HydraulicWalers(.WL_Index).Name
+                        Case 2
+                            S(2, 2 + i) = P3.TimberWalerSections(.WL_Index).Name
+                        Case Else
+                            S(2, 2 + i) = P3.WaleSections(.WL_Index).Name
+                    End Select
                     S(3, 2 + i) = P3.NODES(.N1).Name
                     S(4, 2 + i) = P3.NODES(.N2).Name
                     S(5, 2 + i) = P3.WallPerimeters(.WP_Index).Name
@@ -413,10 +422,10 @@ Partial Module MOD_Wales3D
 
                 ' Each pass splits the first shared section found and then rescans from the start,
                 ' because the split changes WL_Index values already checked. The loop ends only
-                ' after a pass in which every segment is unique.
+                ' after a pass in which every steel segment is unique (only steel ones are split).
                 Do
                     For i = 0 To n1
-                        Done(i) = W(i).IsUnique(W, i)
+                        Done(i) = W(i).WalerSectionType <> 0 OrElse W(i).IsUnique(W, i)
                         If Not Done(i) Then
                             ExlodeSameWalerList(i, W, WS, 0)
                             Exit For
@@ -428,7 +437,7 @@ Partial Module MOD_Wales3D
         ''' <summary>
         ''' Compares every other entry against this instance's own WL_Index and skips only position
         ''' MyIndx, so the answer concerns W(MyIndx) only when this instance is that element.
-        ''' Section type is not compared, so equal indexes into different section lists still count
+        ''' Section type is compared too, so equal indexes into different section lists do not count
         ''' as shared.
         ''' </summary>
         Private Function IsUnique(ByRef W As List(Of WaleSegment), ByRef MyIndx As Integer) As Boolean
@@ -436,7 +445,7 @@ Partial Module MOD_Wales3D
             IsUnique = True 'default
             For i = 0 To W.Count - 1
                 If Not i = MyIndx Then
-                    If W(i).WL_Index = WL_Index Then
+                    If W(i).WL_Index = WL_Index And W(i).WalerSectionType = WalerSectionType Then
                         'If the waler section is used by another seg, then thir segment is not unique!
                         IsUnique = False
                         Exit Function
@@ -551,7 +560,7 @@ Partial Module MOD_Wales3D
                     ReDim UNQ(m1)
                     HAS_UNQ = False
                     For i = 0 To m1
-                        UNQ(i) = IsUnique(W, LST1(i))
+                        UNQ(i) = W(LST1(i)).IsUnique(W, LST1(i))
                         If UNQ(i) Then
                             'FIRST WALER, RECORRECT THE WL_Sec INDEX OF OTHERS...
                             HAS_UNQ = True
