@@ -139,7 +139,7 @@ Partial Module MOD_Wales3D
             Dim MyMsg5 As String = "Optimize timber waler beam " & Name & " at El. " & Math.Round(Z, 3) & P3.GeneralInfo.UnitL
             Dim TimberDesign As New TimberPileSTRdesign
             OptimizeWalerTimber = TimberDesign.Optimize(P3.TimberWalerSections, WLS, Mloads, MyBeamCheckParams, P3.GeneralInfo, _
-                                                               TimberCodes(TimbCodeIndex), Constant_Fs_All, "Timber strut optimization from existing sections", True, False, True, P3.Timber)
+                                                               TimberCodes(TimbCodeIndex), ConstantFs, "Timber strut optimization from existing sections", True, False, True, P3.Timber)
 
         End Function
 
@@ -393,7 +393,7 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
             'DISPLACEMENTS
             If MyDrawResults(10) Then
                 ScaleII = DrawScale_Displacement(P3.WaleSegments, MyI, MyG, YD)
-                Draw_Waler_Displacements(g, 0, MyRes, MyG, ScaleII, Xo, Yo, DrawResultsSettings(8).MyFillBrush, LHpiles, P3.GeneralInfo, OptTransformedDraw)
+                Draw_Waler_Displacements(g, 0, MyRes, MyG, ScaleII, Xo, Yo, DrawResultsSettings(10).MyFillBrush, LHpiles, P3.GeneralInfo, OptTransformedDraw)
                 DrawAxisNoteVertical(g, Xo, Yo, 0, -LHpiles, MyG, "Displacement DY", Brushes.Black, MyFontLarge)
                 LHpiles += LHwales
             End If
@@ -513,7 +513,7 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
                                 ReturnWaleDescription = ReturnWaleDescription & " (Section: " & WSEC.Name & ")"
                             End If
                         Case WaleTypes.Concrete_Beam
-                            ReturnWaleDescription = ReturnWaleDescription & WSEC.SL.Bf & WSEC.SL.H
+                            ReturnWaleDescription = ReturnWaleDescription & WSEC.SL.Bf & "x" & WSEC.SL.H
                             If optFull Then
                                 ReturnWaleDescription = ReturnWaleDescription & "/Fc= " & Math.Round(P3.Concrete(WSEC.ConcMatIndex).Fb, 3) & P3.GeneralInfo.UnitFy
                                 ReturnWaleDescription = ReturnWaleDescription & "/Fy= " & Math.Round(P3.RebarSteel(WSEC.RebarMatIndex).Fb, 3) & P3.GeneralInfo.UnitFy
