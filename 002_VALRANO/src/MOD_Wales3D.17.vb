@@ -24,7 +24,7 @@ Partial Module MOD_Wales3D
             ' The offsets come from the measured text size: x moves by the text height and y by
             ' half the width, so the turned note sits beside the point and is centred on MyY.
             xplot = CInt(Xo + (MyX - MyG.Xmin) * MyG.ScaleX - ytext)
-            yplot = CInt(Yo + (MyG.Ymax - MyY) * MyG.ScaleX + xtext / 2)
+            yplot = CInt(Yo + (MyG.Ymax - MyY) * MyG.ScaleY + xtext / 2)
 
             RotateString(g, MyNote, -89, xplot, yplot, MyFont)
 
@@ -131,7 +131,7 @@ Partial Module MOD_Wales3D
 
                         Select Case NarrElementToDrawIndex(I)
                             Case 0
-                                SupportReact = A3(NarrType(I)).MySupport.FxST(N) * Math.Abs(Math.Cos(A3(NarrType(I)).angleZ * 180 / Math.PI))
+                                SupportReact = A3(NarrType(I)).MySupport.FxST(N) * Math.Abs(Math.Cos(A3(NarrType(I)).angleZ * Math.PI / 180))
                             Case 1
                         End Select
 
@@ -399,7 +399,7 @@ L0:
             If Hins.IsOnlyJoint Then
                 Lright = Lleft
             End If
-            MyIndex = HYDsegIndexAtLength(H, Hins.Lhyd)
+            MyIndex = HYDsegIndexAtLength(H, Lleft)
 
             Dim S1 As HYDwaleSEG
             Dim S2 As HYDwaleSEG
@@ -466,6 +466,8 @@ L0:
 
         Public Sub ReadjustHYDwalersAtNodeIndex(ByRef WL3 As List(Of WaleSegment), ByRef NDindex As Integer, ByRef P3 As Project3D_Deep)
             For Each wL In WL3
+                If wL.WalerSectionType <> 1 Then Continue For
+                If wL.N1 <> NDindex And wL.N2 <> NDindex Then Continue For
 
                 wL.adjustPinOffsets(P3)
 
@@ -574,7 +576,7 @@ L0:
             End If
 
             For i = 0 To WL3.Count - 1
-                If WL3(i).WalerSectionType = 0 Then
+                If WL3(i).WalerSectionType <> 1 Then
                     'conventional wale: nothing to generate
                 Else
                     WL3(i).AutoGenerateHYDwale(P3)
