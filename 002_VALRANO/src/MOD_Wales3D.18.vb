@@ -470,6 +470,7 @@ Partial Module MOD_Wales3D
                             surf.DrawPath(Pens.Black, myGraph)
 
                             surf.DrawPath(Pens.Black, pinGraph)
+                            pinGraph.Dispose()
 
 
                             ' CloseFigure runs after drawing, so the outline on screen stays open
