@@ -143,6 +143,7 @@ Partial Module MOD_Wales3D
                     surf.FillPath(SectionColor, pathinner1)
                     surf.DrawPath(Pens.Black, pathinner1)
                     surf.DrawPath(Pens.Black, pathSection)
+                    pathSection.Dispose()
                     ' The figure is closed only after it has been drawn. The screen outline stays
                     ' open at that edge, while the path handed back is a closed figure.
                     pathinner1.CloseFigure()
@@ -263,8 +264,8 @@ Partial Module MOD_Wales3D
                     surf.DrawPath(Pens.Black, pathSection)
                     pathSection.CloseFigure()
                     arPT.Add(pathSection)
-                    ' Pin drawn at curJoint.Width across from pBase; this offset carries no ssign.
-                    Dim pSide As sVertexType = pBase.themA_deg(azimuth + 90, curJoint.Width)
+                    ' Pin drawn at curJoint.Width across from pBase, on the outline's side (-ssign).
+                    Dim pSide As sVertexType = pBase.themA_deg(azimuth + 90, -curJoint.Width * ssign)
                     Dim pSides As sVertexType = getDeepScreenCoord(pSide, Xo, Yo, grSet)
                     surf.FillEllipse(System.Drawing.Brushes.Gray, New RectangleF(pSides.X - rpin, pSides.Y - rpin, rpin * 2, rpin * 2))
                     surf.DrawEllipse(System.Drawing.Pens.Black, New RectangleF(pSides.X - rpin, pSides.Y - rpin, rpin * 2, rpin * 2))
@@ -594,8 +595,8 @@ Partial Module MOD_Wales3D
                     arWSEnd1 = WP(k).GenerateListOfConnectedWallSegments(nodeEND1)
                     If arWSEnd1.Count > 0 Then
                         For j = 0 To arWSEnd1.Count - 1
-                            ' Segments with this wale's own WS_Index are left out.
-                            If arWSEnd1(j) <> Me.WS_Index Then
+                            ' This wale's own segment (same perimeter and WS_Index) is left out.
+                            If k <> Me.WP_Index OrElse arWSEnd1(j) <> Me.WS_Index Then
                                 CalculateLineLoadDueToAdjWallSegment(MyN1, nodeEND1, WP, WP(k).SEGS(arWSEnd1(j)), NN, NV)
                             End If
                         Next
