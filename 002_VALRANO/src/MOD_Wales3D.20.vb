@@ -108,9 +108,10 @@ Partial Module MOD_Wales3D
 
             If EndWalerIndex = -3 And RET.Count > 0 Then
                 Dim i = LP.Count - 1
-                ' The last pile's load is at LP.Count - 1, which is also passed on as the load
-                ' index.
-                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, i)
+                ' The last pile's load is at LP.Count - 1. The line load is read at the wale's
+                ' last station.
+                Dim iEnd As Integer = MyWaler.l.GetUpperBound(0)
+                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, iEnd)
                 RET(i) += AdjacentWallLL
             End If
 
@@ -131,7 +132,7 @@ Partial Module MOD_Wales3D
 
             If EndWalerIndex = -3 And RET.Count > 0 Then
                 Dim i = LP.Count - 1
-                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, i)
+                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, MyWaler.l.GetUpperBound(0))
                 RET(i) += AdjacentWallLL
             End If
 
@@ -194,9 +195,9 @@ Partial Module MOD_Wales3D
 
                 If Lst.Count > 0 Then
                     For j = 0 To Lst.Count - 1
-                        ' Skips this wale's own segment index so it is not added as its own
-                        ' neighbour.
-                        If Lst(j) = WS_Index Then Continue For
+                        ' Skips this wale's own segment on its own perimeter so it is not added as
+                        ' its own neighbour.
+                        If i = WP_Index And Lst(j) = WS_Index Then Continue For
                         CLL += CalculateLineLoadDueToAdjWallSeg(MyN, WP, WP(i).SEGS(Lst(j)), NN, NV, i1)
                     Next
                 End If
