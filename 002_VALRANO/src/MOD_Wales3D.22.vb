@@ -228,7 +228,7 @@ Partial Module MOD_Wales3D
                                 Dim lenUsed = DX + MyWaler.l(i)
 
                                 If lenUsed > 0.5# * WaleLength - arcStart And lenUsed <= 0.5# * WaleLength Then
-                                    ArchingFactor(i) = Math.Min(Math.Max(1.0# - P2 * (lenUsed / arcStart), 0), 1)
+                                    ArchingFactor(i) = Math.Min(Math.Max(1.0# - P2 * (lenUsed - (0.5# * WaleLength - arcStart)) / arcStart, 0), 1)
 
                                 End If
                             Next
