@@ -53,29 +53,35 @@ Partial Module MOD_Wales3D
                   DrawPlan_Beam(g, HWSG(MyWALE_INDEX).MainSection,
               CInt(Xo), CInt(Yo), MyG, SCLP, SCL,
               hydSeg.NN1, hydSeg.NN2, BETA, C_Off, AutoC_off, 0, 0, pth, HydWaleBrush, True)
+                  HydWaleBrush.Dispose()
 
                 Case HYDwalesegmentTypes.OUT
                   Dim HydWaleBrush = New SolidBrush(Color.Red)
 
                   DrawPlan_Beam(g, HWSG(MyWALE_INDEX).HYDout, CInt(Xo), CInt(Yo), MyG, SCLP, SCL, hydSeg.NN1, hydSeg.NN2, BETA, C_Off, AutoC_off, 0, 0, pth, HydWaleBrush, True)
+                  HydWaleBrush.Dispose()
 
                 Case HYDwalesegmentTypes.IN
                   Dim HydWaleBrush = New SolidBrush(Color.Yellow)
 
                   DrawPlan_Beam(g, HWSG(MyWALE_INDEX).HYDinn, CInt(Xo), CInt(Yo), MyG, SCLP, SCL, hydSeg.NN1, hydSeg.NN2, BETA, C_Off, AutoC_off, 0, 0, pth, HydWaleBrush, True)
+                  HydWaleBrush.Dispose()
 
                 Case HYDwalesegmentTypes.Trans
                   Dim HydWaleBrush = New SolidBrush(Color.Orange)
 
                   DrawPlan_Beam(g, HWSG(MyWALE_INDEX).TRANS, CInt(Xo), CInt(Yo), MyG, SCLP, SCL, hydSeg.NN1, hydSeg.NN2, BETA, C_Off, AutoC_off, 0, 0, pth, HydWaleBrush, True)
+                  HydWaleBrush.Dispose()
 
                 Case Else
                   Dim HydWaleBrush = New SolidBrush(System.Drawing.Color.Gray)
 
                   DrawPlan_Beam(g, HWSG(MyWALE_INDEX).MainSection, CInt(Xo), CInt(Yo), MyG, SCLP, SCL, hydSeg.NN1, hydSeg.NN2, BETA, C_Off, AutoC_off, 0, 0, pth, HydWaleBrush, True)
+                  HydWaleBrush.Dispose()
               End Select
 
               DetectPath.GRP.AddPath(pth, True)
+              pth.Dispose()
 
             Next
 
@@ -85,6 +91,7 @@ Partial Module MOD_Wales3D
             For Each Jpath In Jpaths
 
               DetectPath.GRP.AddPath(Jpath, True)
+              Jpath.Dispose()
 
             Next
 
@@ -279,6 +286,7 @@ Partial Module MOD_Wales3D
                   End Try
                   myCapAutoOff = False
                   Dim capBrushColor = Color.FromArgb(125, Color.LightGray)
+                  myCapBrush.Dispose()
                   myCapBrush = New SolidBrush(capBrushColor)
 
                 End If
@@ -505,6 +513,7 @@ Partial Module MOD_Wales3D
                 DrawPlan_ConcreteBeam(g, WSG(MyWALE_INDEX).SL, CInt(Xo), CInt(Yo), MyG,
                      SCLP, SCL, MyN1, MyN2, BETA, myCapOffset, myCapAutoOff, ANGLE1,
                      ANGLE2, DetectPath.GRP, myCapBrush)
+                myCapBrush.Dispose()
 
 
             End Select
@@ -519,6 +528,7 @@ Partial Module MOD_Wales3D
 
             ' BETA is ByRef, so this also sets the caller's variable to 90.
             BETA = 90
+            WaleBrush.Dispose()
             WaleBrush = New SolidBrush(Color.BurlyWood)
             DrawPlan_Beam(g, Section, CInt(Xo), CInt(Yo), MyG, SCLP, SCL, NN1, NN2,
                           BETA, C_Off, AutoC_off, 0, 0,
@@ -532,6 +542,7 @@ Partial Module MOD_Wales3D
             End If
 
         End Select
+        WaleBrush.Dispose()
 
 
         ' Labels appear only when zoomed in far enough. For unit systems above 1, the scale is
@@ -542,8 +553,8 @@ Partial Module MOD_Wales3D
           If OptShowName Then
 
             Dim myAng As Double = FindAnglefromX(NN1, NN2)
-            Dim x0 As Integer = CInt((NN1.X + NN2.X) / 2)
-            Dim y0 As Integer = CInt((NN1.Y + NN2.Y) / 2)
+            Dim x0 As Double = (NN1.X + NN2.X) / 2
+            Dim y0 As Double = (NN1.Y + NN2.Y) / 2
 
             Dim DNN As Double = Node_DistancePlan(NN1, NN2) * MyG.ScaleX
             ' Model to screen mapping: X is measured from Xmin and Y is flipped from Ymax, with
