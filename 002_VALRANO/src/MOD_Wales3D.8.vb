@@ -16,7 +16,7 @@ Partial Module MOD_Wales3D
             Dim BETA As Double
             BETA = FindAnglefromX(NN1, NN2)
             Dim BETAPerp As Double
-            BETAPerp = BETA - PI / 2
+            BETAPerp = BETA + PI / 2
             Dim Px1 As Double, PX2 As Double
             Dim Py1 As Double, PY2 As Double
             Dim PLXs As Double, PLYs As Double, PLXe As Double, PLYe As Double
@@ -27,9 +27,9 @@ Partial Module MOD_Wales3D
                 ' MC_L values are distances from NN1 along the NN1 to NN2 direction, in model
                 ' units. Each dashed line then runs Offset1 * MyWidth from that point.
                 Px1 = NN1.X + MC_L(i) * Math.Cos(BETA)
-                PX2 = NN1.X + MC_L(i) * Math.Cos(BETA) + Offset1 * MyWidth * Math.Sin(BETA)
+                PX2 = NN1.X + MC_L(i) * Math.Cos(BETA) + Offset1 * MyWidth * Math.Cos(BETAPerp)
                 Py1 = NN1.Y + MC_L(i) * Math.Sin(BETA)
-                PY2 = NN1.Y + MC_L(i) * Math.Sin(BETA) + Offset1 * MyWidth * Math.Cos(BETA)
+                PY2 = NN1.Y + MC_L(i) * Math.Sin(BETA) + Offset1 * MyWidth * Math.Sin(BETAPerp)
 
                 ' Screen y grows downward, so y is measured from Ymax.
                 PLXs = Xo + (Px1 - MyG.Xmin) * MyG.ScaleX
@@ -39,6 +39,7 @@ Partial Module MOD_Wales3D
 
                 g.DrawLine(MyPen, CInt(PLXs), CInt(PLYs), CInt(PLXe), CInt(PLYe))
             Next i
+            MyPen.Dispose()
 
         End Sub
 
@@ -381,6 +382,7 @@ FineLinea:
             End If
 
             DrawStressGradient(g, MyN, MyWaler, WSEC, Xo, Yo, DS11, DS22, MyG, TYP, HWSEC, WLidx, P3)
+            mybrush.Dispose()
         End Sub
 
         'MyN is the index of the staging sequence
@@ -439,6 +441,8 @@ FineLinea:
                 Xm11 = Xm22
                 YM11 = YM22
             Next
+            myPth.Dispose()
+            mybrush.Dispose()
 
             'find the max ARtio
             If Show_MinMax Then
