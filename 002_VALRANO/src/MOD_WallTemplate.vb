@@ -882,8 +882,8 @@ Module MOD_WallTemplate
                 ' Sfact is read per stage as in the moment envelope.
                 If OptSetUltimate = True Then Sfact = DS.Stages(i).FS_STR_Wall
                 For J As Integer = 0 To NlenEL
-                    Vshear(J) = Math.Max(Vshear(J), Math.Abs(VI(J, i)))
-                    Vshear(J) = Math.Max(Vshear(J), Math.Abs(VJ(J, i)))
+                    Vshear(J) = Math.Max(Vshear(J), Math.Abs(VI(J, i)) * Sfact)
+                    Vshear(J) = Math.Max(Vshear(J), Math.Abs(VJ(J, i)) * Sfact)
                 Next
             Next
             If OptPerUnitLength = True Then
