@@ -394,7 +394,8 @@ Module MOD_WallTypeClass
                     W.UsesRebarMAT = False
                     W.UsesSteelMAT = False
                     ' Soil mix sets IsReinforcedConcrete and IsPlainConcrete both to True.
-                    ' UsesRebarMAT stays False, so the wall receives UseReinforcement False.
+                    ' UsesRebarMAT stays False, but IsReinforcedConcrete gives the wall
+                    ' UseReinforcement True.
                     W.IsReinforcedConcrete = True
                     W.IsPlainConcrete = True
                     W.ShowConcreteEffective = False
@@ -1143,10 +1144,10 @@ Module MOD_WallTypeClass
         Public Sub PassSettingsToWall(ByRef W As Wall, ByRef MyI As ProjectInformation)
             W.WallType = Me.WallType
             W.PileType = Me.PileType
-            ' Reinforcement follows UsesRebarMAT, not IsReinforcedConcrete. Soil mix types have
+            ' Reinforcement follows UsesRebarMAT or IsReinforcedConcrete. Soil mix types have
             ' IsReinforcedConcrete True but UsesRebarMAT False, so they arrive with
-            ' UseReinforcement False.
-            W.UseReinforcement = Me.UsesRebarMAT
+            ' UseReinforcement True.
+            W.UseReinforcement = Me.UsesRebarMAT Or Me.IsReinforcedConcrete
             W.UsePlainConcrete = Me.IsPlainConcrete
             ' HasSecondaryPile is only ever set to True by SetWallType. An entry keeps True once
             ' it has held type 34 or 35.
@@ -1237,9 +1238,9 @@ Module MOD_WallTypeClass
             Select Case MyW.WallType
                 Case 0
                     ' The soil mix index is returned only when UseReinforcement and
-                    ' UsePlainConcrete are both True. PassSettingsToWall copies UseReinforcement
-                    ' from UsesRebarMAT, which is False for the soil mix types. A wall set from
-                    ' TYPE_SP_SoilMix therefore reaches the Beam.Type branch below instead.
+                    ' UsePlainConcrete are both True. PassSettingsToWall sets UseReinforcement
+                    ' from UsesRebarMAT or IsReinforcedConcrete, which is True for the soil mix
+                    ' types.
                     If MyW.UseReinforcement Then
                         If Not MyW.UsePlainConcrete Then
                             DetermineWallTypeClassInteger = TYPE_SP_ReinforcedConcrete
