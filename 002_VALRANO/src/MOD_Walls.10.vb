@@ -37,9 +37,9 @@ Partial Module MOD_Walls
 
         If DS.ProjectInfo.UnitSystem > 1 Then
             Dim UnitConv = DetermineUnitConvertor(1, DS.ProjectInfo.UnitSystem)
-            For Each TH As Double In ThicknessList
-                TH *= UnitConv.Dx
-                TH = Math.Round(TH, UnitConv.rDx)
+            For iTh As Integer = 0 To ThicknessList.Count - 1
+                Dim TH As Double = ThicknessList(iTh) * UnitConv.Dx
+                ThicknessList(iTh) = Math.Round(TH, UnitConv.rDx)
             Next
         End If
 
@@ -170,7 +170,7 @@ Partial Module MOD_Walls
                 End If
                 iIndex(nIndex) = LCV
                 Dmx(nIndex) = ThicknessList(LCV) * DS.ProjectInfo.ConvLD
-                Selx(nIndex) = ThicknessList(LCV) & DS.ProjectInfo.ConvLD & ", Stress check= " & Math.Round(ThList(LCV), 3)
+                Selx(nIndex) = ThicknessList(LCV) & " " & DS.ProjectInfo.UnitD & ", Stress check= " & Math.Round(ThList(LCV), 3)
 
 
                 Try
@@ -502,25 +502,25 @@ Partial Module MOD_Walls
         'Produce the new thickness
         If SLok_L And SLok_R Then
             If SCL.StressCheck > SCR.StressCheck Then        'Left Slab Spanning Control
-                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
-                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3) And Redesign_DiaphragmWall
             Else                                                        'Right Slab Spanning Control
-                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
-                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3) And Redesign_DiaphragmWall
             End If
         Else
             ' Without valid stress checks on both sides, the larger moment decides the order, in
             ' the same pattern as the stress check branch.
             If BLL.Mx > BLR.Mx Then
-                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
-                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3) And Redesign_DiaphragmWall
             Else
-                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
-                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Top(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3)
+                Redesign_DiaphragmWall = Redesign_WallSlab_Bottom(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3) And Redesign_DiaphragmWall
             End If
         End If
 
-        ' NewW replaces the wall section only if the last redesign call returned True.
+        ' NewW replaces the wall section only if both redesign calls returned True.
         If Redesign_DiaphragmWall Then
             MyW.Diaphragm(0) = NewW
         End If
@@ -661,23 +661,23 @@ Partial Module MOD_Walls
             If SCL.StressCheck > SCR.StressCheck Then        'Left Slab Spanning Control
                 ' Both calls size the same NewW in turn, so the order decides which load is
                 ' applied first.
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel) And Redesign_ReinforcedPileWall
             Else                                                        'Right Slab Spanning Control
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel) And Redesign_ReinforcedPileWall
             End If
         Else
             If BLL.Mx > BLR.Mx Then
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel) And Redesign_ReinforcedPileWall
             Else
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
-                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLL.Mx, BLL.P, Sub_FS_L, LuXL, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel)
+                Redesign_ReinforcedPileWall = Redesign_WallSlab_CIRcolTop(NewW, BLR.Mx, BLR.P, Sub_FS_R, LuXR, Rebars, MyR.SLB_Smin, MyR.SLB_Smax, MyR.SLB_DS, MyR.WL_SLW_Increase, MyR.WL_SLW_Dmax, MyR.WL_SP_Dminus, MyI, p3.Concrete, p3.RebarSteel) And Redesign_ReinforcedPileWall
             End If
         End If
 
-        ' The new pile section is stored only if the last call returned True.
+        ' The new pile section is stored only if both calls returned True.
         If Redesign_ReinforcedPileWall Then
             MyW.Diaphragm(0) = NewW
         End If
