@@ -19,6 +19,7 @@ Partial Module MOD_Walls
         If W.WallType = 8 And MyVER < 10.004 Then
             W.WallType = 1
             W.WallTypeClassIndex = 7
+            tmpWti = W.WallTypeClassIndex
             Csheet = W.CombinedSheet
         End If
 
@@ -28,9 +29,8 @@ Partial Module MOD_Walls
         e = e & W.Fc & DIVS & W.FyRebar & DIVS & W.FySteel & DIVS
         e = e & Wi.ELpass & DIVS & Wi.Nd & DIVS & Wi.L & DIVS & W.Lb & DIVS
         e = e & W.S & DIVS & W.Sact & DIVS & W.Spass & DIVS
-        ' This writes tmpWt, the type read before the conversion above, not the converted
-        ' W.WallType.
-        e = e & Wi.UseElPass & DIVS & tmpWt & DIVS & W.W & vbCrLf
+        ' This writes W.WallType, the type after the conversion above, not tmpWt.
+        e = e & Wi.UseElPass & DIVS & W.WallType & DIVS & W.W & vbCrLf
 
 
         e = e & Wi.DFrictionType & DIVS & Wi.DFR & DIVS & Wi.DFRP & vbCrLf
@@ -74,7 +74,7 @@ Partial Module MOD_Walls
                     End If
                     SlabToString(e, W.Diaphragm(i), DIVS, MyVER)
                 Catch ex As Exception
-                    ReDim Preserve W.Diaphragm(0)
+                    If W.Diaphragm(i) Is Nothing Then W.Diaphragm(i) = New ConcreteSection(0)
                     W.Diaphragm(i).Name = " "
                     W.Diaphragm(i).E = W.Econc
                     W.Diaphragm(i).Fy = W.FyRebar
