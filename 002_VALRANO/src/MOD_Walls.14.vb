@@ -276,6 +276,10 @@ Partial Module MOD_Walls
         If DS.ShapeType = ShapeType.Axisymmetric And DS.UseSprings = True Then
 
             With DS
+                .Staging(0).Wres.HoopMaxALL = 0
+                .Staging(0).Wres.HoopMinAll = 0
+                .Staging(0).Wres.HoopMaxSigmaALL = 0
+                .Staging(0).Wres.HoopMinSigmaAll = 0
                 For i = 0 To .GetNumberOfStages()
 
                     .Staging(0).S(i).HasFS_Buckling_Hoop = False
@@ -284,10 +288,6 @@ Partial Module MOD_Walls
                     ' FS 100 with HasFS_Buckling_Hoop False is the default until a check produces
                     ' a value.
                     .Staging(0).S(i).FS_BucklingHoop = 100
-                    .Staging(0).Wres.HoopMaxALL = 0
-                    .Staging(0).Wres.HoopMinAll = 0
-                    .Staging(0).Wres.HoopMaxSigmaALL = 0
-                    .Staging(0).Wres.HoopMinSigmaAll = 0
                     If .Staging(0).S(i).SpringIsCalculated = True Then
                         If .Staging(0).S(i).BaseWallIsActive = True Then
                             Dim W As Wall = DS.GetWallSection(0, P3)
