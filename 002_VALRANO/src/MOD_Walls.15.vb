@@ -63,7 +63,7 @@ Partial Module MOD_Walls
                 W.MyXML(l, MyN).Add_SimpleEqual("Equivalent wall hoop thickness T", "hoop", Math.Round(Arev, 3), MyI.UnitL)
                 If C.UsesGamma = True Then
                     W.MyXML(l, MyN).Add_FractionOneByTwoExtended("Fc", "des.hoop.Comp", "f", "ck", "", "FS", "", "", GREEK_GAMMA, "c", "", Math.Round(myCompression, 3), MyI.UnitS, Math.Round(Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3), Math.Round(C.gConc, 3), 1.0#, 1.0#)
-                    W.MyXML(l, MyN).Add_FractionTwoByOneExtended("Fc", "des.hoop.Tension", Math.Round(Wsec.FcTP / 100, 3) & "f", "ck", "", "FS", "", "", GREEK_GAMMA, "c", "", Math.Round(myTension, 3), MyI.UnitS, Math.Round(Wsec.FcTP / 100 * Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3), Math.Round(C.gConc, 3), 1.0#, 1.0#)
+                    W.MyXML(l, MyN).Add_FractionOneByTwoExtended("Fc", "des.hoop.Tension", Math.Round(Wsec.FcTP / 100, 3) & "f", "ck", "", "FS", "", "", GREEK_GAMMA, "c", "", Math.Round(myTension, 3), MyI.UnitS, Math.Round(Wsec.FcTP / 100 * Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3), Math.Round(C.gConc, 3), 1.0#, 1.0#)
                 Else
                     W.MyXML(l, MyN).Add_FractionTwoByOneExtended("Fc", "des.hoop.Comp", GREEK_PHI, "c.plain", "", "f", "ck", "", "FS", "", "", Math.Round(myCompression, 3), MyI.UnitS, Math.Round(C.Fc_Plain, 3), 1.0#, 1.0#, Math.Round(Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3))
                     W.MyXML(l, MyN).Add_FractionTwoByOneExtended("Fc", "des.hoop.Tension", GREEK_PHI, "c.tension", "", Math.Round(Wsec.FcTP / 100, 3) & "f", "ck", "", "FS", "", "", Math.Round(myTension, 3), MyI.UnitS, Math.Round(C.Fa, 3), 1.0#, 1.0#, Math.Round(Wsec.FcTP / 100 * Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3))
@@ -281,10 +281,9 @@ Partial Module MOD_Walls
             Try
                 W1.Diaphragm(m).Copy(W2.Diaphragm(m))
             Catch ex As Exception
-                ' The source list is cut to its first entry, and only that entry reaches slot 0.
-                ' Later target slots stay as new empty sections.
-                ReDim Preserve W1.Diaphragm(0)
-                W1.Diaphragm(0).Copy(W2.Diaphragm(0))
+                ' This target slot stays a new empty section. The source list is left as it is
+                ' and later slots are still copied.
+                W2.Diaphragm(m) = New ConcreteSection(0)
             End Try
         Next m
 
