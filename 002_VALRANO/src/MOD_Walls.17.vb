@@ -81,9 +81,11 @@ Partial Module MOD_Walls
                 If Not MyP(i) = 0.0R Then
                     ' The allowable moments are read again at this point's axial load, overwriting
                     ' the zero-load values. The positive-side slot goes into Mn_MINUS and the
-                    ' negative-side slot into Mu, as above. They are not made absolute here, so a
-                    ' capacity of zero or less gives the ratio 100.
+                    ' negative-side slot into Mu, as above. Both are made absolute, as for the
+                    ' zero-load values.
                     DetermineAllowableMomentsFromEnvelope(SL(MyWres.SlabIndex(i)), Mn_MINUS, Mu, MyP(i), True)
+                    Mu = Math.Abs(Mu)
+                    Mn_MINUS = Math.Abs(Mn_MINUS)
                     STR_m = WALL_STR_CHECK(MyWres.M(i, MyN), Mu, Mn_MINUS, FS)
                     MyWres.StressCheckM(i, MyN) = STR_m
                     SL(N).DetermineAllowableAxialAndMomentsFromEnvelopeAndLoadVector(SL(MyWres.SlabIndex(i)), Mn_P_MINUS, Mn_P_PLUS, Mn_MINUS_ENV, Mn_PLUS, MyWres.M(i, MyN), MyP(i), False)
@@ -115,6 +117,8 @@ Partial Module MOD_Walls
                 MyWres.StressCheck(i, MyN) = MyWres.StressCheckM(i, MyN)
                 If Not MyP(i) = 0.0R Then
                     DetermineAllowableMomentsFromEnvelope(SL(MyWres.SlabIndex(i)), Mn_MINUS, Mu, MyP(i), True)
+                    Mu = Math.Abs(Mu)
+                    Mn_MINUS = Math.Abs(Mn_MINUS)
                     STR_m = WALL_STR_CHECK(MyWres.M(i, MyN), Mu, Mn_MINUS, FS)
                     MyWres.StressCheckM(i, MyN) = STR_m
                     SL(N).DetermineAllowableAxialAndMomentsFromEnvelopeAndLoadVector(SL(MyWres.SlabIndex(i)), Mn_P_MINUS, Mn_P_PLUS, Mn_MINUS_ENV, Mn_PLUS, MyWres.M(i, MyN), MyP(i), False)
@@ -126,8 +130,8 @@ Partial Module MOD_Walls
                     MyWres.StressCheck(i, MyN) = Math.Max(MyWres.StressCheckM(i, MyN), STR)
                 End If
                 'GFRP CHECK
-                If Math.Abs(MyWres.M(i, MyN)) > Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), MyWres.MultL(i, MyN) / FS) Then
-                    STR = Math.Abs(MyWres.M(i, MyN)) / Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), MyWres.MultL(i, MyN) / FS)
+                If Math.Abs(MyWres.M(i, MyN)) > Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), Mu / FS) Then
+                    STR = Math.Abs(MyWres.M(i, MyN)) / Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), Mu / FS)
                     ' A ratio that is not a number is reported as 100, the value used for a
                     ' missing capacity.
                     If Double.IsNaN(STR) Then STR = 100
@@ -137,8 +141,8 @@ Partial Module MOD_Walls
                     ' the one left in StressCheckM.
                     MyWres.StressCheckM(i, MyN) = STR
                 End If
-                If Math.Abs(MyWres.M(i, MyN)) > Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), MyWres.MultR(i, MyN) / FS) Then
-                    STR = Math.Abs(MyWres.M(i, MyN)) / Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), MyWres.MultR(i, MyN) / FS)
+                If Math.Abs(MyWres.M(i, MyN)) > Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), Mn_MINUS / FS) Then
+                    STR = Math.Abs(MyWres.M(i, MyN)) / Math.Min(GFRP_M_Ncr(MyWres.SlabIndex(i)), Mn_MINUS / FS)
                     If Double.IsNaN(STR) Then STR = 100
                     MyWres.StressCheck(i, MyN) = Math.Max(MyWres.StressCheck(i, MyN), STR)
                     MyWres.StressCheckM(i, MyN) = STR
@@ -293,7 +297,7 @@ Partial Module MOD_Walls
             SL.UserRebars.Add(New ReinforcementLayer)
             ' This layer is placed beyond the single bottom layer by half its bar, the stirrup and
             ' half its own bar. Its Y equals its depth because the origin is at the web bottom.
-            SL.UserRebars(k).c = SL.Tsection_Web2ndLayer.c + SL.RSbot(0).C + SL.RSbot(0).R.D / 2.0R + SL.Rv.D + SL.Tsection_Web2ndLayer.R.D / 2.0R
+            SL.UserRebars(k).c = SL.RSbot(0).C + SL.RSbot(0).R.D / 2.0R + SL.Rv.D + SL.Tsection_Web2ndLayer.R.D / 2.0R
             SL.UserRebars(k).nBars = SL.Tsection_Web2ndLayer.nBars
             SL.UserRebars(k).R = SL.Tsection_Web2ndLayer.R
             SL.UserRebars(k).Y1 = SL.UserRebars(k).c
