@@ -47,7 +47,7 @@ Partial Module MOD_Walls
         MyW.Econc = P3.Concrete(0).E
         MyW.Fc = P3.Concrete(0).Fc
         MyW.FcTP = P3.Concrete(0).FcTP
-        MyW.FyRebar = P3.RebarSteel(0).E
+        MyW.FyRebar = P3.RebarSteel(0).Ft(0)
         MyW.FySteel = P3.Steel(0).Ft(0)
         MyW.Esteel = P3.Steel(0).E
 
@@ -374,7 +374,7 @@ Partial Module MOD_Walls
         Next
         Reallign_DX_AtTwoPoints(MyN, MyW, iFixFrom, iSP, DX)
         ' Nodes below the toe bottom get zero displacement.
-        If iDW < DX.GetUpperBound(0) Then
+        If iDW >= 0 AndAlso iDW < DX.GetUpperBound(0) Then
             For i = iDW + 1 To DX.GetUpperBound(0)
                 DX(i) = 0.0#
             Next
