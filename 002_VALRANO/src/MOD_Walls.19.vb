@@ -326,26 +326,24 @@ Partial Module MOD_Walls
     End Function
 
     ''' <summary>
-    ''' Returns true if there is at least another section in the array that matches the provided.
-    ''' More specifically, returns false if the provided section is the first matching section in the array.
+    ''' Returns the index of the first section in the array that matches the provided one, or -1
+    ''' when none matches.
     ''' </summary>
     ''' <param name="W1">The wall section to be checked for indexing.</param>
     ''' <param name="W">The Walls array.</param>
-    ''' <returns>A Boolean value indicating whether there is previous wall and such is equal to the provided.</returns>
+    ''' <returns>The index of the first matching wall section, or -1.</returns>
     ''' <remarks></remarks>
-    Public Function WallSectionMatchingIndex(ByRef W1 As Wall, ByRef W() As Wall) As Boolean
-        If W Is Nothing Then Return True
+    Public Function WallSectionMatchingIndex(ByRef W1 As Wall, ByRef W() As Wall) As Integer
+        If W Is Nothing Then Return -1
 
         For m As Integer = 0 To W.GetUpperBound(0)
             If WallSectionMatches(W1, W(m)) Then
-                ' Only the first matching section decides the result. A match at index 0 returns
-                ' False even if later copies exist.
-                Return m <> 0
+                ' Only the first matching section decides the result.
+                Return m
             End If
         Next
 
-        ' A section that matches nothing in the array also returns True.
-        Return True
+        Return -1
 
     End Function
 
@@ -356,6 +354,7 @@ Partial Module MOD_Walls
         ' W1 may be changed by this check: missing Lag_Settings, MyBoxSheet and SecondaryPile
         ' objects are created on it.
         If W1.Lag_Settings Is Nothing Then W1.Lag_Settings = New LaggingAnalysisSettings()
+        If W2.Lag_Settings Is Nothing Then W2.Lag_Settings = New LaggingAnalysisSettings()
         If W2.Name <> W1.Name Then Return False
         If W2.WallType <> W1.WallType Then Return False
         If W2.PileType <> W1.PileType Then Return False
