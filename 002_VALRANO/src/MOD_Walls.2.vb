@@ -264,13 +264,13 @@ Partial Module MOD_Walls
             Next i
         End If
 
-        ' Every node from nST to nFin gets one value, the sum divided by Nd+1 nodes. Example:
+        ' Every node from nST to nFin gets one value, the sum divided by the nodes in that range. Example:
         ' Nd=3, EI 10,20,30,40 over 0..3 gives 25 at all nodes.
         a = 0
         For i = nST To nFin
             a += MyW.EI(i, n)
         Next i
-        a /= (MyW.Nd + 1)
+        a /= (nFin - nST + 1)
         For i = nST To nFin
             MyW.EI(i, n) = a
         Next i
@@ -472,10 +472,10 @@ Partial Module MOD_Walls
                 Dim tempa As Double
                 Dim tempb As Double
 
-                tempa = Ixx + (Ast * ((D / 2) - cmx1))
-                ' Concrete compression block of width Beff and depth cmx1, taken about the neutral
+                tempa = Ixx + (Ast * (((D / 2) - cmx1) ^ 2))
+                ' Concrete compression block of transformed width Beff/nn and depth cmx1, taken about the neutral
                 ' axis as b*x^3/3.
-                tempb = (Beff * (cmx1 ^ 3)) / 3
+                tempb = (bmod * (cmx1 ^ 3)) / 3
 
                 ICrack_SecantWall = tempa + tempb 'CALCULATION DONE in US UNITS
             Else
@@ -564,8 +564,8 @@ Partial Module MOD_Walls
         'used for both single wall and secant wall
         'NB Primarily Axial needs to be based on Moment e.g. frame2015 base forces
 
-        If MySP.Count = 0 Then Exit Sub
         If MySP Is Nothing Then Exit Sub
+        If MySP.Count = 0 Then Exit Sub
 
         Dim i As Integer
         Dim j As Integer
@@ -668,8 +668,8 @@ Partial Module MOD_Walls
         Dim Dx As Double
         Dim MyLimit As Integer
 
-        ' Nothing is added when the top node is at or next to the last index.
-        If i1 + 1 >= P.GetUpperBound(0) Then Exit Sub
+        ' Nothing is added when the top node is at the last index.
+        If i1 + 1 > P.GetUpperBound(0) Then Exit Sub
 
         V = MOD_Seismic.Calculate_WallLinearWeight(MyW, MyI, MSTL, MCONC, MREB)
 
