@@ -123,7 +123,7 @@ Partial Module MOD_Walls
                                 SecantPile_2ndReinf_Mcapacity(MyN, MyW, MyP, Windex, MCONC, MREB, DS, ConcreteCodes(DS.ConcCodeIndex), aUD2, MyWsec, PHImat, P3)
                             Else
                                 Concrete_Pile_Mcapacity(MyN, MyW, MyP, Windex, MCONC, MREB, DS, ConcreteCodes(DS.ConcCodeIndex),
-                                                          FS_STR_Wall, MyWsec, PHImat, aU, DS.ProjectInfo)
+                                                          aUD2, MyWsec, PHImat, aU, DS.ProjectInfo)
                             End If
                         Else 'plain concrete
                             Mcapacity_PlainWall(MyN, MyW, MyI.UnitSystem, MyI, MyWsec)
@@ -350,10 +350,10 @@ Partial Module MOD_Walls
                         DL = MyW.EL(IAt_S([iS] - 1)) - MyW.EL(IAt_S([iS]))
                     End If
                 Else 'below sharp point of excavation, it's not cantilevered
-                    ' Below the excavation node this writes the last node, NdW, rather than node
-                    ' i; the clamp to Lb on the next lines still applies to node i.
-                    MyLx(NdW) = 1.0#
-                    MyLy(NdW) = 1.0
+                    ' Below the excavation node the lengths are set to 1.0; the clamp to Lb on
+                    ' the next lines still applies to node i.
+                    MyLx(i) = 1.0#
+                    MyLy(i) = 1.0
                 End If
                 ' Unsupported lengths are never shorter than Lb.
                 MyLx(i) = Math.Max(MyLx(i), MyWsec.Lb)
@@ -477,9 +477,10 @@ Partial Module MOD_Walls
         SB.rT = SB.rX
         SB.Sxx = MySheet.Sxx * MySpacing
         SB.Syy = MySheet.Sxx * MySpacing
-        ' tf is set back to the sheet's own Tf here, so when Tf is 0 the fallback thickness from
-        ' above remains only in T, tP and k.
+        ' tf is set back to the sheet's own Tf here, and the fallback thickness is used again
+        ' when Tf is 0.
         SB.tf = MySheet.Tf
+        If MySheet.Tf = 0 Then SB.tf = MySheet.A / (1.5 * MyI.ConvLD)
         SB.tw = MySheet.Tw
         If SB.tw = 0 Then SB.tw = MySheet.A / (1.5 * MyI.ConvLD)
         SB.W = MySheet.W * MySpacing
