@@ -240,7 +240,7 @@ GoNoSupports:
             S90 += "    x3 = + s1/2 = " + Round(x3, 3).ToString + DS.ProjectInfo.UnitL + ", y3= - Beam.D/2 = " + Round(y3, 3).ToString + DS.ProjectInfo.UnitL
             If MyScratch IsNot Nothing Then MyScratch.WriteMSG(S90)
         Else
-            y1 = -MyW.W * 0.5 * Sin(TH1) * DS.ProjectInfo.ConvDX
+            y1 = -MyW.W * 0.5 * Sin(TH1)
             y2 = 0.0#
             y3 = y1
             y2 = y1 / 2.0#
@@ -261,7 +261,7 @@ GoNoSupports:
         If MyW.UseReinforcement Then
             Yinter = 0.5 * Sin(TH1) * MyW.W
             'distance from intersection to center of arch (outside radius part 1)
-            Ro1 = Sqrt((x1 - Xc) ^ 2 + (MyW.Beam.D / 2.0# * DS.ProjectInfo.ConvDX - Yc) ^ 2)
+            Ro1 = Sqrt((x1 - Xc) ^ 2 + (Yinter - Yc) ^ 2)
             S90 = "   Outside arch radius Ro.1 = ((x1 - Xc) ^ 2 + (Yinter - Yc) ^ 2)^1/2 = " + Round(Ro1, 3).ToString + DS.ProjectInfo.UnitL
         Else
             Ro1 = Sqrt((x1 - Xc) ^ 2 + (MyW.Beam.D / 2.0# * DS.ProjectInfo.ConvDX - Yc) ^ 2)
@@ -372,8 +372,8 @@ GoNoSupports:
                     S90 = "       Outer stress is tensile, design capacity Cap.Ro= outer determined from CapT = " + Round(FVc0, 3).ToString + vbNewLine
                 End If
                 MyWres.Secant_QuCap(N) = Fc0
-                MyWres.LagFSm(N) = Max(SigmaRi / MyWres.Secant_QuCap(N), SigmaRo / MyWres.Secant_QuCapT(N))
-                S90 += "       Critical stress ratio = Max(SigmaRi/CapC, SigmaRo/Cap.Ro) = " + Round(MyWres.LagFSm(N), 3).ToString + vbNewLine
+                MyWres.LagFSm(N) = Max(SigmaRi / MyWres.Secant_QuCap(N), Abs(SigmaRo) / MyWres.Secant_QuCapT(N))
+                S90 += "       Critical stress ratio = Max(SigmaRi/CapC, |SigmaRo|/Cap.Ro) = " + Round(MyWres.LagFSm(N), 3).ToString + vbNewLine
                 If MyScratch IsNot Nothing Then MyScratch.WriteMSG(S90)
             End If
         Next
