@@ -167,7 +167,7 @@ Partial Module MOD_Walls
                 With MyW
                     For i = 0 To .Nd
                         If .EL(i) >= myELend Then
-                            l_x(i) = Math.Max(.Nd - myELend, 1)
+                            l_x(i) = Math.Max(.Top - myELend, 1)
                             l_b(i) = MyWsec.Lb
                         Else
                             l_x(i) = 1
@@ -397,8 +397,8 @@ nextEL_I:
                         z += 1
                         myLsupp = MyW.EL(myE(z - 1)) - MyW.EL(myE(z))
                     End If
-                    If i >= myE(myNs) And myNs > 0 Then
-                        If i < myE(myNs - 1) Then
+                    If myNs > 0 AndAlso i > myE(myNs - 1) Then
+                        If i <= myE(myNs) Then
                             myLsupp = MyW.EL(myE(myNs - 1)) - MyW.EL(myE(myNs)) + myLsub
                         End If
                     End If
