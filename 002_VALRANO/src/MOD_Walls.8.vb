@@ -67,9 +67,8 @@ Partial Module MOD_Walls
         ' nonzero.
         If isService = False Then MyVcap = (MyWsec.MyVinylSheet.Vallow * MyWsec.S) / FS_STR
         For i = 0 To MyW.Nd
-            ' Exit Sub, not Continue For: the first excluded node ends the loop, and every later
-            ' node keeps its previous VultL and VultR.
-            If MyW.DoNotUseBaseWall(i, MyN) = True Then Exit Sub
+            ' Excluded base-wall nodes are skipped and keep their previous VultL and VultR.
+            If MyW.DoNotUseBaseWall(i, MyN) = True Then Continue For
             MyW.VultL(i, MyN) = MyVcap
             MyW.VultR(i, MyN) = MyW.VultL(i, MyN)
         Next
