@@ -85,6 +85,7 @@ Partial Module MOD_Walls
                             MyResReq, WsecREQ, P3)
             End If
         Catch ex As Exception
+            MsgBox(ex.ToString, , MyProgName & ": Error Determining Req Wall Parameters")
         End Try
 
         Try
@@ -568,7 +569,10 @@ Partial Module MOD_Walls
                     SMfu, DS.ProjectInfo)
 
         'Return optimized steel beam
-        If TEandYN Then MyW.Beam = MySteelB
+        If TEandYN Then
+            Call Transfer_Sheet_To_Beam(MyW.Sheet, MySteelB, MyW.Esteel, MyW.FySteel, MyU, MyW.S)
+            MyW.Beam = MySteelB
+        End If
         Redesign_Wall_SheetPile = TEandYN
     End Function
 
