@@ -331,7 +331,7 @@ Partial Module MOD_Walls
             ' segment that holds the tip is moved onto it. Nodes below the tip are kept.
             If MyWres.EL(MyWres.EL.GetUpperBound(0)) < MyWall.Top - MyWall.L Then
                 temp2 = MyWall.Top - MyWall.L
-                For i = MyWall.Nd - 1 To 0 Step -1
+                For i = MyWres.EL.GetUpperBound(0) - 1 To 0 Step -1
                     If temp2 <= MyWres.EL(i) And temp2 > MyWres.EL(i + 1) Then
                         MyWres.EL(i) = temp2
                         Exit For
@@ -459,7 +459,7 @@ Partial Module MOD_Walls
 
         For i = 0 To DS.GetNumberOfWalls()
 
-            Call SetUpWallElevationsNew(DS.Supports, DS.Staging(0), P3.Borings.Item(DS.BoringIndex), DS, 0, True, P3)
+            Call SetUpWallElevationsNew(DS.Supports, DS.Staging(i), P3.Borings.Item(DS.BoringIndex), DS, i, True, P3)
 
             Try
                 RedimensionWallParameters(DS.Staging(i).Wres, Ntemp, DS, True, DS.Staging(i).MyWall.MyRT_WallIndex, _
@@ -484,8 +484,8 @@ Partial Module MOD_Walls
             Try
 
                 Call SetUp_SoilSpringStrengths(P3.Borings.Item(DS.BoringIndex), DS.Staging(i).Wres, DS.Staging(i).S, _
-                                        DS.Staging(0).Water, P3.Soils, _
-                                        tempUserCode, DS, True, 0, UseCustomLineMode, OptResetSuSVE, _
+                                        DS.Staging(i).Water, P3.Soils, _
+                                        tempUserCode, DS, True, i, UseCustomLineMode, OptResetSuSVE, _
                                         DS.Staging(i).MyWall, MyScratch, P3.Borings, P3.Soils, P3.SPT_Records, P3.CPTlogs, P3)
 
             Catch ex As Exception
@@ -756,7 +756,7 @@ jmp1:
 
 
                 Case 1
-                    XL = Min(DS.Staging(0).S(myNtemp).SurfaceL(DS.Staging(1).S(myNtemp).SurfaceL.GetUpperBound(0)).Y, DS.Staging(1).S(myNtemp).SurfaceR(0).Y)
+                    XL = Min(DS.Staging(1).S(myNtemp).SurfaceL(DS.Staging(1).S(myNtemp).SurfaceL.GetUpperBound(0)).Y, DS.Staging(1).S(myNtemp).SurfaceR(0).Y)
                     XL = Max(XL, DS.Staging(1).MyWall.Top - DS.Staging(1).MyWall.L)
 
             End Select
