@@ -92,6 +92,7 @@ Partial Module MOD_Warnings
 LeftWallChecked:
                 End If
                 If DS.UseRightWall Then
+                    S_index = DS.Staging(1).S(iST).SurfaceL.GetUpperBound(0)
                     MaxElevation = Math.Max(DS.Staging(1).S(iST).SurfaceL(S_index).Y, DS.Staging(1).S(iST).SurfaceR(0).Y)
                     MaxElevation = Math.Max(MaxElevation, DS.Staging(1).MyWall.Top)
                     MinElevation = Math.Min(DS.Staging(1).S(iST).SurfaceL(S_index).Y, DS.Staging(1).S(iST).SurfaceR(0).Y)
