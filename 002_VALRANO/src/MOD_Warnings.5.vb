@@ -379,7 +379,7 @@ Partial Module MOD_Warnings
                         If RefExceed < 1 Then
                             STW(iloop).AddFromStandardWarning(W, STW(iloop), DS_index, Windex, stloop, stloop, "", RefExceed, Label, ST(stloop).ToeFS_required.FS_toe_Passive)
                             W(W.Count - 1).Recommend = 1
-                            If ST(stloop).ToeFS_required.FS_toe_Rotation.IsAvailable = True Then
+                            If ST(stloop).ToeFS_required.FS_toe_Passive.IsAvailable = True Then
                                 W(W.Count - 1).Recommend = ST(stloop).ToeFS_required.FS_toe_Passive.FSval
                             End If
                         End If
@@ -392,7 +392,7 @@ Partial Module MOD_Warnings
                         If RefExceed < 1 Then
                             STW(iloop).AddFromStandardWarning(W, STW(iloop), DS_index, Windex, stloop, stloop, "", RefExceed, Label, ST(stloop).ToeFS_required.FS_toe_Length)
                             W(W.Count - 1).Recommend = 1
-                            If ST(stloop).ToeFS_required.FS_toe_Rotation.IsAvailable = True Then
+                            If ST(stloop).ToeFS_required.FS_toe_Length.IsAvailable = True Then
                                 W(W.Count - 1).Recommend = ST(stloop).ToeFS_required.FS_toe_Length.FSval
                             End If
                         End If
