@@ -391,6 +391,7 @@ Partial Module MOD_Warnings
                                 MomentCapacity = 1000
                             End If
                             If My < MomentCapacity Then
+                                iwlrM = i
                                 My = Math.Max(My, MomentCapacity)
                                 Mzd = Math.Abs(MyW.MI(j, i))
                             End If
@@ -429,6 +430,7 @@ Partial Module MOD_Warnings
                                     MomentCapacity = 1000
                                 End If
                                 If M1 < MomentCapacity Then
+                                    iwlr = i
                                     M1 = Math.Max(M1, MomentCapacity)
                                     Myd = Math.Abs(MyW.MJ(j, i))
                                 End If
@@ -480,6 +482,7 @@ Partial Module MOD_Warnings
                                 MomentCapacity = 1000
                             End If
                             If Vy < MomentCapacity Then
+                                iwlrV = i
                                 Vy = Math.Max(Vy, MomentCapacity)
                                 Vzd = Math.Abs(MyW.VJ(j, i))
                             End If
@@ -491,6 +494,7 @@ Partial Module MOD_Warnings
                                 MomentCapacity = 1000
                             End If
                             If Vt < MomentCapacity Then
+                                iwlrVt = i
                                 Vt = Math.Max(Vt, MomentCapacity)
                                 Vyd = Math.Abs(MyW.VJ(j, i))
                             End If
