@@ -47,6 +47,7 @@ Partial Module MOD_Warnings
             ' The file number 115 is fixed. It is closed first so a handle left open by an earlier
             ' failed load does not block FileOpen.
             Dim imyfile As Integer = 115
+            Dim loadError As Exception = Nothing
 
             Try
                 FileClose(imyfile)
@@ -69,7 +70,8 @@ Partial Module MOD_Warnings
                 Loop
 
                 ' With only a header, nlines is 0 and W becomes empty, so W(0) below throws. An
-                ' empty file makes this ReDim throw. Both cases end in the empty Catch.
+                ' empty file makes this ReDim throw. Both cases end in the Catch, and the error is
+                ' raised again once the file is closed.
                 ReDim W(0 To nlines - 1)
                 For i = 1 To nlines
                     Nwar = i - 1
@@ -79,6 +81,7 @@ Partial Module MOD_Warnings
                 'If the warnings have a different set of units, activate the unit conversion procedure
                 W(0).MofifyUnitsForAll(W, MyUnits, U)
             Catch ex As Exception
+                loadError = ex
 
             End Try
 
@@ -87,6 +90,8 @@ Partial Module MOD_Warnings
             Catch ex As Exception
 
             End Try
+
+            If loadError IsNot Nothing Then Throw loadError
 
         End Sub
         Private Sub GetWarningFromLine(ByRef e As String, ByRef W As Warning)
@@ -196,6 +201,8 @@ Partial Module MOD_Warnings
                 Case "LENGTH"
                     MyConv = U(W.MyU - 1).L / U(MyU - 1).L
                     nConv = 1
+                Case Else
+                    Exit Sub
             End Select
             ' The factor is the table's unit factor over the chosen one. For example, a stress of
             ' 0.5 with S = 1000 in the table's set and S = 1 in the chosen set becomes 500.
@@ -206,11 +213,15 @@ Partial Module MOD_Warnings
             W.ValueRec = Math.Round(newValue, nConv)
         End Sub
         Public Sub MofifyUnitsForAll(ByRef W() As Warning, ByRef MyUnit As Integer, ByRef U() As UnitConversion)
-            ' One Try wraps the whole loop, so the first warning that throws leaves every later
-            ' warning unconverted.
+            ' Each warning is converted in its own Try, so one that throws does not stop the
+            ' later warnings from being converted.
             Try
                 For i = 0 To W.GetUpperBound(0)
-                    W(i).ModifyUnit(W(i), MyUnit, U)
+                    Try
+                        W(i).ModifyUnit(W(i), MyUnit, U)
+                    Catch exW As Exception
+
+                    End Try
                 Next
             Catch ex As Exception
 
