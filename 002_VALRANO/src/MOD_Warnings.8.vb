@@ -19,7 +19,7 @@ Partial Module MOD_Warnings
             W2.ValueRec = W1.ValueRec
             W2.UnitType = W1.UnitType
             W2.Comparison = W1.Comparison
-            W2.ActionLauches = W1.ActionDirection
+            W2.ActionLauches = W1.ActionLauches
             W2.DSindex = W1.DSindex
             W2.WLindex = W1.WLindex
             W2.Index = W1.Index
