@@ -134,7 +134,7 @@ Module MOD_WaterFlowNet
                 dyW(i) = (MaxEL - Y_TopWall_Bot(i)) / nyW(i)
             Next
             'distance below design wall toe to global minimum
-            Ny2 = Int(Y_TopWall_Bot(0) - GRF.Ymin) / (dL + 1)
+            Ny2 = Int((Y_TopWall_Bot(0) - GRF.Ymin) / (dL + 1))
 
             'total number elements below toe of wall = number of elements in wall + number of elements below wall toe
             Ny2 = nyW(0) + 1 + Ny2
@@ -160,7 +160,7 @@ Module MOD_WaterFlowNet
                 X = Pw(0, 0).X + (DS.Staging(0).MyWall.X - GRF.Xmin) * i / nxW(0)
                 ' Rows 0 to nyW(0) run evenly down from MaxEL. The rows below run from the toe
                 ' down to GRF.Ymin, so row Ny2 sits exactly at Ymin.
-                Dy = MaxEL - DS.Staging(0).MyWall.Top + DS.Staging(0).MyWall.L
+                Dy = MaxEL - Y_TopWall_Bot(0)
                 For j = 0 To nyW(0)
                     Pw(i, j).X = X
                     Pw(i, j).Y = MaxEL - Dy * j / nyW(0)
@@ -212,7 +212,7 @@ Module MOD_WaterFlowNet
             For i = nxW(iwall) + 1 To nxW(iwall + 1)
 
                 Pw(i, 0).X = X + (Cx * (i - nxW(iwall) - 1) / (nxW(iwall + 1) - nxW(iwall) - 1))
-                Dy = MaxEL - Y_TopWall_Bot(iwall - 1)
+                Dy = MaxEL - Y_TopWall_Bot(iwall)
 
                 For j = 0 To nyW(iwall)
                     Pw(i, j).X = Pw(i, 0).X
@@ -629,6 +629,7 @@ Module MOD_WaterFlowNet
             For i_w = 0 To NoW
                 With DS.Staging(i_w).S(MyN)
                     Dim wall_width As Double = DS.GetWallSection(i_w, P3).GetSectionWidth
+                    jbi_left = 0 : jtop_left = 0 : jbot = 0 : Y_ir = 0
                     If .AnyWallIsActive Then
 
                         Y_top_save = .WallTopActive
@@ -749,7 +750,7 @@ Module MOD_WaterFlowNet
                         Dim syl As Double = .SurfaceL(.SurfaceL.GetUpperBound(0)).Y
                         Dim syr As Double = .SurfaceR(0).Y
                         Dim xyl As Double = DS.Staging(i_w).Wres.x
-                        Dim xyr As Double = .SurfaceR(i_w).X
+                        Dim xyr As Double = .SurfaceR(0).X
                         'find the coordinates above the point of plugging.
 
                         'Point for point, make the elevations above water to zero.
