@@ -496,7 +496,7 @@ Module MOD_WavePressures
                     Return 0.5 * (PI * (Hinc ^ 2) / (Lwave)) * Math.Cosh(2 * PI * d_water / Lwave)
                 Case DesignMethod_Miche
                     p1 = PI * (Hwave ^ 2) / (4 * Lwave)
-                    p2 = 1 + ((3) / (4 * Mod_Math.sinh((2 * PI * d_water / Lwave)) ^ 2 - (1 / (4 * (Math.Cosh(2 * PI * d_water / Lwave)) ^ 2))))
+                    p2 = 1 + ((3) / (4 * Mod_Math.sinh((2 * PI * d_water / Lwave)) ^ 2)) - (1 / (4 * (Math.Cosh(2 * PI * d_water / Lwave)) ^ 2))
                     p4 = 2 * PI * d_water / Lwave
                     p3 = Mod_Math.coth(p4)
 
@@ -533,7 +533,7 @@ Module MOD_WavePressures
         Public Function Return_po(ByRef Method As Integer, ByRef pg_water As Double, ByRef Hlocal As Double, ByRef Hinc As Double, ByRef d_water As Double, ByRef Hwave As Double, ByRef Lwave As Double) As Double
             Select Case Method
                 Case DesignMethod_SainFlou
-                    Return pg_water * 2 * Hlocal / Math.Cosh(PI * d_water / Lwave)
+                    Return pg_water * 2 * Hlocal / Math.Cosh(2 * PI * d_water / Lwave)
                 Case DesignMethod_Leidraad_Kustwerken_2003
                     Return pg_water * Hinc / Math.Cosh(2 * PI * d_water / Lwave)
                 Case DesignMethod_CEM_2002
@@ -683,6 +683,8 @@ Module MOD_WavePressures
                     TPeriod = Tavg
                 Case WaveLengthMethod_Tpeak
                     TPeriod = Tp
+                Case WaveLengthMethod_Tloc
+                    TPeriod = Tloc
             End Select
             Return g * (TPeriod ^ 2) / (2 * PI)
         End Function
@@ -1006,12 +1008,13 @@ Module MOD_WavePressures
                     If MyDesignMethod = DesignMethod_ModifiedGoda Then
                         Dim BERMWIDTH As Double = Return_BermWidthTop(StA, SIDE)
                         Dim alpi0 As Double = Takahashi_alpha_i0(Hd, aboveTOP)
-                        Dim d11, d1, d22, alpi1, alp4 As Double
+                        Dim d11, d1, d22, d2, alpi1, alp4 As Double
                         d11 = Takahashi_d11(BERMWIDTH, Lwave, d_front, aboveTOP)
                         d1 = Takahashi_d1(d11)
                         d22 = Takahashi_d22(BERMWIDTH, Lwave, d_front, aboveTOP)
+                        d2 = Takahashi_d2(d22)
                         Dim alpi02 As Double = Takahashi_alpha_i0(d_front, aboveTOP)
-                        alpi1 = Takahash_alpha_i1(alpi02, d1)
+                        alpi1 = Takahash_alpha_i1(d2, d1)
 
                         alp4 = alpi1 * alpi0
                         a_4 = Math.Max(a_2, alp4)
@@ -1093,7 +1096,7 @@ Module MOD_WavePressures
                     p2_bot = 1.2 * aboveTOP * g
                     pu_base = p2_bot
                 Case Else
-                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, MyDesignMethod, p2_seaward, P3)
+                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3)
                     pu_base = p2_bot
                     pu_base_seaward = p2_seaward
             End Select
@@ -1217,7 +1220,7 @@ Module MOD_WavePressures
                     BSR = ST.SurfaceR(TOPnode).X - ST.SurfaceR(0).X
                     For I = 1 To ST.SurfaceR.GetUpperBound(0)
                         If ST.SurfaceR(I).Y < BottomELLIM Then
-                            BSR = ST.SurfaceR(I + 1).X - ST.SurfaceR(0).X
+                            BSR = ST.SurfaceR(I - 1).X - ST.SurfaceR(0).X
                             Exit For
                         End If
                     Next
@@ -1292,6 +1295,7 @@ Module MOD_WavePressures
             If MyI.UnitSystem = 1 Then midE = 1
             If MySide > 0 Then
                 Yex = ST.GetRightLimitEL
+                Xex = ST.GetRightXLimit
                 For I = ST.SurfaceR.GetUpperBound(0) - 1 To 0 Step -1
                     If ST.SurfaceR(I).Y <= Yex + midE Then
                         Xex = ST.SurfaceR(I).X
@@ -1850,7 +1854,7 @@ Module MOD_WavePressures
             RC2 = Math.Min(1.3499, RC2)
 
 
-            q_EQ_6_51 = 0.0115 * (Hmo1 / (h * s_mo)) * Math.Exp(-(2.2 * RC2))
+            q_EQ_6_51 = 0.0115 * ((Hmo1 / (h * s_mo)) ^ 0.5) * Math.Exp(-(2.2 * RC2))
             q_EQ_6_51 = q_EQ_6_51 * SQRTgHmo3(Hmo1, MyI) * 1000
         End Function
         Public Function q_EQ_6_52(ByRef Hmo1 As Double, ByRef Rc As Double, ByRef h As Double, ByRef s_mo As Double, ByRef MyI As MODprojectInfo.ProjectInformation) As Double
