@@ -403,8 +403,14 @@ Module MOD_Wizard2D
             Dim LN As Integer = 0
             Dim RN As Integer = -1
             If (DS.GetNumberOfWalls() > 0) Then RN = 1
-            Dim iTemp As Integer
+            Dim iTemp As Integer = -1
             Dim ELMAX As Double
+            If (iTLOCAL >= 0) Then
+                ELMAX = DS.Supports(0).Z : iTemp = 0
+                For si = 0 To iTLOCAL
+                    If DS.Supports(si).Z > ELMAX Then ELMAX = DS.Supports(si).Z : iTemp = si
+                Next
+            End If
             ' ELBOT is both the first slab elevation and the bottom of the first removal band.
             Dim ELBOT As Double = ELL(0)
 
