@@ -65,6 +65,7 @@ Friend Class MeshProperties
     Private Sub TXT_DX_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TXT_DX.Validating
         Try
             Dim s As String = sender.text
+            ErrorProvider1.SetError(sender, "")
             If s = "" Or s = "Default" Then
                 sender.text = "Default"
                 Return
@@ -72,7 +73,7 @@ Friend Class MeshProperties
             ValidateNumber(sender)
             Dim dx As Double = TXT_DX.Text
             Dim val As Double = sender.text
-            If val < 0 Then
+            If val <= 0 Then
                 Throw New Exception("Value must be greater than 0")
             End If
         Catch ex As Exception
