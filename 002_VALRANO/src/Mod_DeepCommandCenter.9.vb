@@ -76,7 +76,7 @@ Partial Module MOD_DeepCommandCenter
                 End If
 
             Catch ex As Exception
-
+                Throw
             End Try
 
 
