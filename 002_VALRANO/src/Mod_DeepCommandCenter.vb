@@ -222,15 +222,15 @@ Partial Module MOD_DeepCommandCenter
             Else
 
                 Dim dt As Double = DS.Staging(0).S(MyN).SurfaceR(n).Y
-                DS.Staging(0).S(MyN).SurfaceR(n).Y = VAL
 
                 MoveSurfaceEL(DS.Staging(0).S(MyN).SurfaceR, VAL - dt)
+                DS.Staging(0).S(MyN).SurfaceR(n).Y = VAL
 
                 If DS.UseRightWall Then
                     MatchCenterPointsForTwoWalls(DS.Staging(0).S(MyN), DS.Staging(1).S(MyN))
                     n = DS.Staging(0).S(MyN).SurfaceR.GetUpperBound(0)
                     DS.Staging(1).S(MyN).SurfaceL(n).Y = Math.Min(DS.Staging(0).S(MyN).SurfaceR(n).Y, DS.Staging(1).MyWall.Top)
-                    DS.Staging(1).S(MyN).SurfaceL(n).Y = Math.Max(DS.Staging(0).S(MyN).SurfaceR(n).Y, DS.Staging(1).MyWall.Top - DS.Staging(1).MyWall.L)
+                    DS.Staging(1).S(MyN).SurfaceL(n).Y = Math.Max(DS.Staging(1).S(MyN).SurfaceL(n).Y, DS.Staging(1).MyWall.Top - DS.Staging(1).MyWall.L)
                 End If
             End If
 
@@ -333,7 +333,7 @@ Partial Module MOD_DeepCommandCenter
 
                 i = DS.Staging(0).S(MyN).SurfaceR.GetUpperBound(0)
                 DS.Staging(1).S(MyN).SurfaceL(i).Y = Math.Min(DS.Staging(0).S(MyN).SurfaceR(i).Y, DS.Staging(1).MyWall.Top)
-                DS.Staging(1).S(MyN).SurfaceL(i).Y = Math.Max(DS.Staging(0).S(MyN).SurfaceR(i).Y, DS.Staging(1).MyWall.Top - DS.Staging(1).MyWall.L)
+                DS.Staging(1).S(MyN).SurfaceL(i).Y = Math.Max(DS.Staging(1).S(MyN).SurfaceL(i).Y, DS.Staging(1).MyWall.Top - DS.Staging(1).MyWall.L)
 
                 ' Both walls are rechecked because the centre ground changed for each.
                 Recheck_StagesAndItems(DS, 0, P3)
@@ -359,7 +359,7 @@ Partial Module MOD_DeepCommandCenter
                 If iW < NOW Then DS.SetLevelSurface(VAL, -1, iW + 1, MyN, MyN, P3)
             Else
                 DS.Staging(iW).S(MyN).SurfaceR(0).Y = VAL
-                If iW < NOW Then DS.Staging(iW + 1).S(MyN).SurfaceL(DS.Staging(iW).S(MyN).SurfaceL.GetUpperBound(0)).Y = VAL
+                If iW < NOW Then DS.Staging(iW + 1).S(MyN).SurfaceL(DS.Staging(iW + 1).S(MyN).SurfaceL.GetUpperBound(0)).Y = VAL
             End If
 
             Recheck_StagesAndItems(DS, iW, P3)
