@@ -66,7 +66,7 @@ Partial Module MOD_Struts3D
                         ' as the start points of the connection stubs.
                         SetStartAndEndNodes(NODE1, NODE2, NN, AngN1, AngN2, WP, WLS, True, P3, DrawLine1, DrawLine2)
 
-                        Dim BearingPlateDir2 As Double 'The direction that the bearing plate is attached in respect to the strut
+                        Dim BearingPlateDir2 As Double = MOD_Math.FindAnglefromX(NODE2, NODE1) 'The direction that the bearing plate is attached in respect to the strut
                         If DrawLine1 = True Or DrawLine2 = True Then
                             SetStartAndEndNodes(NODE1ex, NODE2ex, NN, AngN1, AngN2, WP, WLS, False, P3, False, False)
                         End If
@@ -312,6 +312,7 @@ Partial Module MOD_Struts3D
                                 If P3.Frame3DisCalculated And MyDrawResults(25) Then colfc = Return_StressCheckColor(MyN, MyDrawResults, OptDrawBlackWhite, P3.Frame3DisCalculated, P3.HydraulicStruts)
                                 ' A new brush is built from the timber colour. The hydraulic case
                                 ' passes colfc directly instead.
+                                mybrush.Dispose()
                                 mybrush = New SolidBrush(colfc)
                                 BETA = 0
                                 ' The timber section is built as a SteelBeam of Type 2 from the
@@ -332,6 +333,7 @@ Partial Module MOD_Struts3D
 
 
                         End Select
+                        mybrush.Dispose()
                         If P3.Frame3DisCalculated And Show_MinMax = True Then
                             If MyDrawResults(25) = True Then
 
@@ -372,9 +374,9 @@ Partial Module MOD_Struts3D
                                     a *= 180 / PI
 
                                 Else
-                                    a *= 180 / PI
                                     Xt += -TW * System.Math.Cos(a) * 0.5
                                     Yt += -TW * System.Math.Sin(a) * 0.5
+                                    a *= 180 / PI
 
                                 End If
 
@@ -390,6 +392,7 @@ Partial Module MOD_Struts3D
                                 Dim LengthPen As New Pen(Color.DarkGreen, 3)
 
                                 .LengthPTS(ii).DrawPlan(g, SCLP, MyG, ANG_st, LengthPen, 10, Xo, Yo)
+                                LengthPen.Dispose()
 
                             Next
                         End If
@@ -427,9 +430,9 @@ Partial Module MOD_Struts3D
                                     a *= 180 / PI
 
                                 Else
-                                    a *= 180 / PI
                                     Xt += -TW * System.Math.Cos(a) * 0.5
                                     Yt += -TW * System.Math.Sin(a) * 0.5
+                                    a *= 180 / PI
 
                                 End If
 
@@ -490,9 +493,9 @@ Partial Module MOD_Struts3D
                     Dim dist1 As Double = 0
                     Dim dist2 As Double = 0
 
-                    Dim AngN1 As Double
+                    Dim AngN1, AngN2 As Double
                     Dim NODE2 As NODE
-                    SetStartAndEndNodes(NODE1, NODE2, NN, AngN1, dN2, P3.WallPerimeters, WLS, False, P3, False, False)
+                    SetStartAndEndNodes(NODE1, NODE2, NN, AngN1, AngN2, P3.WallPerimeters, WLS, False, P3, False, False)
                     'THE ONE WE NEED IS NODE 2 (TEMPORARY)
 
                     Copy_Node3D(NN2, NODE2)
