@@ -53,9 +53,10 @@ Module MOD_WallPerimeters
         If GraphicsPathIsInternalToGraphicsPath(input, innerCutter) Then
         Else
             outerCutter.AddPath(innerCutter, False)
-            Dim reg As Object = New Region(outerCutter)
-            reg.Intersect(input)
-            rPath.AddRectangles(reg.GetRegionScans(New Drawing2D.Matrix))
+            Using reg As New Region(outerCutter), mtx As New Drawing2D.Matrix
+                reg.Intersect(input)
+                rPath.AddRectangles(reg.GetRegionScans(mtx))
+            End Using
             rPath.CloseAllFigures()
         End If
         Return rPath
@@ -267,6 +268,8 @@ Module MOD_WallPerimeters
                     DrawMark(g, XT2, YT2, MyMarkStyle)
                 End If
             Next
+            MyPen.Dispose()
+            MyFillBrush.Dispose()
         End Sub
         ''' <summary>
         ''' Reads one perimeter from the text project format, starting at offset n, and leaves n
@@ -834,7 +837,7 @@ L0:
                             A3(i).WS_Index1 += 1
                         End If
                     End If
-                    If A3(i).UseWale1 Then
+                    If A3(i).UseWale2 Then
                         If A3(i).WS_Index2 > iWale Then
                             A3(i).WS_Index2 += 1
                         End If
@@ -1609,7 +1612,7 @@ L0:
                 Dim indc As Integer = e.IndexOf("#ENDWALLSEGDX" & vbCrLf, n)
                 xml = e.Substring(n, indc - n)
                 Me.UpdateSegmentDxFromXMLstring(xml, False, P3)
-                n = indc + 14
+                n = indc + 15
             End If
         End Sub
         ''' <summary>
@@ -1960,6 +1963,7 @@ L0:
             Dim XT3, YT3 As Integer
             XT3 = Xo + MyG.ScaleX * (X2 + C_OFF * Math.Sin(ThetaRAD) - MyG.Xmin)
             YT3 = Yo + MyG.ScaleY * (MyG.Ymax - Y2 + C_OFF * Math.Cos(ThetaRAD))
+            If MyDetect.GRP IsNot Nothing Then MyDetect.GRP.Dispose()
             MyDetect.GRP = New Drawing2D.GraphicsPath
             MyDetect.GRP.AddLine(xp1, yp1, xp2, yp2)
             MyDetect.GRP.AddLine(xp2, yp2, XT3, YT3)
@@ -2061,7 +2065,7 @@ L0:
             Me.Items.ItemList.Clear()
             For nK = kmin To KMax
                 Dim wiNEW As New WallItemDx
-                wiNEW.Name = Me.Name & "_" & kmin
+                wiNEW.Name = Me.Name & "_" & nK
                 wiNEW.SectionTag = WallSectionIndex & "_" & "MAIN"
                 wiNEW.Transform.Position.x = nK * MyL / NSEG
                 Me.Items.ItemList.Add(wiNEW)
