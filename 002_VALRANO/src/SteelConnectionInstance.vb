@@ -114,9 +114,8 @@ Partial Module MOD_SteelConnectionInstance
                 Dim NewDefault As Double = MyI.ConvLD * 0.01
 
                 ' With UnitSystem above 1 the defaults become ConvLD * 0.01, so ConvLD = 25 gives
-                ' 0.25. StiffenerCheckMax is set here rather than StiffenerWeld, so StiffenerWeld
-                ' keeps 0.375.
-                StiffenerCheckMax = NewDefault
+                ' 0.25. StiffenerWeld takes the same default as the other welds.
+                StiffenerWeld = NewDefault
                 BaseWeld = NewDefault
                 ConnectorWeld = NewDefault
                 BasePlateWeld = NewDefault
@@ -255,6 +254,10 @@ Partial Module MOD_SteelConnectionInstance
             Next
 
             For Each w In StrutWelds
+                w.ModifyUnits(U, True)
+            Next
+
+            For Each w In ConnectorWelds
                 w.ModifyUnits(U, True)
             Next
 
