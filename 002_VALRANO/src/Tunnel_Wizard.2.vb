@@ -405,7 +405,7 @@ Partial Public Class Tunnel_Wizard
         P1.InternalPressure = CDbl(TXT_HDD_roamPress.Text)
         tun1.StageParam.Add(P1)
         If returnTunnelInstanceModel Then
-            Me.tunnelinstanceref = tun.Clone(True)
+            Me.tunnelinstanceref = tun1.Clone(True)
         Else
             DSref.TunnelInstances.Add(tun1)
 
