@@ -211,6 +211,7 @@ Partial Public Class Tunnel_Wizard
             Dim thetaob As Double, thetaoh As Double, bspacing1 As Double
             If kb <> 0 Then
                 thetaob = R * getThetaOverall(bb / 2, R - H, 0, R, R, 0)
+                bspacing1 = thetaside / (CDbl(TXT_SEM_Nrb.Text) - 1) * 2
             Else
                 ' When H < rbd <= H + hb, rd lies in [0, 1) and only the upper (1 - rd) part of
                 ' the sloped bench side is bolted. With hb = 2, H = 5 and rbd = 6, rd = 0.5.
