@@ -19,7 +19,7 @@ Partial Public Class Tunnel_Wizard
         ' y0 is the sagitta of the invert arc, with radius 1/r2 and chord tWidth. r2 0.1 and
         ' tWidth 12 give 10 - sqrt(100 - 36) = 2. The radius must be at least tWidth/2, otherwise
         ' Math.Sqrt returns NaN.
-        If r2 <> 0 Then
+        If r2 > 0 Then
             y0 = 1 / r2 - Math.Sqrt(1 / r2 ^ 2 - (tWidth / 2) ^ 2)
         End If
 
@@ -185,8 +185,18 @@ Partial Public Class Tunnel_Wizard
         Dim scale As Double
         scale = SEM_getScale(PCB_SEM_section)
         ' CreateGraphics draws at once, and the Paint handlers below redraw on each repaint.
-        drawSEMSection(PCB_SEM_section, PCB_SEM_section.CreateGraphics, scale)
-        drawSEMSide(PCB_SEM_side, PCB_SEM_side.CreateGraphics, scale)
+        Dim sectionGraphics As Graphics = PCB_SEM_section.CreateGraphics
+        Try
+            drawSEMSection(PCB_SEM_section, sectionGraphics, scale)
+        Finally
+            sectionGraphics.Dispose()
+        End Try
+        Dim sideGraphics As Graphics = PCB_SEM_side.CreateGraphics
+        Try
+            drawSEMSide(PCB_SEM_side, sideGraphics, scale)
+        Finally
+            sideGraphics.Dispose()
+        End Try
 
 
     End Sub
@@ -206,7 +216,6 @@ Partial Public Class Tunnel_Wizard
     End Sub
 
     Public Sub drawSEMSection(ByRef illustration As PictureBox, ByRef graphics As Graphics, ByRef scale As Double)
-        Dim semipen As New Pen(Brushes.Black, 0.1)
         Dim graphicssketch As New graphicsSketch2D
         graphicssketch.define(illustration, illustration.BackColor, False, 0)
         graphicssketch.clearBackGround()
@@ -220,7 +229,6 @@ Partial Public Class Tunnel_Wizard
     End Sub
 
     Public Sub drawSEMSide(ByRef illustration As PictureBox, ByRef graphics As Graphics, ByRef scale As Double)
-        Dim semipen As New Pen(Brushes.Black, 0.1)
         Dim graphicssketch As New graphicsSketch2D
         graphicssketch.define(illustration, illustration.BackColor, False, 0)
         graphicssketch.clearBackGround()
@@ -250,7 +258,7 @@ Partial Public Class Tunnel_Wizard
         Dim Ykr = tHeight + bHeight
 
 
-        If r2 <> 0 Then
+        If r2 > 0 Then
             y0 = 1 / r2 - Math.Sqrt(1 / (r2 ^ 2) - (tWidth / 2) ^ 2)
         End If
 
@@ -332,7 +340,9 @@ Partial Public Class Tunnel_Wizard
             Get2pointRadiusArc(xlist, ylist, x0, y0_, x22, y22, r, cascade, inverse)
         End If
 
-        graphicssketch.drawFillPolygon(New Pen(Brushes.Black, 0.1), Brushes.White, xlist, ylist, scale, 0, 0)
+        Dim edge As New Pen(Brushes.Black, 0.1)
+        graphicssketch.drawFillPolygon(edge, Brushes.White, xlist, ylist, scale, 0, 0)
+        edge.Dispose()
 
 
         text = "W=" & Math.Round(tWidth, Project3D.GeneralInfo.RoundDX) & Project3D.GeneralInfo.UnitL
@@ -385,7 +395,7 @@ Partial Public Class Tunnel_Wizard
 
             text = "h1=" & Math.Round(CDbl(TXT_SEM_Seq_s_h1.Text), Project3D.GeneralInfo.RoundDX) & Project3D.GeneralInfo.UnitL
             graphicssketch.drawVertDim(0, Ykr / 2 - CDbl(TXT_SEM_Seq_s_h1.Text), 0, Ykr / 2, text, 50 / scale, scale)
-
+            linept.Dispose()
 
         ElseIf CBX_SEM_SH_ExcSteps.SelectedIndex = 2 Then
 
@@ -410,7 +420,7 @@ Partial Public Class Tunnel_Wizard
             text = "h2=" & Math.Round(CDbl(TXT_SEM_Seq_d_h2.Text), Project3D.GeneralInfo.RoundDX) & Project3D.GeneralInfo.UnitL
             ' The offset of 80 keeps h2 clear of the h1 dimension drawn at 50.
             graphicssketch.drawVertDim(0, Ykr / 2 - CDbl(TXT_SEM_Seq_d_h2.Text), 0, Ykr / 2, text, 80 / scale, scale)
-
+            linept.Dispose()
         End If
 
         If CHK_useRockbolts.Checked = True Then drawrockboltsHorseSHoe(graphicssketch, scale)
@@ -431,13 +441,14 @@ Partial Public Class Tunnel_Wizard
         Dim Ykr = tHeight + bHeight
 
 
-        If r2 <> 0 Then
+        If r2 > 0 Then
             y0 = 1 / r2 - Math.Sqrt(1 / (r2 ^ 2) - (tWidth / 2) ^ 2)
         End If
 
         Ykr = Ykr + y0
 
         Dim rockbolddepth = CDbl(TXT_SEM_rockboltDepth.Text)
+        Dim boltpen As New Pen(Brushes.Black, 0.3)
 
         Dim sectionroof As Double = getRfrom3points(-bWidth / 2, 0, 0, tHeight, bWidth / 2, 0)
 
@@ -482,7 +493,7 @@ Partial Public Class Tunnel_Wizard
                 ' sectionroof, so the arc top meets the crown at Ykr/2.
                 pty1 = pty1 + Ykr / 2 - sectionroof
                 pty2 = pty2 + Ykr / 2 - sectionroof
-                graphicssketch.drawline(New Pen(Brushes.Black, 0.3), ptx1, ptx2, pty1, pty2, scale, scale)
+                graphicssketch.drawline(boltpen, ptx1, ptx2, pty1, pty2, scale, scale)
             Next
 
 
@@ -524,11 +535,11 @@ Partial Public Class Tunnel_Wizard
                     LInterp = ptx1 + htstep
 
                     pty2 = pty1 - hstep
-                    graphicssketch.drawline(New Pen(Brushes.Black, 0.3), ptx1, LInterp, pty1, pty2, scale, scale)
+                    graphicssketch.drawline(boltpen, ptx1, LInterp, pty1, pty2, scale, scale)
                     ' Mirrors the bolt to the left wall about the vertical axis.
                     ptx1 = -ptx1
                     LInterp = -LInterp
-                    graphicssketch.drawline(New Pen(Brushes.Black, 0.3), ptx1, LInterp, pty1, pty2, scale, scale)
+                    graphicssketch.drawline(boltpen, ptx1, LInterp, pty1, pty2, scale, scale)
 
                 Next
 
@@ -554,16 +565,17 @@ Partial Public Class Tunnel_Wizard
                 getPointAtPhi(ptx2, pty2, y2, t1 + t * horDistance / sectionroof)
                 pty1 = pty1 + Ykr / 2 - sectionroof
                 pty2 = pty2 + Ykr / 2 - sectionroof
-                graphicssketch.drawline(New Pen(Brushes.Black, 0.3), ptx1, ptx2, pty1, pty2, scale, scale)
+                graphicssketch.drawline(boltpen, ptx1, ptx2, pty1, pty2, scale, scale)
                 'otherwise left
                 ptx1 = -ptx1
                 ptx2 = -ptx2
-                graphicssketch.drawline(New Pen(Brushes.Black, 0.3), ptx1, ptx2, pty1, pty2, scale, scale)
+                graphicssketch.drawline(boltpen, ptx1, ptx2, pty1, pty2, scale, scale)
 
             Next
 
         End If
 
+        boltpen.Dispose()
     End Sub
 #End Region
 
