@@ -127,6 +127,7 @@ Partial Public Class Tunnel_Wizard
         Dim FRMLS As FRM_liningSections
         FRMLS = New FRM_liningSections(nType)
         FRMLS.ShowDialog()
+        FRMLS.Dispose()
         ' Sections may have been added or removed in the editor, so the combos are refilled
         ' afterwards.
         updateLiningSectionCombos()
@@ -157,6 +158,7 @@ Partial Public Class Tunnel_Wizard
         Dim FRMLS As FRM_liningSections
         FRMLS = New FRM_liningSections(nType)
         FRMLS.ShowDialog()
+        FRMLS.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
@@ -202,6 +204,7 @@ Partial Public Class Tunnel_Wizard
         Dim FRMLS As FRM_liningSections
         FRMLS = New FRM_liningSections(nType)
         FRMLS.ShowDialog()
+        FRMLS.Dispose()
         updateLiningSectionCombos()
         NewComboboxUpdate()
     End Sub
