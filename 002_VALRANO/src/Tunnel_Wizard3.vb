@@ -24,6 +24,7 @@ Partial Public Class Tunnel_Wizard
         Dim zp As New List(Of Double)
         Dim stroke As New Pen(Brushes.Black, 0.1)
         stroke.DashStyle = Drawing2D.DashStyle.Dash
+        Dim edge As New Pen(Brushes.Black, 0.1)
 
         If CBX_SEM_SH_ExcSteps.SelectedIndex = 0 Then
             ' Get3pointArc appends only the points after its start, so the start point is
@@ -97,7 +98,7 @@ Partial Public Class Tunnel_Wizard
 
         End If
 
-        graphicssketch.drawFillPolygon(New Pen(Brushes.Black, 0.1), Brushes.White, xp, zp, scale, 0, 0)
+        graphicssketch.drawFillPolygon(edge, Brushes.White, xp, zp, scale, 0, 0)
 
         If CBX_SEM_SH_ExcSteps.SelectedIndex = 0 Then
 
@@ -107,11 +108,11 @@ Partial Public Class Tunnel_Wizard
             ' that thickness, applied inward from the crown.
             Dim shiftZ As Double = (Width / 2) - 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             shiftZ = (-Width / 2) + 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             ' Leader lines run from 30 px above the crown to 10 px below the face they label.
             ' Each label's two text lines sit 20 px and 32 px below the line end.
@@ -129,19 +130,19 @@ Partial Public Class Tunnel_Wizard
             Dim shiftX As Double = -30 / scale
             Dim shiftZ As Double = (Width / 2) - 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             ' The heading and invert plates are half the span long, placed a quarter span
             ' either side of the origin and pulled 30 px left like the crown plate.
             shiftX = ((widthL / 2) * 0.5) - 30 / scale
             shiftZ = (Width / 2) - TXT_SEM_Seq_s_h1.Text + 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL / 2) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL / 2) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             shiftX = (-(widthL / 2) * 0.5) - 30 / scale
             shiftZ = (-Width / 2) + 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL / 2) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL / 2) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             graphicssketch.drawline(stroke, (widthL / 2) - 30 / scale, (widthL / 2) - 30 / scale, (Width / 2) + 30 / scale, (Width / 2) - TXT_SEM_Seq_s_h1.Text - 10 / scale, scale, scale)
             graphicssketch.drawString((widthL / 2) - 30 / scale, (Width / 2) - TXT_SEM_Seq_s_h1.Text - 20 / scale, "stage i+1:", scale)
@@ -167,18 +168,18 @@ Partial Public Class Tunnel_Wizard
             Dim shiftX As Double = -30 / scale
             Dim shiftZ As Double = (Width / 2) - 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             ' With three stages, the plates are a third of the span long, placed at ±widthL/3.
             shiftX = ((widthL / 3)) - 30 / scale
             shiftZ = (Width / 2) - TXT_SEM_Seq_d_h1.Text + 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL / 3) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL / 3) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             shiftX = (-(widthL / 3)) - 30 / scale
             shiftZ = (-Width / 2) + 3 / scale
 
-            graphicssketch.drawFillRectangular(New Pen(Brushes.Black, 0.1), Brushes.Gray, ((widthL / 3) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
+            graphicssketch.drawFillRectangular(edge, Brushes.Gray, ((widthL / 3) - (60 / scale)), 6 / scale, scale, scale, shiftX, shiftZ, True)
 
             graphicssketch.drawline(stroke, (widthL / 2) - 30 / scale, (widthL / 2) - 30 / scale, (Width / 2) + 30 / scale, (Width / 2) - TXT_SEM_Seq_d_h1.Text - 10 / scale, scale, scale)
             graphicssketch.drawString((widthL / 2) - 30 / scale, (Width / 2) - TXT_SEM_Seq_d_h1.Text - 20 / scale, "stage i+1:", scale)
@@ -218,11 +219,13 @@ Partial Public Class Tunnel_Wizard
             ' the quotient infinite and the conversion throws OverflowException, while a
             ' negative value draws no bolts.
             Dim nrockbolts As Integer = (widthL - 30 / scale) / CDbl(TXT_SEM_Srb.Text)
+            Dim boltPen As New Pen(Brushes.Black, 0.3)
             For rockbolt = 0 To nrockbolts - 1
                 ' Bolts start 30 px in from the right edge and step left by Srb, each rising
                 ' Lrb above the crown.
-                graphicssketch.drawline(New Pen(Brushes.Black, 0.3), (widthL / 2) - 30 / scale - rockbolt * CDbl(TXT_SEM_Srb.Text), (widthL / 2) - 30 / scale - rockbolt * CDbl(TXT_SEM_Srb.Text), (Width / 2), (Width / 2 + CDbl(TXT_SEM_Lrb.Text)), scale, scale)
+                graphicssketch.drawline(boltPen, (widthL / 2) - 30 / scale - rockbolt * CDbl(TXT_SEM_Srb.Text), (widthL / 2) - 30 / scale - rockbolt * CDbl(TXT_SEM_Srb.Text), (Width / 2), (Width / 2 + CDbl(TXT_SEM_Lrb.Text)), scale, scale)
             Next
+            boltPen.Dispose()
 
             Dim sDimension As String = "Srb=" & Math.Round(CDbl(TXT_SEM_Srb.Text), MOD_3D_Project.Project3D.GeneralInfo.RoundDX) & MOD_3D_Project.Project3D.GeneralInfo.UnitL
 
@@ -231,6 +234,8 @@ Partial Public Class Tunnel_Wizard
 
         End If
 
+        stroke.Dispose()
+        edge.Dispose()
 
     End Sub
 
