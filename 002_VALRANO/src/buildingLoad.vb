@@ -73,7 +73,9 @@ Class buildingLoad
                 Dim qz As Double = 1 / build.Foot(i, j).Bx / build.Foot(i, j).By
 
                 ' yi and yf are equal, so the footing line is horizontal with mb=0 and qb=y.
-                activateLoadFooting(factor, trianglelist, outputFile, stg, xi, xf, y, y, build.Foot(i, j).P(stg) * qz)
+                If (build.Foot(i, j).y <= ymax And build.Foot(i, j).y >= ymin) Then
+                    activateLoadFooting(factor, trianglelist, outputFile, stg, xi, xf, y, y, build.Foot(i, j).P(stg) * qz)
+                End If
 
             Next j
         Next i
