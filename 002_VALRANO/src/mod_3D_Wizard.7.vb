@@ -52,7 +52,7 @@ Partial Module MOD_3D_Wizard
                     Dim WSE = W.GetSegmentDx(P3)
                     Dim OptDone As Boolean = False
                     Dim ELold As Double
-                    Dim d As Double
+                    Dim d As Double = 0
 
                     If Not WSE Is Nothing Then
                         ELold = WSE.Transform.Position.z
@@ -208,7 +208,7 @@ Partial Module MOD_3D_Wizard
                     Dim WSE = W.GetSegmentDx(P3)
                     Dim OptDone As Boolean = False
                     Dim ELold As Double
-                    Dim d As Double
+                    Dim d As Double = 0
 
                     If Not WSE Is Nothing Then
                         ELold = WSE.Transform.Position.z
@@ -245,8 +245,8 @@ Partial Module MOD_3D_Wizard
                                     Dim ELground = dt.InterpolatePointElevationInTriangle(P1.x, P1.y, nA2(0).id)
                                     ' change elevation in local system but all the calculations should have been done in real coords
                                     ' so, deduct the walltop/walltip from the groundelevation...
-                                    NODE.Transform.Position.z = ELground - ELold
-                                    ' Example: ELold 100 and ground 102.34567 give a local z of
+                                    NODE.Transform.Position.z = ELground - WSE.Transform.Position.z
+                                    ' Example: origin 100 and ground 102.34567 give a local z of
                                     ' 2.34567, which is stored as 2.346.
                                     NODE.Transform.Position.z = Math.Round(NODE.Transform.Position.z, 3)
 
