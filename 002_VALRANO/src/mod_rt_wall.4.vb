@@ -136,7 +136,7 @@ Partial Module MOD_RT_WALL
                     ' Stresses are sampled 0.01 off the vertex instead of on it, in line with the
                     ' note above about end points.
                     X_toCalc = R.RL(i).xp(j)
-                    If Math.Round(xLeft, 3) = Math.Round(xLeft, 3) Then
+                    If Math.Round(xLeft, 3) = Math.Round(X_toCalc, 3) Then
                         X_toCalc += -0.01
                     Else
                         X_toCalc += 0.01
@@ -230,7 +230,7 @@ Partial Module MOD_RT_WALL
                         For j = 0 To N_RL
                             If R.RL(j).xp Is Nothing Then Continue For
                             If R.RL(j).IsAtBot Is Nothing Then Continue For
-                            If Not R.RL(j).IsAtBot(MyN) And Not R.RL(j).IsKey(MyN) Then
+                            If Not R.RL(j).IsAtBot(0) And Not R.RL(j).IsKey(0) Then
                                 N_points = R.RL(j).xp.GetUpperBound(0)
                                 ' Vertical levels, whose first and last x are equal, get no
                                 ' surcharge.
@@ -344,9 +344,9 @@ Partial Module MOD_RT_WALL
                                 If Math.Round(y_2Use, 3) = Math.Round(L.Z(MyN), 3) Then
                                     For i = 0 To N_points - 1
                                         If R.RL(j).xp(i) <= L.X And R.RL(j).xp(i + 1) >= L.X Then
-                                            ' This assigns rather than adds, so a later line load
-                                            ' on the same segment replaces this one.
-                                            R.RL(j).QLy(i, MyN) = L.Pz(MyN) * LF
+                                            ' This adds to the segment, so a later line load
+                                            ' on the same segment is summed with this one.
+                                            R.RL(j).QLy(i, MyN) += L.Pz(MyN) * LF
                                             GoTo Nextj2
                                         End If
                                     Next i
@@ -390,7 +390,7 @@ IntersectlinePoints:
                             If Math.Round(y_2Use, 3) = Math.Round(yline, 3) Then
                                 For i = 0 To N_points - 1
                                     If R.RL(j).xp(i) <= L.X And R.RL(j).xp(i + 1) >= L.X Then
-                                        R.RL(j).QLy(i, MyN) = L.Pz(MyN) * LF
+                                        R.RL(j).QLy(i, MyN) += L.Pz(MyN) * LF
                                         GoTo Nextj1
                                     End If
                                 Next i
