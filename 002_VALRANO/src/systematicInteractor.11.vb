@@ -165,7 +165,7 @@ Partial Friend Class systematicInteractor
 
                         ' Same rule as the left face, using side 1 of the surface and the water
                         ' table.
-                        If StageSurfaces(stg).isabove(xint, StageWaterTable(stg).getY(xint, 0), 1) Then
+                        If StageSurfaces(stg).isabove(xint, StageWaterTable(stg).getY(xint, 1), 1) Then
                             If StageSurfaces(stg).isaboveOrOnSurface(xint, yint, 1) Then 'top point in soil
                                 Dim waterHead As Double
                                 waterHead = yint - StageWaterTable(stg).getY(xint, 1)
@@ -434,6 +434,7 @@ Partial Friend Class systematicInteractor
                 ' Stage index i maps to file number i + 1, so stage 0 reads OUTdisp1.txt.
                 urlOUTdisp = url & "/OUTdisp" & (i + 1) & ".txt"
                 Dim readOUTdisp As New StreamReader(urlOUTdisp)
+                Try
                 Dim numberOfNodes As Integer = SoilNodeNum
 
                 ' One line per soil node is skipped before the structural blocks start.
@@ -476,7 +477,9 @@ Partial Friend Class systematicInteractor
                 Next
 
 
+                Finally
                 readOUTdisp.Close()
+                End Try
 
             End If
 
@@ -503,6 +506,7 @@ Partial Friend Class systematicInteractor
 
                 outstressUrl = url & "/OUTstress" & (i + 1) & ".txt"
                 outstressRead = New StreamReader(outstressUrl)
+                Try
                 Dim numberOfTriangleNodes As Integer = SoilElements.Count
 
                 ' One line per soil element is skipped before the structural blocks start.
@@ -540,7 +544,9 @@ Partial Friend Class systematicInteractor
                     SoilNails(j).import(i, DS.SoilNails(j), outstressRead)
                 Next
 
+                Finally
                 outstressRead.Close()
+                End Try
             End If
 
 
@@ -559,16 +565,16 @@ Partial Friend Class systematicInteractor
         Dim b As Integer
         Dim step1 As Integer = postProcessTriangles.Count - 1 ' the array rows
         If OptIncludeHeaders Then
-            ReDim S(11, 3 * step1 + 1) ' the allocation of array (including headers row)
+            ReDim S(11, 3 * step1 + 3) ' the allocation of array (including headers row)
             S(0, 0) = "" : S(1, 0) = "element id" : S(2, 0) = "node id" : S(3, 0) = "X (" & DS.ProjectInfo.UnitL & ")" : S(4, 0) = "Z (" & DS.ProjectInfo.UnitL & ")" : S(5, 0) = "sxx,eff (" & DS.ProjectInfo.UnitS & ")"
             S(6, 0) = "szz,eff (" & DS.ProjectInfo.UnitS & ")" : S(7, 0) = "sxz (" & DS.ProjectInfo.UnitS & ")" : S(8, 0) = "szz,tot (" & DS.ProjectInfo.UnitS & ")" : S(9, 0) = "Head (" & DS.ProjectInfo.UnitL & ")"
             S(10, 0) = "Steady State Pressure (" & DS.ProjectInfo.UnitS & ")" : S(11, 0) = "Excess Pore Pressure (" & DS.ProjectInfo.UnitS & ")"
             b = 1
         Else
-            ReDim S(11, 3 * step1)
+            ReDim S(11, 3 * step1 + 2)
         End If
 
-        For i As Integer = 0 To step1 - 1
+        For i As Integer = 0 To step1
             For j As Integer = 0 To 2 ' node 1, 2 or 3
                 ' Column 0 is the zero-based triangle index and column 1 the one-based element id.
                 S(0, 3 * i + j + b) = CStr(i) : S(1, 3 * i + j + b) = CStr(i + 1)
