@@ -77,7 +77,7 @@ Partial Class systematicInteractor
 
                 ElseIf supp.Type = 1 Then 'Raker struts
 
-                    If supp.ConnectionTypeStart > -1 And supp.ConnectionTypeStart > -1 Then
+                    If supp.ConnectionTypeStart > -1 And supp.ConnectionTypeEnd > -1 Then
 
                         Dim EA = DS.GetStrutRakerEA(supp.MySupport, True, Project3D.Struts, Project3D.Steel)
                         Dim EI = DS.GetStrutRakerEI(supp.MySupport, True, Project3D.Struts, Project3D.Steel)
