@@ -131,7 +131,7 @@ Partial Class systematicInteractor
 
                     If Sup.WallIndex > -1 And Sup.WallIndexEnd > -1 Then
                         Supports.Add(New FEstrutMoment(X1, Sup.Z, X2, Sup.Z, 1, EA, EI, Sup.WallIndex, Sup.WallIndexEnd, TolGeo, Asup, 0, 0, Sup.IsPrestressed, Sup.Prestress, Sup.S, Sup.AllowTension))
-                        Supports(Supports.Count - 1).createMeshRefinement(5, walls, gravitywalls)
+                        Supports(Supports.Count - 1).createMeshRefinement(0, walls, gravitywalls)
 
                         Supports(Supports.Count - 1).CheckForNodesAboveSoil(walls, gravitywalls, topsurface)
 
