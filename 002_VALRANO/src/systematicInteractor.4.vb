@@ -278,11 +278,12 @@ Nextstep:
         Dim pROC As Process = Process.Start(startGMSh)
         pROC.WaitForExit()
         Dim exitCode As Integer = pROC.ExitCode
+        pROC.Dispose()
         Select Case exitCode
             Case 0
 
             Case Else
-
+                Throw New Exception("FEM analysis: mesh generation failed (gmsh exit code " & exitCode & ").")
         End Select
 
 
