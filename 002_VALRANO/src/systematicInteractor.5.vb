@@ -50,16 +50,16 @@ Partial Friend Class systematicInteractor
                         End If
                     Next
                 End If
-                Dim lindx As Integer
+                If ilayer = -1 Then
+                    ilayer = 1
+                End If
+                Dim lindx As Integer = 0
                 For i12 = 0 To Me.boring.MyLayers.Count - 1
                     If boring.MyLayers(i12).LayerIndx = ilayer Then
                         lindx = i12
                         Exit For
                     End If
                 Next
-                If ilayer = -1 Then
-                    ilayer = 1
-                End If
 
                 ' Permeabilities are scaled by 86400, the number of seconds in a day. For example,
                 ' 1e-5 becomes 0.864.
@@ -74,7 +74,7 @@ Partial Friend Class systematicInteractor
                 Me.SoilElements.Add(New FEquadTriangle(i + 1, Me.Nodes(n1).copyme, Me.Nodes(n2).copyme, Me.Nodes(n3).copyme, Me.Nodes(n4).copyme, Me.Nodes(n5).copyme, Me.Nodes(n6).copyme, Cx, Cy, lindx, ndof, gr, Kx, Kz))
 
             Catch ex As Exception
-
+                Throw
             End Try
 
         Next
