@@ -123,9 +123,11 @@ Partial Friend Class systematicInteractor
                 If ds.FE_HardeningSoil_Solution = 0 Then
                     outputfile.WriteLine("ExponentialOpt" & " " & i & " " & Mysoils(id).E * 2 * Sint & " " & Mysoils(id).m & " " & Mysoils(id).Pref & " " & Mysoils(id).rEur * Mysoils(id).E & " " & Mysoils(id).v & " " & Mysoils(id).c * ds.ProjectInfo.ConvC & " " & Mysoils(id).FR & " " & ph & " " & "drained ")
                 Else
+                    ph = Min(Max(10, Mysoils(id).yAngle), Mysoils(id).FR)
                     outputfile.WriteLine("HardeningOpt" & " " & i & " " & Mysoils(id).E & " " & Mysoils(id).rEur * Mysoils(id).E & " " & Mysoils(id).m & " " & Mysoils(id).Pref & " " & Mysoils(id).vur & " " & Mysoils(id).c * ds.ProjectInfo.ConvC & " " & Mysoils(id).FR & " " & ph & " " & "drained ")
                 End If
             Else 'small strain behavior
+                ph = Min(Max(10, Mysoils(id).yAngle), Mysoils(id).FR)
                 outputfile.WriteLine("HardeningSmallOpt" & " " & i & " " & Mysoils(id).E & " " & Mysoils(id).rEur * Mysoils(id).E & " " & Mysoils(id).Go & " " & Mysoils(id).g70 & " " & Mysoils(id).m & " " & Mysoils(id).Pref & " " & Mysoils(id).vur & " " & Mysoils(id).c * ds.ProjectInfo.ConvC & " " & Mysoils(id).FR & " " & ph & " " & "drained ")
             End If
 
