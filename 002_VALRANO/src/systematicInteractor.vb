@@ -396,7 +396,7 @@ Partial Class systematicInteractor
 
                 Next
 
-                FES.addPoint(right, DS.Staging(DS.Staging.Count - 1).S(i).Water.Zexc, DS.Staging(0).S(i).Water.Zexc)
+                FES.addPoint(right, DS.Staging(DS.Staging.Count - 1).S(i).Water.Zexc, DS.Staging(DS.Staging.Count - 1).S(i).Water.Zexc)
             End If
             StageWaterTable.Add(FES)
 
@@ -482,7 +482,7 @@ Partial Class systematicInteractor
         ' g and wid count positions in gravitywalls and walls as stagings are visited in order, so
         ' each one only advances for its own kind of wall.
         For i As Integer = 0 To DS.Staging.Count - 1
-            If DS.Staging(i).MyWall.UseRT_Wall Then
+            If DS.Staging(i).MyWall.UseRT_Wall = True And (DS.Staging(i).RT_Wal.GeneralType = 0 Or DS.Staging(i).RT_Wal.GeneralType = 3) Then
                 Dim deactivate As Boolean = True
                 For stage As Integer = 0 To DS.Nstages
                     If DS.Staging(i).S(stage).AnyWallIsActive = True Then
