@@ -278,14 +278,14 @@ Jump21:
                     If MyWaler.l(i) >= MLU(TT - 1) And MyWaler.l(i + 1) <= MLU(TT) Then
                         ' Loads are given in element-local coordinates with their sign reversed.
                         ' Each segment goes to only one element, because of Exit For.
-                        WaleBeam.elementlist(TT - 1).inputDistributedLoad((MyWaler.l(i) - MLU(TT - 1)), (MyWaler.l(i + 1) - MLU(TT - 1)), -MyWaler.RES(MyN).wi(i), -MyWaler.RES(MyN).wj(i + 1))
+                        WaleBeam.elementlist(TT - 1).inputDistributedLoad((MyWaler.l(i) - MLU(TT - 1)), (MyWaler.l(i + 1) - MLU(TT - 1)), -MyWaler.RES(MyN).wj(i), -MyWaler.RES(MyN).wi(i + 1))
                         Exit For
-                    ElseIf MyWaler.l(i) > MLU(TT - 1) And MyWaler.l(i) * 1.0001 < MLU(TT) And MyWaler.l(i + 1) > MLU(TT) Then
+                    ElseIf MyWaler.l(i) >= MLU(TT - 1) And MyWaler.l(i) * 1.0001 < MLU(TT) And MyWaler.l(i + 1) > MLU(TT) Then
                         Dim ndl As Object
-                        ndl = MyWaler.RES(MyN).wi(i) + (MyWaler.RES(MyN).wj(i + 1) - MyWaler.RES(MyN).wi(i)) * (MLU(TT) - MyWaler.l(i)) / (MyWaler.l(i + 1) - MyWaler.l(i))
-                        WaleBeam.elementlist(TT - 1).inputDistributedLoad((MyWaler.l(i) - MLU(TT - 1)), (MLU(TT) - MLU(TT - 1)), -MyWaler.RES(MyN).wi(i), -ndl)
+                        ndl = MyWaler.RES(MyN).wj(i) + (MyWaler.RES(MyN).wi(i + 1) - MyWaler.RES(MyN).wj(i)) * (MLU(TT) - MyWaler.l(i)) / (MyWaler.l(i + 1) - MyWaler.l(i))
+                        WaleBeam.elementlist(TT - 1).inputDistributedLoad((MyWaler.l(i) - MLU(TT - 1)), (MLU(TT) - MLU(TT - 1)), -MyWaler.RES(MyN).wj(i), -ndl)
                         ' The second piece starts at 0.0001 rather than 0 in local coordinates.
-                        WaleBeam.elementlist(TT).inputDistributedLoad(0.0001, (MyWaler.l(i + 1) - MLU(TT)), -ndl, -MyWaler.RES(MyN).wj(i + 1))
+                        WaleBeam.elementlist(TT).inputDistributedLoad(0.0001, (MyWaler.l(i + 1) - MLU(TT)), -ndl, -MyWaler.RES(MyN).wi(i + 1))
                         Exit For
                     End If
                 Next
