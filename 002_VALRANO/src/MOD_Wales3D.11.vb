@@ -268,17 +268,17 @@ Lo:
                     ' node within that tolerance still count as inside the element. Loads are
                     ' negated to match the model's sign convention.
                     If Math.Round(MyWaler.l(i), 5) >= Math.Round(HB(jjA - 1), 5) And Math.Round(MyWaler.l(i + 1), 5) <= Math.Round(HB(jjA), 5) Then
-                        FE_MODEL.elementlist(jjA - 1).inputDistributedLoad(MyWaler.l(i) - HB(jjA - 1), MyWaler.l(i + 1) - HB(jjA - 1), -RES_MyN.wi(i), -RES_MyN.wj(i + 1))
+                        FE_MODEL.elementlist(jjA - 1).inputDistributedLoad(MyWaler.l(i) - HB(jjA - 1), MyWaler.l(i + 1) - HB(jjA - 1), -RES_MyN.wj(i), -RES_MyN.wi(i + 1))
                         Exit For
                     ElseIf Math.Round(MyWaler.l(i), 5) >= Math.Round(HB(jjA - 1), 5) And Math.Round(MyWaler.l(i), 5) < Math.Round(HB(jjA), 5) And Math.Round(MyWaler.l(i + 1), 5) > Math.Round(HB(jjA), 5) Then
                         ' The trapezoidal load is split where the station interval crosses an
                         ' element end, and the load there is found by linear interpolation.
-                        ' For example, wi = 10 and wj = 20 over 3 to 5 with a boundary at 4
+                        ' For example, wj(i) = 10 and wi(i + 1) = 20 over 3 to 5 with a boundary at 4
                         ' gives 15.
-                        PYFF = RES_MyN.wi(i) + (RES_MyN.wj(i + 1) - RES_MyN.wi(i)) * (HB(jjA) - MyWaler.l(i)) / (MyWaler.l(i + 1) - MyWaler.l(i))
-                        FE_MODEL.elementlist(jjA - 1).inputDistributedLoad(MyWaler.l(i) - HB(jjA - 1), HB(jjA) - HB(jjA - 1), -RES_MyN.wi(i), -PYFF)
+                        PYFF = RES_MyN.wj(i) + (RES_MyN.wi(i + 1) - RES_MyN.wj(i)) * (HB(jjA) - MyWaler.l(i)) / (MyWaler.l(i + 1) - MyWaler.l(i))
+                        FE_MODEL.elementlist(jjA - 1).inputDistributedLoad(MyWaler.l(i) - HB(jjA - 1), HB(jjA) - HB(jjA - 1), -RES_MyN.wj(i), -PYFF)
                         Try
-                            FE_MODEL.elementlist(jjA).inputDistributedLoad(0, MyWaler.l(i + 1) - HB(jjA), -PYFF, -RES_MyN.wj(i + 1))
+                            FE_MODEL.elementlist(jjA).inputDistributedLoad(0, MyWaler.l(i + 1) - HB(jjA), -PYFF, -RES_MyN.wi(i + 1))
                         Catch ex As Exception
                         End Try
                         Exit For
