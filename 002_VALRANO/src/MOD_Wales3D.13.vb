@@ -319,7 +319,7 @@ Partial Module MOD_Wales3D
                     Next i
                 Else
                     For i As Integer = m - 1 To 0 Step -1
-                        tempF = -0.5 * (MyWaler.RES(MyN).wj(i + 1) + MyWaler.RES(MyN).wi(i)) * (MyWaler.l(i + 1) - MyWaler.l(i))
+                        tempF = -0.5 * (MyWaler.RES(MyN).wj(i) + MyWaler.RES(MyN).wi(i + 1)) * (MyWaler.l(i + 1) - MyWaler.l(i))
                         tempF = tempF * Tan(deltaInterface * PI / 180)
                         AdjustAxial(MyN, 0, i, tempF)
                     Next i
@@ -335,7 +335,7 @@ Partial Module MOD_Wales3D
                     Next i
                 Else
                     For i As Integer = m - 1 To 0 Step -1
-                        tempF = -AddMultiplier * 0.5 * (MyWaler.RES(MyN).wj(i + 1) + MyWaler.RES(MyN).wi(i)) * (MyWaler.l(i + 1) - MyWaler.l(i))
+                        tempF = -AddMultiplier * 0.5 * (MyWaler.RES(MyN).wj(i) + MyWaler.RES(MyN).wi(i + 1)) * (MyWaler.l(i + 1) - MyWaler.l(i))
                         tempF = tempF * Tan(deltaInterface * PI / 180)
                         AdjustAxial(MyN, 0, i, tempF)
                     Next i
