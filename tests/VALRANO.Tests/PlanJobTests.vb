@@ -424,4 +424,19 @@ Public Class PlanJobTests
         Assert.Equal(1.3, T.Return_STR_SafetyFactor(n + 1, DS, MOD_SteelCodes.SteelCodes(MOD_SteelCodes.SteelCodesListSelectable.AISC_360_16)))
     End Sub
 
+    ' Job: a second strut added between the same two walers at the same place, 7 m along each, as the
+    ' first one: both sit on one support point of each waler and share its reaction, 24.71 q (see above).
+    <Fact>
+    Public Sub TwoStrutsAtOnePointOfTheirWalersShareItsReaction()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        AddStrutBetweenTwoWalers(P3)
+        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = 7}
+        T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+        AnalyzeSectionsAndFrame(P3)
+        Dim SP As MOD_Supports.Support = P3.DesignSections(0).Supports(0)
+        Dim q As Double = SP.Fx(3) * Math.Cos(SP.Angle * Math.PI / 180) / SP.S
+        Assert.All(P3.Struts3D, Sub(S) Assert.Equal(24.71 * q / 2, S.MySupport.FxST(3), 0.01 * 24.71 * q))
+    End Sub
+
 End Class
