@@ -374,4 +374,32 @@ Public Class DeepCalculatorTests
         Assert.Equal(5.0, R.QpresI(i, 1), 0.1)
     End Sub
 
+    ' Job: a strip surcharge on the right side in the analysis with the one-way distribution
+    ' (approach 2, Ka x qV; Surcharge_ApplySVE_toQ). 10 kPa on the ground (100) right of the wall,
+    ' dug 4 m on the left, sand (phi 30) on looser sand (phi 20) from El. 89.8: at that node the
+    ' upper end takes Ka(30) x 10 and the lower end Ka(20) x 10 = tan^2(35) x 10 = 4.903 kPa.
+    <Fact>
+    Public Sub RightStripSurchargeTakesTheLowerSoilsKaBelowALayerBoundary()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 30, .C = 0, .gt = 19, .gd = 19})
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Loose sand", .FR = 20, .Gt = 19, .Gd = 19}
+        P3.Borings(1).MyLayers.Add(New MOD_BoringClass.SoilLayer With {.EL = 89.8, .LayerIndx = 2})
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate left 4"), P3.DesignSections, 0, 1, False)
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(DS.Surcharges, 2.0, 100.0, 60.0, 100.0, 10.0, 0.0, DS, 1)
+        DS.OptUseDistributionSurchargeApproachLEM = 2
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 89.8) < 0.001)
+        Assert.Equal(-10 / 3, R.QpresI(i, 1), 3)
+        Assert.Equal(-10 * Math.Tan(35 * Math.PI / 180) ^ 2, R.QpresJ(i, 1), 3)
+    End Sub
+
 End Class
