@@ -842,6 +842,7 @@ ExitLine:
                     s += sTEMP
                 Next I
             Catch Ex As Exception
+                Throw
             End Try
         End If
         ' The reader skips this line without checking its text.
@@ -892,6 +893,7 @@ ExitLine:
                 U(I).FromString(n, e, MyVER, DIVS)
             Next I
         Catch Ex As Exception
+            Throw
         End Try
 LineA:
         'end point load
