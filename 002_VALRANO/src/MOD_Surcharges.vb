@@ -72,13 +72,12 @@ Partial Module MOD_Surcharges
 
         If NumItems >= 0 Then
             Try
-                ' If any item throws, the remaining items are left as placeholders and no error is
-                ' raised.
+                ' If any item throws, the rest are not read and the error is passed on.
                 For i = 0 To NumItems
                     Call U(i).FromString(n, e, MyVER, DIVS)
                 Next i
             Catch ex As Exception
-
+                Throw
             End Try
         End If
         ' This consumes the footer line written by UniformAreaSurcharges_ToString.
