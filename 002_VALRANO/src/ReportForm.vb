@@ -54,6 +54,9 @@ Public Class ReportForm
             Next j
 
             REP(i) = MyReports(i)
+            REP(i).Sections = MyReports(i).Sections.Clone()
+            REP(i).graph = MyReports(i).graph.Clone()
+            REP(i).printGraph = MyReports(i).printGraph.Clone()
 
             REP(i).PrintSlopeDetail = MyReports(i).PrintSlopeDetail
         Next i
@@ -365,6 +368,7 @@ Public Class ReportForm
         Dim i As Integer
         Dim a As String
         i = LST_Sections.SelectedIndex
+        If i < 0 Then Exit Sub
         a = LST_Sections.SelectedItem
         Dim ua As Integer = REP(0).Sections.GetUpperBound(0)
         ua = ua + 1
@@ -437,9 +441,9 @@ Public Class ReportForm
         tind = LST_PrintSections.SelectedIndex
         nmax = REP(0).Sections.GetUpperBound(0)
 
-        ' With no selection tind is -1, so the test passes. The same swap as BTN_Up keeps the list
+        ' With no selection tind is -1 and nothing is moved. The same swap as BTN_Up keeps the list
         ' and Sections aligned.
-        If tind < nmax Then
+        If tind >= 0 AndAlso tind < nmax Then
             a = LST_PrintSections.Items(tind + 1)
             LST_PrintSections.Items(tind + 1) = LST_PrintSections.Items(tind)
             LST_PrintSections.Items(tind) = a
