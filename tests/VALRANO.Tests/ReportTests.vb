@@ -128,4 +128,31 @@ Public Class ReportTests
         Return P3.DesignSections(0)
     End Function
 
+    ' Job: Report... with the default options. Down and Add with nothing selected do nothing; the
+    ' first section moved down and the graph's printing turned off, then Cancel, leave the
+    ' project's options as they were.
+    <Fact>
+    Public Sub ReportOptionsCancelLeavesTheProjectsOptions()
+        Dim P3 = TestProjects.SandProject()
+        Dim R As MODgraphs.PrintReport = ModMain.MyReports(0)
+        Dim Sections = R.Sections.ToArray
+        Try
+            FormTests.OnDialog(Of ReportForm)(Sub(F)
+                                                  F.BTN_Down.PerformClick()
+                                                  F.BTN_ADD.PerformClick()
+                                                  F.LST_PrintSections.SelectedIndex = 0
+                                                  F.BTN_Down.PerformClick()
+                                                  F.CHK_PrintGraph.Checked = False
+                                                  F.BTNcancel.PerformClick()
+                                              End Sub, Sub()
+                                                           Dim F As New ReportForm(0)
+                                                       End Sub)
+            Assert.Equal(Sections, ModMain.MyReports(0).Sections)
+            Assert.True(ModMain.MyReports(0).printGraph(0))
+        Finally
+            ModMain.MyReports(0).Sections = Sections
+            ModMain.MyReports(0).printGraph(0) = True
+        End Try
+    End Sub
+
 End Class
