@@ -213,4 +213,18 @@ Public Class SectionCommandTests
         Assert.Equal({1, iNew, 1}, Enumerable.Range(1, B.Nlayers).Select(Function(i) B.MyLayers(i).LayerIndx).ToArray)
     End Sub
 
+    ' Job: backfill between two walls (Calculate > Text command). The ground between them rises by
+    ' the amount said, but at the second wall it stops at that wall's top.
+    <Fact>
+    Public Sub BackfillBetweenTwoWallsStopsAtTheSecondWallsTop()
+        Dim P3 = TestProjects.SandProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Command(P3, "add right wall")
+        Assert.True(DS.UseRightWall)
+        Dim Top As Double = DS.Staging(1).MyWall.Top, G As Double = DS.Staging(0).S(0).SurfaceR(0).Y
+        Command(P3, "backfill centre 2")
+        Assert.Equal(G + 2, DS.Staging(0).S(0).SurfaceR(0).Y, 6)
+        Assert.Equal(Math.Min(G + 2, Top), DS.Staging(1).S(0).SurfaceL.Last.Y, 6)
+    End Sub
+
 End Class
