@@ -216,6 +216,7 @@ Partial Class systematicInteractor
         Dim proc = System.Diagnostics.Process.Start(runProcess)
         proc.WaitForExit()
         Dim exitCode As Integer = proc.ExitCode
+        proc.Dispose()
         If exitCode = 255 Then exitCode = -1 ' -1 reads back as 255 where exit codes are one byte
         ' An exit code of -1 means every stage converged. Any other code is read as the 1-based
         ' number of the stage that failed. For example, exit code 3 marks stages 0 and 1 as
@@ -341,13 +342,13 @@ Partial Class systematicInteractor
             If DS.Staging(0).S(s).PerformStrengthReductionAnalysis And DS.Stages(s).FEM_IsCalculated Then
                 Dim reducedstrengthfile As String
                 reducedstrengthfile = url & "/OUTfs" & s + 1 & ".txt"
-                Dim disps As New StreamReader(reducedstrengthfile)
+                Using disps As New StreamReader(reducedstrengthfile)
                 Dim line As String
                 Dim temp() As String
                 line = disps.ReadLine
                 temp = line.Split(New String() {" ", vbTab}, StringSplitOptions.RemoveEmptyEntries)
                 DS.Staging(0).S(s).FS_FEM_C_PHI = temp(0)
-                disps.Close()
+                End Using
             End If
         Next
 
