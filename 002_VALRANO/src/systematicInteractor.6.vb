@@ -129,7 +129,7 @@ Partial Friend Class systematicInteractor
                 If StageWaterTable(stg).isaboveOrOnSurface(walls(i).ContactRight(j).x, walls(i).ContactRight(j).y, 1) Then
                     outputfile.WriteLine("ImposedHead " & walls(i).ContactRight(j).id & " " & walls(i).ContactRight(j).y)
                 Else
-                    If StageSurfaces(stg).isabove(walls(i).ContactRight(j).x, StageWaterTable(stg).getY(walls(i).ContactRight(j).x), 1) Then
+                    If StageSurfaces(stg).isabove(walls(i).ContactRight(j).x, StageWaterTable(stg).getY(walls(i).ContactRight(j).x, 1), 1) Then
                         If StageSurfaces(stg).isonSurface(walls(i).ContactRight(j).x, walls(i).ContactRight(j).y, 1) Then
                             outputfile.WriteLine("ImposedHead " & walls(i).ContactRight(j).id & " " & StageWaterTable(stg).getY(walls(i).ContactRight(j).x, 1))
                         End If
