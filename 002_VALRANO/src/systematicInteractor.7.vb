@@ -128,14 +128,14 @@ Partial Friend Class systematicInteractor
         Next
     End Sub
     ''' <summary>
-    ''' Counts stages before wid into gwid (RT walls) or fewid (others), and sets the counter of the
-    ''' other kind to -1. Counts add to the values passed in. Example: stages RT, FE, RT with wid =
+    ''' Counts stages before wid into gwid (RT walls of general type 0 or 3, which are meshed as
+    ''' gravity walls) or fewid (others), and sets the counter of the other kind to -1. Counts add to the values passed in. Example: stages RT, FE, RT with wid =
     ''' 2 and zeros in gives gwid = 1 and fewid = -1. If wid is out of range, neither is set to -1.
     ''' </summary>
     Sub getGwallid(ByRef wid As Integer, ByRef gwid As Integer, ByRef fewid As Integer, ByRef DS As MOD_DesignSectionClass.DesignSection)
         Dim I As Integer
         For I = 0 To DS.Staging.Count - 1
-            If DS.Staging(I).MyWall.UseRT_Wall = True Then
+            If DS.Staging(I).MyWall.UseRT_Wall = True And (DS.Staging(I).RT_Wal.GeneralType = 0 Or DS.Staging(I).RT_Wal.GeneralType = 3) Then
                 If wid = I Then
                     fewid = -1
                     Exit For
