@@ -167,7 +167,7 @@ Partial Class systematicInteractor
         ' iw and igw count Staging entries of each kind in order, so walls and gravitywalls must
         ' follow that same order.
         For j = 0 To DS.Staging.Count - 1
-            If DS.Staging(j).MyWall.UseRT_Wall = True Then
+            If DS.Staging(j).MyWall.UseRT_Wall = True And (DS.Staging(j).RT_Wal.GeneralType = 0 Or DS.Staging(j).RT_Wal.GeneralType = 3) Then
                 ' Not binds looser than =, so this is true when AnyWallIsActive is True. This code
                 ' only switches walls on. A wall that is not active in stg keeps its earlier flag.
                 If Not DS.Staging(j).S(stg).AnyWallIsActive = False Then
