@@ -408,15 +408,15 @@ jump0:
             Try
 
                 'individuazione noidi nodi variabili
-                j = NVAR.GetUpperBound(0)     'suppongo sempre che sia coinciodente con le dimensioni di iOriginal
+                j = NVAR.GetUpperBound(0)     'suppongo sempre che sia coinciodente con le dimensioni di iOriginalV
                 ' The counter restarts at -1 and A is resized from it below, so positions queued
                 ' in the NFIX pass are not applied to NVAR.
                 jNNmax = -1
                 For i = 0 To j
                     Try
-                        jOriginalMax = iOriginal.GetUpperBound(0)
+                        jOriginalMax = iOriginalV.GetUpperBound(0)
                         For k = 0 To jOriginalMax
-                            If iOriginal(k) = NVAR(i) Then
+                            If iOriginalV(k) = NVAR(i) Then
                                 NVAR(i) = k
                                 GoTo jump1
                             End If
