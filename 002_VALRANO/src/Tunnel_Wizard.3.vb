@@ -167,7 +167,7 @@ Partial Public Class Tunnel_Wizard
         Dim ki As Double = CDbl(TXT_SEM_HS_Ki.Text)
         Dim rbl As Double = CDbl(TXT_SEM_Lrb.Text)
         Dim fi As Double = 0
-        If ki <> 0 Then
+        If ki > 0 Then
             ' fi is the rise of an arc of curvature ki over the chord B. With ki = 0.2 and B = 8
             ' it is 5 - sqrt(25 - 16) = 2. When ki * B / 2 exceeds 1 the root is of a negative
             ' number and fi becomes NaN.
@@ -317,7 +317,7 @@ Partial Public Class Tunnel_Wizard
         Dim hb As Double = CDbl(TXT_SEM_HS_Hb.Text)
         Dim b As Double = CDbl(TXT_SEM_HS_W.Text)
         Dim fi As Double = 0
-        If ki <> 0 Then
+        If ki > 0 Then
             fi = (1 / ki - Math.Sqrt((1 / Math.Pow(ki, 2)) - Math.Pow(b / 2, 2)))
         End If
         ' This matches the height formula in addAllRockbolts, and both must change together or
