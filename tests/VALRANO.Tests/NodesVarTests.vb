@@ -44,4 +44,22 @@ Public Class NodesVarTests
         Assert.Equal({Names(0), Names(3)}, P3.NODES_VAR.Select(Function(N) N.Name).ToArray())
     End Sub
 
+    ' Job: the same two rows deleted with a surface over the variable nodes NV0 to NV3: the surface
+    ' keeps the nodes that stay, NV0 and NV3, numbered 0 and 1 as they now stand.
+    <Fact>
+    Public Sub RowsDeletedRenumberTheSurfaceVariableNodes()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        P3.Surfaces3D(0).NVAR = {0, 1, 2, 3}
+        FormTests.OnDialog(Of FRM_NodesVAR)(Sub(D)
+                                                D.DGR.CurrentCell = D.DGR.Item(0, 0)
+                                                D.DGR.Rows.RemoveAt(2)
+                                                D.DGR.Rows.RemoveAt(1)
+                                                D.BTNOk.PerformClick()
+                                            End Sub, Sub()
+                                                         Dim F As New FRM_NodesVAR()
+                                                     End Sub)
+        Assert.Equal({0, 1}, P3.Surfaces3D(0).NVAR)
+    End Sub
+
 End Class
