@@ -270,4 +270,18 @@ Public Class TunnelTests
         Assert.Equal(0.784, PT.Single(Function(q) q.X = 60).Y, 2)
     End Sub
 
+    ' Job: the same wizard as the plan's tunnel command opens it (it hands back the tunnel), for
+    ' directional drilling with its defaults: it hands back the final hole, of the pipe's radius.
+    <Fact>
+    Public Sub TunnelWizardHandsBackTheFinalHoleOfADrilling()
+        Dim P3 = TestProjects.SandProject()
+        P3.Linings.Add(New reinforcedConcreteLining("Lining 1"))
+        Dim W As New Tunnel_Wizard(P3.DesignSections(0), True)
+        W.CBX_tunnelType.SelectedIndex = 2
+        W.addTunnels()
+        W.Dispose()
+        Dim T As TunnelInstance = W.tunnelinstanceref
+        Assert.Equal(CDbl(W.TXT_HDD_pipeRadius.Text), P3.TunnelSections.Single(Function(q) q.Tag = T.SectionTag).r)
+    End Sub
+
 End Class
