@@ -186,4 +186,15 @@ Public Class AnalysisChecksTests
         Assert.Equal(FS(0), FS(1), 6)
     End Sub
 
+    ' Job: the lateral-buckling moment of the timber check for a deep strut (sawn 10 x 30 cm over
+    ' 2 m, Fb 10 MPa, E 10000 MPa): the bending strength reduced by CL, so at most the section's
+    ' moment Fb S.
+    <Fact>
+    Public Sub TimberBucklingMomentIsAtMostTheSectionMoment()
+        Dim I As New MODprojectInfo.ProjectInformation
+        ModMain.ResetProjectInfo(I, 2)
+        Dim T As New MOD_TimberDesign.TimberPileSTRdesign, S As Double = 10 * 30 ^ 2 / 6
+        Assert.InRange(T.AASHTO_MnB_Rect(S, 10, 30, 10, 2, 10000, I), 0.9 * T.Mn_Section(S, 10, I), T.Mn_Section(S, 10, I))
+    End Sub
+
 End Class
