@@ -42,10 +42,10 @@ Partial Module MOD_Struts3D
         ''' <remarks></remarks>
         Private Function IsUnique(ByRef W As List(Of Strut3DD), ByRef MyIndx As Integer) As Boolean
             IsUnique = True
-            ' Only SP_Index is compared; the section type is ignored.
+            ' SP_Index and the section type are compared, as each type has its own section list.
             For i As Integer = 0 To W.Count - 1
                 If i <> MyIndx Then
-                    If W.Item(i).SP_Index = SP_Index Then
+                    If W.Item(i).SP_Index = SP_Index And W.Item(i).StrutSectionType = StrutSectionType Then
                         IsUnique = False
                         Exit For
                     End If
