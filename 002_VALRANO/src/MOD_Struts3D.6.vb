@@ -1048,7 +1048,7 @@ Partial Module MOD_Struts3D
 ' split.
 LOOP_0_10:
             For i = 0 To i_N
-                MAP(i) = W(i).IsUnique(W, i)
+                MAP(i) = W(i).StrutSectionType <> 0 OrElse W(i).IsUnique(W, i)
                 If MAP(i) = False Then
                     ExlodeSameStrutList(i, W, WS)
                     GoTo LOOP_0_10
