@@ -439,4 +439,19 @@ Public Class PlanJobTests
         Assert.All(P3.Struts3D, Sub(S) Assert.Equal(24.71 * q / 2, S.MySupport.FxST(3), 0.01 * 24.71 * q))
     End Sub
 
+    ' Job: Report... with the 3D struts section, on the plan of two walers and a strut where the second
+    ' waler is of a timber section: the report's input table of the wale segments (as MOD_Reports
+    ' builds it) names that section.
+    <Fact>
+    Public Sub ReportNamesTheTimberSectionOfATimberWaler()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        AddStrutBetweenTwoWalers(P3)
+        P3.TimberWalerSections.Add(New MOD_TimberSections.TimberSection With {.Name = "T 8x10"})
+        P3.WaleSegments(1).WalerSectionType = 2
+        Dim T(,) As String = Nothing
+        P3.WaleSegments(0).GenerateInputTable(T, P3.WaleSegments, P3)
+        Assert.Equal("T 8x10", T(2, 3))
+    End Sub
+
 End Class
