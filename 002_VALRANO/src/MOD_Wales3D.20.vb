@@ -210,10 +210,10 @@ Partial Module MOD_Wales3D
         Function IntegrateWalerLineLoad(ByRef i1 As Integer, ByRef i2 As Integer, ByRef MyN As Integer) As Double
             Dim RET As Double
 
-            ' Trapezoid rule on wj only. Stations at 0 and 0.5 with wj 10 and 14 give 0.5 × 24 ×
-            ' 0.5 = 6. When i1 equals i2 the result is 0.
+            ' Trapezoid rule from wj(i), right of station i, to wi(i + 1), left of the next. Stations at 0
+            ' and 0.5 with 10 and 14 give 0.5 × 24 × 0.5 = 6. When i1 equals i2 the result is 0.
             For i = i1 To i2 - 1
-                RET += 0.5 * (MyWaler.RES(MyN).wj(i) + MyWaler.RES(MyN).wj(i + 1)) * (MyWaler.l(i + 1) - MyWaler.l(i))
+                RET += 0.5 * (MyWaler.RES(MyN).wj(i) + MyWaler.RES(MyN).wi(i + 1)) * (MyWaler.l(i + 1) - MyWaler.l(i))
 
             Next
 
