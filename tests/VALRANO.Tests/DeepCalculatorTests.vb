@@ -402,4 +402,21 @@ Public Class DeepCalculatorTests
         Assert.Equal(-10 * Math.Tan(35 * Math.PI / 180) ^ 2, R.QpresJ(i, 1), 3)
     End Sub
 
+    ' Job: the required sheet pile of the analysis (Redesign_Wall_SheetPile). The cantilever dug
+    ' 4 m picks PZ 22 for the default custom sheet; the required wall's equivalent beam is that
+    ' of PZ 22 over the wall spacing (Ixx = sheet Ixx x S, depth h), not the custom sheet's.
+    <Fact>
+    Public Sub RequiredSheetPileWallCarriesTheBeamOfTheChosenSheet()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 1, False)
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim Req As MOD_Walls.Wall = DS.ReqWall(0)
+        Assert.Equal("PZ 22", Req.Sheet.Designation)
+        Assert.Equal(Req.Sheet.Ixx * Req.S, Req.Beam.Ixx, 6)
+        Assert.Equal(Req.Sheet.h, Req.Beam.D, 6)
+    End Sub
+
 End Class
