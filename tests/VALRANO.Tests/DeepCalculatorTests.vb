@@ -419,4 +419,26 @@ Public Class DeepCalculatorTests
         Assert.Equal(Req.Sheet.h, Req.Beam.D, 6)
     End Sub
 
+    ' Job: the report of the WMATA apparent pressures (Drive_PressureMethod 11,
+    ' SetApparentPressuresBase) for the wizard's section with two tiebacks dug to 88: the last
+    ' stage's report gives the excavation height 12 from El. 100 to 88 and the vertical stresses of
+    ' the driving (left) side at El. 88, not 0 and the stresses at the wall top.
+    <Fact>
+    Public Sub WmataReportGivesTheExcavationHeightAndStressesAtExcavationLevel()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0), N As Integer = DS.GetNumberOfStages()
+        For k As Integer = 0 To N
+            DS.Staging(0).S(k).Drive_PressureMethod = 11
+        Next
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres, Rows As String = String.Join("", DS.Staging(0).S(N).MyXML.MyRow)
+        Assert.Contains("Excavation height H= 12, Surface ELtop: = 100, Excavation ELexc: 88", Rows)
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 88.0) < 0.001)
+        For Each Sv In {R.SvTL(i, N), R.SvL(i, N)}
+            Assert.True(Sv > 100.0)
+            Assert.Contains(" = " & Math.Round(Sv, 3) & "kPa at excavation level.", Rows)
+        Next
+    End Sub
+
 End Class
