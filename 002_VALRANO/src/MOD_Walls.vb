@@ -862,7 +862,7 @@ jmp1:
             Ca += MyW.EI(k, n)
         Next k
 
-        Ca /= (MyW.Nd + 1)
+        Ca /= (nFin - nSt + 1)
 
         For k = nSt To nFin
             MyW.EI(k, n) = Ca
