@@ -688,9 +688,9 @@ NEXT_UP_RT:
                         If R.RL(L1).xp Is Nothing Then Continue For
                         If R.RL(L1).IsAtBot Is Nothing Then Continue For
 
-                        ' Only lines that are neither at the bottom nor keys, for stage MyN,
-                        ' receive footing pressure.
-                        If Not (R.RL(L1).IsAtBot(MyN)) And Not R.RL(L1).IsKey(MyN) Then
+                        ' Only lines that are neither at the bottom nor keys receive footing
+                        ' pressure.
+                        If Not (R.RL(L1).IsAtBot(0)) And Not R.RL(L1).IsKey(0) Then
 
 
                             i2 = R.RL(L1).xp.GetUpperBound(0)
@@ -745,7 +745,7 @@ NEXT_UP_RT:
                         End If
 NEXT_RL_f:
 
-                        If Not (R.RL(L1).IsAtBot(MyN)) And Not R.RL(L1).IsKey(MyN) Then
+                        If Not (R.RL(L1).IsAtBot(0)) And Not R.RL(L1).IsKey(0) Then
                             'Sx
                             i2 = R.RL(L1).xp.GetUpperBound(0)
                             ' Lines with equal first and last yp are horizontal and get no lateral
