@@ -98,8 +98,8 @@ Partial Module MOD_RT_WALL
                     '************************************************************************************
                     ' SOIL PRESSURES
                     '************************************************************************************
-                    If R.RL(s).IsAtBot(MyN) = False And _
-                        R.RL(s).IsKey(MyN) = False Then
+                    If R.RL(s).IsAtBot(0) = False And _
+                        R.RL(s).IsKey(0) = False Then
 
                         If Not R.RL(s).xp Is Nothing Then
                             z = R.RL(s).xp.GetUpperBound(0)
