@@ -555,7 +555,8 @@ SC2:                    'Reset Support arrays if required.
                             End If
 
                         Catch ex As Exception
-
+                            ' the warnings table could not be loaded: the user is told, as no warning can be raised
+                            Update_TXTbox(TXT_Msg, "Standard warnings not loaded: " & ex.Message & vbCrLf)
                         End Try
 
                         Call MOD_SoilReinforcement.SoilrEINF_SetElementsAll(DS, TheCode, MultiCodeCounter)
