@@ -227,4 +227,21 @@ Public Class GravityWallTests
         Next
     End Sub
 
+    ' Job: two line loads of 10 kN/m each at the middle of the top of the gravity block of TestProjects, on
+    ' its one top segment, from the first stage: that segment carries both, 20 kN/m in every stage
+    ' (the second load took the first one's place: 10).
+    <Fact>
+    Public Sub TwoLineLoadsOnOneTopSegmentAreBothCarried()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0), W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        Dim Xm As Double = Enumerable.Range(0, R.x.Length).Where(Function(i) R.y(i) = W.Top).Average(Function(i) R.x(i))
+        DS.AddNewWallLineLoad(Xm, W.Top, 10.0, 0, 0)
+        DS.AddNewWallLineLoad(Xm, W.Top, 10.0, 0, 0)
+        Analyze(P3)
+        For n As Integer = 0 To DS.GetNumberOfStages()
+            Assert.Equal(20.0, R.RL.Where(Function(L) L.QLy IsNot Nothing).Sum(Function(L) Enumerable.Range(0, L.np + 1).Sum(Function(i) L.QLy(i, n))), 6)
+        Next
+    End Sub
+
 End Class
