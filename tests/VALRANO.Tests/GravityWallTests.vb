@@ -244,4 +244,23 @@ Public Class GravityWallTests
         Next
     End Sub
 
+    ' Job: the wizard's "Caisson walls" (tile 14), height 10, sized by Yes, with Sainflou wave pressures in the
+    ' wave stage (2) and the wave length taken from the local period (Tloc), here equal to the peak period:
+    ' the base pressure under the wall is that of the wave length from the peak period (it had no period:
+    ' wave length 0 and no number).
+    <Fact>
+    Public Sub WaveLengthFromTheLocalPeriodGivesTheWavePressures()
+        Dim uR(1) As Double
+        For k As Integer = 0 To 1
+            Dim P3 = WizardWall(14, True, "10")
+            Dim S = P3.DesignSections(0).Staging(0), WS = S.S(2).WaveSettings
+            WS.DesignMethod = 1 : WS.Tloc = WS.Tp
+            WS.WaveLengthMethod = If(k = 0, MOD_WavePressures.WaveAnalysisSettings.WaveLengthMethod_Tpeak, MOD_WavePressures.WaveAnalysisSettings.WaveLengthMethod_Tloc)
+            Analyze(P3)
+            uR(k) = S.Wres.pu_wave_baseR(2)
+        Next
+        Assert.True(uR(0) < -1)
+        Assert.Equal(uR(0), uR(1), 6)
+    End Sub
+
 End Class
