@@ -508,21 +508,22 @@ Partial Module MOD_Walls
                 End If
 
                 'Checek also for FRP min moments
-                If Abs(MyW.M(j, MyN)) > Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), MyW.MultL(j, MyN) / FS) Then
-                    ' The limit is the smaller of the GFRP cracking moment and MultL/FS, and it
-                    ' applies only when |M| exceeds it. Example: M=120, Mcrack=100 and
-                    ' MultL/FS=150 give bb=1.2. A NaN result from 0/0 is replaced by 100.
+                If Abs(MyW.M(j, MyN)) > Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), If(ConcreteSections(MyW.SlabIndex(j)).UseUserRebars, Mrebu1, Mrebx1) / FS) Then
+                    ' The limit is the smaller of the GFRP cracking moment and this node's
+                    ' capacity over FS (the MultL stored below), and it applies only when |M|
+                    ' exceeds it. Example: M=120, Mcrack=100 and capacity/FS=150 give bb=1.2.
+                    ' A NaN result from 0/0 is replaced by 100.
                     ' StressCheckM takes bb outright, while StressCheck keeps the maximum.
-                    Dim bb As Double = Abs(MyW.M(j, MyN)) / Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), MyW.MultL(j, MyN) / FS)
+                    Dim bb As Double = Abs(MyW.M(j, MyN)) / Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), If(ConcreteSections(MyW.SlabIndex(j)).UseUserRebars, Mrebu1, Mrebx1) / FS)
                     If Double.IsNaN(bb) = True Then bb = 100
                     MyW.StressCheck(j, MyN) = Max(MyW.StressCheck(j, MyN), bb)
                     MyW.StressCheckM(j, MyN) = bb
                 End If
                 'Checek also for FRP min moments
-                If Abs(MyW.M(j, MyN)) > Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), MyW.MultR(j, MyN) / FS) Then
+                If Abs(MyW.M(j, MyN)) > Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), Mrebx1 / FS) Then
                     ' This is the same check against the right side, and it can overwrite the
                     ' StressCheckM set by the left-side check.
-                    Dim bb As Double = Abs(MyW.M(j, MyN)) / Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), MyW.MultR(j, MyN) / FS)
+                    Dim bb As Double = Abs(MyW.M(j, MyN)) / Min(MyGFRP_Mcrack(MyW.SlabIndex(j)), Mrebx1 / FS)
                     If Double.IsNaN(bb) = True Then bb = 100
                     MyW.StressCheck(j, MyN) = Max(MyW.StressCheck(j, MyN), bb)
                     MyW.StressCheckM(j, MyN) = bb
@@ -531,8 +532,6 @@ Partial Module MOD_Walls
 
                 'Allow cracked section with main rebars in the tension side only
                 If ConcreteSections(MyW.SlabIndex(j)).UseUserRebars = True Then
-                    ' These are written only after the FRP checks above, which therefore use MultL
-                    ' and MultR as they stood before this node was processed.
                     MyW.MultR(j, MyN) = Mrebx1 / MyFS
                     MyW.MultL(j, MyN) = Mrebu1 / MyFS
                 Else
