@@ -141,4 +141,19 @@ Public Class XmlTests
         Assert.Equal({False, True, True}, S2.Mult_CodesIsIncluded)
     End Sub
 
+    ' Job: File > Merge design sections from project, where the wall section that is the same as
+    ' the merged project's is this project's second one: the merged section uses it and no copy of
+    ' it is added.
+    <Fact>
+    Public Sub MergedSectionSharesTheSameWallSectionAtALaterIndex()
+        Dim P = TestProjects.SandProject()
+        MOD_Wales.SetDefaultWales(P.WaleSections, P)
+        Dim P3 = TestProjects.SandProject()
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        P3.WallSections = {New MOD_Walls.Wall With {.Name = "Other wall"}, P3.WallSections(0)}
+        P3.MergeOtherProject2D(P)
+        Assert.Equal(2, P3.WallSections.Length)
+        Assert.Equal(1, P3.DesignSections(1).Staging(0).MyWall.MyWallIndex)
+    End Sub
+
 End Class
