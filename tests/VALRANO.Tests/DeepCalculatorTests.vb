@@ -441,4 +441,26 @@ Public Class DeepCalculatorTests
         Next
     End Sub
 
+    ' Job: the CALTRANS cantilever deflection method of an anchored wall
+    ' (MOD_Walls.CALTRANS_AdjustAnchWallDisplacements) where the required toe, 8 below the dig at
+    ' El. 95, lies below the wall bottom at 90. The deflections (k^2 at node k, El. 100 - k) are
+    ' realigned to zero at the anchor node 2 and the fixity node 9 (El. 91, half the toe up), so
+    ' node k keeps (k - 2)(k - 9); none is wiped as if it lay below the toe.
+    <Fact>
+    Public Sub AnchoredWallDeflectionsAreKeptWhenTheToeIsBelowTheWall()
+        Dim R As New MOD_WallTemplate.WallResults
+        R.EL = Enumerable.Range(0, 11).Select(Function(k) 100.0 - k).ToArray()
+        R.iExc = {5}
+        ReDim R.dx(10, 0)
+        For k As Integer = 0 To 10
+            R.dx(k, 0) = k * k
+        Next
+        Dim ST As New MOD_StageClass.Stage With {.ReqToe = 8}
+        ST.CALTRANS_Settings.DoFixDepthPercent = 50
+        MOD_Walls.CALTRANS_AdjustAnchWallDisplacements(ST, R, 1, 2, 0)
+        For k As Integer = 0 To 10
+            Assert.Equal((k - 2) * (k - 9), R.dx(k, 0), 9)
+        Next
+    End Sub
+
 End Class
