@@ -463,4 +463,19 @@ Public Class DeepCalculatorTests
         Next
     End Sub
 
+    ' Job: the redesign of a timber sheet-pile wall (MOD_Walls.Redesign_Wall_TimberSheetPile) in
+    ' the SI project. The trial thicknesses 1.5 to 6 in become cm (1.5 in = 3.8 cm); a small moment
+    ' passes the thinnest, so the wall gets 3.8 cm = 0.038 m.
+    <Fact>
+    Public Sub TimberSheetPileRedesignedInAMetricProjectGetsTheThicknessInMetres()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        MOD_TimberDesign.SetUpTimberDesignCodes()
+        Dim R As New MOD_WallTemplate.WallResults
+        ReDim R.M(0, 0), R.P(0, 0), R.VI(0, 0), R.VJ(0, 0)
+        R.M(0, 0) = 0.01
+        Dim W As MOD_Walls.Wall = P3.WallSections(0)
+        Assert.True(MOD_Walls.Redesign_Wall_TimberSheetPile(W, 0, 0, 0, 0, 1.0, 1.0, 0, New MOD_Redesign.DEEP_Redesign, 2, P3.DesignSections(0), 0, R, False, P3))
+        Assert.Equal(0.038, W.W, 9)
+    End Sub
+
 End Class
