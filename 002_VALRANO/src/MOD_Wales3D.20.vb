@@ -108,9 +108,10 @@ Partial Module MOD_Wales3D
 
             If EndWalerIndex = -3 And RET.Count > 0 Then
                 Dim i = LP.Count - 1
-                ' The last pile's load is at LP.Count - 1, which is also passed on as the load
-                ' index.
-                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, i)
+                ' The last pile's load is at LP.Count - 1. The line load is read at the wale's
+                ' last station.
+                Dim iEnd As Integer = MyWaler.l.GetUpperBound(0)
+                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, iEnd)
                 RET(i) += AdjacentWallLL
             End If
 
@@ -131,7 +132,7 @@ Partial Module MOD_Wales3D
 
             If EndWalerIndex = -3 And RET.Count > 0 Then
                 Dim i = LP.Count - 1
-                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, i)
+                Dim AdjacentWallLL = CalculateLineLoadDueToAdjWallSegmentsPointLoad(MyN, N2, WP, NN, NV, MyWaler.l.GetUpperBound(0))
                 RET(i) += AdjacentWallLL
             End If
 
@@ -194,9 +195,9 @@ Partial Module MOD_Wales3D
 
                 If Lst.Count > 0 Then
                     For j = 0 To Lst.Count - 1
-                        ' Skips this wale's own segment index so it is not added as its own
-                        ' neighbour.
-                        If Lst(j) = WS_Index Then Continue For
+                        ' Skips this wale's own segment on its own perimeter so it is not added as
+                        ' its own neighbour.
+                        If i = WP_Index And Lst(j) = WS_Index Then Continue For
                         CLL += CalculateLineLoadDueToAdjWallSeg(MyN, WP, WP(i).SEGS(Lst(j)), NN, NV, i1)
                     Next
                 End If
@@ -209,10 +210,10 @@ Partial Module MOD_Wales3D
         Function IntegrateWalerLineLoad(ByRef i1 As Integer, ByRef i2 As Integer, ByRef MyN As Integer) As Double
             Dim RET As Double
 
-            ' Trapezoid rule on wj only. Stations at 0 and 0.5 with wj 10 and 14 give 0.5 × 24 ×
-            ' 0.5 = 6. When i1 equals i2 the result is 0.
+            ' Trapezoid rule from wj(i), right of station i, to wi(i + 1), left of the next. Stations at 0
+            ' and 0.5 with 10 and 14 give 0.5 × 24 × 0.5 = 6. When i1 equals i2 the result is 0.
             For i = i1 To i2 - 1
-                RET += 0.5 * (MyWaler.RES(MyN).wj(i) + MyWaler.RES(MyN).wj(i + 1)) * (MyWaler.l(i + 1) - MyWaler.l(i))
+                RET += 0.5 * (MyWaler.RES(MyN).wj(i) + MyWaler.RES(MyN).wi(i + 1)) * (MyWaler.l(i + 1) - MyWaler.l(i))
 
             Next
 

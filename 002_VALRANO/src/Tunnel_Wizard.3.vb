@@ -167,7 +167,7 @@ Partial Public Class Tunnel_Wizard
         Dim ki As Double = CDbl(TXT_SEM_HS_Ki.Text)
         Dim rbl As Double = CDbl(TXT_SEM_Lrb.Text)
         Dim fi As Double = 0
-        If ki <> 0 Then
+        If ki > 0 Then
             ' fi is the rise of an arc of curvature ki over the chord B. With ki = 0.2 and B = 8
             ' it is 5 - sqrt(25 - 16) = 2. When ki * B / 2 exceeds 1 the root is of a negative
             ' number and fi becomes NaN.
@@ -211,6 +211,7 @@ Partial Public Class Tunnel_Wizard
             Dim thetaob As Double, thetaoh As Double, bspacing1 As Double
             If kb <> 0 Then
                 thetaob = R * getThetaOverall(bb / 2, R - H, 0, R, R, 0)
+                bspacing1 = thetaside / (CDbl(TXT_SEM_Nrb.Text) - 1) * 2
             Else
                 ' When H < rbd <= H + hb, rd lies in [0, 1) and only the upper (1 - rd) part of
                 ' the sloped bench side is bolted. With hb = 2, H = 5 and rbd = 6, rd = 0.5.
@@ -316,7 +317,7 @@ Partial Public Class Tunnel_Wizard
         Dim hb As Double = CDbl(TXT_SEM_HS_Hb.Text)
         Dim b As Double = CDbl(TXT_SEM_HS_W.Text)
         Dim fi As Double = 0
-        If ki <> 0 Then
+        If ki > 0 Then
             fi = (1 / ki - Math.Sqrt((1 / Math.Pow(ki, 2)) - Math.Pow(b / 2, 2)))
         End If
         ' This matches the height formula in addAllRockbolts, and both must change together or

@@ -374,4 +374,108 @@ Public Class DeepCalculatorTests
         Assert.Equal(5.0, R.QpresI(i, 1), 0.1)
     End Sub
 
+    ' Job: a strip surcharge on the right side in the analysis with the one-way distribution
+    ' (approach 2, Ka x qV; Surcharge_ApplySVE_toQ). 10 kPa on the ground (100) right of the wall,
+    ' dug 4 m on the left, sand (phi 30) on looser sand (phi 20) from El. 89.8: at that node the
+    ' upper end takes Ka(30) x 10 and the lower end Ka(20) x 10 = tan^2(35) x 10 = 4.903 kPa.
+    <Fact>
+    Public Sub RightStripSurchargeTakesTheLowerSoilsKaBelowALayerBoundary()
+        Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Sand", .FR = 30, .C = 0, .gt = 19, .gd = 19})
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Loose sand", .FR = 20, .Gt = 19, .Gd = 19}
+        P3.Borings(1).MyLayers.Add(New MOD_BoringClass.SoilLayer With {.EL = 89.8, .LayerIndx = 2})
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate left 4"), P3.DesignSections, 0, 1, False)
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(DS.Surcharges, 2.0, 100.0, 60.0, 100.0, 10.0, 0.0, DS, 1)
+        DS.OptUseDistributionSurchargeApproachLEM = 2
+        MOD_DeepCalculator.SkipRedesignRoutines = True
+        Try
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Finally
+            MOD_DeepCalculator.SkipRedesignRoutines = False
+        End Try
+
+        Dim R = DS.Staging(0).Wres
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 89.8) < 0.001)
+        Assert.Equal(-10 / 3, R.QpresI(i, 1), 3)
+        Assert.Equal(-10 * Math.Tan(35 * Math.PI / 180) ^ 2, R.QpresJ(i, 1), 3)
+    End Sub
+
+    ' Job: the required sheet pile of the analysis (Redesign_Wall_SheetPile). The cantilever dug
+    ' 4 m picks PZ 22 for the default custom sheet; the required wall's equivalent beam is that
+    ' of PZ 22 over the wall spacing (Ixx = sheet Ixx x S, depth h), not the custom sheet's.
+    <Fact>
+    Public Sub RequiredSheetPileWallCarriesTheBeamOfTheChosenSheet()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        DS.AddStage(P3)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 1, False)
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim Req As MOD_Walls.Wall = DS.ReqWall(0)
+        Assert.Equal("PZ 22", Req.Sheet.Designation)
+        Assert.Equal(Req.Sheet.Ixx * Req.S, Req.Beam.Ixx, 6)
+        Assert.Equal(Req.Sheet.h, Req.Beam.D, 6)
+    End Sub
+
+    ' Job: the report of the WMATA apparent pressures (Drive_PressureMethod 11,
+    ' SetApparentPressuresBase) for the wizard's section with two tiebacks dug to 88: the last
+    ' stage's report gives the excavation height 12 from El. 100 to 88 and the vertical stresses of
+    ' the driving (left) side at El. 88, not 0 and the stresses at the wall top.
+    <Fact>
+    Public Sub WmataReportGivesTheExcavationHeightAndStressesAtExcavationLevel()
+        Dim P3 = TestProjects.WizardProject()
+        Dim DS As DesignSection = P3.DesignSections(0), N As Integer = DS.GetNumberOfStages()
+        For k As Integer = 0 To N
+            DS.Staging(0).S(k).Drive_PressureMethod = 11
+        Next
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+
+        Dim R = DS.Staging(0).Wres, Rows As String = String.Join("", DS.Staging(0).S(N).MyXML.MyRow)
+        Assert.Contains("Excavation height H= 12, Surface ELtop: = 100, Excavation ELexc: 88", Rows)
+        Dim i As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 88.0) < 0.001)
+        For Each Sv In {R.SvTL(i, N), R.SvL(i, N)}
+            Assert.True(Sv > 100.0)
+            Assert.Contains(" = " & Math.Round(Sv, 3) & "kPa at excavation level.", Rows)
+        Next
+    End Sub
+
+    ' Job: the CALTRANS cantilever deflection method of an anchored wall
+    ' (MOD_Walls.CALTRANS_AdjustAnchWallDisplacements) where the required toe, 8 below the dig at
+    ' El. 95, lies below the wall bottom at 90. The deflections (k^2 at node k, El. 100 - k) are
+    ' realigned to zero at the anchor node 2 and the fixity node 9 (El. 91, half the toe up), so
+    ' node k keeps (k - 2)(k - 9); none is wiped as if it lay below the toe.
+    <Fact>
+    Public Sub AnchoredWallDeflectionsAreKeptWhenTheToeIsBelowTheWall()
+        Dim R As New MOD_WallTemplate.WallResults
+        R.EL = Enumerable.Range(0, 11).Select(Function(k) 100.0 - k).ToArray()
+        R.iExc = {5}
+        ReDim R.dx(10, 0)
+        For k As Integer = 0 To 10
+            R.dx(k, 0) = k * k
+        Next
+        Dim ST As New MOD_StageClass.Stage With {.ReqToe = 8}
+        ST.CALTRANS_Settings.DoFixDepthPercent = 50
+        MOD_Walls.CALTRANS_AdjustAnchWallDisplacements(ST, R, 1, 2, 0)
+        For k As Integer = 0 To 10
+            Assert.Equal((k - 2) * (k - 9), R.dx(k, 0), 9)
+        Next
+    End Sub
+
+    ' Job: the redesign of a timber sheet-pile wall (MOD_Walls.Redesign_Wall_TimberSheetPile) in
+    ' the SI project. The trial thicknesses 1.5 to 6 in become cm (1.5 in = 3.8 cm); a small moment
+    ' passes the thinnest, so the wall gets 3.8 cm = 0.038 m.
+    <Fact>
+    Public Sub TimberSheetPileRedesignedInAMetricProjectGetsTheThicknessInMetres()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        MOD_TimberDesign.SetUpTimberDesignCodes()
+        Dim R As New MOD_WallTemplate.WallResults
+        ReDim R.M(0, 0), R.P(0, 0), R.VI(0, 0), R.VJ(0, 0)
+        R.M(0, 0) = 0.01
+        Dim W As MOD_Walls.Wall = P3.WallSections(0)
+        Assert.True(MOD_Walls.Redesign_Wall_TimberSheetPile(W, 0, 0, 0, 0, 1.0, 1.0, 0, New MOD_Redesign.DEEP_Redesign, 2, P3.DesignSections(0), 0, R, False, P3))
+        Assert.Equal(0.038, W.W, 9)
+    End Sub
+
 End Class

@@ -227,4 +227,40 @@ Public Class GravityWallTests
         Next
     End Sub
 
+    ' Job: two line loads of 10 kN/m each at the middle of the top of the gravity block of TestProjects, on
+    ' its one top segment, from the first stage: that segment carries both, 20 kN/m in every stage
+    ' (the second load took the first one's place: 10).
+    <Fact>
+    Public Sub TwoLineLoadsOnOneTopSegmentAreBothCarried()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0), W As MOD_WallTemplate.WallInstance = DS.Staging(0).MyWall
+        Dim R As MOD_RT_WALL.RT_Wall = DS.Staging(0).RT_Wal
+        Dim Xm As Double = Enumerable.Range(0, R.x.Length).Where(Function(i) R.y(i) = W.Top).Average(Function(i) R.x(i))
+        DS.AddNewWallLineLoad(Xm, W.Top, 10.0, 0, 0)
+        DS.AddNewWallLineLoad(Xm, W.Top, 10.0, 0, 0)
+        Analyze(P3)
+        For n As Integer = 0 To DS.GetNumberOfStages()
+            Assert.Equal(20.0, R.RL.Where(Function(L) L.QLy IsNot Nothing).Sum(Function(L) Enumerable.Range(0, L.np + 1).Sum(Function(i) L.QLy(i, n))), 6)
+        Next
+    End Sub
+
+    ' Job: the wizard's "Caisson walls" (tile 14), height 10, sized by Yes, with Sainflou wave pressures in the
+    ' wave stage (2) and the wave length taken from the local period (Tloc), here equal to the peak period:
+    ' the base pressure under the wall is that of the wave length from the peak period (it had no period:
+    ' wave length 0 and no number).
+    <Fact>
+    Public Sub WaveLengthFromTheLocalPeriodGivesTheWavePressures()
+        Dim uR(1) As Double
+        For k As Integer = 0 To 1
+            Dim P3 = WizardWall(14, True, "10")
+            Dim S = P3.DesignSections(0).Staging(0), WS = S.S(2).WaveSettings
+            WS.DesignMethod = 1 : WS.Tloc = WS.Tp
+            WS.WaveLengthMethod = If(k = 0, MOD_WavePressures.WaveAnalysisSettings.WaveLengthMethod_Tpeak, MOD_WavePressures.WaveAnalysisSettings.WaveLengthMethod_Tloc)
+            Analyze(P3)
+            uR(k) = S.Wres.pu_wave_baseR(2)
+        Next
+        Assert.True(uR(0) < -1)
+        Assert.Equal(uR(0), uR(1), 6)
+    End Sub
+
 End Class
