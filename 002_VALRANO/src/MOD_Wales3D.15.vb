@@ -331,10 +331,8 @@ Partial Module MOD_Wales3D
                         S(7, j) = Math.Round(W.Item(i).MyWaler.StressCheckMaxV, 3)
                         S(8, j) = Math.Round(W.Item(i).ReturnLength(P3.NODES, P3.NODES_VAR, P3.WallPerimeters), 3)
                         S(9, j) = Math.Round(W.Item(i).TotalWeight(P3.NODES, P3.NODES_VAR, P3.WallPerimeters, P3.WaleSections, P3.Timber, P3.HydraulicWalers, P3.TimberWalerSections, P3.GeneralInfo) * CDbl(P3.GeneralInfo.ConvWLtoF), P3.GeneralInfo.RoundF + 2) 'Alias F = kb...F*WL
-                        If W.Item(i).WalerSectionType = 2 Then
-                            S(10, j) = P3.TimberWalerSections(W.Item(i).WL_Index).Name
-                        ElseIf W.Item(i).WalerSectionType <> 0 Then
-                            S(10, j) = P3.HydraulicWalers(W.Item(i).WL_Index).Name
+                        If W.Item(i).WalerSectionType <> 0 Then
+                            S(10, j) = W.Item(i).GetSectionDescription(P3.WaleSections, P3.HydraulicWalers, P3.TimberWalerSections, P3.GeneralInfo)
                         Else
                             S(10, j) = P3.WaleSections(W.Item(i).WL_Index).Name
                         End If
@@ -382,14 +380,7 @@ Partial Module MOD_Wales3D
                 With W.Item(i)
                     S(0, 2 + i) = .Name
                     S(1, 2 + i) = Math.Round(.Z, 3)
-                    Select Case .WalerSectionType
-                        Case 1
-                            S(2, 2 + i) = P3.HydraulicWalers(.WL_Index).Name
-                        Case 2
-                            S(2, 2 + i) = P3.TimberWalerSections(.WL_Index).Name
-                        Case Else
-                            S(2, 2 + i) = P3.WaleSections(.WL_Index).Name
-                    End Select
+                    S(2, 2 + i) = If(.WalerSectionType = 0, P3.WaleSections(.WL_Index).Name, .GetSectionDescription(P3.WaleSections, P3.HydraulicWalers, P3.TimberWalerSections, P3.GeneralInfo))
                     S(3, 2 + i) = P3.NODES(.N1).Name
                     S(4, 2 + i) = P3.NODES(.N2).Name
                     S(5, 2 + i) = P3.WallPerimeters(.WP_Index).Name
