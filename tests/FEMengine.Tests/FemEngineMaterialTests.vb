@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports FEMengine
 
 ''' <summary>
-''' Material models (issue 4): every materials.txt tag in an analysis, the SoilTest mode, the soil
+''' Material models: every materials.txt tag in an analysis, the SoilTest mode, the soil
 ''' tests button and the Diagnostic window.
 ''' </summary>
 Public Class FemEngineMaterialTests

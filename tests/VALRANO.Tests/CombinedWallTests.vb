@@ -2,7 +2,7 @@ Imports VALRANO.MOD_DesignSectionClass
 
 Public Class CombinedWallTests
 
-    ' Job: a combined wall (issue 30). In the wall editor a combined wall of single H piles
+    ' Job: a combined wall. In the wall editor a combined wall of single H piles
     ' (WallTypeClassIndex 26) lists SingleHpileCombinedSheetData.txt; W14X48/PZ 22 picked and OK
     ' fill the wall from it (US table into this SI project): system width 52.03 in = 1.322 m,
     ' combined Ixx 194.7507 in4/ft = 26,595 cm4/m. Dug to 4 m in two stages and analysed, the

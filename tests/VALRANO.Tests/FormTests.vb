@@ -1,6 +1,6 @@
 Imports VALRANO.MOD_DesignSectionClass
 
-' The dialogs that the program's code opens (issue 18): each is opened as its caller opens it, the
+' The dialogs that the program's code opens: each is opened as its caller opens it, the
 ' test acts on it while it shows (a timer in its message loop), and then reads what came back.
 Public Class FormTests
 

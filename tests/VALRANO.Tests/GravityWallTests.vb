@@ -1,6 +1,6 @@
 Imports VALRANO.MOD_DesignSectionClass
 
-' Issue 42: a gravity wall made by the wizard or registered as the wizard does, analysed by Calculate >
+' A gravity wall made by the wizard or registered as the wizard does, analysed by Calculate >
 ' Analyze (the window's CalculateCurrentSection), as a licensed copy with the gravity-wall module.
 Public Class GravityWallTests
 

@@ -1,6 +1,6 @@
 Imports VALRANO.MOD_DesignSectionClass
 
-' The section commands and the walls, footings and soils of issue 29, each reached the way the main
+' The section commands and the walls, footings and soils, each reached the way the main
 ' window and the text commands reach it, on the wizard's sand section (ground at 100, dig to 88,
 ' water at 95, tiebacks at 97 and 93).
 Public Class SectionCommandTests

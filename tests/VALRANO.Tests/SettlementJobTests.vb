@@ -1,5 +1,5 @@
 ' Tunnels, settlements, building and utility damage and monitoring as a user reaches them from the main
-' window (issue 26): the window's menu entries are clicked, and the dialogs they open are answered.
+' window: the window's menu entries are clicked, and the dialogs they open are answered.
 Public Class SettlementJobTests
     Implements IDisposable
 

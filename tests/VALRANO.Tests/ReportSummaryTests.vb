@@ -1,6 +1,6 @@
 Imports VALRANO.MOD_DesignSectionClass
 
-Public Class Audit24Tests
+Public Class ReportSummaryTests
 
     ' Job: Report... → Print Report. The quick summary of each stage gives the analysis's own largest
     ' wall shear (the window's "shear max / min", over both ends of each wall element): below the
@@ -14,7 +14,7 @@ Public Class Audit24Tests
         MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, Log, Log, 0, Nothing, 0, Nothing, True, False)
 
         Dim Text As String = FRM_XMLcalcReview.WriteHtml(MOD_Reports.BuildReport(ModMain.MyReports(0), 0, P3),
-                                                         IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_audit24"), MOD_Reports.ReportFileName(DS))
+                                                         IO.Path.Combine(IO.Path.GetTempPath(), "VALRANO_reportsummary"), MOD_Reports.ReportFileName(DS))
         Dim Lines() As String = Text.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Dim R = DS.Staging(0).Wres, n As Integer = DS.GetNumberOfStages()
         Dim V As Double = If(-R.VminST(n) > R.VmaxST(n), R.VminST(n), R.VmaxST(n))

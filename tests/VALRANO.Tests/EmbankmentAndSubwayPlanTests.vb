@@ -1,6 +1,6 @@
 Imports VALRANO.MOD_3D_Project
 
-Public Class PlanJobTests2
+Public Class EmbankmentAndSubwayPlanTests
 
     ' Job: the plan's subway context menu "elevation profile" (FRM_DrawPlanNew.CNTM_SUB_ELEV_PROFILE_Click)
     ' opens the line's vertical cross section from the main window. A line 100 m long at elevation 80 in

@@ -1,5 +1,5 @@
-' Findings of the audit of issues 26, 29 and 30 as a user meets them from the main window.
-Public Class Audit26Tests
+' A utility line drawn in the plan, as a user meets it from the main window.
+Public Class UtilityLineTests
 
     ' Job: a utility line drawn in the plan lies where the user clicked. The plan maps a click at
     ' screen X to Xmin + (X - Xo) / scale (and Y alike, from Ymax down), so the line from (-20, 20) to

@@ -1,7 +1,7 @@
 Imports VALRANO.MOD_DesignSectionClass
 
-' Issue 29, the rest: abutment piles under a gravity wall and the geogrid catalogue.
-Public Class SectionCommandTests2
+' Abutment piles under a gravity wall, the geogrid catalogue, the MSE wall drawing and footing loads.
+Public Class AbutmentGeogridAndFootingTests
 
     Private Shared Sub Command(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Text As String)
         ModMain.RunInSilentMode = True

@@ -1,5 +1,5 @@
-''' <summary>Found by the audit of issues 22 and 23 as a user.</summary>
-Public Class Audit22Tests
+''' <summary>The wizard's Stages grid as a user types in it.</summary>
+Public Class WizardStagesGridTests
 
     ' Job: a support depth typed in the wizard's Stages grid. The wizard opens with the row depth 2,
     ' Hexc 2.5; the grid parses a typed depth into the type of the value the cell holds (under Mono),
