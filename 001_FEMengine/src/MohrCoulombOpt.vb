@@ -1411,7 +1411,7 @@ Public Class MohrCoulombOpt
         Dim ssm As Double
         Dim ct As Double
         Dim st As Double
-        Dim aaa As Double
+        Dim invPrincipalDiff As Double
 
         ssm = sx + sy
         st = Sqrt((sx - sy) ^ 2 + 4 * sxy ^ 2)
@@ -1465,17 +1465,17 @@ Public Class MohrCoulombOpt
             '     general procedure
             '
             For i = 0 To 1
-                ' ct = -sp(j) and aaa = 1/(sp(i) - sp(j)), giving the projection (A -
+                ' ct = -sp(j) and invPrincipalDiff = 1/(sp(i) - sp(j)), giving the projection (A -
                 ' sp(j)·I)/(sp(i) - sp(j)). For example, sx = 3, sy = 1, sxy = 0 gives projection
                 ' 0 = (1, 0, 0).
                 ct = sp(i) - ssm
-                aaa = (1 / (sp(i) + ct))
+                invPrincipalDiff = (1 / (sp(i) + ct))
 
 
-                eigproj(0, i) = aaa * (sx + ct)
-                eigproj(1, i) = aaa * (sy + ct)
+                eigproj(0, i) = invPrincipalDiff * (sx + ct)
+                eigproj(1, i) = invPrincipalDiff * (sy + ct)
 
-                eigproj(2, i) = aaa * sxy
+                eigproj(2, i) = invPrincipalDiff * sxy
 
             Next
         End If
