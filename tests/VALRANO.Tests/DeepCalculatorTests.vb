@@ -8,7 +8,7 @@ Public Class DeepCalculatorTests
         Return TestProjects.SandProject()
     End Function
 
-    ' Job: the cubic spline of the cross-section tools (Splines, MOD_DeepCommandCenter.10), whose
+    ' Job: the cubic spline of the cross-section tools (Splines, MOD_DeepCommandCenter.AddCrossSection.vb), whose
     ' end slopes come from a Cholesky solve. Points on the line y = 2x + 1 give every knot slope
     ' 2, so the spline is the line itself between the knots and 0 outside them.
     <Fact>

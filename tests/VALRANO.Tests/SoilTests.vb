@@ -29,7 +29,7 @@ Public Class SoilTests
         Assert.Equal(0.5, MODsoils.Ko_MayneKullhawy_1982_Sands(1.0, S.FR), 9)
     End Sub
 
-    ' Job: soil layers estimated from an SPT log (MOD_DeepCommandCenter.8 with Soil_Equations).
+    ' Job: soil layers estimated from an SPT log (MOD_DeepCommandCenter.OptimizeAndSoilsFromSPT.vb with Soil_Equations).
     ' Four tests of N = 20 in the top layer (100 to 90) give a layer whose modulus and unit weight
     ' are the SPT correlations for N = 20, and whose friction (Kulhawy and Mayne, with the 50 %
     ' value of the spread) is the mean of the estimates at the four test depths.
