@@ -43,7 +43,7 @@ Partial Module MOD_DeepCalculator
         Dim Pass(n) As Double       'water pressure on ground surface
         Dim SigV(n) As Double       'vertical stress
         Dim Qsub(n) As Double
-        Dim IsInVayIntersection(n) As MODsoils.Soil
+        Dim sliceSoil(n) As MODsoils.Soil
 
         'subdivision areas
         Dim Dsurf(n - 1) As Double      'trial line length
@@ -51,10 +51,10 @@ Partial Module MOD_DeepCalculator
         Dim AlphaSurf(n - 1) As Double  'angle of trial line
         Dim AlphaWall(n - 1) As Double  'angle of surface
         Dim Pxanswer(n - 1) As Double   'mobilized normal force
-        Dim Vavy(n - 1) As Double
+        Dim baseShearResistance(n - 1) As Double
         Dim Lpaw(n - 1) As Double
         Dim Lpavesum(n - 1) As Double
-        Dim Psvay(n - 1) As Double
+        Dim wallSegmentForce(n - 1) As Double
         Dim Ubase(n - 1) As Double
         Dim Wx_Total(n - 1) As Double
         Dim Eax(n - 1) As Double
@@ -66,8 +66,8 @@ Partial Module MOD_DeepCalculator
         Dim isRockSoil(n) As Boolean
 
         Dim Wx_Gross_Total As Double = 0
-        Dim gDUbase As Double = 0
-        Dim gDQUaved As Double = 0
+        Dim totalBaseWaterForce As Double = 0
+        Dim totalWallSegmentForce As Double = 0
         Dim SurfaceEL As Double
         Dim Dist As Double
         Dim wallav As Double
@@ -86,11 +86,11 @@ Partial Module MOD_DeepCalculator
         XX(n) = X1
         ' Soil is sampled 0.1 below the surface point so the lookup falls inside the ground at the
         ' end of the trial line.
-        IsInVayIntersection(n) = ModMain.SoilAt_XYZ(MyN, XX(n), YY(n) - 0.1, MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
+        sliceSoil(n) = ModMain.SoilAt_XYZ(MyN, XX(n), YY(n) - 0.1, MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
 
-        PxI(n) = IsInVayIntersection(n).c / Fs
+        PxI(n) = sliceSoil(n).c / Fs
         ' Converts degrees to radians.
-        Phi(n) = IsInVayIntersection(n).FR * PI / 180
+        Phi(n) = sliceSoil(n).FR * PI / 180
 
         AvailRiser(n) = MODwater.Water_EL(MyN, GWT, XX(n), MyW.x)
         SigV(n) = SVE(P3.Slabs, MyN, XX(n), YY(n), YY(n), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
@@ -106,14 +106,14 @@ Partial Module MOD_DeepCalculator
             Ux(n) = MODwater.Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, Max(XX(n), SurfaceEL), YY(n), 0, MyU, DS.ProjectInfo, DS, MyW, P3)
         End If
 
-        If IsInVayIntersection(n).SoilType = 5 Then
-            If IsInVayIntersection(n).RockStrengthModel > 0 Then
+        If sliceSoil(n).SoilType = 5 Then
+            If sliceSoil(n).RockStrengthModel > 0 Then
                 ' Any rock point switches the solution to the iterated branch below.
                 DeepWaterCalcs = True 'use for 2 stage deep water calc...
                 isRockSoil(n) = True
                 ' Rock uses friction and cohesion taken from the rock model at the effective
                 ' vertical stress SigV - Ux.
-                MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(IsInVayIntersection(n), SigV(n) - Ux(n), tempUserCode.S(0).F_Su, Phi(n), PxI(n))
+                MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(sliceSoil(n), SigV(n) - Ux(n), tempUserCode.S(0).F_Su, Phi(n), PxI(n))
             End If
         End If
 
@@ -129,9 +129,9 @@ Partial Module MOD_DeepCalculator
         YY(0) = Y
         XX(0) = X0
 
-        IsInVayIntersection(0) = ModMain.SoilAt_XYZ(MyN, XX(0), YY(0), MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
-        PxI(0) = IsInVayIntersection(0).c / Fs
-        Phi(0) = IsInVayIntersection(0).FR * PI / 180
+        sliceSoil(0) = ModMain.SoilAt_XYZ(MyN, XX(0), YY(0), MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
+        PxI(0) = sliceSoil(0).c / Fs
+        Phi(0) = sliceSoil(0).FR * PI / 180
         AvailRiser(0) = MODwater.Water_EL(MyN, GWT, XX(0), MyW.x)
         SigV(0) = SVE(P3.Slabs, MyN, XX(0), YY(0), AvailRiser(0), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
@@ -145,11 +145,11 @@ Partial Module MOD_DeepCalculator
         Pass(0) = Max(0, MODwater.Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, XX(0), YY2(0), 0, MyU, DS.ProjectInfo, DS, MyW, P3))
 
         Lpaw(0) = MODwater.Water_LineF(MyN, GWT, MyWinst, MyST, XX(0), YY(0), XX(0), YY2(0), 1, MyU, DS.ProjectInfo, DS, MyW, P3, MySTF)
-        If IsInVayIntersection(0).SoilType = 5 Then
-            If IsInVayIntersection(0).RockStrengthModel > 0 Then
+        If sliceSoil(0).SoilType = 5 Then
+            If sliceSoil(0).RockStrengthModel > 0 Then
                 DeepWaterCalcs = True 'use for 2 stage deep water calc...
                 isRockSoil(0) = True
-                MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(IsInVayIntersection(0), SigV(0) - Ux(0), tempUserCode.S(0).F_Su, Phi(0), PxI(0))
+                MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(sliceSoil(0), SigV(0) - Ux(0), tempUserCode.S(0).F_Su, Phi(0), PxI(0))
             End If
         End If
 
@@ -160,10 +160,10 @@ Partial Module MOD_DeepCalculator
             YY(i) = YY(0) + (XX(i) - XX(0)) * Shoulder1
             AvailRiser(i) = MODwater.Water_EL(MyN, GWT, XX(i), MyW.x)
 
-            IsInVayIntersection(i) = ModMain.SoilAt_XYZ(MyN, XX(i), YY(i), MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
+            sliceSoil(i) = ModMain.SoilAt_XYZ(MyN, XX(i), YY(i), MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
 
-            PxI(i) = IsInVayIntersection(i).c / Fs
-            Phi(i) = IsInVayIntersection(i).FR * PI / 180
+            PxI(i) = sliceSoil(i).c / Fs
+            Phi(i) = sliceSoil(i).FR * PI / 180
             SigV(i) = SVE(P3.Slabs, MyN, XX(i), YY(i), AvailRiser(i), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
             If X1 >= X0 Then
@@ -179,11 +179,11 @@ Partial Module MOD_DeepCalculator
                 Pass(i) = Max(0, MODwater.Water_U(MyN, GWT, Max(XX(i), SurfaceEL), YY2(i), MyW.x, MyU, DS.ProjectInfo, DS))
             End If
 
-            If IsInVayIntersection(i).SoilType = 5 Then
-                If IsInVayIntersection(i).RockStrengthModel > 0 Then
+            If sliceSoil(i).SoilType = 5 Then
+                If sliceSoil(i).RockStrengthModel > 0 Then
                     DeepWaterCalcs = True 'use for 2 stage deep water calc...
                     isRockSoil(i) = True
-                    MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(IsInVayIntersection(i), SigV(i) - Ux(i), tempUserCode.S(0).F_Su, Phi(i), PxI(i))
+                    MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(sliceSoil(i), SigV(i) - Ux(i), tempUserCode.S(0).F_Su, Phi(i), PxI(i))
                 End If
             End If
             'Element Length
@@ -204,10 +204,10 @@ Partial Module MOD_DeepCalculator
             Lpavesum(i - 1) = Lpaw(i)
             ' These are trapezoid areas. Example: pressures of 10 and 20 over a length of 2 give
             ' 30.
-            Psvay(i - 1) = (Pass(i) + Pass(i - 1)) * DWall(i - 1) / 2
-            gDQUaved += Psvay(i - 1)
+            wallSegmentForce(i - 1) = (Pass(i) + Pass(i - 1)) * DWall(i - 1) / 2
+            totalWallSegmentForce += wallSegmentForce(i - 1)
             Ubase(i - 1) = (Ux(i) + Ux(i - 1)) * Dsurf(i - 1) / 2
-            gDUbase += Ubase(i - 1)
+            totalBaseWaterForce += Ubase(i - 1)
             ' The slice weight is the mean vertical stress times the horizontal width. The zero
             ' factors keep surface water pressure out of the weight. Abs keeps the width positive
             ' when X1 < X0.
@@ -240,10 +240,10 @@ Partial Module MOD_DeepCalculator
 
         AvailRiser(i) = MODwater.Water_EL(MyN, GWT, XX(i), MyW.x)
 
-        Psvay(i - 1) = (Pass(i) + Pass(i - 1)) * DWall(i - 1) / 2
-        gDQUaved += Psvay(i - 1)
+        wallSegmentForce(i - 1) = (Pass(i) + Pass(i - 1)) * DWall(i - 1) / 2
+        totalWallSegmentForce += wallSegmentForce(i - 1)
         Ubase(i - 1) = (Ux(i) + Ux(i - 1)) * Dsurf(i - 1) / 2
-        gDUbase += Ubase(i - 1)
+        totalBaseWaterForce += Ubase(i - 1)
 
         Dist = XX(i) - XX(i - 1)
         AlphaSurf(i - 1) = Atan((YY(i) - YY(i - 1)) / Dist)
@@ -271,7 +271,7 @@ Partial Module MOD_DeepCalculator
             For i = 0 To n - 1
                 ' Qsub and Eax are never filled here, so they add zero. X scales the cohesion
                 ' term.
-                Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + Psvay(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
+                Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + wallSegmentForce(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
                 ' This is vertical equilibrium of the slice solved for the normal force on its
                 ' base.
                 Pxanswer(i) = Cl / (Cos(AlphaSurf(i)) + Tan(phaveg(i)) * Sin(AlphaSurf(i)))
@@ -279,11 +279,11 @@ Partial Module MOD_DeepCalculator
                 'Mobilized horizontal force
                 If Pxanswer(i) > 0 Then MyDIR = MyDIR + 1
 
-                Vavy(i) = Pxanswer(i) * Tan(phaveg(i)) + Caveg(i) * Dsurf(i)
-                Pav = Pxanswer(i) * Sin(AlphaSurf(i)) - Vavy(i) * Cos(AlphaSurf(i))
+                baseShearResistance(i) = Pxanswer(i) * Tan(phaveg(i)) + Caveg(i) * Dsurf(i)
+                Pav = Pxanswer(i) * Sin(AlphaSurf(i)) - baseShearResistance(i) * Cos(AlphaSurf(i))
                 ' DR_Side sets the sign of the horizontal part of the surface water force for the
                 ' side being solved.
-                wallav = Lpavesum(i) + Ubase(i) * Sin(AlphaSurf(i)) - Lpaw(i) - Psvay(i) * Sin(AlphaWall(i)) * DR_Side
+                wallav = Lpavesum(i) + Ubase(i) * Sin(AlphaSurf(i)) - Lpaw(i) - wallSegmentForce(i) * Sin(AlphaWall(i)) * DR_Side
                 Pav += wallav
                 ' A slice whose net force is negative adds nothing, so no slice can lower the
                 ' total thrust.
@@ -293,7 +293,7 @@ Partial Module MOD_DeepCalculator
         Else
             For i = 0 To n - 1
                 If isRockSoil(i) Then
-                    Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + Psvay(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
+                    Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + wallSegmentForce(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
                     Pxanswer(i) = Cl / (Cos(AlphaSurf(i)) + Tan(phaveg(i)) * Sin(AlphaSurf(i)))
                     ' Rock strength depends on the normal stress on the slice base, which in turn
                     ' depends on that strength. So the friction and cohesion are reset from the
@@ -307,24 +307,24 @@ Partial Module MOD_DeepCalculator
                         Dim tmpPrev_Fs As Double = Pxanswer(i) / Dsurf(i)
                         ' In this loop the rock values at the trial stress replace the slice's
                         ' edge-averaged friction and cohesion.
-                        MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(IsInVayIntersection(i), tmpPrev_Fs, tempUserCode.S(0).F_Su, phaveg(i), Caveg(i))
-                        Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + Psvay(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
+                        MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(sliceSoil(i), tmpPrev_Fs, tempUserCode.S(0).F_Su, phaveg(i), Caveg(i))
+                        Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + wallSegmentForce(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
                         Pxanswer(i) = Cl / (Cos(AlphaSurf(i)) + Tan(phaveg(i)) * Sin(AlphaSurf(i)))
                         If Iter > MaxIter Then Exit Do
                         If Mod_Math.VAL_IsWithinTolerance(Pxanswer(i), tmpPrev_Pxanswer, Abs(0.05 * tmpPrev_Pxanswer)) Then Exit Do
                         Iter = Iter + 1
                     Loop
                 Else
-                    Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + Psvay(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
+                    Cl = Qsub(i) + Eax(i) + Wx_Total(i) - Ubase(i) * Cos(AlphaSurf(i)) + wallSegmentForce(i) * Abs(Cos(AlphaWall(i))) - X * Caveg(i) * Dsurf(i) * Sin(AlphaSurf(i))
                     Pxanswer(i) = Cl / (Cos(AlphaSurf(i)) + Tan(phaveg(i)) * Sin(AlphaSurf(i)))
                 End If
 
                 'Mobilized horizontal force
                 If Pxanswer(i) > 0 Then MyDIR = MyDIR + 1
 
-                Vavy(i) = Pxanswer(i) * Tan(phaveg(i)) + Caveg(i) * Dsurf(i)
-                Pav = Pxanswer(i) * Sin(AlphaSurf(i)) - Vavy(i) * Cos(AlphaSurf(i))
-                wallav = Lpavesum(i) + Ubase(i) * Sin(AlphaSurf(i)) - Lpaw(i) - Psvay(i) * Sin(AlphaWall(i)) * DR_Side
+                baseShearResistance(i) = Pxanswer(i) * Tan(phaveg(i)) + Caveg(i) * Dsurf(i)
+                Pav = Pxanswer(i) * Sin(AlphaSurf(i)) - baseShearResistance(i) * Cos(AlphaSurf(i))
+                wallav = Lpavesum(i) + Ubase(i) * Sin(AlphaSurf(i)) - Lpaw(i) - wallSegmentForce(i) * Sin(AlphaWall(i)) * DR_Side
                 Pav += wallav
                 Pav = Max(Pav, 0)
                 Dx_temp += Pav

@@ -453,14 +453,14 @@ EndP:   Return RotFS
 
 
             Dim MBO As Double = Mi1
-            Dim NOBO As Boolean = False
+            Dim momentHasDrivingSign As Boolean = False
 
-            ' NOBO records whether the moment already has the driving side's sign. A zero crossing
+            ' momentHasDrivingSign records whether the moment already has the driving side's sign. A zero crossing
             ' only counts after that, and only below the excavation node.
             If DR_Side = -1 Then
-                If MBO <= 0 Then NOBO = True
+                If MBO <= 0 Then momentHasDrivingSign = True
             Else
-                If MBO >= 0 Then NOBO = True
+                If MBO >= 0 Then momentHasDrivingSign = True
             End If
 
             For j = Math.Max(iExc, iSP) To chkpoint - 1  'get index when moment is 0
@@ -473,7 +473,7 @@ EndP:   Return RotFS
                 'will need to consider a linear weight interpolation later.
                 Mi1 = Mi1 - (QL(j + 1) * (HL + ML))
                 'proceed if moment is negative
-                If NOBO = True Then
+                If momentHasDrivingSign = True Then
                     If j > iExc Then
                         If DR_Side = -1 Then
                             If Mi1 >= 0 Then
@@ -491,9 +491,9 @@ EndP:   Return RotFS
                     End If
                 Else
                     If DR_Side = -1 Then
-                        If Mi1 <= 0 Then NOBO = True
+                        If Mi1 <= 0 Then momentHasDrivingSign = True
                     Else
-                        If Mi1 >= 0 Then NOBO = True
+                        If Mi1 >= 0 Then momentHasDrivingSign = True
                     End If
                 End If
             Next

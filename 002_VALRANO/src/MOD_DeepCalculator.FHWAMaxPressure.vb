@@ -50,17 +50,17 @@ Partial Module MOD_DeepCalculator
         ' AlphaSurDR goes to Math.Sin, so it must be in radians. For example, 0.2 rad gives K210 =
         ' 1.199.
         If UseSingleAlpha And AlphaSurDR <> 0 Then K210 = 1 + Math.Sin(AlphaSurDR)
-        Dim to_K210 As Double = 0, RankiteEarthAndSurchargeForce As Double = 0
+        Dim activeForce As Double = 0, RankineEarthAndSurchargeForce As Double = 0
         Dim IndexOfExcavation As Integer = MyW.iExc(MyN), iEnd As Integer
         If Not UseSingleAlpha Then
-            to_K210 = Integrate_ActivePressures(MyW, MyN, 0, IndexOfExcavation, MySide)
-            RankiteEarthAndSurchargeForce = IntegrateCalculate_ActiveRankinePressures(MyW, MyN, 0, IndexOfExcavation, MySide)
+            activeForce = Integrate_ActivePressures(MyW, MyN, 0, IndexOfExcavation, MySide)
+            RankineEarthAndSurchargeForce = IntegrateCalculate_ActiveRankinePressures(MyW, MyN, 0, IndexOfExcavation, MySide)
             Dim ClayAdd As Double = Integrate_mClayPressures(MyW, MyN, 0, IndexOfExcavation, MySide, mClay)
-            to_K210 = to_K210 + ClayAdd
-            RankiteEarthAndSurchargeForce = RankiteEarthAndSurchargeForce + ClayAdd
+            activeForce = activeForce + ClayAdd
+            RankineEarthAndSurchargeForce = RankineEarthAndSurchargeForce + ClayAdd
             ' K210 is the ratio of wedge force to Rankine force, with the clay term added to both.
             ' If the Rankine force is not positive, K210 stays at 1.
-            If RankiteEarthAndSurchargeForce > 0 Then K210 = to_K210 / RankiteEarthAndSurchargeForce
+            If RankineEarthAndSurchargeForce > 0 Then K210 = activeForce / RankineEarthAndSurchargeForce
         End If
         ' H is the elevation difference between the surface and excavation nodes for this stage,
         ' so it is positive only when EL falls with index.
@@ -72,8 +72,8 @@ Partial Module MOD_DeepCalculator
             MyXML.Add_TwoParameterAdd("Pressure factor for slopped ground m", "slope", "1", "", "sin(" & GREEK_ALPHA & ")", "", Math.Round(K210, 3), " (approximate factor)")
         ElseIf Not UseSingleAlpha And K210 <> 1 Then
             MyXML.Add_TwoParameterFractionExtended("Approximate pressure increase factor m", "slope", "F", "h.WedgeAnalysis", "", "F", "h.ActiveRankine", "", Math.Round(K210, 3),
-                                                   " (approximation)", Math.Round(to_K210, 3), 1,
-                                                   1, Math.Round(RankiteEarthAndSurchargeForce, 3))
+                                                   " (approximation)", Math.Round(activeForce, 3), 1,
+                                                   1, Math.Round(RankineEarthAndSurchargeForce, 3))
             MyXML.Add_SimpleText("Note: m factor calculated from top of wall to excavation subgrade.")
         End If
         tempECHO = tempECHO & MySpaceS & "* Peck pressures calculations follow " & vbCrLf

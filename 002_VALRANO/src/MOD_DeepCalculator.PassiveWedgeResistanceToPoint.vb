@@ -29,7 +29,7 @@ Partial Module MOD_DeepCalculator
             MyDIR = 2
 
         Else
-            Dim hhh As Boolean = False
+            Dim hasHoekBrownRock As Boolean = False
 
 
             Dim F As Double = 1.0#
@@ -129,11 +129,11 @@ Partial Module MOD_DeepCalculator
             End If
 
             ' For rock with a strength model, Hoek-Brown gives equivalent friction and cohesion
-            ' from effective stress (MyWI - MyWL). The flag hhh switches the slice loop to the
+            ' from effective stress (MyWI - MyWL). The flag hasHoekBrownRock switches the slice loop to the
             ' iterative branch.
             If MySoil(NI).SoilType = 5 Then
                 If MySoil(NI).RockStrengthModel > 0 Then
-                    hhh = True
+                    hasHoekBrownRock = True
                     MyBoulder(NI) = True
                     MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(MySoil(NI), MyWI(NI) - MyWL(NI), tempUserCode.S(0).F_Su, MyFR(NI), MyCI(NI))
                 End If
@@ -157,7 +157,7 @@ Partial Module MOD_DeepCalculator
 
             If MySoil(0).SoilType = 5 Then
                 If MySoil(0).RockStrengthModel > 0 Then
-                    hhh = True
+                    hasHoekBrownRock = True
                     MyBoulder(0) = True
                     MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(MySoil(0), MyWI(0) - MyWL(0), tempUserCode.S(0).F_Su, MyFR(0), MyCI(0))
                 End If
@@ -183,7 +183,7 @@ Partial Module MOD_DeepCalculator
 
                 If MySoil(I).SoilType = 5 Then
                     If MySoil(I).RockStrengthModel > 0 Then
-                        hhh = True
+                        hasHoekBrownRock = True
                         MyBoulder(I) = True
                         MOD_HoekBrown.HoekBrownConverter.SetFrictionAndCohesion(MySoil(I), MyWI(I) - MyWL(I), tempUserCode.S(0).F_Su, MyFR(I), MyCI(I))
                     End If
@@ -283,7 +283,7 @@ Partial Module MOD_DeepCalculator
 
             MyDIR = 0
             Dim MyFS As Double = 1.0#
-            If hhh = False Then
+            If hasHoekBrownRock = False Then
                 For I = 0 To NI - 1
                     ' The denominator of the base normal force. If it is negative for any slice,
                     ' the whole line is rejected with 0 and MyDIR = -1.

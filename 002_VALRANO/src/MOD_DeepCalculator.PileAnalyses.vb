@@ -356,7 +356,7 @@ Partial Module MOD_DeepCalculator
             Dim myDZ As Double
             Dim Dperiphery As Double
             Dim ShaftArea As Double
-            Dim ADJARE As Double
+            Dim equivalentWidth As Double
             Dim NumP As Integer 'number of loading points to output vertical stress 
             Dim StressAtPoint As Double
 
@@ -399,12 +399,12 @@ Partial Module MOD_DeepCalculator
                     End If
                     ' Bx and By are set to the side of a square with the same area as the shaft or
                     ' tip plate.
-                    ADJARE = Math.Sqrt(ShaftArea)
-                    tempfooting.Bx = ADJARE
-                    tempfooting.By = ADJARE
+                    equivalentWidth = Math.Sqrt(ShaftArea)
+                    tempfooting.Bx = equivalentWidth
+                    tempfooting.By = equivalentWidth
                     tempfooting.y = MyPile.Y
                     tempfooting.P(MyN) = POINTLOAD
-                    tempfooting.Name = "At EL." & Math.Round(tempfooting.z(MyN), 4) & " with load " & Math.Round(POINTLOAD, 5) & " and Bx=" & Math.Round(ADJARE, 4) & ", pile " & MyNpile
+                    tempfooting.Name = "At EL." & Math.Round(tempfooting.z(MyN), 4) & " with load " & Math.Round(POINTLOAD, 5) & " and Bx=" & Math.Round(equivalentWidth, 4) & ", pile " & MyNpile
 
 
                     Call Calculate_FootingStressesOnWallNoPiles(tempfooting, MyW, ST, MyN, DS, tempUserCode, SoilCase1, EchoString, DR_Side, _

@@ -865,7 +865,7 @@ Partial Module MOD_DeepCalculator
                 FXdrive = Fact(i2)
                 FXresist = Fpas(i2)
 
-                Cant_FS_PAS = CType((Fpas(i2) / Fact(i2)), Double)
+                Cant_FS_PAS = Fpas(i2) / Fact(i2)
 
 
                 If OptRecordXML = True Then 'record XML

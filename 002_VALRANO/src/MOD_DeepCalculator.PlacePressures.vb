@@ -336,14 +336,14 @@ doPlaceDriveKpMobilizationModifier:
                     Dim H_2 As Double = H - ((H - H1) / 3.0#)
                     ' If the depth to excavation bottom (hy) is greater than 2/3 (H-Hy) use straight line to 0.5 (KsM) at H - (H-Hy)/3
                     If Hc >= H_2 Then
-                        Dim KS123456 As Double
+                        Dim ksSlope As Double
                         Dim Y1 As Double = H - H_2
                         ' At Hc = H_2 the falling line gives exactly 0.5. From there it rises in a
                         ' straight line to 1.0 at Hc = H. With H1 = 3 and H = 12: H_2 = 9, and Hc
                         ' = 10.5 gives 0.75.
-                        KS123456 = (H - H_2) / (2.0# * (H - H1) / 3.0#)
-                        KS123456 = (1.0 - KS123456) / Y1
-                        KsM = KS123456 * (Hc - H_2) + (H - H_2) / (2.0# * (H - H1) / 3.0#)
+                        ksSlope = (H - H_2) / (2.0# * (H - H1) / 3.0#)
+                        ksSlope = (1.0 - ksSlope) / Y1
+                        KsM = ksSlope * (Hc - H_2) + (H - H_2) / (2.0# * (H - H1) / 3.0#)
                     End If
                 Else
                     If Hc >= H Then

@@ -192,7 +192,7 @@ Error_Found:
         ' Assume that temporary Triangular diagrams are drawn from ELsupport to the ELexc on each side until the calcs are done.
 
         Dim QT As Double
-        Dim Dumy As Double
+        Dim depthBelowTop As Double
         Dim L1 As Integer
 
         ' A negative nSP matches neither branch and leaves the pressures unchanged.
@@ -201,15 +201,15 @@ Error_Found:
                 For L1 = iTop To iExc    ' SUB from first stage to excavation
                     ' Depth is measured down from the iTop node. FHWA_PER_SINGLE or FHWA_PER_MULT
                     ' gives the fraction of qMax at that depth.
-                    Dumy = MyW.EL(iTop) - MyW.EL(L1)
-                    QT = FHWA_PER_SINGLE(H1, H, Dumy, Use50PerCentLimitStiffProfilesB)
+                    depthBelowTop = MyW.EL(iTop) - MyW.EL(L1)
+                    QT = FHWA_PER_SINGLE(H1, H, depthBelowTop, Use50PerCentLimitStiffProfilesB)
                     MyW.SpLI(L1).R(MyN) = QT * qMax
                     If L1 < iExc Then MyW.SpLJ(L1).R(MyN) = MyW.SpLI(L1).R(MyN)
                 Next
             Else
                 For L1 = iTop To iExc    ' SUB from first stage to excavation
-                    Dumy = MyW.EL(iTop) - MyW.EL(L1)
-                    QT = FHWA_PER_SINGLE(H1, H, Dumy, Use50PerCentLimitStiffProfilesB)
+                    depthBelowTop = MyW.EL(iTop) - MyW.EL(L1)
+                    QT = FHWA_PER_SINGLE(H1, H, depthBelowTop, Use50PerCentLimitStiffProfilesB)
                     MyW.SpRI(L1).R(MyN) = QT * qMax
                     If L1 < iExc Then MyW.SpRJ(L1).R(MyN) = MyW.SpRI(L1).R(MyN)
                 Next
@@ -217,15 +217,15 @@ Error_Found:
         ElseIf nSP > 0 Then
             If DRside <= 0 Then
                 For L1 = iTop To iExc    ' SUB from first stage to excavation
-                    Dumy = MyW.EL(iTop) - MyW.EL(L1)
-                    QT = FHWA_PER_MULT(H1, H, Hn, Dumy, Use50PerCentLimitStiffProfilesB)
+                    depthBelowTop = MyW.EL(iTop) - MyW.EL(L1)
+                    QT = FHWA_PER_MULT(H1, H, Hn, depthBelowTop, Use50PerCentLimitStiffProfilesB)
                     MyW.SpLI(L1).R(MyN) = QT * qMax
                     If L1 < iExc Then MyW.SpLJ(L1).R(MyN) = MyW.SpLI(L1).R(MyN)
                 Next
             Else
                 For L1 = iTop To iExc    ' SUB from first stage to excavation
-                    Dumy = MyW.EL(iTop) - MyW.EL(L1)
-                    QT = FHWA_PER_MULT(H1, H, Hn, Dumy, Use50PerCentLimitStiffProfilesB)
+                    depthBelowTop = MyW.EL(iTop) - MyW.EL(L1)
+                    QT = FHWA_PER_MULT(H1, H, Hn, depthBelowTop, Use50PerCentLimitStiffProfilesB)
                     MyW.SpRI(L1).R(MyN) = QT * qMax
                     If L1 < iExc Then MyW.SpRJ(L1).R(MyN) = MyW.SpRI(L1).R(MyN)
                 Next

@@ -4,7 +4,7 @@ Option Explicit On
 Partial Module MOD_DeepCalculator
 
     Public Sub SoilSpringPressuresKp(ByVal MyN As Integer, ByRef SPR As ModMain.SoilSpring, ByRef sv1 As Double, ByRef ST As MOD_StageClass.Stage, ByRef aSuP As Double, ByRef OptRecordXML As Boolean, ByRef MyXML As MOD_XmlResults.MyXML_Result, ByRef Kp As Double, ByVal PassToSpringReaction As Boolean, ByRef SVT As Double, ByRef MyI As MODprojectInfo.ProjectInformation, Optional ByVal FS_PASS As Double = 1)
-        Dim kimbk As Double = 0
+        Dim adhesionFactor As Double = 0
         Dim SVB As Double = sv1
         ' An inactive spring gets zero passive, active and at-rest pressure, but still records the
         ' vertical stress sv1.
@@ -34,13 +34,13 @@ Partial Module MOD_DeepCalculator
             If OptRecordXML = True And SVB <> 0 Then
                 MyXML.Add_SimpleEqual("K", "p.h", Math.Round(Kp, 3), " user defined")
             End If
-            ' kimbk stays 0 unless UseWallKpC is set, so the cohesion term reduces to 2·c·√Kp.
-            If ST.UseWallKpC = True Then kimbk = aSuP
+            ' adhesionFactor stays 0 unless UseWallKpC is set, so the cohesion term reduces to 2·c·√Kp.
+            If ST.UseWallKpC = True Then adhesionFactor = aSuP
             ' Sv always stores sv1, even when the pressure above was computed from SVT.
             SPR.Sv(MyN) = sv1
-            ' Passive pressure is Kp·SVB + 2·c·√(Kp·(1+kimbk)). For example, Kp = 3, SVB = 100, c
-            ' = 10 and kimbk = 0 give 300 + 20·1.732 = 334.64.
-            SPR.Sp(MyN) = Kp * SVB + 2 * SPR.c(MyN) * ((Kp * (1 + kimbk)) ^ 0.5)
+            ' Passive pressure is Kp·SVB + 2·c·√(Kp·(1+adhesionFactor)). For example, Kp = 3, SVB = 100, c
+            ' = 10 and adhesionFactor = 0 give 300 + 20·1.732 = 334.64.
+            SPR.Sp(MyN) = Kp * SVB + 2 * SPR.c(MyN) * ((Kp * (1 + adhesionFactor)) ^ 0.5)
             ' The pressure is clamped at zero before dividing by FS_PASS, so 334.64 with FS_PASS =
             ' 1.5 becomes 223.09. An FS_PASS of 0 gives Infinity, or NaN when the clamped pressure
             ' is 0.
@@ -63,13 +63,13 @@ Partial Module MOD_DeepCalculator
                 ' SVT-based value computed above.
                 If SPR.SoilType(MyN) = 1 And ST.UndrainedAnalysis = 3 Then AR(1) = "v.tot" : Aeq(2) = "+ 2 Su (K"
                 MyXML.Add_MergeGeneric(GREEK_Sigma, "h.p", SR, Aeq, AR, Seq, Math.Round(SPR.Sp(MyN), 3), MyI.UnitS & " for horizontal ground.")
-                MyXML.Add_SimpleEqual(GREEK_ALPHA, "KpC", Math.Round(kimbk, 3), " factor for cohesive " & "adhesion on vertical face.")
+                MyXML.Add_SimpleEqual(GREEK_ALPHA, "KpC", Math.Round(adhesionFactor, 3), " factor for cohesive " & "adhesion on vertical face.")
             End If
         End If
     End Sub
 
     Public Sub SoilSpringPressuresKa(ByVal MyN As Integer, ByRef SPR As ModMain.SoilSpring, ByRef sv1 As Double, ByRef ST As MOD_StageClass.Stage, ByRef aSuP As Double, ByRef OptRecordXML As Boolean, ByRef MyXML As MOD_XmlResults.MyXML_Result, ByRef Ka As Double, ByVal PassToSpringReaction As Boolean, ByRef SVT As Double, ByRef MyI As MODprojectInfo.ProjectInformation, Optional ByVal FS_DRIVE As Double = 1)
-        Dim kimbk As Double = 0
+        Dim adhesionFactor As Double = 0
         Dim SVB As Double = sv1
         If SPR.IsActive(MyN) = False Then
             SPR.Sp(MyN) = 0
@@ -93,13 +93,13 @@ Partial Module MOD_DeepCalculator
             If OptRecordXML = True And SVB <> 0 Then
                 MyXML.Add_SimpleEqual("K", "a.h", Math.Round(Ka, 3), " user defined")
             End If
-            ' kimbk stays 0 unless UseWallKaC is set, so the cohesion term reduces to 2·c·√Ka.
-            If ST.UseWallKaC = True Then kimbk = aSuP
+            ' adhesionFactor stays 0 unless UseWallKaC is set, so the cohesion term reduces to 2·c·√Ka.
+            If ST.UseWallKaC = True Then adhesionFactor = aSuP
             SPR.Sv(MyN) = sv1
-            ' Active pressure is Ka·SVB − 2·c·√(Ka·(1+kimbk)). For example, Ka = 0.33, SVB = 100
+            ' Active pressure is Ka·SVB − 2·c·√(Ka·(1+adhesionFactor)). For example, Ka = 0.33, SVB = 100
             ' and c = 10 give 33 − 20·0.574 = 21.51. With c = 20 the result is 10.02, and a larger
             ' c drives it below zero.
-            SPR.Sa(MyN) = Ka * SVB - 2 * SPR.c(MyN) * ((Ka * (1 + kimbk)) ^ 0.5)
+            SPR.Sa(MyN) = Ka * SVB - 2 * SPR.c(MyN) * ((Ka * (1 + adhesionFactor)) ^ 0.5)
             ' Negative active pressure is cut to zero before it is multiplied by FS_DRIVE, so
             ' cohesion never produces tension on the wall.
             SPR.Sa(MyN) = Math.Max(0, SPR.Sa(MyN)) * FS_DRIVE
@@ -118,7 +118,7 @@ Partial Module MOD_DeepCalculator
                 Aeq(4) = "))" : Seq(4) = "0.5"
                 If SPR.SoilType(MyN) = 1 And ST.UndrainedAnalysis = 3 Then AR(1) = "v.tot" : Aeq(2) = "- 2 Su (K"
                 MyXML.Add_MergeGeneric(GREEK_Sigma, "h.a", SR, Aeq, AR, Seq, Math.Round(SPR.Sa(MyN), 3), MyI.UnitS & " for horizontal ground.")
-                MyXML.Add_SimpleEqual(GREEK_ALPHA, "KaC", Math.Round(kimbk, 3), " factor for cohesive " & "adhesion on vertical face.")
+                MyXML.Add_SimpleEqual(GREEK_ALPHA, "KaC", Math.Round(adhesionFactor, 3), " factor for cohesive " & "adhesion on vertical face.")
             End If
         End If
     End Sub

@@ -31,24 +31,24 @@ Partial Module MOD_DeepCalculator
         Dim IndxST As Integer = MyST.Count - 1
 
         'Set up the equivalent boring at left slope coordinates
-        Dim MYERB As New Boring(False)
+        Dim equivalentBoring As New Boring(False)
         ' The left boring is built once at the wall x and reused for all stages.
-        DS.LayerLines(0).GenerateEquivalentBoringAtX(0, MyW.x, DS, MYERB, MySoils, P3)
+        DS.LayerLines(0).GenerateEquivalentBoringAtX(0, MyW.x, DS, equivalentBoring, MySoils, P3)
         For J = 0 To MyST.Count - 1
             ' Each stage starts again from the equivalent boring as generated. Zone changes made
             ' for one stage never carry into the next.
-            MYERB.CopyTo(MyB, False, False)
+            equivalentBoring.CopyTo(MyB, False, False)
             '
             MOD_SoilZone.SoilZone.AdjustBoringForZones(MyB, J, MyW.x, MySoils, DS.SoilZones)
             Call Setup_LeftSoilSpringsStandardOneStage(MyB, MyW, MySoils, J, DS)
         Next
 
         'Set up the equivalent boring at right slope coordinates
-        DS.LayerLines(0).GenerateEquivalentBoringAtX(0, MyST(0).SurfaceR(0).X, DS, MYERB, MySoils, P3)
+        DS.LayerLines(0).GenerateEquivalentBoringAtX(0, MyST(0).SurfaceR(0).X, DS, equivalentBoring, MySoils, P3)
         For J = 0 To MyST.Count - 1
             ' The right boring is built once at the first right-surface point of stage 0. It is
             ' reused for every stage, with only the zones changing.
-            MYERB.CopyTo(MyB, False, False)
+            equivalentBoring.CopyTo(MyB, False, False)
             '
             MOD_SoilZone.SoilZone.AdjustBoringForZones(MyB, J, MyST(0).SurfaceR(0).X, MySoils, DS.SoilZones)
             Call Setup_RightSoilSpringsStandardOneStage(MyB, MyW, MySoils, J, DS)

@@ -33,7 +33,7 @@ Public Sub Calculate_StripSurcharge(ByVal MyN As Integer, ByRef MyW As WallResul
     ' Negative user elastic factors are treated as 0.
     Dim mElasticLoads0 As Double = System.Math.Max(mElasticLoads, 0)
     Dim qVertTemp As Double = 0
-    Dim IsElasticLoadReductionHoliday As Boolean = UseRigidityEquationsB
+    Dim useRigidityEquations As Boolean = UseRigidityEquationsB
     Dim mFactor As Double = 1
     Dim TextStr As String
     Dim Tabs As String = vbTab & vbTab
@@ -257,7 +257,7 @@ Public Sub Calculate_StripSurcharge(ByVal MyN As Integer, ByRef MyW As WallResul
 
                 ' For a surface load with rigidity equations, the user elastic factor is replaced
                 ' by 1.
-                If (MyS.IsSurface And IsElasticLoadReductionHoliday) = True Then
+                If (MyS.IsSurface And useRigidityEquations) = True Then
                     'Overrides elastic theory loading for stiff 'rigid' walls:
                     mElasticTemp = 1
                     If OptRecordXML = True Then
@@ -284,9 +284,9 @@ Public Sub Calculate_StripSurcharge(ByVal MyN As Integer, ByRef MyW As WallResul
                         nPoisson = MyW.nPoissonI(i)
 
 
-                        Ph = Kstrip * SH_StripLoad(MyS, MyN, MyP0, nPoisson, IsSurface, MyST, MyWinst, DS, IsElasticLoadReductionHoliday, MyS.CutOffAboveElevation, P3) * mFactor * mElasticTemp
+                        Ph = Kstrip * SH_StripLoad(MyS, MyN, MyP0, nPoisson, IsSurface, MyST, MyWinst, DS, useRigidityEquations, MyS.CutOffAboveElevation, P3) * mFactor * mElasticTemp
                         nPoisson = MyW.nPoissonJ(i)
-                        Pv = Kstrip * SH_StripLoad(MyS, MyN, MyP0, nPoisson, IsSurface, MyST, MyWinst, DS, IsElasticLoadReductionHoliday, MyS.CutOffAboveElevation, P3) * mFactor * mElasticTemp
+                        Pv = Kstrip * SH_StripLoad(MyS, MyN, MyP0, nPoisson, IsSurface, MyST, MyWinst, DS, useRigidityEquations, MyS.CutOffAboveElevation, P3) * mFactor * mElasticTemp
 
 
                         ' Tracks the largest magnitude for the report. ELhmax keeps EL(0) if no

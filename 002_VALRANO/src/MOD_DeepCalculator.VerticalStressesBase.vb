@@ -49,21 +49,21 @@ Partial Module MOD_DeepCalculator
         Dim gam As Double
         Dim addstress As Double
         Dim Pconv As Double = 1000.0#
-        Dim sonu As Double = MyWinst.Top
+        Dim wallTopEL As Double = MyWinst.Top
 
         Dim waterleftzone As Double
         Dim waterrightzone As Double
 
 
-        ' Any failure here, including a bad element index, falls back to the instance top, so sonu
+        ' Any failure here, including a bad element index, falls back to the instance top, so wallTopEL
         ' is always set.
         Try 'Determine the wall's top elevation since user brings excavation side above the wall top.
             If DS.WallElements IsNot Nothing Then 'this is coming blank for some reason.
                 c = DS.WallElements.Count - 1
-                sonu = DS.WallElements(0).WallElementsTopEL(MyWinst, DS.WallElements, Windex)
+                wallTopEL = DS.WallElements(0).WallElementsTopEL(MyWinst, DS.WallElements, Windex)
             End If
         Catch ex As Exception
-            sonu = MyWinst.Top
+            wallTopEL = MyWinst.Top
         End Try
 
         For i = 0 To MyW.EL.GetUpperBound(0)
@@ -99,8 +99,8 @@ Partial Module MOD_DeepCalculator
 
         ' When the wall top lies below the ground surface, the soil above it acts as a surcharge
         ' at node 0. SVE supplies that stress so the running sum starts from it.
-        If sonu < MyST.SurfaceL(MyST.SurfaceL.GetUpperBound(0)).Y Then
-            addstress = Mod_DeepCalculator.SVE(P3.Slabs, MyN, MyW.x, sonu, waterleftzone, 0, MyST, MyB, MyWinst, True, MyU, MySoils, DS, False, UseCustomLineMode, SoilCodes(0), False, P3)
+        If wallTopEL < MyST.SurfaceL(MyST.SurfaceL.GetUpperBound(0)).Y Then
+            addstress = Mod_DeepCalculator.SVE(P3.Slabs, MyN, MyW.x, wallTopEL, waterleftzone, 0, MyST, MyB, MyWinst, True, MyU, MySoils, DS, False, UseCustomLineMode, SoilCodes(0), False, P3)
             MyW.SvTL(0, MyN) += addstress
         End If
 
@@ -176,8 +176,8 @@ Partial Module MOD_DeepCalculator
 
         ' This is the same surcharge step for the right side, evaluated at the x of the first
         ' right surface point.
-        If sonu < MyST.SurfaceR(0).Y Then
-            addstress = Mod_DeepCalculator.SVE(P3.Slabs, MyN, MyST.SurfaceR(0).X, sonu, waterrightzone, 0, MyST, MyB, MyWinst, True, MyU, MySoils, DS, False, UseCustomLineMode, SoilCodes(0), False, P3)
+        If wallTopEL < MyST.SurfaceR(0).Y Then
+            addstress = Mod_DeepCalculator.SVE(P3.Slabs, MyN, MyST.SurfaceR(0).X, wallTopEL, waterrightzone, 0, MyST, MyB, MyWinst, True, MyU, MySoils, DS, False, UseCustomLineMode, SoilCodes(0), False, P3)
             MyW.SvTR(0, MyN) += addstress
         End If
         Select Case MyB.Nlayers
@@ -354,7 +354,7 @@ Partial Module MOD_DeepCalculator
         Dim gam As Double
         Dim addstress As Double
         Dim Pconv As Double = 1000.0#
-        Dim sonu As Double = MyWinst.Top
+        Dim wallTopEL As Double = MyWinst.Top
 
         Dim waterleftzone As Double
 
@@ -364,9 +364,9 @@ Partial Module MOD_DeepCalculator
         ' to the instance top.
         Try 'Determine the wall's top elevation since user brings excavation side above the wall top.
             c = DS.WallElements.Count - 1
-            sonu = DS.WallElements(0).WallElementsTopEL(MyWinst, DS.WallElements, Windex)
+            wallTopEL = DS.WallElements(0).WallElementsTopEL(MyWinst, DS.WallElements, Windex)
         Catch ex As Exception
-            sonu = MyWinst.Top
+            wallTopEL = MyWinst.Top
         End Try
 
         For i = 0 To MyW.EL.GetUpperBound(0)
@@ -389,8 +389,8 @@ Partial Module MOD_DeepCalculator
         MyW.SvTL(0, MyN) = 0.0#
 
         ' Soil above the wall top acts as a surcharge at node 0, as on the two-sided path.
-        If sonu < MyST.SurfaceL(MyST.SurfaceL.GetUpperBound(0)).Y Then
-            addstress = Mod_DeepCalculator.SVE(P3.Slabs, MyN, MyW.x, sonu, waterleftzone, 0, MyST, MyB, MyWinst, True, MyU, MySoils, DS, False, UseCustomLineMode, SoilCodes(0), False, P3)
+        If wallTopEL < MyST.SurfaceL(MyST.SurfaceL.GetUpperBound(0)).Y Then
+            addstress = Mod_DeepCalculator.SVE(P3.Slabs, MyN, MyW.x, wallTopEL, waterleftzone, 0, MyST, MyB, MyWinst, True, MyU, MySoils, DS, False, UseCustomLineMode, SoilCodes(0), False, P3)
             MyW.SvTL(0, MyN) += addstress
         End If
 
