@@ -411,7 +411,7 @@ Partial Module MOD_RT_WALL
         Dim MyPen As New Pen(Color.Black)
         MyPen.Width = 1
         Dim i1 As Integer ' iterator
-        Dim xxx() As Point
+        Dim outlinePts() As Point
 
 
         Dim N1 As Integer
@@ -464,7 +464,7 @@ Partial Module MOD_RT_WALL
             ' The whole section, piles, reinforcement and infill are drawn only when ReverseY is
             ' set. Otherwise nothing is drawn.
             N = R.x.GetUpperBound(0)
-            ReDim xxx(N)
+            ReDim outlinePts(N)
 
 
             ' Screen Y grows downward, so elevation is measured down from Ymax. For example, with
@@ -473,15 +473,15 @@ Partial Module MOD_RT_WALL
             YY = Yo + ((MyG.Ymax - R.y(0)) * ScaleY)
             XXo = Xo + (R.x(0) - MyG.Xmin) * ScaleX
 
-            xxx(0).X = XXo
-            xxx(0).Y = YY
+            outlinePts(0).X = XXo
+            outlinePts(0).Y = YY
 
             For i = 1 To N
                 y1 = Yo + ((MyG.Ymax - R.y(i)) * ScaleY)
 
                 X1 = Xo + (R.x(i) - MyG.Xmin) * ScaleX
-                xxx(i).X = X1
-                xxx(i).Y = y1
+                outlinePts(i).X = X1
+                outlinePts(i).Y = y1
 
                 g.DrawLine(MyPen, XXo, YY, X1, y1)
                 MyPath.AddLine(XXo, YY, X1, y1)
@@ -511,11 +511,11 @@ Partial Module MOD_RT_WALL
             ' Blocks are drawn before the outline path, so the outline is not hidden. This branch
             ' also turns the outline pen dashed.
             If R.Type = 14 And IsActiveB Then
-                Dim ZZGG As New Pen(Color.DarkGray)
+                Dim blockPen As New Pen(Color.DarkGray)
                 MyPen.DashStyle = Drawing2D.DashStyle.Dash
 
                 For Each B As SegmentalBlock In R.Blocks
-                    B.Draw(g, ZZGG, Xo, Yo, MyG)
+                    B.Draw(g, blockPen, Xo, Yo, MyG)
                 Next
             End If
 
@@ -911,8 +911,8 @@ Partial Module MOD_RT_WALL
         Dim xxx As Integer
         Dim yyy As Integer
         Dim ich As Integer
-        Dim xxx1 As Integer
-        Dim yyy1 As Integer
+        Dim labelX As Integer
+        Dim labelY As Integer
 
         Dim footFont As New Font("Arial", 8, FontStyle.Regular)
         Dim MyBrush As New SolidBrush(Color.Black)
@@ -973,9 +973,9 @@ Partial Module MOD_RT_WALL
                     ' The label is pushed along the mean direction of the two side angles, by up
                     ' to 5 px across and 10 px up. Math.Cos and Math.Sin take the angles in
                     ' radians.
-                    xxx1 = CInt(XX + 5 * Math.Cos((R.RL(i).an(0) + R.RL(j).an(0)) / 2))
-                    yyy1 = CInt(YY - 10 * Math.Sin((R.RL(i).an(0) + R.RL(j).an(0)) / 2))
-                    g.DrawString(ch, footFont, MyBrush, xxx1, yyy1)
+                    labelX = CInt(XX + 5 * Math.Cos((R.RL(i).an(0) + R.RL(j).an(0)) / 2))
+                    labelY = CInt(YY - 10 * Math.Sin((R.RL(i).an(0) + R.RL(j).an(0)) / 2))
+                    g.DrawString(ch, footFont, MyBrush, labelX, labelY)
                 Next i
             End If
         End If

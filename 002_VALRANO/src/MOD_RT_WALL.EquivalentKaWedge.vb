@@ -286,7 +286,7 @@ Partial Module MOD_RT_WALL
         Dim XAtY() As Double
         Dim result1 As Boolean
         Dim result2 As Boolean
-        Dim SurVe As Double
+        Dim surchargeSx As Double
         Dim result As Boolean
         Dim palificationPileCap As PalificationPileCap
         Dim palificationOther As PalificationStripFooting
@@ -318,10 +318,10 @@ Partial Module MOD_RT_WALL
                 End If
             End If
             If result2 Then
-                SurVe = Calculate_SX3D_AtPoint(MyN, P3.Buildings, P3.Footings, DS.LineLoads, DS.Surcharges, RB.xp(i), MyW.Y, RB.yp(i), 0.35, ST, MyW, DS, 0, THETArad, tempUserCode, DR_Side, SoilCase1, UseStandardFactorB, StandardFactor, CBool(0), result, P3)
+                surchargeSx = Calculate_SX3D_AtPoint(MyN, P3.Buildings, P3.Footings, DS.LineLoads, DS.Surcharges, RB.xp(i), MyW.Y, RB.yp(i), 0.35, ST, MyW, DS, 0, THETArad, tempUserCode, DR_Side, SoilCase1, UseStandardFactorB, StandardFactor, CBool(0), result, P3)
                 ' For DR_Side of ±1 the sign makes qx point toward the wall. DR_Side = 0 stores
                 ' zero.
-                RB.qx(i, MyN) = SurVe * (-DR_Side)
+                RB.qx(i, MyN) = surchargeSx * (-DR_Side)
 
             End If
         Next i

@@ -43,7 +43,7 @@ Partial Module MOD_RT_WALL
         Dim CNV As Object = 12
 
 
-        Dim try1 As Boolean = False
+        Dim calcOk As Boolean = False
         If MyU >= 2 Then CNV = MyI.ConvLD
         Try
             If R.UseHeel Then
@@ -197,9 +197,9 @@ Partial Module MOD_RT_WALL
 
             End If
 
-            try1 = True
+            calcOk = True
         Catch ex As Exception
-            try1 = False
+            calcOk = False
         End Try
 
 
@@ -208,7 +208,7 @@ Partial Module MOD_RT_WALL
         M = R_Overturning
         V = R_Stabilizing
 
-        Return try1
+        Return calcOk
 
     End Function
     ''' <summary>
@@ -238,7 +238,7 @@ Partial Module MOD_RT_WALL
         Dim dDPE As Double
         Dim CNV As Object = 12
 
-        Dim try1 As Boolean = False
+        Dim calcOk As Boolean = False
 
 
         If MyU >= 2 Then CNV = MyI.ConvDX
@@ -391,9 +391,9 @@ Partial Module MOD_RT_WALL
 
             End If
 
-            try1 = True
+            calcOk = True
         Catch ex As Exception
-            try1 = False
+            calcOk = False
         End Try
 
 NEXT_UP_RT:
@@ -401,7 +401,7 @@ NEXT_UP_RT:
         M = R_Overturning
         V = R_Stabilizing
 
-        Return try1
+        Return calcOk
 
 
     End Function

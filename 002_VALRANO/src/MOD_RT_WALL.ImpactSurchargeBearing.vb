@@ -530,7 +530,7 @@ Partial Module MOD_RT_WALL
     ''' </summary>
     Public Sub RT_Wall_GetSlabAtZ(ByRef R As RT_Wall, ByRef Z As Double, ByRef MySL As ConcreteSection, ByRef MyU As Integer, ByRef Fc As Double, ByRef Fy As Double, ByRef Econc As Double, ByRef Esteel As Double, ByRef MyI As ProjectInformation)
 
-        Dim TFTF As Boolean
+        Dim limitsFound As Boolean
         Dim A As Double, B As Double, C As Double
         Dim MyZ As Double = Z
         Dim i As Integer, j As Integer
@@ -567,7 +567,7 @@ Partial Module MOD_RT_WALL
         AngleL = 0.0
         AngleR = 0.0
         'find the left and right faces of the wall at this elevation
-        TFTF = Find_RT_Xlimits_AtEL(R, MyZ, L_X, R_x)
+        limitsFound = Find_RT_Xlimits_AtEL(R, MyZ, L_X, R_x)
         AF_Smear = 1.0
         slope = 0.0
         Cap = 0.1

@@ -469,13 +469,13 @@ Partial Module MOD_RT_WALL
                                 End If
 
 
-                                Dim Frirems As Double
-                                Dim Frjrems As Double
+                                Dim stressMaxI As Double
+                                Dim stressMaxJ As Double
                                 ' At each node the larger of the two horizontal stresses is used,
                                 ' then averaged over the segment as a trapezoid.
-                                Frirems = Max(R.RL(I).sxi(Ic, MyN), R.RL(I).sxj(Ic, MyN))
-                                Frjrems = Max(R.RL(I).sxi(Ic + 1, MyN), R.RL(I).sxj(Ic + 1, MyN))
-                                Mri = 0.5 * (Frirems + Frjrems) * DeltaX
+                                stressMaxI = Max(R.RL(I).sxi(Ic, MyN), R.RL(I).sxj(Ic, MyN))
+                                stressMaxJ = Max(R.RL(I).sxi(Ic + 1, MyN), R.RL(I).sxj(Ic + 1, MyN))
+                                Mri = 0.5 * (stressMaxI + stressMaxJ) * DeltaX
 
                                 SAGY_withDist = Top
 
@@ -485,7 +485,7 @@ Partial Module MOD_RT_WALL
                                     ' shifts toward the node with the larger stress.
                                     If R.RL(I).xDir(Ic) = -1 Or R.RL(I).xDir(Ic) = 1 Then
                                         'calc the centroid of the trapazoid
-                                        BC = R.RL(I).xp(Ic) + TrapezoidRight_Center(R.RL(I).xp(Ic + 1) - R.RL(I).xp(Ic), Frirems, Frjrems)
+                                        BC = R.RL(I).xp(Ic) + TrapezoidRight_Center(R.RL(I).xp(Ic + 1) - R.RL(I).xp(Ic), stressMaxI, stressMaxJ)
                                     End If
                                 End If
 
@@ -495,7 +495,7 @@ Partial Module MOD_RT_WALL
                                 If R.RL(I).yp(Ic) = R.RL(I).yp(Ic + 1) Then
                                 Else
 
-                                    SAGY_withDist = R.RL(I).yp(Ic) + TrapezoidRight_Center(R.RL(I).yp(Ic + 1) - R.RL(I).yp(Ic), Frirems, Frjrems)
+                                    SAGY_withDist = R.RL(I).yp(Ic) + TrapezoidRight_Center(R.RL(I).yp(Ic + 1) - R.RL(I).yp(Ic), stressMaxI, stressMaxJ)
 
                                 End If
 

@@ -610,11 +610,11 @@ Partial Module MOD_RT_WALL
 
             ' The factors multiply uWave in place, so this must run once per stage and only after
             ' the pressures above are set; a second call would apply the factors again.
-            AdjustWavePressuresForNovVerticalSides(MyW, MyN, ST, DS)
+            AdjustWavePressuresForNonVerticalSides(MyW, MyN, ST, DS)
 
         End Sub
 
-        Public Sub AdjustWavePressuresForNovVerticalSides(ByRef MyW As MOD_WallTemplate.WallResults, ByRef MyN As Integer, ByRef ST As MOD_StageClass.Stage, ByRef DS As MOD_DesignSectionClass.DesignSection)
+        Public Sub AdjustWavePressuresForNonVerticalSides(ByRef MyW As MOD_WallTemplate.WallResults, ByRef MyN As Integer, ByRef ST As MOD_StageClass.Stage, ByRef DS As MOD_DesignSectionClass.DesignSection)
 
             Dim uL As Double, uR As Double
 
@@ -644,7 +644,7 @@ Partial Module MOD_RT_WALL
         End Sub
         Public Sub AdjustWavePressuresForNonVerticalWallRightSide(ByRef MyW As MOD_WallTemplate.WallResults, ByRef DS As MOD_DesignSectionClass.DesignSection, ByRef MyN As Integer, ByRef ST As MOD_StageClass.Stage)
             Dim mm As Double
-            Dim iBearing As Integer = FindBrearingFacePTright(MyN)
+            Dim iBearing As Integer = FindBearingFacePTright(MyN)
 
             ' An index of 0 counts as no bearing face, so the first line can never act as one.
             If iBearing <= 0 Then Exit Sub
@@ -705,7 +705,7 @@ Partial Module MOD_RT_WALL
         Public Sub AdjustWavePressuresForNonVerticalWallLeftSide(ByRef MyW As MOD_WallTemplate.WallResults, ByRef DS As MOD_DesignSectionClass.DesignSection, ByRef MyN As Integer, ByRef ST As MOD_StageClass.Stage)
 
             Dim mm As Double
-            Dim iBearing As Integer = FindBrearingFacePTLeft(MyN)
+            Dim iBearing As Integer = FindBearingFacePTLeft(MyN)
 
             ' An index of 0 counts as no bearing face, so the first line can never act as one.
             If iBearing <= 0 Then Exit Sub
@@ -765,7 +765,7 @@ Partial Module MOD_RT_WALL
             Next
         End Sub
 
-        Public Function FindBrearingFacePTright(ByRef MyN As Integer) As Integer
+        Public Function FindBearingFacePTright(ByRef MyN As Integer) As Integer
 
             Dim EL As Double = y(0)
 
@@ -785,7 +785,7 @@ Partial Module MOD_RT_WALL
 
         End Function
 
-        Public Function FindBrearingFacePTLeft(ByRef MyN As Integer) As Integer
+        Public Function FindBearingFacePTLeft(ByRef MyN As Integer) As Integer
 
 
             Dim EL As Double = y(0)

@@ -122,11 +122,11 @@ Partial Module MOD_RT_WALL
                 Case 1
                     x_BackEdgeDR = R.x(0) + R.B + 0.0001
             End Select
-            Dim Cubature As Integer = 1
-            ' Drive_PressureMethod 1 switches the slice integration to Cubature 0.
-            If ST.Drive_PressureMethod = 1 Then Cubature = 0
+            Dim pressureType As Integer = 1
+            ' Drive_PressureMethod 1 changes the earth-pressure type passed as TYPP from Coulomb active (1) to at-rest (0).
+            If ST.Drive_PressureMethod = 1 Then pressureType = 0
             Dim y1 As Double = Y_Surface(MyN, x_BackEdgeDR, ST, MyW, R, P3)
-            F_RL_Slice = Fhorizontal_VSliceSoil(Cubature, ST, MyN, x_BackEdgeDR, R.y(0), y1, 40, GWT, MyB, MyW, MyU, MySoils, TempUserCode, DS, R, False, y_EDGE, DR_Side, FY_EDGE, T_Angle, SoilCase1, UseStandardFactorB, StandardFactor, UseCustomLineMode, FXdr_WaterSum, My_WaterEdge, R.MyResults.BackRT(MyN), Wres, P3)
+            F_RL_Slice = Fhorizontal_VSliceSoil(pressureType, ST, MyN, x_BackEdgeDR, R.y(0), y1, 40, GWT, MyB, MyW, MyU, MySoils, TempUserCode, DS, R, False, y_EDGE, DR_Side, FY_EDGE, T_Angle, SoilCase1, UseStandardFactorB, StandardFactor, UseCustomLineMode, FXdr_WaterSum, My_WaterEdge, R.MyResults.BackRT(MyN), Wres, P3)
             ' The edge moment is taken about the design point Yc.
             Med_Edge = F_RL_Slice * (y_EDGE - Yc) 'computing Med at Xc,Yc for design point
             tempMdrive = Med_Edge

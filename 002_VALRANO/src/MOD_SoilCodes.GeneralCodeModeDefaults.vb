@@ -1,11 +1,11 @@
 Partial Module MOD_SoilCodes
 
     ''' <summary>
-    ''' Despite the name, this reads: it copies the ValMax and ValMin child elements of wn into F.
+    ''' Copies the ValMax and ValMin child elements of wn into F.
     ''' Other elements are ignored. A missing element leaves that field unchanged, and a repeated
     ''' one overwrites the earlier value.
     ''' </summary>
-    Public Sub ReadAASHTOLoadFactorToXML(ByRef wn As Xml.XmlNode, ByRef F As AASHTO_LoadFactor)
+    Public Sub ReadAASHTOLoadFactorXML(ByRef wn As Xml.XmlNode, ByRef F As AASHTO_LoadFactor)
         For Each Me_ As Xml.XmlNode In wn.ChildNodes
             Select Case Me_.LocalName
                 Case "ValMax"

@@ -226,7 +226,7 @@ Partial Module MOD_SoilCodes
     ''' Rebuilds G from the child nodes of wn. G is passed by reference, so the caller's array is
     ''' replaced, and it stays Nothing if no Number node is read.
     ''' </summary>
-    Public Sub ReadGeneralSoilCodeArrayToXML(ByRef wn As XmlNode, ByRef G() As General_SoilCode)
+    Public Sub ReadGeneralSoilCodeArrayXML(ByRef wn As XmlNode, ByRef G() As General_SoilCode)
         ' Starts at -1 so the first General_SoilCode entry lands in slot 0.
         Dim ni As Integer = -1
         Dim i As Integer = 0

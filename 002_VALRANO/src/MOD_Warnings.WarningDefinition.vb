@@ -79,7 +79,7 @@ Partial Module MOD_Warnings
                     W(Nwar).GetWarningFromLine(MyStringLines(i), W(Nwar))
                 Next
                 'If the warnings have a different set of units, activate the unit conversion procedure
-                W(0).MofifyUnitsForAll(W, MyUnits, U)
+                W(0).ModifyUnitsForAll(W, MyUnits, U)
             Catch ex As Exception
                 loadError = ex
 
@@ -147,8 +147,8 @@ Partial Module MOD_Warnings
 
                 Endindex = e.IndexOf(del, StartIndex)
                 SubStr = e.Substring(StartIndex, Endindex - StartIndex)
-                Dim mything As String = "."
-                Smart_DecimalStringReplace(SubStr, mything)
+                Dim decimalSeparator As String = "."
+                Smart_DecimalStringReplace(SubStr, decimalSeparator)
                 W.ValueRec = SubStr
                 StartIndex += SubStr.Length + 1
 
@@ -212,7 +212,7 @@ Partial Module MOD_Warnings
             ' Decimals follow the chosen unit set (rDx, rS, rD). Lengths always keep one decimal.
             W.ValueRec = Math.Round(newValue, nConv)
         End Sub
-        Public Sub MofifyUnitsForAll(ByRef W() As Warning, ByRef MyUnit As Integer, ByRef U() As UnitConversion)
+        Public Sub ModifyUnitsForAll(ByRef W() As Warning, ByRef MyUnit As Integer, ByRef U() As UnitConversion)
             ' Each warning is converted in its own Try, so one that throws does not stop the
             ' later warnings from being converted.
             Try
@@ -305,66 +305,66 @@ Partial Module MOD_Warnings
         End Function
         Public Sub AddFromStandardWarning(ByRef W As List(Of Warning), ByRef STW As Warning, ByRef DS_Index As Integer, ByRef nWall As Integer, ByRef nST As Integer, ByRef Index As Integer, ByRef AdditionalDescription As String, ByRef CurrentVal As String, ByRef AdditionalTitle As String)
             'Warnings Autonumerations
-            Dim MyExplVar As Integer = -1
-            If W IsNot Nothing Then MyExplVar = W.Count - 1
-            ' MyExplVar ends equal to the count before Add, which is the index the new entry
+            Dim newIndex As Integer = -1
+            If W IsNot Nothing Then newIndex = W.Count - 1
+            ' newIndex ends equal to the count before Add, which is the index the new entry
             ' takes.
-            MyExplVar += 1
+            newIndex += 1
             W.Add(New Warning)
-            W(MyExplVar).Description = STW.Description.ToString
-            W(MyExplVar).AnalysisType = STW.AnalysisType
-            W(MyExplVar).ActionLauches = STW.ActionLauches
-            W(MyExplVar).ActionDirection = STW.ActionDirection
-            W(MyExplVar).BaseID = STW.BaseID
-            W(MyExplVar).Comparison = STW.Comparison
-            W(MyExplVar).Critical = STW.Critical
+            W(newIndex).Description = STW.Description.ToString
+            W(newIndex).AnalysisType = STW.AnalysisType
+            W(newIndex).ActionLauches = STW.ActionLauches
+            W(newIndex).ActionDirection = STW.ActionDirection
+            W(newIndex).BaseID = STW.BaseID
+            W(newIndex).Comparison = STW.Comparison
+            W(newIndex).Critical = STW.Critical
             ' This overwrites the Description set above and appends the caller's suffix.
-            W(MyExplVar).Description = STW.Description & AdditionalDescription
-            W(MyExplVar).MyU = STW.MyU
-            W(MyExplVar).Name = STW.Name
-            W(MyExplVar).Recommend = STW.Recommend
-            W(MyExplVar).UnitType = STW.UnitType
-            W(MyExplVar).Subject = STW.Subject & AdditionalTitle
-            W(MyExplVar).SubjectType = STW.SubjectType
-            W(MyExplVar).Type = STW.Type
-            W(MyExplVar).DSindex = DS_Index
-            W(MyExplVar).WLindex = nWall
-            W(MyExplVar).StageNo = nST
-            W(MyExplVar).Index = Index
-            W(MyExplVar).ValueRec = STW.ValueRec
-            W(MyExplVar).Value = CurrentVal
-            W(MyExplVar).Vital = STW.Vital
+            W(newIndex).Description = STW.Description & AdditionalDescription
+            W(newIndex).MyU = STW.MyU
+            W(newIndex).Name = STW.Name
+            W(newIndex).Recommend = STW.Recommend
+            W(newIndex).UnitType = STW.UnitType
+            W(newIndex).Subject = STW.Subject & AdditionalTitle
+            W(newIndex).SubjectType = STW.SubjectType
+            W(newIndex).Type = STW.Type
+            W(newIndex).DSindex = DS_Index
+            W(newIndex).WLindex = nWall
+            W(newIndex).StageNo = nST
+            W(newIndex).Index = Index
+            W(newIndex).ValueRec = STW.ValueRec
+            W(newIndex).Value = CurrentVal
+            W(newIndex).Vital = STW.Vital
         End Sub
         Public Sub AddFromStandardWarning(ByRef W As List(Of Warning), ByRef STW As Warning, ByRef DS_Index As Integer, ByRef nWall As Integer, ByRef nST As Integer, ByRef Index As Integer, ByRef AdditionalDescription As String, ByRef CurrentVal As String, ByRef AdditionalTitle As String, ByRef FS As FS_option)
             'Warnings Autonumerations
-            Dim MyExplVar As Integer = -1
+            Dim newIndex As Integer = -1
             W.Add(New Warning)
-            MyExplVar = W.Count - 1
-            W(MyExplVar).Description = STW.Description.ToString
-            W(MyExplVar).AnalysisType = STW.AnalysisType
-            W(MyExplVar).ActionLauches = STW.ActionLauches
-            W(MyExplVar).ActionDirection = STW.ActionDirection
-            W(MyExplVar).BaseID = STW.BaseID
-            W(MyExplVar).Comparison = STW.Comparison
-            W(MyExplVar).Critical = STW.Critical
-            W(MyExplVar).Description = STW.Description & AdditionalDescription
-            W(MyExplVar).MyU = STW.MyU
-            W(MyExplVar).Name = STW.Name
-            W(MyExplVar).Recommend = STW.Recommend
-            W(MyExplVar).UnitType = STW.UnitType
-            W(MyExplVar).Subject = STW.Subject & AdditionalTitle
-            W(MyExplVar).SubjectType = STW.SubjectType
-            W(MyExplVar).Type = STW.Type
-            W(MyExplVar).DSindex = DS_Index
-            W(MyExplVar).WLindex = nWall
-            W(MyExplVar).StageNo = nST
-            W(MyExplVar).Index = Index
-            W(MyExplVar).ValueRec = STW.ValueRec
+            newIndex = W.Count - 1
+            W(newIndex).Description = STW.Description.ToString
+            W(newIndex).AnalysisType = STW.AnalysisType
+            W(newIndex).ActionLauches = STW.ActionLauches
+            W(newIndex).ActionDirection = STW.ActionDirection
+            W(newIndex).BaseID = STW.BaseID
+            W(newIndex).Comparison = STW.Comparison
+            W(newIndex).Critical = STW.Critical
+            W(newIndex).Description = STW.Description & AdditionalDescription
+            W(newIndex).MyU = STW.MyU
+            W(newIndex).Name = STW.Name
+            W(newIndex).Recommend = STW.Recommend
+            W(newIndex).UnitType = STW.UnitType
+            W(newIndex).Subject = STW.Subject & AdditionalTitle
+            W(newIndex).SubjectType = STW.SubjectType
+            W(newIndex).Type = STW.Type
+            W(newIndex).DSindex = DS_Index
+            W(newIndex).WLindex = nWall
+            W(newIndex).StageNo = nST
+            W(newIndex).Index = Index
+            W(newIndex).ValueRec = STW.ValueRec
             ' This stores the same limit that the FS overload of CompareToValue compares against,
             ' so the shown limit matches the check.
-            If FS.IsAvailable = True Then W(MyExplVar).ValueRec = FS.FSval
-            W(MyExplVar).Value = CurrentVal
-            W(MyExplVar).Vital = STW.Vital
+            If FS.IsAvailable = True Then W(newIndex).ValueRec = FS.FSval
+            W(newIndex).Value = CurrentVal
+            W(newIndex).Vital = STW.Vital
         End Sub
 
 

@@ -109,7 +109,7 @@ Partial Module ModMain
                     Case "Vehicles" : MOD_Surcharges.Vehicle.ReadXMLarray(X.ChildNodes, P3.Vehicles)
                     Case "SurchargeGrids" : MOD_Surcharges.SurchargeGrid.ReadXMLarray(X.ChildNodes, P3.SurchargeGrids)
                     Case "ExtrudedStructures" : MOD_ExtrudedStructure.ExtrudedStructure.ReadXMLlist(X.ChildNodes, P3.ExtrudedStructures, P3.GeneralInfo)
-                    Case "UserSoilCodes" : MOD_SoilCodes.ReadGeneralSoilCodeArrayToXML(X, MOD_SoilCodes.UserSoilCodes)
+                    Case "UserSoilCodes" : MOD_SoilCodes.ReadGeneralSoilCodeArrayXML(X, MOD_SoilCodes.UserSoilCodes)
                     Case "DesignSections"
                         Dim L As New List(Of MOD_DesignSectionClass.DesignSection)
                         For Each XD As XmlNode In X.ChildNodes
