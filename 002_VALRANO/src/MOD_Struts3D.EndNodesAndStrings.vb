@@ -369,10 +369,10 @@ Partial Module MOD_Struts3D
         ''' misread.
         ''' </summary>
         Overloads Function ToString(ByVal DIVS As String, ByRef MyVER As Double) As String
-            Dim BOOL As Boolean = False
+            Dim isRaker As Boolean = False
             ' This slot holds only the polar flag, so a truss strut writes False here. From 20.23
             ' on, the full type is written at the end.
-            If Me.GENERALTYPE = 1 Then BOOL = True
+            If Me.GENERALTYPE = 1 Then isRaker = True
 
 
             Dim j As Integer, I As Integer
@@ -384,7 +384,7 @@ Partial Module MOD_Struts3D
 
             ToString += CStr(GenMultiple) + DIVS + CStr(S) + vbCrLf
             ToString += CStr(UserActive) + vbCrLf
-            ToString += CStr(BOOL) + DIVS + CStr(AngleZ) + DIVS + CStr(AngleXY) + vbCrLf
+            ToString += CStr(isRaker) + DIVS + CStr(AngleZ) + DIVS + CStr(AngleXY) + vbCrLf
             ToString += CStr(UseCustomL) + DIVS + CStr(Luser) + vbCrLf
 
             If MyVER >= 12.13 Then ToString += CStr(StrutSectionType) + vbCrLf
@@ -510,12 +510,12 @@ Partial Module MOD_Struts3D
             n = n + tmp.Length + 2
 
 
-            Dim BOOL As Boolean
+            Dim isRaker As Boolean
             If MyVER >= 8.071 Then
 
                 pt = e.IndexOf(DIVS, n)
                 tmp = e.Substring(n, pt - n)
-                BOOL = CBool(tmp)
+                isRaker = CBool(tmp)
                 n = n + tmp.Length + 1
 
 
@@ -528,7 +528,7 @@ Partial Module MOD_Struts3D
                 AngleXY = CDbl(tmp)
                 n = n + tmp.Length + 2
             Else
-                BOOL = False
+                isRaker = False
                 AngleZ = 0 : AngleXY = 0
             End If
 
@@ -633,7 +633,7 @@ Partial Module MOD_Struts3D
                 Me.EndConnectionItemTag = GetTextToCharNew(e, n, ControlChars.Cr)
                 Me.OffsetFromEnd = CBool(GetTextToCharNew(e, n, ControlChars.Cr))
             Else
-                If BOOL = True Then GENERALTYPE = 1
+                If isRaker = True Then GENERALTYPE = 1
             End If
         End Sub
 

@@ -162,8 +162,8 @@ Partial Module MOD_Wales3D
                 RR = SupportWalerAngle - WalerAngle
                 RR += -90 * Math.PI / 180
 
-                Dim aStart As Double = CDbl(0)
-                Dim aFinis As Double = CDbl(-RR)
+                Dim aStart As Double = 0.0
+                Dim aFinis As Double = -RR
                 Dim aText As String = Math.Abs(Math.Round(RR * 180 / Math.PI, 0))
 
                 ' When the arc would open to the back side, it is redrawn from 180°. For example,

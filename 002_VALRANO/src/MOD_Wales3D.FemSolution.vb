@@ -657,7 +657,7 @@ L0:
 
             Dim M1, M2 As Double
             Dim mPartial1, mPartial2 As Double
-            Dim Function1, Function2 As Double
+            Dim integralAtX2, integralAtX1 As Double
 
             M1 = 0.0#
             M2 = 0.0#
@@ -681,24 +681,24 @@ L0:
 
                         ' This is the integral of x(L-x)^2/L^2. For a uniform load q over the
                         ' whole span it gives L^2/12, so M1 = -qL^2/12.
-                        Function1 = x2 * x2 / 2 - 2 * x2 * x2 * x2 / (3 * LengthOverall) + x2 * x2 * x2 * x2 / (4 * LengthOverall * LengthOverall)
-                        Function2 = (x1 ^ 2 / 2 - 2 * x1 ^ 3 / (3 * LengthOverall) + x1 ^ 4 / (4 * LengthOverall * LengthOverall))
+                        integralAtX2 = x2 * x2 / 2 - 2 * x2 * x2 * x2 / (3 * LengthOverall) + x2 * x2 * x2 * x2 / (4 * LengthOverall * LengthOverall)
+                        integralAtX1 = (x1 ^ 2 / 2 - 2 * x1 ^ 3 / (3 * LengthOverall) + x1 ^ 4 / (4 * LengthOverall * LengthOverall))
 
                         'Add up all sevtions in the x directions
-                        M1 = M1 - q2 * (Function1 - Function2)
+                        M1 = M1 - q2 * (integralAtX2 - integralAtX1)
 
                         ' Slope of the linear part of the load. The part is integrated as
                         ' q1*(x-x1), which gives the x^2 integral minus x1 times the x integral.
                         q1 = (W1(i) - W2(i - 1)) / dx            'reset 22-01-21
 
-                        Function1 = x2 ^ 3 / 3 - 2 * x2 ^ 4 / (4 * LengthOverall) + x2 ^ 5 / (5 * LengthOverall * LengthOverall)
-                        Function2 = x1 ^ 3 / 3 - 2 * x1 ^ 4 / (4 * LengthOverall) + x1 ^ 5 / (5 * LengthOverall * LengthOverall)
+                        integralAtX2 = x2 ^ 3 / 3 - 2 * x2 ^ 4 / (4 * LengthOverall) + x2 ^ 5 / (5 * LengthOverall * LengthOverall)
+                        integralAtX1 = x1 ^ 3 / 3 - 2 * x1 ^ 4 / (4 * LengthOverall) + x1 ^ 5 / (5 * LengthOverall * LengthOverall)
 
                         mPartial1 = x1 * (x2 ^ 2 / 2 - 2 * x2 ^ 3 / (3 * LengthOverall) + x2 ^ 4 / (4 * LengthOverall * LengthOverall))
                         mPartial2 = x1 * (x1 ^ 2 / 2 - 2 * x1 ^ 3 / (3 * LengthOverall) + x1 ^ 4 / (4 * LengthOverall * LengthOverall))
 
                         'Add up all sevtions in the x directions
-                        M2 = M2 - (q1 * Function1 - q1 * Function2 - (q1 * mPartial1 - q1 * mPartial2))
+                        M2 = M2 - (q1 * integralAtX2 - q1 * integralAtX1 - (q1 * mPartial1 - q1 * mPartial2))
 
                     End If
 
@@ -801,9 +801,9 @@ L0:
         Private Function FX_M2(ByVal MyN As Integer, ByVal wi As Double(), ByVal wj As Double(), ByVal QL As Double(),
                                 ByVal nStart As Integer, ByVal nFinish As Integer) As Double
             Dim i As Integer
-            Dim Function1, x1, x2 As Double
+            Dim termX5, x1, x2 As Double
             Dim M2 As Double = 0.0#
-            Dim LDUM As Double
+            Dim distToEnd As Double
             Dim LengthOverall As Double
             Dim q1, q2 As Double
             Dim M1 As Double
@@ -827,16 +827,16 @@ L0:
                         Dim m As Double
                         m = (q2 - q1) / (x2 - x1)
 
-                        Dim a5, b3, a3, Function2, Function3 As Double
+                        Dim a5, b3, a3, termX4, termX3 As Double
 
                         a5 = -m / 5
                         b3 = (LengthOverall * m + m * x1 - q1) / 4
                         a3 = (q1 * LengthOverall - LengthOverall * m * x1) / 3
 
-                        Function1 = a5 * (x2 ^ 5 - x1 ^ 5)
-                        Function2 = b3 * (x2 ^ 4 - x1 ^ 4)
-                        Function3 = a3 * (x2 ^ 3 - x1 ^ 3)
-                        Moment1 = (Function1 + Function2 + Function3) / (LengthOverall ^ 2)
+                        termX5 = a5 * (x2 ^ 5 - x1 ^ 5)
+                        termX4 = b3 * (x2 ^ 4 - x1 ^ 4)
+                        termX3 = a3 * (x2 ^ 3 - x1 ^ 3)
+                        Moment1 = (termX5 + termX4 + termX3) / (LengthOverall ^ 2)
                     Else
                         Moment1 = 0.0#                              'end = start
                     End If
@@ -851,12 +851,12 @@ L0:
             M2 = 0.0#
 
             For i = nStart To nFinish - 1
-                Dim LDUM2 As Double
-                LDUM2 = MyWaler.l(i + 1) - MyWaler.l(nStart)
-                LDUM = LengthOverall - LDUM2
+                Dim distFromStart As Double
+                distFromStart = MyWaler.l(i + 1) - MyWaler.l(nStart)
+                distToEnd = LengthOverall - distFromStart
                 ' The point load at node i+1 uses a^2*b/L^2, so a load at nFinish, where b=0, adds
                 ' nothing.
-                M2 = M2 + QL(i + 1) * LDUM * LDUM2 * LDUM2 / LengthOverall ^ 2
+                M2 = M2 + QL(i + 1) * distToEnd * distFromStart * distFromStart / LengthOverall ^ 2
             Next
 
             M1 = M1 + M2                                   'moment is DUE TO POINT LOADS
@@ -873,9 +873,9 @@ L0:
                                 ByVal nStart As Integer, ByVal nFinish As Integer) As Double
 
             Dim i As Integer
-            Dim LDUM2 As Double
-            Dim LDUM As Double
-            Dim Function1, x1, x2 As Double
+            Dim distFromStart As Double
+            Dim distToEnd As Double
+            Dim segmentMoment, x1, x2 As Double
             Dim M2 As Double
             Dim LengthOverall As Double
             Dim q1, q2 As Double
@@ -900,25 +900,25 @@ L0:
                     If x2 <> x1 Then
                         'moment about FRHS
                         Dim FX_MDUM As Double = 0.0#
-                        Function1 = MOD_DeepCalculator.FX_M_TRAPEZOID_RIGHT(q1, q2, x1, x2, FX_MDUM, LengthOverall)
+                        segmentMoment = MOD_DeepCalculator.FX_M_TRAPEZOID_RIGHT(q1, q2, x1, x2, FX_MDUM, LengthOverall)
                     Else
-                        Function1 = 0.0#
+                        segmentMoment = 0.0#
                     End If
                 Catch ex As Exception
-                    Function1 = 0.0#
+                    segmentMoment = 0.0#
                 End Try
 
-                M1 = M1 + Function1
+                M1 = M1 + segmentMoment
 
             Next
 
             M2 = 0.0#
 
             For i = nStart To nFinish - 1
-                LDUM2 = MyWaler.l(i + 1) - MyWaler.l(nStart)
-                LDUM = LengthOverall - LDUM2   '= DISTANCE FROM RHS
+                distFromStart = MyWaler.l(i + 1) - MyWaler.l(nStart)
+                distToEnd = LengthOverall - distFromStart   '= DISTANCE FROM RHS
                 ' P*b^2*a/L^2 with b measured from the right end.
-                M2 = M2 + QL(i + 1) * LDUM * LDUM * LDUM2 / LengthOverall ^ 2
+                M2 = M2 + QL(i + 1) * distToEnd * distToEnd * distFromStart / LengthOverall ^ 2
             Next
 
 

@@ -323,8 +323,8 @@ Lo:
                                 RES_MyN.DYJ(i) = FE_MODEL.elementlist(jjA - 1).GetU(0.0001) / UC
                             End If
                             If MyWaler.l(i) = HB(jjA) Then
-                                Dim tempvarI2(,) As Single = FE_MODEL.elementlist(jjA - 1).GetNQM(0.9999 * (MyWaler.l(i) - HB(jjA - 1)))
-                                RES_MyN.VI(i) = tempvarI2(2, 1) : RES_MyN.MI(i) = tempvarI2(3, 1)
+                                Dim nqm(,) As Single = FE_MODEL.elementlist(jjA - 1).GetNQM(0.9999 * (MyWaler.l(i) - HB(jjA - 1)))
+                                RES_MyN.VI(i) = nqm(2, 1) : RES_MyN.MI(i) = nqm(3, 1)
                                 RES_MyN.DYI(i) = FE_MODEL.elementlist(jjA - 1).GetU(MyWaler.l(i) - HB(jjA - 1)) / UC
                             End If
                         End If

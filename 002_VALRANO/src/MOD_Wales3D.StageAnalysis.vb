@@ -70,8 +70,7 @@ Partial Module MOD_Wales3D
             x1 = L(1).X
             y1 = L(1).Y
             '----------------------------------------------------
-            Dim La As Double = Math.Sqrt((x0 - x1) ^ 2 + (y0 - y1) ^ 2)
-            Return La
+            Return Math.Sqrt((x0 - x1) ^ 2 + (y0 - y1) ^ 2)
         End Function
         Public Function CopyWalerBeamStageResults(ByRef W1 As WalerBeamStageResults, ByRef W2 As WalerBeamStageResults)
             Mod_Math.Array_Copy(W1.DYI, W2.DYI, -1)

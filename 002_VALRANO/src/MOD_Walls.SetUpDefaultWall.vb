@@ -323,7 +323,7 @@ Partial Module MOD_Walls
         WallEL_Mid = (ELFixFrom + WallEL_Bot) / 2.0#
         iFixTo = Find_iAtEL(MyW, WallEL_Mid)
         Dim DX() As Double
-        Dim Bumper As Double
+        Dim savedDxAtFixTo As Double
         MyInc = MyW.EL.GetUpperBound(0)
         ' Displacements are edited in a local copy and written back to MyW.dx only after both
         ' realignments and the sign flip.
@@ -333,9 +333,9 @@ Partial Module MOD_Walls
         Next
         ' The value at iFixTo is kept here and restored before the second realignment, so that
         ' call starts from the original displacement at that node.
-        Bumper = DX(iFixTo)
+        savedDxAtFixTo = DX(iFixTo)
         Reallign_DX(MyN, MyW, iFixTo, iFixFrom, DX, 0.0, 0.0, False, True, False)
-        DX(iFixTo) = Bumper
+        DX(iFixTo) = savedDxAtFixTo
         Reallign_DX(MyN, MyW, iDW, iFixTo, DX, 0.0, 0.0, False, False, False)
 
         ' Displacements from the midpoint down to the toe bottom are mirrored in sign.

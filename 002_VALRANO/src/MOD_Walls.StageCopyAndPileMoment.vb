@@ -433,8 +433,8 @@ Partial Module MOD_Walls
                     ' Mrebx1 and Mrebu1. These axial-adjusted values are also what MultR and MultL
                     ' receive below.
                     DetermineAllowableMomentsFromEnvelope(ConcreteSections(MyW.SlabIndex(j)), Mrebx1, Mrebu1, MyP(j), True)
-                    Dim MMM As Double = WALL_STR_CHECK(MyW.M(j, MyN), Mrebx1, Mrebx1, FS)
-                    MyW.StressCheckM(j, MyN) = MMM
+                    Dim momentCheck As Double = WALL_STR_CHECK(MyW.M(j, MyN), Mrebx1, Mrebx1, FS)
+                    MyW.StressCheckM(j, MyN) = momentCheck
 
                     ConcreteSections(MMax).DetermineAllowableAxialAndMomentsFromEnvelopeAndLoadVector(ConcreteSections(MyW.SlabIndex(j)), MyM0x, MyM0u, MyNx, MyNu, MyW.M(j, MyN), MyP(j), False)
 
@@ -491,8 +491,8 @@ Partial Module MOD_Walls
                     ' This is the same axial recomputation as the non-FRP branch, so MultR and
                     ' MultL again receive the axial-adjusted capacities.
                     DetermineAllowableMomentsFromEnvelope(ConcreteSections(MyW.SlabIndex(j)), Mrebx1, Mrebu1, MyP(j), True)
-                    Dim MMM As Double = WALL_STR_CHECK(MyW.M(j, MyN), Mrebx1, Mrebx1, MyFS)
-                    MyW.StressCheckM(j, MyN) = MMM
+                    Dim momentCheck As Double = WALL_STR_CHECK(MyW.M(j, MyN), Mrebx1, Mrebx1, MyFS)
+                    MyW.StressCheckM(j, MyN) = momentCheck
 
                     ConcreteSections(MMax).DetermineAllowableAxialAndMomentsFromEnvelopeAndLoadVector(ConcreteSections(MyW.SlabIndex(j)), MyM0x, MyM0u, MyNx, MyNu, MyW.M(j, MyN), MyP(j), False)
 

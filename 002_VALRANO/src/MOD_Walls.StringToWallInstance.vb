@@ -206,10 +206,10 @@ Partial Module MOD_Walls
 
         If MyVer >= 8.06 Then
             s1 = GetTextToChar(e, n, ln, vbCrLf, True)
-            Dim foo As Double = s1
+            Dim pileSpacing As Double = s1
             n = n + s1.Length + 2
         Else
-            Dim foo As Double = Math.Round(Wi.L / Wi.Nd, 3)
+            Dim pileSpacing As Double = Math.Round(Wi.L / Wi.Nd, 3)
         End If
 
         ' Only unit systems 1 and 2 get default unit weights. Any other value leaves gConc and
