@@ -607,15 +607,15 @@ Module MOD_3D_Project
             If ConnectionType = ConnectionType_ImportedFileWithDifferentName Then
                 'Extract Path from "ProjectFileName1".
 
-                Dim k15 As Integer
-                Dim k16 As Integer
-                k15 = ProjectFileName1.LastIndexOf("\")
-                k16 = ProjectFileName1.LastIndexOf(".")
+                Dim lastSlashIndex As Integer
+                Dim lastDotIndex As Integer
+                lastSlashIndex = ProjectFileName1.LastIndexOf("\")
+                lastDotIndex = ProjectFileName1.LastIndexOf(".")
                 Dim pathString As String
                 ' The project's folder, up to and including the last backslash, is joined to
                 ' FileName. Example: "Jobs\Pit.prj" with FileName "site.xyh" gives
                 ' "Jobs\site.xyh". A project name with no backslash gives FileName alone.
-                pathString = ProjectFileName1.Substring(0, k15 + 1)
+                pathString = ProjectFileName1.Substring(0, lastSlashIndex + 1)
                 pathString = pathString & FileName
 
                 Return pathString
@@ -624,17 +624,17 @@ Module MOD_3D_Project
             If ConnectionType = ConnectionType_ImportedFileWithSameName Then
                 'Extract Path from "ProjectFileName1".
 
-                Dim k15 As Integer
-                Dim k16 As Integer
-                k15 = ProjectFileName1.LastIndexOf("\")
-                k16 = ProjectFileName1.LastIndexOf(".")
+                Dim lastSlashIndex As Integer
+                Dim lastDotIndex As Integer
+                lastSlashIndex = ProjectFileName1.LastIndexOf("\")
+                lastDotIndex = ProjectFileName1.LastIndexOf(".")
                 Dim pathString As String
                 ' The project path is cut at its last dot and Extension is appended with a single
                 ' dot, so the file sits beside the project with the project's base name.
-                If k16 >= 0 AndAlso Extension IsNot Nothing AndAlso Extension.StartsWith(".") Then
-                    pathString = ProjectFileName1.Substring(0, k16)
+                If lastDotIndex >= 0 AndAlso Extension IsNot Nothing AndAlso Extension.StartsWith(".") Then
+                    pathString = ProjectFileName1.Substring(0, lastDotIndex)
                 Else
-                    pathString = ProjectFileName1.Substring(0, k16 + 1)
+                    pathString = ProjectFileName1.Substring(0, lastDotIndex + 1)
                 End If
                 pathString = pathString & Extension
 

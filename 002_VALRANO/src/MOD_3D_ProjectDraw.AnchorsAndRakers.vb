@@ -24,7 +24,7 @@ Partial Module MOD_3D_ProjectDraw
             ' further down.
             If (P3.GeneralInfo.UnitSystem = 1) Then ZTOL = 5
 
-            Dim Xpath1(), Ypath1(), Zpath1(), Xpath2(), Ypath2(), Zpath2(), Xproj1(), Yproj1(), PP(), DX(), Xproj2(), Yproj2() As Double, BR As MOD_Concrete.Rebar
+            Dim Xpath1(), Ypath1(), Zpath1(), Xpath2(), Ypath2(), Zpath2(), Xproj1(), Yproj1(), zWale1(), DX(), Xproj2(), Yproj2() As Double, BR As MOD_Concrete.Rebar
 
             Try
 
@@ -53,7 +53,7 @@ Partial Module MOD_3D_ProjectDraw
 
                     Try
 
-                        Dim QQ() As Double
+                        Dim zWale2() As Double
 
                         If MySP(i).UseWale1() = True And MySP(i).UseWale2() = True And MySP(i).AutoGEN = True Then
 
@@ -90,8 +90,8 @@ Partial Module MOD_3D_ProjectDraw
                                 Find_PathIntervalPoints(Xpath1, Ypath1, MySP(i).Xoff1, Spacing, Xproj1, Yproj1, DX, False)
                                 Find_PathIntervalPoints(Xpath2, Ypath2, MySP(i).Xoff2, Spacing, Xproj2, Yproj2, DX, True)
 
-                                ReDim PP(Xproj1.GetUpperBound(0))
-                                ReDim QQ(Xproj2.GetUpperBound(0))
+                                ReDim zWale1(Xproj1.GetUpperBound(0))
+                                ReDim zWale2(Xproj2.GetUpperBound(0))
 
                                 ' Points are paired only up to the shorter list, so extra points
                                 ' on the longer path get no tendon.
@@ -99,8 +99,8 @@ Partial Module MOD_3D_ProjectDraw
 
                                 For j = 0 To mymin0
 
-                                    PP(j) = WS(MySP(i).WS_Index1).Z
-                                    QQ(j) = WS(MySP(i).WS_Index2).Z
+                                    zWale1(j) = WS(MySP(i).WS_Index1).Z
+                                    zWale2(j) = WS(MySP(i).WS_Index2).Z
 
                                     MOD_RT_WALL.Draw_Reinforcement(g, MyG, BR, Xproj1(j), Xproj2(j), Yproj1(j), Yproj2(j), 0, 0, 0, Xo, Yo, MyI.UnitSystem, MyI)
 

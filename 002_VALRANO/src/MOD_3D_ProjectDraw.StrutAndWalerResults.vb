@@ -303,13 +303,13 @@ Partial Module MOD_3D_ProjectDraw
                 If p3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 ' Level mode draws only walers whose Z lies within ZTOL of the lowest level for
                 ' this stage and level. ZTOL is 1.5 in imperial units and 5 in metric.
-                Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, p3.WaleSegments, MyCurrentLevel, p3)
+                Dim zLowestLevel As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, p3.WaleSegments, MyCurrentLevel, p3)
                 If WL3 IsNot Nothing Then
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
 
                         If WL3(W).IsActive(IX) Then
-                            If VAL_IsWithinTolerance(WL3(W).Z, ZZZ, ZTOL) Then
+                            If VAL_IsWithinTolerance(WL3(W).Z, zLowestLevel, ZTOL) Then
                                 WL3(W).Draw_Waler_LineLoad(g, IX, WL3(W).MyWaler, MyG, WaleMaxQline, MyXo, MyYo, DrawResultsSettings(eDeepExWalerRESULTS._ReactionPerRow).MyFillBrush, MyOffset, p3.GeneralInfo, ShowMinMax)
                             End If
                         End If
@@ -322,13 +322,13 @@ Partial Module MOD_3D_ProjectDraw
             If Not OptShowAll And WalerDisplacement <> 0 Then
                 Dim ZTOL As Double = 1.5
                 If p3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
-                Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, p3.WaleSegments, MyCurrentLevel, p3)
+                Dim zLowestLevel As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, p3.WaleSegments, MyCurrentLevel, p3)
                 If WL3 IsNot Nothing Then
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
 
                         If WL3(W).IsActive(IX) Then
-                            If VAL_IsWithinTolerance(WL3(W).Z, ZZZ, ZTOL) Then
+                            If VAL_IsWithinTolerance(WL3(W).Z, zLowestLevel, ZTOL) Then
 
                                 WL3(W).Draw_Waler_PointLoads(g, IX, WL3(W).MyWaler, MyG, WalerDisplacement, MyXo, MyYo, Pens.Red, MyOffset, p3.GeneralInfo)
                             End If
@@ -378,7 +378,7 @@ END_Sub:
                 End If
             Else
 
-                Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
+                Dim zLowestLevel As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                 Dim ZTOL As Double = 1.5
                 If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
                 If WL3 IsNot Nothing Then
@@ -386,7 +386,7 @@ END_Sub:
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
 
                         If WL3(W).IsActive(IX) Then
-                            If VAL_IsWithinTolerance(WL3(W).Z, ZZZ, ZTOL) Then
+                            If VAL_IsWithinTolerance(WL3(W).Z, zLowestLevel, ZTOL) Then
                                 WL3(W).Draw_Waler_Displacements(g, IX, WL3(W).MyWaler, MyG, WalerDisplacement, MyXo, MyYo, Brushes.Green, MyOffset, P3.GeneralInfo, ShowMinMax)
                             End If
                         End If
@@ -433,13 +433,13 @@ END_Sub:
             Else
                 Dim ZTOL As Double = 1.5
                 If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
-                Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
+                Dim zLowestLevel As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                 If WL3 IsNot Nothing Then
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
 
                         If WL3(W).IsActive(IX) Then
-                            If VAL_IsWithinTolerance(WL3(W).Z, ZZZ, ZTOL) Then
+                            If VAL_IsWithinTolerance(WL3(W).Z, zLowestLevel, ZTOL) Then
                                 WL3(W).Draw_Waler_Moments(g, IX, WL3(W).MyWaler, MyG, WallerMaxMoment, MyXo, MyYo, Brushes.Green, MyOffset, P3.GeneralInfo, ShowMinMax)
                             End If
                         End If
@@ -488,12 +488,12 @@ END_Sub:
                 If WL3 IsNot Nothing Then
                     Dim ZTOL As Double = 1.5
                     If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
-                    Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
+                    Dim zLowestLevel As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
 
                         If WL3(W).IsActive(IX) Then
-                            If VAL_IsWithinTolerance(WL3(W).Z, ZZZ, ZTOL) Then
+                            If VAL_IsWithinTolerance(WL3(W).Z, zLowestLevel, ZTOL) Then
                                 WL3(W).Draw_Waler_Shears(g, IX, WL3(W).MyWaler, MyG, WallerMaxShear, MyXo, MyYo, DrawResultsSettings(eDeepExWalerRESULTS._shearS).MyFillBrush, MyOffset, P3.GeneralInfo, ShowMinMax)
                             End If
                         End If
@@ -547,12 +547,12 @@ END_Sub:
                 If WL3 IsNot Nothing Then
                     Dim ZTOL As Double = 1.5
                     If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI Then ZTOL = 5
-                    Dim ZZZ As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
+                    Dim zLowestLevel As Double = MOD_3D_Project.Project3D_Deep.Return_3D_LowestLevel(MyN, P3.WaleSegments, MyCurrentLevel, P3)
                     For W = 0 To WL3.Count - 1
                         IX = Math.Min(WL3(W).IsActive.GetUpperBound(0), MyN)
 
                         If WL3(W).IsActive(IX) Then
-                            If VAL_IsWithinTolerance(WL3(W).Z, ZZZ, ZTOL) Then
+                            If VAL_IsWithinTolerance(WL3(W).Z, zLowestLevel, ZTOL) Then
                                 WL3(W).Draw_Waler_Axial(g, IX, WL3(W).MyWaler, MyG, WallerMaxAxial, MyXo, MyYo, DrawResultsSettings(eDeepExWalerRESULTS._axial).MyFillBrush, MyOffset, P3.GeneralInfo, ShowMinMax)
                             End If
                         End If

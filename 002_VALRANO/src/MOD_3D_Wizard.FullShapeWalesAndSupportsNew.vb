@@ -155,8 +155,8 @@ Partial Module MOD_3D_Wizard
                     Continue For
                 End If
 
-                Dim zz_jj As Integer = po(p)
-                For j = 0 To zz_jj
+                Dim lastPointIndex As Integer = po(p)
+                For j = 0 To lastPointIndex
                     'PERIMETER 3D process
                     If po(p) >= 0 Then
                         Select Case SUPtype

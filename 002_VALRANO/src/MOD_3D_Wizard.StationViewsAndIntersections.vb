@@ -146,29 +146,29 @@ Partial Class WizardDeepEX3D
                 If Q(i).PT(1).X = Q(i + 1).PT(0).X And Q(i).PT(1).Y = Q(i + 1).PT(0).Y Then
                     kj = i + 1
                 Else
-                    Dim QQ As New NodePath3D
+                    Dim runPath As New NodePath3D
 
-                    QQ.PT.Add(Q(ki).PT(0).Clone)
+                    runPath.PT.Add(Q(ki).PT(0).Clone)
                     kj = i
                     For ii = ki To kj
-                        QQ.PT.Add(Q(ii).PT(1).Clone)
+                        runPath.PT.Add(Q(ii).PT(1).Clone)
                     Next
 
-                    Q2.Add(QQ)
+                    Q2.Add(runPath)
                     ki = i + 1
                 End If
             Else
 
 
-                Dim QQ As New NodePath3D
+                Dim runPath As New NodePath3D
 
-                QQ.PT.Add(Q(ki).PT(0).Clone)
+                runPath.PT.Add(Q(ki).PT(0).Clone)
                 kj = i
                 For ii = ki To kj
-                    QQ.PT.Add(Q(ii).PT(1).Clone)
+                    runPath.PT.Add(Q(ii).PT(1).Clone)
                 Next
 
-                Q2.Add(QQ)
+                Q2.Add(runPath)
                 Exit For
             End If
 

@@ -140,7 +140,7 @@ Partial Module MOD_RCsolver_Calculations
 
 			If MyCE.Type = 4 Then
 				'BILOFO
-				TEMPrtrn = Red_Factor * omega * h * h * 3.141592653589793 * fcd / fyd
+				TEMPrtrn = Red_Factor * omega * h * h * Math.PI * fcd / fyd
 
 				tempS += "Area of calculated required reinforcement:" & vbCrLf
 				tempS += "As_rot_req = omega * r  * r  * π * fcd / fyd = " & Math.Round(TEMPrtrn, 2) & " " & MyI.UnitA & vbCrLf
@@ -188,7 +188,7 @@ Partial Module MOD_RCsolver_Calculations
 
 				If MyCE.Type = 4 Then
 					'BILOFO
-					Tr2 = 0.002 * h * h * 3.141592653589793
+					Tr2 = 0.002 * h * h * Math.PI
 				Else
 					Tr2 = 0.002 * b * h
 				End If
@@ -223,7 +223,7 @@ Partial Module MOD_RCsolver_Calculations
 			' The minimum here is 1% of the gross area. For example, 30×50 gives 15.
 			If MyCE.Sections(Section_index).Type = 4 Then
 				'BILOFO
-				TEMPrtrn = 0.01 * h * h * 3.141592653589793
+				TEMPrtrn = 0.01 * h * h * Math.PI
 			Else
 				TEMPrtrn = 0.01 * b * h
 			End If
@@ -249,7 +249,7 @@ Partial Module MOD_RCsolver_Calculations
 			If MyC.IsEC2 Then
 				If MyCE.Type = 4 Then
 					'BILOFO
-					TEMPrtrn = 0.04 * h * h * 3.141592653589793
+					TEMPrtrn = 0.04 * h * h * Math.PI
 				Else
 					TEMPrtrn = 0.04 * b * h
 				End If

@@ -437,12 +437,12 @@ Partial Module MOD_RCsolver_Calculations
             ' This variant multiplies by kt and Return_Fcd_Slab does not, so the two results
             ' differ whenever kt is not 1.
             If Version_Show_Equations = True Then
-                Dim Test As Object = "<row>" &
+                Dim row As Object = "<row>" &
 "<c><x v='f'/><s v='cd'/><x v=' = kt · acc · '/></c>" &
 "<f v='0'><n><x v='fck'/></n><d><x v='γc'/></d></f>" &
 "<c><x v=' = " & Math.Round(Return_Fcd_Slab_with_string, 3) & " MPa'/></c>" &
 "</row>"
-                MyXML.MyRow.Add(Test)
+                MyXML.MyRow.Add(row)
             End If
 
         End Function
@@ -456,12 +456,12 @@ Partial Module MOD_RCsolver_Calculations
             Return_Fyd_slab_with_string = MyCE.Sections(Section_index).Fy / tempCode_g
             Return_Fyd_slab_with_string = Math.Round(Return_Fyd_slab_with_string, 3)
             If Version_Show_Equations = True Then
-                Dim Test As Object = "<row>" &
+                Dim row As Object = "<row>" &
 "<c><x v='f'/><s v='yd'/><x v=' = '/></c>" &
 "<f v='0'><n><x v='fyk'/></n><d><x v='γs'/></d></f>" &
 "<c><x v=' = " & Math.Round(Return_Fyd_slab_with_string, 3) & " MPa'/></c>" &
 "</row>"
-                MyXML.MyRow.Add(Test)
+                MyXML.MyRow.Add(row)
             End If
         End Function
 
@@ -577,12 +577,12 @@ Partial Module MOD_RCsolver_Calculations
 
             If Version_Show_Equations = True Then
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(300) & "'/></c></row>")
-                Dim Test As Object = "<row>" &
+                Dim row As Object = "<row>" &
 "<c><x v='A'/><s v='s,req'/><x v=' = '/></c>" &
 "<f v='0'><n><x v='M'/></n><d><x v='f'/><s v='yd'/><x v=' · x'/></d></f>" &
 "<c><x v=' = " & As_req & " cm'/><e v='2'/></c>" &
 "</row>"
-                MyXML.MyRow.Add(Test)
+                MyXML.MyRow.Add(row)
             End If
 
             'Minimum longitudinal reinforcement
@@ -590,10 +590,10 @@ Partial Module MOD_RCsolver_Calculations
 
             TempS += "Asreq = Max{Asreq,As_min} = " & As_req & " " & MyI.UnitA & vbNewLine
             If Version_Show_Equations = True Then
-                Dim Test As Object = "<row>" &
+                Dim row As Object = "<row>" &
 "<c><x v='A'/><s v='s,req'/><x v=' = Max{A'/><s v='s,req'/><x v=',A'/><s v='s,min'/><x v='} = " & As_req & " cm'/><e v='2'/></c>" &
 "</row>"
-                MyXML.MyRow.Add(Test)
+                MyXML.MyRow.Add(row)
             End If
             Return As_req
 
@@ -619,12 +619,12 @@ Partial Module MOD_RCsolver_Calculations
 
             If Version_Show_Equations = True Then
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(301) & "'/></c></row>")
-                Dim Test As Object = "<row>" &
+                Dim row As Object = "<row>" &
 "<c><x v='A'/><s v='s,min,calc'/><x v=' = 0.26 · F'/><s v='ctm'/><x v=' · b · '/></c>" &
 "<f v='0'><n><x v='d'/></n><d><x v='f'/><s v='yk'/></d></f>" &
 "<c><x v=' = " & Return_As_min_calc & " cm'/><e v='2'/></c>" &
 "</row>"
-                MyXML.MyRow.Add(Test)
+                MyXML.MyRow.Add(row)
             End If
 
         End Function

@@ -65,21 +65,21 @@ Partial Module MOD_RCsolver_Calculations
         End Function
 
         Public Function Return_Shear_Capacity_Design_V_for_beam_EC8(ByRef MyBeam As ConcreteElement, ByRef L_clear As Double, ByRef V_cap As Double, ByRef V_norm As Double, ByRef V_eq As Double, ByRef MRD_beam_Left As Double, ByRef MRD_beam_Right As Double, ByRef Sum_MRD_beam_Left As Double, ByRef Sum_MRD_beam_Right As Double, ByRef MRD_Col_Left As Double, ByRef MRD_Col_Right As Double, ByRef MyCode As ConcreteCode, ByRef GRD As Double) As Double
-            Dim Lo As Double
-            Dim Temp1 As Double
-            Dim temp2 As Double
+            Dim designShear As Double
+            Dim factorLeft As Double
+            Dim factorRight As Double
 
             ' Each ratio is capped at 1, so column strength can only scale down the beam moments,
             ' never raise them.
-            Temp1 = Math.Min(1, MRD_Col_Left / Sum_MRD_beam_Left)
-            temp2 = Math.Min(1, MRD_Col_Right / Sum_MRD_beam_Right)
+            factorLeft = Math.Min(1, MRD_Col_Left / Sum_MRD_beam_Left)
+            factorRight = Math.Min(1, MRD_Col_Right / Sum_MRD_beam_Right)
 
             ' V_cap is ByRef, so the caller receives the capacity shear. The return value is the
             ' larger of its magnitude and |V_norm|.
-            V_cap = (GRD * (Temp1 * MRD_beam_Left + temp2 * MRD_beam_Right) / L_clear) + V_eq
-            Lo = Math.Max(Math.Abs(V_cap), Math.Abs(V_norm))
+            V_cap = (GRD * (factorLeft * MRD_beam_Left + factorRight * MRD_beam_Right) / L_clear) + V_eq
+            designShear = Math.Max(Math.Abs(V_cap), Math.Abs(V_norm))
 
-            Return_Shear_Capacity_Design_V_for_beam_EC8 = Lo
+            Return_Shear_Capacity_Design_V_for_beam_EC8 = designShear
 
         End Function
 

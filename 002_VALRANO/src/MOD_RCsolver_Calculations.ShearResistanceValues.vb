@@ -162,27 +162,27 @@ Partial Module MOD_RCsolver_Calculations
             End If
         End Sub
         Function Return_Z(ByRef MyCE As ConcreteElement, ByRef Section_index As Integer, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyXML As MyXML_Result) As Double
-            Dim Temp1 As Double = Return_D(MyCE, Section_index)
+            Dim d As Double = Return_D(MyCE, Section_index)
             ' Example: d = 0.50 gives z = 0.45.
-            Dim Temp As Double = 0.9 * Temp1
+            Dim leverArm As Double = 0.9 * d
             TempS += "Lever arm of internal forces:" & vbCrLf
-            TempS += "z = 0.9 * d = " & Round(Temp, 3) & " " & MyI.UnitD & vbCrLf
+            TempS += "z = 0.9 * d = " & Round(leverArm, 3) & " " & MyI.UnitD & vbCrLf
             If Version_Show_Equations Then
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(132) & "'/></c></row>")
-                MyXML.MyRow.Add("<row><c><x v='z = 0.9 · d = " & Round(Temp, 3) & " m'/></c></row>")
+                MyXML.MyRow.Add("<row><c><x v='z = 0.9 · d = " & Round(leverArm, 3) & " m'/></c></row>")
             End If
-            Return Temp
+            Return leverArm
         End Function
         Function Return_Z(ByRef MyCE As ConcreteSection, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyXML As MyXML_Result) As Double
-            Dim Temp1 As Double = Return_D(MyCE)
-            Dim Temp As Double = 0.9 * Temp1
+            Dim d As Double = Return_D(MyCE)
+            Dim leverArm As Double = 0.9 * d
             TempS += "Lever arm of internal forces:" & vbCrLf
-            TempS += "z = 0.9 * d = " & Round(Temp, 3) & " " & MyI.UnitD & vbCrLf
+            TempS += "z = 0.9 * d = " & Round(leverArm, 3) & " " & MyI.UnitD & vbCrLf
             If Version_Show_Equations Then
                 MyXML.MyRow.Add("<row><c><x v='" & lstr(132) & "'/></c></row>")
-                MyXML.MyRow.Add("<row><c><x v='z = 0.9 · d = " & Round(Temp, 3) & " m'/></c></row>")
+                MyXML.MyRow.Add("<row><c><x v='z = 0.9 · d = " & Round(leverArm, 3) & " m'/></c></row>")
             End If
-            Return Temp
+            Return leverArm
         End Function
         Function Return_V1(ByRef MyCE As ConcreteSection, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyXML As MyXML_Result, ByRef CC As ConcreteCode) As Double
             Dim Temp, Temp2 As Double

@@ -165,7 +165,7 @@ Partial Module MOD_SteelConnectionInstance
             Dim T5 As Double = WSth
 
 
-            Dim X6 As New List(Of Double)
+            Dim stiffenerOffsets As New List(Of Double)
 
             Dim StrutPlanWidth As Double = S3.PlanWidth(P3) * MyI.ConvLD
 
@@ -179,7 +179,7 @@ Partial Module MOD_SteelConnectionInstance
             Dim IsW14 As Boolean
 
             ' ConnectionBeamType must be 0 to 3, or BP stays Nothing when its Type is read. Strut
-            ' section type 1 adds no positions, so X6 stays empty and every existing stiffener is
+            ' section type 1 adds no positions, so stiffenerOffsets stays empty and every existing stiffener is
             ' removed below.
             Select Case S3.StrutSectionType
 
@@ -211,8 +211,8 @@ Partial Module MOD_SteelConnectionInstance
                             ' Two stiffeners at ±0.9·D/2 along the wale, widened by the lean. E.g.
                             ' D = 12 gives ±5.4 square-on, or ±10.8 at Alpha = 60°.
                             HW2a = Math.Round(0.9 * BP.D / 2 / Math.Abs(Math.Cos(Alpha)), MyI.RoundDX) * MyI.ConvDX
-                            X6.Add(Dis - HW2a)
-                            X6.Add(Dis + HW2a)
+                            stiffenerOffsets.Add(Dis - HW2a)
+                            stiffenerOffsets.Add(Dis + HW2a)
                             T5 = Math.Max(T5, BP.tP)
                         Case 2
 
@@ -220,16 +220,16 @@ Partial Module MOD_SteelConnectionInstance
                                 'the plate is flat and lays on the steel wale
                                 HW2b = Math.Round((BP.bf - BP.tP) / 2 / Math.Abs(Math.Cos(Alpha)), MyI.RoundDX) * MyI.ConvDX
 
-                                X6.Add(Dis - HW2b)
-                                X6.Add(Dis + HW2b)
+                                stiffenerOffsets.Add(Dis - HW2b)
+                                stiffenerOffsets.Add(Dis + HW2b)
                                 T5 = Math.Max(T5, BP.tP)
                             Else
                                 'the plate is flat and lays on the steel strut
                                 'NOTE the web is perpendicular to the strut section here
                                 Dim HWW As Double = Math.Round((BP.D - BP.tP) / 2 / Math.Abs(Math.Cos(Alpha)), MyI.RoundDX) * MyI.ConvDX
 
-                                X6.Add(Dis - HWW)
-                                X6.Add(Dis + HWW)
+                                stiffenerOffsets.Add(Dis - HWW)
+                                stiffenerOffsets.Add(Dis + HWW)
                                 T5 = Math.Max(T5, BP.tP)
                             End If
                         Case Else
@@ -241,8 +241,8 @@ Partial Module MOD_SteelConnectionInstance
                                 'the plate is flat and lays on the steel wale
                                 Dim HWW As Double = Math.Round((BP.D - BP.tf) / 2 / Math.Abs(Math.Cos(Alpha)), MyI.RoundDX) * MyI.ConvDX
 
-                                X6.Add(Dis - HWW)
-                                X6.Add(Dis + HWW)
+                                stiffenerOffsets.Add(Dis - HWW)
+                                stiffenerOffsets.Add(Dis + HWW)
                                 T5 = Math.Max(T5, BP.tf)
 
                             Else
@@ -250,7 +250,7 @@ Partial Module MOD_SteelConnectionInstance
 
                                 ' A non-flat beam of this type gets a single stiffener pair,
                                 ' centred on the strut.
-                                X6.Add(Dis)
+                                stiffenerOffsets.Add(Dis)
                             End If
                     End Select
                 Case 1
@@ -340,8 +340,8 @@ Partial Module MOD_SteelConnectionInstance
             ' 2i+1 with LocationType 1. Surplus pairs beyond the needed positions are trimmed from
             ' the end.
             Dim StiffenerNumber2 As Integer = CInt(v.Stiffeners.Count / 2 - 1)
-            Dim HW4 As Integer = X6.Count - 1
-            Dim NeededStiffenersCount As Integer = (X6.Count * 2) - 1
+            Dim HW4 As Integer = stiffenerOffsets.Count - 1
+            Dim NeededStiffenersCount As Integer = (stiffenerOffsets.Count * 2) - 1
             Dim SI2 As Integer
 
             If StiffenerNumber2 > HW4 Then
@@ -352,16 +352,16 @@ Partial Module MOD_SteelConnectionInstance
 
             Dim HA As Double = AngleS - PI / 2
             Dim ZFT As Double = WSfT * MyI.ConvDX
-            ' The two ends of each stiffener are projected at X6(i) along the wale, offset by tf
+            ' The two ends of each stiffener are projected at stiffenerOffsets(i) along the wale, offset by tf
             ' and D − tf. Both pair members get the same nodes at Z = ZF and differ only by
             ' LocationType.
             Dim ZFB As Double = (WaleSection.D - WSfT) * MyI.ConvDX
             For i As Integer = 0 To HW4
-                Dim pt1 = ProjectionNode(StartEnd1(0), StartEnd1(1), X6(i), ZFT)
+                Dim pt1 = ProjectionNode(StartEnd1(0), StartEnd1(1), stiffenerOffsets(i), ZFT)
 
                 pt1.Z = ZF
 
-                Dim pt2 = ProjectionNode(StartEnd1(0), StartEnd1(1), X6(i), ZFB)
+                Dim pt2 = ProjectionNode(StartEnd1(0), StartEnd1(1), stiffenerOffsets(i), ZFB)
                 pt2.Z = ZF
                 Dim pt3 = pt1
                 Dim pt4 = pt2
@@ -429,7 +429,7 @@ Partial Module MOD_SteelConnectionInstance
         ''' existing stiffeners.
         ''' </summary>
         Public Shared Sub SetStiffeners(ByRef v As SteelConnectionInstance, ByRef W As WaleSegment, ByRef S3 As Strut3DD, ByRef WP As List(Of WallPerimeter), ByRef NN As NODE(), ByRef NV As NODE_VAR(), ByRef IsStart As Boolean, ByRef WLS As List(Of WaleSegment), ByRef MyI As ProjectInformation, ByRef tStiff As Double, ByRef tWeld As Double, ByRef Hstiff As Double, ByRef P3 As Project3D_Deep)
-            Dim X6 As New List(Of Double)
+            Dim stiffenerOffsets As New List(Of Double)
             Dim AngleVB As Double
             ' Here AngleVB is the connection angle itself, not the strut direction.
             AngleVB = RAD(v.AngHOR)
@@ -489,16 +489,16 @@ Partial Module MOD_SteelConnectionInstance
                             ' applies no 0.75 factor or step rounding, and a raised tStiff goes
                             ' back to the caller.
                             Dim HW2a = Math.Round(0.9 * ConnectionBeam.D / 2 / Math.Abs(Math.Cos(AngleVB)), MyI.RoundDX) * MyI.ConvDX
-                            X6.Add(Dis - HW2a)
-                            X6.Add(Dis + HW2a)
+                            stiffenerOffsets.Add(Dis - HW2a)
+                            stiffenerOffsets.Add(Dis + HW2a)
                         Case 2
 
                             If ConnectionBeam.IsFlat = False Then
                                 'the plate is flat and lays on the steel wale
                                 Dim HW2b = Math.Round((ConnectionBeam.bf - ConnectionBeam.tP) / 2 / Math.Abs(Math.Cos(AngleVB)), MyI.RoundDX) * MyI.ConvDX
 
-                                X6.Add(Dis - HW2b)
-                                X6.Add(Dis + HW2b)
+                                stiffenerOffsets.Add(Dis - HW2b)
+                                stiffenerOffsets.Add(Dis + HW2b)
                                 tStiff = Math.Max(tStiff, ConnectionBeam.tP)
 
 
@@ -507,8 +507,8 @@ Partial Module MOD_SteelConnectionInstance
                                 'NOTE the web is perpendicular to the strut section here
                                 Dim HW2c = Math.Round((ConnectionBeam.D - ConnectionBeam.tP) / 2 / Math.Abs(Math.Cos(AngleVB)), MyI.RoundDX) * MyI.ConvDX
 
-                                X6.Add(Dis - HW2c)
-                                X6.Add(Dis + HW2c)
+                                stiffenerOffsets.Add(Dis - HW2c)
+                                stiffenerOffsets.Add(Dis + HW2c)
                             End If
                         Case Else
 
@@ -516,15 +516,15 @@ Partial Module MOD_SteelConnectionInstance
                                 'the plate is flat and lays on the steel wale
                                 Dim HW2c = Math.Round((ConnectionBeam.D - ConnectionBeam.tf) / 2 / Math.Abs(Math.Cos(AngleVB)), MyI.RoundDX) * MyI.ConvDX
 
-                                X6.Add(Dis - HW2c)
-                                X6.Add(Dis + HW2c)
+                                stiffenerOffsets.Add(Dis - HW2c)
+                                stiffenerOffsets.Add(Dis + HW2c)
 
 
                             Else
                                 'the plate is flat and lays on the steel strut
                                 'NOTE the web is perpendicular to the strut section here
                                 tStiff = Math.Max(tStiff, ConnectionBeam.tw)
-                                X6.Add(Dis)
+                                stiffenerOffsets.Add(Dis)
                             End If
 
                     End Select
@@ -535,8 +535,8 @@ Partial Module MOD_SteelConnectionInstance
             ' Same pair layout and trimming as in SetFromWalerAndStrut: pair i is at indices 2i
             ' and 2i+1.
             Dim StiffenerNumber2 As Integer = CInt(v.Stiffeners.Count / 2 - 1)
-            Dim HW4 As Integer = X6.Count - 1
-            Dim NeededStiffenersCount As Integer = (X6.Count * 2) - 1
+            Dim HW4 As Integer = stiffenerOffsets.Count - 1
+            Dim NeededStiffenersCount As Integer = (stiffenerOffsets.Count * 2) - 1
             Dim SI2 As Integer
 
             If StiffenerNumber2 > HW4 Then
@@ -549,11 +549,11 @@ Partial Module MOD_SteelConnectionInstance
             Dim ZFT As Double = WaleSection.tf * MyI.ConvDX
             Dim ZFB As Double = (WaleSection.D - WaleSection.tf) * MyI.ConvDX
             For i As Integer = 0 To HW4
-                Dim pt1 = ProjectionNode(StartEnd1(0), StartEnd1(1), X6(i), ZFT)
+                Dim pt1 = ProjectionNode(StartEnd1(0), StartEnd1(1), stiffenerOffsets(i), ZFT)
 
                 pt1.Z = ZF
 
-                Dim pt2 = ProjectionNode(StartEnd1(0), StartEnd1(1), X6(i), ZFB)
+                Dim pt2 = ProjectionNode(StartEnd1(0), StartEnd1(1), stiffenerOffsets(i), ZFB)
                 pt2.Z = ZF
                 Dim pt3 = pt1
                 Dim pt4 = pt2
