@@ -54,17 +54,17 @@ Partial Public Class FemSolver
         ' * Creates the global stiffness matrix *
 
         'create the qi vector is computed
-        Dim ColGider(NfreeDofs + Nconsolfree - 1) As List(Of Integer)
+        Dim rowColumns(NfreeDofs + Nconsolfree - 1) As List(Of Integer)
         ' One list of columns and one list of values per row of the coupled system. Rows 0 to
         ' NfreeDofs - 1 are the free displacement dofs, and rows from NfreeDofs on are the free
         ' pore-pressure nodes. A column may appear several times, once per element sharing the
         ' dof.
-        Dim ValGider(NfreeDofs + Nconsolfree - 1) As List(Of Double)
-        Dim Giderwiqi(NfreeDofs + Nconsolfree - 1) As Double
-        Dim SizeGider = ColGider.Length
-        For i = 0 To SizeGider - 1
-            ColGider(i) = New List(Of Integer)()
-            ValGider(i) = New List(Of Double)()
+        Dim rowValues(NfreeDofs + Nconsolfree - 1) As List(Of Double)
+        Dim residual(NfreeDofs + Nconsolfree - 1) As Double
+        Dim rowCount = rowColumns.Length
+        For i = 0 To rowCount - 1
+            rowColumns(i) = New List(Of Integer)()
+            rowValues(i) = New List(Of Double)()
         Next
 
         Start_assembly = Now
@@ -109,11 +109,11 @@ Partial Public Class FemSolver
                     If (mapg(row) < NfreeDofs) Then
                         For col = 0 To RowSizeElemf - 1
                             If (mapg(col) < NfreeDofs) Then
-                                ColGider(mapg(row)).Add(mapg(col))
-                                ValGider(mapg(row)).Add(ElemStiffnessf(col, row))
+                                rowColumns(mapg(row)).Add(mapg(col))
+                                rowValues(mapg(row)).Add(ElemStiffnessf(col, row))
                             End If
                         Next
-                        Giderwiqi(mapg(row)) = Giderwiqi(mapg(row)) + ElemForcef(row, 0)
+                        residual(mapg(row)) = residual(mapg(row)) + ElemForcef(row, 0)
                     End If
                 Next
 
@@ -136,8 +136,8 @@ Partial Public Class FemSolver
                                 If (mapConsol(col) < Nconsolfree) Then
                                     ' Pressure unknowns come after the displacement unknowns, so
                                     ' both the row and the column are offset by NfreeDofs.
-                                    ColGider(NfreeDofs + mapConsol(row)).Add(NfreeDofs + mapConsol(col))
-                                    ValGider(NfreeDofs + mapConsol(row)).Add(-dt * elements(element).getCflow(row, col) / rho_gwater) ' - sign because of newtons raphson use inverted value - signs cancels
+                                    rowColumns(NfreeDofs + mapConsol(row)).Add(NfreeDofs + mapConsol(col))
+                                    rowValues(NfreeDofs + mapConsol(row)).Add(-dt * elements(element).getCflow(row, col) / rho_gwater) ' - sign because of newtons raphson use inverted value - signs cancels
                                 End If
                             End If
                         Next
@@ -150,11 +150,11 @@ Partial Public Class FemSolver
                             For col = 0 To dimElement_int - 1
                                 If (mapConsol(col) < Nconsolfree) Then
                                     ' u,p part
-                                    ColGider(mapg(row)).Add(NfreeDofs + mapConsol(col)) ' true same element gets added to same row ones
-                                    ValGider(mapg(row)).Add(elements(element).getLcons(row, col)) ' true same value gets added to same row ones
+                                    rowColumns(mapg(row)).Add(NfreeDofs + mapConsol(col)) ' true same element gets added to same row ones
+                                    rowValues(mapg(row)).Add(elements(element).getLcons(row, col)) ' true same value gets added to same row ones
                                     'p,u part
-                                    ColGider(NfreeDofs + mapConsol(col)).Add(mapg(row))
-                                    ValGider(NfreeDofs + mapConsol(col)).Add(elements(element).getLcons(row, col))
+                                    rowColumns(NfreeDofs + mapConsol(col)).Add(mapg(row))
+                                    rowValues(NfreeDofs + mapConsol(col)).Add(elements(element).getLcons(row, col))
                                 End If
                             Next
                         End If
@@ -179,14 +179,14 @@ Partial Public Class FemSolver
         For i = 0 To NfreeDofs - 1
             ' Out-of-balance force on the free displacement dofs: the external load minus the
             ' assembled internal force minus the coupling term L_dp.
-            Giderwiqi(i) = loadvector(i) - Giderwiqi(i) - L_dp(i)
+            residual(i) = loadvector(i) - residual(i) - L_dp(i)
         Next
         For i = 0 To Nconsolfree - 1
-            ' The flow rows of the right side are filled only on the first iteration. Giderwiqi is
+            ' The flow rows of the right side are filled only on the first iteration. residual is
             ' a new zeroed array on each call and elements add nothing to these rows, so later
             ' iterations solve with a zero flow right side.
             If first_iter Then
-                Giderwiqi(NfreeDofs + i) = qvector(i)
+                residual(NfreeDofs + i) = qvector(i)
             End If
         Next
 
@@ -196,7 +196,7 @@ Partial Public Class FemSolver
         If Not first_iter Then
             tolerance = 0.0
             For i = 0 To NfreeDofs - 1
-                tolerance += Giderwiqi(i) ^ 2
+                tolerance += residual(i) ^ 2
             Next
             tolerance = Math.Sqrt(tolerance)
         End If
@@ -207,29 +207,29 @@ Partial Public Class FemSolver
             ' to size Colin and Valin.
             Dim NnonZeros As Integer = 0
             For i = 1 To NfreeDofs + Nconsolfree
-                NnonZeros += ColGider(i - 1).Count
+                NnonZeros += rowColumns(i - 1).Count
             Next
             ' Row pointers, one more than the number of rows. Rowindex(0) stays 0, and Rowindex(k
             ' + 1) is one past the last entry of row k.
-            Dim Rowindex(NfreeDofs + Nconsolfree) As Integer '(i) gives the starting pointer for colgider()
+            Dim Rowindex(NfreeDofs + Nconsolfree) As Integer '(i) gives the starting pointer for rowColumns()
             Dim Colin(NnonZeros - 1) As Integer
             Dim Valin(NnonZeros - 1) As Double
 
             ' Sort each row by column index and move the values along with them. This makes equal
             ' columns from different elements neighbours, so the merge loop below can sum them.
             For element = 0 To NfreeDofs + Nconsolfree - 1
-                For i = 1 To ColGider(element).Count - 1
-                    Dim temp = ColGider(element)(i)
-                    Dim temp2 = ValGider(element)(i)
+                For i = 1 To rowColumns(element).Count - 1
+                    Dim temp = rowColumns(element)(i)
+                    Dim temp2 = rowValues(element)(i)
                     ' Insertion sort step. If this loop runs to the end without Exit For, m is
                     ' left at -1, so m + 1 = 0 puts the value at the front of the row.
                     For m = i - 1 To 0 Step -1
-                        If ColGider(element)(m) <= temp Then Exit For
-                        ColGider(element)(m + 1) = ColGider(element)(m)
-                        ValGider(element)(m + 1) = ValGider(element)(m)
+                        If rowColumns(element)(m) <= temp Then Exit For
+                        rowColumns(element)(m + 1) = rowColumns(element)(m)
+                        rowValues(element)(m + 1) = rowValues(element)(m)
                     Next
-                    ColGider(element)(m + 1) = temp
-                    ValGider(element)(m + 1) = temp2
+                    rowColumns(element)(m + 1) = temp
+                    rowValues(element)(m + 1) = temp2
                 Next
             Next
 
@@ -237,21 +237,21 @@ Partial Public Class FemSolver
             For element = 0 To NfreeDofs + Nconsolfree - 1
                 ' An empty row means no active element reaches this dof; the message names the
                 ' dof.
-                If ColGider(element).Count = 0 Then
+                If rowColumns(element).Count = 0 Then
                     MsgBox(RenumberedDOFtoNodeDOF(element))
                 End If
                 iconsol += 1
-                Colin(iconsol) = ColGider(element)(0)
-                Valin(iconsol) = ValGider(element)(0)
-                For m = 1 To ColGider(element).Count - 1
+                Colin(iconsol) = rowColumns(element)(0)
+                Valin(iconsol) = rowValues(element)(0)
+                For m = 1 To rowColumns(element).Count - 1
                     ' Equal neighbouring columns are summed into one entry. For example, columns
                     ' 3, 3, 7 with values a, b, c become column 3 with a + b and column 7 with c.
-                    If ColGider(element)(m) = ColGider(element)(m - 1) Then
-                        Valin(iconsol) = Valin(iconsol) + ValGider(element)(m)
+                    If rowColumns(element)(m) = rowColumns(element)(m - 1) Then
+                        Valin(iconsol) = Valin(iconsol) + rowValues(element)(m)
                     Else
                         iconsol += 1
-                        Colin(iconsol) = ColGider(element)(m)
-                        Valin(iconsol) = ValGider(element)(m)
+                        Colin(iconsol) = rowColumns(element)(m)
+                        Valin(iconsol) = rowValues(element)(m)
                     End If
                 Next
                 Rowindex(element + 1) = iconsol + 1
@@ -277,19 +277,19 @@ Partial Public Class FemSolver
 
 
             ' Copy of the right side handed to the solver. The solution is read back from this
-            ' array, while Giderwiqi is reused in the line search.
-            Dim GiderwiqiRenumbered As Double() = New Double(NfreeDofs + Nconsolfree - 1) {}
+            ' array, while residual is reused in the line search.
+            Dim residualRenumbered As Double() = New Double(NfreeDofs + Nconsolfree - 1) {}
 
             For i = 0 To NfreeDofs + Nconsolfree - 1
-                GiderwiqiRenumbered(i) = Giderwiqi(i)
+                residualRenumbered(i) = residual(i)
             Next
 
-            Solvers.SuperLUsolve(Valin, GiderwiqiRenumbered, Colin, Rowindex, NnonZeros, NfreeDofs + Nconsolfree)
+            Solvers.SuperLUsolve(Valin, residualRenumbered, Colin, Rowindex, NnonZeros, NfreeDofs + Nconsolfree)
 
             For i = 0 To NfreeDofs - 1
                 ' Solver rows are in renumbered order. MappingSchemeInv puts each increment back
                 ' at its original dof number, and constrained dofs stay zero.
-                du_with_i_solver(MappingSchemeInv(i)) = GiderwiqiRenumbered(i)
+                du_with_i_solver(MappingSchemeInv(i)) = residualRenumbered(i)
             Next
 
             ' Slaved dofs take the increment of their master. du_with starts at zero, so this
@@ -305,7 +305,7 @@ Partial Public Class FemSolver
             For i = 0 To Nconsolfree - 1
                 ' dp_with_i_solver covers all pressure nodes; the entries of constrained and
                 ' inactive nodes stay zero.
-                dp_with_i_solver(MappingSchemeInvConsol(i)) = GiderwiqiRenumbered(NfreeDofs + i)
+                dp_with_i_solver(MappingSchemeInvConsol(i)) = residualRenumbered(NfreeDofs + i)
             Next
 
             ' make linesearch
@@ -322,9 +322,9 @@ Partial Public Class FemSolver
                 For i = 0 To du_with.GetUpperBound(0)
                     xke(i) = du(i) + du_with(i)
                 Next
-                ' Giderwiqi is recomputed for the trial displacement xke. The loop below subtracts
+                ' residual is recomputed for the trial displacement xke. The loop below subtracts
                 ' it from the load in the same way as the internal force in the first residual.
-                createGlobalF_consolidation(xke, Giderwiqi)
+                createGlobalF_consolidation(xke, residual)
                 Dim pe(qvector.GetUpperBound(0)) As Double
                 ' pe is the flow right side: qvector on the first iteration and zero otherwise,
                 ' matching the flow rows of the coupled system.
@@ -340,12 +340,12 @@ Partial Public Class FemSolver
                 calc_dp_for_du(dt, Rdp_with_i, dp_with_i_solver, du_with, pe, Hj, Hxa, Hv, Li, Lj, Lv) ' calculates dp_with_i out off du_with_i
 
                 For i = 0 To NfreeDofs - 1
-                    Giderwiqi(i) = loadvector(i) - Giderwiqi(i) - Rdp_with_i(i) - L_dp(i)
+                    residual(i) = loadvector(i) - residual(i) - Rdp_with_i(i) - L_dp(i)
                 Next
 
                 Dim normik = 0.0
                 For i = 0 To NfreeDofs - 1
-                    normik += Giderwiqi(i) ^ 2
+                    normik += residual(i) ^ 2
                 Next
                 normik = Math.Sqrt(normik)
 
@@ -454,13 +454,13 @@ Partial Public Class FemSolver
     Public Sub calculateHmatrix(ByRef Hi() As Integer, ByRef Hj() As Integer, ByRef Hxa() As Integer, ByRef Hv() As Double)
         Dim m As Integer
 
-        Dim ColGider As List(Of Integer)()
-        Dim ValGider As List(Of Double)()
-        ReDim ColGider(Nconsolfree - 1)
-        ReDim ValGider(Nconsolfree - 1)
-        For i = 0 To ColGider.Length - 1
-            ColGider(i) = New List(Of Integer)()
-            ValGider(i) = New List(Of Double)()
+        Dim rowColumns As List(Of Integer)()
+        Dim rowValues As List(Of Double)()
+        ReDim rowColumns(Nconsolfree - 1)
+        ReDim rowValues(Nconsolfree - 1)
+        For i = 0 To rowColumns.Length - 1
+            rowColumns(i) = New List(Of Integer)()
+            rowValues(i) = New List(Of Double)()
         Next
         Dim NnonZeros As Integer
         Dim temp As Integer
@@ -490,8 +490,8 @@ Partial Public Class FemSolver
                         For ijiv = 0 To dimElementc - 1
                             If (mapConsol(iv) < Nconsolfree) Then
                                 If (mapConsol(ijiv) < Nconsolfree) Then
-                                    ColGider(mapConsol(iv)).Add(mapConsol(ijiv))
-                                    ValGider(mapConsol(iv)).Add(elements(element).getCflow(iv, ijiv) / rho_gwater)
+                                    rowColumns(mapConsol(iv)).Add(mapConsol(ijiv))
+                                    rowValues(mapConsol(iv)).Add(elements(element).getCflow(iv, ijiv) / rho_gwater)
                                 End If
                             End If
                         Next
@@ -503,7 +503,7 @@ Partial Public Class FemSolver
 
         NnonZeros = 0
         For i = 1 To Nconsolfree
-            NnonZeros += ColGider(i - 1).Count
+            NnonZeros += rowColumns(i - 1).Count
         Next
 
 
@@ -516,38 +516,38 @@ Partial Public Class FemSolver
 
         ' Order the colgid in rising order
         For element = 0 To Nconsolfree - 1
-            For i = 1 To ColGider(element).Count - 1
-                temp = ColGider(element)(i)
-                temp2 = ValGider(element)(i)
+            For i = 1 To rowColumns(element).Count - 1
+                temp = rowColumns(element)(i)
+                temp2 = rowValues(element)(i)
                 For m = i - 1 To 0 Step -1
-                    If ColGider(element)(m) <= temp Then Exit For
-                    ColGider(element)(m + 1) = ColGider(element)(m)
-                    ValGider(element)(m + 1) = ValGider(element)(m)
+                    If rowColumns(element)(m) <= temp Then Exit For
+                    rowColumns(element)(m + 1) = rowColumns(element)(m)
+                    rowValues(element)(m + 1) = rowValues(element)(m)
                 Next
-                ColGider(element)(m + 1) = temp
-                ValGider(element)(m + 1) = temp2
+                rowColumns(element)(m + 1) = temp
+                rowValues(element)(m + 1) = temp2
             Next
         Next
 
         iv = -1
         For element = 0 To Nconsolfree - 1
-            If ColGider(element).Count = 0 Then
+            If rowColumns(element).Count = 0 Then
                 MsgBox(RenumberedDOFtoNodeDOFConsol(element))
             End If
             iv += 1
             Hi(iv) = element
-            Hj(iv) = ColGider(element)(0)
-            Hv(iv) = ValGider(element)(0)
+            Hj(iv) = rowColumns(element)(0)
+            Hv(iv) = rowValues(element)(0)
 
-            For m = 1 To ColGider(element).Count - 1
+            For m = 1 To rowColumns(element).Count - 1
 
-                If ColGider(element)(m) = ColGider(element)(m - 1) Then
-                    Hv(iv) = Hv(iv) + ValGider(element)(m)
+                If rowColumns(element)(m) = rowColumns(element)(m - 1) Then
+                    Hv(iv) = Hv(iv) + rowValues(element)(m)
                 Else
                     iv += 1
                     Hi(iv) = element
-                    Hj(iv) = ColGider(element)(m)
-                    Hv(iv) = ValGider(element)(m)
+                    Hj(iv) = rowColumns(element)(m)
+                    Hv(iv) = rowValues(element)(m)
                 End If
             Next
             Hxa(element + 1) = iv + 1
@@ -562,13 +562,13 @@ Partial Public Class FemSolver
     Public Sub calculateSmatrix(ByRef Hi() As Double, ByRef Hj() As Double, ByRef Hv() As Double)
         Dim m As Integer
 
-        Dim ColGider As List(Of Integer)()
-        Dim ValGider As List(Of Double)()
-        ReDim ColGider(Nconsolfree - 1)
-        ReDim ValGider(Nconsolfree - 1)
-        For i = 0 To ColGider.Length - 1
-            ColGider(i) = New List(Of Integer)()
-            ValGider(i) = New List(Of Double)()
+        Dim rowColumns As List(Of Integer)()
+        Dim rowValues As List(Of Double)()
+        ReDim rowColumns(Nconsolfree - 1)
+        ReDim rowValues(Nconsolfree - 1)
+        For i = 0 To rowColumns.Length - 1
+            rowColumns(i) = New List(Of Integer)()
+            rowValues(i) = New List(Of Double)()
         Next
         Dim NnonZeros As Integer
         Dim Hxa() As Integer
@@ -600,8 +600,8 @@ Partial Public Class FemSolver
                         For ijiv = 0 To dimElementc - 1
                             If (mapConsol(iv) < Nconsolfree) Then
                                 If (mapConsol(ijiv) < Nconsolfree) Then
-                                    ColGider(mapConsol(iv)).Add(mapConsol(ijiv))
-                                    ValGider(mapConsol(iv)).Add(elements(element).getSflow(iv, ijiv)) ' Storativitet
+                                    rowColumns(mapConsol(iv)).Add(mapConsol(ijiv))
+                                    rowValues(mapConsol(iv)).Add(elements(element).getSflow(iv, ijiv)) ' Storativitet
                                 End If
                             End If
                         Next
@@ -613,7 +613,7 @@ Partial Public Class FemSolver
 
         NnonZeros = 0
         For i = 1 To Nconsolfree
-            NnonZeros += ColGider(i - 1).Count
+            NnonZeros += rowColumns(i - 1).Count
         Next
 
 
@@ -625,39 +625,39 @@ Partial Public Class FemSolver
 
         ' Order the colgid in rising order        
         For element = 0 To Nconsolfree - 1
-            For i = 1 To ColGider(element).Count - 1
-                temp = ColGider(element)(i)
-                temp2 = ValGider(element)(i)
+            For i = 1 To rowColumns(element).Count - 1
+                temp = rowColumns(element)(i)
+                temp2 = rowValues(element)(i)
                 For m = i - 1 To 0 Step -1
-                    If ColGider(element)(m) <= temp Then Exit For
-                    ColGider(element)(m + 1) = ColGider(element)(m)
-                    ValGider(element)(m + 1) = ValGider(element)(m)
+                    If rowColumns(element)(m) <= temp Then Exit For
+                    rowColumns(element)(m + 1) = rowColumns(element)(m)
+                    rowValues(element)(m + 1) = rowValues(element)(m)
                 Next
-                ColGider(element)(m + 1) = temp
-                ValGider(element)(m + 1) = temp2
+                rowColumns(element)(m + 1) = temp
+                rowValues(element)(m + 1) = temp2
             Next
         Next
 
         iv = -1
         For element = 0 To Nconsolfree - 1
-            If ColGider(element).Count = 0 Then
+            If rowColumns(element).Count = 0 Then
                 MsgBox(RenumberedDOFtoNodeDOFConsol(element))
             End If
             iv += 1
             Hi(iv) = element
-            Hj(iv) = ColGider(element)(0)
-            Hv(iv) = ValGider(element)(0)
+            Hj(iv) = rowColumns(element)(0)
+            Hv(iv) = rowValues(element)(0)
 
-            For m = 1 To ColGider(element).Count - 1
+            For m = 1 To rowColumns(element).Count - 1
 
-                If ColGider(element)(m) = ColGider(element)(m - 1) Then
+                If rowColumns(element)(m) = rowColumns(element)(m - 1) Then
 
-                    Hv(iv) = Hv(iv) + ValGider(element)(m)
+                    Hv(iv) = Hv(iv) + rowValues(element)(m)
                 Else
                     iv += 1
                     Hi(iv) = element
-                    Hj(iv) = ColGider(element)(m)
-                    Hv(iv) = ValGider(element)(m)
+                    Hj(iv) = rowColumns(element)(m)
+                    Hv(iv) = rowValues(element)(m)
                 End If
             Next
             Hxa(element + 1) = iv + 1
@@ -670,14 +670,14 @@ Partial Public Class FemSolver
     ''' trailing entries stay zero.
     ''' </summary>
     Public Sub calculateLmatrix(ByRef Hi() As Integer, ByRef Hj() As Integer, ByRef Hv() As Double)
-        Dim ColGider(NfreeDofs - 1) As List(Of Integer)
-        Dim ValGider(NfreeDofs - 1) As List(Of Double)
+        Dim rowColumns(NfreeDofs - 1) As List(Of Integer)
+        Dim rowValues(NfreeDofs - 1) As List(Of Double)
         Dim m As Integer
         Dim i As Integer
 
-        For i = 0 To ColGider.Length - 1
-            ColGider(i) = New List(Of Integer)()
-            ValGider(i) = New List(Of Double)()
+        For i = 0 To rowColumns.Length - 1
+            rowColumns(i) = New List(Of Integer)()
+            rowValues(i) = New List(Of Double)()
         Next
         Dim NnonZeros As Integer
         Dim Hxa() As Integer
@@ -747,8 +747,8 @@ Partial Public Class FemSolver
                             For col = 0 To dimElement_int - 1
                                 If (mapConsol(col) < Nconsolfree) Then
                                     ' u,p part
-                                    ColGider(mapg(row)).Add(mapConsol(col)) ' true same element gets added to same row ones
-                                    ValGider(mapg(row)).Add(elements(element).getLcons(row, col)) ' true same value gets added to same row ones
+                                    rowColumns(mapg(row)).Add(mapConsol(col)) ' true same element gets added to same row ones
+                                    rowValues(mapg(row)).Add(elements(element).getLcons(row, col)) ' true same value gets added to same row ones
                                 End If
                             Next
                         End If
@@ -761,7 +761,7 @@ Partial Public Class FemSolver
 
         NnonZeros = 0
         For i = 1 To NfreeDofs
-            NnonZeros += ColGider(i - 1).Count
+            NnonZeros += rowColumns(i - 1).Count
         Next
         ReDim Hxa(NfreeDofs)
         ReDim Hi(NnonZeros - 1)
@@ -770,16 +770,16 @@ Partial Public Class FemSolver
 
         ' Order the colgid in rising order
         For element = 0 To NfreeDofs - 1
-            For i = 1 To ColGider(element).Count - 1
-                temp = ColGider(element)(i)
-                temp2 = ValGider(element)(i)
+            For i = 1 To rowColumns(element).Count - 1
+                temp = rowColumns(element)(i)
+                temp2 = rowValues(element)(i)
                 For m = i - 1 To 0 Step -1
-                    If ColGider(element)(m) <= temp Then Exit For
-                    ColGider(element)(m + 1) = ColGider(element)(m)
-                    ValGider(element)(m + 1) = ValGider(element)(m)
+                    If rowColumns(element)(m) <= temp Then Exit For
+                    rowColumns(element)(m + 1) = rowColumns(element)(m)
+                    rowValues(element)(m + 1) = rowValues(element)(m)
                 Next
-                ColGider(element)(m + 1) = temp
-                ValGider(element)(m + 1) = temp2
+                rowColumns(element)(m + 1) = temp
+                rowValues(element)(m + 1) = temp2
             Next
         Next
 
@@ -787,21 +787,21 @@ Partial Public Class FemSolver
         For element = 0 To NfreeDofs - 1
             ' A displacement dof that lies in no flow element has no coupling entries, so such
             ' rows are skipped without a message.
-            If (ColGider(element).Count > 0) Then
+            If (rowColumns(element).Count > 0) Then
                 iv += 1
                 Hi(iv) = element
-                Hj(iv) = ColGider(element)(0)
-                Hv(iv) = ValGider(element)(0)
+                Hj(iv) = rowColumns(element)(0)
+                Hv(iv) = rowValues(element)(0)
 
-                For m = 1 To ColGider(element).Count - 1
+                For m = 1 To rowColumns(element).Count - 1
 
-                    If ColGider(element)(m) = ColGider(element)(m - 1) Then
-                        Hv(iv) = Hv(iv) + ValGider(element)(m)
+                    If rowColumns(element)(m) = rowColumns(element)(m - 1) Then
+                        Hv(iv) = Hv(iv) + rowValues(element)(m)
                     Else
                         iv += 1
                         Hi(iv) = element
-                        Hj(iv) = ColGider(element)(m)
-                        Hv(iv) = ValGider(element)(m)
+                        Hj(iv) = rowColumns(element)(m)
+                        Hv(iv) = rowValues(element)(m)
                     End If
                 Next
             End If

@@ -233,7 +233,7 @@ Partial Public Class FemSolver
                     Call tangent_solve_step(ddu, du, Fextern, k, toleratedError, stressErorr, La, lineSearchB, Linesearch, FailedToconverge)
                 End If
             ElseIf SolverAlgorithm = 2 Then
-                Call Krulov_solve_step(ddu, du, Fextern, k, toleratedError, stressErorr, La, lineSearchB, Linesearch, FailedToconverge)
+                Call Krylov_solve_step(ddu, du, Fextern, k, toleratedError, stressErorr, La, lineSearchB, Linesearch, FailedToconverge)
                 If FailedToconverge And combineAlgorithms Then
                     k = 0
                     ConsoleWrite("Try newton with linesearch algorithm.")

@@ -307,7 +307,7 @@ Partial Public Class FemSolver
 
             ElseIf SolverAlgorithm = 2 Then
                 'Krylov method
-                Krulov_solve_step(du, duprev, D1, iterations, tolerance, RelativeTolDenominator, distancedone, distancestep, Frozenstep, FailedToconverge)
+                Krylov_solve_step(du, duprev, D1, iterations, tolerance, RelativeTolDenominator, distancedone, distancestep, Frozenstep, FailedToconverge)
 
                 If FailedToconverge = True And combineAlgorithms Then
                     iterations = 0
@@ -449,23 +449,23 @@ Partial Public Class FemSolver
 
     End Sub
 
-    Public Sub Krulov_solve_step(ByRef du() As Double, ByRef dupr() As Double, ByRef stepload() As Double, ByRef iterations As Integer, ByRef tolerance As Double, ByRef RelativeTolDenominator As Double, ByRef distanceDone As Double, ByRef distancestep As Double, ByRef reduceStep As Double, ByRef FailedToconverge As Double)
+    Public Sub Krylov_solve_step(ByRef du() As Double, ByRef dupr() As Double, ByRef stepload() As Double, ByRef iterations As Integer, ByRef tolerance As Double, ByRef RelativeTolDenominator As Double, ByRef distanceDone As Double, ByRef distancestep As Double, ByRef reduceStep As Double, ByRef FailedToconverge As Double)
         'assembly matrix most cases and solve iteratively till the stage is solved.
         Dim toleranceAll As New List(Of Double)
 
         ' At most 3 directions are stored, fewer when the model has fewer free dofs. The stiffness
-        ' is reassembled every Krustep + 1 iterations, and the stored history restarts with it.
-        Dim Krustep As Integer = Math.Min(NfreeDofs, 3)
-        ' Starting above Krustep makes the first pass assemble the stiffness.
-        Dim kk As Integer = Krustep + 1
+        ' is reassembled every krylovSteps + 1 iterations, and the stored history restarts with it.
+        Dim krylovSteps As Integer = Math.Min(NfreeDofs, 3)
+        ' Starting above krylovSteps makes the first pass assemble the stiffness.
+        Dim kk As Integer = krylovSteps + 1
 
         Dim Tatt(0 To NfreeDofs) As Integer   'assembly initialization
         Dim Tcoef(0 To 1) As Integer           'at least a value is needed (row size is at least 2)
         Dim Tval(0 To 1) As Double        'assembly initialization
         Dim i10 As Integer
 
-        Dim Uk(0 To NfreeDofs - 1, 0 To Krustep) As Double
-        Dim Wk(0 To NfreeDofs - 1, 0 To Krustep) As Double
+        Dim Uk(0 To NfreeDofs - 1, 0 To krylovSteps) As Double
+        Dim Wk(0 To NfreeDofs - 1, 0 To krylovSteps) As Double
         Dim fres(0 To NfreeDofs - 1) As Double
 
 
@@ -484,7 +484,7 @@ Partial Public Class FemSolver
         Dim deltaKrylov As New DenseVector(NfreeDofs)
         While tolerance >= SubstepingTolerance * RelativeTolDenominator
 
-            If kk > Krustep Then
+            If kk > krylovSteps Then
                 assemble_initial_stiffness(Tatt, Tcoef, Tval, i10)
                 kk = 0
             End If

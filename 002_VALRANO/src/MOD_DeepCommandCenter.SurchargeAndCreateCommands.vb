@@ -490,9 +490,9 @@ Partial Module MOD_DeepCommandCenter
             ' The first number is the height and the second the support count; signs are dropped
             ' by Abs.
             Dim MyHeight As Double = Abs(MyVC.MyNumber(0))
-            Dim Nstronts As Integer = -1
+            Dim nSupports As Integer = -1
             If MyVC.MyNumber.Count > 1 Then
-                Nstronts = CInt(Abs(MyVC.MyNumber(1)))
+                nSupports = CInt(Abs(MyVC.MyNumber(1)))
             End If
             Dim H1 As Double = 10
             If P3.GeneralInfo.UnitSystem > 1 Then
@@ -501,16 +501,16 @@ Partial Module MOD_DeepCommandCenter
             ' Without a usable count, one is estimated only for heights above 1.35 × H1, as
             ' CInt((H - H1) / H1). With H1 = 10, H = 30 gives 2. H = 14 gives CInt(0.4) = 0, which
             ' is stored as -1. H of 13.5 or less also stays -1.
-            If Nstronts <= 0 Then
+            If nSupports <= 0 Then
                 If MyHeight > 1.35 * H1 Then
-                    Nstronts = CInt(Max((MyHeight - H1) / H1, 0))
-                    If Nstronts = 0 Then Nstronts = -1
+                    nSupports = CInt(Max((MyHeight - H1) / H1, 0))
+                    If nSupports = 0 Then nSupports = -1
                 End If
             End If
             Dim SupportType As Integer = MyVC.ReturnSupportType
             ' A missing support type falls back to 0.
             If SupportType < 0 Then SupportType = 0
-            Dim WallF As New FRM_Wizard(DSindex, MyHeight, Nstronts, SupportType, False, -1)
+            Dim WallF As New FRM_Wizard(DSindex, MyHeight, nSupports, SupportType, False, -1)
         End Sub
         Public Sub HandleCreateSoilLayer(ByRef MyVC As MyVoiceCommandActionResult, ByRef DS As DesignSection, ByRef B As Boring, ByRef SL() As Soil, ByRef Slabs() As ConcreteSection, ByRef P3 As Project3D_Deep)
             If Not MyVC.HasSoilTypeItem Then

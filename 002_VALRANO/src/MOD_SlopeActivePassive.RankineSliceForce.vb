@@ -132,10 +132,8 @@ Partial Module MOD_SlopeActivePassive
             Dim DELTAEL As Double
 
             Dim KAsoil As Double
-            Dim V As Double
 
-            V = MODsoils.Rankine_Ka(S.Fr(MyN), True)
-            KAsoil = V
+            KAsoil = MODsoils.Rankine_Ka(S.Fr(MyN), True)
             ' A positive KaAverage replaces the spring's own Rankine Ka.
             If KaAverage > 0 Then KAsoil = KaAverage
 

@@ -86,7 +86,7 @@ Partial Module MOD_SlopeActivePassive
 
             If OptConsiderActiveLoad = True Then
                 'active load is from internal mechanism UDES in this case
-                Dim SoilMechantCHanneling As Integer = -1
+                Dim ActiveThrustSign As Integer = -1
                 ' The active load goes on the end slice nearest the wall: the last slice when
                 ' DR_Side <= 0, the first slice otherwise.
                 If DR_Side <= 0 Then
@@ -95,9 +95,9 @@ Partial Module MOD_SlopeActivePassive
                     ' Zact here is the parameter, which hides the field of the same name. FXact is
                     ' multiplied by -1, so the horizontal active thrust acts opposite to its given
                     ' sign on the slice.
-                    Me.Slices(DXsign).Force_GenerateMomentsForcesXYToSlices(SoilMechantCHanneling * FXact, FZact, Xact, Zact, DR_Side, True, True)
+                    Me.Slices(DXsign).Force_GenerateMomentsForcesXYToSlices(ActiveThrustSign * FXact, FZact, Xact, Zact, DR_Side, True, True)
                 Else
-                    Me.Slices(0).Force_GenerateMomentsForcesXYToSlices(SoilMechantCHanneling * FXact, FZact, Xact, Zact, DR_Side, True, True)
+                    Me.Slices(0).Force_GenerateMomentsForcesXYToSlices(ActiveThrustSign * FXact, FZact, Xact, Zact, DR_Side, True, True)
                 End If
 
             End If

@@ -73,7 +73,7 @@ Partial Module MOD_Surcharges
 
         TEXT1 = CStr(Lenght1) & " " & MyI.UnitF & " (3D)"
         ' An angle of PI/2 draws the leader vertically.
-        DrawLeader(g, CDbl(Xm), CDbl(Ym), Lenght1 * TLength1, Math.PI / 2 - AngleRadT, CDbl(TitleDist), 0,
+        DrawLeader(g, Xm, Ym, Lenght1 * TLength1, Math.PI / 2 - AngleRadT, TitleDist, 0,
                    TEXT1, PenLine, MyFont)
         DrawMark(g, Xm, Ym, MARK1)
         PenLine.Dispose()
@@ -426,7 +426,7 @@ Partial Module MOD_Surcharges
         Dim N1 As Integer = X.GetUpperBound(0)
         Dim M1 As Integer = X.GetUpperBound(1)
         Dim IMS As Double, IMMS As Double
-        Dim Vmi As Double = 100000
+        Dim MaxLevelCap As Double = 100000
         ' When the intervals are checked here, InStep starts from 1/4, or from 5 when MyU = 2;
         ' otherwise the caller's value is kept.
         If CheckIntervalsB Then InStep = 1 / 4
@@ -440,7 +440,7 @@ Partial Module MOD_Surcharges
         Dim ALFA As Integer
         Dim barcolor As Color
 
-        Dim R__, Bl, Gr As Integer
+        Dim greenLevel, Bl, blueLevel As Integer
         If CheckIntervalsB Then
             InMax = -10000000000.0
             InMin = 10000000000.0
@@ -467,7 +467,7 @@ Partial Module MOD_Surcharges
                 ' 3.25.
                 InMax = (Int(InMax / InStep) * InStep) + InStep
 
-                InMax = Math.Min(InMax, Vmi)
+                InMax = Math.Min(InMax, MaxLevelCap)
                 I = 0
                 For IMS = InMin To InMax Step InStep
                     I += 1
@@ -525,13 +525,13 @@ Partial Module MOD_Surcharges
                 For L = 0 To I
                     IMS = InMin + L * InStep
                     IMMS = IMS + InStep
-                    R__ = 255 - L * IC1
-                    Gr = IC1 * L / 2
+                    greenLevel = 255 - L * IC1
+                    blueLevel = IC1 * L / 2
 
                     ' Alpha 120 keeps the shading see-through. Red stays 255 while green falls and
                     ' blue rises with L, so low bands are yellow and high bands move toward
                     ' red-pink.
-                    barcolor = Color.FromArgb(120, 255, R__, Gr)
+                    barcolor = Color.FromArgb(120, 255, greenLevel, blueLevel)
                     Call Draw_GridShade(g, IMS, IMMS, XX, YY, VV, Xo, Yo, MyG, barcolor)
                 Next
 

@@ -281,9 +281,9 @@ Partial Class systematicInteractor
                     If Sup.WallIndex > -1 Then
 
 
-                        Dim pila1(), pila2(), pila3(), pila4() As Double
-                        Dim Dpatial As List(Of Lsection)
-                        Sup.MyPile.Pile.getembededpilerow_Properties(pila1, pila2, pila3, pila4, Dpatial, Project3D.HelicalAnchors, Project3D.NonHelicalSections, Project3D.GeneralInfo, Project3D)
+                        Dim pileEI(), pileEA(), pileDepth(), pileWc() As Double
+                        Dim pileSegments As List(Of Lsection)
+                        Sup.MyPile.Pile.getembededpilerow_Properties(pileEI, pileEA, pileDepth, pileWc, pileSegments, Project3D.HelicalAnchors, Project3D.NonHelicalSections, Project3D.GeneralInfo, Project3D)
 
                         Dim Xa, Za As Double
                         ' The pile element covers the whole Lfree + Lfix length, unlike tiebacks
@@ -292,7 +292,7 @@ Partial Class systematicInteractor
                         Xa = X1 - (Sup.Lfree + Sup.Lfix) * Cos(Sup.Angle / 360 * 2 * PI)
 
                         ' Pile rows skip CheckForNodesAboveSoil.
-                        Supports.Add(New FEPile(X1, Sup.Z, Xa, Za, Sup.S, TolGeo, pila1, pila2, pila3, pila4, Dpatial, Sup.MyPile.PileIsFixed, Sup.WallIndex))
+                        Supports.Add(New FEPile(X1, Sup.Z, Xa, Za, Sup.S, TolGeo, pileEI, pileEA, pileDepth, pileWc, pileSegments, Sup.MyPile.PileIsFixed, Sup.WallIndex))
                         Supports(Supports.Count - 1).createMeshRefinement(6, walls, gravitywalls)
                     Else
                         Supports.Add(New FE_Support())

@@ -102,11 +102,11 @@ Partial Friend Class systematicInteractor
             If Mysoils(id).SoilType = 5 Then 'weathered rock
                 If Mysoils(id).Model = 4 Then
                     'rock
-                    Dim zmm9 As Double = 0.5 + 1 / 6.0 * (Exp(-Mysoils(id).GSI / 15) - Exp(-20 / 3))
-                    Dim mb9 As Double = Exp((Mysoils(id).GSI - 100) / (9 - 3 * Mysoils(id).Dhb))
-                    Dim sb9 As Double = Mysoils(id).mi * Exp((Mysoils(id).GSI - 100) / (28 - 14 * Mysoils(id).Dhb))
-                    Dim ab9 As Double = Mysoils(id).sci
-                    outputfile.WriteLine("HoekBrown" & " " & i & " " & Mysoils(id).E & " " & Mysoils(id).v & " " & zmm9 & " " & mb9 & " " & sb9 & " " & ab9 & " " & ph & " " & "drained ")
+                    Dim hbA As Double = 0.5 + 1 / 6.0 * (Exp(-Mysoils(id).GSI / 15) - Exp(-20 / 3))
+                    Dim hbS As Double = Exp((Mysoils(id).GSI - 100) / (9 - 3 * Mysoils(id).Dhb))
+                    Dim hbMb As Double = Mysoils(id).mi * Exp((Mysoils(id).GSI - 100) / (28 - 14 * Mysoils(id).Dhb))
+                    Dim hbSigmaCi As Double = Mysoils(id).sci
+                    outputfile.WriteLine("HoekBrown" & " " & i & " " & Mysoils(id).E & " " & Mysoils(id).v & " " & hbA & " " & hbS & " " & hbMb & " " & hbSigmaCi & " " & ph & " " & "drained ")
                     ' Returning here skips the tension flag and the drained lines below.
                     Return
                 End If

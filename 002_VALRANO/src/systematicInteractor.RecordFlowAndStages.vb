@@ -291,23 +291,23 @@ Partial Friend Class systematicInteractor
     Sub imposeK0stressState(outputfile As StreamWriter)
 
         ' loop over all elements
-        Dim Ino = New Double(2) {}
-        Dim Imhe = New Double(2) {}
+        Dim horizontalStress = New Double(2) {}
+        Dim verticalStress = New Double(2) {}
         For i = 0 To SoilElements.Count - 1
             ' for all the integration points of the element
             For igp = 0 To 2
                 Dim x, y As Double
                 SoilElements(i).getXYgp(igp, x, y)
-                ' The SVE_DS result is negated. Ino scales it by the Ko_AtXYZ factor at the same
-                ' point, so both keep the same sign. For example, 100 and 0.5 give Imhe = -100 and
-                ' Ino = -50.
-                Imhe(igp) = -DS.SVE_DS(0, x, y, boring, True, Mysoils, DS, True, MOD_SoilCodes.SoilCodes(0), False, Project3D.Slabs, Project3D)
-                Ino(igp) = DS.Ko_AtXYZ(0, x, y, Project3D.Borings, Project3D.Soils, Project3D) * Imhe(igp)
+                ' The SVE_DS result is negated. horizontalStress scales it by the Ko_AtXYZ factor at the same
+                ' point, so both keep the same sign. For example, 100 and 0.5 give verticalStress = -100 and
+                ' horizontalStress = -50.
+                verticalStress(igp) = -DS.SVE_DS(0, x, y, boring, True, Mysoils, DS, True, MOD_SoilCodes.SoilCodes(0), False, Project3D.Slabs, Project3D)
+                horizontalStress(igp) = DS.Ko_AtXYZ(0, x, y, Project3D.Borings, Project3D.Soils, Project3D) * verticalStress(igp)
             Next
             Dim line As String
-            ' The layout is three Ino values, three Imhe values, three zeros, then the three Ino
+            ' The layout is three horizontalStress values, three verticalStress values, three zeros, then the three horizontalStress
             ' values again. The order must match what the reader of stages.txt expects.
-            line = Ino(0) & " " & Ino(1) & " " & Ino(2) & " " & Imhe(0) & " " & Imhe(1) & " " & Imhe(2) & " 0 0 0 " & Ino(0) & " " & Ino(1) & " " & Ino(2)
+            line = horizontalStress(0) & " " & horizontalStress(1) & " " & horizontalStress(2) & " " & verticalStress(0) & " " & verticalStress(1) & " " & verticalStress(2) & " 0 0 0 " & horizontalStress(0) & " " & horizontalStress(1) & " " & horizontalStress(2)
             outputfile.WriteLine("ImposedStressState " & SoilElements(i).eleId & " " & line)
 
         Next
