@@ -405,7 +405,7 @@ Partial Public Class FRM_DrawPlanNew
     ''' </summary>
     Public Sub UpdateDrawing()
         If IsGMAP = False Then
-            DrawRoutines123()
+            DrawPlanBuffered()
             Me.Refresh()
             Exit Sub
         End If

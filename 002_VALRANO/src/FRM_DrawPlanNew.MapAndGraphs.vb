@@ -95,7 +95,7 @@ Partial Public Class FRM_DrawPlanNew
         If IsGMAP Then
             GMP.Invalidate()
         Else
-            Call DrawRoutines123()
+            Call DrawPlanBuffered()
         End If
     End Sub
 
@@ -108,7 +108,7 @@ Partial Public Class FRM_DrawPlanNew
     ''' Zooming with the wheel or releasing the mouse changes the view, so the plan is redrawn.
     ''' </summary>
     Private Sub GMP_Roller(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GMP.MouseWheel, GMP.MouseUp
-        Call DrawRoutines123()
+        Call DrawPlanBuffered()
     End Sub
 
     ''' <summary>
@@ -530,7 +530,7 @@ Partial Public Class FRM_DrawPlanNew
     ''' Choosing a row clears the typed text and that row's value. Because Val("") is 0, this resets
     ''' that coordinate to 0.
     ''' </summary>
-    Private Sub ListBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CoordinatesSelectionBox.SelectionChanged
+    Private Sub CoordinatesSelectionBox_SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CoordinatesSelectionBox.SelectionChanged
         Me.Numberstring = ""
         Me.coordinatesSelection = Me.CoordinatesSelectionBox.SelectedItemIndex
         Me.CoordinatesSelectionBox.Items(Me.coordinatesSelection) = ""
@@ -541,7 +541,7 @@ Partial Public Class FRM_DrawPlanNew
     ''' Runs on KeyDown in the coordinate box. Each typed key updates the selected coordinate and
     ''' its row.
     ''' </summary>
-    Private Sub FRM_DrawPlanNew_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles CoordinatesSelectionBox.KeyDown
+    Private Sub CoordinatesSelectionBox_KeyDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles CoordinatesSelectionBox.KeyDown
         If DeepCommandManager.IsActive("PushDrawSubwayAllignment") = True Then
             CheckIfKeyIsNUmber(e, False)
             ChangeValuexyz(Me.Numberstring)

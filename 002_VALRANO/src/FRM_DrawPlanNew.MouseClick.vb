@@ -69,7 +69,7 @@ Partial Public Class FRM_DrawPlanNew
                 ' pixel 150 gives X = 50. Ymax 100, MyYo 20, pixel 60 gives Y = 100 - 40 / 2 = 80.
                 MyXc = myG.Xmin + (i - MyXo) / SCLP
                 MyYc = myG.Ymax - (j - MyYo) / SCLP
-                If IsGMAP = False Then DrawRoutines123()
+                If IsGMAP = False Then DrawPlanBuffered()
 
             End If
 
@@ -284,17 +284,17 @@ Partial Public Class FRM_DrawPlanNew
                             .SP_Index = 0
                             .WalerSectionType = 0
 
-                            Dim ter As Double
+                            Dim levelZ As Double
                             ' With a level selected (index 0 or more), the wale sits at that
                             ' level. Otherwise it sits at the lowest level returned for the
                             ' current stage.
                             If MOD_3D_Project.Project3D.D3_CurrentLevel >= 0 Then
-                                ter = MOD_3D_Project.Project3D.D3_Levels(MOD_3D_Project.Project3D.D3_CurrentLevel)
+                                levelZ = MOD_3D_Project.Project3D.D3_Levels(MOD_3D_Project.Project3D.D3_CurrentLevel)
                             Else
-                                ter = Project3D_Deep.Return_3D_LowestLevel(MOD_3D_Project.Project3D.StageNumber, MOD_3D_Project.Project3D.WaleSegments, MOD_3D_Project.Project3D.D3_CurrentLevel, MOD_3D_Project.Project3D)
+                                levelZ = Project3D_Deep.Return_3D_LowestLevel(MOD_3D_Project.Project3D.StageNumber, MOD_3D_Project.Project3D.WaleSegments, MOD_3D_Project.Project3D.D3_CurrentLevel, MOD_3D_Project.Project3D)
                             End If
 
-                            .Z = ter
+                            .Z = levelZ
                             Dim frm As New FRM_3DWaleSegment(waleSeg, MOD_3D_Project.Project3D.WallPerimeters(detectedWallPerimters(0)), False, wallSeg.BracingLines)
                         End With
                         ' The command resets only when a wall segment was hit. A click that misses
@@ -764,10 +764,10 @@ Partial Public Class FRM_DrawPlanNew
 
 
                                 nj = "Would you like to create a condensed model (initial stage + stage with embankment)?"
-                                Dim CondenseStits As Boolean = MsgBox(nj, MsgBoxStyle.YesNo, MyProgName & ": Condense Stages") = MsgBoxResult.Yes
+                                Dim condenseStages As Boolean = MsgBox(nj, MsgBoxStyle.YesNo, MyProgName & ": Condense Stages") = MsgBoxResult.Yes
                                 Dim Doembankment As Boolean
                                 ' Doembankment stays False unless the condensed model is chosen.
-                                If CondenseStits Then
+                                If condenseStages Then
                                     Doembankment = True
                                 End If
 

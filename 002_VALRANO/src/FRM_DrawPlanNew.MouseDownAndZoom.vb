@@ -74,7 +74,7 @@ Partial Public Class FRM_DrawPlanNew
         If IsGMAP = True Then
 
         Else
-            DrawRoutines123()
+            DrawPlanBuffered()
         End If
     End Sub
 
@@ -86,11 +86,11 @@ Partial Public Class FRM_DrawPlanNew
         If IsGMAP = True Then
 
         Else
-            DrawRoutines123()
+            DrawPlanBuffered()
         End If
     End Sub
 
-    Private Sub DrawRoutines123()
+    Private Sub DrawPlanBuffered()
         ' Drawable size excludes the origin offset and the far-side spacing: Width 800, MyXo 40,
         ' MyXsp 20 gives 740.
         MyWidth = Me.Width - MyXo - MyXsp
@@ -163,7 +163,7 @@ Partial Public Class FRM_DrawPlanNew
         If IsGMAP = True Then
 
         Else
-            DrawRoutines123()
+            DrawPlanBuffered()
         End If
     End Sub
 
@@ -173,7 +173,7 @@ Partial Public Class FRM_DrawPlanNew
         If IsGMAP = True Then
 
         Else
-            DrawRoutines123()
+            DrawPlanBuffered()
         End If
     End Sub
 
@@ -200,7 +200,7 @@ Partial Public Class FRM_DrawPlanNew
                 If IsGMAP = True Then
 
                 Else
-                    DrawRoutines123()
+                    DrawPlanBuffered()
                 End If
             ElseIf RollDirection < 0 Then
                 TrackCommand = 2
@@ -209,7 +209,7 @@ Partial Public Class FRM_DrawPlanNew
                 If IsGMAP = True Then
 
                 Else
-                    DrawRoutines123()
+                    DrawPlanBuffered()
                 End If
             End If
         Catch ex As Exception

@@ -78,7 +78,7 @@ Partial Public Class FRM_DrawPlanNew
 
                                 ' tempPTS holds the origin, the second click and this click here;
                                 ' the second click, not the current one, is passed as the far end.
-                                WizardDeepEX3D.HandleSubwayStationAdding(TX, TY, tempPTS(1).X, tempPTS(1).Y, subwayLine, tempShapeType, Nothing, CDbl(SX))
+                                WizardDeepEX3D.HandleSubwayStationAdding(TX, TY, tempPTS(1).X, tempPTS(1).Y, subwayLine, tempShapeType, Nothing, SX)
 
                                 ' A finished station resets the click count, hides the previews
                                 ' and ends the command, then exits so the increment at the end of
@@ -101,12 +101,12 @@ Partial Public Class FRM_DrawPlanNew
 
                         Projection_PointToLine(Me.tempStation.PointOfRef.X, Me.tempStation.PointOfRef.Y, Me.tempStation.AngleFromX, Me.Xcur, Me.Ycur, xdist, ydist)
                         SX = Math.Round(2.0# * Math.Sqrt((Me.Xcur - xdist) ^ 2 + (Me.Ycur - ydist) ^ 2), 1)
-                        ' TY holds the X of the origin and TX its Y; they are passed as TY, TX, so
+                        ' TX holds the X of the origin and TY its Y; they are passed as TX, TY, so
                         ' the call still receives X first.
-                        TY = tempPTS(0).X
-                        TX = tempPTS(0).Y
+                        TX = tempPTS(0).X
+                        TY = tempPTS(0).Y
 
-                        WizardDeepEX3D.HandleSubwayStationAdding(TY, TX, tempPTS(1).X, tempPTS(1).Y, subwayLine, tempShapeType, Nothing, CDbl(SX))
+                        WizardDeepEX3D.HandleSubwayStationAdding(TX, TY, tempPTS(1).X, tempPTS(1).Y, subwayLine, tempShapeType, Nothing, SX)
 
                         ClickIs = 0
 
@@ -213,7 +213,7 @@ Partial Public Class FRM_DrawPlanNew
                 MyYc += DY
 
                 If Not IsGMAP Then
-                    DrawRoutines123()
+                    DrawPlanBuffered()
                 End If
 
             End If
@@ -411,7 +411,7 @@ Partial Public Class FRM_DrawPlanNew
                 MyYc += DY
 
                 If Not IsGMAP Then
-                    DrawRoutines123()
+                    DrawPlanBuffered()
                 End If
 
             End If
@@ -628,7 +628,7 @@ Partial Public Class FRM_DrawPlanNew
     ''' <summary>
     ''' Runs on double clicks of the map or this control.
     ''' </summary>
-    Private Sub Me_MouseDown(ByVal Sender As Object, ByVal e As MouseEventArgs) Handles GMP.MouseDoubleClick, Me.MouseDoubleClick
+    Private Sub Me_MouseDoubleClick(ByVal Sender As Object, ByVal e As MouseEventArgs) Handles GMP.MouseDoubleClick, Me.MouseDoubleClick
 
         Me.MouseCur.X = e.X
         Me.MouseCur.Y = e.Y
@@ -665,24 +665,24 @@ Partial Public Class FRM_DrawPlanNew
             Dim TXT1 As String = " "
             HandleEnterPress(TXT1)
         Else
-            Dim tottal As Boolean
+            Dim viewPanned As Boolean
             Dim step01 As Double = 5.0#
             ' Arrow keys pan by 5, or by 2 when UnitSystem is above 1; Up raises Y.
             If Project3D.GeneralInfo.UnitSystem > 1 Then step01 = 2
             If e.KeyCode = Keys.Up Then
-                tottal = True
+                viewPanned = True
                 MyYc += step01
             End If
             If e.KeyCode = Keys.Left Then
-                tottal = True
+                viewPanned = True
                 MyXc += -step01
             End If
             If e.KeyCode = Keys.Right Then
-                tottal = True
+                viewPanned = True
                 MyXc += step01
             End If
             If e.KeyCode = Keys.Down Then
-                tottal = True
+                viewPanned = True
                 MyYc += -step01
             End If
             ' Delete skips the redraw and number entry below.
@@ -690,7 +690,7 @@ Partial Public Class FRM_DrawPlanNew
                 Handle_Delete_Pressed(Me.TBC_Stages.SelectedIndex, Project3D)
             Else
 
-                If tottal Then
+                If viewPanned Then
                     Me.Invalidate()
                 End If
 
@@ -753,7 +753,7 @@ Partial Public Class FRM_DrawPlanNew
 
         MTXT_Command.Text = ""
         If Not IsGMAP Then
-            DrawRoutines123()
+            DrawPlanBuffered()
         End If
         GoTo exita
 
@@ -789,7 +789,7 @@ exita:
         Try
 
             If Not IsGMAP Then
-                DrawRoutines123()
+                DrawPlanBuffered()
             End If
 
         Catch ex As Exception

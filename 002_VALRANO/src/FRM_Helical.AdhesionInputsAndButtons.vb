@@ -7,7 +7,7 @@ Partial Public Class FRM_Helical
             Dim ss1 As Double
             Dim ss2 As Double = 1.5
             ss1 = 0.5
-            Dim Smb As String
+            Dim msg As String
             If Project3D.GeneralInfo.UnitSystem > 1 Then
                 ss1 = 25
                 ss2 = 100
@@ -22,9 +22,9 @@ Partial Public Class FRM_Helical
             MOD_DesignSections.ValidatePositiveNumber(sender)
             Dim sve As Double = sender.text
             If ss2 < sve Then
-                Smb = "If used, a typical max recommended limiting vertical stress is " & ss2 & " " & Project3D.GeneralInfo.UnitS & vbCrLf
-                Smb = Smb & "Would you like to use this value?"
-                Dim nres As Integer = MsgBox(Smb, MsgBoxStyle.YesNo, "Recommendation: Possible unreasonable value")
+                msg = "If used, a typical max recommended limiting vertical stress is " & ss2 & " " & Project3D.GeneralInfo.UnitS & vbCrLf
+                msg = msg & "Would you like to use this value?"
+                Dim nres As Integer = MsgBox(msg, MsgBoxStyle.YesNo, "Recommendation: Possible unreasonable value")
                 If nres = vbYes Then
                     sender.text = ss2
                 End If
@@ -32,9 +32,9 @@ Partial Public Class FRM_Helical
             ' The test uses the value read before any replacement above. Because ss1 is smaller
             ' than ss2, at most one of the two prompts can appear.
             If ss1 > sve Then
-                Smb = "If used, a typical min recommended limiting vertical stress is " & ss1 & " " & Project3D.GeneralInfo.UnitS & vbCrLf
-                Smb = Smb & "Would you like to use this value?"
-                Dim nres As Integer = MsgBox(Smb, MsgBoxStyle.YesNo, "Recommendation: Possible unreasonable value")
+                msg = "If used, a typical min recommended limiting vertical stress is " & ss1 & " " & Project3D.GeneralInfo.UnitS & vbCrLf
+                msg = msg & "Would you like to use this value?"
+                Dim nres As Integer = MsgBox(msg, MsgBoxStyle.YesNo, "Recommendation: Possible unreasonable value")
                 If nres = vbYes Then
                     sender.text = ss1
                 End If
@@ -64,14 +64,14 @@ Partial Public Class FRM_Helical
             MOD_DesignSections.ValidatePositiveNumber(sender)
             Dim cd As Double = sender.Text
             If cd > 3 Then
-                Dim Smb As String = "Typical densification factors are less than 3" & vbCrLf
-                Smb = Smb & "Do you want to keep " & cd & "?"
-                Dim nret As Integer = MsgBox(Smb, MsgBoxStyle.OkCancel, MyProgName & ": Unreasonable densification factor")
+                Dim msg As String = "Typical densification factors are less than 3" & vbCrLf
+                msg = msg & "Do you want to keep " & cd & "?"
+                Dim nret As Integer = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ": Unreasonable densification factor")
                 ' In an OkCancel box, 1 is OK. Cancel throws the prompt text so the field keeps
                 ' focus with the error shown.
                 If nret = 1 Then
                 Else
-                    Throw New System.Exception(Smb)
+                    Throw New System.Exception(msg)
                 End If
             End If
         Catch ex As Exception
@@ -96,8 +96,8 @@ Partial Public Class FRM_Helical
             Dim ca1 As Double = sender.Text
             ' The check is strictly greater than 1, so 1 itself is accepted.
             If ca1 > 1 Then
-                Dim Smb As String = "Adhesion factor has to be smaller than 1"
-                Throw New System.Exception(Smb)
+                Dim msg As String = "Adhesion factor has to be smaller than 1"
+                Throw New System.Exception(msg)
             End If
         Catch ex As Exception
             e.Cancel = True
@@ -120,8 +120,8 @@ Partial Public Class FRM_Helical
             MOD_DesignSections.ValidatePositiveNumber(sender)
             Dim ca1 As Double = sender.Text
             If ca1 > 1 Then
-                Dim Smb As String = "Adhesion factor has to be smaller than 1"
-                Throw New System.Exception(Smb)
+                Dim msg As String = "Adhesion factor has to be smaller than 1"
+                Throw New System.Exception(msg)
             End If
         Catch ex As Exception
             e.Cancel = True
@@ -146,8 +146,8 @@ Partial Public Class FRM_Helical
             MOD_DesignSections.ValidatePositiveNumber(sender)
             Dim Clim1 As Double = sender.Text
             If Clim1 > Clim2 Then
-                Dim Smb As String = "Limite Clim1 must be smaller than " & Clim2
-                Throw New System.Exception(Smb)
+                Dim msg As String = "Limite Clim1 must be smaller than " & Clim2
+                Throw New System.Exception(msg)
             End If
         Catch ex As Exception
             e.Cancel = True
@@ -172,8 +172,8 @@ Partial Public Class FRM_Helical
             MOD_DesignSections.ValidatePositiveNumber(sender)
             Dim Clim2 As Double = sender.Text
             If Clim2 < Clim1 Then
-                Dim Smb As String = "Limit Clim2 must be greater than " & Clim1
-                Throw New System.Exception(Smb)
+                Dim msg As String = "Limit Clim2 must be greater than " & Clim1
+                Throw New System.Exception(msg)
             End If
         Catch ex As Exception
             e.Cancel = True
@@ -236,9 +236,9 @@ Partial Public Class FRM_Helical
                 Throw New System.Exception("Factor must be less than 1")
             End If
             If alSTR > 0.65 Then
-                Dim Smb As String = "Typical allowable stress factors are smaller than 0.65" & vbCrLf
-                Smb = Smb & "Do you want to use 0.65?"
-                Dim nret As Integer = MsgBox(Smb, MsgBoxStyle.OkCancel, MyProgName & ": WARNING HIGH ALLOWABLE STRESS FACTOR")
+                Dim msg As String = "Typical allowable stress factors are smaller than 0.65" & vbCrLf
+                msg = msg & "Do you want to use 0.65?"
+                Dim nret As Integer = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ": WARNING HIGH ALLOWABLE STRESS FACTOR")
                 ' Cancel keeps the entered value, which can be anything above 0.65 up to and
                 ' including 1.
                 If nret = vbOK Then
@@ -284,7 +284,7 @@ Partial Public Class FRM_Helical
     End Sub
     Private Sub TXT_EMOD_Validating(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TXT_Emod.Validating
         Dim ua As Double
-        Dim Smb As String
+        Dim msg As String
         Dim i As Integer
         Try
             ' Values from 0 to 300 are accepted here. Values above 10 only prompt, and answering
@@ -293,12 +293,12 @@ Partial Public Class FRM_Helical
             Dim EMOD As Double = sender.Text
 
             If EMOD > 10 Then
-                Smb = "Typical modifications smaller than 10%" & vbCrLf
-                Smb = Smb & "Do you want to keep " & EMOD & "?"
-                Dim nret As Integer = MsgBox(Smb, MsgBoxStyle.YesNo, MyProgName & ": Unreasonable factor")
+                msg = "Typical modifications smaller than 10%" & vbCrLf
+                msg = msg & "Do you want to keep " & EMOD & "?"
+                Dim nret As Integer = MsgBox(msg, MsgBoxStyle.YesNo, MyProgName & ": Unreasonable factor")
                 If nret = vbYes Then
                 Else
-                    Throw New System.Exception(Smb)
+                    Throw New System.Exception(msg)
                 End If
             End If
         Catch ex As Exception
@@ -333,9 +333,9 @@ Partial Public Class FRM_Helical
             ' An upper bound of 0 means only one anchor is left, so deletion is refused and at
             ' least one anchor always remains.
             If ipos > 0 Then
-                Dim Smb As String = "This action will erase this section." & vbCrLf
-                Smb = Smb & "Would you like to proceed?"
-                Dim nret As Integer = MsgBox(Smb, MsgBoxStyle.YesNo, "WARNING: DELETE SECTION?")
+                Dim msg As String = "This action will erase this section." & vbCrLf
+                msg = msg & "Would you like to proceed?"
+                Dim nret As Integer = MsgBox(msg, MsgBoxStyle.YesNo, "WARNING: DELETE SECTION?")
                 If nret = vbYes Then
                 Else
                     Return
@@ -367,22 +367,22 @@ Partial Public Class FRM_Helical
     Private Sub BTNOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNOk.Click
         ' Both language branches clear the same flags: the section and only its current stage.
         If IsCalculated Then
-            Dim Smb As String
+            Dim msg As String
             With Project3D
                 ' LangNumber 1 selects the Italian prompt.
                 If LangNumber = 1 Then
-                    Smb = "Questa azione cancellerà i risultati dell' analisi precedente." & vbCrLf
-                    Smb = Smb & "Si desidera procedere?"
-                    Dim nret As Integer = MsgBox(Smb, MsgBoxStyle.OkCancel, MyProgName & ":  Avviso")
+                    msg = "Questa azione cancellerà i risultati dell' analisi precedente." & vbCrLf
+                    msg = msg & "Si desidera procedere?"
+                    Dim nret As Integer = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ":  Avviso")
                     If nret = vbOK Then
                         GetValues = True
                         .DesignSections(nSectionCur).IsCalculated = False
                         .DesignSections(nSectionCur).Stages(.DesignSections(nSectionCur).StageCur).IsCalculated = False
                     End If
                 Else
-                    Smb = "This action will reset project results." & vbCrLf
-                    Smb = Smb & "Do you want to proceed?"
-                    Dim nret As Integer = MsgBox(Smb, MsgBoxStyle.OkCancel, MyProgName & ": WARNING")
+                    msg = "This action will reset project results." & vbCrLf
+                    msg = msg & "Do you want to proceed?"
+                    Dim nret As Integer = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ": WARNING")
                     If nret = vbOK Then
                         GetValues = True
                         .DesignSections(nSectionCur).IsCalculated = False

@@ -348,7 +348,7 @@ Partial Public Class FRM_TunnelSec
         End Try
     End Sub
 
-    Private Sub TXT_OVAL_rH_TextChanged(sender As Object, e As CancelEventArgs) Handles TXT_OVAL_rH.Validating
+    Private Sub TXT_OVAL_rH_Validating(sender As Object, e As CancelEventArgs) Handles TXT_OVAL_rH.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
@@ -361,7 +361,7 @@ Partial Public Class FRM_TunnelSec
 
     End Sub
 
-    Private Sub TXT_OVAL_rV_TextChanged(sender As Object, e As CancelEventArgs) Handles TXT_OVAL_rV.Validating
+    Private Sub TXT_OVAL_rV_Validating(sender As Object, e As CancelEventArgs) Handles TXT_OVAL_rV.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text
@@ -373,7 +373,7 @@ Partial Public Class FRM_TunnelSec
         End Try
     End Sub
 
-    Private Sub TXT_Oval_H_TextChanged(sender As Object, e As CancelEventArgs) Handles TXT_Oval_H.Validating
+    Private Sub TXT_Oval_H_Validating(sender As Object, e As CancelEventArgs) Handles TXT_Oval_H.Validating
         Try
             ValidatePositiveNumber(sender)
             Dim val As Double = sender.Text

@@ -200,11 +200,11 @@ Partial Public Class FRM_TunnelSec
     Private Sub DGV_linings_CellContentClick_1(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV_linings.CellContentClick
         Dim dgv As Object = CType(sender, DataGridView)
         If TypeOf (dgv.Columns(e.ColumnIndex)) Is DataGridViewButtonColumn Then
-            Dim ffff As Integer
+            Dim liningIndex As Integer
             ' Math.Max keeps the dialog index at 0 or above when the cell text matches no combo
             ' item.
-            ffff = Math.Max(0, DGV_USER_SECTION.Items.IndexOf(DGV_linings.Rows(e.RowIndex).Cells(1).Value))
-            Dim farmTunnels As New FRM_liningSections(ffff)
+            liningIndex = Math.Max(0, DGV_USER_SECTION.Items.IndexOf(DGV_linings.Rows(e.RowIndex).Cells(1).Value))
+            Dim farmTunnels As New FRM_liningSections(liningIndex)
             farmTunnels.ShowDialog()
             farmTunnels.Dispose()
             ' Both sets of section combos are refreshed after the dialog closes, because the list

@@ -36,15 +36,15 @@ Partial Public Class FRM_Wizard
         ' When no soil has FR 40.0, a default relief soil is appended at the end of Soils and its
         ' new index is kept.
         If i_relief <= 0 Then
-            Dim oil As New Soil
+            Dim reliefSoil As New Soil
             Dim nA As Integer
-            Call oil.SetDefaultReliefSoil(Project3D.GeneralInfo)
+            Call reliefSoil.SetDefaultReliefSoil(Project3D.GeneralInfo)
             nA = Project3D.Soils.GetUpperBound(0)
             nA = nA + 1
             ' ReDim Preserve grows the array by one and keeps the existing soils.
             ReDim Preserve Project3D.Soils(nA)
-            oil.SetNextDBIDNegative()
-            oil.CopyTo(Project3D.Soils(nA), False)
+            reliefSoil.SetNextDBIDNegative()
+            reliefSoil.CopyTo(Project3D.Soils(nA), False)
             i_relief = nA
         End If
 
@@ -57,14 +57,14 @@ Partial Public Class FRM_Wizard
             End If
         Next i
         If i_base <= 0 Then
-            Dim oil As New Soil
+            Dim baseSoil As New Soil
             Dim nA As Integer
-            Call oil.SetDefaultDenseBaseSoil(Project3D.GeneralInfo)
+            Call baseSoil.SetDefaultDenseBaseSoil(Project3D.GeneralInfo)
             nA = Project3D.Soils.GetUpperBound(0)
             nA = nA + 1
             ReDim Preserve Project3D.Soils(nA)
-            oil.SetNextDBIDNegative()
-            oil.CopyTo(Project3D.Soils(nA), False)
+            baseSoil.SetNextDBIDNegative()
+            baseSoil.CopyTo(Project3D.Soils(nA), False)
             i_base = nA
         End If
         ' Refresh Soil List    

@@ -334,9 +334,9 @@ Partial Public Class FRM_Wizard
                             Z1 = CDbl(FRM.TXT_AngleB.Text)
                             ' Both angles are converted to radians here only for the trigonometry.
                             ' Angle1 below keeps the typed degrees.
-                            Z1 = Z1 * 3.141592653589793 / 180
+                            Z1 = Z1 * Math.PI / 180
                             Z2 = CDbl(FRM.TXT_Angle.Text)
-                            Z2 = Z2 * 3.141592653589793 / 180
+                            Z2 = Z2 * Math.PI / 180
 
                             ' actual geometry
                             tanAlfa = Math.Tan(Z2)   ' Slope of the tieback
@@ -345,7 +345,7 @@ Partial Public Class FRM_Wizard
                                 ' AngleB is taken from the vertical. For example, 60 degrees gives
                                 ' dh = -tan(30 degrees) = -0.577. A non-positive AngleB passes the
                                 ' flag instead of a slope.
-                                dh = -Math.Tan(3.141592653589793 / 2 - Z1)
+                                dh = -Math.Tan(Math.PI / 2 - Z1)
                             Else
                                 SplInf = True
                                 dh = 0
@@ -390,16 +390,16 @@ Partial Public Class FRM_Wizard
                             ' the imposed angle is then changed.
                             If FRM.CHK_RakersToSamePoint.Checked = False Then
                                 ' The open Deep excavation case
-                                If Math.Abs(Math.Sin(Angle1 * 3.141592653589793 / 180)) <> 0 And Math.Abs(Math.Sin(Angle1 * 3.141592653589793 / 180)) <> 1 Then
+                                If Math.Abs(Math.Sin(Angle1 * Math.PI / 180)) <> 0 And Math.Abs(Math.Sin(Angle1 * Math.PI / 180)) <> 1 Then
                                     Z = Math.Abs(SupLevels(l) - (DS.Staging(0).MyWall.Top - CDbl(FRM.TXT_D.Text)))
                                     ' Slope length from the support down to the excavation bottom.
                                     ' With a height of 4 and an angle of 45, X1 = 4 / 0.707 =
                                     ' 5.66.
-                                    X1 = Z / Math.Abs(Math.Sin(Angle1 * 3.141592653589793 / 180))
+                                    X1 = Z / Math.Abs(Math.Sin(Angle1 * Math.PI / 180))
                                     ' Limits rakers length to B
                                     Z = CDbl(FRM.TXT_B.Text)
-                                    If X1 * Math.Abs(Math.Cos(Angle1 * 3.141592653589793 / 180)) > Z Then
-                                        X1 = Z / Math.Abs(Math.Cos(Angle1 * 3.141592653589793 / 180))
+                                    If X1 * Math.Abs(Math.Cos(Angle1 * Math.PI / 180)) > Z Then
+                                        X1 = Z / Math.Abs(Math.Cos(Angle1 * Math.PI / 180))
                                     End If
                                 Else
                                     ' A horizontal or vertical raker has no usable slope length,
@@ -408,9 +408,9 @@ Partial Public Class FRM_Wizard
                                 End If
                             Else
                                 ' The bottom-up construction case. 
-                                If Math.Abs(Math.Sin(Angle1 * 3.141592653589793 / 180)) <> 0 And Math.Abs(Math.Sin(Angle1 * 3.141592653589793 / 180)) <> 1 Then
+                                If Math.Abs(Math.Sin(Angle1 * Math.PI / 180)) <> 0 And Math.Abs(Math.Sin(Angle1 * Math.PI / 180)) <> 1 Then
                                     Z = Math.Abs(SupLevels(0) - (DS.Staging(0).MyWall.Top - CDbl(FRM.TXT_D.Text)))
-                                    Z1 = Z / Math.Abs(Math.Tan(Angle1 * 3.141592653589793 / 180))  ' Distance from the wall
+                                    Z1 = Z / Math.Abs(Math.Tan(Angle1 * Math.PI / 180))  ' Distance from the wall
                                     Z2 = Math.Abs(SupLevels(l) - (DS.Staging(0).MyWall.Top - CDbl(FRM.TXT_D.Text)))   ' Depth of the support
                                     X1 = Math.Sqrt(Z1 ^ 2 + Z2 ^ 2)
                                     ' Every raker ends at the point fixed by the first level and
@@ -419,7 +419,7 @@ Partial Public Class FRM_Wizard
                                     ' level 5 above the bottom then gets X1 = sqrt(9 + 25) = 5.83,
                                     ' and the angle becomes -180 - 59.036, or 120.964 after adding
                                     ' 360.
-                                    Angle1 = Math.Round(-180 - Math.Atan(Z2 / Z1) * 180 / 3.141592653589793, 3)  ' correct value
+                                    Angle1 = Math.Round(-180 - Math.Atan(Z2 / Z1) * 180 / Math.PI, 3)  ' correct value
                                 Else
                                     X1 = CDbl(FRM.TXT_B.Text)
                                 End If

@@ -38,7 +38,7 @@ Partial Public Class Tunnel_Wizard
         End If
     End Sub
 
-    Private Sub SEM_Nrb_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_SEM_Nrb.Validated
+    Private Sub SEM_Nrb_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXT_SEM_Nrb.Validated
         If IsNumeric(sender.text) Then
             Dim nrb As Integer
             ' IsNumeric accepts "2.5", but Int32.TryParse does not, so the bolt count must be a

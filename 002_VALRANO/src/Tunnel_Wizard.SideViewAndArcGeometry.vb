@@ -349,16 +349,16 @@ Partial Public Class Tunnel_Wizard
             Dim Xc2 = Yc2 * slope + mac
 
             Dim myslope As Double = (y2 - y1) / (x2 - x1)
-            Dim intercebt = y1 - (myslope * x1)
+            Dim intercept = y1 - (myslope * x1)
             Dim xc As Double : Dim yc As Double
             If (CenterAbove) Then
-                If (Yc1 > myslope * Xc1 + intercebt) Then
+                If (Yc1 > myslope * Xc1 + intercept) Then
                     xc = Xc1 : yc = Yc1
                 Else
                     xc = Xc2 : yc = Yc2
                 End If
             Else
-                If (Yc1 < myslope * Xc1 + intercebt) Then
+                If (Yc1 < myslope * Xc1 + intercept) Then
                     xc = Xc1 : yc = Yc1
                 Else
                     xc = Xc2 : yc = Yc2
@@ -381,13 +381,13 @@ Partial Public Class Tunnel_Wizard
             ' arcAbove, so the complementary sweep is drawn instead.
             Dim CorrectArc As Boolean = True
             If (arcAbove) Then
-                If (midYarc > myslope * midXarc + intercebt) Then
+                If (midYarc > myslope * midXarc + intercept) Then
                     CorrectArc = False
                 Else
                     CorrectArc = True
                 End If
             Else
-                If (midYarc < myslope * midXarc + intercebt) Then
+                If (midYarc < myslope * midXarc + intercept) Then
                     CorrectArc = False
                 Else
                     CorrectArc = True
@@ -448,16 +448,16 @@ Partial Public Class Tunnel_Wizard
             Dim Xc2 = Yc2 * slope + mac
 
             Dim myslope As Double = (y2 - y1) / (x2 - x1)
-            Dim intercebt = y1 - (myslope * x1)
+            Dim intercept = y1 - (myslope * x1)
             Dim xc As Double : Dim yc As Double
             If (CenterAbove) Then
-                If (Yc1 > myslope * Xc1 + intercebt) Then
+                If (Yc1 > myslope * Xc1 + intercept) Then
                     xc = Xc1 : yc = Yc1
                 Else
                     xc = Xc2 : yc = Yc2
                 End If
             Else
-                If (Yc1 < myslope * Xc1 + intercebt) Then
+                If (Yc1 < myslope * Xc1 + intercept) Then
                     xc = Xc1 : yc = Yc1
                 Else
                     xc = Xc2 : yc = Yc2
@@ -478,13 +478,13 @@ Partial Public Class Tunnel_Wizard
 
             Dim CorrectArc As Boolean = True
             If (arcAbove) Then
-                If (midYarc > myslope * midXarc + intercebt) Then
+                If (midYarc > myslope * midXarc + intercept) Then
                     CorrectArc = False
                 Else
                     CorrectArc = True
                 End If
             Else
-                If (midYarc < myslope * midXarc + intercebt) Then
+                If (midYarc < myslope * midXarc + intercept) Then
                     CorrectArc = False
                 Else
                     CorrectArc = True
@@ -552,9 +552,7 @@ Partial Public Class Tunnel_Wizard
         Dim Yint1 As Double = (e - a * f / c) / (b - a * d / c)
         Dim Xint1 As Double = (f - d * Yint1) / c : Dim r As Double = 0
 
-        Dim dd As Double = Math.Sqrt(Math.Pow(x1 - Xint1, 2) + Math.Pow(y1 - Yint1, 2)) ' get radius R
-
-        Return dd
+        Return Math.Sqrt(Math.Pow(x1 - Xint1, 2) + Math.Pow(y1 - Yint1, 2)) ' get radius R
 
     End Function
 
