@@ -9,9 +9,9 @@ Module Reports
 
     Public Const LSTR_COUNT As Integer = 6000
 
-    Public lstr() As String = PlaceholderTable()
+    Public lstr() As String = MessageTable()
 
-    Private Function PlaceholderTable() As String()
+    Private Function MessageTable() As String()
         Dim T(LSTR_COUNT) As String
         For i As Integer = 0 To LSTR_COUNT
             T(i) = "Message " & i
