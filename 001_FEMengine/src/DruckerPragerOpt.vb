@@ -25,7 +25,7 @@ Public Class DruckerPragerOpt
     ''' <summary>
     ''' Set by the stress routines: 1 shear cone, 2 its apex, 3 corner, 4 tension cone, 5 its apex.
     ''' </summary>
-    Private RetrunSurface As Integer
+    Private ReturnSurface As Integer
     ''' <summary>
     ''' Factor already applied to co and ph; changeMaterialsStrength scales relative to it.
     ''' </summary>
@@ -179,7 +179,7 @@ Public Class DruckerPragerOpt
                 Punsc_trial = q_trial - G * dg
 
                 If Punsc_trial < 0 Then
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     Dim muel As Double
                     muel = ksi / etat
                     Dim tt As Double
@@ -211,7 +211,7 @@ Public Class DruckerPragerOpt
                     etotTemp(1) = etot(1) + de(1)
                     etotTemp(5) = etot(5) + de(2) / 2
                 Else 'return to tension cutoff surface
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     P_ret = P_trial - K * etat * dg
                     Dim A As Double
                     If q_trial = 0 Then
@@ -280,7 +280,7 @@ Public Class DruckerPragerOpt
             Dgp = q_trial - G * dg
 
             If Dgp >= 0 Then
-                RetrunSurface = 1
+                ReturnSurface = 1
 
                 P_ret = P_trial - K * etaBar * dg
                 f_trial = Dgp + eta * P_ret - ksi * co
@@ -315,7 +315,7 @@ Public Class DruckerPragerOpt
                 etotTemp(5) = etot(5) + de(2) / 2
 
             Else 'Return to tip surface
-                RetrunSurface = 2
+                ReturnSurface = 2
 
                 Dim muel As Double
                 muel = ksi / eta
@@ -360,7 +360,7 @@ Public Class DruckerPragerOpt
                     ' surface at the trial pressure. If it still violates it, the state goes to
                     ' the corner (3); otherwise it stays on the cutoff cone (4).
                     If Dgp + eta * P_trial - ksi * co > tol Then ' Return to fracture surface
-                        RetrunSurface = 3
+                        ReturnSurface = 3
                         If etat <> eta Then ' careful here
                             ' Both cones are active: their two consistency conditions give dg and dgb.
                             CornerReturn(q_trial, P_trial)
@@ -397,7 +397,7 @@ Public Class DruckerPragerOpt
                         etotTemp(1) = etot(1) + de(1)
                         etotTemp(5) = etot(5) + de(2) / 2
                     Else 'Return to tension cutoff surface
-                        RetrunSurface = 4
+                        ReturnSurface = 4
                         P_ret = P_trial - K * etat * dg
                         Dim A As Double
 
@@ -430,7 +430,7 @@ Public Class DruckerPragerOpt
                         etotTemp(5) = etot(5) + de(2) / 2
                     End If
                 Else 'Return to tip surface
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     Dim muel As Double
                     muel = ksi / etat
 
@@ -478,7 +478,7 @@ Public Class DruckerPragerOpt
     Public Overrides Sub CalculationDnPlaneStrain(ByRef Dn(,) As Double)
         Dim n As Integer = 0, m As Integer = 0
 
-        ' Uses IsYielded, RetrunSurface, dg, dgb and edev from the latest stress call, so that
+        ' Uses IsYielded, ReturnSurface, dg, dgb and edev from the latest stress call, so that
         ' call must come first.
         If IsYielded = False Then
             For n = 0 To 2
@@ -487,8 +487,8 @@ Public Class DruckerPragerOpt
                 Next
             Next
         Else
-            If RetrunSurface = 2 Then 'Tip
-            ElseIf RetrunSurface = 1 Then
+            If ReturnSurface = 2 Then 'Tip
+            ElseIf ReturnSurface = 1 Then
                 Dim norm As Double, n_vec_N(0 To 2) As Double, i As Integer, arati As Double, A1 As Double,
                 A2 As Double, B As Double, C As Double, D As Double, dgd As Double
 
@@ -523,7 +523,7 @@ Public Class DruckerPragerOpt
                         Dn(n, m) = A1 * ConstantValues.FOID(n, m) + B * n_vec_N(n) * n_vec_N(m) + C * (eta * n_vec_N(n) * ConstantValues.SOPID(m) + etaBar * ConstantValues.SOPID(n) * n_vec_N(m)) + (D - A2) * ConstantValues.SOPID(n) * ConstantValues.SOPID(m)
                     Next m
                 Next n
-            ElseIf RetrunSurface = 3 Then
+            ElseIf ReturnSurface = 3 Then
                 Dim norm As Double, n_vec_N(0 To 2) As Double, i As Integer, arati As Double, A1 As Double,
                 A2 As Double, B As Double, C As Double, D As Double, Ec As Double, dgd As Double
                 norm = Math.Sqrt(edev(0) ^ 2 + edev(1) ^ 2 + 2 * edev(2) ^ 2 + edev(3) ^ 2)
@@ -552,7 +552,7 @@ Public Class DruckerPragerOpt
                         Dn(n, m) = A1 * ConstantValues.FOID(n, m) + B * n_vec_N(n) * n_vec_N(m) + C * (n_vec_N(n) * ConstantValues.SOPID(m)) + D * (ConstantValues.SOPID(n) * n_vec_N(m)) + (Ec - A2) * ConstantValues.SOPID(n) * ConstantValues.SOPID(m)
                     Next m
                 Next n
-            ElseIf (RetrunSurface = 4) Then
+            ElseIf (ReturnSurface = 4) Then
                 Dim norm As Double, n_vec_N(0 To 2) As Double, i As Integer, arati As Double, A1 As Double,
                 A2 As Double, B As Double, C As Double, D As Double, dgd As Double
 
@@ -581,7 +581,7 @@ Public Class DruckerPragerOpt
                         Dn(n, m) = A1 * ConstantValues.FOID(n, m) + B * n_vec_N(n) * n_vec_N(m) + C * (etat * n_vec_N(n) * ConstantValues.SOPID(m) + etat * ConstantValues.SOPID(n) * n_vec_N(m)) + (D - A2) * ConstantValues.SOPID(n) * ConstantValues.SOPID(m)
                     Next m
                 Next n
-            ElseIf (RetrunSurface = 5) Then
+            ElseIf (ReturnSurface = 5) Then
 
             End If
         End If
@@ -625,7 +625,7 @@ Public Class DruckerPragerOpt
                 Punsc_trial = q_trial - G * dg
 
                 If Punsc_trial < 0 Then
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     Dim muel As Double
                     muel = ksi / etat
                     Dim tt As Double
@@ -652,7 +652,7 @@ Public Class DruckerPragerOpt
                     etotTemp(1) = etot(1) + de(1)
                     etotTemp(2) = etot(2) + de(2)
                 Else 'return to tension cutoff surface
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     P_ret = P_trial - K * etat * dg
                     Dim A As Double
                     If q_trial = 0 Then
@@ -707,7 +707,7 @@ Public Class DruckerPragerOpt
             Dgp = q_trial - G * dg
 
             If Dgp >= 0 Then
-                RetrunSurface = 1
+                ReturnSurface = 1
 
                 P_ret = P_trial - K * etaBar * dg
                 f_trial = Dgp + eta * P_ret - ksi * co
@@ -739,7 +739,7 @@ Public Class DruckerPragerOpt
                 etotTemp(1) = etot(1) + de(1)
                 etotTemp(2) = etot(2) + de(2)
             Else 'Return to tip surface
-                RetrunSurface = 2
+                ReturnSurface = 2
 
                 Dim muel As Double
                 muel = ksi / eta
@@ -776,7 +776,7 @@ Public Class DruckerPragerOpt
                 Dgp = q_trial - G * dg
                 If Dgp >= 0 Then
                     If Dgp + eta * P_trial - ksi * co > tol Then ' Return to fracture surface
-                        RetrunSurface = 3
+                        ReturnSurface = 3
                         If etat <> eta Then ' careful here
                             ' Both cones are active: their two consistency conditions give dg and dgb.
                             CornerReturn(q_trial, P_trial)
@@ -812,7 +812,7 @@ Public Class DruckerPragerOpt
                         etotTemp(1) = etot(1) + de(1)
                         etotTemp(2) = etot(2) + de(2)
                     Else 'Return to tension cutoff surface
-                        RetrunSurface = 4
+                        ReturnSurface = 4
                         P_ret = P_trial - K * etat * dg
                         Dim A As Double
 
@@ -844,7 +844,7 @@ Public Class DruckerPragerOpt
                         etotTemp(2) = etot(2) + de(2)
                     End If
                 Else 'Return to tip surface
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     Dim muel As Double
                     muel = ksi / etat
 
@@ -931,10 +931,10 @@ Public Class DruckerPragerOpt
         '----------------------------------------------------------------------------------------------------------------
         If IsYielded = True Then
             ' Cutoff-related states 3, 4 and 5 are reported as 0; only 1 and 2 are passed through.
-            If RetrunSurface > 2 Then
+            If ReturnSurface > 2 Then
                 StateLocation = 0
             Else
-                StateLocation = RetrunSurface
+                StateLocation = ReturnSurface
             End If
         Else
             StateLocation = 0
@@ -990,7 +990,7 @@ Public Class DruckerPragerOpt
                 Punsc_trial = q_trial - G * dg
 
                 If Punsc_trial < 0 Then
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     Dim muel As Double
                     muel = ksi / etat
                     Dim tt As Double
@@ -1010,7 +1010,7 @@ Public Class DruckerPragerOpt
                     eeTemp(2) = Eez
                     eeTemp(5) = 0
                 Else 'return to tension cutoff surface
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     P_ret = P_trial - K * etat * dg
                     If q_trial = 0 Then
                         A = 0
@@ -1051,7 +1051,7 @@ Public Class DruckerPragerOpt
             Dgp = q_trial - G * dg
 
             If Dgp >= 0 Then
-                RetrunSurface = 1
+                ReturnSurface = 1
 
                 P_ret = P_trial - K * etaBar * dg
                 f_trial = Dgp + eta * P_ret - ksi * co
@@ -1076,7 +1076,7 @@ Public Class DruckerPragerOpt
                 ee(2) = (stot(2)) / (2 * G)
                 ee(3) = (stot(3) - Sm) / (2 * G) + Eez
             Else 'Return to tip surface
-                RetrunSurface = 2
+                ReturnSurface = 2
 
                 Dim muel As Double
                 muel = ksi / eta
@@ -1107,7 +1107,7 @@ Public Class DruckerPragerOpt
                 Dgp = q_trial - G * dg
                 If Dgp >= 0 Then
                     If Dgp + eta * P_trial - ksi * co > tol Then ' Return to fracture surface
-                        RetrunSurface = 3
+                        ReturnSurface = 3
                         If etat <> eta Then ' careful here
                             ' Both cones are active: their two consistency conditions give dg and dgb.
                             CornerReturn(q_trial, P_trial)
@@ -1136,7 +1136,7 @@ Public Class DruckerPragerOpt
                         ee(2) = (stot(2)) / (2 * G)
                         ee(3) = (stot(3) - Sm) / (2 * G) + Eez
                     Else 'Return to tension cutoff surface
-                        RetrunSurface = 4
+                        ReturnSurface = 4
                         P_ret = P_trial - K * etat * dg
 
                         If q_trial = 0 Then
@@ -1159,7 +1159,7 @@ Public Class DruckerPragerOpt
                         ee(3) = (stot(3) - Sm) / (2 * G) + Eez
                     End If
                 Else 'Return to tip surface
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     Dim muel As Double
 
                     muel = ksi / etat

@@ -91,7 +91,7 @@ Public Class Element
 
     End Sub
 
-    Public Overridable Sub editContraction(ByVal tagetdisp As Double)
+    Public Overridable Sub editContraction(ByVal targetDisp As Double)
 
     End Sub
     ''' <summary>

@@ -22,7 +22,7 @@ Public Class ExponentialCohOpt
     Private c2 As Double
     Private fsCurrent As Double = 1
     'Returned stress state
-    Private RetrunSurface As Integer
+    Private ReturnSurface As Integer
     Private ph As Double
     Private ps As Double
     Private etot(5) As Double
@@ -102,7 +102,7 @@ Public Class ExponentialCohOpt
     ''' <summary>
     ''' Return mapping for one strain increment de = (exx, eyy, gamma_xy), engineering shear,
     ''' tension positive. Results go only to stotTemp and etotTemp; stot and etot change when update
-    ''' is called. RetrunSurface, dg, dgb and c2 are kept for CalculationDnPlaneStrain, so that call
+    ''' is called. ReturnSurface, dg, dgb and c2 are kept for CalculationDnPlaneStrain, so that call
     ''' must follow this one for the same increment.
     ''' </summary>
     Public Overrides Sub CalculationSnPlaneStrain(ByRef de As Double(), ByRef Sn As Double())
@@ -146,7 +146,7 @@ Public Class ExponentialCohOpt
                 dg = (q + etat * dpress2 - ksi * ct) / (G + K * etat * etat)
                 dgstar = q - G * dg
                 If dgstar >= 0 Then
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     dpress1 = dpress2 - K * etat * dg
                     If q = 0 Then
                         ro = 0
@@ -169,7 +169,7 @@ Public Class ExponentialCohOpt
                     ' etot(5) holds the tensor shear strain, half of the summed engineering shear.
                     etotTemp(5) = etot(5) + de(2) / 2
                 Else
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     'Vertice of TENSION CUTOFF
                     Dim beta As Double = ksi / etat
                     Dim lambda = -(ct * beta - dpress2) / K
@@ -217,7 +217,7 @@ Public Class ExponentialCohOpt
 
         'Corrector phase
         If dgstar >= 0 Then
-            RetrunSurface = 1
+            ReturnSurface = 1
             Dim pstar As Double
             pstar = dpress2 - K * etaBar * dg
             f2 = dgstar + eta * pstar - ksi * co
@@ -241,7 +241,7 @@ Public Class ExponentialCohOpt
             etotTemp(1) = etot(1) + de(1)
             etotTemp(5) = etot(5) + de(2) / 2
         Else
-            RetrunSurface = 2
+            ReturnSurface = 2
             Dim beta As Double = ksi / eta
             ' This makes dpress1 equal ksi*co/eta whatever the trial pressure. For phi = 45
             ' degrees ksi equals eta, so co = 10 gives 10 in every normal component and zero
@@ -263,17 +263,17 @@ Public Class ExponentialCohOpt
         End If
 
         'Tension cut-off
-        Dim vtst As Double = q + etat * dpress2 - ksi * ct
+        Dim tensionYield As Double = q + etat * dpress2 - ksi * ct
 
-        If TensionCUTOFF = True And (vtst > tol) Then
+        If TensionCUTOFF = True And (tensionYield > tol) Then
             IsYielded = True
             'if high triaxial tension
-            dg = vtst / (G + K * etat * etat)
+            dg = tensionYield / (G + K * etat * etat)
             Dim dqstar = q - G * dg
             If dqstar >= 0 Then
                 'Check Drucker-Prager sides
                 If dqstar + eta * dpress2 - ksi * co > tol Then
-                    RetrunSurface = 3
+                    ReturnSurface = 3
                     If etat <> eta Then
                         'Non smooth portion, apex
                         CornerReturn(q, dpress2)
@@ -303,7 +303,7 @@ Public Class ExponentialCohOpt
                     etotTemp(1) = etot(1) + de(1)
                     etotTemp(5) = etot(5) + de(2) / 2
                 Else
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     dpress1 = dpress2 - K * etat * dg
                     If q = 0 Then
                         ro = 0
@@ -326,7 +326,7 @@ Public Class ExponentialCohOpt
                     etotTemp(5) = etot(5) + de(2) / 2
                 End If
             Else
-                RetrunSurface = 5
+                ReturnSurface = 5
                 'Vertice of TENSION CUTOFF
                 Dim beta As Double = ksi / etat
                 Dim lambda = -(ct * beta - dpress2) / K
@@ -362,7 +362,7 @@ Public Class ExponentialCohOpt
     End Sub
 
     ''' <summary>
-    ''' Tangent for the last return. It reads RetrunSurface, dg, dgb and c2 left by the last stress
+    ''' Tangent for the last return. It reads ReturnSurface, dg, dgb and c2 left by the last stress
     ''' call. For codes 2 and 5 no branch writes Dn, so it keeps whatever the caller passed in.
     ''' </summary>
     Public Overrides Sub CalculationDnPlaneStrain(ByRef Dn As Double(,))
@@ -391,9 +391,9 @@ Public Class ExponentialCohOpt
             Next
 
         Else
-            If RetrunSurface = 2 Then
+            If ReturnSurface = 2 Then
                 'Simple shear plasticity model, apex return
-            ElseIf RetrunSurface = 1 Then
+            ElseIf ReturnSurface = 1 Then
 
                 'MatConstruct, deviatoric tensor
                 Dim devium, dA, dB, Cd, Cdv, Cvd, Cv As Double
@@ -426,7 +426,7 @@ Public Class ExponentialCohOpt
                     Next
                 Next
 
-            ElseIf RetrunSurface = 3 Then
+            ElseIf ReturnSurface = 3 Then
 
                 'mat3, 10/11/2015, Tension cut-off
                 Dim devium2, dA, dB, Cd, Cdv, Cvd, Cvd2, Cv As Double
@@ -457,7 +457,7 @@ Public Class ExponentialCohOpt
                                    Cvd2 * (ConstantValues.SOPID(i) * Mf(j)) + (Cv - Cd) * ConstantValues.SOPID(i) * ConstantValues.SOPID(j)
                     Next
                 Next
-            ElseIf RetrunSurface = 4 Then
+            ElseIf ReturnSurface = 4 Then
                 'High tension
                 Dim devium3, dA, dB, Cd, Cdv, Cvd, Cv As Double
                 Dim Mf(2) As Double
@@ -485,7 +485,7 @@ Public Class ExponentialCohOpt
                                                                                               etat * ConstantValues.SOPID(i) * Mf(j)) + (Cv - Cd) * ConstantValues.SOPID(i) * ConstantValues.SOPID(j)
                     Next
                 Next
-            ElseIf RetrunSurface = 5 Then
+            ElseIf ReturnSurface = 5 Then
 
             End If
         End If
@@ -573,7 +573,7 @@ Public Class ExponentialCohOpt
                 dg = (q + etat * dpress2 - ksi * ct) / (G + K * etat * etat)
                 dgstar = q - G * dg
                 If dgstar >= 0 Then
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     dpress1 = dpress2 - K * etat * dg
                     If q = 0 Then
                         ro = 0
@@ -589,7 +589,7 @@ Public Class ExponentialCohOpt
                     etotTemp(1) = etot(1)
                     etotTemp(5) = etot(5)
                 Else
-                    RetrunSurface = 5
+                    ReturnSurface = 5
                     'Vertice of TENSION CUTOFF
                     Dim beta As Double = ksi / etat
                     Dim lambda = -(ct * beta - dpress2) / K
@@ -627,7 +627,7 @@ Public Class ExponentialCohOpt
 
         'Corrector phase
         If dgstar >= 0 Then
-            RetrunSurface = 1
+            ReturnSurface = 1
             Dim pstar As Double
             pstar = dpress2 - K * etaBar * dg
             f2 = dgstar + eta * pstar - ksi * co
@@ -646,7 +646,7 @@ Public Class ExponentialCohOpt
             etotTemp(1) = etot(1)
             etotTemp(5) = etot(5)
         Else
-            RetrunSurface = 2
+            ReturnSurface = 2
             Dim beta As Double = ksi / eta
             Dim lambda = -(co * beta - dpress2) / K
             dpress1 = dpress2 - K * lambda
@@ -661,17 +661,17 @@ Public Class ExponentialCohOpt
         End If
 
         'Tension cut-off
-        Dim vtst As Double = q + etat * dpress2 - ksi * ct
+        Dim tensionYield As Double = q + etat * dpress2 - ksi * ct
 
-        If TensionCUTOFF = True And (vtst > tol) Then
+        If TensionCUTOFF = True And (tensionYield > tol) Then
             IsYielded = True
             'if high triaxial tension
-            dg = vtst / (G + K * etat * etat)
+            dg = tensionYield / (G + K * etat * etat)
             Dim dqstar = q - G * dg
             If dqstar >= 0 Then
                 'Check Drucker-Prager sides
                 If dqstar + eta * dpress2 - ksi * co > tol Then
-                    RetrunSurface = 3
+                    ReturnSurface = 3
                     If etat <> eta Then
                         'Non smooth portion, apex
                         CornerReturn(q, dpress2)
@@ -695,7 +695,7 @@ Public Class ExponentialCohOpt
                     etotTemp(1) = etot(1)
                     etotTemp(5) = etot(5)
                 Else
-                    RetrunSurface = 4
+                    ReturnSurface = 4
                     dpress1 = dpress2 - K * etat * dg
                     If q = 0 Then
                         ro = 0
@@ -712,7 +712,7 @@ Public Class ExponentialCohOpt
                     etotTemp(5) = etot(5)
                 End If
             Else
-                RetrunSurface = 5
+                ReturnSurface = 5
                 'Vertice of TENSION CUTOFF
                 Dim beta As Double = ksi / etat
                 Dim lambda = -(ct * beta - dpress2) / K

@@ -462,7 +462,7 @@ Public Class ExponentialOpt
     ''' </summary>
     Overrides Sub CalculationDnPlaneStrain(ByRef Dn(,) As Double)
 
-        Dim repetedEigval As Boolean
+        Dim repeatedEigval As Boolean
         Dim s(3) As Double
 
         'Internal Parameters
@@ -499,7 +499,7 @@ Public Class ExponentialOpt
         Dim eigvx(2, 1) As Double
 
         'Calculate Eigenvalues and Eigenvectors of StressTensor
-        Call spec2D(s(0), s(1), s(2), tempEigV, eigvx, repetedEigval)
+        Call spec2D(s(0), s(1), s(2), tempEigV, eigvx, repeatedEigval)
         tempEigV(2) = s(3)
 
         ' Projects the returned stress on each principal direction. The xy term counts twice
@@ -611,7 +611,7 @@ Public Class ExponentialOpt
 
         ' State 3 assigns no entries, so modD is zero at the apex. Only the in-plane 2x2 block of
         ' modD is used below; the zz row and column are dropped.
-        If (repetedEigval) Then
+        If (repeatedEigval) Then
             'Eigenvalues Repeated
             For i = 0 To 2
                 For j = 0 To 2
@@ -641,7 +641,7 @@ Public Class ExponentialOpt
     ''' </summary>
     Sub CalculationDnPlaneStrainFDif(ByRef Dn(,) As Double)
 
-        Dim repetedEigval As Boolean
+        Dim repeatedEigval As Boolean
         Dim s(3) As Double
 
         'Internal Parameters
@@ -678,7 +678,7 @@ Public Class ExponentialOpt
         Dim eigvx(2, 1) As Double
 
         'Calculate Eigenvalues and Eigenvectors of StressTensor
-        Call spec2D(s(0), s(1), s(2), tempEigV, eigvx, repetedEigval)
+        Call spec2D(s(0), s(1), s(2), tempEigV, eigvx, repeatedEigval)
         tempEigV(2) = s(3)
 
         vector(0) = stotTemp(0) * eigvx(0, 0) + stotTemp(1) * eigvx(1, 0) + 2.0 * stotTemp(2) * eigvx(2, 0)
@@ -761,7 +761,7 @@ Public Class ExponentialOpt
 
         End If
 
-        If (repetedEigval) Then
+        If (repeatedEigval) Then
             'Eigenvalues Repeated
             For i = 0 To 2
                 For j = 0 To 2

@@ -299,10 +299,10 @@ Partial Public Class FemSolver
                 ' written above for the same node.
                 If watertable.below(Nodes(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1).x, Nodes(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1).y) Then
                     mapped = Me.MappingSchemeFlow(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1)
-                    Dim Hatyinhead As Double = watertable.getYwater(Nodes(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1).x, Nodes(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1).y)
+                    Dim waterTableHead As Double = watertable.getYwater(Nodes(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1).x, Nodes(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1).y)
                     If mapped <= Me.Npwfree + Me.NpwConstrained - 1 Then
-                        El_imposedV(mapped - Me.Npwfree) = Hatyinhead
-                        Ho(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1) = Hatyinhead
+                        El_imposedV(mapped - Me.Npwfree) = waterTableHead
+                        Ho(Me.FemStages(Me.currentStage).SeepageNodes(i) - 1) = waterTableHead
                     End If
                 End If
             Next

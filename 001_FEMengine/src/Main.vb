@@ -2,7 +2,7 @@ Public Class Main
     Public appPath As String
     Dim AnalysisResults As Integer
     Dim args() As String
-    Dim CorectArguments As Boolean = True
+    Dim correctArguments As Boolean = True
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         If Not BackgroundWorker1.IsBusy Then BackgroundWorker1.RunWorkerAsync()
@@ -32,7 +32,7 @@ Public Class Main
         Else
             ' No worker runs in this branch, so the report is written here instead of by
             ' backgroundprocessWorker_Finished.
-            CorectArguments = False
+            correctArguments = False
             Me.RichTextBox1.Text = RichTextBox1.Text + vbNewLine + "Wrong number of Arguments."
             ' Splitting on the CR and LF characters separately with RemoveEmptyEntries drops the
             ' blank pieces that CR LF pairs would leave.
@@ -58,7 +58,7 @@ Public Class Main
             e.Cancel = True
         Else
             Dim filename As String
-            If CorectArguments = True Then
+            If correctArguments = True Then
                 filename = args(1)
                 Dim modelBuilder As FemSolver = New FemSolver(BackgroundWorker1)
                 If args.GetUpperBound(0) >= 5 Then
@@ -140,7 +140,7 @@ Public Class Main
         End If
         Dim reader As String() = RichTextBox1.Text.Split(vbNewLine.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         Dim filename As String
-        If CorectArguments = True Then
+        If correctArguments = True Then
             ' In normal runs the report goes to the second argument's folder, not the model
             ' folder.
             filename = args(2) + "/AnalysisReport.txt"

@@ -113,8 +113,8 @@ Public Class MohrCoulombOpt
         Dim riduzstr As Double
         Dim eetr_vol As Double
         Dim trialstress As Double
-        Dim mpoj As Double
-        Dim vf_adi As Double
+        Dim threeK As Double
+        Dim meanStress As Double
         Dim dTens As Double
 
         eetr(0) = ee(0) + de(0)
@@ -127,15 +127,15 @@ Public Class MohrCoulombOpt
         ' K times the trial volumetric elastic strain, i.e. the trial mean stress.
         trs = K * (ee(0) + de(0) + ee(1) + de(1) + ee(3))
 
-        Dim sFORTYVET(3) As Double
-        sFORTYVET(0) = 2 * G * (ee(0) + de(0) - (ee(0) + de(0) + ee(1) + de(1) + ee(3)) / 3) + trs
-        sFORTYVET(1) = 2 * G * (ee(1) + de(1) - (ee(0) + de(0) + ee(1) + de(1) + ee(3)) / 3) + trs
-        sFORTYVET(2) = 2 * G * (ee(2) + de(2) / 2)
-        sFORTYVET(3) = 2 * G * (ee(3) - (ee(0) + de(0) + ee(1) + de(1) + ee(3)) / 3) + trs
-        spec2D(sFORTYVET(0), sFORTYVET(1), sFORTYVET(2), str, st, cylindrical)
+        Dim sTrial(3) As Double
+        sTrial(0) = 2 * G * (ee(0) + de(0) - (ee(0) + de(0) + ee(1) + de(1) + ee(3)) / 3) + trs
+        sTrial(1) = 2 * G * (ee(1) + de(1) - (ee(0) + de(0) + ee(1) + de(1) + ee(3)) / 3) + trs
+        sTrial(2) = 2 * G * (ee(2) + de(2) / 2)
+        sTrial(3) = 2 * G * (ee(3) - (ee(0) + de(0) + ee(1) + de(1) + ee(3)) / 3) + trs
+        spec2D(sTrial(0), sTrial(1), sTrial(2), str, st, cylindrical)
 
         ' zz has no shear coupling, so it is already the third principal stress.
-        str(2) = sFORTYVET(3)
+        str(2) = sTrial(3)
 
         ncorner = 0
         icorMax = 0
@@ -291,28 +291,28 @@ Public Class MohrCoulombOpt
             End If
             If TensionCUTOFF Then
                 If ((corner1 + corner2 + corner3) / 3 - Pt <> 0) Then
-                    vf_adi = (smax + sm + smin) / 3
-                    dg = (vf_adi - Pt) / 3 / K
-                    mpoj = 3 * K
-                    corner1 = smax - mpoj * dg
-                    corner2 = sm - mpoj * dg
-                    corner3 = smin - mpoj * dg
+                    meanStress = (smax + sm + smin) / 3
+                    dg = (meanStress - Pt) / 3 / K
+                    threeK = 3 * K
+                    corner1 = smax - threeK * dg
+                    corner2 = sm - threeK * dg
+                    corner3 = smin - threeK * dg
 
 
                     If ((corner1 - corner3 + (corner1 + corner3) * sinphi - 2 * cosphi * co) > tol) Then
 
-                        corner1 = smax - Fcor1 * dg - mpoj * dgb
-                        corner2 = sm + Fcor2 * dg - mpoj * dgb
-                        corner3 = smin + Fcor3 * dg - mpoj * dgb
+                        corner1 = smax - Fcor1 * dg - threeK * dgb
+                        corner2 = sm + Fcor2 * dg - threeK * dgb
+                        corner3 = smin + Fcor3 * dg - threeK * dgb
                         If ((corner1 + riduzstr >= corner2) And (corner2 + riduzstr >= corner3)) Then
                             If right = True Then
-                                corner1 = smax - Fcor1 * (dg + dgb) - mpoj * dTens
-                                corner2 = sm + Fcor2 * dg + Fcor3 * dgb - mpoj * dTens
-                                corner3 = smin + Fcor3 * dg + Fcor2 * dgb - mpoj * dTens
+                                corner1 = smax - Fcor1 * (dg + dgb) - threeK * dTens
+                                corner2 = sm + Fcor2 * dg + Fcor3 * dgb - threeK * dTens
+                                corner3 = smin + Fcor3 * dg + Fcor2 * dgb - threeK * dTens
                             Else
-                                corner1 = smax - Fcor1 * dg + Fcor2 * dgb - mpoj * dTens
-                                corner2 = sm + Fcor2 * dg - Fcor1 * dgb - mpoj * dTens
-                                corner3 = smin + Fcor3 * (dg + dgb) - mpoj * dTens
+                                corner1 = smax - Fcor1 * dg + Fcor2 * dgb - threeK * dTens
+                                corner2 = sm + Fcor2 * dg - Fcor1 * dgb - threeK * dTens
+                                corner3 = smin + Fcor3 * (dg + dgb) - threeK * dTens
                             End If
 
                         End If
@@ -360,10 +360,10 @@ Public Class MohrCoulombOpt
             IsYielded = True
         Else
             state = 0
-            Sn(0) = sFORTYVET(0)
-            Sn(1) = sFORTYVET(1)
-            Sn(2) = sFORTYVET(2)
-            Sn(3) = sFORTYVET(3)
+            Sn(0) = sTrial(0)
+            Sn(1) = sTrial(1)
+            Sn(2) = sTrial(2)
+            Sn(3) = sTrial(3)
 
             stotTemp(0) = Sn(0)
             stotTemp(1) = Sn(1)
@@ -406,7 +406,7 @@ Public Class MohrCoulombOpt
 
         Dim aux, sinth, phi1 As Double
         Dim afic, costh1, fcor1, fcor2, fcor3, y, phi3, coen, phi2, b, db As Double
-        Dim corner1, corner2, corner3, riduzstr, vf_adi, mpoj, dTens As Double
+        Dim corner1, corner2, corner3, riduzstr, meanStress, threeK, dTens As Double
 
 
         ths = (sPred(0) + sPred(1) + sPred(2)) / 3
@@ -536,30 +536,30 @@ Public Class MohrCoulombOpt
             'tensile cutoff
             If TensionCUTOFF Then
                 If ((corner1 + corner2 + corner3) / 3 - Pt <> 0) Then
-                    vf_adi = (aux + sinth + afic) / 3
-                    dg = (vf_adi - Pt) / 3 / K
+                    meanStress = (aux + sinth + afic) / 3
+                    dg = (meanStress - Pt) / 3 / K
 
-                    mpoj = 3 * K
+                    threeK = 3 * K
 
-                    corner1 = aux - mpoj * dg
-                    corner2 = sinth - mpoj * dg
-                    corner3 = afic - mpoj * dg
+                    corner1 = aux - threeK * dg
+                    corner2 = sinth - threeK * dg
+                    corner3 = afic - threeK * dg
 
                     If ((corner1 - corner3 + (corner1 + corner3) * sinphi - 2 * cosphi * co) > tol) Then
-                        corner1 = aux - fcor1 * dg - mpoj * dgb
-                        corner2 = sinth + fcor2 * dg - mpoj * dgb
-                        corner3 = afic + fcor3 * dg - mpoj * dgb
+                        corner1 = aux - fcor1 * dg - threeK * dgb
+                        corner2 = sinth + fcor2 * dg - threeK * dgb
+                        corner3 = afic + fcor3 * dg - threeK * dgb
 
                         If ((corner1 + riduzstr >= corner2) And (corner2 + riduzstr >= corner3)) Then
                             If right = True Then
-                                corner1 = aux - fcor1 * (dg + dgb) - mpoj * dTens
-                                corner2 = sinth + fcor2 * dg + fcor3 * dgb - mpoj * dTens
-                                corner3 = afic + fcor3 * dg + fcor2 * dgb - mpoj * dTens
+                                corner1 = aux - fcor1 * (dg + dgb) - threeK * dTens
+                                corner2 = sinth + fcor2 * dg + fcor3 * dgb - threeK * dTens
+                                corner3 = afic + fcor3 * dg + fcor2 * dgb - threeK * dTens
 
                             Else
-                                corner1 = aux - fcor1 * dg + fcor2 * dgb - mpoj * dTens
-                                corner2 = sinth + fcor2 * dg - fcor1 * dgb - mpoj * dTens
-                                corner3 = afic + fcor3 * (dg + dgb) - mpoj * dTens
+                                corner1 = aux - fcor1 * dg + fcor2 * dgb - threeK * dTens
+                                corner2 = sinth + fcor2 * dg - fcor1 * dgb - threeK * dTens
+                                corner3 = afic + fcor3 * (dg + dgb) - threeK * dTens
                             End If
 
                         End If
@@ -1139,11 +1139,11 @@ Public Class MohrCoulombOpt
     ''' stot and ee directly, not the Temp arrays.
     ''' </summary>
     Public Overrides Sub imposeStressStatePlainStrain(ByRef Sxx As Double, ByRef Syy As Double, ByRef Szz As Double, ByRef Sxy As Double)
-        Dim sFORTYVET(3) As Double
-        sFORTYVET(0) = Sxx
-        sFORTYVET(1) = Syy
-        sFORTYVET(2) = Sxy
-        sFORTYVET(3) = Szz
+        Dim sImposed(3) As Double
+        sImposed(0) = Sxx
+        sImposed(1) = Syy
+        sImposed(2) = Sxy
+        sImposed(3) = Szz
 
         ' Mean stress, playing the role trs plays in CalculationSnPlaneStrain.
         Dim trs = (Sxx + Syy + Szz) / 3
@@ -1155,8 +1155,8 @@ Public Class MohrCoulombOpt
         Dim cylindrical As Boolean
 
 
-        spec2D(sFORTYVET(0), sFORTYVET(1), sFORTYVET(2), sPrinc, st, cylindrical)
-        sPrinc(2) = sFORTYVET(3)
+        spec2D(sImposed(0), sImposed(1), sImposed(2), sPrinc, st, cylindrical)
+        sPrinc(2) = sImposed(3)
 
 
         Dim ncorner, icorMax, icorMin, ieigd2 As Integer
@@ -1169,7 +1169,7 @@ Public Class MohrCoulombOpt
         Dim smin As Double
 
         Dim costh1, fcor1, fcor2, fcor3, y, corner1, phi3, corner2, corner3, b, db, fcor_eps1 As Double
-        Dim difff, ddeps2, dss_str2, dTens, ths, eetr_vol, ss3 As Double
+        Dim meanStress, ddeps2, dss_str2, dTens, ths, eetr_vol, ss3 As Double
 
 
         ncorner = 0
@@ -1313,8 +1313,8 @@ Public Class MohrCoulombOpt
 
             If TensionCUTOFF Then
                 If ((corner1 + corner2 + corner3) / 3 - Pt <> 0) Then
-                    difff = (smax + sm + smin) / 3
-                    dg = (difff - Pt) / 3 / K
+                    meanStress = (smax + sm + smin) / 3
+                    dg = (meanStress - Pt) / 3 / K
                     ddeps2 = 3 * K
 
                     corner1 = smax - ddeps2 * dg
@@ -1381,10 +1381,10 @@ Public Class MohrCoulombOpt
             state = 0
 
 
-            stot(0) = sFORTYVET(0)
-            stot(1) = sFORTYVET(1)
-            stot(2) = sFORTYVET(2)
-            stot(3) = sFORTYVET(3)
+            stot(0) = sImposed(0)
+            stot(1) = sImposed(1)
+            stot(2) = sImposed(2)
+            stot(3) = sImposed(3)
             IsYielded = False
             ss3 = (stot(0) + stot(1) + stot(3)) / 3
 

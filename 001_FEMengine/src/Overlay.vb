@@ -199,12 +199,12 @@ Public Class Overlay
         ' Gsecondary keeps G from before the reduction below, and GetCurrentG returns this value
         ' rather than the G used for stress.
         Gsecondary = G
-        Dim ttrp As Double = G / G0
+        Dim gOverG0 As Double = G / G0
 
         ' When the new G/G0 falls below the lowest ratio reached so far, shearstress is halved and
-        ' G is recomputed. ttrp was taken before this step, so the history stores the ratio from
+        ' G is recomputed. gOverG0 was taken before this step, so the history stores the ratio from
         ' before the halving.
-        If ttrp < GoverGmaxHistory Then
+        If gOverG0 < GoverGmaxHistory Then
             shearstress = gamma07 / 2
             tn1 = 1 + (0.385 * tauicap / (2 * shearstress))
             t0r = 1 + (0.385 * taui / (2 * shearstress))
@@ -249,8 +249,8 @@ Public Class Overlay
 
         ' The history ratio can only be lowered here, never raised, and it takes effect only when
         ' update commits it.
-        If ttrp < GoverGmaxHistory Then
-            GoverGmaxHistoryTemp = ttrp
+        If gOverG0 < GoverGmaxHistory Then
+            GoverGmaxHistoryTemp = gOverG0
         End If
 
         HTempVec(0) = h(0, 0)
@@ -392,9 +392,9 @@ Public Class Overlay
             G = G0 * (1 / t0r - taui / (shearstress / 0.385) / (t0r ^ 2))
         End If
 
-        Dim ttrp As Double = G / G0
+        Dim gOverG0 As Double = G / G0
 
-        If ttrp < GoverGmaxHistory Then
+        If gOverG0 < GoverGmaxHistory Then
             shearstress = gamma07 / 2
             tn1 = 1 + (0.385 * tauicap / (2 * shearstress))
             t0r = 1 + (0.385 * taui / (2 * shearstress))
@@ -438,8 +438,8 @@ Public Class Overlay
         HTempVec(1) = h(1, 1)
         HTempVec(2) = h(2, 2)
 
-        If ttrp < GoverGmaxHistory Then
-            GoverGmaxHistoryTemp = ttrp
+        If gOverG0 < GoverGmaxHistory Then
+            GoverGmaxHistoryTemp = gOverG0
         End If
 
         etotTemp(0) = etot(0) + de(0)

@@ -159,7 +159,7 @@ salida:
         deps(1) = du1
         deps(2) = du2
 
-        Dim paracho As Integer = 0
+        Dim iterationCount As Integer = 0
 
         While residual > 0.01
 
@@ -197,8 +197,8 @@ salida:
             Next
 
 
-            paracho = paracho + 1
-            If paracho > 150 Then
+            iterationCount = iterationCount + 1
+            If iterationCount > 150 Then
                 SolveNewtonPushover = New Double() {-1000000, 0.0, 0.0}
                 Exit Function
 

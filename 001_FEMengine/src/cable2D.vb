@@ -86,16 +86,16 @@ Public Class cable2D
             ' The prestress is expressed as an equivalent axial elongation at node j, P / (EA/L).
             ' Example: P = 100, EA/L = 1000 gives 0.1.
             fpre(2, 0) = Me.prestressCoefficient * Me.prestressedForce / EAdl
-            Dim ffo = T.TransposeThisAndMultiply(fpre)
+            Dim prestressDisplacement = T.TransposeThisAndMultiply(fpre)
             ' Zero stiffness during installation, so the cable adds nothing to the global matrix
             ' while its force is prescribed.
-            Dim coeficientinstalation As Double = 0
-            Klocal(0, 0) = coeficientinstalation * EAdl
-            Klocal(0, 2) = coeficientinstalation * -EAdl
-            Klocal(2, 0) = coeficientinstalation * -EAdl
-            Klocal(2, 2) = coeficientinstalation * EAdl
+            Dim installationStiffnessFactor As Double = 0
+            Klocal(0, 0) = installationStiffnessFactor * EAdl
+            Klocal(0, 2) = installationStiffnessFactor * -EAdl
+            Klocal(2, 0) = installationStiffnessFactor * -EAdl
+            Klocal(2, 2) = installationStiffnessFactor * EAdl
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
-            Fin = Klocal.Multiply(utemp.Add(ffo))
+            Fin = Klocal.Multiply(utemp.Add(prestressDisplacement))
 
 
             ' The installation force is equal and opposite along the axis and does not depend on
@@ -114,13 +114,13 @@ Public Class cable2D
             utemp = u.Add(du)
             Dim fpre As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
             fpre(2, 0) = Me.prestressedForce / EAdl
-            Dim ffogf = T.TransposeThisAndMultiply(fpre)
+            Dim prestressDisplacement = T.TransposeThisAndMultiply(fpre)
             ' convergence of slack elements
             Dim coefs As Double = 1
             ' Local axial elongation including the prestress elongation. A negative value means
             ' the cable has shortened past its prestress and is slack. Example: prestress 0.1,
             ' shortening 0.15 gives -0.05.
-            Dim DudL = (T.Multiply(utemp.Add(ffogf)))(2, 0) - (T.Multiply(utemp.Add(ffogf)))(0, 0)
+            Dim DudL = (T.Multiply(utemp.Add(prestressDisplacement)))(2, 0) - (T.Multiply(utemp.Add(prestressDisplacement)))(0, 0)
 
             If DudL < 0 Then
                 ' A small nonzero factor rather than zero, so a slack cable still contributes some
@@ -137,7 +137,7 @@ Public Class cable2D
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
             ' With zero displacement this returns the full prestress. Example: EA/L = 1000 times
             ' 0.1 gives 100 axially.
-            Fin = Klocal.Multiply(utemp.Add(ffogf))
+            Fin = Klocal.Multiply(utemp.Add(prestressDisplacement))
             Fitemp = Fin.Clone
 
         End If
@@ -152,14 +152,14 @@ Public Class cable2D
         If Me.InstalationStage = True Then
             Dim fpre As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
             fpre(2, 0) = Me.prestressCoefficient * Me.prestressedForce / EAdl
-            Dim ffo = T.TransposeThisAndMultiply(fpre)
-            Dim coeficientinstalation As Double = 0
-            Klocal(0, 0) = coeficientinstalation * EAdl
-            Klocal(0, 2) = coeficientinstalation * -EAdl
-            Klocal(2, 0) = coeficientinstalation * -EAdl
-            Klocal(2, 2) = coeficientinstalation * EAdl
+            Dim prestressDisplacement = T.TransposeThisAndMultiply(fpre)
+            Dim installationStiffnessFactor As Double = 0
+            Klocal(0, 0) = installationStiffnessFactor * EAdl
+            Klocal(0, 2) = installationStiffnessFactor * -EAdl
+            Klocal(2, 0) = installationStiffnessFactor * -EAdl
+            Klocal(2, 2) = installationStiffnessFactor * EAdl
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
-            Fin = Klocal.Multiply(utemp.Add(ffo))
+            Fin = Klocal.Multiply(utemp.Add(prestressDisplacement))
 
 
             Dim f12 As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
@@ -174,10 +174,10 @@ Public Class cable2D
             utemp = u.Add(du)
             Dim fpre As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
             fpre(2, 0) = Me.prestressedForce / EAdl
-            Dim ffogf = T.TransposeThisAndMultiply(fpre)
+            Dim prestressDisplacement = T.TransposeThisAndMultiply(fpre)
             ' convergence of slack elements
             Dim coefs As Double = 1
-            Dim DudL = (T.Multiply(utemp.Add(ffogf)))(2, 0) - (T.Multiply(utemp.Add(ffogf)))(0, 0)
+            Dim DudL = (T.Multiply(utemp.Add(prestressDisplacement)))(2, 0) - (T.Multiply(utemp.Add(prestressDisplacement)))(0, 0)
 
             If DudL < 0 Then
                 coefs = 0.0001
@@ -190,7 +190,7 @@ Public Class cable2D
             Klocal(2, 2) = coefs * EAdl
 
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
-            Fin = Klocal.Multiply(utemp.Add(ffogf))
+            Fin = Klocal.Multiply(utemp.Add(prestressDisplacement))
             Fitemp = Fin.Clone
             'elastic
             Klocal = New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 4)
@@ -212,11 +212,11 @@ Public Class cable2D
     Public Overrides Sub calculateStiffnessElastic(ByRef Klocal As MathNet.Numerics.LinearAlgebra.Double.DenseMatrix)
         Dim EAdl As Double = A * E / L
         If Me.InstalationStage = True Then
-            Dim coeficientinstalation As Double = 0
-            Klocal(0, 0) = coeficientinstalation * EAdl
-            Klocal(0, 2) = coeficientinstalation * -EAdl
-            Klocal(2, 0) = coeficientinstalation * -EAdl
-            Klocal(2, 2) = coeficientinstalation * EAdl
+            Dim installationStiffnessFactor As Double = 0
+            Klocal(0, 0) = installationStiffnessFactor * EAdl
+            Klocal(0, 2) = installationStiffnessFactor * -EAdl
+            Klocal(2, 0) = installationStiffnessFactor * -EAdl
+            Klocal(2, 2) = installationStiffnessFactor * EAdl
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
         Else
             Dim coefs As Double = 1
@@ -239,14 +239,14 @@ Public Class cable2D
         If Me.InstalationStage = True Then
             Dim fpre As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
             fpre(2, 0) = Me.prestressCoefficient * Me.prestressedForce / EAdl
-            Dim ffo = T.TransposeThisAndMultiply(fpre)
-            Dim coeficientinstalation As Double = 1
-            Klocal(0, 0) = coeficientinstalation * EAdl
-            Klocal(0, 2) = coeficientinstalation * -EAdl
-            Klocal(2, 0) = coeficientinstalation * -EAdl
-            Klocal(2, 2) = coeficientinstalation * EAdl
+            Dim prestressDisplacement = T.TransposeThisAndMultiply(fpre)
+            Dim installationStiffnessFactor As Double = 1
+            Klocal(0, 0) = installationStiffnessFactor * EAdl
+            Klocal(0, 2) = installationStiffnessFactor * -EAdl
+            Klocal(2, 0) = installationStiffnessFactor * -EAdl
+            Klocal(2, 2) = installationStiffnessFactor * EAdl
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
-            Fin = Klocal.Multiply(utemp.Add(ffo))
+            Fin = Klocal.Multiply(utemp.Add(prestressDisplacement))
 
             Dim f12 As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
             f12(0, 0) = -Me.prestressCoefficient * Me.prestressedForce
@@ -260,10 +260,10 @@ Public Class cable2D
             utemp = u.Add(du)
             Dim fpre As New MathNet.Numerics.LinearAlgebra.Double.DenseMatrix(4, 1)
             fpre(2, 0) = Me.prestressedForce / EAdl
-            Dim ffogf = T.TransposeThisAndMultiply(fpre)
+            Dim prestressDisplacement = T.TransposeThisAndMultiply(fpre)
             ' convergence of slack elements
             Dim coefs As Double = 1
-            Dim DudL = (T.Multiply(utemp.Add(ffogf)))(2, 0) - (T.Multiply(utemp.Add(ffogf)))(0, 0)
+            Dim DudL = (T.Multiply(utemp.Add(prestressDisplacement)))(2, 0) - (T.Multiply(utemp.Add(prestressDisplacement)))(0, 0)
 
             If DudL < 0 Then
                 coefs = 0.0001
@@ -276,7 +276,7 @@ Public Class cable2D
             Klocal(2, 2) = coefs * EAdl
 
             Klocal = T.TransposeThisAndMultiply(Klocal.Multiply(T))
-            Fin = Klocal.Multiply(utemp.Add(ffogf))
+            Fin = Klocal.Multiply(utemp.Add(prestressDisplacement))
             Fitemp = Fin.Clone
 
         End If

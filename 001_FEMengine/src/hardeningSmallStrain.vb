@@ -497,12 +497,12 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
                         Dequdlambda = Dequdlambda / max
                         qu = qu / max
 
-                        Dim boh As Double
-                        boh = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
+                        Dim discriminant As Double
+                        discriminant = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
 
                         Dim dlambda As Double
                         ' The larger of the two roots is taken.
-                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(boh)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(boh)) / (2.0 * (Dd2qA)))
+                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)))
 
                         'end of return method algorithm
                         '
@@ -531,9 +531,9 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
                         Dequdlambda = Dequdlambda / max
                         Dd2qA = Dd2qA / max
                         '
-                        boh = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
+                        discriminant = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
 
-                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(boh)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(boh)) / (2.0 * (Dd2qA)))
+                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)))
 
                         'determine new stress states
                         s1_dq0 = s1_dp0 - capA * (dlambda)
@@ -567,9 +567,9 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
                         Dequdlambda = Dequdlambda / max
                         Dd2qA = Dd2qA / max
                         '
-                        boh = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
+                        discriminant = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
 
-                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(boh)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(boh)) / (2.0 * (Dd2qA)))
+                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)))
 
                         'determine new stress states
                         s1_dq0 = s1_dp0 - capA * (dlambda)
@@ -600,9 +600,9 @@ Public Class hardeningSmallStrain : Inherits constitutiveLawOpt
                         Dequdlambda = Dequdlambda / max
                         Dd2qA = Dd2qA / max
                         '
-                        boh = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
+                        discriminant = ((Dequdlambda) ^ 2.0 - 4.0 * (Dd2qA) * (qu))
 
-                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(boh)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(boh)) / (2.0 * (Dd2qA)))
+                        dlambda = Math.Max((-Dequdlambda + Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)), (-Dequdlambda - Math.Sqrt(discriminant)) / (2.0 * (Dd2qA)))
 
                         'determine new stress states
                         s1_dq0 = s1_dp0 - capA * (dlambda)

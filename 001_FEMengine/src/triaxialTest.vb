@@ -89,15 +89,15 @@ Public Class triaxialTest
         Dim dStrain As New DenseMatrix(6, 1)
         Dim diafora1 As Matrix = New DenseMatrix(6, 1)
         Dim dStress As New DenseMatrix(6, 1)
-        Dim counttotol As Double = 1000000
+        Dim residualNorm As Double = 1000000
         ' Converges when the Euclidean norm of the stress residual drops to 0.1 or less; there is
         ' no iteration cap.
-        Do While counttotol > 0.1
+        Do While residualNorm > 0.1
             Dim stress As New DenseMatrix(6, 1)
             Dim Dtan As New DenseMatrix(6, 6)
             law.CalculationDepSn3D(dStrain, Dtan, stress)
             diafora1 = calcDiafora(Sexternal, stress)
-            counttotol = calcTol(diafora1)
+            residualNorm = calcTol(diafora1)
             ' The solved vector is a strain correction, not a stress; it is added to the strain
             ' increment below.
             dStress = Dtan.Solve(diafora1)
@@ -113,12 +113,12 @@ Public Class triaxialTest
         Dim dStrain As New DenseMatrix(6, 1)
         Dim diafora1 As Matrix = New DenseMatrix(6, 1)
         Dim dStress As New DenseMatrix(6, 1)
-        Dim counttotol As Double = 1000000
+        Dim residualNorm As Double = 1000000
         ' Axial strain stays fixed at dea; only components 1 to 5 are solved, so residual 0 is
         ' left out of the tolerance.
         dStrain(0, 0) = dea
         Dim con = 0
-        Do While counttotol > 0.1
+        Do While residualNorm > 0.1
             Dim stress As New DenseMatrix(6, 1)
             Dim Dtan As New DenseMatrix(6, 6)
             Dim Dtan2 As New DenseMatrix(5, 5)
@@ -128,7 +128,7 @@ Public Class triaxialTest
             For i = 0 To 4
                 dif2(i, 0) = diafora1(i + 1, 0)
             Next
-            counttotol = calcTol(dif2)
+            residualNorm = calcTol(dif2)
             For i = 0 To 4
                 For j = 0 To 4
                     ' Drops row and column 0 of the tangent to match the prescribed axial
