@@ -59,10 +59,10 @@ Module MOD_BracingLine3D
             LoadingPatterns.Clear()
             If SPindex < 0 Then Exit Sub
             Dim Lx As Double = Math.Sqrt((NN1.X - NN2.X) ^ 2 + (NN1.Y - NN2.Y) ^ 2)
-            Dim NWALE As New WaleLoadingPatternClass With {.L1 = 0, .L2 = Lx,
+            Dim pattern As New WaleLoadingPatternClass With {.L1 = 0, .L2 = Lx,
                                                            .DSindex = DSindex, .SPindex = SPindex,
                                                            .ApplyToFullLength = ApplyToFullLength}
-            LoadingPatterns.Add(NWALE)
+            LoadingPatterns.Add(pattern)
         End Sub
         ''' <summary>
         ''' Along-beam length is the running sum of AddLength between points, so it follows the
@@ -117,23 +117,23 @@ Module MOD_BracingLine3D
         ''' </summary>
         Public Sub SetPTdrawCoordinatesFromPoints(ByRef NN1 As NODE, ByRef NN2 As NODE)
             PTdraw.Clear()
-            Dim Xbai As Double = FindAnglefromX(NN1, NN2)
+            Dim lineAngle As Double = FindAnglefromX(NN1, NN2)
             For I = 0 To PT.Count - 1
                 Dim PND As NODE = PT(I)
                 PND.X += NN1.X
                 PND.Y += NN1.Y
-                Rotate_Coordinates(PND.X, PND.Y, NN1.X, NN1.Y, Xbai)
+                Rotate_Coordinates(PND.X, PND.Y, NN1.X, NN1.Y, lineAngle)
                 PTdraw.Add(PND)
             Next
             Copy_Node3D(NN1, PTref)
         End Sub
         Public Function FindRealNodeCoordinates(ByRef L As Double, ByRef NN1 As NODE, ByRef NN2 As NODE) As NODE
             Dim PTOUT As New NODE
-            Dim Xbai As Double = FindAnglefromX(NN1, NN2)
+            Dim lineAngle As Double = FindAnglefromX(NN1, NN2)
             PTOUT.X = GetXAtL(L)
             PTOUT.Z = GetElevationAtL(L, True)
             PTOUT.X += NN1.X : PTOUT.Y += NN1.Y
-            Rotate_Coordinates(PTOUT.X, PTOUT.Y, NN1.X, NN1.Y, Xbai)
+            Rotate_Coordinates(PTOUT.X, PTOUT.Y, NN1.X, NN1.Y, lineAngle)
             Return PTOUT
         End Function
         ''' <summary>
@@ -143,12 +143,12 @@ Module MOD_BracingLine3D
         ''' </summary>
         Public Function FindRealNodeCoordinates(ByRef L As Double, Optional ByVal IsRelative As Boolean = True) As NODE
             Dim PTOUT As New NODE
-            Dim Xbai As Double = FindAnglefromX(PTdraw(0), PTdraw(PTdraw.Count - 1))
+            Dim lineAngle As Double = FindAnglefromX(PTdraw(0), PTdraw(PTdraw.Count - 1))
             If IsRelative = False Then PTOUT.X = L Else PTOUT.X = GetXAtL(L)
             PTOUT.Z = GetElevationAtL(L, IsRelative)
             ' Turned about the origin before the offset is added, unlike the overload above, which
             ' shifts first and turns about NN1.
-            Rotate_Coordinates(PTOUT.X, PTOUT.Y, 0, 0, Xbai)
+            Rotate_Coordinates(PTOUT.X, PTOUT.Y, 0, 0, lineAngle)
             If IsRelative = False Then PTOUT.X += PTdraw(0).X : PTOUT.Y += PTdraw(0).Y _
             Else PTOUT.X += PTref.X : PTOUT.Y += PTref.Y
             Return PTOUT
@@ -182,9 +182,9 @@ Module MOD_BracingLine3D
             LoadingPatterns.Clear()
             If ptx >= 0 Then
                 For I = 0 To ptx
-                    Dim Lofa As New WaleLoadingPatternClass
-                    Lofa.FromString(e, n, MyVER, DIVS)
-                    LoadingPatterns.Add(Lofa)
+                    Dim pattern As New WaleLoadingPatternClass
+                    pattern.FromString(e, n, MyVER, DIVS)
+                    LoadingPatterns.Add(pattern)
                 Next
             End If
         End Sub

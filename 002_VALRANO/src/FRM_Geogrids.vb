@@ -223,21 +223,21 @@ Public Class FRM_Geogrids
         Dim msg As String
         If IsCalculated Then
 
-            Dim Cevent As MsgBoxResult
+            Dim answer As MsgBoxResult
             If LangNumber = 1 Then
                 msg = "Questa azione cancellerà i risultati dell' analisi precedente." & vbCrLf
                 msg = msg + "Si desidera procedere?"
-                Cevent = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ":  Avviso")
+                answer = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ":  Avviso")
             Else
                 msg = "This action will reset project results." + vbCrLf
                 msg = msg + "Do you want to proceed?"
-                Cevent = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ": WARNING")
+                answer = MsgBox(msg, MsgBoxStyle.OkCancel, MyProgName & ": WARNING")
             End If
 
 
             ' 1 is MsgBoxResult.Ok. On Cancel GetValues keeps its value, and the dialog still
             ' hides below, so the edits are not written back.
-            If Cevent = 1 Then
+            If answer = MsgBoxResult.Ok Then
 
                 GetValues = True
                 With Project3D
@@ -319,14 +319,14 @@ Public Class FRM_Geogrids
             Dim k As Integer
 
             Dim kmax As Integer = MySS1.GetUpperBound(0)
-            Dim Cevent As Integer
+            Dim answer As Integer
             Dim msg As String
             If kmax > 0 Then
                 msg = "This action will erase this section." + vbCrLf
                 msg = msg + "Would you like to proceed?"
-                Cevent = MsgBox(msg, MsgBoxStyle.YesNo, "WARNING: DELETE SECTION?")
+                answer = MsgBox(msg, MsgBoxStyle.YesNo, "WARNING: DELETE SECTION?")
 
-                If Cevent = 6 Then
+                If answer = MsgBoxResult.Yes Then
                     If kmax = 0 Then
                         Call Enable_form(False)
                     End If

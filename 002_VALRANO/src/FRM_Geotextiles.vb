@@ -195,7 +195,7 @@ Public Class FRM_Geotextiles
 
             ' MsgBoxResult.Ok is 1. If the prompt is cancelled, GetValues stays False, the dialog
             ' still hides, and the edits are dropped.
-            If MyResponse = 1 Then
+            If MyResponse = MsgBoxResult.Ok Then
                 GetValues = True
                 'Erase project results
                 With Project3D

@@ -932,7 +932,7 @@ Public Class FRM_StageCoord
                 sout = sout & "Do you want to delete the current stage " & StageCur & " ?"
                 j = MsgBox(sout, MsgBoxStyle.YesNoCancel, "DEEP WARNING: STAGE TO DELETE")
                 ' 6 is the Yes result of the message box.
-                If j = 6 Then
+                If j = MsgBoxResult.Yes Then
                     IsCalculated = False
                     DeleteStage(ii, project3D.DesignSections(nSectionCur), Project3D)
                     project3D.DesignSections(nSectionCur).Nstages = project3D.DesignSections(nSectionCur).GetNumberOfStages

@@ -461,27 +461,27 @@ Friend Class encapDesignSection
 
                         Dim ptGr As sVertexType = PointStart.themA_deg(270 - supportAngle, brokenPointonGr)
 
-                        Dim dimTiebacksOffese As Double = textsize * 1.7
+                        Dim dimTiebacksOffset As Double = textsize * 1.7
                         Dim textDimsHeight As Double = textsize * 0.6
-                        Dim partialDimLineNOTUSED As Integer = 2
+                        Dim totalDimOffsetFactor As Integer = 2
                         Dim textOnBreakPointLine As Integer = 1
                         ' Multiplier for the overall length dimension offset. It normally sits
                         ' twice as far out as the leg dimensions, and at the same distance when
                         ' partial lengths are shown as text. Example: textsize 0.5 gives legs at
                         ' 0.85 and the total at 1.7.
-                        If prj.settings.settingDimsTiebacksPartialAsText Then partialDimLineNOTUSED = 1
+                        If prj.settings.settingDimsTiebacksPartialAsText Then totalDimOffsetFactor = 1
                         Dim leftOrRightLegText As Double = 0
                         Dim leftPartialLineOffsetX As Double = 0.4
 
                         Dim Tieback_shorterLegDim, Tieback_GrLegDim, TiebackLfixLegDim As sLinearDimension
                         If supportAngle < 90 Then
-                            Tieback_shorterLegDim = New sLinearDimension(PointStart, PointEnd, 0, -dimTiebacksOffese * partialDimLineNOTUSED, textDimsHeight, layerName_Dimensions, "ByLayer")
-                            Tieback_GrLegDim = New sLinearDimension(PointStart, ptGr, 0, -dimTiebacksOffese, textDimsHeight, layerName_Dimensions, "ByLayer")
-                            TiebackLfixLegDim = New sLinearDimension(ptGr, PointEnd, 0, -dimTiebacksOffese, textDimsHeight, layerName_Dimensions, "ByLayer")
+                            Tieback_shorterLegDim = New sLinearDimension(PointStart, PointEnd, 0, -dimTiebacksOffset * totalDimOffsetFactor, textDimsHeight, layerName_Dimensions, "ByLayer")
+                            Tieback_GrLegDim = New sLinearDimension(PointStart, ptGr, 0, -dimTiebacksOffset, textDimsHeight, layerName_Dimensions, "ByLayer")
+                            TiebackLfixLegDim = New sLinearDimension(ptGr, PointEnd, 0, -dimTiebacksOffset, textDimsHeight, layerName_Dimensions, "ByLayer")
                         Else
-                            Tieback_shorterLegDim = New sLinearDimension(PointStart, PointEnd, 0, dimTiebacksOffese * partialDimLineNOTUSED, textDimsHeight, layerName_Dimensions, "ByLayer")
-                            Tieback_GrLegDim = New sLinearDimension(PointStart, ptGr, 0, dimTiebacksOffese, textDimsHeight, layerName_Dimensions, "ByLayer")
-                            TiebackLfixLegDim = New sLinearDimension(ptGr, PointEnd, 0, dimTiebacksOffese, textDimsHeight, layerName_Dimensions, "ByLayer")
+                            Tieback_shorterLegDim = New sLinearDimension(PointStart, PointEnd, 0, dimTiebacksOffset * totalDimOffsetFactor, textDimsHeight, layerName_Dimensions, "ByLayer")
+                            Tieback_GrLegDim = New sLinearDimension(PointStart, ptGr, 0, dimTiebacksOffset, textDimsHeight, layerName_Dimensions, "ByLayer")
+                            TiebackLfixLegDim = New sLinearDimension(ptGr, PointEnd, 0, dimTiebacksOffset, textDimsHeight, layerName_Dimensions, "ByLayer")
                             textOnBreakPointLine = -1
                             leftOrRightLegText = -180
                             leftPartialLineOffsetX = 0.6
@@ -1055,7 +1055,7 @@ Friend Class encapDesignSection
     End Function
 
     Friend Function renderBoring(blck As classEntitiesCollection, ByRef insertPnt As sVertexType, baseTxtHt As Double, ByVal indx As Integer) As sHatchType
-        Dim retun
+        Dim result
         Dim boring As MOD_BoringClass.Boring = arrayRefs.rBorings(thisSection.BoringIndex)
         Dim boring_width As Double = baseTxtHt * 17
         Dim boringInsertPoint As New sVertexType(insertPnt.x, boring.Z)
@@ -1073,13 +1073,13 @@ Friend Class encapDesignSection
 
         For soillayerIndx As Integer = 1 To boring.Nlayers
             ' The height is negative so each rectangle extends downward from its layer top.
-            Dim soillayerRect As sHatchType = blck.addFilledRectangle(CType(boringInsertPoint.x, Double), boring.MyLayers(soillayerIndx).EL, boring_width, -DYlayers(soillayerIndx), layerName_Walls)
+            Dim soillayerRect As sHatchType = blck.addFilledRectangle(boringInsertPoint.x, boring.MyLayers(soillayerIndx).EL, boring_width, -DYlayers(soillayerIndx), layerName_Walls)
             soillayerRect.isSolid = True
             soillayerRect.drawBoundary = True
             soillayerRect.textureScale = 0.7
             soillayerRect.fillColor = getClosestDXFcolorByRGB(Me.arrayRefs.rSoils(boring.MyLayers(soillayerIndx).LayerIndx).Color)
 
-            Dim soillayerTable As New sTable(New sVertexType(CType(boringInsertPoint.x, Double), boring.MyLayers(soillayerIndx).EL), baseTxtHt, boring_width, 1, Me.arrayRefs.rSoils(boring.MyLayers(soillayerIndx).LayerIndx).Name, layerName_Dimensions, 7)
+            Dim soillayerTable As New sTable(New sVertexType(boringInsertPoint.x, boring.MyLayers(soillayerIndx).EL), baseTxtHt, boring_width, 1, Me.arrayRefs.rSoils(boring.MyLayers(soillayerIndx).LayerIndx).Name, layerName_Dimensions, 7)
             soillayerTable.drawLines = False
             soillayerTable.clearBack = False
 
@@ -1091,7 +1091,7 @@ Friend Class encapDesignSection
         boringName.alignment = 10
         blck.addLabel(boringName)
 
-        Return retun
+        Return result
     End Function
 
     Friend Function renderInfoTable(blck As classEntitiesCollection, ByRef insertPnt As sVertexType, txtHt As Double, totalWidth As Integer) As sTable
@@ -1114,7 +1114,7 @@ Friend Class encapDesignSection
         ' Out-of-range styles fall back to 0. Style 0 has ticks to the right and labels to the
         ' left, and style 1 is its mirror.
         If style < 0 Or style > 1 Then style = 0
-        Dim retun
+        Dim result
         Dim elevSystemUpperLimit As Double = thisSection.ProjectInfo.Top + 1
         Dim elevSystemLowerLimit As Double = baseY
 
@@ -1144,16 +1144,16 @@ Friend Class encapDesignSection
                 ' There is a tick at every whole unit from Top + 1 down to baseY, with a long tick
                 ' and a label every 5 units. CInt rounds both ends to the nearest integer.
                 For curY As Integer = CInt(axTopPoint.y) To CInt(axBotPoint.y) Step -1
-                    Dim lineLenght As Double
+                    Dim lineLength As Double
                     If curY Mod 5 = 0 Then
-                        lineLenght = stripMarkSize
+                        lineLength = stripMarkSize
                         Dim elevText As New sTextType(Str(curY), axTopPoint.x - txtHt * 0.5, curY - txtHt / 2, txtHt, 0, layerName)
                         elevText.alignment = 11
                         blck.addLabel(elevText)
                     Else
-                        lineLenght = stripMarkSize / 2
+                        lineLength = stripMarkSize / 2
                     End If
-                    Dim elevMark As New slineType(axTopPoint.x, curY, axTopPoint.x + lineLenght, curY, layerName)
+                    Dim elevMark As New slineType(axTopPoint.x, curY, axTopPoint.x + lineLength, curY, layerName)
                     blck.addLine(elevMark)
                 Next
                 ' The title is centred halfway between the axis top and baseY and runs vertically.
@@ -1163,15 +1163,15 @@ Friend Class encapDesignSection
             Case 1
                 blck.addLine(elevationAxis.calcOffset(stripMarkSize * 0.15))
                 For curY As Integer = CInt(axTopPoint.y) To CInt(axBotPoint.y) Step -1
-                    Dim lineLenght As Double
+                    Dim lineLength As Double
                     If curY Mod 5 = 0 Then
-                        lineLenght = stripMarkSize
+                        lineLength = stripMarkSize
                         Dim elevText As New sTextType(Str(curY), axTopPoint.x + txtHt * 0.5, curY - txtHt / 2, txtHt, 0, layerName)
                         blck.addLabel(elevText)
                     Else
-                        lineLenght = stripMarkSize / 2
+                        lineLength = stripMarkSize / 2
                     End If
-                    Dim elevMark As New slineType(axTopPoint.x, curY, axTopPoint.x - lineLenght, curY, layerName)
+                    Dim elevMark As New slineType(axTopPoint.x, curY, axTopPoint.x - lineLength, curY, layerName)
                     blck.addLine(elevMark)
                 Next
                 Dim axTitle As New sTextType(elevAxisTitle, axTopPoint.x + txtHt * 4.5, axTopPoint.y + (baseY - elevSystemUpperLimit) / 2, txtHt, 270, layerName)
@@ -1179,7 +1179,7 @@ Friend Class encapDesignSection
                 blck.addLabel(axTitle)
         End Select
 
-        Return retun
+        Return result
     End Function
 
     Friend Function renderGround(blck As classEntitiesCollection, indx As Integer) As sHatchType
@@ -1368,7 +1368,7 @@ Friend Class encapDesignSection
 
                         Dim nameInsPnt As sVertexType
                         Dim nameAngle As Double = 0
-                        Dim fucShtHW As Double = supp.getSupportHeight(Me) / 2
+                        Dim supportHalfHeight As Double = supp.getSupportHeight(Me) / 2
                         Dim rotateName As Boolean = False
 
                         Dim legDispMark As Double = supp.thisSupport.S
@@ -1390,7 +1390,7 @@ Friend Class encapDesignSection
                             ' below it by two marker sizes.
                             Dim cutLength As Double = supp.calcTiebackCutLength(cutOffDist, A, B, tieback_flagPartial, suppCut_crossLength, False)
                             nameInsPnt = supInsPnt.themA_deg(-supp.thisSupport.Angle + 270, cutLength)
-                            fucShtHW = -fucShtHW - elevMarkerSize * 2
+                            supportHalfHeight = -supportHalfHeight - elevMarkerSize * 2
 
                             If legDispMark = 1 Then nameText = supp.getName(Me) Else nameText = String.Format(supp.getName(Me) + "/{0:0.##}", legDispMark)
                             ' Tiebacks steeper than 90 degrees get their name turned by 180
@@ -1412,12 +1412,12 @@ Friend Class encapDesignSection
                                 nameAngle = supp.thisSupport.Angle + 180
                                 ' Dividing by |cos| gives the vertical extent of an inclined
                                 ' member. Example: half-height 0.2 at 60 degrees gives 0.4.
-                                fucShtHW = fucShtHW / Math.Abs(Math.Cos(Math.PI * supp.thisSupport.Angle / 180))
+                                supportHalfHeight = supportHalfHeight / Math.Abs(Math.Cos(Math.PI * supp.thisSupport.Angle / 180))
 
                                 If indexOFwall <> 2 Then rotateName = True
                             Else
                                 nameAngle = supp.thisSupport.Angle
-                                fucShtHW = fucShtHW / Math.Abs(Math.Cos(Math.PI * supp.thisSupport.Angle / 180))
+                                supportHalfHeight = supportHalfHeight / Math.Abs(Math.Cos(Math.PI * supp.thisSupport.Angle / 180))
 
                                 If indexOFwall <> 2 Then rotateName = False
 
@@ -1439,9 +1439,9 @@ Friend Class encapDesignSection
                             nameInsPnt = supInsPnt.clone
                         End If
 
-                        Dim textOffsetY As Double = fucShtHW + elevMarkerSize / 2
+                        Dim textOffsetY As Double = supportHalfHeight + elevMarkerSize / 2
                         If prj.settings.settingShowSupportLabels Then
-                            Dim suppName As New sTextType(nameText, CType(nameInsPnt.x, Double), CType(nameInsPnt.y + textOffsetY, Double), elevMarkerSize, CType(nameAngle, Single), layerName_SupportActive)
+                            Dim suppName As New sTextType(nameText, nameInsPnt.x, nameInsPnt.y + textOffsetY, elevMarkerSize, CType(nameAngle, Single), layerName_SupportActive)
                             If rotateName Then suppName.alignment = 11
                             prj.entities.addLabel(suppName)
                         End If
@@ -1455,7 +1455,7 @@ Friend Class encapDesignSection
     End Function
 
     Friend Function renderElevationMarker(ByRef blck As classEntitiesCollection, ByVal insertionPnt As sVertexType, ByVal txtHt As Double, ByVal style As Integer, layerName As String)
-        Dim retun
+        Dim result
         Dim useHatch As Boolean = False
         Dim hatchFill As Boolean = False
         Dim textAlignOnRight As Boolean = False
@@ -1490,9 +1490,9 @@ Friend Class encapDesignSection
         Dim linS As slineType
         If textAlignOnRight Then
             ' The leader line extends 3.5 text heights toward the side the text is on.
-            linS = New slineType(CType(vertS.x - txtHt * 3.5, Double), CType(insertionPnt.y, Double), CType(vertD.x, Double), insertionPnt.y, "0", "ByLayer")
+            linS = New slineType(vertS.x - txtHt * 3.5, insertionPnt.y, vertD.x, insertionPnt.y, "0", "ByLayer")
         Else
-            linS = New slineType(CType(vertS.x, Double), CType(insertionPnt.y, Double), CType(vertD.x + txtHt * 3.5, Double), insertionPnt.y, "0", "ByLayer")
+            linS = New slineType(vertS.x, insertionPnt.y, vertD.x + txtHt * 3.5, insertionPnt.y, "0", "ByLayer")
         End If
 
         mark.addEntity(linS, False)
@@ -1515,7 +1515,7 @@ Friend Class encapDesignSection
 
         ' Rounds to two decimals and always shows a sign. Example: 3.456 gives " +3.46" and -2
         ' gives " -2.00".
-        Dim elevNUMB As New sTextType(String.Format(" {0:'+'0.00;'-'0.00}", Math.Round(insertionPnt.y, 2)), CType(vertA.x + txtHt, Double), CType(vertA.y + txtHt * 0.3, Double), txtHt, 0)
+        Dim elevNUMB As New sTextType(String.Format(" {0:'+'0.00;'-'0.00}", Math.Round(insertionPnt.y, 2)), vertA.x + txtHt, vertA.y + txtHt * 0.3, txtHt, 0)
         If textAlignOnRight Then
             elevNUMB.insertP.x = vertA.x - txtHt * 1.5
             elevNUMB.alignment = 11
@@ -1532,13 +1532,13 @@ Friend Class encapDesignSection
         ' block is added even when it is empty.
         If hatchFill Then
             Dim markSize2 As Double = markSize * 0.7
-            waterLine.addEntity(New slineType(CType(vertA.x - markSize2, Double), CType(vertA.y - markSize * 0.33, Double), CType(vertA.x + markSize2, Double), CType(vertA.y - markSize * 0.33, Double), "0", "ByLayer"), False)
-            waterLine.addEntity(New slineType(CType(vertA.x - markSize2 * 0.66, Double), CType(vertA.y - markSize * 0.66, Double), CType(vertA.x + markSize2 * 0.66, Double), CType(vertA.y - markSize * 0.66, Double), "0", "ByLayer"), False)
-            waterLine.addEntity(New slineType(CType(vertA.x - markSize2 * 0.33, Double), CType(vertA.y - markSize, Double), CType(vertA.x + markSize2 * 0.33, Double), CType(vertA.y - markSize, Double), "0", "ByLayer"), False)
+            waterLine.addEntity(New slineType(vertA.x - markSize2, vertA.y - markSize * 0.33, vertA.x + markSize2, vertA.y - markSize * 0.33, "0", "ByLayer"), False)
+            waterLine.addEntity(New slineType(vertA.x - markSize2 * 0.66, vertA.y - markSize * 0.66, vertA.x + markSize2 * 0.66, vertA.y - markSize * 0.66, "0", "ByLayer"), False)
+            waterLine.addEntity(New slineType(vertA.x - markSize2 * 0.33, vertA.y - markSize, vertA.x + markSize2 * 0.33, vertA.y - markSize, "0", "ByLayer"), False)
         End If
         blck.addSimpleBlock(waterLine)
 
-        Return retun
+        Return result
 
     End Function
 

@@ -331,16 +331,16 @@ Partial Friend Class encapSteelBeam
         Tw = parentDS.convDXtoBig(Me.thisBeam.tw)
         Tp = parentDS.convDXtoBig(Me.thisBeam.tP)
         ' Then gets the X and Z coordinates
-        Dim zer As VALRANO.calnotoCad.sVertexType
-        zer = New VALRANO.calnotoCad.sVertexType(startX, startZ, 0)
+        Dim centerPoint As VALRANO.calnotoCad.sVertexType
+        centerPoint = New VALRANO.calnotoCad.sVertexType(startX, startZ, 0)
 
         ' Then calculates the lines according to the rotation angle
         Dim axisA1, axisA2 As VALRANO.calnotoCad.sVertexType
         ' The main axis runs through (startX, startZ) along rotation for the full depth.
         ' secondAxis crosses it at axisA1, so offsets of Dsection from secondAxis reach the other
         ' end, and every shape stays centred on the given point.
-        axisA1 = zer.themA_deg(rotation, -Dsection / 2)
-        axisA2 = zer.themA_deg(rotation, Dsection / 2)
+        axisA1 = centerPoint.themA_deg(rotation, -Dsection / 2)
+        axisA2 = centerPoint.themA_deg(rotation, Dsection / 2)
 
         Dim midLineA1, midLineA2 As VALRANO.calnotoCad.sVertexType
         midLineA1 = axisA1.themA_deg(rotation - 90, BfSection / 2)
@@ -403,10 +403,10 @@ Partial Friend Class encapSteelBeam
                 Dim web1 As VALRANO.calnotoCad.sCircleType
                 Dim web2 As VALRANO.calnotoCad.sCircleType
 
-                ' Both circles are centred on zer, with outer radius Dsection / 2 and inner radius
+                ' Both circles are centred on centerPoint, with outer radius Dsection / 2 and inner radius
                 ' Dsection / 2 - Tp; rotation has no effect on this shape.
-                web1 = New VALRANO.calnotoCad.sCircleType(zer, Dsection / 2) With {.layer = layerName}
-                web2 = New VALRANO.calnotoCad.sCircleType(zer, Dsection / 2 - Tp) With {.layer = layerName}
+                web1 = New VALRANO.calnotoCad.sCircleType(centerPoint, Dsection / 2) With {.layer = layerName}
+                web2 = New VALRANO.calnotoCad.sCircleType(centerPoint, Dsection / 2 - Tp) With {.layer = layerName}
 
 
                 blck.addCircle(web1)

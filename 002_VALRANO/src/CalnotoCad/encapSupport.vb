@@ -951,12 +951,12 @@ Friend Class encapSupport
         ' 16.4.
         Dim LsectionLength As Double = netlength - LhydraulicUnit - Lconnect * 2 - leftAdds - rightAdds
 
-        Dim hydraulicSecton As New encapSteelBeam(hydraulic.MainStrutSection.BM)
+        Dim hydraulicSection As New encapSteelBeam(hydraulic.MainStrutSection.BM)
 
         Dim SPlate = hydraulic.StartStrutPlate
         Dim EPlate = hydraulic.EndStrutPlate
 
-        Dim StrutD As Double = parentDS.convDXtoBig(hydraulicSecton.thisBeam.D)
+        Dim StrutD As Double = parentDS.convDXtoBig(hydraulicSection.thisBeam.D)
         Dim SLstTop As Double = parentDS.convDXtoBig(SPlate.LstTop)
         Dim SLstBot As Double = parentDS.convDXtoBig(SPlate.LstBot)
         Dim SDpl As Double = parentDS.convDXtoBig(SPlate.Dpl)
@@ -1012,9 +1012,9 @@ Friend Class encapSupport
         ' A cut section gets a cut line at the support angle - 90 at its cut end. An uncut one
         ' gets 90° at both ends.
         If theCutDistanceFromTop > 0 Then
-            hydraulicSecton.renderWithCutsSimple(BlockA4, parentDS, X0, lastd2 + addTop, cutLen, LsectionLength - addBot, theCutDistanceFromTop, layername, 90, thisSupport.Angle - 90)
+            hydraulicSection.renderWithCutsSimple(BlockA4, parentDS, X0, lastd2 + addTop, cutLen, LsectionLength - addBot, theCutDistanceFromTop, layername, 90, thisSupport.Angle - 90)
         Else
-            hydraulicSecton.renderWithCutsSimple(BlockA4, parentDS, X0, lastd2 + addTop, cutLen, LsectionLength - addBot, theCutDistanceFromTop, layername, 90, 90)
+            hydraulicSection.renderWithCutsSimple(BlockA4, parentDS, X0, lastd2 + addTop, cutLen, LsectionLength - addBot, theCutDistanceFromTop, layername, 90, 90)
         End If
 
 
@@ -1161,9 +1161,9 @@ Friend Class encapSupport
 
         For fila = 0 To 1
             ' The two longitudinal stiffeners sit at X0 - d1/8 and X0 + d1/8.
-            Dim btainpos = X0 - d1 / 8 + fila * d1 / 4
-            blck.addRectangle(btainpos - Tstiff / 2, Y0, Tstiff, LstiffTot, layerName) 'RETTANGOLO LONGITUDINALE RINFORZI Tstiff
-            blck.addEntity(New slineType(btainpos - Tstiff / 2, Y0 + Lstiff1, btainpos + Tstiff / 2, Y0 + Lstiff1, "0", "ByLayer")).layer = layerName 'INSERISCE LINEA TRASVERSALE A SPECCHIO ALL'ASSE DEI RINFORZI ALLA LUNGHEZZA Lstiff1
+            Dim stiffenerX = X0 - d1 / 8 + fila * d1 / 4
+            blck.addRectangle(stiffenerX - Tstiff / 2, Y0, Tstiff, LstiffTot, layerName) 'RETTANGOLO LONGITUDINALE RINFORZI Tstiff
+            blck.addEntity(New slineType(stiffenerX - Tstiff / 2, Y0 + Lstiff1, stiffenerX + Tstiff / 2, Y0 + Lstiff1, "0", "ByLayer")).layer = layerName 'INSERISCE LINEA TRASVERSALE A SPECCHIO ALL'ASSE DEI RINFORZI ALLA LUNGHEZZA Lstiff1
 
         Next
 

@@ -291,7 +291,7 @@ Friend Class encapWall
                 ' zone to the beam drawing. Example: W 0.6 and D 0.4 give strips 0.1 wide.
                 If (flagUseSurfaceElevations And thisWall.LagType <> -1) Then
                     Dim sideWidth As Double = (Wdth - beamDepth) / 2
-                    Dim pmtritha3 As New sPolylineType
+                    Dim leftStrip As New sPolylineType
 
                     Dim A As New sVertexType(INSpnt.x, surfaceElevationLeft, 0)
                     Dim B As New sVertexType(INSpnt.x + sideWidth, surfaceElevationLeft, 0)
@@ -299,14 +299,14 @@ Friend Class encapWall
                     Dim C As New sVertexType(INSpnt.x, INSpnt.y - Lngth, 0)
                     Dim D As New sVertexType(INSpnt.x + sideWidth, INSpnt.y - Lngth, 0)
 
-                    pmtritha3.addVertex(B)
-                    pmtritha3.addVertex(A)
-                    pmtritha3.addVertex(C)
-                    pmtritha3.addVertex(D)
+                    leftStrip.addVertex(B)
+                    leftStrip.addVertex(A)
+                    leftStrip.addVertex(C)
+                    leftStrip.addVertex(D)
 
-                    blck.addPolyline(pmtritha3)
+                    blck.addPolyline(leftStrip)
 
-                    Dim Hatch_1 As New sHatchType(pmtritha3)
+                    Dim Hatch_1 As New sHatchType(leftStrip)
                     Hatch_1.isSolid = True
                     Hatch_1.drawBoundary = False
                     Hatch_1.fillColor = "254"
@@ -316,7 +316,7 @@ Friend Class encapWall
 
                     blck.addHatch(Hatch_1)
 
-                    Dim pmtritha4 As New sPolylineType
+                    Dim rightStrip As New sPolylineType
 
                     Dim A_1 As New sVertexType(INSpnt.x + Wdth, surfaceElevationRight, 0)
                     Dim B_1 As New sVertexType(INSpnt.x + Wdth - sideWidth, surfaceElevationRight, 0)
@@ -324,14 +324,14 @@ Friend Class encapWall
                     Dim C_1 As New sVertexType(INSpnt.x + Wdth, INSpnt.y - Lngth, 0)
                     Dim D_1 As New sVertexType(INSpnt.x + Wdth - sideWidth, INSpnt.y - Lngth, 0)
 
-                    pmtritha4.addVertex(B_1)
-                    pmtritha4.addVertex(A_1)
-                    pmtritha4.addVertex(C_1)
-                    pmtritha4.addVertex(D_1)
+                    rightStrip.addVertex(B_1)
+                    rightStrip.addVertex(A_1)
+                    rightStrip.addVertex(C_1)
+                    rightStrip.addVertex(D_1)
 
-                    blck.addPolyline(pmtritha4)
+                    blck.addPolyline(rightStrip)
 
-                    Dim Hatch_2 As New sHatchType(pmtritha4)
+                    Dim Hatch_2 As New sHatchType(rightStrip)
                     Hatch_2.isSolid = True
                     Hatch_2.drawBoundary = False
                     Hatch_2.fillColor = "254"
@@ -342,11 +342,11 @@ Friend Class encapWall
 
                 Else
                     ' Otherwise the full pile width and length is filled and given a boundary.
-                    Dim RectanglePointy As sHatchType = CType(blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName), sHatchType)
-                    RectanglePointy.isSolid = True
-                    RectanglePointy.drawBoundary = True
-                    RectanglePointy.fillColor = "254"
-                    RectanglePointy.textureScale = 0.7
+                    Dim pileFill As sHatchType = blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName)
+                    pileFill.isSolid = True
+                    pileFill.drawBoundary = True
+                    pileFill.fillColor = "254"
+                    pileFill.textureScale = 0.7
                 End If
 
 
@@ -545,7 +545,7 @@ Friend Class encapWall
                         ' separate boards.
                         If (thisWall.LagType = 2) Then
                             'steel
-                            Dim rct As sHatchType = CType(blck.addFilledRectangle(Lagging.x - Tlag / 2, Lagging.y, Tlag, -Distance1, layerName_Lagging), sHatchType)
+                            Dim rct As sHatchType = blck.addFilledRectangle(Lagging.x - Tlag / 2, Lagging.y, Tlag, -Distance1, layerName_Lagging)
                             rct.isSolid = True
                             rct.drawBoundary = True
                             rct.fillColor = "163"
@@ -573,13 +573,13 @@ Friend Class encapWall
             ' Sheet piles are outlined on the BEAMS layer whatever isActive says, and are not
             ' solid-filled.
             Case 1
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName_Beams), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName_Beams)
                 Hatch_1.isSolid = False
                 Hatch_1.drawBoundary = True
                 Hatch_1.fillColor = "254"
                 Hatch_1.textureScale = 0.7
             Case 2
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName), sHatchType) 'steel solid
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName) 'steel solid
                 Hatch_1.isSolid = True
                 Hatch_1.drawBoundary = True
                 Hatch_1.fillColor = "254"
@@ -607,7 +607,7 @@ Friend Class encapWall
                 End If
 
             Case 3
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName), sHatchType) 'tangent
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName) 'tangent
                 Hatch_1.isSolid = True
                 Hatch_1.drawBoundary = True
                 Hatch_1.fillColor = "254"
@@ -638,7 +638,7 @@ Friend Class encapWall
                     blck.addLine(l2)
                     blck.addLine(l_2)
 
-                    Dim rt As sHatchType = CType(blck.addFilledRectangle(INSpnt.x + Wdth, INSpnt.y, D0, -Lngth, layerName), sHatchType)
+                    Dim rt As sHatchType = blck.addFilledRectangle(INSpnt.x + Wdth, INSpnt.y, D0, -Lngth, layerName)
                     rt.isSolid = True
                     rt.drawBoundary = True
                     rt.fillColor = "254"
@@ -652,7 +652,7 @@ Friend Class encapWall
 
             Case 5
 
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName), sHatchType) 'tremied
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName) 'tremied
                 Hatch_1.isSolid = True
                 Hatch_1.drawBoundary = True
                 Hatch_1.fillColor = "254"
@@ -663,7 +663,7 @@ Friend Class encapWall
                 flangeThick = parentDS.convDXtoBig(encapBeam.thisBeam.tf)
 
             Case Else
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(INSpnt.x, INSpnt.y, Wdth, -Lngth, layerName)
                 Hatch_1.isSolid = True
                 Hatch_1.drawBoundary = True
                 Hatch_1.fillColor = "254"
@@ -804,7 +804,7 @@ Friend Class encapWall
                     Else
                         ' Timber lagging is an outline in colour 30; steel lagging is a solid fill
                         ' in colour 163.
-                        Dim rct As sHatchType = CType(blck.addFilledRectangle(Lagging.x - Tlag / 2.0, Lagging.y, Tlag, f1, layerName_Lagging), sHatchType)
+                        Dim rct As sHatchType = blck.addFilledRectangle(Lagging.x - Tlag / 2.0, Lagging.y, Tlag, f1, layerName_Lagging)
                         rct.drawBoundary = True
                         If (thisWall.LagType = 2) Then
                             'steel
@@ -868,7 +868,7 @@ Friend Class encapWall
                     Dim cnt As New sVertexType(insertPnt.x - wdth / 2.0, insertPnt.y, 0)
                     Dim hat_1 As sHatchType
 
-                    hat_1 = CType(blck.addFilledRectangle(cnt.x, cnt.y, thisWall.W, spacing, layerName_Walls), sHatchType)
+                    hat_1 = blck.addFilledRectangle(cnt.x, cnt.y, thisWall.W, spacing, layerName_Walls)
                     hat_1.fillColor = "254"
                     If (thisWall.WallTypeClassIndex = 23) Then
                         hat_1.drawBoundary = True
@@ -963,7 +963,7 @@ Friend Class encapWall
                 End If
 
             Case Else
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(insertPnt.x, insertPnt.y, thisWall.W, spacing, layerName_Walls), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(insertPnt.x, insertPnt.y, thisWall.W, spacing, layerName_Walls)
                 Hatch_1.isSolid = False
                 Hatch_1.drawBoundary = True
                 Hatch_1.fillColor = "7"
@@ -1882,7 +1882,7 @@ Friend Class encapWall
 
         Select Case thisConcrete.Type
             Case 0
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(startPnt.x, startPnt.y, Tc, -ThisWallLength, layerName), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(startPnt.x, startPnt.y, Tc, -ThisWallLength, layerName)
                 Hatch_1.drawBoundary = True
                 Hatch_1.closed = True
                 Hatch_1.fixedScale = True
@@ -1950,14 +1950,14 @@ Friend Class encapWall
             ' A T in elevation is a flange strip Tf wide on the left with a web strip Tc - Tf wide
             ' beside it. Type 2 mirrors this.
             Case 1
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(startPnt.x, startPnt.y, Tf, -ThisWallLength, layerName), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(startPnt.x, startPnt.y, Tf, -ThisWallLength, layerName)
                 Hatch_1.drawBoundary = True
                 Hatch_1.closed = True
                 Hatch_1.fixedScale = True
                 Hatch_1.fillColor = "254"
                 Hatch_1.textureScale = 0.7
 
-                Dim Hatch_2 As sHatchType = CType(blck.addFilledRectangle(startPnt.x + Tf, startPnt.y, Tc - Tf, -ThisWallLength, layerName), sHatchType)
+                Dim Hatch_2 As sHatchType = blck.addFilledRectangle(startPnt.x + Tf, startPnt.y, Tc - Tf, -ThisWallLength, layerName)
                 Hatch_2.drawBoundary = True
                 Hatch_2.closed = True
                 Hatch_2.fixedScale = True
@@ -1983,14 +1983,14 @@ Friend Class encapWall
                 Next
 
             Case 2
-                Dim Hatch_2 As sHatchType = CType(blck.addFilledRectangle(startPnt.x + Tc - Tf, startPnt.y, Tf, -ThisWallLength, layerName), sHatchType)
+                Dim Hatch_2 As sHatchType = blck.addFilledRectangle(startPnt.x + Tc - Tf, startPnt.y, Tf, -ThisWallLength, layerName)
                 Hatch_2.drawBoundary = True
                 Hatch_2.closed = True
                 Hatch_2.fixedScale = True
                 Hatch_2.fillColor = "254"
                 Hatch_2.textureScale = 0.7
 
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(startPnt.x, startPnt.y, Tc - Tf, -ThisWallLength, layerName), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(startPnt.x, startPnt.y, Tc - Tf, -ThisWallLength, layerName)
                 Hatch_1.drawBoundary = True
                 Hatch_1.closed = True
                 Hatch_1.fixedScale = True
@@ -2044,7 +2044,7 @@ Friend Class encapWall
                 Next
 
                 'grouped reinf
-                Dim Hatch_1 As sHatchType = CType(blck.addFilledRectangle(insertPnt.x - Tc / 2.0, insertPnt.y, Tc, S, layerName_Walls), sHatchType)
+                Dim Hatch_1 As sHatchType = blck.addFilledRectangle(insertPnt.x - Tc / 2.0, insertPnt.y, Tc, S, layerName_Walls)
                 Hatch_1.drawBoundary = True
                 Hatch_1.closed = True
                 Hatch_1.fixedScale = True
