@@ -13,19 +13,19 @@ Module MOD_3DCalculator
                                 ByRef DXrec As Double, ByRef DYrec As Double, ByRef P3 As MOD_3D_Project.Project3D_Deep) As Boolean
         DifferentRectExcSizeProposed = False
         Dim MyWallindex As Integer = DS.MyWallIndex(Windex)
-        Dim Mywslength As Double, WallSectionSultable As Boolean
+        Dim Mywslength As Double, WallSectionSuitable As Boolean
         Select Case P3.WallSections(MyWallindex).WallType
             Case E_WallType.Sheetpile
                 ' A sheet pile section contributes b * 2 of wall length, scaled by ConvDX.
                 Mywslength = P3.WallSections(MyWallindex).Sheet.b * 2 * P3.GeneralInfo.ConvDX
-                WallSectionSultable = True
+                WallSectionSuitable = True
             Case E_WallType.SteelTube
                 Mywslength = P3.WallSections(MyWallindex).S
-                WallSectionSultable = True
+                WallSectionSuitable = True
         End Select
 
         DXrec = DX : DYrec = DY
-        If WallSectionSultable Then
+        If WallSectionSuitable Then
             ' Example with width 0.8 and DX 10.3: 12 bays give 9.6, which is short, so DXrec
             ' becomes 13 * 0.8 = 10.4. Comparing at 2 decimals ignores differences under about
             ' 0.005.
@@ -428,7 +428,7 @@ Module MOD_3DCalculator
                 If W.Count > 0 Then
                     Dim w2 As New WaleSegment(False, 0, P3)
                     Dim ListOS(W.Count - 1) As String
-                    Dim LIST12(W.Count - 1) As String
+                    Dim ListOptimized(W.Count - 1) As String
                     Dim iOS(W.Count - 1) As Boolean
                     ' Section names are recorded before and after optimization for the report.
                     ' Multi-beam walers show as count, "x", then the section.
@@ -441,15 +441,15 @@ Module MOD_3DCalculator
                     w2.OptimizeWalers(W, WLS, P3.DesignSections(0).DEEP_RED, DS, P3)
                     For i = 0 To W.Count - 1
                         If W(i).WalerSectionType = WaleSectionType.Normal Then
-                            LIST12(i) = WLS(W(i).WL_Index).BM.Section
-                            If WLS(W(i).WL_Index).UseMultipleBeams Then LIST12(i) = WLS(W(i).WL_Index).nBeams & "x" & WLS(W(i).WL_Index).BM.Section
+                            ListOptimized(i) = WLS(W(i).WL_Index).BM.Section
+                            If WLS(W(i).WL_Index).UseMultipleBeams Then ListOptimized(i) = WLS(W(i).WL_Index).nBeams & "x" & WLS(W(i).WL_Index).BM.Section
                         End If
                     Next
                     Dim MyList(W.Count - 1) As String
                     Dim MyMsg As String
                     For i = 0 To W.Count - 1
                         If W(i).WalerSectionType = WaleSectionType.Normal Then
-                            MyList(i) = "Waler: " & W(i).Name & " original section: " & ListOS(i) & ", optimized section: " & LIST12(i)
+                            MyList(i) = "Waler: " & W(i).Name & " original section: " & ListOS(i) & ", optimized section: " & ListOptimized(i)
                             MyMsg = MyMsg & MyList(i) + vbNewLine
                         Else
                             MyList(i) = "Waler: " & W(i).Name & " is hydraulic waler, cannot be optimized"
@@ -461,18 +461,18 @@ Module MOD_3DCalculator
             If S3 Is Nothing = False Then
                 If S3.Count > 0 Then
                     Dim ListOS(S3.Count - 1) As String
-                    Dim LIST12(S3.Count - 1) As String
+                    Dim ListOptimized(S3.Count - 1) As String
                     For i = 0 To S3.Count - 1
                         ListOS(i) = ST3(S3(i).SP_Index).BM.Section
                     Next
                     Strut3DD.OptimizeAllStruts(S3, ST3, P3.DesignSections(0).DEEP_RED, DS, P3)
                     For i = 0 To S3.Count - 1
-                        LIST12(i) = ST3(S3(i).SP_Index).BM.Section
+                        ListOptimized(i) = ST3(S3(i).SP_Index).BM.Section
                     Next
                     Dim MyList(S3.Count - 1) As String
                     Dim MyMsg As String
                     For i = 0 To S3.Count - 1
-                        MyList(i) = "Strut: " & S3(i).Name & " original section: " & ListOS(i) & ", optimized section: " & LIST12(i)
+                        MyList(i) = "Strut: " & S3(i).Name & " original section: " & ListOS(i) & ", optimized section: " & ListOptimized(i)
                         MyMsg = MyMsg & MyList(i) + vbNewLine
                     Next
                     MsgBox(MyMsg,, MyProgName + ":  Strut Optimization")
@@ -787,9 +787,9 @@ Module MOD_3DCalculator
         ''' </summary>
         Private Sub RemoveWaleLoadAxialPathPTfromList(ByRef iWL As Integer, ByRef PT As List(Of Calculator3D.WaleLoadAxialPathPT))
             If PT.Count = 0 Then Exit Sub
-            For ZXC = PT.Count - 1 To 0 Step -1
-                If PT(ZXC).iW = iWL Then
-                    PT.RemoveAt(ZXC)
+            For i = PT.Count - 1 To 0 Step -1
+                If PT(i).iW = iWL Then
+                    PT.RemoveAt(i)
                     If PT.Count = 0 Then Exit Sub
                 End If
             Next

@@ -43,7 +43,7 @@ Partial Module MOD_3D_Wizard
             Dim SP1 As String
             Dim IY1 As Integer
             Dim IY2 As Integer
-            Dim iNgphB As Integer
+            Dim iSlab As Integer
             Dim j As Integer
             Dim F As Boolean
 
@@ -226,7 +226,7 @@ Partial Module MOD_3D_Wizard
 
             Dim iA As Integer = -1
             Dim iW As Integer = -1
-            iNgphB = -1
+            iSlab = -1
             Try
                 IY1 = P3.Anchors3D.Count - 1
             Catch ex As Exception
@@ -234,7 +234,7 @@ Partial Module MOD_3D_Wizard
             End Try
 
             IY2 = P3.Struts3D.Count - 1
-            iNgphB = P3.Slabs3D.Count - 1
+            iSlab = P3.Slabs3D.Count - 1
 
             Try
                 W2 = WLS.Count - 1
@@ -446,7 +446,7 @@ Partial Module MOD_3D_Wizard
                                         P3.Anchors3D(k).ConnectedAtEndType = 0
                                         ' The anchor sits half a spacing from the wale start.
                                         ' Example: S = 3 gives 1.5. Rakers instead use S * a.
-                                        P3.Anchors3D(k).Xoff1 = CDbl(CDbl(DS.Supports(ID(i)).S) / CDbl(2))
+                                        P3.Anchors3D(k).Xoff1 = DS.Supports(ID(i)).S / 2
                                         P3.Anchors3D(k).WS_Index1 = iW
                                         P3.Anchors3D(k).WS_Index2 = iW
                                         P3.Anchors3D(k).AutoGEN = True
@@ -513,11 +513,11 @@ Partial Module MOD_3D_Wizard
 
                             ElseIf DS.Supports(ID(i)).Type = 3 Then
 
-                                ' iNgphB started at the last slab index and moves in step with
+                                ' iSlab started at the last slab index and moves in step with
                                 ' Add, so k addresses the slab just added.
-                                iNgphB += 1
+                                iSlab += 1
                                 P3.Slabs3D.Add(New MOD_Slabs3D.Slab3D(True, P3))
-                                k = iNgphB
+                                k = iSlab
                                 P3.Slabs3D(k).Name = "Slab: " & ID(i) & "@ EL" & Math.Round(DS.Supports(ID(i)).Z, 2)
                                 MOD_3D_Project.Project3D.SetNextSlab3DTag(P3.Slabs3D(k),
                                     MOD_3D_Project.Project3D.CounterNextSlab3D)

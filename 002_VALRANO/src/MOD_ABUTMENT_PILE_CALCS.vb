@@ -589,7 +589,7 @@ Module MOD_ABUTMENT_PILE_CALCS
             Dim ForceAt As Double
             Dim PilelocalX As Double
 
-            Dim TheICT As Double
+            Dim centroidY As Double
             Dim WallBase As Double = WallX - F.Xs + F.ReturnWallBase(0) / 2
 
             With F
@@ -607,20 +607,20 @@ Module MOD_ABUTMENT_PILE_CALCS
                     SUMasd += ForceAt * Math.Sin(RAD(.Piles(iP).Pile.Angle))
                 Next
                 PilelocalX = AbutmentFindPileLocalCentroidXX(F, MyN, ReportedSettlY) + WallX
-                TheICT = AbutmentFindPileLocalCentroidYY(F, MyN, ReportedSettlY)
+                centroidY = AbutmentFindPileLocalCentroidYY(F, MyN, ReportedSettlY)
 
                 ' These are the second moments of the weights about the weighted centroid, in X
                 ' and in Y. A row of piles (or one pile) has none about the line it lies on and
                 ' takes no moment about that line below.
                 For iP2 = 0 To F.Piles.Count - 1
                     SUMzC += Math.Abs(F.Piles(iP2).localX + WallX - PilelocalX) ^ 2 * Math.Abs(AxialLoadPiles(iP2) * Math.Sin(RAD(.Piles(iP2).Pile.Angle)))
-                    SUMzC2 += Math.Abs(F.Piles(iP2).localY - TheICT) ^ 2 * Math.Abs(AxialLoadPiles(iP2) * Math.Sin(RAD(.Piles(iP2).Pile.Angle)))
+                    SUMzC2 += Math.Abs(F.Piles(iP2).localY - centroidY) ^ 2 * Math.Abs(AxialLoadPiles(iP2) * Math.Sin(RAD(.Piles(iP2).Pile.Angle)))
                 Next
             End With
 
             ' The Y moment is the axial load times the Y centroid, so a group centred on localY =
             ' 0 gets no Y term.
-            Dim VmyIC As Double = Pnet * TheICT
+            Dim VmyIC As Double = Pnet * centroidY
             ' This is the moment about the pile centroid: the net base moment plus the axial load
             ' times the offset between the pile centroid and the wall base centreline.
             Dim MmyIC As Double = Pnet * (PilelocalX - WallBase) + MxxNETbase
@@ -633,7 +633,7 @@ Module MOD_ABUTMENT_PILE_CALCS
             For i = 0 To F.Piles.Count - 1
                 Dim V As Double = Pnet * AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle)) / SUMasd
                 If SUMzC > 0 Then V += MmyIC * (F.Piles(i).localX + WallX - PilelocalX) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle))) / SUMzC
-                If SUMzC2 > 0 Then V += VmyIC * (F.Piles(i).localY - TheICT) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle)) / SUMzC2)
+                If SUMzC2 > 0 Then V += VmyIC * (F.Piles(i).localY - centroidY) * Math.Abs(AxialLoadPiles(i) * Math.Sin(RAD(F.Piles(i).Pile.Angle)) / SUMzC2)
 
                 V /= Math.Abs(Math.Sin(RAD(F.Piles(i).Pile.Angle)))
 
@@ -824,7 +824,7 @@ Module MOD_ABUTMENT_PILE_CALCS
                             For i = 0 To PileList.Count - 1
                                 iPile = PileList(i)
                                 PileCTR = F.Piles(iPile).Pile.GetLength
-                                Dim WhatDis As Double = 0
+                                Dim stripLoadIncrement As Double = 0
                                 Dim aBovPilCTR As Integer = 0
 
                                 Dim PtotEmbank As Double = 0 'best estimate of the pressure on the stress point
@@ -853,9 +853,9 @@ Module MOD_ABUTMENT_PILE_CALCS
                                             ' the factor 2 is summed into the start intensity Qxs.
                                             ' The block below does the same at the load end into
                                             ' Qxf.
-                                            WhatDis = SH_StripLoad_ForceTreatAsSurfaceLoad(item, MyN, Ptot1, Vertical_Spacing, DS, PileCTR, EL_Above) *
+                                            stripLoadIncrement = SH_StripLoad_ForceTreatAsSurfaceLoad(item, MyN, Ptot1, Vertical_Spacing, DS, PileCTR, EL_Above) *
                                                 HRES(iPile).StressPoints(MyN).D_Shaft(aBovPilCTR) * DS.ProjectInfo.ConvDX * InfluenceFactor1
-                                            LTRAP(iPile).myLoads(u).Qxs(MyN) += WhatDis
+                                            LTRAP(iPile).myLoads(u).Qxs(MyN) += stripLoadIncrement
 
                                         Next
                                     End If
@@ -870,9 +870,9 @@ Module MOD_ABUTMENT_PILE_CALCS
                                         Ptot1.Y = HRES(iPile).StressPoints(MyN).Z(aBelowPilCTR)
 
                                         For Each item As Surcharge In SurchargeList
-                                            WhatDis = SH_StripLoad_ForceTreatAsSurfaceLoad(item, MyN, Ptot1, Vertical_Spacing, DS, PileCTR, EL_Above) *
+                                            stripLoadIncrement = SH_StripLoad_ForceTreatAsSurfaceLoad(item, MyN, Ptot1, Vertical_Spacing, DS, PileCTR, EL_Above) *
                                                 HRES(iPile).StressPoints(MyN).D_Shaft(aBelowPilCTR) * DS.ProjectInfo.ConvDX * InfluenceFactor1
-                                            LTRAP(iPile).myLoads(u).Qxf(MyN) += WhatDis
+                                            LTRAP(iPile).myLoads(u).Qxf(MyN) += stripLoadIncrement
 
                                         Next
                                     End If
@@ -991,7 +991,7 @@ Module MOD_ABUTMENT_PILE_CALCS
             Dim EL2 As Double
             Dim P1 As Double
             Dim P2 As Double
-            Dim asdf As Integer
+            Dim waterLineIndex As Integer
             Dim topValue, BotVal As Double
             Dim iSTa As Integer
             Dim iLast As Integer
@@ -1027,15 +1027,15 @@ Module MOD_ABUTMENT_PILE_CALCS
                         ' On the left, a segment counts when either end is above the top. On the
                         ' right, both ends must be at or above it.
                         If EL1 > topValue Or EL2 > topValue Then
-                            BotVal = Water_EL(MyN, DXwaterDOWN, DS, asdf)
+                            BotVal = Water_EL(MyN, DXwaterDOWN, DS, waterLineIndex)
                             P1 = Water_UatXYZ(0, DS, DXwaterDOWN, BotVal, topValue, DS.ProjectInfo)
 
-                            BotVal = Water_EL(MyN, DXWaterUp, DS, asdf)
+                            BotVal = Water_EL(MyN, DXWaterUp, DS, waterLineIndex)
                             P2 = Water_UatXYZ(0, DS, DXWaterUp, BotVal, topValue, DS.ProjectInfo)
 
                             ' Each end takes the SVE value at topValue, with the water pressure
                             ' found at that X.
-                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, Water_EL(MyN, DXwaterDOWN, DS, asdf), P1,
+                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, Water_EL(MyN, DXwaterDOWN, DS, waterLineIndex), P1,
                              ST, MyB, MyW, True, DS.ProjectInfo.UnitSystem, MySoils, DS, False, DS.UseCustomLineMode, SoilCodes(0), False, P3) - SUTwall
                             SUT2 = SVE(P3.Slabs, MyN, DXWaterUp, topValue, BotVal, P2,
                              ST, MyB, MyW, True, DS.ProjectInfo.UnitSystem, MySoils, DS, False, DS.UseCustomLineMode, SoilCodes(0), False, P3) - SUTwall
@@ -1064,12 +1064,12 @@ ENSE1:
                         If DXwaterDOWN < rtWallx Then DXwaterDOWN = rtWallx
                         If EL1 = EL2 And EL1 = topValue Then GoTo ENSE2
                         If EL1 >= topValue And EL2 >= topValue Then
-                            BotVal = Water_EL(MyN, DXwaterDOWN, DS, asdf)
+                            BotVal = Water_EL(MyN, DXwaterDOWN, DS, waterLineIndex)
                             P1 = Water_UatXYZ(0, DS, DXwaterDOWN, BotVal, topValue, DS.ProjectInfo)
-                            BotVal = Water_EL(MyN, DXWaterUp, DS, asdf)
+                            BotVal = Water_EL(MyN, DXWaterUp, DS, waterLineIndex)
                             P2 = Water_UatXYZ(0, DS, DXWaterUp, BotVal, topValue, DS.ProjectInfo)
 
-                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, Water_EL(MyN, DXwaterDOWN, DS, asdf), P1,
+                            SUT1 = SVE(P3.Slabs, MyN, DXwaterDOWN, topValue, Water_EL(MyN, DXwaterDOWN, DS, waterLineIndex), P1,
                              ST, MyB, MyW, True, DS.ProjectInfo.UnitSystem, MySoils, DS, False, DS.UseCustomLineMode, SoilCodes(0), False, P3)
 
                             SUT2 = SVE(P3.Slabs, MyN, DXWaterUp, topValue, BotVal, P2,

@@ -915,7 +915,6 @@ skip:
         End Sub
         Public Sub ReadXML(ByRef wn As XmlNodeList)
             Dim InnerLoop As Boolean
-            Dim IonnerLoop As Boolean
             Dim ConnectToAnchor3D As Boolean
             Dim FromWaleStartAngle As Boolean
             Dim FromWaleEndAngle As Boolean

@@ -613,12 +613,12 @@ Module MOD_BuildingDamageCalculator
                 ' structures and ncor = 2, ProcItems = 31, giving ranges 0..31 and 32..59. The
                 ' loop then exits when iEX1 reaches 60.
                 Dim ProcItems As Integer = B.Count / ncor + 1
-                Dim mytreads As New List(Of Threading.Thread)
+                Dim myThreads As New List(Of Threading.Thread)
                 iEX1 = 0
                 For i = 0 To ncor
 
                     ' The loop runs to ncor inclusive but stops once every index has been handed
-                    ' out. mytreads(i) stays in step with i because the exit happens before a
+                    ' out. myThreads(i) stays in step with i because the exit happens before a
                     ' thread is added.
                     If iEX1 >= B.Count Then Exit For
 
@@ -631,9 +631,9 @@ Module MOD_BuildingDamageCalculator
 
                     Dim tFrom As Integer = iEX1
                     Dim tTo As Integer = iEX2
-                    mytreads.Add(New Threading.Thread(Sub() CalculateExtrStructure(Project3D.ExtrudedStructures, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D, ndtmSETTL, tFrom, tTo)))
-                    mytreads(i).Priority = System.Threading.ThreadPriority.Highest
-                    mytreads(i).Start()
+                    myThreads.Add(New Threading.Thread(Sub() CalculateExtrStructure(Project3D.ExtrudedStructures, Project3D.DesignSections, GlobalSettlements3D, Project3D.WallPerimeters, Project3D, ndtmSETTL, tFrom, tTo)))
+                    myThreads(i).Priority = System.Threading.ThreadPriority.Highest
+                    myThreads(i).Start()
                     ' Each worker thread gets its own copy of iEX1 and iEX2 before it is created,
                     ' so the next pass of this loop can overwrite both.
                     wait(0.1)
@@ -648,8 +648,8 @@ Module MOD_BuildingDamageCalculator
                 Loop
                 ' Threads still running after the wait, for example after the idle timeout, are
                 ' aborted. Their unfinished structures are handled just below.
-                For i = 0 To mytreads.Count - 1
-                    mytreads(i).Abort()
+                For i = 0 To myThreads.Count - 1
+                    myThreads(i).Abort()
                 Next
                 ' Any structure index missing from Calculated is computed here on the calling
                 ' thread. This way every structure ends with results whether or not the threads

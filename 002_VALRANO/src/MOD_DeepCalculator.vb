@@ -65,10 +65,10 @@ Partial Module MOD_DeepCalculator
             ' keeps its previous iExc.
             If DS.UseFE Then
                 Dim NocWalls = DS.GetNumberOfWalls
-                For iii = 0 To NocWalls
+                For iFeWall = 0 To NocWalls
                     For k = 0 To DS.GetNumberOfStages
                         Try
-                            DS.Staging(iii).Wres.iExc(k) = Find_iExc(DS.Staging(iii).Wres, DS.Staging(iii).S(k))  ' locate min d
+                            DS.Staging(iFeWall).Wres.iExc(k) = Find_iExc(DS.Staging(iFeWall).Wres, DS.Staging(iFeWall).S(k))  ' locate min d
                         Catch ex As Exception
                         End Try
                     Next

@@ -146,7 +146,7 @@ Module MOD_DetectItems
         Dim d As Double
         Dim ds2 As Double = 12.0#
         Dim i As Integer
-        Dim C1, y1, Y2, f, X1, pappo, Y3 As Double, Block As Integer
+        Dim C1, y1, Y2, f, X1, swapX, Y3 As Double, Block As Integer
         Dim DX As Double
 
         Block = -1
@@ -236,11 +236,11 @@ Module MOD_DetectItems
             ' Swaps the ends so C1 is the smaller X. The interpolation below needs this and only
             ' tests Xcur between C1 and X1. Each end's Z moves with its X.
             If X1 < C1 Then
-                pappo = C1
+                swapX = C1
                 Y3 = y1
                 C1 = X1
                 y1 = Y2
-                X1 = pappo
+                X1 = swapX
                 Y2 = Y3
             End If
 

@@ -54,7 +54,7 @@ Module MOD_DrawUtilityLines
             myPnoActive.DashStyle = Drawing.Drawing2D.DashStyle.Dash
             ' Threshold is 3, or 0.5 when UnitSystem is 1.
             Dim scaleMax As Double = 3
-            If Project3D.GeneralInfo.UnitSystem = 1 Then
+            If Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then
                 scaleMax = scaleMax / 6
             End If
             Dim xend As Integer = xo + MyG.ScaleX * (MyG.Xmax - MyG.Xmin)
@@ -81,13 +81,13 @@ Module MOD_DrawUtilityLines
                 Dim ys1 As Integer = yo + (MyG.Ymax - p1.N1.y) * MyG.ScaleY
                 Dim xs2 As Integer = xo + (p2.N1.x - MyG.Xmin) * MyG.ScaleX
                 Dim ys2 As Integer = yo + (MyG.Ymax - p2.N1.y) * MyG.ScaleY
-                Dim go3 As Boolean = True
+                Dim drawSegment As Boolean = True
                 ' Skip the segment only when both ends lie beyond the same edge of the area from 0
                 ' to xend; a segment crossing the view is still drawn.
-                If xs1 < 0 And xs2 < 0 Then go3 = False Else If xs1 > xend And xs2 > xend Then go3 = False
+                If xs1 < 0 And xs2 < 0 Then drawSegment = False Else If xs1 > xend And xs2 > xend Then drawSegment = False
                 ' Same test vertically, against 0 and yend.
-                If ys2 < 0 And ys1 < 0 Then go3 = False Else If ys1 > yend And ys2 > yend Then go3 = False
-                If go3 Then
+                If ys2 < 0 And ys1 < 0 Then drawSegment = False Else If ys1 > yend And ys2 > yend Then drawSegment = False
+                If drawSegment Then
                     ' Sections are paired by index, so p2 must have at least as many sections as
                     ' p1.
                     For ns = 0 To p1.Sections.Count - 1
@@ -160,7 +160,7 @@ Module MOD_DrawUtilityLines
             Dim myP4(3) As Point
             Dim scaleMax As Double = 3
             Dim myd As Double
-            If Project3D.GeneralInfo.UnitSystem = 1 Then
+            If Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then
                 scaleMax = scaleMax / 6
             End If
             Dim n0 As New sNodeCl With {.x = L(0).Items(0).N1.x, .y = (L(0).Items(0).N1.y)}

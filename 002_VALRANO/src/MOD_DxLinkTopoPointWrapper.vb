@@ -20,8 +20,7 @@ Public Class MOD_DxLinkTopoPointWrapper
     ''' Returns whatever the library deserialises from the string, unchanged.
     ''' </summary>
     Public Shared Function ImportFromXml(ByVal xmlString As String) As TopoPointCollection
-        Dim topoPoints = DeepExLink.Utilities.XML.ImportFromXMLString(Of TopoPointCollection)(xmlString)
-        Return topoPoints
+        Return DeepExLink.Utilities.XML.ImportFromXMLString(Of TopoPointCollection)(xmlString)
     End Function
 
 End Class

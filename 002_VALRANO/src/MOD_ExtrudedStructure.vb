@@ -249,7 +249,7 @@ Module MOD_ExtrudedStructure
             ' With UnitSystem 1, elevations are divided by 0.3048, which turns metres into
             ' feet. Example: 30.48 becomes 100. The conversion also applies to the vertices read
             ' before a failed line.
-            If MyI.UnitSystem = 1 Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 For ik = 0 To R.Count - 1
                     SetNodeZ(R(ik), R(ik).Z / 0.3048)
                 Next
@@ -606,11 +606,11 @@ Module MOD_ExtrudedStructure
             Dim nodeList As New List(Of NODE)
             For Each vertex In mesh.vertexGeoCoordList
                 Dim nd As New NODE
-                nd.X = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).x
-                nd.Y = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).y
-                nd.Z = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).z
-                nd.Name = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).Name
-                nd.Index = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).id
+                nd.X = vertex.x
+                nd.Y = vertex.y
+                nd.Z = vertex.z
+                nd.Name = vertex.Name
+                nd.Index = vertex.id
                 nodeList.Add(nd)
             Next
             Return nodeList
@@ -619,11 +619,11 @@ Module MOD_ExtrudedStructure
             Dim nodeList As New List(Of NODE)
             For Each vertex In mesh.vertexList
                 Dim nd As New NODE
-                nd.X = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).x
-                nd.Y = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).y
-                nd.Z = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).z
-                nd.Name = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).Name
-                nd.Index = CType(vertex, CalnotoCadMark2.Dtm.sDtmVertexL).id
+                nd.X = vertex.x
+                nd.Y = vertex.y
+                nd.Z = vertex.z
+                nd.Name = vertex.Name
+                nd.Index = vertex.id
                 nodeList.Add(nd)
             Next
             Return nodeList
@@ -639,9 +639,9 @@ Module MOD_ExtrudedStructure
                 N.Y = triangle.Normal.y
                 N.Z = triangle.Normal.z
                 Dim tri As New MeshTriangle With {
-                    .N1 = CType(triangle, CalnotoCadMark2.Dtm.sBuildingMeshTriangleL).v0,
-                    .N2 = CType(triangle, CalnotoCadMark2.Dtm.sBuildingMeshTriangleL).v1,
-                    .N3 = CType(triangle, CalnotoCadMark2.Dtm.sBuildingMeshTriangleL).v2,
+                    .N1 = triangle.v0,
+                    .N2 = triangle.v1,
+                    .N3 = triangle.v2,
                     .h1 = triangle.H1,
                     .h2 = triangle.H2,
                     .h3 = triangle.H3,
@@ -680,7 +680,7 @@ Module MOD_ExtrudedStructure
             Dim X1 As Integer, X2 As Integer, Y1 As Integer, Y2 As Integer
             Dim tMin As Double = 4.0
             Dim wP As Integer = 4
-            If P3.GeneralInfo.UnitSystem = 1 Then tMin = 12
+            If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then tMin = 12
             Dim wW As Double = MyG.ScaleX * tMin
             If wW > 25 Then
                 For Each w As MOD_ExtrudedStructure.ExtrudedWall In Me.Walls
@@ -1430,7 +1430,7 @@ JPOINT:
                 End If
             End If
             Dim IncludeText As Boolean = True
-            If MyI.UnitSystem = 1 Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 If MyG.ScaleX < 2 Then IncludeText = False
             Else
                 If MyG.ScaleX < 6 Then IncludeText = False
@@ -1440,7 +1440,7 @@ JPOINT:
             Dim eP As MOD_Draw2DPlan.NODE
             If IncludeStructure Then
                 Dim IncludeSurchText As Boolean = True
-                If MyI.UnitSystem = 1 Then
+                If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                     If MyG.ScaleX < 3 Then IncludeSurchText = False
                 Else
                     If MyG.ScaleX < 9 Then IncludeSurchText = False
@@ -1974,7 +1974,7 @@ JPOINT:
             If BL.Count = 0 Then Exit Sub
             If P3.BuildingDamageCostAnalysis.AnalysisMode = 0 Then Exit Sub
             Dim HF As Double = 6.0
-            If P3.GeneralInfo.UnitSystem = 1 Then HF = 10.0
+            If P3.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US Then HF = 10.0
             Dim P As MOD_BuildingDamageCostProfile.BuildingDamageCostProfile
             P = MOD_BuildingDamageCostProfile.BuildingDamageCostProfile.GetByTag(P3.BuildingDamageCostAnalysis.ProfileTag, P3.BuildingDamageCostProfiles)
             If P Is Nothing Then Exit Sub

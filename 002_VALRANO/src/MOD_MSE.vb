@@ -667,7 +667,7 @@ Module MOD_MSE
             Dim BW As Double
             ' BW is the thickness of a row and matches the Height that BlockBox.SetDefault gives
             ' for the same unit system. The Gabion template is not read in this layout.
-            If MyI.UnitSystem = 1 Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 BW = 3
             Else
                 BW = 0.8

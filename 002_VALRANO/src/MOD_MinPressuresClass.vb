@@ -144,7 +144,7 @@ Module MOD_MinPressuresClass
                     ma = 0.035
                     ' The 0.035 is used unchanged only when UnitSystem is 1. Otherwise it is
                     ' converted from UnitConvert(0).
-                    If DS.ProjectInfo.UnitSystem <> 1 Then
+                    If DS.ProjectInfo.UnitSystem <> eUNIT_SYSTEM.US Then
                         Dim u As ModMain.UnitConversion = MOD_UnitConversions.DetermineUnitConvertor(MOD_UnitConversions.UnitConvert(0), MOD_UnitConversions.UnitConvert(DS.ProjectInfo.UnitSystem - 1))
                         ma *= u.S / u.L
                     End If

@@ -1864,7 +1864,7 @@ Extra_Spring_1:
             ' Unit system 1 scales bonds by 0.144. Otherwise ConvC is used, times 10000 for unit
             ' system 5.
             Dim Bond_CONV As Double = 1.0
-            If DS.ProjectInfo.UnitSystem = 1 Then
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.US Then
                 Bond_CONV = 0.144
             Else
                 Bond_CONV = DS.ProjectInfo.ConvC
@@ -2230,7 +2230,7 @@ Sections:
             Dim Dtip As Double           'depth below EXC to calc Nq and Nc
             WallArea1 = WallEffective_BearingArea(MyW, DS.ProjectInfo, ISPLUG, ConContinuous, Dtip)
             Dim WTip As Double = Dtip
-            Dim UW As Double, Ufous As Double, UfOUT As Double    'Hydrostatic pore pressure
+            Dim UW As Double    'Hydrostatic pore pressure
             Dim i, SType As Integer, EXC_DIP As Double, TC50, TC5, WT, f0, gR0, WC As Double
             Dim TotalFS As Double, K1, K2, D1tot, TC0 As Double, hnode As Double, hq As Double, hc As Double
             Dim dL, RL As Double

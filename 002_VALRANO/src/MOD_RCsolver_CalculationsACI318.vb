@@ -179,7 +179,7 @@ Partial Public Class RCsolver
         Dim fy_k As Double = Fy
         ' fy_k is in base units. 0.108/fy_k equals 0.0018·60/fy, so fy 75 gives a ratio of
         ' 0.00144, while fy at or below 55 uses 0.002.
-        If MyI.UnitSystem <> 1 Then fy_k = Fy * UnitConvert(MyI.UnitSystem - 1).fc / UnitConvert(0).fc
+        If MyI.UnitSystem <> eUNIT_SYSTEM.US Then fy_k = Fy * UnitConvert(MyI.UnitSystem - 1).fc / UnitConvert(0).fc
         If fy_k > 55 Then
             as_k = 0.108 / fy_k
             ACI_Slab_ShrinkageReinforcement = as_k * b * h
@@ -199,7 +199,7 @@ Partial Public Class RCsolver
         Dim Sp2 As Double = S.h * 2
         ' The 18 in limit is converted from base units into project units. S.h is already in
         ' project units.
-        If MyI.UnitSystem <> 1 Then Sp = Sp * UnitConvert(0).Dx / UnitConvert(MyI.UnitSystem - 1).Dx
+        If MyI.UnitSystem <> eUNIT_SYSTEM.US Then Sp = Sp * UnitConvert(0).Dx / UnitConvert(MyI.UnitSystem - 1).Dx
 
         ' Example: h = 6 in gives 2h = 12, which governs over 18.
         ACI_Slab_MaxReinforcementSpacing = Math.Min(Sp, Sp2)
@@ -210,7 +210,7 @@ Partial Public Class RCsolver
 #Region "ACIRectangularBeam"
     Public Function ACI_ReturnFCinPSI(ByRef fc As Double, ByRef MyI As ProjectInformation) As Double
         ACI_ReturnFCinPSI = fc
-        If MyI.UnitSystem <> 1 Then
+        If MyI.UnitSystem <> eUNIT_SYSTEM.US Then
             ACI_ReturnFCinPSI = ACI_ReturnFCinPSI * UnitConvert(MyI.UnitSystem - 1).fc / UnitConvert(0).fc
         End If
         ' After conversion to the base stress units, the ×1000 gives psi for the β1 formula.

@@ -250,8 +250,7 @@ Module MOD_SheetPileCorrosion
             BM.tw -= DT
         End Sub
         Public Function SheetPile_AdjustedSxx(ByRef tFNew As Double, ByRef s As SheetPile) As Double
-            Dim Raot As Double = tFNew / s.Tf
-            Return s.Sxx * Raot
+            Return s.Sxx * (tFNew / s.Tf)
         End Function
 
         Public Function SheetPile_Tnew(ByRef EL As Double, ByRef ST As Stage, ByRef MyN As Integer, ByRef S As SheetPile, ByRef TlossCalculated As Double, ByRef WallX As Double) As Double
@@ -283,9 +282,7 @@ Module MOD_SheetPileCorrosion
             SetELWelevations(SIDE, MyN, ST, ELhw, ELlw, ELsplash, EbotSplash, WallX)
             tLossR = TLossOneSide(EL, ST.SurfaceR(0).Y, ELhw, ELlw, ELsplash, EbotSplash)
 
-            Dim ReturnTloss As Double = tLossL + tLossR
-
-            Return ReturnTloss
+            Return tLossL + tLossR
         End Function
         Public Sub SetELWelevations(ByRef SIDE As Integer, ByRef MyN As Integer,
                                                 ByRef ST As Stage,

@@ -1852,7 +1852,7 @@ L1:
 
                         ' Catalogue values are in unit system 1 and are converted only when the
                         ' project uses another system.
-                        If MyI.UnitSystem <> 1 Then
+                        If MyI.UnitSystem <> eUNIT_SYSTEM.US Then
 
                             Dim U As UnitConversion
                             U = DetermineUnitConvertor(UnitConvert(0), UnitConvert(MyI.UnitSystem - 1))
@@ -2009,7 +2009,7 @@ L1:
                         ST.Alpha = LNT(51)
 
 
-                        If MyI.UnitSystem <> 1 Then
+                        If MyI.UnitSystem <> eUNIT_SYSTEM.US Then
 
                             Dim U As UnitConversion
                             U = DetermineUnitConvertor(UnitConvert(0), UnitConvert(MyI.UnitSystem - 1))
@@ -2154,7 +2154,7 @@ L1:
                         SB.J = Math.Sqrt(SB.Iyy ^ 2 + SB.Ixx ^ 2)
                         SB.rT = Math.Sqrt(SB.J / SB.A)
                         CS.Alpha = 89
-                        If MyI.UnitSystem <> 1 Then
+                        If MyI.UnitSystem <> eUNIT_SYSTEM.US Then
 
                             Dim U As UnitConversion
                             U = DetermineUnitConvertor(UnitConvert(0), UnitConvert(MyI.UnitSystem - 1))

@@ -25,7 +25,7 @@ Partial Module MOD_SoilCodes
         ' Rounds each value to three decimals using banker's rounding. Trailing zeros are dropped
         ' and the current culture's decimal separator is used, e.g. max 1.25 and min 0.9 give
         ' "1.25/0.9".
-        S = CDbl(Math.Round(F.ValMax, 3)) & "/" & CDbl(Math.Round(F.ValMin, 3))
+        S = Math.Round(F.ValMax, 3) & "/" & Math.Round(F.ValMin, 3)
         Return S
     End Function
 

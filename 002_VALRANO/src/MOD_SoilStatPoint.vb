@@ -243,8 +243,8 @@ Module MOD_SoilStatPoint
         ''' </summary>
         Public Shared Function ReturnUnits(ByRef InputType As Integer, ByRef MyI As ProjectInformation) As String
             Select Case InputType
-                Case SoilStatPoint.Input_SPT : Return If(MyI.UnitSystem = 1, "bpf", "b/30cm")
-                Case SoilStatPoint.Input_SPT_Corrected : Return If(MyI.UnitSystem = 1, "bpf", "b/30cm")
+                Case SoilStatPoint.Input_SPT : Return If(MyI.UnitSystem = eUNIT_SYSTEM.US, "bpf", "b/30cm")
+                Case SoilStatPoint.Input_SPT_Corrected : Return If(MyI.UnitSystem = eUNIT_SYSTEM.US, "bpf", "b/30cm")
                 Case SoilStatPoint.Input_CPT : Return " "
                 Case SoilStatPoint.Input_DR : Return "%"
                 Case SoilStatPoint.Input_FRICTION : Return "deg"
@@ -254,8 +254,8 @@ Module MOD_SoilStatPoint
                 Case SoilStatPoint.Input_PI : Return "%"
                 Case SoilStatPoint.Input_PL : Return "%"
                 Case SoilStatPoint.Input_LL : Return "%"
-                Case SoilStatPoint.Input_SPT_N60 : Return If(MyI.UnitSystem = 1, "bpf", "b/30cm")
-                Case SoilStatPoint.Input_SPT_N1_60 : Return If(MyI.UnitSystem = 1, "bpf", "b/30cm")
+                Case SoilStatPoint.Input_SPT_N60 : Return If(MyI.UnitSystem = eUNIT_SYSTEM.US, "bpf", "b/30cm")
+                Case SoilStatPoint.Input_SPT_N1_60 : Return If(MyI.UnitSystem = eUNIT_SYSTEM.US, "bpf", "b/30cm")
                 Case SoilStatPoint.Input_PRESSL : Return MyI.UnitFy
                 Case SoilStatPoint.Input_OCR : Return " "
             End Select
@@ -294,7 +294,7 @@ Module MOD_SoilStatPoint
                 Case SoilStatPoint.Item_E : Return MyI.UnitS
                 Case SoilStatPoint.Item_DR : Return "%"
                 Case SoilStatPoint.Item_e50 : Return " "
-                Case SoilStatPoint.Item_kReese : Return If(MyI.UnitSystem = 1, "psi", MyI.UnitS)
+                Case SoilStatPoint.Item_kReese : Return If(MyI.UnitSystem = eUNIT_SYSTEM.US, "psi", MyI.UnitS)
                 Case SoilStatPoint.Item_OCR : Return " "
                 Case SoilStatPoint.Item_Bond : Return MyI.UnitQ
             End Select

@@ -704,14 +704,14 @@ Module MOD_SteelConnectionDeep
             RES.RES.P_axial = AxialStrut * FS
             RES.RES.FS_LOADS = FS
             RES.RES.Myy = 0
-            Dim MyOne As Double = 0
+            Dim stubMoment As Double = 0
             If HasStub = True Then
                 ' The stub moment is the factored vertical shear times the stub distance: Vy of 10
                 ' at a distance of 2 gives Myy of 20.
                 Dim iLexternal As Double = CI.ReturnDistanceForStub(P3.GeneralInfo, S3, P3)
-                MyOne = RES.RES.Vy * iLexternal
-                wL.Myy = MyOne
-                RES.RES.Myy = MyOne
+                stubMoment = RES.RES.Vy * iLexternal
+                wL.Myy = stubMoment
+                RES.RES.Myy = stubMoment
             End If
             SCC.CalculateConnection(SC, RES.RES, wL, P3.GeneralInfo)
             If HasStub = True Then
@@ -726,7 +726,7 @@ Module MOD_SteelConnectionDeep
             RES.RES.F_Normal = wL.P
             RES.RES.Vx = wL.Vx
             RES.RES.Vy = wL.Vy
-            wL.Myy = MyOne / FS
+            wL.Myy = stubMoment / FS
             RES.RES.P_axial = AxialStrut * FS
         End Sub
         Public Shared Sub PerformCalculationsForStageWaler(ByRef MyN As Integer, ByRef CI As MOD_SteelConnectionInstance.SteelConnectionInstance, ByRef W As WaleSegment, ByRef S3 As WaleSegment, ByRef IsAtStart As Boolean, ByRef RES As SteelConnectionDeepResults, ByRef NN() As NODE, ByRef NV() As NODE_VAR, ByRef WP As List(Of WallPerimeter), ByRef FS As Double, ByRef MyStiffenerDesignMode As Integer, ByRef CodeIndex As Integer, ByRef P3 As Project3D_Deep)

@@ -1436,8 +1436,6 @@ Module MOD_TunnelSettlementCalcs
                 CalculateSettlementConsolidationOnPointDueToTunnelItemLineBase(t1, t2, MyB1, MyB2, PL, P3, OffsetLeftFactor, OffsetRightFactor, VlossP1, VlossP2, MyN, _
                                                                                kTunnelPerm1, kTunnelPerm2, TimeC1, TimeC2, tempUserCode)
             Catch ex As Exception
-                Dim Nkk As Integer = 1
-                Nkk = Nkk
             End Try
         End Sub
         Public Shared Sub CalculateSettlementConsolidationOnPointDueToTunnelItemLineBase(ByRef t1 As ItemLinePoint, ByRef t2 As ItemLinePoint, ByRef MyB1 As Boring, ByRef MyB2 As Boring, ByRef PL As List(Of SettlementPoint), ByRef P3 As Project3D_Deep, ByRef OffsetLeftFactor As Double, ByRef OffsetRightFactor As Double, ByRef VlossP1 As Double, ByRef VlossP2 As Double, ByRef MyN As Integer, ByRef kTunnelPerm1 As Double, ByRef kTunnelPerm2 As Double, ByRef TimeC1 As Double, ByRef TimeC2 As Double, ByRef tempUserCode As General_SoilCode)

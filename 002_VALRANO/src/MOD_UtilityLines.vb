@@ -1143,25 +1143,25 @@ Module MOD_UtilityLines
 
         End Function
         Public Function GetPlanLength() As Double
-            Dim MyLengh As Double
+            Dim MyLength As Double
             If Me.Items.Count > 1 Then
                 For i = 1 To Me.Items.Count - 1
-                    MyLengh = MyLengh + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
+                    MyLength = MyLength + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
                 Next
             End If
-            Return MyLengh
+            Return MyLength
         End Function
         ''' <summary>
         ''' iPT is a point index; 0 gives 0, and it must not exceed Items.Count - 1.
         ''' </summary>
         Public Function GetPlanLengthAtPointIndex(ByRef iPT As Integer) As Double
-            Dim MyLengh As Double
+            Dim MyLength As Double
             If Me.Items.Count > 1 Then
                 For i = 1 To iPT
-                    MyLengh = MyLengh + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
+                    MyLength = MyLength + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
                 Next
             End If
-            Return MyLengh
+            Return MyLength
         End Function
 
         ''' <summary>
@@ -1170,14 +1170,14 @@ Module MOD_UtilityLines
         ''' of D22 = 5, so it lies 40% along that leg and iPOS = 1.
         ''' </summary>
         Public Function GetNodeAtStation(ByRef LPOS As Double, ByRef iPOS As Integer) As sNodeCl
-            Dim MyLengh As Double, MyLengh0 As Double
+            Dim MyLength As Double, MyLength0 As Double
             If Me.Items.Count <= 1 Then Return Nothing
 
             For i = 1 To Me.Items.Count - 1
-                MyLengh = MyLengh + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
+                MyLength = MyLength + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
 
-                If LPOS <= MyLengh Then
-                    Dim D11 As Double = LPOS - MyLengh0
+                If LPOS <= MyLength Then
+                    Dim D11 As Double = LPOS - MyLength0
                     Dim D22 As Double = DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
 
                     Dim DX As Double = Me.Items(i - 1).N1.x + (Me.Items(i).N1.x - Me.Items(i - 1).N1.x) * D11 / D22
@@ -1190,7 +1190,7 @@ Module MOD_UtilityLines
                     iPOS = i - 1
                     Return POS
                 End If
-                MyLengh0 = MyLengh
+                MyLength0 = MyLength
             Next
             Return Nothing
         End Function
@@ -1199,13 +1199,13 @@ Module MOD_UtilityLines
         ''' rescaled to unit length and no sections are built.
         ''' </summary>
         Public Function GetItemLinePointBasicDimensionsAtStation(ByRef LPOS As Double, ByRef iPOS As Integer) As ItemLinePoint
-            Dim MyLengh As Double, MyLengh0 As Double
+            Dim MyLength As Double, MyLength0 As Double
             If Me.Items.Count <= 1 Then Return Nothing
 
             For i = 1 To Me.Items.Count - 1
-                MyLengh = MyLengh + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
-                If LPOS <= MyLengh Then
-                    Dim D11 As Double = LPOS - MyLengh0
+                MyLength = MyLength + DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
+                If LPOS <= MyLength Then
+                    Dim D11 As Double = LPOS - MyLength0
                     Dim D22 As Double = DistanceNodeToScNodePlan(Me.Items(i).N1, Me.Items(i - 1).N1)
 
                     Dim DX As Double = Me.Items(i - 1).N1.x + (Me.Items(i).N1.x - Me.Items(i - 1).N1.x) * D11 / D22
@@ -1226,7 +1226,7 @@ Module MOD_UtilityLines
                     Return ITM
 
                 End If
-                MyLengh0 = MyLengh
+                MyLength0 = MyLength
             Next
             Return Nothing
         End Function
@@ -1244,8 +1244,7 @@ Module MOD_UtilityLines
             Return NL
         End Function
         Public Function GetStationXposAtnode(ByRef nInter As Node3D, ByRef v As List(Of Node3D)) As Double
-            Dim R As Double = SubwayAlignment.GetNodeStationAtProjectionGeneral(nInter, v)
-            Return R
+            Return SubwayAlignment.GetNodeStationAtProjectionGeneral(nInter, v)
         End Function
     End Class
 

@@ -133,7 +133,7 @@ Module MOD_WMATA
             ' The rate is per foot of height in psf; dividing by 1000 gives ksf per foot.
             Ydelta /= 1000.0#
             'To define DeltaP
-            If MyI.UnitSystem <> 1 Then
+            If MyI.UnitSystem <> eUNIT_SYSTEM.US Then
                 Dim myUCF As UnitConversion
                 myUCF = DetermineUnitConvertor(UnitConvert(0), UnitConvert(MyI.UnitSystem - 1))  'Is one less than the drop down
                 Ydelta *= myUCF.S / myUCF.L
@@ -367,10 +367,10 @@ Module MOD_WMATA
 
             If PfromSurcharge = 0 Then Exit Sub '*PLACE SURCHUNGING OR FOUNDATION LOADS ON DRIVING SIDE OF WALL
 
-            Dim Jinx As Integer = Find_iAtEL(MyW.EL, ELmaxPressure)
+            Dim iMaxPressure As Integer = Find_iAtEL(MyW.EL, ELmaxPressure)
             ' This keeps at least one node between the load and the peak, so the ramp divisor
             ' below is not zero for distinct node elevations.
-            Jinx = Max(IINX_LOAD_BOT + 1, Jinx)
+            iMaxPressure = Max(IINX_LOAD_BOT + 1, iMaxPressure)
 
             'The located pressure that starts off as existing or previously placed pressure from surcharges or point loads plus change in pressure with depth
             Dim locP As Double
@@ -398,16 +398,16 @@ Module MOD_WMATA
             ' The pressure rises linearly from zero at the load elevation to the full value at the
             ' peak node. Values are added, so pressures from several loads accumulate and must be
             ' cleared by the caller.
-            For nn As Integer = IINX_LOAD_BOT To Jinx
-                locP = (MyW.EL(IINX_LOAD_BOT) - MyW.EL(nn)) * PfromSurcharge / (MyW.EL(IINX_LOAD_BOT) - MyW.EL(Jinx))
+            For nn As Integer = IINX_LOAD_BOT To iMaxPressure
+                locP = (MyW.EL(IINX_LOAD_BOT) - MyW.EL(nn)) * PfromSurcharge / (MyW.EL(IINX_LOAD_BOT) - MyW.EL(iMaxPressure))
                 MyW.QpresI(nn, MyN) += locP
                 MyW.QpresJ(nn, MyN) += locP
             Next
 
             ' Below the peak the pressure falls linearly from the full value towards the residual
             ' value at excavation level.
-            For nn As Integer = Jinx + 1 To iExc - 1
-                locP = PfromSurcharge - (MyW.EL(Jinx) - MyW.EL(nn)) * (PfromSurcharge - SurchargeInfluence) / (MyW.EL(Jinx) - ExcLevel)
+            For nn As Integer = iMaxPressure + 1 To iExc - 1
+                locP = PfromSurcharge - (MyW.EL(iMaxPressure) - MyW.EL(nn)) * (PfromSurcharge - SurchargeInfluence) / (MyW.EL(iMaxPressure) - ExcLevel)
                 MyW.QpresI(nn, MyN) += locP
                 MyW.QpresJ(nn, MyN) += locP
             Next

@@ -553,8 +553,7 @@ Module MOD_Wales
         End Select
         ' Only E is scaled, by ConvFY; the area is used as stored.
         E = E * MyI.ConvFY
-        Dim EA As Double = E * Ai
-        Return EA
+        Return E * Ai
     End Function
     Public Function WaleSection_E(ByRef WS As WaleSection, ByRef MyI As ProjectInformation, ByRef P3 As Project3D_Deep) As Double
 

@@ -165,7 +165,7 @@ Module MOD_WavePressures
         ''' An option outside 0 to 3 leaves tS as Nothing, so only the number is returned.
         ''' </summary>
         Public Function ReturnHDesign() As String
-            Dim HHH As Double = Return_Hinc()
+            Dim Hinc As Double = Return_Hinc()
             Dim tS As String
             Select Case Hdesign_Option
                 Case Hdesign_User
@@ -178,7 +178,7 @@ Module MOD_WavePressures
                     tS = "Use Hs= "
             End Select
 
-            ReturnHDesign = tS & Math.Round(HHH, 3)
+            ReturnHDesign = tS & Math.Round(Hinc, 3)
         End Function
         Public Function ReturnASCE7CAT() As String
             Select Case ASCE7_RISK_CATEGORY
@@ -672,7 +672,7 @@ Module MOD_WavePressures
 
             Dim TPeriod As Double
             Dim g As Double = 9.81
-            If MyI.UnitSystem = 1 Then g = g * 3.280839895013123
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then g = g * 3.280839895013123
 
             Select Case MyType
                 Case WaveLengthMethod_User
@@ -1292,7 +1292,7 @@ Module MOD_WavePressures
         Public Function ReturnToeLocationX(ByRef ST As MOD_StageClass.Stage, ByRef MySide As Integer, ByRef yTOE As Double, ByRef MyI As MODprojectInfo.ProjectInformation) As Double
             Dim Yex, Xex As Double
             Dim midE As Double = 0.5
-            If MyI.UnitSystem = 1 Then midE = 1
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then midE = 1
             If MySide > 0 Then
                 Yex = ST.GetRightLimitEL
                 Xex = ST.GetRightXLimit
@@ -1321,7 +1321,6 @@ Module MOD_WavePressures
         ''' Below it, the value comes from (ELBOT, pBase) to (EL_MAX, pMax).
         ''' </summary>
         Public Sub ApplyWavePressuresLeft(ByRef MyN As Integer, ByRef MyW As MOD_WallTemplate.WallResults, ByRef EL_TOP As Double, ByRef EL_MAX As Double, ByRef ELBOT As Double, ByRef pMax As Double, ByRef pBase As Double)
-            Dim SSS As Integer = 0
 
 
             For I = 0 To MyW.GetNd
@@ -1339,7 +1338,6 @@ Module MOD_WavePressures
         ''' Same node rule as ApplyWavePressuresLeft, written to uWaveR.
         ''' </summary>
         Public Sub ApplyWavePressuresRight(ByRef MyN As Integer, ByRef MyW As MOD_WallTemplate.WallResults, ByRef EL_TOP As Double, ByRef EL_MAX As Double, ByRef ELBOT As Double, ByRef pMax As Double, ByRef pBase As Double)
-            Dim SSS As Integer = 0
 
             For I = 0 To MyW.GetNd
                 If MyW.EL(I) < EL_TOP And MyW.EL(I) >= ELBOT Then
@@ -1479,9 +1477,9 @@ Module MOD_WavePressures
             ' GenerateWavePressureBaseValues: 7 is DesignMethod_ModifiedGoda, 8 is
             ' DesignMethod_Allsop and NoImpact is DesignMethod_Blackmore. Renumbering those
             ' constants changes what PROVERBS selects.
-            Const VericalWall As Integer = 7
-            Const CompoundWall As Integer = VericalWall
-            Const RubbleMoundWall As Integer = 8
+            Const VerticalWall As Integer = DesignMethod_ModifiedGoda
+            Const CompoundWall As Integer = VerticalWall
+            Const RubbleMoundWall As Integer = DesignMethod_Allsop
             Const NoImpact As Integer = DesignMethod_Blackmore
 
 
@@ -1489,7 +1487,7 @@ Module MOD_WavePressures
             ' vertical wall case.
             If BermH <= 0.3 Then
                 If s_h < 0.35 Then
-                    Return VericalWall
+                    Return VerticalWall
                 Else
                     Return RubbleMoundWall
                 End If
@@ -1501,7 +1499,7 @@ Module MOD_WavePressures
             Dim Lp As Double = ReturnWaveLength(WaveLengthMethod, DS.ProjectInfo)
             If S_a < 0.6 Then
                 If s_h < 0.2 Then
-                    Return VericalWall
+                    Return VerticalWall
                 ElseIf s_h >= 0.2 And s_h < 0.6 Then
                     Return RubbleMoundWall
                 Else
@@ -1829,7 +1827,7 @@ Module MOD_WavePressures
         ''' </summary>
         Public Function SQRTgHmo3(ByRef Hmo1 As Double, ByRef MyI As MODprojectInfo.ProjectInformation) As Double
             Dim zHmo As Double = Hmo1
-            If MyI.UnitSystem = 1 Then
+            If MyI.UnitSystem = eUNIT_SYSTEM.US Then
                 zHmo = zHmo * (1 / 3.280839895013123)
             End If
             Dim zg As Double = 9.81
