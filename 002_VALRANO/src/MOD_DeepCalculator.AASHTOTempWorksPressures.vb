@@ -20,11 +20,11 @@ Partial Module MOD_DeepCalculator
 
         Dim tmpStr As String = ""
         Dim AuxStr As String = ""
-        Dim ici, isp1, ispN As Integer, Side As Integer
+        Dim nSP, iTop, iExc As Integer, Side As Integer
         Dim SpacingH As String
-        ici = -1
-        isp1 = 0
-        ispN = 0
+        nSP = -1
+        iTop = 0
+        iExc = 0
         Side = 0
         SpacingH = vbTab & vbTab
         ' This is the single-slope factor m = 1 + sin(alpha), with AlphaSur in radians for
@@ -37,8 +37,8 @@ Partial Module MOD_DeepCalculator
         End If
         MyXML.Add_SimpleText(" ")
 
-        Dim ELexc, ELtop As Double, svtBOT, sveBOT, HZz As Double
-        Call SetExcavationLevelsAndIndexes(ST, MyW, ELexc, ELtop, HZz, Side, isp1, ispN)
+        Dim ELexc, ELtop As Double, svtBOT, sveBOT, H As Double
+        Call SetExcavationLevelsAndIndexes(ST, MyW, ELexc, ELtop, H, Side, iTop, iExc)
 
         ' Side 0 from the level lookup falls back to MyDRside. Everywhere below, Side <= 0 selects
         ' the left arrays and Side > 0 the right arrays.
@@ -47,28 +47,28 @@ Partial Module MOD_DeepCalculator
         End If
 
         If Side <= 0 Then
-            sveBOT = MyW.SvL(ispN, MyN)
+            sveBOT = MyW.SvL(iExc, MyN)
         Else
-            sveBOT = MyW.SvR(ispN, MyN)
+            sveBOT = MyW.SvR(iExc, MyN)
         End If
 
         Select Case Side
             Case Is <= 0
-                svtBOT = MyW.SvTL(ispN, MyN)
+                svtBOT = MyW.SvTL(iExc, MyN)
             Case Is > 0
-                svtBOT = MyW.SvTR(ispN, MyN)
+                svtBOT = MyW.SvTR(iExc, MyN)
         End Select
 
         Dim SvLI, SvTLI As Double
         If Not UseSingleAlpha Then
-            SvLI = Integrate_ActivePressures(MyW, MyN, 0, ispN, Side)
-            SvTLI = IntegrateCalculate_ActiveRankinePressures(MyW, MyN, 0, ispN, Side)
-            Dim SvClay As Double = Integrate_mClayPressures(MyW, MyN, 0, ispN, Side, ST.mClay)
+            SvLI = Integrate_ActivePressures(MyW, MyN, 0, iExc, Side)
+            SvTLI = IntegrateCalculate_ActiveRankinePressures(MyW, MyN, 0, iExc, Side)
+            Dim SvClay As Double = Integrate_mClayPressures(MyW, MyN, 0, iExc, Side, ST.mClay)
             SvLI += SvClay
             SvTLI += SvClay
             If SvTLI > 0 Then
                 ' When the ground is not one slope, m is the ratio of the wedge thrust to the
-                ' Rankine thrust from node 0 to ispN, with clay pressures added to both. Example:
+                ' Rankine thrust from node 0 to iExc, with clay pressures added to both. Example:
                 ' 120 / 100 gives m = 1.2. If the Rankine thrust is not positive, m keeps the 1 +
                 ' sin(alpha) value.
                 mSur = SvLI / SvTLI
@@ -78,7 +78,7 @@ Partial Module MOD_DeepCalculator
 
         Dim DzBase, NsIndex, SuBase As Double
         tmpStr = SpacingH + "AASHTO GUIDE DESIGN SPECIFICATIONS FOR TEMPORARY WORKS 2nd Edition, selected for driving earth pressures" + vbCrLf
-        tmpStr += SpacingH + "Excavation height H= " + CStr(HZz) + ", Surface ELtop: = " + CStr(ELtop) +
+        tmpStr += SpacingH + "Excavation height H= " + CStr(H) + ", Surface ELtop: = " + CStr(ELtop) +
             ", Excavation ELexc: " + CStr(Math.Round(ELexc, 3)) + vbCrLf
         tmpStr += SpacingH + "Total vertical stress at excavation svtBOT = " + CStr(Math.Round(svtBOT, 3)) + MyI.UnitS + vbCrLf
         tmpStr += SpacingH + "Effective vertical stress at excavation sveBOT = " + CStr(Math.Round(sveBOT, 3)) + MyI.UnitS
@@ -88,13 +88,13 @@ Partial Module MOD_DeepCalculator
         End If
 
         MyXML.Add_SimpleText("AASHTO GUIDE DESIGN SPEC. FOR TEMPORARY WORKS 2nd Edition, selected for driving earth pressures, stage: " + ST.Name)
-        MyXML.Add_SimpleText("Excavation height H= " + CStr(Math.Round(HZz, 3)) + ", Surface ELtop: = " + CStr(Math.Round(ELtop, 3)) +
+        MyXML.Add_SimpleText("Excavation height H= " + CStr(Math.Round(H, 3)) + ", Surface ELtop: = " + CStr(Math.Round(ELtop, 3)) +
                              ", Excavation ELexc: " + CStr(Math.Round(ELexc, 3)))
         MyXML.Add_SimpleEqual("Total vertical stress " + GREEK_Sigma, "vt.Bot", CStr(Math.Round(svtBOT, 3)), MyI.UnitS + " at excavation level.")
         MyXML.Add_SimpleEqual("Effective vertical stress " + GREEK_Sigma, "ve.Bot", CStr(Math.Round(sveBOT, 3)), MyI.UnitS + " at excavation level.")
 
         Dim ELsupTop, ELsupBot, H1, Hn As Double
-        Call GetTopBottomSupportElevations(SP, MyN, Windex, ELsupTop, ELsupBot, ELexc, ELtop, ici)
+        Call GetTopBottomSupportElevations(SP, MyN, Windex, ELsupTop, ELsupBot, ELexc, ELtop, nSP)
 
         Dim UseAsshoTrapesoidal As Boolean = True
         Dim HPtr, Hptrb As Double
@@ -103,14 +103,14 @@ Partial Module MOD_DeepCalculator
             ' and Hn 3. With H 10 these are 20% and 30%.
             H1 = ELtop - ELsupTop
             Hn = ELsupBot - ELexc
-            HPtr = H1 / HZz * 100
-            Hptrb = Hn / HZz * 100
+            HPtr = H1 / H * 100
+            Hptrb = Hn / H * 100
         Catch ex As Exception
         End Try
 
         'Write equations for top and bot trap distribution Percentages
-        If ici > 0 Then
-            ' ici comes from GetTopBottomSupportElevations: above zero means several supports,
+        If nSP > 0 Then
+            ' nSP comes from GetTopBottomSupportElevations: above zero means several supports,
             ' zero means one support and below zero means none. UseAsshoTrapesoidal stays True
             ' only for one support, and it is passed to FHWA_TotalMaxPressure.
             UseAsshoTrapesoidal = False
@@ -120,7 +120,7 @@ Partial Module MOD_DeepCalculator
             MyXML.Add_SimpleText("AASHTO Trapezoidal earth pressure distribution for multiple supports is applied.")
             MyXML.Add_SimpleEqual("Top support elevation EL", "sp1", CStr(Math.Round(ELsupTop, 3)), P3.GeneralInfo.UnitL)
             MyXML.Add_SimpleEqual("Bottom support elevation EL", "spn", CStr(Math.Round(ELsupBot, 3)), P3.GeneralInfo.UnitL)
-        ElseIf ici = 0 Then
+        ElseIf nSP = 0 Then
             tmpStr = SpacingH + "AASHTO Trapezoidal earth pressure distribution for one support is applied." + vbCrLf
             tmpStr += SpacingH + "Support elevation ELsp1: " + CStr(ELsupTop) + vbCrLf
             MyXML.Add_SimpleText("AASHTO Trapezoidal earth pressure distribution for one supports is applied.")
@@ -183,14 +183,14 @@ Partial Module MOD_DeepCalculator
         Dim OneLayer As Boolean = True
         Dim Fr, C, Tc, TFr As Double
         ' Tc keeps the friction value of the first layer and TFr its cohesion. The branches below
-        ' test Tc as friction. The loop stops at ispN - 1, so the node at excavation level is not
+        ' test Tc as friction. The loop stops at iExc - 1, so the node at excavation level is not
         ' compared.
         If Side <= 0 Then
-            Fr = MyW.SpLJ(isp1).Fr(MyN)
-            C = MyW.SpLJ(isp1).C(MyN)
+            Fr = MyW.SpLJ(iTop).Fr(MyN)
+            C = MyW.SpLJ(iTop).C(MyN)
             Tc = Fr
             TFr = C
-            For Ia = isp1 To ispN - 1
+            For Ia = iTop To iExc - 1
                 If MyW.SpLJ(Ia).Fr(MyN) <> Fr Then
                     OneLayer = False
                     Exit For
@@ -201,11 +201,11 @@ Partial Module MOD_DeepCalculator
                 End If
             Next
         Else
-            Fr = MyW.SpRJ(isp1).Fr(MyN)
-            C = MyW.SpRJ(isp1).C(MyN)
+            Fr = MyW.SpRJ(iTop).Fr(MyN)
+            C = MyW.SpRJ(iTop).C(MyN)
             Tc = Fr
             TFr = C
-            For Ia = isp1 To ispN - 1
+            For Ia = iTop To iExc - 1
                 If MyW.SpRJ(Ia).Fr(MyN) <> Fr Then
                     OneLayer = False
                     Exit For
@@ -278,7 +278,7 @@ Partial Module MOD_DeepCalculator
             tmpStr = SpacingH + "AASHTO: Recalculate active earth pressures"
             MyXML.Add_SimpleText("Recalculate active earth pressures.")
             ' Active pressures are recalculated, then spring Ka changes and minimum pressures are
-            ' applied. This all happens before the branches below read Sa at ispN, so they see the
+            ' applied. This all happens before the branches below read Sa at iExc, so they see the
             ' values after these steps.
             Call Drive_Ka(MyN, MyW, Side)
             If ST.UseWallFRA Then
@@ -308,13 +308,13 @@ Partial Module MOD_DeepCalculator
             If OneLayer Then
                 If C = 0 And Tc > 0 Then
                     If Side <= 0 Then
-                        SaMax = MyW.SpLI(ispN).Sa(MyN)
+                        SaMax = MyW.SpLI(iExc).Sa(MyN)
                     Else
-                        SaMax = MyW.SpRI(ispN).Sa(MyN)
+                        SaMax = MyW.SpRI(iExc).Sa(MyN)
                     End If
                     ' Triangular thrust from the peak at excavation. Example: Sa 30 and H 10 give
                     ' 150.
-                    HTotal = SaMax * HZz / 2
+                    HTotal = SaMax * H / 2
                     tmpStr += SpacingH + "    Total horizontal load= qMax1 x H / 2= " + CStr(Math.Round(HTotal, 3))
                     If Not MyScratch Is Nothing Then
                         MyScratch.WriteMSG(tmpStr)
@@ -325,18 +325,18 @@ Partial Module MOD_DeepCalculator
                     tmpStr += SpacingH + "    qMax1 = sh.active1 = " + CStr(Math.Round(SaMax, 3)) + ", qMax = " + CStr(Math.Round(SaMax, 3)) + MyI.UnitS + vbCrLf
                     MyXML.Add_SimpleEqual("Active pressure at excavation " + GREEK_Sigma,
                                           "h.active", CStr(Math.Round(SaMax, 3)), MyI.UnitS +
-                                          " (El. " + CStr(Math.Round(MyW.EL(ispN), 3)) + MyI.UnitL + ")")
+                                          " (El. " + CStr(Math.Round(MyW.EL(iExc), 3)) + MyI.UnitL + ")")
                     MyXML.Add_SimpleEqual("Total horizontal active soil force F", "h.active",
                                     CStr(Math.Round(HTotal, MyI.RoundF + 1)), MyI.UnitF)
 
-                    If ici = 0 Then
+                    If nSP = 0 Then
                         MyXML.Add_SimpleEqual("Max apparent pressure set to active q",
                                           "max", CStr(Math.Round(SaMax, 3)), MyI.UnitS + " for one support.")
-                    ElseIf ici >= 1 Then
+                    ElseIf nSP >= 1 Then
                         ' For several supports the active peak is rescaled by H / (1.5 H - 0.5 H1
                         ' - 0.5 Hn). Example: H 10 with H1 2 and Hn 2 gives 10 / 13, so qmax is
                         ' about 0.77 of the active pressure.
-                        SaMax = SaMax * HZz / (1.5 * HZz - 0.5 * H1 - 0.5 * Hn)
+                        SaMax = SaMax * H / (1.5 * H - 0.5 * H1 - 0.5 * Hn)
                         MyXML.Add_FractionSimple("q", "max",
                                           "H " + GREEK_Sigma, "h.active", "", "", "",
                                           "1.5 H - 0.5 H1 - 0.5 Hn", "", "", "",
@@ -350,26 +350,26 @@ Partial Module MOD_DeepCalculator
                     'FHWA multiplication factor for soils with cohesion and friction 
                     Dim mFactor As Double = 4 / 3
                     If Side <= 0 Then
-                        SaMax = mFactor * MyW.SpLI(ispN).Sa(MyN)
+                        SaMax = mFactor * MyW.SpLI(iExc).Sa(MyN)
                     Else
-                        SaMax = mFactor * MyW.SpRI(ispN).Sa(MyN)
+                        SaMax = mFactor * MyW.SpRI(iExc).Sa(MyN)
                     End If
 
                     tmpStr = SpacingH + "Active pressure at excavation (one layer with friction and c') sh.active1= " + CStr(Math.Round(SaMax / mFactor, 3)) + MyI.UnitS + vbCrLf
                     tmpStr += SpacingH + "    qMax1 = sh.active1 x Pressure multiplier= " + CStr(Math.Round(SaMax / mFactor, 3)) + " x " + CStr(mFactor) +
                         ", qMax = " + CStr(Math.Round(SaMax, 3)) + MyI.UnitS + vbCrLf
 
-                    HTotal = SaMax * HZz / 2
+                    HTotal = SaMax * H / 2
                     tmpStr += SpacingH + "    Total horizontal load= qMax1 x H / 2= " + CStr(Math.Round(HTotal, 3))
 
                     MyXML.Add_SimpleEqual("Active pressure at excavation " + GREEK_Sigma,
                                           "h.active", CStr(Math.Round(SaMax / mFactor, 3)), MyI.UnitS +
-                                          " (El. " + CStr(Math.Round(MyW.EL(ispN), 3)) + MyI.UnitL + ")")
+                                          " (El. " + CStr(Math.Round(MyW.EL(iExc), 3)) + MyI.UnitL + ")")
                     ' HTotal is recomputed by integrating the active pressures from node 0 to
-                    ' ispN. This replaces the triangular SaMax x H / 2 written to the scratch
+                    ' iExc. This replaces the triangular SaMax x H / 2 written to the scratch
                     ' text. It is then multiplied by 4/3 and turned into a peak by
                     ' FHWA_TotalMaxPressure.
-                    HTotal = Integrate_ActivePressures(MyW, MyN, 0, ispN, Side)
+                    HTotal = Integrate_ActivePressures(MyW, MyN, 0, iExc, Side)
                     MyXML.Add_SimpleEqual("Total horizontal active soil force F", "h.active",
                                     CStr(Math.Round(HTotal, MyI.RoundF + 1)), MyI.UnitF)
                     MyXML.Add_SimpleEqual("Multiplication factor on active forces m",
@@ -382,7 +382,7 @@ Partial Module MOD_DeepCalculator
                                     CStr(Math.Round(HTotal * mFactor, MyI.RoundF + 1)), MyI.UnitF)
                     HTotal = HTotal * mFactor
 
-                    SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, HZz, H1, Hn, tmpStr, MyXML, MyI)
+                    SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, H, H1, Hn, tmpStr, MyXML, MyI)
                     tmpStr = SpacingH + tmpStr
                     If Not MyScratch Is Nothing Then
                         MyScratch.WriteMSG(tmpStr)
@@ -395,8 +395,8 @@ Partial Module MOD_DeepCalculator
                         ' Clay peak = mClay x effective vertical stress at the excavation node.
                         ' Example: 0.4 x 150 = 60, and with m = 1.2 this becomes 72. The Ns 4 to 6
                         ' block below overwrites it.
-                        SaMax = ST.mClay * MyW.SvL(ispN, MyN)
-                        tmpStr += SpacingH + "    qMax1 = mClay x sveBOT (left side)= " + CStr(ST.mClay) + " x " + CStr(Math.Round(MyW.SvL(ispN, MyN), 3)) +
+                        SaMax = ST.mClay * MyW.SvL(iExc, MyN)
+                        tmpStr += SpacingH + "    qMax1 = mClay x sveBOT (left side)= " + CStr(ST.mClay) + " x " + CStr(Math.Round(MyW.SvL(iExc, MyN), 3)) +
                             ", qMax = " + CStr(Math.Round(SaMax, 3)) + MyI.UnitS + vbCrLf
                         MyXML.Add_TwoParameterMultiply(
                                           "Max. soil apparent pressure q",
@@ -404,8 +404,8 @@ Partial Module MOD_DeepCalculator
                                           "m", "clay", GREEK_Sigma, "v.eff",
                                           CStr(Math.Round(SaMax, 3)), MyI.UnitS)
                     Else
-                        SaMax = ST.mClay * MyW.SvR(ispN, MyN)
-                        tmpStr += SpacingH + "    qMax1 = mClay x sveBOT (right side)= " + CStr(ST.mClay) + " x " + CStr(Math.Round(MyW.SvR(ispN, MyN), 3)) +
+                        SaMax = ST.mClay * MyW.SvR(iExc, MyN)
+                        tmpStr += SpacingH + "    qMax1 = mClay x sveBOT (right side)= " + CStr(ST.mClay) + " x " + CStr(Math.Round(MyW.SvR(iExc, MyN), 3)) +
                             ", qMax = " + CStr(Math.Round(SaMax, 3)) + MyI.UnitS + vbCrLf
                         MyXML.Add_TwoParameterMultiply(
                                           "Max. soil apparent pressure q",
@@ -448,7 +448,7 @@ Partial Module MOD_DeepCalculator
                     End If
                     ' The soft clay diagram replaces the support-based H1 and Hn. These values
                     ' also reach FHWA_DistributePressures at the end of the routine.
-                    H1 = 0.25 * HZz
+                    H1 = 0.25 * H
                     Hn = 0
 
                     MyXML.Add_SimpleText("Soft clay diagram 23.c used according to Terzaghi-Peck")
@@ -478,7 +478,7 @@ Partial Module MOD_DeepCalculator
                         ' The 0.875 factor follows the resultant location reasoning in the comment
                         ' above the matching line in the Ns > 6 branch. The result replaces the
                         ' SaMax set in the one-layer branch above.
-                        HTotal = 0.875 * FAPressureMult * sveBOT * HZz
+                        HTotal = 0.875 * FAPressureMult * sveBOT * H
                         tmpStr += SpacingH + "    Total horizontal load= 0.875 x kA1 x sveBOT x  H= " + CStr(Math.Round(HTotal, 3)) + vbCrLf
                         MyXML.Add_TwoParameterMultiply(
                                           "Total horizontal soil load F",
@@ -486,7 +486,7 @@ Partial Module MOD_DeepCalculator
                                           "0.875 H K", "a", GREEK_Sigma, "v.total",
                             CStr(Math.Round(HTotal, MyI.RoundF + 1)), MyI.UnitF)
 
-                        SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, HZz, H1, Hn, tmpStr, MyXML, MyI)
+                        SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, H, H1, Hn, tmpStr, MyXML, MyI)
 
 
                         tmpStr = SpacingH + tmpStr
@@ -507,7 +507,7 @@ Partial Module MOD_DeepCalculator
                                           " greater than 6 indicates that basal stability may be an issue.")
 
                     Try
-                        H1 = 0.25 * HZz
+                        H1 = 0.25 * H
                         Hn = 0
 
 
@@ -524,7 +524,7 @@ Partial Module MOD_DeepCalculator
                         ' This is the Henkel equivalent K. Example: C 20, svtBOT 200, DzBase 5, H
                         ' 10 and SuBase 25 give 1 - 0.4 + 2.828 x 0.5 x (1 - 0.6425), which is
                         ' about 1.106.
-                        FAPressureMult = 1 - 4 * C / svtBOT + 2 * Math.Sqrt(2) * (DzBase / HZz) * (1 - 5.14 * SuBase / svtBOT)
+                        FAPressureMult = 1 - 4 * C / svtBOT + 2 * Math.Sqrt(2) * (DzBase / H) * (1 - 5.14 * SuBase / svtBOT)
                         'Fix from Terzaghi Peck, Kp= (B/L) Kpline + (L/B) Kp square
                         'Keq= (B/L) Keq + (L/B) Keq
                         'Kp represent K at the length of the excavation
@@ -550,7 +550,7 @@ Partial Module MOD_DeepCalculator
                                           "m", "slope", "K", "a.horizontal",
                                           CStr(Math.Round(FAPressureMult, 3)), " (approximation).")
                         End If
-                        tmpStr += SpacingH + "Ka1 = 1 - 4 x " + CStr(Math.Round(C, 3)) + " / " + CStr(Math.Round(svtBOT, 3)) + " + 2 x 2^0.5 x (" + CStr(Math.Round(DzBase, 3)) + "/" + CStr(Math.Round(HZz, 3)) + ") x "
+                        tmpStr += SpacingH + "Ka1 = 1 - 4 x " + CStr(Math.Round(C, 3)) + " / " + CStr(Math.Round(svtBOT, 3)) + " + 2 x 2^0.5 x (" + CStr(Math.Round(DzBase, 3)) + "/" + CStr(Math.Round(H, 3)) + ") x "
                         tmpStr += "(1 - 5.14 x " + CStr(Math.Round(SuBase, 3)) + "/" + CStr(Math.Round(svtBOT, 3)) + ")"
                         tmpStr += " = " + CStr(Math.Round(FAPressureMult, 3)) + vbCrLf
                     Catch ex As Exception
@@ -570,13 +570,13 @@ Partial Module MOD_DeepCalculator
                         ' however AASHTO has simplified to H/3  or (El. to Pressure Centroid) = 0.333 H
                         'HL = H - (El. to Pressure Centroid) = (1 - 0.333H) = 0.666 H
                         'HL = 0.666H => (0.875 x 0.666) = 1.75/4   to FAss = 1.75/4 => 0.875
-                        HTotal = 0.875 * FAPressureMult * sveBOT * HZz
+                        HTotal = 0.875 * FAPressureMult * sveBOT * H
                         tmpStr += SpacingH + "    Total horizontal load= kA1 x sveBOT x  0.875= " + CStr(Math.Round(HTotal, 3)) + vbCrLf
                         If Not MyScratch Is Nothing Then
                             MyScratch.WriteMSG(tmpStr)
                         End If
 
-                        SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, HZz, H1, Hn, tmpStr, MyXML, MyI)
+                        SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, H, H1, Hn, tmpStr, MyXML, MyI)
 
                         tmpStr = SpacingH + tmpStr
                         If Not MyScratch Is Nothing Then
@@ -587,10 +587,10 @@ Partial Module MOD_DeepCalculator
                 End If
 
             Else
-                If ici = 0 Then
+                If nSP = 0 Then
                     ' For one support the bottom triangle spans two thirds of the height below the
                     ' support. Example: H 10 and H1 2 give 2 x 8 / 30 x 100 = 53.33%.
-                    Hptrb = 2 * (HZz - H1) / (3 * HZz) * 100
+                    Hptrb = 2 * (H - H1) / (3 * H) * 100
                 End If
 
                 FAPressureMult = 4 / 3
@@ -605,24 +605,24 @@ Partial Module MOD_DeepCalculator
                     If Side <= 0 Then
                         TFr = 0
                         Fr = 0
-                        ' Cohesion and sv' x tan(phi) are averaged over the nodes isp1 to ispN
-                        ' inclusive, so the divisor is ispN - isp1 + 1. Example: two nodes with c
+                        ' Cohesion and sv' x tan(phi) are averaged over the nodes iTop to iExc
+                        ' inclusive, so the divisor is iExc - iTop + 1. Example: two nodes with c
                         ' 10 and 0 and sv' tan(phi) 20 and 40 give 5 + 30 = 35 as Su.Average.
-                        For ISOIL = isp1 To ispN
+                        For ISOIL = iTop To iExc
                             TFr += MyW.SpLJ(ISOIL).C(MyN)
                             Fr += MyW.SvL(ISOIL, MyN) * Math.Tan(MyW.SpLJ(ISOIL).Fr(MyN))
                         Next
-                        TFr = TFr / (ispN - isp1 + 1)
-                        Fr = Fr / (ispN - isp1 + 1)
+                        TFr = TFr / (iExc - iTop + 1)
+                        Fr = Fr / (iExc - iTop + 1)
                     ElseIf Side > 0 Then
                         TFr = 0
                         Fr = 0
-                        For ISOIL = isp1 To ispN
+                        For ISOIL = iTop To iExc
                             TFr += MyW.SpRJ(ISOIL).C(MyN)
                             Fr += MyW.SvR(ISOIL, MyN) * Math.Tan(MyW.SpRJ(ISOIL).Fr(MyN))
                         Next
-                        TFr = TFr / (ispN - isp1 + 1)
-                        Fr = Fr / (ispN - isp1 + 1)
+                        TFr = TFr / (iExc - iTop + 1)
+                        Fr = Fr / (iExc - iTop + 1)
                     End If
 
                     tmpStr = SpacingH + "AASHTO: NsIndex = " + CStr(Math.Round(NsIndex, 3)) + " > 6, typically indicates that basal stability can be issue. Use Henkel equation for kA (Eq. 12, pg 58 FHWA)." + vbCrLf
@@ -640,8 +640,8 @@ Partial Module MOD_DeepCalculator
                     tmpStr += SpacingH + "kA1 = 1 - 4 x Su / svtBOT + 2 x (2)^0.5 x (Dbase/H) x (1-5.14 x SuBase /svtBOT) " + vbCrLf
 
                     ' This Henkel form is built from the averaged Su of stratified soil. The
-                    ' one-layer form uses C from the layer at isp1.
-                    FAPressureMult = 1 - 4 * TFr / svtBOT + 2 * Math.Sqrt(2) * (DzBase / HZz) * (1 - 5.14 * SuBase / svtBOT)
+                    ' one-layer form uses C from the layer at iTop.
+                    FAPressureMult = 1 - 4 * TFr / svtBOT + 2 * Math.Sqrt(2) * (DzBase / H) * (1 - 5.14 * SuBase / svtBOT)
                     'Fix from Terzaghi Peck, Kp= (B/L) Kpline + (L/B) Kp square
                     'Keq= (B/L) Keq + (L/B) Keq
                     'Kp represent K at the length of the excavation
@@ -660,7 +660,7 @@ Partial Module MOD_DeepCalculator
                                                "a.eq", EqEld,
                                                Math.Round(FAPressureMult, 3), " FHWA Eq. 12 (Henkel basal mechanism).")
 
-                    tmpStr += SpacingH + "Ka1 = 1 - 4 x " + CStr(Math.Round(TFr, 3)) + " / " + CStr(Math.Round(svtBOT, 3)) + " + 2 x 2^0.5 x (" + CStr(Math.Round(DzBase, 3)) + "/" + CStr(Math.Round(HZz, 3)) + ") x "
+                    tmpStr += SpacingH + "Ka1 = 1 - 4 x " + CStr(Math.Round(TFr, 3)) + " / " + CStr(Math.Round(svtBOT, 3)) + " + 2 x 2^0.5 x (" + CStr(Math.Round(DzBase, 3)) + "/" + CStr(Math.Round(H, 3)) + ") x "
                     tmpStr += "(1 - 5.14 x " + CStr(Math.Round(SuBase, 3)) + "/" + CStr(Math.Round(svtBOT, 3)) + ")"
                     tmpStr += " = " + CStr(Math.Round(FAPressureMult, 3)) + vbCrLf
 
@@ -675,7 +675,7 @@ Partial Module MOD_DeepCalculator
 
                     ' The stratified Henkel thrust uses 0.5 K sv' H. The one-layer Henkel branch
                     ' uses 0.875 instead.
-                    HTotal = 0.5 * FAPressureMult * sveBOT * HZz
+                    HTotal = 0.5 * FAPressureMult * sveBOT * H
                     MyXML.Add_TwoParameterMultiply(
                                           "Total driving soil force F",
                                           "h.total",
@@ -686,15 +686,15 @@ Partial Module MOD_DeepCalculator
                     If Not MyScratch Is Nothing Then
                         MyScratch.WriteMSG(tmpStr)
                     End If
-                    SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, HZz, H1, Hn, tmpStr, MyXML, MyI)
+                    SaMax = FHWA_TotalMaxPressure(HTotal, UseAsshoTrapesoidal, H, H1, Hn, tmpStr, MyXML, MyI)
                     tmpStr = SpacingH + tmpStr
                     If Not MyScratch Is Nothing Then
                         MyScratch.WriteMSG(tmpStr)
                     End If
 
                     'determine earth pressure multiplier m
-                    Call FHWA_DistributePressures(ici, MyW, MyN, SaMax, Side, isp1, ispN, H1,
-                                                  HZz, Hn, ST.Use50PerCentLimitStiffProfiles)
+                    Call FHWA_DistributePressures(nSP, MyW, MyN, SaMax, Side, iTop, iExc, H1,
+                                                  H, Hn, ST.Use50PerCentLimitStiffProfiles)
                     ' This exit keeps the stratified Henkel result from reaching Drive_Ka_Trap
                     ' below and the final FHWA_DistributePressures.
                     Exit Sub
@@ -713,11 +713,11 @@ Partial Module MOD_DeepCalculator
                 ' 1.333, which Math.Round shows as 1.
                 MyXML.Add_SimpleEqual("Top triangular portion percentage H",
                                           "tr.top",
-                                          "0.666 Htop= " + CStr(Math.Round(HPtr / 150 * HZz)),
+                                          "0.666 Htop= " + CStr(Math.Round(HPtr / 150 * H)),
                                           MyI.UnitL)
                 MyXML.Add_SimpleEqual("Bottom triangular portion percentage H",
                                           "tr.bot",
-                                          "0.666 Htop= " + CStr(Math.Round(Hptrb / 150 * HZz)),
+                                          "0.666 Htop= " + CStr(Math.Round(Hptrb / 150 * H)),
                                           MyI.UnitL)
 
                 ' Both percentages are scaled by 2/3 before use. Example: HPtr 20% becomes 13.33%
@@ -733,16 +733,16 @@ Partial Module MOD_DeepCalculator
                 Dim hr1, hrn As Double
                 ' hr1 and hrn are the lengths of the two triangles after the same 2/3 scaling
                 ' passed to Drive_Ka_Trap.
-                hr1 = HZz * (HPtr / 100) * 2 / 3
-                hrn = HZz * (Hptrb / 100) * 2 / 3
+                hr1 = H * (HPtr / 100) * 2 / 3
+                hrn = H * (Hptrb / 100) * 2 / 3
                 Call FHWA_SetUndrainedClaysPeck(MyN, MyW, Side, mclay, ST.Use50PerCentLimitStiffProfiles,
                                                 AuxStr, SpacingH, UseSingleAlpha, AlphaSur, MyXML, hr1, hrn, NsIndex,
                                                 P3.Soils, P3.GeneralInfo, ST.FHWA_PECK_SOFT_CLAY_METHOD)
 
                 ' The 50% option works only on the lower triangle. Nodes below ElStart whose
-                ' pressure is under half the maximum are raised linearly, and node ispN is set to
+                ' pressure is under half the maximum are raised linearly, and node iExc is set to
                 ' the maximum. Example: Hptrb 30% of H = 10 gives a 3 high triangle and ElStart
-                ' 1.5 above ispN. A maximum of 60 gives DP = 20, so a node 0.75 above ispN gets 30
+                ' 1.5 above iExc. A maximum of 60 gives DP = 20, so a node 0.75 above iExc gets 30
                 ' + 20 x 0.75 = 45.
                 If ST.Use50PerCentLimitStiffProfiles Then
                     'Turned on option, default values. Most probably, a linear increase or decrease in Ka pressures should be used.
@@ -751,12 +751,12 @@ Partial Module MOD_DeepCalculator
                     Dim MaxPressure As Double = 0
                     Dim ILayer As Integer
                     If Side <= 0 Then
-                        For ILayer = 0 To ispN
+                        For ILayer = 0 To iExc
                             MaxPressure = Math.Max(MaxPressure, MyW.SpLI(ILayer).R(MyN))
                             MaxPressure = Math.Max(MaxPressure, MyW.SpLJ(ILayer).R(MyN))
                         Next
                     ElseIf Side > 0 Then
-                        For ILayer = 0 To ispN
+                        For ILayer = 0 To iExc
                             MaxPressure = Math.Max(MaxPressure, MyW.SpRI(ILayer).R(MyN))
                             MaxPressure = Math.Max(MaxPressure, MyW.SpRJ(ILayer).R(MyN))
                         Next
@@ -769,9 +769,9 @@ Partial Module MOD_DeepCalculator
                         If Not MyScratch Is Nothing Then
                             MyScratch.WriteMSG(tmpStr)
                         End If
-                        Dim DP As Double = MaxPressure / (Hptrb * HZz / 100)
-                        Dim ElStart As Double = MyW.EL(ispN) + 0.5 * Hptrb * HZz / 100
-                        For ILayer = 0 To ispN - 1
+                        Dim DP As Double = MaxPressure / (Hptrb * H / 100)
+                        Dim ElStart As Double = MyW.EL(iExc) + 0.5 * Hptrb * H / 100
+                        For ILayer = 0 To iExc - 1
                             If MyW.EL(ILayer) < ElStart Then
                                 If Side <= 0 Then
                                     If MyW.SpLI(ILayer).R(MyN) < Stressp Then
@@ -786,7 +786,7 @@ Partial Module MOD_DeepCalculator
                                 End If
                             End If
                         Next
-                        ILayer = ispN
+                        ILayer = iExc
                         If Side <= 0 Then
                             MyW.SpLI(ILayer).R(MyN) = MaxPressure
                         ElseIf Side > 0 Then
@@ -802,8 +802,8 @@ Partial Module MOD_DeepCalculator
         End If
         ' This is reached by the one-layer cases and by the Drive_KaTrap_UseHdefinition case.
         ' Stratified soils always exit earlier.
-        Call FHWA_DistributePressures(ici, MyW, MyN, SaMax, Side, isp1, ispN, H1,
-                                          HZz, Hn, ST.Use50PerCentLimitStiffProfiles)
+        Call FHWA_DistributePressures(nSP, MyW, MyN, SaMax, Side, iTop, iExc, H1,
+                                          H, Hn, ST.Use50PerCentLimitStiffProfiles)
 
 
     End Sub

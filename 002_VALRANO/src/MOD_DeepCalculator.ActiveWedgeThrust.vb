@@ -61,7 +61,7 @@ Partial Module MOD_DeepCalculator
         Dim Caveg(n - 1) As Double
         Dim phaveg(n - 1) As Double
 
-        Dim AvailRiser(n) As Double
+        Dim sliceWaterEL(n) As Double
         Dim Fs As Double = 1000
         Dim isRockSoil(n) As Boolean
 
@@ -92,7 +92,7 @@ Partial Module MOD_DeepCalculator
         ' Converts degrees to radians.
         Phi(n) = sliceSoil(n).FR * PI / 180
 
-        AvailRiser(n) = MODwater.Water_EL(MyN, GWT, XX(n), MyW.x)
+        sliceWaterEL(n) = MODwater.Water_EL(MyN, GWT, XX(n), MyW.x)
         SigV(n) = SVE(P3.Slabs, MyN, XX(n), YY(n), YY(n), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
         ' SurfaceEL holds an X coordinate, the outer end of the surface on that side. Water
@@ -132,8 +132,8 @@ Partial Module MOD_DeepCalculator
         sliceSoil(0) = ModMain.SoilAt_XYZ(MyN, XX(0), YY(0), MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
         PxI(0) = sliceSoil(0).c / Fs
         Phi(0) = sliceSoil(0).FR * PI / 180
-        AvailRiser(0) = MODwater.Water_EL(MyN, GWT, XX(0), MyW.x)
-        SigV(0) = SVE(P3.Slabs, MyN, XX(0), YY(0), AvailRiser(0), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
+        sliceWaterEL(0) = MODwater.Water_EL(MyN, GWT, XX(0), MyW.x)
+        SigV(0) = SVE(P3.Slabs, MyN, XX(0), YY(0), sliceWaterEL(0), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
         Ux(0) = MODwater.Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, XX(0), YY(0), 0, MyU, DS.ProjectInfo, DS, MyW, P3)
 
@@ -158,13 +158,13 @@ Partial Module MOD_DeepCalculator
         For i = 1 To n - 1
             ' Inner points are placed by linear interpolation along the straight trial line.
             YY(i) = YY(0) + (XX(i) - XX(0)) * Shoulder1
-            AvailRiser(i) = MODwater.Water_EL(MyN, GWT, XX(i), MyW.x)
+            sliceWaterEL(i) = MODwater.Water_EL(MyN, GWT, XX(i), MyW.x)
 
             sliceSoil(i) = ModMain.SoilAt_XYZ(MyN, XX(i), YY(i), MyST, MyB, MyWinst, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
 
             PxI(i) = sliceSoil(i).c / Fs
             Phi(i) = sliceSoil(i).FR * PI / 180
-            SigV(i) = SVE(P3.Slabs, MyN, XX(i), YY(i), AvailRiser(i), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
+            SigV(i) = SVE(P3.Slabs, MyN, XX(i), YY(i), sliceWaterEL(i), 0, MyST, MyB, MyWinst, False, MyU, MySoils, DS, True, UseCustomLineMode, tempUserCode, True, P3)
 
             If X1 >= X0 Then
                 Ux(i) = MODwater.Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, Min(XX(i), SurfaceEL), YY(i), 0, MyU, DS.ProjectInfo, DS, MyW, P3)
@@ -238,7 +238,7 @@ Partial Module MOD_DeepCalculator
             Ux(i) = MODwater.Water_UatXYZ(MyN, GWT, MyWinst, MyST, MySTF, Max(XX(i), SurfaceEL), YY(i), 0, MyU, DS.ProjectInfo, DS, MyW, P3)
         End If
 
-        AvailRiser(i) = MODwater.Water_EL(MyN, GWT, XX(i), MyW.x)
+        sliceWaterEL(i) = MODwater.Water_EL(MyN, GWT, XX(i), MyW.x)
 
         wallSegmentForce(i - 1) = (Pass(i) + Pass(i - 1)) * DWall(i - 1) / 2
         totalWallSegmentForce += wallSegmentForce(i - 1)

@@ -31,19 +31,19 @@ Partial Module MOD_DeepCalculator
         Dim WIpRES(MyW.Nd) As Double, WJpRES(MyW.Nd) As Double
         Dim QLOAD_D(MyW.Nd) As Double, QLOAD_R(MyW.Nd) As Double
         '
-        Dim XSDRDR As Integer
-        Dim XSDRRES As Integer
+        Dim iNodeDrLeft As Integer
+        Dim iNodeDrRight As Integer
         If DR_Side = -1 Then
             'get active 
             Place_SidePres(MyN, MyW, WIpDR, WJpDR, Elpass, DR_Side, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalMethodB)
             Place_SidePresRES(MyN, MyW, WIpRES, WJpRES, Elpass, -1 * DR_Side, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalMethodB)
 
-            For XSDRDR = 0 To MyW.Nd
+            For iNodeDrLeft = 0 To MyW.Nd
                 ' QL is split by sign, so a value of 5 gives D=5, R=0 and a value of -3 gives D=0,
                 ' R=-3. Which part drives depends on DR_Side.
-                QLOAD_D(XSDRDR) = Max(QL(XSDRDR), 0)
-                QLOAD_R(XSDRDR) = Min(QL(XSDRDR), 0)
-            Next XSDRDR
+                QLOAD_D(iNodeDrLeft) = Max(QL(iNodeDrLeft), 0)
+                QLOAD_R(iNodeDrLeft) = Min(QL(iNodeDrLeft), 0)
+            Next iNodeDrLeft
             'get overturning moment FSdr
             MomtopDR = Mtop_about_i(i_SP, 0, MyW, QLOAD_D, WIpDR, WJpDR, 0, -1, Winst)
             ' Magnitudes are used so that the ratio does not depend on which side drives.
@@ -59,10 +59,10 @@ Partial Module MOD_DeepCalculator
             Place_SidePresRES(MyN, MyW, WIpRES, WJpRES, Elpass, -1, DR_Side, WaterFDR, WaterFRES, UseNetWaterMethodB, UseTotalMethodB)
 
 
-            For XSDRRES = 0 To MyW.Nd
-                QLOAD_D(XSDRRES) = Max(QL(XSDRRES), 0)
-                QLOAD_R(XSDRRES) = Min(QL(XSDRRES), 0)
-            Next XSDRRES
+            For iNodeDrRight = 0 To MyW.Nd
+                QLOAD_D(iNodeDrRight) = Max(QL(iNodeDrRight), 0)
+                QLOAD_R(iNodeDrRight) = Min(QL(iNodeDrRight), 0)
+            Next iNodeDrRight
 
             'get overturning moment FSdr
             MomtopDR = Mtop_about_i(i_SP, 0, MyW, QLOAD_R, WIpDR, WJpDR, 0, 1, Winst)

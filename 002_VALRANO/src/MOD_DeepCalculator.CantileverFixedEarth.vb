@@ -9,7 +9,7 @@ Partial Module MOD_DeepCalculator
         Dim ResistEcho As String = Nothing
         Dim FixStart, ToeIndex As Integer
         Dim MaxMoment As Double
-        Dim FullyTrianglularFailure As Boolean = False
+        Dim useTotalStress As Boolean = False
         Dim Nd As Integer = MyW.Nd()
         Dim ShearI(Nd) As Double
         Dim ShearJ(Nd) As Double
@@ -259,10 +259,10 @@ CantileverFullFixity:
         '*********************************************************************************************
 
         If MYST.UndrainedAnalysis = 3 Then
-            FullyTrianglularFailure = True
+            useTotalStress = True
         End If
 
-        Call Place_TotalPres(MyN, MyW, ActPres, ActPhi, Kai, Dr_Side, tempUserCode.S(SoilCase1).F_WaterDR, tempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterPressureMethodB, FullyTrianglularFailure)
+        Call Place_TotalPres(MyN, MyW, ActPres, ActPhi, Kai, Dr_Side, tempUserCode.S(SoilCase1).F_WaterDR, tempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterPressureMethodB, useTotalStress)
 
         'fixes the water level for the cantilevered portion
         Call Pass_WL_ToWall(MyW, MyN, ActPres, ActPhi)

@@ -72,7 +72,7 @@ Partial Module MOD_DeepCalculator
         If MYST.UndrainedAnalysis = SoilCode.UndrainedMethod.EffectiveStress Then UndrainedAnalysis = True
 
         Dim WL1, WL2 As Double
-        Dim isTEM As Boolean = False, UseNetMyNW As Boolean
+        Dim useTotalStress As Boolean = False, UseNetMyNW As Boolean
         Dim jj As Integer
         Dim Mr2 As Double, ReqPas As Double = 0, ReqRot As Double = 0, EmbedFS1 As Double, PasFS1 As Double = 0, RotFS1 As Double = 0, FS1 As Double = 0, RMr2 As Double
         Dim ZeroCase As Boolean = False
@@ -91,11 +91,11 @@ Partial Module MOD_DeepCalculator
 
         Call Place_LineLoadQ(MyN, LineQ, MyW, MYST, MyGWT, MyB, Qbar1, Dr_Side, Windex, DS, TempUserCode, 0, UseStandardFactorB, StandardFactor, EchoString, MySpaceS)
 
-        If MYST.UndrainedAnalysis = SoilCode.UndrainedMethod.EffectiveStress Then isTEM = True
+        If MYST.UndrainedAnalysis = SoilCode.UndrainedMethod.EffectiveStress Then useTotalStress = True
 
         UseNetMyNW = UseNetWaterMethod(MYST, TempUserCode.S(0))
 
-        Call Place_TotalPres(MyN, MyW, Pres1, Pres2, Qbar1, Dr_Side, TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetMyNW, isTEM)
+        Call Place_TotalPres(MyN, MyW, Pres1, Pres2, Qbar1, Dr_Side, TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetMyNW, useTotalStress)
         Pass_WL_ToWall(MyW, MyN, Pres1, Pres2)
         Vr = Place_Shear(MyN, MyW, Vi0, VJ0, Pres1, Pres2, LineQ, ToeShear, MyWinst)
         Mr = CDbl(Place_Moment(MyN, MyW, MM, Vi0, VJ0, Pres1, Pres2, LineQ, MyWinst))

@@ -142,8 +142,8 @@ Partial Module MOD_DeepCalculator
         If MyDrSide = 0 Then
             MyDrSide = -1
             If DS.UseRightWall = True Then
-                Dim MyBo As Integer
-                Dim Myto As Integer
+                Dim lastLeftPt As Integer
+                Dim lastRightPt As Integer
                 Select Case Windex
                     Case 0 'Left wall
                         If DS.Staging(1).S(MyN).SurfaceR(0).Y <= DS.Staging(0).S(MyN).SurfaceL(0).Y Then
@@ -152,17 +152,17 @@ Partial Module MOD_DeepCalculator
                             MyDrSide = 1
                         End If
                     Case 1 'Right wall
-                        MyBo = DS.Staging(0).S(MyN).SurfaceL.GetUpperBound(0)
-                        Myto = DS.Staging(0).S(MyN).SurfaceR.GetUpperBound(0)
-                        If DS.Staging(0).S(MyN).SurfaceL(MyBo).Y < DS.Staging(0).S(MyN).SurfaceR(Myto).Y Then
+                        lastLeftPt = DS.Staging(0).S(MyN).SurfaceL.GetUpperBound(0)
+                        lastRightPt = DS.Staging(0).S(MyN).SurfaceR.GetUpperBound(0)
+                        If DS.Staging(0).S(MyN).SurfaceL(lastLeftPt).Y < DS.Staging(0).S(MyN).SurfaceR(lastRightPt).Y Then
                             MyDrSide = 1
                         Else
                             MyDrSide = -1
                         End If
                     Case Else
-                        MyBo = DS.Staging(Windex - 1).S(MyN).SurfaceL.GetUpperBound(0)
-                        Myto = DS.Staging(Windex - 1).S(MyN).SurfaceR.GetUpperBound(0)
-                        If DS.Staging(Windex - 1).S(MyN).SurfaceL(MyBo).Y < DS.Staging(Windex - 1).S(MyN).SurfaceR(Myto).Y Then
+                        lastLeftPt = DS.Staging(Windex - 1).S(MyN).SurfaceL.GetUpperBound(0)
+                        lastRightPt = DS.Staging(Windex - 1).S(MyN).SurfaceR.GetUpperBound(0)
+                        If DS.Staging(Windex - 1).S(MyN).SurfaceL(lastLeftPt).Y < DS.Staging(Windex - 1).S(MyN).SurfaceR(lastRightPt).Y Then
                             MyDrSide = 1
                         Else
                             MyDrSide = -1
@@ -582,13 +582,13 @@ SKIP_Drive_Preesures_AREADY_SOLVED:
                 EchoString = ""
                 Dim WIndexMin As Integer, WIndexMax As Integer
                 Dim IMPACTFACTOR_CALC As Double
-                Dim SteppedWall_IsWidendex As Boolean
+                Dim loadRightB As Boolean
                 ' The impact factor always receives the lower-indexed wall first, whichever wall
                 ' is the source.
                 WIndexMin = Math.Min(ImpactFromWallIndex, Windex)
                 WIndexMax = Math.Max(ImpactFromWallIndex, Windex)
                 IMPACTFACTOR_CALC = DeepCalculator.SteppedWalls_ImpactFactor(MyN, DS.Staging(WIndexMin).MyWall, DS.Staging(WIndexMax).MyWall, DS.Staging(WIndexMin).S(MyN),
-                                                              DS.Staging(WIndexMax).S(MyN), SteppedWall_IsWidendex, EchoString, TabIndent, True, MyXML, DS.ProjectInfo)
+                                                              DS.Staging(WIndexMax).S(MyN), loadRightB, EchoString, TabIndent, True, MyXML, DS.ProjectInfo)
                 If Not EchoString = "" Then
                     If Not MyScratch Is Nothing Then
                         MyScratch.WriteMSG(EchoString)

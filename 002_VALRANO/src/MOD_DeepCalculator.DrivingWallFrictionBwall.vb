@@ -302,17 +302,17 @@ Partial Module MOD_DeepCalculator
         End With
 
         Dim i As Integer
-        Dim GWtab As Double
-        Dim GWtap As Double
-        Dim GWdep As Double
-        ' GWtab is used for the left side and GWtap for the right side, both taken at the wall
+        Dim waterELleft As Double
+        Dim waterELright As Double
+        Dim waterELdriving As Double
+        ' waterELleft is used for the left side and waterELright for the right side, both taken at the wall
         ' position MyW.x.
-        ST.GetLeftRightWaterElev(GWtab, GWtap, MyW.x)
+        ST.GetLeftRightWaterElev(waterELleft, waterELright, MyW.x)
 
         ' -1 selects the left springs. Any other value, not only +1, falls to the right-side
         ' branch.
         If DR_Side = -1 Then
-            GWdep = GWtab
+            waterELdriving = waterELleft
 
             ' This loop clears nodes 0 to iSur, including the surface node. The next loop starts
             ' at iSur again, so that node is overwritten and cleared again below.
@@ -326,15 +326,15 @@ Partial Module MOD_DeepCalculator
 
                 ' Elevations decrease with depth, so a greater EL means the node is above the
                 ' step.
-                If MyW.EL(i) > GWdep Then
+                If MyW.EL(i) > waterELdriving Then
                     MyW.SpLI(i).R(MyN) = Skappa
                     MyW.SpLJ(i).R(MyN) = Skappa
                 End If
-                If MyW.EL(i) = GWdep Then
+                If MyW.EL(i) = waterELdriving Then
                     MyW.SpLI(i).R(MyN) = Skappa
                     MyW.SpLJ(i).R(MyN) = SkappaL
                 End If
-                If MyW.EL(i) < GWdep Then
+                If MyW.EL(i) < waterELdriving Then
                     MyW.SpLI(i).R(MyN) = SkappaL
                     MyW.SpLJ(i).R(MyN) = SkappaL
                 End If
@@ -344,7 +344,7 @@ Partial Module MOD_DeepCalculator
             MyW.SpLJ(MyW.Nd).R(MyN) = 0
 
         Else
-            GWdep = GWtap
+            waterELdriving = waterELright
 
             For i = 0 To MyW.iSur(MyN)
                 MyW.SpRI(i).R(MyN) = 0
@@ -354,15 +354,15 @@ Partial Module MOD_DeepCalculator
 
             For i = MyW.iSur(MyN) To MyW.Nd
 
-                If MyW.EL(i) > GWdep Then
+                If MyW.EL(i) > waterELdriving Then
                     MyW.SpRI(i).R(MyN) = Skappa
                     MyW.SpRJ(i).R(MyN) = Skappa
                 End If
-                If MyW.EL(i) = GWdep Then
+                If MyW.EL(i) = waterELdriving Then
                     MyW.SpRI(i).R(MyN) = Skappa
                     MyW.SpRJ(i).R(MyN) = SkappaL
                 End If
-                If MyW.EL(i) < GWdep Then
+                If MyW.EL(i) < waterELdriving Then
                     MyW.SpRI(i).R(MyN) = SkappaL
                     MyW.SpRJ(i).R(MyN) = SkappaL
                 End If

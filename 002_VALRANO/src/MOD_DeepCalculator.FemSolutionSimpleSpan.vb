@@ -23,7 +23,7 @@ Partial Module MOD_DeepCalculator
         Dim SUM(), Mi As Double
         Dim NodeString As String
         Dim ArrayII(,) As Double
-        Dim ReqTo As Double
+        Dim toeBaseResistance As Double
         Dim NodeWP() As Integer
         Dim UseNetWaterMethod As Boolean
         Dim YT1 As Double
@@ -163,10 +163,10 @@ Loop_Dup:
 
         Place_LineLoadQ(MyN, A, MyW, MyST, MyGWT, MyB, YT1, DR_Side, Windex, DS, TempUserCode, SoilCase1, UseStandardFactorB, StandardFactor, EchoString, MySpaceS)
 
-        Dim DontBreak As Boolean = False
-        If MyST.UndrainedAnalysis = 3 Then DontBreak = True
+        Dim useTotalStress As Boolean = False
+        If MyST.UndrainedAnalysis = 3 Then useTotalStress = True
 
-        Place_TotalPres(MyN, MyW, B, C, YT1, DR_Side, TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterMethod, DontBreak)
+        Place_TotalPres(MyN, MyW, B, C, YT1, DR_Side, TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterMethod, useTotalStress)
 
         Pass_WL_ToWall(MyW, MyN, B, C)
 
@@ -516,8 +516,8 @@ Loop_Dup:
 
         If MyST.UseBaseResistanceInToeFS Then
             Dim CI As New ToeBaseResistanceCalculator
-            ' When base resistance is off, ReqTo stays 0 for the passive check.
-            ReqTo = CI.BaseResistance(MyN, MyST, MyW, DS, MyB, Windex, MySoils, TempUserCode, MyXML, True, Winst, P3)
+            ' When base resistance is off, toeBaseResistance stays 0 for the passive check.
+            toeBaseResistance = CI.BaseResistance(MyN, MyST, MyW, DS, MyB, Windex, MySoils, TempUserCode, MyXML, True, Winst, P3)
         End If
 
         '----------------------------------------------------------------
@@ -525,7 +525,7 @@ Loop_Dup:
             If MyST.Use_FS_ROT Then
                 MyST.ToeFSrot = FS_Toe_MULTI(MyN, MyW, MyST, DR_Side, Nodearray(NCount), A, MyW.El(MyW.iExc(MyN)), FindXXExcavation, _
                     TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterMethod, MyST.ToeFSrot_Mdr, _
-                    MyST.ToeFSrot_Mres, False, EchoString, MySpaceS, OptRecordXML, MyXML, DontBreak, Winst, DS.ProjectInfo)
+                    MyST.ToeFSrot_Mres, False, EchoString, MySpaceS, OptRecordXML, MyXML, useTotalStress, Winst, DS.ProjectInfo)
             End If
 
             If Not CantWallBelowExcavation Then
@@ -534,14 +534,14 @@ Loop_Dup:
                 If MyST.Use_FS_PAS And F(Fbn) <> 0 Then
                     MyST.ToeFSpas = FS_Toe_MULTI_PAS(MyN, MyW, MyST, DR_Side, Nodearray(NCount), A, MyW.El(MyW.iExc(MyN)), F(Fbn), Nodearray(Fbn), Mi, _
                         TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterMethod, MyST.ToeFSpas_Fdr, _
-                        MyST.ToeFSpas_Fres, EchoString, MySpaceS, OptRecordXML, MyXML, DontBreak, ReqTo, Winst, DS.ProjectInfo)
+                        MyST.ToeFSpas_Fres, EchoString, MySpaceS, OptRecordXML, MyXML, useTotalStress, toeBaseResistance, Winst, DS.ProjectInfo)
                 End If
             Else
                 If MyST.Use_FS_PAS Then
                     i = (Int(Nodearray(NCount) + MyW.iExc(MyN)) / 2)
                     MyST.ToeFSpas = FS_Toe_MULTI_PAS_TOTAL(MyN, MyW, MyST, DR_Side, Nodearray(NCount), A, MyW.El(MyW.iExc(MyN)), i, Mi, _
                         TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, UseNetWaterMethod, MyST.ToeFSpas_Fdr, _
-                        MyST.ToeFSpas_Fres, EchoString, MySpaceS, OptRecordXML, MyXML, DontBreak, ReqTo, Winst, DS.ProjectInfo)
+                        MyST.ToeFSpas_Fres, EchoString, MySpaceS, OptRecordXML, MyXML, useTotalStress, toeBaseResistance, Winst, DS.ProjectInfo)
                 End If
             End If
 

@@ -16,15 +16,15 @@ Partial Module MOD_DeepCalculator
         Dim S_text As String
         Dim Index_Ntper_support As Integer
         Dim ForceSign As Double
-        Dim USE_NWM, Opt_MComb As Boolean
+        Dim USE_NWM, useTotalStress As Boolean
         Dim MRes As MOD_ToeBaseResistance.ToeBaseResistanceCalculator
         Dim Exc_ToeRes As Double
 
         EchoString = EchoString & vbNewLine & MySpaceS & "* Support reactions calculated with tributary area method." & vbNewLine
         ' -1 means no support has been collected yet. It ends as the last valid index.
         NSP_end = -1
-        ' Opt_MComb stays False unless UndrainedAnalysis is 3.
-        If MyST.UndrainedAnalysis = 3 Then Opt_MComb = True
+        ' useTotalStress stays False unless UndrainedAnalysis is 3.
+        If MyST.UndrainedAnalysis = 3 Then useTotalStress = True
         If OptRecordXML = True Then
             MyXML.Add_SimpleText(" ")
             MyXML.Add_SimpleText("Calculate support reactions using tributary area method for stage: " & MyST.Name)
@@ -387,7 +387,7 @@ Partial Module MOD_DeepCalculator
                         ' When base resistance is not used, Exc_ToeRes keeps its default of 0.
                         Exc_ToeRes = MRes.BaseResistance(MyN, MyST, MyW, DS, MyB, Windex, MySoils, TempUserCode, MyXML, True, MyWi, P3)
                     End If
-                    MyST.ToeFSpas = FS_Toe_MULTI_PAS_DISTRIBUTED(MyN, MyW, MyST, DR_Side, I_sp_array_Index(Index_Ntper_support), QDrop1, EL_exc, Ntribut_elevation(Index_Ntper_support + 1), TempVal, TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, USE_NWM, MyST.ToeFSpas_Fdr, MyST.ToeFSpas_Fres, EchoString, MySpaceS, OptRecordXML, MyXML, Opt_MComb, Exc_ToeRes, MyWi, DS.ProjectInfo)
+                    MyST.ToeFSpas = FS_Toe_MULTI_PAS_DISTRIBUTED(MyN, MyW, MyST, DR_Side, I_sp_array_Index(Index_Ntper_support), QDrop1, EL_exc, Ntribut_elevation(Index_Ntper_support + 1), TempVal, TempUserCode.S(SoilCase1).F_WaterDR, TempUserCode.S(SoilCase1).F_WaterRES, USE_NWM, MyST.ToeFSpas_Fdr, MyST.ToeFSpas_Fres, EchoString, MySpaceS, OptRecordXML, MyXML, useTotalStress, Exc_ToeRes, MyWi, DS.ProjectInfo)
                     ' A negative factor is stored as its magnitude and ReqToe is left unchanged.
                     ' Otherwise ReqToe keeps the larger of its current value and TempVal.
                     If MyST.ToeFSpas < 0 Then

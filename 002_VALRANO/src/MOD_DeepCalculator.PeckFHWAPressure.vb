@@ -276,13 +276,7 @@ fine:
         Dim addc As Double
         Dim Myc As Double
         Dim Mys As Double
-        Dim Myp1 As String
-        Dim Myp2 As String
-        Dim Myp3 As String
-        Dim Myp4 As String
         Dim MyO() As String
-        Dim Myplus As String
-        Dim MyminusCorr As String
 
         FrictionUS = SP.Fr(MyN)
         tR = SP.R(MyN)

@@ -254,11 +254,11 @@ Error_Found:
 
         Dim MyM As Double
         Dim TWk1, TWk2 As Double
-        Dim EL, DEL As Double
+        Dim EL, ELtop As Double
         Dim Dumy As Double
         Dim i As Integer
         Dim Ba, Bap, Hb, Htrap, Rapp As Double
-        Dim iTop, iLeft, iBot As Integer
+        Dim iExc, iTop, DRside As Integer
         Dim tE1, tE2 As Double
         Dim TheUnit1 As Integer
         Dim Rx As Double
@@ -268,9 +268,9 @@ Error_Found:
         ' These values are set before the calls below, which return the excavation levels and
         ' indexes by reference.
         i = -1
+        iExc = 0
         iTop = 0
-        iLeft = 0
-        iBot = 0
+        DRside = 0
 
         ' AlphaSur goes to Math.Sin, so it must be in radians. This value only survives in the
         ' multiple-angle branch when the Rankine integral is not positive.
@@ -278,8 +278,8 @@ Error_Found:
 
         MyXML.Add_SimpleText(" ")
 
-        Call SetExcavationLevelsAndIndexes(ST, MyW, EL, DEL, Hb, iBot, iLeft,
-                                   iTop)
+        Call SetExcavationLevelsAndIndexes(ST, MyW, EL, ELtop, Hb, DRside, iTop,
+                                   iExc)
         ' A zero height exits before any diagram is written. Only the blank report lines have been
         ' added at that point.
         If Hb = 0.0# Then Exit Sub  ' We cannot compute this option for a zero height wall.
@@ -288,7 +288,7 @@ Error_Found:
 
 Step_1a:
         Call GetTopBottomSupportElevations(SP, MyN, Windex, tE1, tE2, EL,
-                                   DEL, i)
+                                   ELtop, i)
 
         ' The top and bottom triangles each span 20 percent of the height. For example, Hb = 30
         ' gives 6 at each end, which leaves a constant 18 in the middle.
@@ -329,9 +329,9 @@ Step_1a:
                     'This allows user to reduce height of wall for broken slopes - or user can choose another diagram. 
                     MyXML.Add_SimpleText _
                         ("For broken slope user is assuming maximum surface height from excavation.")
-                    ' An iBot of 0 or less selects the left side, the same convention the
+                    ' A DRside of 0 or less selects the left side, the same convention the
                     ' integrators use for DR_Side.
-                    If iBot <= 0 Then
+                    If DRside <= 0 Then
                         TWk2 = ST.GetMaxSurfaceELleft()
                     Else
                         TWk2 = ST.GetMaxSurfaceELright()
@@ -349,12 +349,12 @@ Step_1a:
                     MyXML.Add_TwoParameterMultiply("q", "max", "m", "app", "H", "exc", Math.Round(Rx, MyI.RoundF + 1), MyI.UnitS)
                     MyXML.Add_SimpleText _
                         ("25H applicable for level ground, approximate adjustment for irregular sloped ground")
-                    ' Both integrals run from node 0 down to iTop on the side chosen by iBot, with
+                    ' Both integrals run from node 0 down to iExc on the side chosen by DRside, with
                     ' the same clay term added to each. For example, 8 active over 10 Rankine
                     ' gives MyM = 0.8, which lowers q max.
-                    TWk1 = Integrate_ActivePressures(MyW, MyN, 0, iTop, iBot)
-                    TWk2 = IntegrateCalculate_ActiveRankinePressures(MyW, MyN, 0, iTop, iBot)
-                    Dumy = Integrate_mClayPressures(MyW, MyN, 0, iTop, iBot, ST.mClay)
+                    TWk1 = Integrate_ActivePressures(MyW, MyN, 0, iExc, DRside)
+                    TWk2 = IntegrateCalculate_ActiveRankinePressures(MyW, MyN, 0, iExc, DRside)
+                    Dumy = Integrate_mClayPressures(MyW, MyN, 0, iExc, DRside, ST.mClay)
                     TWk1 = TWk1 + Dumy
                     TWk2 = TWk2 + Dumy
                     ' When the Rankine integral is zero or negative, MyM keeps its starting value
@@ -380,7 +380,7 @@ Step_1a:
         End If
         ' Define the pressures here, this will be all we do for this driving mode
         Call Drive_PlaceTrapezoidalPressures _
-            (MyN, iBot, MyW, iLeft, iTop, Hb, Ba, Bap, Rx)
+            (MyN, DRside, MyW, iTop, iExc, Hb, Ba, Bap, Rx)
 
     End Sub
 

@@ -34,7 +34,6 @@ Partial Module MOD_DeepCalculator
         Dim ACTpress() As Double
         Dim PASSpress() As Double
 
-        Dim DeafultMode As Int32
 
         ' The right side is measured from the first point of SurfaceR and the left from the last
         ' point of SurfaceL. Water is read at that same X.

@@ -60,7 +60,6 @@ Partial Module MOD_DeepCalculator
         Dim d As Double
         Dim Su1 As Double
         Dim Su2 As Double
-        Dim ZoR As Double
         Dim LayersToSkip As Double
         Dim P1 As Double
         Dim Zb2 As Double

@@ -22,7 +22,7 @@ Partial Module MOD_DeepCalculator
         '   DEEPEX'**********************************'
 
         '   DEEPEX'----------------------------'
-        Dim i, siu As Integer
+        Dim i As Integer
         '   DEEPEX'----------------------------'
 
         Dim myKp As Boolean
@@ -181,7 +181,7 @@ nextone2:
         '   DEEPEX'**********************************'
 
         '   DEEPEX'----------------------------'
-        Dim i, siu As Integer
+        Dim i As Integer
         '   DEEPEX'----------------------------'
 
         Dim myKp As Boolean

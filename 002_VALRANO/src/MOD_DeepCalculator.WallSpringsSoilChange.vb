@@ -137,10 +137,10 @@ Partial Module MOD_DeepCalculator
                             Else
                                 If SL(i).nLayer <> MyW.SpLJ(j).LayerIndex(r) Then GoTo 20
                             End If
-                            Dim firstActiveNode As Integer = SL(i).nACT
+                            Dim firstStage As Integer = SL(i).nACT
                             Dim Lt As Integer = Min(SL(i).nFIN, MaxU)
                             'Type
-                            For sig As Integer = firstActiveNode To Lt
+                            For sig As Integer = firstStage To Lt
                                 Select Case SL(i).TYPE
                                     Case -1
                                         Select Case MiS(sig)
@@ -234,10 +234,10 @@ Partial Module MOD_DeepCalculator
                             Else
                                 If SL(i).nLayer <> MyW.SpLJ(j).LayerIndex(r) Then GoTo 200
                             End If
-                            Dim firstActiveNode As Integer = SL(i).nACT
+                            Dim firstStage As Integer = SL(i).nACT
                             Dim Lt As Integer = Min(SL(i).nFIN, MaxU)
                             'Type
-                            For sig As Integer = firstActiveNode To Lt
+                            For sig As Integer = firstStage To Lt
                                 Select Case SL(i).TYPE
                                     Case -1
                                         Select Case MiS(sig)
@@ -374,10 +374,10 @@ Partial Module MOD_DeepCalculator
                             Case 12
                                 u = True
                         End Select
-                        Dim firstActiveNode As Integer = SL(i).nACT
+                        Dim firstStage As Integer = SL(i).nACT
                         Dim Lt As Integer = Min(SL(i).nFIN, MaxU)
                         'Type
-                        For sig As Integer = firstActiveNode To Lt
+                        For sig As Integer = firstStage To Lt
                             Select Case SL(i).TYPE
                                 Case -1
                                     Select Case MiS(sig)
