@@ -364,10 +364,7 @@ Partial Module MOD_RT_WALL
                                          ByRef EL As Double,
                                          ByRef XL As Double,
                                          ByRef XR As Double) As Boolean
-        Dim flag As Boolean = False
-
-        flag = Inter_ClosedPath_Y(R.x, R.y, XL, XR, EL)
-        Return flag
+        Return Inter_ClosedPath_Y(R.x, R.y, XL, XR, EL)
 
     End Function
 
@@ -376,10 +373,7 @@ Partial Module MOD_RT_WALL
                                         ByRef X As Double,
                                         ByRef YT As Double,
                                         ByRef YB As Double) As Boolean
-        Dim flag As Boolean = False
-
-        flag = Inter_ClosedPath_X(R.x, R.y, YT, YB, X)
-        Return flag
+        Return Inter_ClosedPath_X(R.x, R.y, YT, YB, X)
     End Function
 #End Region
 
@@ -406,7 +400,6 @@ Partial Module MOD_RT_WALL
 
         Dim i As Integer
         Dim ireb As Integer
-        Dim ipi As Integer
 
         Dim MyPen As New Pen(Color.Black)
         MyPen.Width = 1
@@ -908,8 +901,6 @@ Partial Module MOD_RT_WALL
         Dim MyPen As New Pen(Color.Black)
         MyPen.Width = 1
         Dim i As Integer
-        Dim xxx As Integer
-        Dim yyy As Integer
         Dim ich As Integer
         Dim labelX As Integer
         Dim labelY As Integer
@@ -928,8 +919,6 @@ Partial Module MOD_RT_WALL
         Dim XX As Integer
         Dim YY As Integer
         Dim Yo1 As Integer
-        Dim xxo As Integer
-        Dim xxo1 As Integer
         Dim NN As Integer
 
         ' Points and labels are drawn only when ReverseY is set.

@@ -625,7 +625,7 @@ NEXTJ:
     Sub RT_Wall_DrawDimensions(ByRef g As System.Drawing.Graphics, ByRef MyF As Font, ByRef MyG As MODgraphs.GraphSetting, ByRef R As RT_Wall, ByRef Xo As Integer, ByRef Zo As Integer, ByRef MyI As MODprojectInfo.ProjectInformation, ByRef MyFont As Font)
         Dim BrushB As New SolidBrush(Color.Black)
         Dim MyPen As New Pen(Color.Black)
-        Dim Yi, Yj, Xi, Xj, Xtest, Xbis As Integer
+        Dim Yi, Yj, Xi, Xj, Xtest As Integer
         Dim INSETmin As Single
         Dim Temp As String
         Dim i, j As Integer

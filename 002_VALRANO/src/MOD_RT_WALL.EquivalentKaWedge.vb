@@ -13,7 +13,6 @@ Partial Module MOD_RT_WALL
     Public Function GenerateEquivalentKa_wedge(ByRef MyN As Integer, ByRef DS As DesignSection, ByRef tanD As Double, ByRef RXact As Double(), ByRef FX As Double(), ByRef y_FX As Double(), ByRef xs As Double, ByRef ys As Double, ByRef VER_Ndiv As Integer, MyB As Boring, ByRef MySoils() As Soil, ByRef tempUserCode As General_SoilCode, DR_Side As Integer, ByRef FZfriction As Double, ByRef SoilCase1 As Integer, ByRef UseStandardFactorB As Boolean, ByRef StandardFactor As Double, ByRef UseCustomLineMode As Boolean, ByRef FwaterX As Double, ByRef ZwaterX As Double, ByRef OptionIncludeWaterOnSidesB As Boolean, ByRef tempECHO As String, ByRef tempSpace As String, ByRef P3 As Project3D_Deep) As Double
         GenerateEquivalentKa_wedge = 0
 
-        Dim tempSpace2 As String = tempSpace & tempSpace
         Dim i As Integer, j As Integer
         Dim Nlayers As Integer = MyB.Nlayers
         Dim EL() As Double
@@ -221,7 +220,6 @@ Partial Module MOD_RT_WALL
                         Dim Ksa As Double
                         Dim y5a As Double
                         Dim x_ys As Double
-                        Dim Tempp As Double
 
                         Ksa = 2 * tempSoil.c * Sqrt(yt(j)) / yt(j)
                         x_ys = Ksa * y2 / y2s

@@ -22,7 +22,7 @@ Partial Module MOD_RT_WALL
         Dim Ua As Double
         Dim Re As Double
         Dim Ka As Double
-        Dim WallFra As Double
+        Dim backFaceAngle As Double
         Dim Ba As Double
         Dim Fd As Double
 
@@ -33,7 +33,7 @@ Partial Module MOD_RT_WALL
 
                 For i = 0 To R.RL(j).xp.GetUpperBound(0)
 
-                    WallFra = MyW.BL(i)
+                    backFaceAngle = MyW.BL(i)
 
                     If R.RL(j).sve(i, MyN) > 0 Then
                         myS = SoilAt_XYZ(MyN, R.RL(j).xp(i), R.RL(j).yp(i), MyST, MyB, MyWi, MySoils, tempUserCode, False, DS, UseCustomLineMode, False, False, P3.Slabs, P3)
@@ -56,15 +56,15 @@ Partial Module MOD_RT_WALL
                             ' Fd = 30 degrees, Sin = 0.5 and Ka = 0.5/1.5 = 0.333.
                             Ka = (1 - Sin(Fd)) / (1 + Sin(Fd))
                             Ba = Cos(Fd) * Cos(Fd) / (Cos(Re) * (1 + Sqrt(Sin(Re + Fd) * Sin(Fd) / Cos(Re))) ^ 2)
-                            ' Coulomb active coefficient for a level backfill, with WallFra as the
+                            ' Coulomb active coefficient for a level backfill, with backFaceAngle as the
                             ' back-face angle and Re as the wall friction angle, all in radians.
-                            ' WallFra must be strictly between Re and PI, or the divisor or the
-                            ' square root fails. With WallFra = PI/2 and Re = 0 this reduces to
+                            ' backFaceAngle must be strictly between Re and PI, or the divisor or the
+                            ' square root fails. With backFaceAngle = PI/2 and Re = 0 this reduces to
                             ' Ka, so the ratio Ba/Ka is 1 and the stresses are left unchanged.
-                            Ba = Sin(WallFra + Fd) * Sin(WallFra + Fd) / (Sin(WallFra) * Sin(WallFra) * Sin(WallFra - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(WallFra - Re) * Sin(WallFra)))) ^ 2)
-                            ' Scaling by Sin(WallFra - Re) keeps only the horizontal component of
+                            Ba = Sin(backFaceAngle + Fd) * Sin(backFaceAngle + Fd) / (Sin(backFaceAngle) * Sin(backFaceAngle) * Sin(backFaceAngle - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(backFaceAngle - Re) * Sin(backFaceAngle)))) ^ 2)
+                            ' Scaling by Sin(backFaceAngle - Re) keeps only the horizontal component of
                             ' the Coulomb thrust. For a vertical back this is Ba*Cos(Re).
-                            Ba *= Sin(WallFra - Re)
+                            Ba *= Sin(backFaceAngle - Re)
 
                             MyW.SpLI(i).R(MyN) = Ua * Ba / Ka
                             ' The stored stress is rescaled in place, so each extra call
@@ -87,8 +87,8 @@ Partial Module MOD_RT_WALL
 
                             Ka = (1 - Sin(Fd)) / (1 + Sin(Fd))
                             Ba = Cos(Fd) * Cos(Fd) / (Cos(Re) * (1 + Sqrt(Sin(Re + Fd) * Sin(Fd) / Cos(Re))) ^ 2)
-                            Ba = Sin(WallFra + Fd) * Sin(WallFra + Fd) / (Sin(WallFra) * Sin(WallFra) * Sin(WallFra - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(WallFra - Re) * Sin(WallFra)))) ^ 2)
-                            Ba *= Sin(WallFra - Re)
+                            Ba = Sin(backFaceAngle + Fd) * Sin(backFaceAngle + Fd) / (Sin(backFaceAngle) * Sin(backFaceAngle) * Sin(backFaceAngle - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(backFaceAngle - Re) * Sin(backFaceAngle)))) ^ 2)
+                            Ba *= Sin(backFaceAngle - Re)
 
                             MyW.SpLJ(i).R(MyN) = Ua * Ba / Ka
                             MyW.SpLJ(i).Sa(MyN) = ui * Ba / Ka
@@ -104,7 +104,7 @@ Partial Module MOD_RT_WALL
 
             For i = 0 To MyW.Nd
 
-                WallFra = MyW.BR(i)
+                backFaceAngle = MyW.BR(i)
 
                 If MyW.SpRI(i).IsActive(MyN) = True Then
                     If MyW.SpRI(i).Fr(MyN) > 0 Then
@@ -121,8 +121,8 @@ Partial Module MOD_RT_WALL
 
                         Ka = (1 - Sin(Fd)) / (1 + Sin(Fd))
                         Ba = Cos(Fd) * Cos(Fd) / (Cos(Re) * (1 + Sqrt(Sin(Re + Fd) * Sin(Fd) / Cos(Re))) ^ 2)
-                        Ba = Sin(WallFra + Fd) * Sin(WallFra + Fd) / (Sin(WallFra) * Sin(WallFra) * Sin(WallFra - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(WallFra - Re) * Sin(WallFra)))) ^ 2)
-                        Ba *= Sin(WallFra - Re)
+                        Ba = Sin(backFaceAngle + Fd) * Sin(backFaceAngle + Fd) / (Sin(backFaceAngle) * Sin(backFaceAngle) * Sin(backFaceAngle - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(backFaceAngle - Re) * Sin(backFaceAngle)))) ^ 2)
+                        Ba *= Sin(backFaceAngle - Re)
 
 
                         MyW.SpRI(i).R(MyN) = Ua * Ba / Ka
@@ -147,8 +147,8 @@ Partial Module MOD_RT_WALL
 
                         Ka = (1 - Sin(Fd)) / (1 + Sin(Fd))
                         Ba = Cos(Fd) * Cos(Fd) / (Cos(Re) * (1 + Sqrt(Sin(Re + Fd) * Sin(Fd) / Cos(Re))) ^ 2)
-                        Ba = Sin(WallFra + Fd) * Sin(WallFra + Fd) / (Sin(WallFra) * Sin(WallFra) * Sin(WallFra - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(WallFra - Re) * Sin(WallFra)))) ^ 2)
-                        Ba *= Sin(WallFra - Re)
+                        Ba = Sin(backFaceAngle + Fd) * Sin(backFaceAngle + Fd) / (Sin(backFaceAngle) * Sin(backFaceAngle) * Sin(backFaceAngle - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(backFaceAngle - Re) * Sin(backFaceAngle)))) ^ 2)
+                        Ba *= Sin(backFaceAngle - Re)
 
 
                         MyW.SpRJ(i).R(MyN) = Ua * Ba / Ka

@@ -773,9 +773,9 @@ FindL:
             For jj = j + 2 To xLeft - 1
 
                 Dim Ang3 As Double = FindAnglefromX(R.x(jj), R.y(jj), R.x(j), R.y(j))
-                Dim xCoss As Double = Math.Cos(Ang3)
+                Dim cos3 As Double = Math.Cos(Ang3)
 
-                If xCoss < cos1 Then
+                If cos3 < cos1 Then
                     For [iS] = j To jj - 1
                         If R.RL([iS]).xDir(0) <> 0 Then
                             ArraySetVal(R.RL([iS]).an, Ang3)

@@ -502,7 +502,7 @@ Partial Module MOD_RT_WALL
             Return T
 
         End Function
-        Public Sub ReturnMixMaxPileSettlement(ByRef DZmin As Double, ByRef DZmax As Double)
+        Public Sub ReturnMinMaxPileSettlement(ByRef DZmin As Double, ByRef DZmax As Double)
 
             ' Both start at 0, so DZmin is never positive and DZmax never negative. Only active
             ' stress points count, each through its first PY result.

@@ -749,22 +749,22 @@ Partial Module MOD_RT_WALL
             Mw += Moment_INFILL_Weight 'Quay_Delta_MresW
             If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    Wall resisting moment MresW = " & Round(Mw, 3) & DS.ProjectInfo.UnitM)
         End If
-        ' Fdrive_res holds the total resisting moment that is stored as MresTotal and used as the
+        ' MresTotal holds the total resisting moment that is stored in R.MyResults and used as the
         ' numerator for overturning.
-        Dim Fdrive_res As Double = Mw * F_Wwall_Sliding
-        Fdrive_res += Mres_SoilY * F_Wbackfill_Sliding
-        Fdrive_res += Mres_SoilXY * F_Wbackfill_Sliding
+        Dim MresTotal As Double = Mw * F_Wwall_Sliding
+        MresTotal += Mres_SoilY * F_Wbackfill_Sliding
+        MresTotal += Mres_SoilXY * F_Wbackfill_Sliding
         ' Horizontal soil resisting moment enters without a factor.
-        Fdrive_res += Mres_SoilX * 1.0
-        Fdrive_res += Mres_LoadsX + Mres_LoadsY
-        Fdrive_res += Mres_FL_SURCHARGE_U
-        Fdrive_res += Mres_LL_SURCHARGE_U
-        Fdrive_res += Mres_LP_SURCHARGE_U
-        Fdrive_res += MRes_Zfriction
-        Fdrive_res += M_FX_RES_wave
-        Fdrive_res += Mres_SUP
+        MresTotal += Mres_SoilX * 1.0
+        MresTotal += Mres_LoadsX + Mres_LoadsY
+        MresTotal += Mres_FL_SURCHARGE_U
+        MresTotal += Mres_LL_SURCHARGE_U
+        MresTotal += Mres_LP_SURCHARGE_U
+        MresTotal += MRes_Zfriction
+        MresTotal += M_FX_RES_wave
+        MresTotal += Mres_SUP
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    *Total resisting moment: MresTotal = MresW + Mres_SoilY + Mres_SoilXY + Mres_LoadsX + Mres_LoadsY +")
-        If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    + Mres_FL + Mres_LL + Mres_LP + MRes_Zfriction + Mres_SUP = " & Round(Fdrive_res, 3) & UnitML)
+        If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    + Mres_FL + Mres_LL + Mres_LP + MRes_Zfriction + Mres_SUP = " & Round(MresTotal, 3) & UnitML)
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    ")
         R.MyResults.MresW(MyN) = Mw
         R.MyResults.Mres_SoilY(MyN) = Mres_SoilY
@@ -778,7 +778,7 @@ Partial Module MOD_RT_WALL
         R.MyResults.Mres_LL_U(MyN) = Mres_LL_SURCHARGE_U
         R.MyResults.Mres_LP_U(MyN) = Mres_LP_SURCHARGE_U
         R.MyResults.MRes_Zfriction(MyN) = MRes_Zfriction
-        R.MyResults.MresTotal(MyN) = Fdrive_res
+        R.MyResults.MresTotal(MyN) = MresTotal
 
         '*****************  Compute Mdr - driving moments
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    E. Total driving moment calculation: ")
@@ -887,7 +887,7 @@ Partial Module MOD_RT_WALL
 
         '*****************  Compute Mnet - net moments on the wall resistance moment - driving moments
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    F. Net moment calculation: ")
-        Dim Mnet As Double = Fdrive_res - tempMdrive
+        Dim Mnet As Double = MresTotal - tempMdrive
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    *Total net moment: Mnet = MresTotal - Mdr = " & Round(Mnet, 3) & UnitML)
         If MyScratch IsNot Nothing Then MyScratch.WriteMSG("    ")
 
@@ -924,19 +924,19 @@ Partial Module MOD_RT_WALL
         'inclined walls must adjust the value Fbasehere by the vertical component of the drive and resistance in order to get the correct value for the horizontal base stress
         Dim Base_qMin As Double
         Dim qmax As Double = Calc_RT_Wall_BaseStresses(MyN, R, ST, DR_Side, tempMdrive, _
-                Fdrive_res, Fbase_ForSliding, x_op, Xc, Yc, _
+                MresTotal, Fbase_ForSliding, x_op, Xc, Yc, _
                 x_BaseEnteringPassiveZoneSlice_BC, _
                 x_BaseExitingPassiveZoneSlice_BC, _
                 Base_qMin, Ubase_HeelForSliding, MyScratch, P3.GeneralInfo)
-        Dim OverFor As Double
+        Dim FSrot As Double
         Try
             ' Zero driving moment gives a fixed factor of 100 instead of a division.
             If tempMdrive <> 0 Then
-                OverFor = Fdrive_res / tempMdrive
+                FSrot = MresTotal / tempMdrive
             Else
-                OverFor = 100
+                FSrot = 100
             End If
-            ST.ToeFSrot = OverFor
+            ST.ToeFSrot = FSrot
 
         Catch ex As Exception
             ST.ToeFSrot = 0
@@ -982,12 +982,12 @@ Partial Module MOD_RT_WALL
             If MyW.WallIsInclined = True And MyW.BetaWall <> 0.0 Then
                 Dim beta_rad As Double = RAD(MyW.BetaWall)
                 Dim beta_cosine As Double = Abs(Cos(beta_rad))
-                Dim bate_sine As Double = Abs(Sin(beta_rad))
+                Dim beta_sine As Double = Abs(Sin(beta_rad))
                 ' On an inclined base, resistance is base shear plus the horizontal resistance and
                 ' the vertical reaction resolved along the base, divided by the driving force
                 ' resolved along the base. Example: Fsl 100, Fres 50, Fbase 400, Fdrive 200, beta
                 ' 10 degrees gives (100 + 49.2 + 69.5) / 197.0, about 1.11.
-                SlidingForSlidingSafetyFactor = (Fsl + (Fres * beta_cosine) + (Fbase * bate_sine)) / (Fdrive * beta_cosine)
+                SlidingForSlidingSafetyFactor = (Fsl + (Fres * beta_cosine) + (Fbase * beta_sine)) / (Fdrive * beta_cosine)
             Else
                 SlidingForSlidingSafetyFactor = (Fsl + Fres) / Fdrive
             End If
@@ -1237,10 +1237,10 @@ Partial Module MOD_RT_WALL
                     Dim x_node1_bearing As Double = 0.5 * (x_BaseExitingPassiveZoneSlice_BC + x_BaseEnteringPassiveZoneSlice_BC)
                     Dim Ubase_Sliding As Double = System.Math.Abs(x_BaseExitingPassiveZoneSlice_BC - x_BaseEnteringPassiveZoneSlice_BC)
                     ' This second bearing check uses the overturning and sliding combination
-                    ' (Fdrive_res, tempMdrive, Fbase), not the bearing-capacity combination. A
+                    ' (MresTotal, tempMdrive, Fbase), not the bearing-capacity combination. A
                     ' zero Fbase gives a non-finite e, and x_node2_bearing then fails the test
                     ' below or carries NaN into the call.
-                    Dim e_sliding As Double = Ubase_Sliding / 2 - (Fdrive_res - tempMdrive) / Fbase
+                    Dim e_sliding As Double = Ubase_Sliding / 2 - (MresTotal - tempMdrive) / Fbase
                     Dim x_node2_bearing As Double = Ubase_Sliding - 2 * e_sliding
 
                     If x_node2_bearing <= 0.0 Then Throw New Exception
@@ -1276,7 +1276,7 @@ Partial Module MOD_RT_WALL
 
                 ' Same inputs as the first call, so qmax and Base_qMin are recalculated for the
                 ' contact pressures stored in R.QbaseMax and R.QbaseMin at the end.
-                qmax = Calc_RT_Wall_BaseStresses(MyN, R, ST, DR_Side, tempMdrive, Fdrive_res, Fbase_ForSliding, x_op, Xc, Yc, x_BaseEnteringPassiveZoneSlice_BC, _
+                qmax = Calc_RT_Wall_BaseStresses(MyN, R, ST, DR_Side, tempMdrive, MresTotal, Fbase_ForSliding, x_op, Xc, Yc, x_BaseEnteringPassiveZoneSlice_BC, _
                  x_BaseExitingPassiveZoneSlice_BC, Base_qMin, Ubase_HeelForSliding, MyScratch, P3.GeneralInfo)
                 'this is for contact pressures
                 ST.FS_Bearing = Min(efactor, eFSBear)

@@ -563,8 +563,8 @@ Partial Module MOD_RT_WALL
                     Else
                         lsi1 = ess - 1
                     End If
-                    Dim RZs As String = e.Substring(lsi, lsi1 - lsi)
-                    R.readXMLString(RZs)
+                    Dim xmlText As String = e.Substring(lsi, lsi1 - lsi)
+                    R.readXMLString(xmlText)
 
                     ' Reading resumes two characters after the dagger symbol, or two characters
                     ' after the closing tag.
@@ -617,8 +617,8 @@ Partial Module MOD_RT_WALL
                     Else
                         lsi1 = ess - 1
                     End If
-                    Dim RZs As String = e.Substring(lsi, lsi1 - lsi)
-                    R.readXMLStringInfillZones(RZs)
+                    Dim xmlText As String = e.Substring(lsi, lsi1 - lsi)
+                    R.readXMLStringInfillZones(xmlText)
                     si = ess + 2
                 End If
             End If
@@ -642,8 +642,8 @@ Partial Module MOD_RT_WALL
                     Else
                         lsi1 = ess - 1
                     End If
-                    Dim RZs As String = e.Substring(lsi, lsi1 - lsi)
-                    SegmentalBlock.readXMLStringSegmentBlocks(RZs, R.Blocks)
+                    Dim xmlText As String = e.Substring(lsi, lsi1 - lsi)
+                    SegmentalBlock.readXMLStringSegmentBlocks(xmlText, R.Blocks)
                     si = ess + 2
                 End If
             End If

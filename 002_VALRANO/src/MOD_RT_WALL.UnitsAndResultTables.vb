@@ -16,7 +16,7 @@ Partial Module MOD_RT_WALL
     ''' diameters, covers and spacings by U.Dx. With DoRound, lengths are rounded to U.rL decimals,
     ''' areas to U.rA and bar sizes to U.rDx. Calling it twice applies the factor twice.
     ''' </summary>
-    Public Sub ModifyUnits_RetaingWall(ByRef R As RT_Wall, ByVal U As UnitConversion, ByVal DoRound As Boolean)
+    Public Sub ModifyUnits_RetainingWall(ByRef R As RT_Wall, ByVal U As UnitConversion, ByVal DoRound As Boolean)
 
 
 

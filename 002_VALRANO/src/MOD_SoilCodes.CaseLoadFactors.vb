@@ -261,7 +261,6 @@ Partial Module MOD_SoilCodes
         'setting the AASHTO FACTORS
 
         Dim F1 As Double = 1.0#
-        Dim Finfmax As Double = 0.0#
         Dim permanentToValue As Boolean
         Dim PVAL As Double = 1#
         Dim ImaxBRAKE As Double = 1.0#
@@ -470,7 +469,6 @@ Partial Module MOD_SoilCodes
     ''' </summary>
     Public Sub SetCanadianCaseFactors(ByRef S As SoilCodeCase, ByRef LCASE As Integer)
         Dim F1 As Double = 1.0#
-        Dim Finfmax As Double = 0.0#
         Dim permanentToValue As Boolean
         Dim PVAL As Double = 1#
         Dim ImaxBRAKE As Double = 1.0#
@@ -494,7 +492,7 @@ Partial Module MOD_SoilCodes
         Dim ImaxCraneDL As Double = 0.0
         Dim ImaxCT As Double = 0.0
         Dim ImaxDRIVE As Double = 1.5
-        Dim IminDRriv As Double = 0.9
+        Dim IminDRIVE As Double = 0.9
         Dim useCrane As Boolean
 
         Select Case LCASE
@@ -505,7 +503,7 @@ Partial Module MOD_SoilCodes
                 IminBRAKE = 1.0#
                 SetAASHTO_OtherLoads(S, 1, 1)
                 ImaxDRIVE = 1.0
-                IminDRriv = 1.0
+                IminDRIVE = 1.0
             Case 14 ' STRENGTH 1 GROUP 14a is not avaiable ' check  factors with 18L-03 Tab 16.6.2.1-1
                 ImaxBRAKE = 0# : IminBRAKE = 0# : ImaxPRE_SNOW_ICE_CT = 1.4# : IminPRE_SNOW_ICE_CT = 1.4#
             Case 15 ' STRENGTH 2 GROUP14b
@@ -547,9 +545,9 @@ Partial Module MOD_SoilCodes
         ' active earth pressure
         S.FS_DriveActive = ImaxDRIVE
         ' Resistance factor is the inverse of the favourable driving factor, for example 1/0.9 ≈
-        ' 1.111, or 1.0 for case 0. IminDRriv must stay nonzero: Double division by zero gives
+        ' 1.111, or 1.0 for case 0. IminDRIVE must stay nonzero: Double division by zero gives
         ' Infinity, not an error.
-        S.F_RES = 1.0# / IminDRriv
+        S.F_RES = 1.0# / IminDRIVE
 
         S.F_WaterDR = ImaxDRIVE ' load factor water
         S.F_LP = ImaxPRE_SNOW_ICE_CT ' load factor pressure
@@ -588,7 +586,7 @@ Partial Module MOD_SoilCodes
 
         ' Runs after the fixed 1.5/0.9 earth pressure row, so the driving factors are what
         ' remains. For example, case 0 gives 1.0/1.0.
-        S.FS_EH.ValMax = ImaxDRIVE : S.FS_EH.ValMin = IminDRriv
+        S.FS_EH.ValMax = ImaxDRIVE : S.FS_EH.ValMin = IminDRIVE
 
         ' Without useCrane, crane pairs keep ImaxCRANE/0 from the transient call. Collision keeps
         ' the value from SetAASHTO_OtherLoads: 0, or 1 for case 0.

@@ -531,7 +531,7 @@ Partial Module MOD_SoilCodes
         Public Function Return_SideResist(ByRef sSoilType As Integer, ByRef Pile_type As Integer, ByRef FRSideShearMethod As Integer) As Double
 
             Select Case Pile_type
-                Case 0 'driven
+                Case TYPE_DRIVEN 'driven
                     If sSoilType = 5 Then 'rock
                         Return_SideResist = SideResist(6)
                     ElseIf sSoilType = 1 Then 'clay
@@ -543,7 +543,7 @@ Partial Module MOD_SoilCodes
                         If FRSideShearMethod = TYPE_DRIVE_AASHTO_Sand_SPT_MeyerhofMethod Then Return_SideResist = SideResist(3) Else Return_SideResist = SideResist(1)
 
                     End If
-                Case 1 'drilled
+                Case TYPE_DRILLED 'drilled
                     If sSoilType = 5 Then 'rock
                         Return_SideResist = SideResist(3)
                     ElseIf sSoilType = 1 Then 'clay
@@ -553,7 +553,7 @@ Partial Module MOD_SoilCodes
                     Else
                         Return_SideResist = SideResist(0)
                     End If
-                Case 2
+                Case TYPE_MICROPILE
 
                     Select Case sSoilType
                         Case 5 'rock
@@ -569,7 +569,7 @@ Partial Module MOD_SoilCodes
         ''' </summary>
         Public Function Return_SideResistUplift(ByRef sSoilType As Integer, ByRef Pile_type As Integer, ByRef FRSideShearMethod As Integer) As Double
             Select Case Pile_type
-                Case 0 'driven
+                Case TYPE_DRIVEN 'driven
                     If sSoilType = 5 Then 'rock
                         ' Driven piles in rock return no uplift factor, matching the zero side
                         ' factor of the rock slot.
@@ -579,7 +579,7 @@ Partial Module MOD_SoilCodes
                     Else
                         If FRSideShearMethod = TYPE_DRIVE_AASHTO_Sand_SPT_MeyerhofMethod Then Return_SideResistUplift = UpResist(3) Else Return_SideResistUplift = UpResist(1)
                     End If
-                Case 1 'drilled
+                Case TYPE_DRILLED 'drilled
                     If sSoilType = 5 Then 'rock
                         Return_SideResistUplift = UpResist(3)
                     ElseIf sSoilType = 1 Then 'clay
@@ -589,7 +589,7 @@ Partial Module MOD_SoilCodes
                     Else
                         Return_SideResistUplift = UpResist(0)
                     End If
-                Case 2
+                Case TYPE_MICROPILE
                     Select Case sSoilType
                         Case 5 'rock
                             Return_SideResistUplift = UpResist(1)
@@ -604,7 +604,7 @@ Partial Module MOD_SoilCodes
         Public Function Return_TipResist(ByRef sSoilType As Integer, ByRef Pile_type As Integer) As Double
 
             Select Case Pile_type
-                Case 0 'driven
+                Case TYPE_DRIVEN 'driven
                     If sSoilType = 5 Then 'rock
                         Return_TipResist = TipResist(6)
                     ElseIf sSoilType = 1 Then 'clay
@@ -612,7 +612,7 @@ Partial Module MOD_SoilCodes
                     Else
                         Return_TipResist = TipResist(3)
                     End If
-                Case 1 'drilled
+                Case TYPE_DRILLED 'drilled
                     If sSoilType = 5 Then 'rock
                         Return_TipResist = TipResist(3)
                     ElseIf sSoilType = 1 Then 'clay
@@ -622,7 +622,7 @@ Partial Module MOD_SoilCodes
                     Else
                         Return_TipResist = TipResist(0)
                     End If
-                Case 2
+                Case TYPE_MICROPILE
                     Select Case sSoilType
                         Case 5 'rock
                             Return_TipResist = TipResist(1)

@@ -1,7 +1,6 @@
 Partial Module MOD_Warnings
     Public Sub Warnings_Cantilever(ByRef DS As DesignSection, ByRef W As List(Of Warning), ByRef STW() As Warning, ByRef DS_Index As Integer)
         Dim I As Integer
-        Dim UI As Integer
         Dim J As Integer
         Dim UJ As Integer
         Dim K As Integer

@@ -306,8 +306,8 @@ Partial Module MOD_Warnings
                     ' decimals. For example, L 12 and Nd 40 give 0.3, and L 10 and Nd 3 give
                     ' 3.333. An Nd of 0 gives Infinity, or NaN when L is 0, rather than an
                     ' exception.
-                    Dim MsimL As Double = Math.Round(DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).L / DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).Nd, 3)
-                    DS(W.DSindex).PARATIE_Mesh = MsimL
+                    Dim meshSize As Double = Math.Round(DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).L / DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).Nd, 3)
+                    DS(W.DSindex).PARATIE_Mesh = meshSize
                     If LaunchFormB = True Then Dim FP18 As New FRM_QuickWall(W.DSindex, W.WLindex, tempBwallEdited, False) : FP18.Dispose()
                     W.IsResolved = True
                 Case Is = 72
@@ -317,14 +317,14 @@ Partial Module MOD_Warnings
                     ' The mesh is computed from MyWall(...).Nd, not from the Staging walls written
                     ' above. The ValueRec just applied reaches it only if MyWall refers to those
                     ' same walls.
-                    Dim MsimL As Double = Math.Round(DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).L / DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).Nd, 3)
-                    DS(W.DSindex).PARATIE_Mesh = MsimL
+                    Dim meshSize As Double = Math.Round(DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).L / DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).Nd, 3)
+                    DS(W.DSindex).PARATIE_Mesh = meshSize
                     W.IsResolved = True
                 Case Is = 73
                     DS(W.DSindex).Staging(0).MyWall.Nd = CInt(W.ValueRec)
                     If DS(W.DSindex).UseRightWall Then DS(W.DSindex).Staging(1).MyWall.Nd = CInt(W.ValueRec)
-                    Dim MsimL As Double = Math.Round(DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).L / DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).Nd, 3)
-                    DS(W.DSindex).PARATIE_Mesh = MsimL
+                    Dim meshSize As Double = Math.Round(DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).L / DS(W.DSindex).MyWall(Math.Max(W.WLindex, 0)).Nd, 3)
+                    DS(W.DSindex).PARATIE_Mesh = meshSize
                     W.IsResolved = True
                 Case Is = 74
                     SL(W.Index).KpCV = CDbl(W.ValueRec)

@@ -409,12 +409,12 @@ Partial Module MOD_Warnings
 
     Public Sub Warnings_WallDisplacement(ByRef MyW As WallResults, ByRef W As List(Of Warning), ByRef STW() As Warning, DS_Index As Integer, Windex As Integer, BuildingsExistB As Boolean)
 
-        Dim stloop As Integer
+        Dim iNode As Integer
         Dim iLoop As Integer
         Dim Ratio As Double
         Dim BoolExceed As Boolean
-        Dim WLeftmax As Integer
-        Dim WToeRatioIsWorst As Double
+        Dim worstStage As Integer
+        Dim prevEnvelope As Double
         Dim WLeft As Double
         Dim WRight As Double
         Dim RefExceed As Double
@@ -425,18 +425,18 @@ Partial Module MOD_Warnings
             ' the most negative dx across all columns, so neither is reset between columns.
             For iLoop = 0 To MyW.dx.GetUpperBound(1)
                 ' This is the envelope before the current column. If the column raises it,
-                ' WLeftmax records that column. For example, a column max of 0.02 followed by
-                ' -0.05 gives an envelope of 0.05 with WLeftmax = 1.
-                WToeRatioIsWorst = Math.Max(WLeft, Math.Abs(WRight))
-                For stloop = 0 To MyW.dx.GetUpperBound(0)
+                ' worstStage records that column. For example, a column max of 0.02 followed by
+                ' -0.05 gives an envelope of 0.05 with worstStage = 1.
+                prevEnvelope = Math.Max(WLeft, Math.Abs(WRight))
+                For iNode = 0 To MyW.dx.GetUpperBound(0)
 
-                    WLeft = Math.Max(WLeft, MyW.dx(stloop, iLoop))
-                    WRight = Math.Min(WRight, MyW.dx(stloop, iLoop))
+                    WLeft = Math.Max(WLeft, MyW.dx(iNode, iLoop))
+                    WRight = Math.Min(WRight, MyW.dx(iNode, iLoop))
                 Next
                 ' The comparison is strict, so a later column that only ties the envelope keeps
-                ' the earlier index. If every dx is zero, WLeftmax stays 0.
-                If Math.Max(WLeft, Math.Abs(WRight)) > WToeRatioIsWorst Then
-                    WLeftmax = iLoop
+                ' the earlier index. If every dx is zero, worstStage stays 0.
+                If Math.Max(WLeft, Math.Abs(WRight)) > prevEnvelope Then
+                    worstStage = iLoop
                 End If
 
             Next
@@ -449,14 +449,14 @@ Partial Module MOD_Warnings
                 RefExceed = Math.Round(Math.Max(WLeft, Math.Abs(WRight)), 3)
                 BoolExceed = STW(Refindex).CompareToValue(STW(Refindex), RefExceed)
                 If BoolExceed = True Then
-                    STW(Refindex).AddFromStandardWarning(W, STW(Refindex), DS_Index, Windex, WLeftmax, WLeftmax, "", RefExceed, RefCO)
+                    STW(Refindex).AddFromStandardWarning(W, STW(Refindex), DS_Index, Windex, worstStage, worstStage, "", RefExceed, RefCO)
                 End If
             Else
                 Refindex = 24
                 RefExceed = Math.Round(Math.Max(WLeft, Math.Abs(WRight)), 3)
                 BoolExceed = STW(Refindex).CompareToValue(STW(Refindex), RefExceed)
                 If BoolExceed = True Then
-                    STW(Refindex).AddFromStandardWarning(W, STW(Refindex), DS_Index, Windex, WLeftmax, WLeftmax, "", RefExceed, RefCO)
+                    STW(Refindex).AddFromStandardWarning(W, STW(Refindex), DS_Index, Windex, worstStage, worstStage, "", RefExceed, RefCO)
                 End If
             End If
         Catch ex As Exception
