@@ -46,13 +46,13 @@ Partial Module MOD_Struts3D
             Return True
         End Function
 
-        Public Function getRemainingLength(totalLength As Double, ByRef segList As List(Of HYDstrutComponent), flagRemaingWithHydFullyCompressed As Boolean) As Double
+        Public Function getRemainingLength(totalLength As Double, ByRef segList As List(Of HYDstrutComponent), flagRemainingWithHydFullyCompressed As Boolean) As Double
             Dim retVal As Double
             For Each seg In segList
                 ' With the flag set, hydraulic (type 1) segments count at their rangeMin, so the
                 ' result is the length left over with the jacks fully closed. The result is
                 ' negative when the segments overrun totalLength.
-                If seg.Type = 1 And flagRemaingWithHydFullyCompressed = True Then
+                If seg.Type = 1 And flagRemainingWithHydFullyCompressed = True Then
                     retVal += seg.rangeMin
                 Else
                     retVal += seg.Length

@@ -60,7 +60,7 @@ Partial Module MOD_Struts3D
         ''' <param name="W"></param>
         ''' <param name="WS"></param>
         ''' <remarks></remarks>
-        Private Shared Sub ExlodeSameStrutList(ByRef MyIndx As Integer, ByRef W As List(Of Strut3DD), ByRef WS() As Strut)
+        Private Shared Sub ExplodeSameStrutList(ByRef MyIndx As Integer, ByRef W As List(Of Strut3DD), ByRef WS() As Strut)
             Dim SameIndexList() As Integer
             Dim WrefIndx As Integer
             Dim nWS As Integer
@@ -200,21 +200,21 @@ Partial Module MOD_Struts3D
             Dim SameStrutIndexList() As Integer
             Dim nSameIndexList As Integer
 
-            Dim S3MY As Integer
+            Dim iCritical As Integer
             If S3.Item(MyIndex).StrutSectionType = 1 Then Exit Function
 
             ReturnSameStrutIndex(S3.Item(MyIndex).SP_Index, S3, SameStrutIndexList, S3.Item(MyIndex).StrutSectionType)
             ' Only the most stressed member of the family is designed. Because the others point to
             ' the same table entry, they take its section.
-            S3MY = ReturnCriticalStrut3D(S3, SameStrutIndexList)
-            Dim CriticalStage As Integer = S3.Item(S3MY).ReturnCriticalStage
+            iCritical = ReturnCriticalStrut3D(S3, SameStrutIndexList)
+            Dim CriticalStage As Integer = S3.Item(iCritical).ReturnCriticalStage
 
             Dim MyResult As String
 
             Dim SteelIndex As Integer = P3.DesignSections(0).SteelCodeIndex
             Dim TimberIndex As Integer = P3.DesignSections(0).SizeStandard
 
-            Dim IsOK As Boolean = S3.Item(S3MY).OptimizeStrut3D(MySTRS, _
+            Dim IsOK As Boolean = S3.Item(iCritical).OptimizeStrut3D(MySTRS, _
                                                                MyResult, _
                                                                SteelCodes(SteelIndex), _
                                                                P3.DesignSections(0).DEEP_RED, _
@@ -232,7 +232,7 @@ Partial Module MOD_Struts3D
                         ' the rest of the family is repointed to stay together.
                         If Not SameStrutIndexList Is Nothing Then
                             For ii As Integer = 0 To SameStrutIndexList.GetUpperBound(0)
-                                S3.Item(SameStrutIndexList(ii)).SP_Index = S3.Item(S3MY).SP_Index
+                                S3.Item(SameStrutIndexList(ii)).SP_Index = S3.Item(iCritical).SP_Index
                             Next
 
                         End If

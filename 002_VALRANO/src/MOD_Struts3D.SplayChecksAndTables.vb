@@ -375,13 +375,13 @@ Partial Module MOD_Struts3D
                     'moment
                     Dim Line2Load As Double = Math.Max(LoadI(i - 1), LoadI(i))
 
-                    Dim Mi2i As Double
+                    Dim midMoment As Double
 
                     ''''''
-                    Mi2i = Find_VALinBetweenX(halfL, POfLoads(i - 1), MassB(i - 1), POfLoads(i), MassB(i))
+                    midMoment = Find_VALinBetweenX(halfL, POfLoads(i - 1), MassB(i - 1), POfLoads(i), MassB(i))
                     ''''''
 
-                    Mi2i = Mi2i + 0.5 * STRweight * halfL * (DistanceFromNodes - halfL)
+                    midMoment = midMoment + 0.5 * STRweight * halfL * (DistanceFromNodes - halfL)
 
 
                     Dim MyBCheck1 As Beam_Check = Nothing
@@ -394,7 +394,7 @@ Partial Module MOD_Struts3D
                     '
                     Dim MyBLoad1 As New BeamLoad
                     MyBLoad1.P = Line2Load
-                    MyBLoad1.Mx = Mi2i
+                    MyBLoad1.Mx = midMoment
                     MyL.Insert(i, MyBLoad1)
                     '
                     AnglesFromX.Insert(i, 0)
@@ -1044,13 +1044,13 @@ Partial Module MOD_Struts3D
 
             Dim MAP(i_N) As Boolean
 
-' W is passed to ExlodeSameStrutList, so the scan starts again from the first strut after every
+' W is passed to ExplodeSameStrutList, so the scan starts again from the first strut after every
 ' split.
 LOOP_0_10:
             For i = 0 To i_N
                 MAP(i) = W(i).StrutSectionType <> 0 OrElse W(i).IsUnique(W, i)
                 If MAP(i) = False Then
-                    ExlodeSameStrutList(i, W, WS)
+                    ExplodeSameStrutList(i, W, WS)
                     GoTo LOOP_0_10
                 End If
             Next

@@ -675,12 +675,12 @@ L0:
             Return countHyd
         End Function
 
-        Public Function getRemainingLength(ByVal totalLength As Double, ByRef segList As List(Of HYDwaleComponent), ByVal flagRemaingWithHydFullyCompressed As Boolean) As Double
+        Public Function getRemainingLength(ByVal totalLength As Double, ByRef segList As List(Of HYDwaleComponent), ByVal flagRemainingWithHydFullyCompressed As Boolean) As Double
             Dim addedLength As Double
             For Each cmp In segList
                 ' With the flag set, each hydraulic counts at rangeMin, while every other type
                 ' counts at Length. The result can be negative.
-                If cmp.Type = 1 And flagRemaingWithHydFullyCompressed = True Then
+                If cmp.Type = 1 And flagRemainingWithHydFullyCompressed = True Then
                     addedLength += cmp.rangeMin
                 Else
                     addedLength += cmp.Length

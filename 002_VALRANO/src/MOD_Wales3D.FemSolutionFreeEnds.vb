@@ -19,7 +19,7 @@ Partial Module MOD_Wales3D
             Dim Conn_MatVInodeN(,) As Integer
             Dim dis1 As Integer
 
-            Dim poj As Integer
+            Dim reactionIndex As Integer
             Dim BB As Integer
 
             Dim i As Integer
@@ -32,7 +32,7 @@ Partial Module MOD_Wales3D
             Dim jjA As Integer
             Dim Npoints As Integer
             Dim u As Integer
-            Dim kAA As Integer
+            Dim lastStation As Integer
             Dim PYFF As Object
 
             Dim Iposition As Integer
@@ -136,43 +136,43 @@ Partial Module MOD_Wales3D
             Next
 ' Duplicate station indices are removed one at a time, and the scan restarts after each removal.
 Lo:
-            kAA = Beam.GetUpperBound(0)
-            For i = 0 To kAA - 1
-                For j = i + 1 To kAA
+            lastStation = Beam.GetUpperBound(0)
+            For i = 0 To lastStation - 1
+                For j = i + 1 To lastStation
                     If Beam(i) = Beam(j) Then
-                        For k = j To kAA - 1
+                        For k = j To lastStation - 1
                             Beam(k) = Beam(k + 1)
                         Next
-                        ReDim Preserve Beam(kAA - 1)
+                        ReDim Preserve Beam(lastStation - 1)
                         GoTo Lo
                     End If
                 Next
             Next
-            kAA = Beam.GetUpperBound(0)
+            lastStation = Beam.GetUpperBound(0)
 
-            ReDim VEI2(kAA)
+            ReDim VEI2(lastStation)
 
             ' When no station is shared, VEI2 stays at -1 and the grouping matrices are not
             ' allocated.
-            For i = 0 To kAA : VEI2(i) = -1 : Next
+            For i = 0 To lastStation : VEI2(i) = -1 : Next
 
             ' Supports at the same station share one beam node. VEI2 counts the extra supports
             ' at each station (0 means one). The matrices keep every support per station, and
             ' the flat arrays keep only the first one.
-            If kAA < iA Then
-                For i = 0 To kAA
+            If lastStation < iA Then
+                For i = 0 To lastStation
                     For j = 0 To iA
                         If Beam(i) = XA2(j) Then VEI2(i) += 1
                     Next
                 Next
                 dis1 = 0
-                For i = 0 To kAA
+                For i = 0 To lastStation
                     If VEI2(i) > dis1 Then dis1 = VEI2(i)
                 Next
-                ReDim Vel_MatN(kAA, dis1)
-                ReDim Conn_MatVN(kAA, dis1)
-                ReDim Conn_MatVInodeN(kAA, dis1)
-                For i = 0 To kAA
+                ReDim Vel_MatN(lastStation, dis1)
+                ReDim Conn_MatVN(lastStation, dis1)
+                ReDim Conn_MatVInodeN(lastStation, dis1)
+                For i = 0 To lastStation
                     u = 0
                     For j = 0 To iA
                         If Beam(i) = XA2(j) Then
@@ -183,17 +183,17 @@ Lo:
                         End If
                     Next
                 Next
-                ReDim XA2(kAA)
-                ReDim NC(kAA)
-                ReDim WaleNodes(kAA)
-                ReDim NodeI(kAA)
-                For i = 0 To kAA
+                ReDim XA2(lastStation)
+                ReDim NC(lastStation)
+                ReDim WaleNodes(lastStation)
+                ReDim NodeI(lastStation)
+                For i = 0 To lastStation
                     XA2(i) = Beam(i)
                     NC(i) = CInt(Vel_MatN(i, 0))
                     WaleNodes(i) = Conn_MatVN(i, 0)
                     NodeI(i) = Conn_MatVInodeN(i, 0)
                 Next
-                iA = kAA
+                iA = lastStation
             End If
 
             Npoints = 0
@@ -333,16 +333,16 @@ Lo:
 
                 Dim FINALREACTIONS1(totalsupports) As Double
                 Dim tempRX(,) As Single = FE_MODEL.ReturnReactions
-                If startindex < 0 Then FINALREACTIONS1(poj) = 0 : poj += 1
+                If startindex < 0 Then FINALREACTIONS1(reactionIndex) = 0 : reactionIndex += 1
 
-                poj = 0
+                reactionIndex = 0
                 If startindex < 0 And endindex < 0 Then BB = 0
                 If startindex >= 0 And endindex < 0 Then BB = 0
 
                 ' BB stays non-zero only when the start is free and the end is connected. The
                 ' end reaction is then not read.
                 For i = 0 To totalsupports - BB
-                    FINALREACTIONS1(poj) = tempRX(2 * i + 2, 1) : poj += 1
+                    FINALREACTIONS1(reactionIndex) = tempRX(2 * i + 2, 1) : reactionIndex += 1
                 Next
                 AdjustReactionsToHorizontal(FINALREACTIONS1, P3.DesignSections, P3.WallPerimeters, P3.WaleSections)
                 PassLoadToSupports(MyN, NC, WaleNodes, NodeI, VEI2, Vel_MatN, Conn_MatVN, Conn_MatVInodeN, P3.Struts3D, FINALREACTIONS1, P3.Anchors3D, P3, AddToExistingLoads)

@@ -48,7 +48,7 @@ Partial Module MOD_Wales3D
         Function getPinOffset(getEndOffset As Boolean, ByRef P3 As Project3D_Deep)
             Dim wsTemp = WS_Index
             Dim returnDist As Double = 0 'for safety since a return var must be set
-            Dim flagNOMA As Boolean
+            Dim flagNeighbourEnd As Boolean
             Dim walerIndex As Integer
             If getEndOffset Then walerIndex = EndWalerIndex Else walerIndex = StartWalerIndex
             ' A negative neighbour index means no segment joins at this end, so the offset is 0
@@ -60,25 +60,25 @@ Partial Module MOD_Wales3D
 
             'get flag for Node Check
             If getEndOffset Then
-                ' flagNOMA is True when the neighbour meets this segment with its own N2 end and
+                ' flagNeighbourEnd is True when the neighbour meets this segment with its own N2 end and
                 ' False when it meets with its N1 end; it picks which end of the neighbour
                 ' supplies the joint and the piece type.
                 If nWs.N1 = N2 Then
-                    flagNOMA = False
+                    flagNeighbourEnd = False
                 ElseIf nWs.N2 = N2 Then
-                    flagNOMA = True
+                    flagNeighbourEnd = True
                 Else
                     ' When the two segments share no node, an end offset falls back to the
                     ' neighbour's start, and a start offset falls back to the neighbour's end.
-                    flagNOMA = Not getEndOffset
+                    flagNeighbourEnd = Not getEndOffset
                 End If
             Else
                 If nWs.N1 = N1 Then
-                    flagNOMA = False
+                    flagNeighbourEnd = False
                 ElseIf nWs.N2 = N1 Then
-                    flagNOMA = True
+                    flagNeighbourEnd = True
                 Else
-                    flagNOMA = Not getEndOffset
+                    flagNeighbourEnd = Not getEndOffset
                 End If
             End If
 
@@ -102,7 +102,7 @@ Partial Module MOD_Wales3D
             End If
 
 
-            If flagNOMA Then
+            If flagNeighbourEnd Then
                 If w2.EndJointTypeOptionAvailable And Not nWs.EndJointUseMainType Then
                     j2 = w2.EndJoint
                     j2_type = w2.EndJoint.Type
@@ -128,7 +128,7 @@ Partial Module MOD_Wales3D
             End If
 
 
-            If flagNOMA Then
+            If flagNeighbourEnd Then
                 If nWs.HYDcomponents.Count > 0 Then Comp2_type = nWs.HYDcomponents(nWs.HYDcomponents.Count - 1).getTypeAtStartEnd(1)
             Else
                 If nWs.HYDcomponents.Count > 0 Then Comp2_type = nWs.HYDcomponents(0).getTypeAtStartEnd(0)

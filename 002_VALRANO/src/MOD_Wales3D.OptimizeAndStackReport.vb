@@ -189,7 +189,7 @@ ByRef MyIndex As Integer, ByRef HWSG As List(Of HydraulicWale), ByRef NN() As NO
             Dim ConvSCL, MySCL As Double
 
             MyI.UnitSystem = P3.GeneralInfo.UnitSystem
-            Dim y0, Hradio As Double
+            Dim y0, stackHeight As Double
             'compute Y0 for sections
             Dim LHpiles As Double = -15.0
             Dim LHwales As Double = -15.0
@@ -209,12 +209,12 @@ ByRef MyIndex As Integer, ByRef HWSG As List(Of HydraulicWale), ByRef NN() As NO
 
             ' Height needed for the plan band plus one band per diagram. For example, 3 diagrams
             ' at 15 give 15 + 3 * 15 = 60.
-            Hradio = (Math.Abs(LHpiles) + nItems * Math.Abs(LHwales))
+            stackHeight = (Math.Abs(LHpiles) + nItems * Math.Abs(LHwales))
             ' A margin of half a band is added on each side. Math.Round(7.5, 0) gives 8, so the
             ' left edge is -8.
             MyI.Left = -Math.Round(Math.Abs(MyBottom / 2), 0)
             MyI.Right = Math.Round(MyPlanWidth + Math.Abs(MyBottom / 2), 0)
-            MyI.Top = Math.Round(Hradio + Math.Abs(MyBottom / 2), 0)
+            MyI.Top = Math.Round(stackHeight + Math.Abs(MyBottom / 2), 0)
             MyI.Bottom = MyBottom
 
             'now we know the size of top plan
@@ -432,13 +432,13 @@ MyDrawResults, beta, 0, False, MyIndex, HWSG, NN, NV, WP, P3)
 
 
             'DRAW SUPPORT REACTIONS
-            Dim axly As Double = 0.4
+            Dim reactionScale As Double = 0.4
             Dim MMax As Double = ProjectPlanDraw.DrawPlan_MaxSupportReaction(P3.Struts3D, P3.Anchors3D)
             ' The largest support reaction is drawn as 0.4 of a band in pixels. With no reactions,
             ' MMax is 0 and the fixed 0.4 is kept.
-            If MMax <> 0 Then axly = 0.4 * Math.Abs(LHwales) * MyG.ScaleX / Math.Abs(MMax)
+            If MMax <> 0 Then reactionScale = 0.4 * Math.Abs(LHwales) * MyG.ScaleX / Math.Abs(MMax)
 
-            DrawHorizontalStack_SupportReactions(g, MyN, MyIndex, P3.Struts3D, P3.Anchors3D, Xo, Yo, MyG, -MySCL / 2, axly, NN, NV, WP, P3)
+            DrawHorizontalStack_SupportReactions(g, MyN, MyIndex, P3.Struts3D, P3.Anchors3D, Xo, Yo, MyG, -MySCL / 2, reactionScale, NN, NV, WP, P3)
 
         End Sub
 

@@ -19,7 +19,7 @@ Partial Module MOD_Wales3D
             Dim i As Integer, J As Integer
             Dim x As Integer, Y As Integer
             Dim nSTR As String
-            Dim Mult, thea As Double
+            Dim Mult, theta As Double
             Dim X1, X2, Y1, Y2 As Integer
             Dim ScaleX, ScaleY As Double
             ScaleX = MyG.ScaleX
@@ -28,10 +28,10 @@ Partial Module MOD_Wales3D
 
 
                 J = W.y.GetUpperBound(0)
-                thea = FindAnglefromX(W.x(J), W.y(J), W.x(0), W.y(0))
+                theta = FindAnglefromX(W.x(J), W.y(J), W.x(0), W.y(0))
                 ' Adding a right angle turns the direction of the waler, taken from start to end,
                 ' into its normal, which is the direction the values are plotted.
-                thea = thea + PI / 2
+                theta = theta + PI / 2
 
 
                 ' Without the switch only interior points whose magnitude is strictly above both
@@ -42,8 +42,8 @@ Partial Module MOD_Wales3D
                         If (Abs(VALI(i)) > Abs(VALI(i - 1)) And Abs(VALI(i)) > Abs(VALI(i + 1))) Then
                             ' Offset is multiplied by the axis scale, while the value is
                             ' multiplied only by SCLDraw.
-                            Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALI(i) * SCLDraw * Sin(thea) + Offset * Sin(thea) * ScaleY)
-                            x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALI(i) * SCLDraw * Cos(thea) - Offset * Cos(thea) * ScaleX)
+                            Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALI(i) * SCLDraw * Sin(theta) + Offset * Sin(theta) * ScaleY)
+                            x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALI(i) * SCLDraw * Cos(theta) - Offset * Cos(theta) * ScaleX)
                             nSTR = CStr(Math.Round(VALI(i), iR)) & MyUnit
                             g.DrawString(nSTR, MyFontSmall, Brushes.Black, x, Y)
                         End If
@@ -53,8 +53,8 @@ Partial Module MOD_Wales3D
                     ' both values at interior points where they differ, which marks jumps in the
                     ' diagram.
                     i = 0
-                    Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALJ(i) * SCLDraw * Sin(thea) + Offset * Sin(thea) * ScaleY)
-                    x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALJ(i) * SCLDraw * Cos(thea) - Offset * Cos(thea) * ScaleX)
+                    Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALJ(i) * SCLDraw * Sin(theta) + Offset * Sin(theta) * ScaleY)
+                    x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALJ(i) * SCLDraw * Cos(theta) - Offset * Cos(theta) * ScaleX)
                     nSTR = CStr(Math.Round(VALJ(i), iR)) & MyUnit
                     g.DrawString(nSTR, MyFontSmall, Brushes.Black, x, Y)
 
@@ -62,22 +62,22 @@ Partial Module MOD_Wales3D
 
                         If Not (VALI(i) = VALJ(i)) Then
 
-                            Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALI(i) * SCLDraw * Sin(thea) + Offset * Sin(thea) * ScaleY)
-                            x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALI(i) * SCLDraw * Cos(thea) - Offset * Cos(thea) * ScaleX)
+                            Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALI(i) * SCLDraw * Sin(theta) + Offset * Sin(theta) * ScaleY)
+                            x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALI(i) * SCLDraw * Cos(theta) - Offset * Cos(theta) * ScaleX)
                             nSTR = CStr(Math.Round(VALI(i), iR)) & MyUnit
                             g.DrawString(nSTR, MyFontSmall, Brushes.Black, x, Y)
 
 
-                            Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALJ(i) * SCLDraw * Sin(thea) + Offset * Sin(thea) * ScaleY)
-                            x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALJ(i) * SCLDraw * Cos(thea) - Offset * Cos(thea) * ScaleX)
+                            Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALJ(i) * SCLDraw * Sin(theta) + Offset * Sin(theta) * ScaleY)
+                            x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALJ(i) * SCLDraw * Cos(theta) - Offset * Cos(theta) * ScaleX)
                             nSTR = CStr(Math.Round(VALJ(i), iR)) & MyUnit
                             g.DrawString(nSTR, MyFontSmall, Brushes.Black, x, Y)
                         End If
                     Next i
 
                     i = J
-                    Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALI(i) * SCLDraw * Sin(thea) + Offset * Sin(thea) * ScaleY)
-                    x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALI(i) * SCLDraw * Cos(thea) - Offset * Cos(thea) * ScaleX)
+                    Y = CInt(Yo + (MyG.Ymax - W.Y(i)) * ScaleY + VALI(i) * SCLDraw * Sin(theta) + Offset * Sin(theta) * ScaleY)
+                    x = CInt(Xo + (W.x(i) - MyG.Xmin) * ScaleX - VALI(i) * SCLDraw * Cos(theta) - Offset * Cos(theta) * ScaleX)
                     nSTR = CStr(Math.Round(VALI(i), iR)) & MyUnit
                     g.DrawString(nSTR, MyFontSmall, Brushes.Black, x, Y)
 
@@ -418,7 +418,7 @@ Partial Module MOD_Wales3D
                     For i = 0 To n1
                         Done(i) = W(i).WalerSectionType <> 0 OrElse W(i).IsUnique(W, i)
                         If Not Done(i) Then
-                            ExlodeSameWalerList(i, W, WS, 0)
+                            ExplodeSameWalerList(i, W, WS, 0)
                             Exit For
                         End If
                     Next i
@@ -450,7 +450,7 @@ Partial Module MOD_Wales3D
         ''' and type isHYD gets its own copy appended to WS. Example: WS upper bound 4 and three
         ''' segments sharing section 2 give new sections 5 and 6, named WL5 and WL6.
         ''' </summary>
-        Private Sub ExlodeSameWalerList(ByRef MyIndx As Integer, ByRef W As List(Of WaleSegment), ByRef WS() As WaleSection, ByRef isHYD As Integer)
+        Private Sub ExplodeSameWalerList(ByRef MyIndx As Integer, ByRef W As List(Of WaleSegment), ByRef WS() As WaleSection, ByRef isHYD As Integer)
             Dim LST() As Integer
             Dim i As Integer
             Dim NewWLIndex As Integer

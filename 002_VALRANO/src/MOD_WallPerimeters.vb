@@ -445,9 +445,9 @@ Module MOD_WallPerimeters
                     .SEGS.AddRange(SEGS)
                     Dim i As Integer
                     Try
-                        Dim nVes As Integer = Me.IsActive.GetUpperBound(0)
-                        ReDim Preserve .IsActive(nVes)
-                        For i = 0 To nVes
+                        Dim lastStage As Integer = Me.IsActive.GetUpperBound(0)
+                        ReDim Preserve .IsActive(lastStage)
+                        For i = 0 To lastStage
                             .IsActive(i) = IsActive(i)
                         Next i
                     Catch ex As Exception
@@ -1191,13 +1191,13 @@ L0:
         ''' shared by two segments gets only one element.
         ''' </summary>
         Public Sub ResetWallPerimeterIndividualItems3D(ByRef DS() As DesignSection, ByRef NN() As NODE, ByRef NV() As NODE_VAR, ByRef MyI As ProjectInformation, ByRef P3 As Project3D_Deep)
-            Dim lsNUM As Integer = SEGS.Count - 1
+            Dim lastSegment As Integer = SEGS.Count - 1
             Dim i As Integer
-            For i = 0 To lsNUM - 1
+            For i = 0 To lastSegment - 1
                 ResetSegmentItems(SEGS(i), DS, NN, NV, MyI, P3)
             Next
-            If lsNUM >= 0 Then
-                ResetSegmentItems(SEGS(lsNUM), DS, NN, NV, MyI, P3, True, False)
+            If lastSegment >= 0 Then
+                ResetSegmentItems(SEGS(lastSegment), DS, NN, NV, MyI, P3, True, False)
             End If
         End Sub
         ''' <summary>
@@ -2159,9 +2159,9 @@ L0:
             End If
             Return rVal
         End Function
-        Public Function GetPositionOfSingleWallItems(EL As Double, ByRef InludedWallTypes As List(Of Integer), ByRef P3 As Project3D_Deep) As List(Of Double)
+        Public Function GetPositionOfSingleWallItems(EL As Double, ByRef IncludedWallTypes As List(Of Integer), ByRef P3 As Project3D_Deep) As List(Of Double)
             Dim retVal As New List(Of Double)
-            Dim refP As List(Of Vertex) = P3.DxLinkWrap.GetSegmentReferencePoints(Me.Tag, InludedWallTypes, True, EL, False)
+            Dim refP As List(Of Vertex) = P3.DxLinkWrap.GetSegmentReferencePoints(Me.Tag, IncludedWallTypes, True, EL, False)
             If refP IsNot Nothing Then
                 For Each v In refP
                     retVal.Add(v.x)

@@ -63,7 +63,7 @@ Partial Module MOD_Walls
         ' and the plain branch runs.
         If MyW.UseGFRP And Not isSLS Then
             For i = 0 To N
-                GFRP_M_Ncr(i) = CDbl(GFRP_DesignCode.AASHTO_MinFactoredMoment_FromConcCracking(MCONC, SL(i), DS.ProjectInfo, 0.0R))
+                GFRP_M_Ncr(i) = GFRP_DesignCode.AASHTO_MinFactoredMoment_FromConcCracking(MCONC, SL(i), DS.ProjectInfo, 0.0R)
             Next
             GFRP_Cracked = True
         End If

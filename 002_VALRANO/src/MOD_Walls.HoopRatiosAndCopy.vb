@@ -12,12 +12,12 @@ Partial Module MOD_Walls
         If Wsec.WallType = E_WallType.DrivenConcrete Then Exit Sub
 
         Dim ExtraM As Double
-        Dim Arev As Double = MOD_PARATIE.ReturnEffectiveWallAxisymThick(Wsec, ExtraM, True, MyL, Nothing, Wi, MyI)
+        Dim hoopThickness As Double = MOD_PARATIE.ReturnEffectiveWallAxisymThick(Wsec, ExtraM, True, MyL, Nothing, Wi, MyI)
 
 
         '################################################################################
         '3.)HOOP STRESS CHECKS
-        If Arev > 0 Then
+        If hoopThickness > 0 Then
             Dim l As Integer
             Dim myCompression As Double
             Dim myTension As Double
@@ -60,7 +60,7 @@ Partial Module MOD_Walls
             Dim Rat_HC As Double
             For l = 0 To W.HoopI.GetUpperBound(0) 'hoop stress)
                 W.MyXML(l, MyN).Add_SimpleText("Examine hoop stresses and checks at El. " & Math.Round(W.EL(l), 3) & MyI.UnitL)
-                W.MyXML(l, MyN).Add_SimpleEqual("Equivalent wall hoop thickness T", "hoop", Math.Round(Arev, 3), MyI.UnitL)
+                W.MyXML(l, MyN).Add_SimpleEqual("Equivalent wall hoop thickness T", "hoop", Math.Round(hoopThickness, 3), MyI.UnitL)
                 If C.UsesGamma = True Then
                     W.MyXML(l, MyN).Add_FractionOneByTwoExtended("Fc", "des.hoop.Comp", "f", "ck", "", "FS", "", "", GREEK_GAMMA, "c", "", Math.Round(myCompression, 3), MyI.UnitS, Math.Round(Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3), Math.Round(C.gConc, 3), 1.0#, 1.0#)
                     W.MyXML(l, MyN).Add_FractionOneByTwoExtended("Fc", "des.hoop.Tension", Math.Round(Wsec.FcTP / 100, 3) & "f", "ck", "", "FS", "", "", GREEK_GAMMA, "c", "", Math.Round(myTension, 3), MyI.UnitS, Math.Round(Wsec.FcTP / 100 * Wsec.Fc * Unit2unit, 3), 1.0#, Math.Round(FS, 3), Math.Round(C.gConc, 3), 1.0#, 1.0#)
@@ -71,11 +71,11 @@ Partial Module MOD_Walls
                 Rat_HC = 0
 
 
-                HoopStressI = W.HoopI(l, MyN) / Arev
-                HoopStressJ = W.HoopJ(l, MyN) / Arev
+                HoopStressI = W.HoopI(l, MyN) / hoopThickness
+                HoopStressJ = W.HoopJ(l, MyN) / hoopThickness
 
-                W.MyXML(l, MyN).Add_TwoParameterFractionExtended("Hoop stress " & GREEK_Sigma, "hoop.I", "Hoop force", "node.I", "", "T", "hoop", "", Math.Round(HoopStressI, 3), MyI.UnitS, Math.Round(W.HoopI(l, MyN), 3), 1.0#, 1.0#, Math.Round(Arev, 3))
-                W.MyXML(l, MyN).Add_TwoParameterFractionExtended("Hoop stress " & GREEK_Sigma, "hoop.J", "Hoop force", "node.J", "", "T", "hoop", "", Math.Round(HoopStressJ, 3), MyI.UnitS, Math.Round(W.HoopJ(l, MyN), 3), 1.0#, 1.0#, Math.Round(Arev, 3))
+                W.MyXML(l, MyN).Add_TwoParameterFractionExtended("Hoop stress " & GREEK_Sigma, "hoop.I", "Hoop force", "node.I", "", "T", "hoop", "", Math.Round(HoopStressI, 3), MyI.UnitS, Math.Round(W.HoopI(l, MyN), 3), 1.0#, 1.0#, Math.Round(hoopThickness, 3))
+                W.MyXML(l, MyN).Add_TwoParameterFractionExtended("Hoop stress " & GREEK_Sigma, "hoop.J", "Hoop force", "node.J", "", "T", "hoop", "", Math.Round(HoopStressJ, 3), MyI.UnitS, Math.Round(W.HoopJ(l, MyN), 3), 1.0#, 1.0#, Math.Round(hoopThickness, 3))
                 ' A zero or negative hoop stress counts as compression. The ratio is the absolute
                 ' stress over the allowable, e.g. -2.4 against an allowable of 12 gives 0.2.
                 If HoopStressI <= 0 Then

@@ -28,7 +28,7 @@ Partial Module MOD_Walls
 
             End Select
 
-            Vshear = CDbl(Tall_Steel(MyN, MyST.Fy, MyXML, MyI)) * MyI.ConvAE * MyI.ConvE
+            Vshear = Tall_Steel(MyN, MyST.Fy, MyXML, MyI) * MyI.ConvAE * MyI.ConvE
 
             MyXML.Add_TwoParameterMultiply("Design shear capacity V", "cap.des1", "t", "des", "A", "v", CStr(Math.Round(Vshear * Aw, MyI.RoundF)), MyI.UnitF)
 

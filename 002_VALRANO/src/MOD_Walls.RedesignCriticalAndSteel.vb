@@ -259,11 +259,11 @@ Partial Module MOD_Walls
             '       iSupp
             '
             Dim myelArr() As Double
-            Dim musupp As Integer = SP.Count - 1
+            Dim lastSupport As Integer = SP.Count - 1
             Dim n1 As Integer = -1
             ' Only supports that are active in stage MyN, attached to this wall at either end, and
             ' above the excavation level bound a span.
-            For iSupp = 0 To musupp
+            For iSupp = 0 To lastSupport
                 If SP(iSupp).IsActive(MyN) Then
                     If ((SP(iSupp).WallIndex = Windex) Or (SP(iSupp).WallIndexEnd = Windex)) Then
                         If SP(iSupp).Z > ELex Then
@@ -382,7 +382,7 @@ Partial Module MOD_Walls
         Dim mychk As Beam_Check, mychkX As Beam_Check
         Dim myload As BeamLoad, myloadx As BeamLoad
         Dim MyChkSel As Beam_Check, MyLoadSel As BeamLoad
-        Dim ConditionL As String, ConditionR As String, MyCondition As String, TEandYN As Boolean
+        Dim ConditionL As String, ConditionR As String, MyCondition As String, isOptimized As Boolean
         Dim myResult As New MyXML_Result
         Redesign_SoldierPileWall = False
       
@@ -445,13 +445,13 @@ Partial Module MOD_Walls
             MyChkSel = mychk
             MyLoadSel = myload
         End If
-        TEandYN = Optimize_Steel_Beam(MySteelB, MyLoadSel, MyChkSel, MyCondition, SteelCodes(MyS_Code), _
+        isOptimized = Optimize_Steel_Beam(MySteelB, MyLoadSel, MyChkSel, MyCondition, SteelCodes(MyS_Code), _
                                       MyR.WL_SP_KeepWithinLimits, MyR.WL_SP_KeepWithinLimits, MyR.WL_SP_Dplus, MyR.WL_SP_Dminus, _
                                       MyU, MyI, MySizeStandard, MyW.SteelMatIndex, MyW.UseDoubleChannel, 0, "Optimize steel pile wall: " & MyW.Name, P3.Steel)
         'Return optimized steel beam
-        If TEandYN Then MyW.Beam = MySteelB
+        If isOptimized Then MyW.Beam = MySteelB
         ' MyW.Beam is replaced only when the optimizer reports success.
-        Redesign_SoldierPileWall = TEandYN
+        Redesign_SoldierPileWall = isOptimized
         'Optimize Steel Beam
     End Function
 
@@ -474,7 +474,7 @@ Partial Module MOD_Walls
         Dim mychk As Beam_Check, mychkX As Beam_Check
         Dim myload As BeamLoad, myloadx As BeamLoad
         Dim MyChkSel As Beam_Check, MyLoadSel As BeamLoad
-        Dim ConditionL As String, ConditionR As String, MyCondition As String, TEandYN As Boolean
+        Dim ConditionL As String, ConditionR As String, MyCondition As String, isOptimized As Boolean
         Dim myResult As New MyXML_Result
         '
         '       Determine Steel Beam Properties
@@ -564,16 +564,16 @@ Partial Module MOD_Walls
         End If
         ' The chosen section is written back through Optimize_Sheet_Pile's ByRef MySH argument,
         ' which receives MyW.Sheet.
-        TEandYN = Optimize_Sheet_Pile(MyW, MyW.Sheet, MyLoadSel, MyChkSel, _
+        isOptimized = Optimize_Sheet_Pile(MyW, MyW.Sheet, MyLoadSel, MyChkSel, _
                     MyCondition, SteelCodes(MyS_Code), MyR.WL_SH_KeepSameMan, MyU, _
                     SMfu, DS.ProjectInfo)
 
         'Return optimized steel beam
-        If TEandYN Then
+        If isOptimized Then
             Call Transfer_Sheet_To_Beam(MyW.Sheet, MySteelB, MyW.Esteel, MyW.FySteel, MyU, MyW.S)
             MyW.Beam = MySteelB
         End If
-        Redesign_Wall_SheetPile = TEandYN
+        Redesign_Wall_SheetPile = isOptimized
     End Function
 
     ''' <summary>
@@ -587,8 +587,8 @@ Partial Module MOD_Walls
                                         ByRef TlossCalc As Double, ByRef MyI As ProjectInformation) As Boolean
         Dim MyBeam As New SteelBeamCalculator
         Dim ilowSH As Integer
-        Dim TEandYN As Boolean = False
-        Dim myman As String
+        Dim isOptimized As Boolean = False
+        Dim manufacturer As String
         Dim myresultX As New MyXML_Result
         Dim MySH2 As SheetPile
         Dim MyA() As Double, MyD() As Double, MyW2() As Double
@@ -601,9 +601,9 @@ Partial Module MOD_Walls
         Try
             ' If the manufacturer cannot be read, it becomes "N/A", which turns off the
             ' same-manufacturer filter.
-            myman = MySH.Manufacturer
+            manufacturer = MySH.Manufacturer
         Catch ex As Exception
-            myman = "N/A"
+            manufacturer = "N/A"
         End Try
         '
         '       Get List of Sheet Pile properties
@@ -619,7 +619,7 @@ Partial Module MOD_Walls
         ' All library sections are tried when KeepSameMan is False or the manufacturer is unknown.
         ' Otherwise, only types matching the manufacturer, ignoring case, are tried, and the rest
         ' are marked not OK.
-        If (KeepSameMan = False) Or (myman = "N/A") Then
+        If (KeepSameMan = False) Or (manufacturer = "N/A") Then
             For ipp = 0 To ilowSH
                 Call GetSheetPileFromDatabase(MyLib(ipp), MySH2, MyI.UnitSystem, True)
                 Call Transfer_Sheet_To_Beam(MySH2, SteelCol, MyW.Esteel, _
@@ -644,7 +644,7 @@ Partial Module MOD_Walls
 10:         Next ipp
         Else
             For ipp = 0 To ilowSH
-                If MyTyp(ipp).ToUpper = myman.ToUpper Then
+                If MyTyp(ipp).ToUpper = manufacturer.ToUpper Then
                     Call GetSheetPileFromDatabase(MyLib(ipp), MySH2, MyI.UnitSystem, True)
                     Call Transfer_Sheet_To_Beam(MySH2, SteelCol, MyW.Esteel, MyW.FySteel, MyU, MyW.S)
                     If TlossCalc > 0.0# Then
@@ -693,10 +693,10 @@ Partial Module MOD_Walls
                         MyU, MyW.S)
             Call MyBeam.Analyze_SteelBeamComb(SteelCol, MyL, MyB, MyResult, MyC, MyU, MyW.SteelMatIndex, False, myresultX, MyI)
             MySH = MySH2
-            TEandYN = True
+            isOptimized = True
         End If
         ' When nothing passes, the result is False and MySH is left unchanged.
-        Return TEandYN
+        Return isOptimized
     End Function
 
 #End Region

@@ -24,7 +24,7 @@ Partial Module MOD_Walls
         Dim MyWall As New WallInstance
         Dim FillSpaces As Double
 
-        Dim dummyStr As String
+        Dim fieldText As String
 
         ' Index of the last character of e. It is the upper bound for every field search.
         LengthSectionLimit = e.Length - 1
@@ -32,76 +32,76 @@ Partial Module MOD_Walls
         nS = nSt
 
         W.Name = GetTextToChar(e, nS, LengthSectionLimit, vbCrLf, True)
-        dummyStr = W.Name.ToString
+        fieldText = W.Name.ToString
         ' Lines end in vbCrLf, so a field that closes a line advances by its length + 2. A field
         ' closed by DIVS advances by + 1, which assumes DIVS is a single character.
-        nS += dummyStr.Length + 2
+        nS += fieldText.Length + 2
 
 
         MyWall.X = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
         ' The advance uses the converted value's text, not the raw field. The stored text must
         ' therefore convert back to a string of the same length.
-        dummyStr = MyWall.X.ToString
-        nS += dummyStr.Length + 1
+        fieldText = MyWall.X.ToString
+        nS += fieldText.Length + 1
 
         MyWall.Top = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = MyWall.Top.ToString
-        nS += dummyStr.Length + 1
+        fieldText = MyWall.Top.ToString
+        nS += fieldText.Length + 1
 
 
 
 
         W.Econc = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.Econc.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.Econc.ToString
+        nS += fieldText.Length + 1
 
 
         W.Esteel = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.Esteel.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.Esteel.ToString
+        nS += fieldText.Length + 1
 
 
         W.Fc = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.Fc.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.Fc.ToString
+        nS += fieldText.Length + 1
 
         W.FyRebar = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.FyRebar.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.FyRebar.ToString
+        nS += fieldText.Length + 1
 
         W.FySteel = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.FySteel.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.FySteel.ToString
+        nS += fieldText.Length + 1
 
 
         W.ELpass = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.ELpass.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.ELpass.ToString
+        nS += fieldText.Length + 1
 
 
         MyWall.Nd = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = MyWall.Nd.ToString
-        nS += dummyStr.Length + 1
+        fieldText = MyWall.Nd.ToString
+        nS += fieldText.Length + 1
 
         MyWall.L = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = MyWall.L.ToString
-        nS += dummyStr.Length + 1
+        fieldText = MyWall.L.ToString
+        nS += fieldText.Length + 1
 
         W.Lb = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.Lb.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.Lb.ToString
+        nS += fieldText.Length + 1
 
         W.S = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.S.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.S.ToString
+        nS += fieldText.Length + 1
 
         W.Sact = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.Sact.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.Sact.ToString
+        nS += fieldText.Length + 1
 
         W.Spass = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = W.Spass.ToString
-        nS += dummyStr.Length + 1
+        fieldText = W.Spass.ToString
+        nS += fieldText.Length + 1
 
 
         ' From here several fields advance by the raw text t, so the stored form does not need to
@@ -122,25 +122,25 @@ Partial Module MOD_Walls
 
 
         MyWall.DFrictionType = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = MyWall.DFrictionType.ToString
-        nS += dummyStr.Length + 1
+        fieldText = MyWall.DFrictionType.ToString
+        nS += fieldText.Length + 1
 
 
         MyWall.DFR = GetTextToChar(e, nS, LengthSectionLimit, DIVS, True)
-        dummyStr = MyWall.DFR.ToString
-        nS += dummyStr.Length + 1
+        fieldText = MyWall.DFR.ToString
+        nS += fieldText.Length + 1
 
 
         MyWall.DFRP = GetTextToChar(e, nS, LengthSectionLimit, vbCrLf, True)
-        dummyStr = MyWall.DFRP.ToString
-        nS += dummyStr.Length + 2
+        fieldText = MyWall.DFRP.ToString
+        nS += fieldText.Length + 2
 
         If MyVer >= 4 Then
 
             ' Only files from version 4 carry Y on its own line. Older files leave Y as created.
             MyWall.Y = GetTextToChar(e, nS, LengthSectionLimit, vbCrLf, True)
-            dummyStr = MyWall.Y.ToString
-            nS += dummyStr.Length + 2
+            fieldText = MyWall.Y.ToString
+            nS += fieldText.Length + 2
 
         End If
 
