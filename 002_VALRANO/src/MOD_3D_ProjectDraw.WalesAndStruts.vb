@@ -324,8 +324,8 @@ Partial Module MOD_3D_ProjectDraw
                             Else
                                 ' Both connected segments must be active at stage MyN.
                                 If W1.ReturnIsActive(MyN) And S1.ReturnIsActive(MyN) Then
-                                    Dim mgf As Boolean = True
-                                    MOD_SteelConnectionInstance.SteelConnectionDraw.DrawConnectionPlan(cn, mgf, g, MyG, Xo, Yo, MyN, DrawRes, Frame3DisCalculated)
+                                    Dim connectionIsActive As Boolean = True
+                                    MOD_SteelConnectionInstance.SteelConnectionDraw.DrawConnectionPlan(cn, connectionIsActive, g, MyG, Xo, Yo, MyN, DrawRes, Frame3DisCalculated)
                                 End If
                             End If
                         End If
@@ -347,8 +347,8 @@ Partial Module MOD_3D_ProjectDraw
 
                                     ' The elevation test uses only the first waler's Z.
                                     If VAL_IsWithinTolerance(W1.Z, Zlowest, ztol) = True Then
-                                        Dim mgf As Boolean = True
-                                        MOD_SteelConnectionInstance.SteelConnectionDraw.DrawConnectionPlan(cn, mgf, g, MyG, Xo, Yo, MyN, DrawRes, Frame3DisCalculated)
+                                        Dim connectionIsActive As Boolean = True
+                                        MOD_SteelConnectionInstance.SteelConnectionDraw.DrawConnectionPlan(cn, connectionIsActive, g, MyG, Xo, Yo, MyN, DrawRes, Frame3DisCalculated)
                                     End If
                                 End If
                             End If

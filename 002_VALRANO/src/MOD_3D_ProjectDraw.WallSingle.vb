@@ -234,22 +234,22 @@ Partial Module MOD_3D_ProjectDraw
                     DrawTopViewDeepEX.Draw_CustomSection(g, MyW, THETA, x1, y1, SCLP, Color.LightCoral, P3.GeneralInfo)
                 'appagavento
                 Case 8
-                    Dim xx, yy, xx2, yy2, DDD3 As Double
+                    Dim xx, yy, xx2, yy2, sheetGap As Double
                     If MyW.Beam.Type = SteelBeamTypes.HEA_HEB_IPE Then
                         If Not MyW.UseDoubleChannel Then
-                            ' DDD3 is the free gap between the two sheet pieces in section units.
+                            ' sheetGap is the free gap between the two sheet pieces in section units.
                             ' Example: S=0.8, b=15, bf=30, ConvDX=0.01 gives (0.8-0.6)/0.01 = 20.
                             ' It reads ConvDX directly, so the CONVDX fallback does not apply
                             ' here.
-                            DDD3 = (MyW.S - (2 * MyW.Sheet.b + MyW.Beam.bf) * P3.GeneralInfo.ConvDX) / P3.GeneralInfo.ConvDX
+                            sheetGap = (MyW.S - (2 * MyW.Sheet.b + MyW.Beam.bf) * P3.GeneralInfo.ConvDX) / P3.GeneralInfo.ConvDX
                             ' If the sheets and flange are wider than the spacing, the gap is
                             ' clamped to zero rather than overlapping.
-                            DDD3 = Max(DDD3, 0.0)
+                            sheetGap = Max(sheetGap, 0.0)
                             ' The sheet is moved along the beam axis by half the beam depth less
                             ' half the sheet height. The second sheet lies one sheet width beyond
                             ' the first.
                             xx = x1 - (MyW.Beam.D / 2.0 - MyW.Sheet.h / 2.0) * SCL
-                            yy = y1 - ((MyW.Beam.bf * SCL) / 2.0 + (DDD3 * SCL) / 2.0)
+                            yy = y1 - ((MyW.Beam.bf * SCL) / 2.0 + (sheetGap * SCL) / 2.0)
                             yy2 = yy - MyW.Sheet.b * SCL
                             xx2 = xx
                             THETArad = -THETA * PI / 180
@@ -259,10 +259,10 @@ Partial Module MOD_3D_ProjectDraw
                         Else
                             ' Double channels use four sheet widths and a full-flange offset
                             ' instead of the single-beam values.
-                            DDD3 = (MyW.S - (2 * MyW.Sheet.b * 2 + MyW.Beam.bf) * P3.GeneralInfo.ConvDX) / P3.GeneralInfo.ConvDX
-                            DDD3 = Max(DDD3, 0.0)
+                            sheetGap = (MyW.S - (2 * MyW.Sheet.b * 2 + MyW.Beam.bf) * P3.GeneralInfo.ConvDX) / P3.GeneralInfo.ConvDX
+                            sheetGap = Max(sheetGap, 0.0)
                             xx = x1 - (MyW.Beam.D / 2.0 - MyW.Sheet.h / 2.0) * SCL
-                            yy = y1 - (MyW.Beam.bf * SCL + (DDD3 * SCL) / 2.0)
+                            yy = y1 - (MyW.Beam.bf * SCL + (sheetGap * SCL) / 2.0)
                             yy2 = yy - MyW.Sheet.b * SCL
                             xx2 = xx
                             THETArad = -THETA * PI / 180
@@ -273,10 +273,10 @@ Partial Module MOD_3D_ProjectDraw
                         Draw_SheetPileSection(g, MyW.Sheet, SCL, xx2, yy2, False, FColorAlternated, Color.Empty, THETA)
                     ElseIf MyW.Beam.Type = SteelBeamTypes.IPN Then
                         ' IPN beams measure the gap with Beam.D in place of bf.
-                        DDD3 = (MyW.S - (2 * MyW.Sheet.b + MyW.Beam.D) * P3.GeneralInfo.ConvDX) / P3.GeneralInfo.ConvDX
-                        DDD3 = Max(DDD3, 0.0)
+                        sheetGap = (MyW.S - (2 * MyW.Sheet.b + MyW.Beam.D) * P3.GeneralInfo.ConvDX) / P3.GeneralInfo.ConvDX
+                        sheetGap = Max(sheetGap, 0.0)
                         xx = x1 - (MyW.Beam.D / 2.0 - MyW.Sheet.h / 2.0) * SCL
-                        yy = y1 - ((MyW.Beam.D * SCL) / 2.0 + (DDD3 * SCL) / 2.0)
+                        yy = y1 - ((MyW.Beam.D * SCL) / 2.0 + (sheetGap * SCL) / 2.0)
                         yy2 = yy - MyW.Sheet.b * SCL
                         xx2 = xx
                         THETArad = -THETA * PI / 180

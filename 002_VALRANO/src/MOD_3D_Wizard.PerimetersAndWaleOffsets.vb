@@ -283,7 +283,7 @@ Partial Module MOD_3D_Wizard
             Dim L As Double
             Dim i, uA As Integer
             Dim A() As Double
-            Dim KEEPROL As Boolean = False
+            Dim offsetsFound As Boolean = False
             Try
                 If Not WLS.IsVar1 Then
                     AX(0) = NN(WLS.N1).X
@@ -340,29 +340,29 @@ Partial Module MOD_3D_Wizard
                         If uA = 1 Then
                             A(0) = 0.25 * L
                             A(1) = 0.75 * L
-                            KEEPROL = True
+                            offsetsFound = True
                         ElseIf uA > 1 Then
                             A(0) = Xoff
                             A(uA) = L - Xoff
                             For i = 1 To uA - 1
                                 A(i) = A(0) + (A(uA) - A(0)) * i / uA
                             Next
-                            KEEPROL = True
+                            offsetsFound = True
                         End If
                     End If
                 End If
             Catch ex As Exception
 
             End Try
-            ' A single point or a failed search leaves KEEPROL False, so the result is False.
-            If KEEPROL = True Then
+            ' A single point or a failed search leaves offsetsFound False, so the result is False.
+            If offsetsFound = True Then
                 uA = A.GetUpperBound(0)
                 ReDim OFF(uA)
                 For i = 0 To uA
                     OFF(i) = A(i)
                 Next
             End If
-            Return KEEPROL
+            Return offsetsFound
         End Function
 
         ''' <summary>

@@ -31,7 +31,7 @@ Partial Module MOD_3D_Wizard
             Dim iWP2, ik, ikL, ikDOWN, ikUP As Integer
             Dim N1, N2, N3, N4 As Integer
             Dim nNodesWALE As Integer = WP.SEGS.Count - 1
-            Dim ifoo As String
+            Dim strutName As String
             Dim I2 As Integer = IsActive.GetUpperBound(0)
             Dim DYright(), DXTop(), DYleft(), DXBottom() As Double
             Dim isBottom, isTop, isRight, isLeft As Boolean
@@ -147,11 +147,11 @@ Partial Module MOD_3D_Wizard
                     ' oldNs is re-read from the list after each Add, which makes it the index of
                     ' the strut just added.
                     oldNs = STR3D.Count - 1
-                    ifoo = NameChar & CStr(I1)
+                    strutName = NameChar & CStr(I1)
                     ' The k-th point from the start of the left wale is paired with the k-th point
                     ' from the end of the bottom wale. The other three loops mirror this for the
                     ' remaining wale pairs.
-                    Call Define_Strut3D(STR3D(oldNs), ifoo, DYleft(ik), DXBottom(nMinus), True, True, oldNw, oldNw + 3, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 3).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
+                    Call Define_Strut3D(STR3D(oldNs), strutName, DYleft(ik), DXBottom(nMinus), True, True, oldNw, oldNw + 3, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 3).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
                     For I = 0 To I2
                         STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                     Next
@@ -171,8 +171,8 @@ Partial Module MOD_3D_Wizard
                     'definisco controventi
                     STR3D.Add(New Strut3DD(False, P3))
                     oldNs = STR3D.Count - 1
-                    ifoo = NameChar & CStr(I1)
-                    Call Define_Strut3D(STR3D(oldNs), ifoo, DYleft(ik), DXTop(nMinus), True, True, oldNw, oldNw + 1, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 1).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
+                    strutName = NameChar & CStr(I1)
+                    Call Define_Strut3D(STR3D(oldNs), strutName, DYleft(ik), DXTop(nMinus), True, True, oldNw, oldNw + 1, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 1).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
                     For I = 0 To I2
                         STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                     Next
@@ -190,8 +190,8 @@ Partial Module MOD_3D_Wizard
                     'definisco controventi
                     STR3D.Add(New Strut3DD(False, P3))
                     oldNs = STR3D.Count - 1
-                    ifoo = NameChar & CStr(I1)
-                    Call Define_Strut3D(STR3D(oldNs), ifoo, DYright(ik), DXTop(nMinus), True, True, oldNw + 2, oldNw + 1, iSTRUTsection, WLS(oldNw + 2).N1, WLS(oldNw + 1).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
+                    strutName = NameChar & CStr(I1)
+                    Call Define_Strut3D(STR3D(oldNs), strutName, DYright(ik), DXTop(nMinus), True, True, oldNw + 2, oldNw + 1, iSTRUTsection, WLS(oldNw + 2).N1, WLS(oldNw + 1).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
                     For I = 0 To I2
                         STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                     Next
@@ -209,8 +209,8 @@ Partial Module MOD_3D_Wizard
                     'definisco controventi
                     STR3D.Add(New Strut3DD(False, P3))
                     oldNs = STR3D.Count - 1
-                    ifoo = NameChar & CStr(I1)
-                    Call Define_Strut3D(STR3D(oldNs), ifoo, DYright(ik), DXBottom(nMinus), True, True, oldNw + 2, oldNw + 3, iSTRUTsection, WLS(oldNw + 2).N1, WLS(oldNw + 3).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
+                    strutName = NameChar & CStr(I1)
+                    Call Define_Strut3D(STR3D(oldNs), strutName, DYright(ik), DXBottom(nMinus), True, True, oldNw + 2, oldNw + 3, iSTRUTsection, WLS(oldNw + 2).N1, WLS(oldNw + 3).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
                     For I = 0 To I2
                         STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                     Next
@@ -241,11 +241,11 @@ Partial Module MOD_3D_Wizard
                             'definisco controventi
                             STR3D.Add(New Strut3DD(False, P3))
                             oldNs = STR3D.Count - 1
-                            ifoo = NameChar & CStr(I1)
+                            strutName = NameChar & CStr(I1)
                             ' Unlike the equal-count branch, both indices here run up from 0. What
                             ' differs per corner is the choice of N1 or N2 end node passed for
                             ' each wale.
-                            Call Define_Strut3D(STR3D(oldNs), ifoo, DYleft(ik), DXBottom(nMinus), True, True, oldNw, oldNw + 3, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 3).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
+                            Call Define_Strut3D(STR3D(oldNs), strutName, DYleft(ik), DXBottom(nMinus), True, True, oldNw, oldNw + 3, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 3).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
                             For I = 0 To I2
                                 STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                             Next
@@ -269,8 +269,8 @@ Partial Module MOD_3D_Wizard
                                 'definisco controventi
                                 STR3D.Add(New Strut3DD(False, P3))
                                 oldNs = STR3D.Count - 1
-                                ifoo = NameChar & CStr(I1)
-                                Call Define_Strut3D(STR3D(oldNs), ifoo, DYleft(ik), DXTop(nMinus), True, True, oldNw, oldNw + 1, iSTRUTsection, WLS(oldNw).N2, WLS(oldNw + 1).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
+                                strutName = NameChar & CStr(I1)
+                                Call Define_Strut3D(STR3D(oldNs), strutName, DYleft(ik), DXTop(nMinus), True, True, oldNw, oldNw + 1, iSTRUTsection, WLS(oldNw).N2, WLS(oldNw + 1).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
                                 For I = 0 To I2
                                     STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                                 Next
@@ -292,8 +292,8 @@ Partial Module MOD_3D_Wizard
                             'definisco controventi
                             STR3D.Add(New Strut3DD(False, P3))
                             oldNs = STR3D.Count - 1
-                            ifoo = NameChar & CStr(I1)
-                            Call Define_Strut3D(STR3D(oldNs), ifoo, DYright(ik), DXTop(nMinus), True, True, oldNw + 2, oldNw + 1, iSTRUTsection, WLS(oldNw + 2).N1, WLS(oldNw + 1).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
+                            strutName = NameChar & CStr(I1)
+                            Call Define_Strut3D(STR3D(oldNs), strutName, DYright(ik), DXTop(nMinus), True, True, oldNw + 2, oldNw + 1, iSTRUTsection, WLS(oldNw + 2).N1, WLS(oldNw + 1).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
                             For I = 0 To I2
                                 STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                             Next
@@ -314,8 +314,8 @@ Partial Module MOD_3D_Wizard
                             'definisco controventi
                             STR3D.Add(New Strut3DD(False, P3))
                             oldNs = STR3D.Count - 1
-                            ifoo = NameChar & CStr(I1)
-                            Call Define_Strut3D(STR3D(oldNs), ifoo, DYright(ik), DXBottom(nMinus), True, True, oldNw + 2, oldNw + 3, iSTRUTsection, WLS(oldNw + 2).N2, WLS(oldNw + 3).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
+                            strutName = NameChar & CStr(I1)
+                            Call Define_Strut3D(STR3D(oldNs), strutName, DYright(ik), DXBottom(nMinus), True, True, oldNw + 2, oldNw + 3, iSTRUTsection, WLS(oldNw + 2).N2, WLS(oldNw + 3).N1, Space, I2 + MyN0, StrutSectionType, True, P3)
                             For I = 0 To I2
                                 STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                             Next
@@ -343,11 +343,11 @@ Partial Module MOD_3D_Wizard
                             'definisco controventi
                             STR3D.Add(New Strut3DD(False, P3))
                             oldNs = STR3D.Count - 1
-                            ifoo = NameChar & CStr(I1)
+                            strutName = NameChar & CStr(I1)
                             ' The same offset is used at both ends. This relies on the right wale
                             ' having the same offsets as the left, either copied after respacing
                             ' or both taken from dyUser.
-                            Call Define_Strut3D(STR3D(oldNs), ifoo, DYleft(ik), DYleft(ik), True, True, oldNw, oldNw + 2, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 2).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
+                            Call Define_Strut3D(STR3D(oldNs), strutName, DYleft(ik), DYleft(ik), True, True, oldNw, oldNw + 2, iSTRUTsection, WLS(oldNw).N1, WLS(oldNw + 2).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
                             For I = 0 To I2
                                 STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                             Next
@@ -370,8 +370,8 @@ Partial Module MOD_3D_Wizard
                             'definisco controventi
                             STR3D.Add(New Strut3DD(False, P3))
                             oldNs = STR3D.Count - 1
-                            ifoo = NameChar & CStr(I1)
-                            Call Define_Strut3D(STR3D(oldNs), ifoo, DXTop(ik), DXTop(ik), True, True, oldNw + 1, oldNw + 3, iSTRUTsection, WLS(oldNw + 1).N1, WLS(oldNw + 3).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
+                            strutName = NameChar & CStr(I1)
+                            Call Define_Strut3D(STR3D(oldNs), strutName, DXTop(ik), DXTop(ik), True, True, oldNw + 1, oldNw + 3, iSTRUTsection, WLS(oldNw + 1).N1, WLS(oldNw + 3).N2, Space, I2 + MyN0, StrutSectionType, True, P3)
                             For I = 0 To I2
                                 STR3D(oldNs).IsActive(I + MyN0) = IsActive(I)
                             Next

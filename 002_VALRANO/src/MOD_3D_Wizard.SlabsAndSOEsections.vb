@@ -559,8 +559,8 @@ Partial Module MOD_3D_Wizard
             If SUP_EL Is Nothing Then Exit Sub
             If SUP_EL.Count <= 1 Then Exit Sub
 
-            Dim XREM As Double = SUP_EL(0) - EL_EXC
-            Dim d As Double = Math.Round(XREM / SUP_EL.Count, 2)
+            Dim heightToExcavation As Double = SUP_EL(0) - EL_EXC
+            Dim d As Double = Math.Round(heightToExcavation / SUP_EL.Count, 2)
 
             For isp As Integer = 1 To SUP_EL.Count - 1
                 SUP_EL(isp) = Math.Round(SUP_EL(isp - 1) - d, 3)

@@ -116,16 +116,16 @@ Partial Class WizardDeepEX3D
 
         Dim ki As Integer
         Dim kj As Integer
-        Dim mny As Integer = Q.Count - 1
+        Dim lastIndex As Integer = Q.Count - 1
         'Given ListNodePath, make sure that every segment is included in a polygon
-        For i = mny To 0 Step -1
-            Dim Rname As New Node3D
-            Rname.X = 1 / 2 * (Q(i).PT(0).X + Q(i).PT(1).X)
-            Rname.Y = 1 / 2 * (Q(i).PT(0).Y + Q(i).PT(1).Y)
+        For i = lastIndex To 0 Step -1
+            Dim midPoint As New Node3D
+            midPoint.X = 1 / 2 * (Q(i).PT(0).X + Q(i).PT(1).X)
+            midPoint.Y = 1 / 2 * (Q(i).PT(0).Y + Q(i).PT(1).Y)
             Dim ISINSIDE As Boolean = False
             For Each SL In U.Stations
                 Dim RWcoords As List(Of Node3D) = SL.GenerateNodes
-                If PointInPolygon(RWcoords, Rname.X, Rname.Y) Then ISINSIDE = True
+                If PointInPolygon(RWcoords, midPoint.X, midPoint.Y) Then ISINSIDE = True
             Next
             If ISINSIDE = False Then
                 Q.RemoveAt(i)
@@ -134,12 +134,12 @@ Partial Class WizardDeepEX3D
 
         ki = 0
         kj = 0
-        mny = Q.Count - 1
+        lastIndex = Q.Count - 1
 
 
         Dim Q2 As New List(Of NodePath3D)
-        For i = 0 To mny
-            If i + 1 <= mny Then
+        For i = 0 To lastIndex
+            If i + 1 <= lastIndex Then
                 ' Runs are joined only when one segment's end equals the next segment's start
                 ' exactly in X and Y. For example, segments 0-1, 1-2 and 4-5 give the paths
                 ' [0,1,2] and [4,5]. If Q is empty, no runs are produced.
@@ -180,14 +180,14 @@ Partial Class WizardDeepEX3D
 
             If qip.PT.Count > 1 Then
                 For i = 0 To qip.PT.Count - 2
-                    Dim Rname As New Node3D
-                    Rname.X = 1 / 2 * (qip.PT(i).X + qip.PT(i + 1).X)
-                    Rname.Y = 1 / 2 * (qip.PT(i).Y + qip.PT(i + 1).Y)
+                    Dim midPoint As New Node3D
+                    midPoint.X = 1 / 2 * (qip.PT(i).X + qip.PT(i + 1).X)
+                    midPoint.Y = 1 / 2 * (qip.PT(i).Y + qip.PT(i + 1).Y)
                     Dim STID As Integer = -1
                     For Each ST In U.Stations
                         STID = STID + 1
                         Dim RWcoords As List(Of Node3D) = ST.GenerateNodes
-                        If PointInPolygon(RWcoords, Rname.X, Rname.Y) Then
+                        If PointInPolygon(RWcoords, midPoint.X, midPoint.Y) Then
                             Dim L1 As New List(Of Integer)
                             For j = 0 To qip.PT.Count - 1
                                 For k1 = 0 To V.Count - 1

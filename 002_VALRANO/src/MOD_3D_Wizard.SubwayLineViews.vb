@@ -186,8 +186,8 @@ Partial Module MOD_3D_Wizard
                         ' This probes 0.1 past the start node so that a node lying exactly on a
                         ' section boundary takes the section that follows it. For example, a
                         ' boundary at 120.0 with the node at 120.0 queries 120.1.
-                        Dim quf = JACK_NODE_STA(IndexAtStation(s)) + 0.1
-                        Dim ap1 = SubwayConstructionSection.ReturnApplicableIndexAtStation(quf, u.ConstructionSections, TunnelConstructionSequence)
+                        Dim stationAfter = JACK_NODE_STA(IndexAtStation(s)) + 0.1
+                        Dim ap1 = SubwayConstructionSection.ReturnApplicableIndexAtStation(stationAfter, u.ConstructionSections, TunnelConstructionSequence)
 
                         ' A negative index means no section applies after this node, so no line
                         ' starts here.
@@ -198,8 +198,8 @@ Partial Module MOD_3D_Wizard
                                 ' counts toward the section ending there. The run grows while the
                                 ' section stays ap1 and stops at the first change or at a station
                                 ' with no section.
-                                Dim qef = JACK_NODE_STA(IndexAtStation(k)) - 0.1
-                                Dim ap2 = SubwayConstructionSection.ReturnApplicableIndexAtStation(qef, u.ConstructionSections, TunnelConstructionSequence)
+                                Dim stationBefore = JACK_NODE_STA(IndexAtStation(k)) - 0.1
+                                Dim ap2 = SubwayConstructionSection.ReturnApplicableIndexAtStation(stationBefore, u.ConstructionSections, TunnelConstructionSequence)
 
                                 If ap2 >= 0 Then
                                     If ap2 = ap1 Then
@@ -269,14 +269,14 @@ Partial Module MOD_3D_Wizard
                     MY_LAST_INDEX = IndexAtStation.Count - 1
 
                     For s = 0 To MY_LAST_INDEX - 1
-                        Dim quf = JACK_NODE_STA(IndexAtStation(s)) + 0.1
-                        Dim ap1 = SubwayConstructionSection.ReturnApplicableIndexAtStation(quf, u.ConstructionSections, TunnelConstructionSequence)
+                        Dim stationAfter = JACK_NODE_STA(IndexAtStation(s)) + 0.1
+                        Dim ap1 = SubwayConstructionSection.ReturnApplicableIndexAtStation(stationAfter, u.ConstructionSections, TunnelConstructionSequence)
 
                         If ap1 >= 0 Then
                             Dim last_s = -1
                             For k = s + 1 To MY_LAST_INDEX
-                                Dim qef = JACK_NODE_STA(IndexAtStation(k)) - 0.1
-                                Dim ap2 = SubwayConstructionSection.ReturnApplicableIndexAtStation(qef, u.ConstructionSections, TunnelConstructionSequence)
+                                Dim stationBefore = JACK_NODE_STA(IndexAtStation(k)) - 0.1
+                                Dim ap2 = SubwayConstructionSection.ReturnApplicableIndexAtStation(stationBefore, u.ConstructionSections, TunnelConstructionSequence)
 
                                 If ap2 >= 0 Then
                                     If ap2 = ap1 Then
@@ -501,14 +501,14 @@ Partial Module MOD_3D_Wizard
                     MY_LAST_INDEX = IndexAtStation.Count - 1
 
                     For s = 0 To MY_LAST_INDEX - 1
-                        Dim quf = JACK_NODE_STA(IndexAtStation(s)) + 0.1
-                        Dim ap1 = SubwayConstructionSection.ReturnApplicableIndexAtStation(quf, u.ConstructionSections, TunnelConstructionSequence)
+                        Dim stationAfter = JACK_NODE_STA(IndexAtStation(s)) + 0.1
+                        Dim ap1 = SubwayConstructionSection.ReturnApplicableIndexAtStation(stationAfter, u.ConstructionSections, TunnelConstructionSequence)
 
                         If ap1 >= 0 Then
                             Dim last_s = -1
                             For k = s + 1 To MY_LAST_INDEX
-                                Dim qef = JACK_NODE_STA(IndexAtStation(k)) - 0.1
-                                Dim ap2 = SubwayConstructionSection.ReturnApplicableIndexAtStation(qef, u.ConstructionSections, TunnelConstructionSequence)
+                                Dim stationBefore = JACK_NODE_STA(IndexAtStation(k)) - 0.1
+                                Dim ap2 = SubwayConstructionSection.ReturnApplicableIndexAtStation(stationBefore, u.ConstructionSections, TunnelConstructionSequence)
 
                                 If ap2 >= 0 Then
                                     If ap2 = ap1 Then

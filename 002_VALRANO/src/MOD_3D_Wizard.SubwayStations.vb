@@ -335,9 +335,9 @@ Partial Module MOD_3D_Wizard
                 Dim haveTopsupports As Boolean
                 If o.TYPE_SUPPORT = 1 Then haveTopsupports = True
 
-                Dim wallwidthmiz As Double = -1.0
+                Dim excWidth As Double = -1.0
                 If o.GENERAL_SHAPE_TYPE = 0 Then
-                    wallwidthmiz = o.width
+                    excWidth = o.width
                 End If
                 Dim o_TYPE_SUPPORT = o.TYPE_SUPPORT
                 ' Circular stations are passed support type -1, and only rectangles pass a wall
@@ -350,7 +350,7 @@ Partial Module MOD_3D_Wizard
                 Dim dx As Double = 0.0
                 Select Case o.GENERAL_SHAPE_TYPE
                     Case 0
-                        Dim FRMa As New FRM_Wizard(DS_idx, Et, WALL_EXC_NUM, o_TYPE_SUPPORT, haveTopsupports, wallwidthmiz)
+                        Dim FRMa As New FRM_Wizard(DS_idx, Et, WALL_EXC_NUM, o_TYPE_SUPPORT, haveTopsupports, excWidth)
 
 
 
@@ -369,7 +369,7 @@ Partial Module MOD_3D_Wizard
                         ds1.AngleFromY = DEG(o.AngleFromX) - 90
                     Case 1
                         ds1.ShapeType = 2
-                        Dim FRMa As New FRM_Wizard(DS_idx, Et, WALL_EXC_NUM, o_TYPE_SUPPORT, haveTopsupports, wallwidthmiz)
+                        Dim FRMa As New FRM_Wizard(DS_idx, Et, WALL_EXC_NUM, o_TYPE_SUPPORT, haveTopsupports, excWidth)
 
                         vCenter = o.PointOfRef.Clone()
                         dx = vCenter.X - ds1.MyWall(0).X
@@ -386,7 +386,7 @@ Partial Module MOD_3D_Wizard
 
                     Case 2
 
-                        Dim FRMa As New FRM_Wizard(DS_idx, Et, WALL_EXC_NUM, o_TYPE_SUPPORT, haveTopsupports, wallwidthmiz)
+                        Dim FRMa As New FRM_Wizard(DS_idx, Et, WALL_EXC_NUM, o_TYPE_SUPPORT, haveTopsupports, excWidth)
 
 
                 End Select

@@ -429,8 +429,8 @@ Partial Module MOD_RCsolver_Calculations
 
             If Version_Show_Equations Then
                 MyXML.MyRow.Add("<row><c><x v='" & Reports.lstr(135) & "S = " & Math.Round(S_calc, 3) & " cm'/></c></row>")
-                Dim TempZZ = "<row><c><x v='" & Reports.lstr(136) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(S_temp) & "'/></c></row>"
-                MyXML.MyRow.Add(TempZZ)
+                Dim row = "<row><c><x v='" & Reports.lstr(136) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(S_temp) & "'/></c></row>"
+                MyXML.MyRow.Add(row)
             End If
 
             ' At the ends the calculated spacing is capped by the code maxima. The middle zone is
@@ -442,10 +442,10 @@ Partial Module MOD_RCsolver_Calculations
                 MyBeam.Sections(SectionIndex).Sv = Math.Min(S_temp, Smax)
 
                 If Version_Show_Equations Then
-                    Dim TempZZ = "<row><c><x v='" & Reports.lstr(433) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv_crit * 10) & " '/></c></row>"
-                    MyXML.MyRow.Add(TempZZ)
-                    TempZZ = "<row><c><x v='" & Reports.lstr(434) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv * 10) & " '/></c></row>"
-                    MyXML.MyRow.Add(TempZZ)
+                    Dim row = "<row><c><x v='" & Reports.lstr(433) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv_crit * 10) & " '/></c></row>"
+                    MyXML.MyRow.Add(row)
+                    row = "<row><c><x v='" & Reports.lstr(434) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv * 10) & " '/></c></row>"
+                    MyXML.MyRow.Add(row)
                 End If
             Else
                 Dim TempSv As Double
@@ -459,8 +459,8 @@ Partial Module MOD_RCsolver_Calculations
 
 
                 If Version_Show_Equations Then
-                    Dim TempZZ = "<row><c><x v='" & Reports.lstr(143) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv_crit * 10) & " '/></c></row>"
-                    MyXML.MyRow.Add(TempZZ)
+                    Dim row = "<row><c><x v='" & Reports.lstr(143) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv_crit * 10) & " '/></c></row>"
+                    MyXML.MyRow.Add(row)
                 End If
 
                 ' At the ends the provided ratio is checked with the critical-zone spacing, the
@@ -474,8 +474,8 @@ Partial Module MOD_RCsolver_Calculations
             Else
 
                 If Version_Show_Equations Then
-                    Dim TempZZ = "<row><c><x v='" & Reports.lstr(143) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv * 10) & " '/></c></row>"
-                    MyXML.MyRow.Add(TempZZ)
+                    Dim row = "<row><c><x v='" & Reports.lstr(143) & MyBeam.Sections(SectionIndex).Rv.Name & "/" & CStr(MyBeam.Sections(SectionIndex).Sv * 10) & " '/></c></row>"
+                    MyXML.MyRow.Add(row)
                 End If
 
                 pw_prov = Return_pw(MyBeam.Sections(SectionIndex), Asw, MyBeam.Sections(SectionIndex).Sv, b, z, TempS, MyI, MyXML)

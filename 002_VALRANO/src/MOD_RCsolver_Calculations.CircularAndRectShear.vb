@@ -21,7 +21,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim Vs_Smax As Double
             Dim Vc As Double
             Dim Avc As Double
-            Dim InAcurateNumber As Double
+            Dim phiVn As Double
             Dim Vcap As Double
             Dim Vmax As Double
             Dim K As UnitConversion
@@ -38,7 +38,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim dedge As Double
             Temp = CE.Sv
 
-            Dim BIGPV As Double
+            Dim Avs As Double
             Dim Compression As Boolean
             Dim pw As Double
 
@@ -55,7 +55,7 @@ Partial Module MOD_RCsolver_Calculations
 
 
             ' Two legs of the shear bar are counted, matching the "2" shown in the report.
-            BIGPV = CE.Rv.Ast * 2.0
+            Avs = CE.Rv.Ast * 2.0
 
             If MyU >= 2 Then
                 K = DetermineUnitConvertor(UnitConvert(MyU - 1), UnitConvert(0))
@@ -65,7 +65,7 @@ Partial Module MOD_RCsolver_Calculations
                 Nu = Nu * K.F
                 Mu = Mu * K.M
                 Temp = Temp * K.Dx
-                BIGPV = BIGPV * K.A
+                Avs = Avs * K.A
             End If
 
             phi_v = CC.Fv
@@ -76,7 +76,7 @@ Partial Module MOD_RCsolver_Calculations
             Fy = Math.Min(Fy, 60)
 
 
-            MyXML.Add_TwoParameterMultiply("Shear steel provided A", "vs", "2", "", CE.Rv.Name, "", CStr(Math.Round(BIGPV, 4)), "in2")
+            MyXML.Add_TwoParameterMultiply("Shear steel provided A", "vs", "2", "", CE.Rv.Name, "", CStr(Math.Round(Avs, 4)), "in2")
 
             MyXML.Add_SimpleEqual(GREEK_PHI, "v", CStr(Math.Round(phi_v, 3)), "")
             MyXML.Add_SimpleEqual("F", "y.v", CStr(Math.Round(Fy, 3)), "ksi limited to 60 ksi by code")
@@ -104,7 +104,7 @@ Partial Module MOD_RCsolver_Calculations
             ' With no longitudinal steel (pw = 0), the shear steel is dropped, so Vs below becomes
             ' zero.
             If pw = 0 Then
-                BIGPV = 0
+                Avs = 0
                 MyXML.Add_SimpleText("Shear area set zero because section has Not Long reinforcement")
             End If
 
@@ -126,7 +126,7 @@ Partial Module MOD_RCsolver_Calculations
             Vcap = phi_v * Vc
             MyXML.Add_TwoParameterMultiply(GREEK_PHI & "V", "c", CStr(Math.Round(phi_v, 3)), "", CStr(Math.Round(Vc, 3)), "", CStr(Math.Round(Vcap, 3)), " k")
 
-            Vs = phi_c * ACI_Vs_COL(Temp, BIGPV, Fy, d1, IsSpiral, MyXML)
+            Vs = phi_c * ACI_Vs_COL(Temp, Avs, Fy, d1, IsSpiral, MyXML)
 
             MyXML.Add_TwoParameterMultiply(GREEK_PHI & "V", "s", CStr(Math.Round(phi_c, 3)), "", "V", "s", CStr(Math.Round(Vs, 3)), "k")
 
@@ -144,7 +144,7 @@ Partial Module MOD_RCsolver_Calculations
             Vs_Smax = Vs + Vcap
             MyXML.Add_TwoParameterAdd("V", "cap", GREEK_PHI & "V", "c", GREEK_PHI & "V", "s", CStr(Math.Round(Vs_Smax, 2)), "k")
 
-            ' On this branch InAcurateNumber is never assigned, so the function returns 0.
+            ' On this branch phiVn is never assigned, so the function returns 0.
             If Vs + Vcap > Vmax Then
                 V_RebarIsGood = False
                 MyXML.Add_SimpleEqual("Provided shear capacity " & GREEK_PHI & "V", "cap", CStr(Math.Round(Vs_Smax, 3)), "k exceeds maximum permitted.")
@@ -152,7 +152,7 @@ Partial Module MOD_RCsolver_Calculations
                 OUTtext = OUTtext & "Shear reinf greater than upper limit" & vbCrLf
             Else
 
-                InAcurateNumber = Vs + Vcap
+                phiVn = Vs + Vcap
 
                 ' Vcap holds phi times Vc at this point, so the threshold is half of phi Vc.
                 If Math.Abs(Vu) > Vcap / 2 Then
@@ -175,7 +175,7 @@ Partial Module MOD_RCsolver_Calculations
                         If Temp > Smax Then
                             V_RebarIsGood = False
                             MeetsSmax = False
-                            InAcurateNumber = 0
+                            phiVn = 0
                             OUTtext = OUTtext & "Shear reinf. spacing greater than d/2." & vbCrLf
 
                             MyXML.Add_SimpleText("Shear spacing is greater than 0.5d or 24inches, does not meet ACI requirements.")
@@ -192,7 +192,7 @@ Partial Module MOD_RCsolver_Calculations
                         If Temp > Smax Then
                             V_RebarIsGood = False
                             MeetsSmax = False
-                            InAcurateNumber = 0
+                            phiVn = 0
                             OUTtext = OUTtext & "Shear reinf. spacing greater than d/4." & vbCrLf
 
                             MyXML.Add_SimpleText("Shear spacing is greater than 0.25d or 12inches, does not meet ACI requirements.")
@@ -204,21 +204,21 @@ Partial Module MOD_RCsolver_Calculations
 
                     V_RebarIsGood = True
 
-                    InAcurateNumber = Vs + Vcap
+                    phiVn = Vs + Vcap
 
 
-                    MyXML.Add_TwoParameterAdd(GREEK_PHI & "V", "n", GREEK_PHI & "V", "s", GREEK_PHI & "V", "c", CStr(Math.Round(InAcurateNumber, 3)), "k")
+                    MyXML.Add_TwoParameterAdd(GREEK_PHI & "V", "n", GREEK_PHI & "V", "s", GREEK_PHI & "V", "c", CStr(Math.Round(phiVn, 3)), "k")
                 Else
 
                     MyXML.Add_SimpleText("Applied shear force Vu=" & Math.Round(Vu, 3) & "k does not exceed half of concrete strength 0.5Vc")
 
 
-                    InAcurateNumber = Vs + Vcap
+                    phiVn = Vs + Vcap
 
                     V_RebarIsGood = True
 
 
-                    MyXML.Add_TwoParameterAdd(GREEK_PHI & "V", "n", "V", "s", "V", "c", CStr(Math.Round(InAcurateNumber, 3)), "k")
+                    MyXML.Add_TwoParameterAdd(GREEK_PHI & "V", "n", "V", "s", "V", "c", CStr(Math.Round(phiVn, 3)), "k")
 
                 End If
 
@@ -229,14 +229,14 @@ Partial Module MOD_RCsolver_Calculations
             ' limit was exceeded or Vu is at most 0.5 phi Vc.
             Smax1 = Smax
             If MyU >= 2 Then
-                InAcurateNumber = InAcurateNumber * (1 / K.F)
+                phiVn = phiVn * (1 / K.F)
                 Smax1 = Smax1 * (1 / K.Dx)
                 MyXML.Add_SimpleEqual("Max. shear reinforcement spacing S", "max", CStr(Math.Round(Smax1, MyGeneralInfo.RoundDX)), MyGeneralInfo.UnitD)
-                MyXML.Add_SimpleEqual(GREEK_PHI & "V", "n", CStr(Math.Round(InAcurateNumber, 3)), MyGeneralInfo.UnitF)
+                MyXML.Add_SimpleEqual(GREEK_PHI & "V", "n", CStr(Math.Round(phiVn, 3)), MyGeneralInfo.UnitF)
             End If
 
 
-            Return InAcurateNumber
+            Return phiVn
         End Function
 
         ''' <summary>

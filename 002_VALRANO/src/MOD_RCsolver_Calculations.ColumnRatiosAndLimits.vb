@@ -395,14 +395,14 @@ Partial Module MOD_RCsolver_Calculations
 			' Only the first bar type of the section sets the bar area and name.
 			As_bar = MyCE.Sections(Section_index).RStop(0).R.Ast
 			Reinf_name = MyCE.Sections(Section_index).RStop(0).R.Name
-			Dim integerx As Double = As_req / As_bar
+			Dim exactBarCount As Double = As_req / As_bar
 
 			' Rounds up to whole bars. For example, 10.5 / 3.14 = 3.34 gives 4 bars, while an
 			' exact quotient of 2 stays 2 before the floor below.
-			If Int(integerx) = integerx Then
-				N_bars = Int(integerx)
+			If Int(exactBarCount) = exactBarCount Then
+				N_bars = Int(exactBarCount)
 			Else
-				N_bars = Int(integerx) + 1
+				N_bars = Int(exactBarCount) + 1
 			End If
 
 			' At least four bars are always placed, even when As_req is zero.

@@ -169,7 +169,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim hc As Double
             Dim vd_col As Double
             Dim bc As Double
-            Dim esysd As Double
+            Dim esyd As Double
             Dim a_w_req As Double
             Dim Lwd As Double
             Dim N_stirrup As Double
@@ -335,7 +335,7 @@ Partial Module MOD_RCsolver_Calculations
 
             mf = Return_mf_EC8(Tc)
             vd_col = Return_vd_col_EC8(MyCols(Column_Index), hc, bc, Fcd, MyGeneralInfo)
-            esysd = Return_esyd_EC8(Fyd, MyCols(Column_Index).Sections(0).E)
+            esyd = Return_esyd_EC8(Fyd, MyCols(Column_Index).Sections(0).E)
 
             '---------------------------------------------------------------------------------------------------
             ' NOTE:losd is "Lenth of section of stirrup for bending. We could consider two stirrup calculations
@@ -354,7 +354,7 @@ Partial Module MOD_RCsolver_Calculations
             '9- Calculate A_w_req
             'needs also the variables of vd,esyd, bc
 
-            a_w_req = Return_a_w_required_EC8(mf, vd_col, esysd, bc, N_stirrup)
+            a_w_req = Return_a_w_required_EC8(mf, vd_col, esyd, bc, N_stirrup)
 
             '10- Calculate Lwd
 

@@ -85,7 +85,7 @@ Partial Module MOD_RCsolver_Calculations
             Dim selP As Boolean
             Dim AreaOK As Boolean
             Dim AreaOKp As Boolean
-            Dim SeakOK As Boolean
+            Dim allSectionsOK As Boolean
 
             Dim MyDesList() As String
             Dim MyDesListP() As String
@@ -187,7 +187,7 @@ Partial Module MOD_RCsolver_Calculations
 
             If MyS.Type = ConcreteSectionType.Circular Then
 
-                SeakOK = True
+                allSectionsOK = True
 
                 For k1 = 0 To Nsections
 
@@ -204,7 +204,7 @@ Partial Module MOD_RCsolver_Calculations
                     If cOK(k1) = False Then
                         ' One failing section makes the whole pile search fail, so no options are
                         ' offered.
-                        SeakOK = False
+                        allSectionsOK = False
                     Else
                         ' The largest required area over all sections governs the bar options.
                         As_Max = Math.Max(As_Max, RAreq(k1))
@@ -213,7 +213,7 @@ Partial Module MOD_RCsolver_Calculations
 
                 Next
 
-                If Not SeakOK Then
+                If Not allSectionsOK Then
                     iThicknessOK = -1
                     GoTo L0
                 Else

@@ -184,11 +184,10 @@ Partial Module MOD_RCsolver_Calculations
             p = Afrp / C.Return_Area(False, MyI)
 
             'Back to calculate K
-            Dim KTest As Double = Math.Pow(((2 * p * n) + Math.Pow((p * n), 2)), 0.5) - (p * n)
 
             ' K = sqrt(2pn + (pn)^2) - pn. For example, p = 0.01 and n = 0.2 give pn = 0.002,
             ' sqrt(0.004004) = 0.06328, so K is about 0.0613.
-            GFRP_Kfactor = KTest
+            GFRP_Kfactor = Math.Pow(((2 * p * n) + Math.Pow((p * n), 2)), 0.5) - (p * n)
         End Function
 
     End Class

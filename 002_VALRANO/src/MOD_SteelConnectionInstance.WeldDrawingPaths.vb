@@ -388,43 +388,43 @@ Partial Module MOD_SteelConnectionInstance
 
                     ' Half the connector web thickness. The four welds sit on both faces of the
                     ' web (±Z) and on both sides of the strut (±Y).
-                    Dim mtw As Double = v.ConnectorBeam.tw * MyI.ConvDX * 0.5
+                    Dim halfTw As Double = v.ConnectorBeam.tw * MyI.ConvDX * 0.5
 
                     Dim PTs As New List(Of Node3D)()
 
                     ' A rectangle from the stub start at X = 0 to its length VL, lying between
                     ' TipWidth and WeldWidth.
-                    PTs.Add(New Node3D With {.X = 0, .Y = TipWidth, .Z = mtw})
-                    PTs.Add(New Node3D With {.X = 0, .Y = WeldWidth, .Z = mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = WeldWidth, .Z = mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = TipWidth, .Z = mtw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = TipWidth, .Z = halfTw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = WeldWidth, .Z = halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = WeldWidth, .Z = halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = TipWidth, .Z = halfTw})
                     Dim W1 As New Weld
                     W1.Path.AddRange(PTs)
 
                     PTs = New List(Of Node3D)()
 
-                    PTs.Add(New Node3D With {.X = 0, .Y = -TipWidth, .Z = mtw})
-                    PTs.Add(New Node3D With {.X = 0, .Y = -WeldWidth, .Z = mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = -WeldWidth, .Z = mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = -TipWidth, .Z = mtw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = -TipWidth, .Z = halfTw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = -WeldWidth, .Z = halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = -WeldWidth, .Z = halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = -TipWidth, .Z = halfTw})
                     Dim W2 As New Weld
                     W2.Path.AddRange(PTs)
 
                     PTs = New List(Of Node3D)()
 
-                    PTs.Add(New Node3D With {.X = 0, .Y = TipWidth, .Z = -mtw})
-                    PTs.Add(New Node3D With {.X = 0, .Y = WeldWidth, .Z = -mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = WeldWidth, .Z = -mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = TipWidth, .Z = -mtw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = TipWidth, .Z = -halfTw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = WeldWidth, .Z = -halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = WeldWidth, .Z = -halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = TipWidth, .Z = -halfTw})
                     Dim W3 As New Weld
                     W3.Path.AddRange(PTs)
 
                     PTs = New List(Of Node3D)()
 
-                    PTs.Add(New Node3D With {.X = 0, .Y = -TipWidth, .Z = -mtw})
-                    PTs.Add(New Node3D With {.X = 0, .Y = -WeldWidth, .Z = -mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = -WeldWidth, .Z = -mtw})
-                    PTs.Add(New Node3D With {.X = VL, .Y = -TipWidth, .Z = -mtw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = -TipWidth, .Z = -halfTw})
+                    PTs.Add(New Node3D With {.X = 0, .Y = -WeldWidth, .Z = -halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = -WeldWidth, .Z = -halfTw})
+                    PTs.Add(New Node3D With {.X = VL, .Y = -TipWidth, .Z = -halfTw})
                     Dim W4 As New Weld
                     W4.Path.AddRange(PTs)
 

@@ -17,11 +17,11 @@ Partial Module MOD_SteelConnectionInstance
                 If CI.ConnectionBeamType = 0 Then
                     Select Case P3.Struts(S3.SP_Index).BM.Type
                         Case 1 'round beam
-                            Dim bem As SteelBeam = P3.Struts(S3.SP_Index).BM
+                            Dim beam As SteelBeam = P3.Struts(S3.SP_Index).BM
                             ' The full circumference is stretched by 1/|cos(angDIF)| for a skewed
                             ' cut. For D = 0.4 this gives 1.257 square-on and 2.513 at 60°. An
                             ' angDIF of ±π/2 makes the cosine zero and the length infinite.
-                            wl = Math.PI * bem.D / Math.Abs(Math.Cos(angDIF))
+                            wl = Math.PI * beam.D / Math.Abs(Math.Cos(angDIF))
                             If v.SideIndex = 0 Then v.L = wl
 
                             Dim plt As BearingPlate
@@ -43,12 +43,12 @@ Partial Module MOD_SteelConnectionInstance
                                 ' gap between them. For bf = 0.3, nBeams = 2 and Cclear = 0.1,
                                 ' this gives 0.7.
                                 If w3.UseMultipleBeams = True Then ww = w3.BM.bf * w3.nBeams + w3.Cclear * (w3.nBeams - 1)
-                                If ww < bem.D Then
-                                    Dim chordAngle As Double = Math.Abs(Math.Asin(ww / bem.D))
+                                If ww < beam.D Then
+                                    Dim chordAngle As Double = Math.Abs(Math.Asin(ww / beam.D))
                                     ' Four arcs of radius D/2, each spanning asin(ww/D). For ww =
                                     ' 0.3 and D = 0.4: asin(0.75) = 0.8481, so 4 × 0.8481 × 0.2 =
                                     ' 0.678 before the skew factor.
-                                    Dim Len As Double = 4 * chordAngle * bem.D / 2 / Math.Abs(Math.Cos(angDIF))
+                                    Dim Len As Double = 4 * chordAngle * beam.D / 2 / Math.Abs(Math.Cos(angDIF))
                                     ' This is set whatever the SideIndex, unlike the full
                                     ' circumference above, which is only set for side 0.
                                     v.L = Len
@@ -76,28 +76,28 @@ Partial Module MOD_SteelConnectionInstance
                             End Select
                             v.L = wl
                         Case Else 'HEA HEB IPE UPN
-                            Dim bem As SteelBeam = P3.Struts(S3.SP_Index).BM
-                            wl = GetWeldLengthHbeam(bem, v.SideIndex, angDIF, Hmax)
+                            Dim beam As SteelBeam = P3.Struts(S3.SP_Index).BM
+                            wl = GetWeldLengthHbeam(beam, v.SideIndex, angDIF, Hmax)
 
                             v.L = wl
                     End Select
                 ElseIf CI.ConnectionBeamType = 1 Then '--Conector beam -UPN-
-                    Dim bem As SteelBeam = CI.ConnectorBeam
+                    Dim beam As SteelBeam = CI.ConnectorBeam
                     ' The UPN connector only gets welds on sides 4 and 10. Every other side is
                     ' given a length of 0.
                     Select Case v.SideIndex
                         Case 4
-                            wl = bem.D / Math.Abs(Math.Cos(angDIF))
+                            wl = beam.D / Math.Abs(Math.Cos(angDIF))
                         Case 10
-                            wl = bem.D / Math.Abs(Math.Cos(angDIF))
+                            wl = beam.D / Math.Abs(Math.Cos(angDIF))
                     End Select
                     v.L = wl
                 ElseIf CI.ConnectionBeamType = 2 Or CI.ConnectionBeamType = 3 Then
-                    Dim bem As SteelBeam = CI.ConnectorBeam
+                    Dim beam As SteelBeam = CI.ConnectorBeam
                     ' This forces the flat branch of GetWeldLengthHbeam for connector types 2 and
                     ' 3.
-                    bem.IsFlat = True
-                    wl = GetWeldLengthHbeam(bem, v.SideIndex, angDIF, Hmax)
+                    beam.IsFlat = True
+                    wl = GetWeldLengthHbeam(beam, v.SideIndex, angDIF, Hmax)
                     v.L = wl
                 End If
             End If
@@ -109,26 +109,26 @@ Partial Module MOD_SteelConnectionInstance
             Dim Hmax As Double
             Hmax = CI.ConnectionDepthLimit(P3.WaleSegments, P3.WaleSections, P3)
             If S3.WalerSectionType = 0 Then
-                Dim bem As SteelBeam = P3.WaleSections(S3.WL_Index).BM
-                Select Case bem.Type
+                Dim beam As SteelBeam = P3.WaleSections(S3.WL_Index).BM
+                Select Case beam.Type
                     ' Round walers get no adjustment, so v.L stays as it was.
                     Case 1 'round beam
                     Case 2 'plate girder
                         Select Case v.SideIndex
                             Case 7
-                                wl = (bem.bf - 6 * bem.tP) / Math.Abs(Math.Cos(angDIF))
+                                wl = (beam.bf - 6 * beam.tP) / Math.Abs(Math.Cos(angDIF))
                                 wl = Math.Min(wl, Hmax)
                             Case 1
-                                wl = (bem.bf - 6 * bem.tP) / Math.Abs(Math.Cos(angDIF))
+                                wl = (beam.bf - 6 * beam.tP) / Math.Abs(Math.Cos(angDIF))
                                 wl = Math.Min(wl, Hmax)
                             Case 4
-                                wl = bem.D - 6 * bem.tP
+                                wl = beam.D - 6 * beam.tP
                             Case 10
-                                wl = bem.D - 6 * bem.tP
+                                wl = beam.D - 6 * beam.tP
                         End Select
                         v.L = wl
                     Case Else 'HEA HEB IPE UPN
-                        wl = GetWeldLengthHbeam(bem, v.SideIndex, angDIF, Hmax)
+                        wl = GetWeldLengthHbeam(beam, v.SideIndex, angDIF, Hmax)
 
                         v.L = wl
                 End Select
@@ -232,16 +232,16 @@ Partial Module MOD_SteelConnectionInstance
         Public Shared Sub SetRecommendedWelds(ByRef v As SteelConnectionInstance, ByRef S3 As Strut3DD, ByRef AngDIF As Double, ByRef P3 As Project3D_Deep)
             Dim wlength As Double
             If S3.StrutSectionType = 0 Then
-                Dim Bems1 As SteelBeam
+                Dim beam As SteelBeam
                 If v.ConnectionBeamType = 0 Then
-                    Bems1 = P3.Struts(S3.SP_Index).BM
+                    beam = P3.Struts(S3.SP_Index).BM
                 Else
-                    Bems1 = v.ConnectorBeam
-                    Bems1.IsFlat = True
+                    beam = v.ConnectorBeam
+                    beam.IsFlat = True
                 End If
-                Select Case Bems1.Type
+                Select Case beam.Type
                     Case 1
-                        wlength = Math.PI * Bems1.D / Math.Abs(Math.Cos(AngDIF))
+                        wlength = Math.PI * beam.D / Math.Abs(Math.Cos(AngDIF))
                         Dim plt As BearingPlate
                         If v.IsAtStartOfStrut(S3, P3.WaleSegments) = True Then
                             plt = BearingPlate.ReturnPlateBasedOnTag(P3.BearingPlates, S3.AttachedStartPlateTag)
@@ -254,9 +254,9 @@ Partial Module MOD_SteelConnectionInstance
                             Dim w3 As WaleSection = P3.WaleSections(WL3.WL_Index)
                             Dim ww = w3.BM.bf
                             If w3.UseMultipleBeams = True Then ww = w3.BM.bf * w3.nBeams + w3.Cclear * (w3.nBeams - 1)
-                            If ww < Bems1.D Then
-                                Dim chordAngle As Double = Math.Abs(Math.Asin(ww / Bems1.D))
-                                Dim Len As Double = 4 * chordAngle * Bems1.D / 2 / Math.Abs(Math.Cos(AngDIF))
+                            If ww < beam.D Then
+                                Dim chordAngle As Double = Math.Abs(Math.Asin(ww / beam.D))
+                                Dim Len As Double = 4 * chordAngle * beam.D / 2 / Math.Abs(Math.Cos(AngDIF))
                                 wlength = Len
                             End If
                         End If
@@ -265,45 +265,45 @@ Partial Module MOD_SteelConnectionInstance
                     Case 2
                         ' Flat girder: flange sides 7 and 1 are not skewed and web sides 4 and 10
                         ' are. The orthogonal case below does the reverse.
-                        If Bems1.IsFlat = True Then 'strut is flat
-                            wlength = Bems1.bf - 6 * Bems1.tP
+                        If beam.IsFlat = True Then 'strut is flat
+                            wlength = beam.bf - 6 * beam.tP
                             v.AddOrAdjustMatchingWeld(wlength, 7, False)
                             v.AddOrAdjustMatchingWeld(wlength, 1, False)
-                            wlength = (Bems1.D - 6 * Bems1.tP) / Math.Abs(Math.Cos(AngDIF))
+                            wlength = (beam.D - 6 * beam.tP) / Math.Abs(Math.Cos(AngDIF))
                             v.AddOrAdjustMatchingWeld(wlength, 4, False)
                             v.AddOrAdjustMatchingWeld(wlength, 10, False)
                         Else 'strut flange flat is orthogonal to walers
-                            wlength = (Bems1.bf - 6 * Bems1.tP) / Math.Abs(Math.Cos(AngDIF))
+                            wlength = (beam.bf - 6 * beam.tP) / Math.Abs(Math.Cos(AngDIF))
                             v.AddOrAdjustMatchingWeld(wlength, 7, False)
                             v.AddOrAdjustMatchingWeld(wlength, 1, False)
-                            wlength = Bems1.D - 6 * Bems1.tP
+                            wlength = beam.D - 6 * beam.tP
                             v.AddOrAdjustMatchingWeld(wlength, 4, False)
                             v.AddOrAdjustMatchingWeld(wlength, 10, False) 'for B and D faces
                         End If
                     Case Else 'other beams
                         ' T is overwritten with the clear web depth D − 2k before being used as a
                         ' weld length below.
-                        Bems1.T = Bems1.D - 2 * Bems1.k
+                        beam.T = beam.D - 2 * beam.k
                         ' Flat: welds on sides 7, 1, 10, 9 and 11. Orthogonal: welds on sides 7,
                         ' 10, 4, 3 and 5. No other sides get a recommended weld.
-                        If Bems1.IsFlat = True Then 'strut is flat
-                            wlength = Bems1.bf
+                        If beam.IsFlat = True Then 'strut is flat
+                            wlength = beam.bf
                             v.AddOrAdjustMatchingWeld(wlength, 7, False)
                             v.AddOrAdjustMatchingWeld(wlength, 1, False)
-                            wlength = Bems1.T / Math.Abs(Math.Cos(AngDIF))
+                            wlength = beam.T / Math.Abs(Math.Cos(AngDIF))
                             v.AddOrAdjustMatchingWeld(wlength, 10, False)
-                            wlength = Bems1.bf / 2 - Bems1.k
+                            wlength = beam.bf / 2 - beam.k
                             v.AddOrAdjustMatchingWeld(wlength, 9, False)
                             v.AddOrAdjustMatchingWeld(wlength, 11, False)
                         Else  'strut flange flat is orthogonal to walers
-                            wlength = Bems1.bf / Math.Abs(Math.Cos(AngDIF))
+                            wlength = beam.bf / Math.Abs(Math.Cos(AngDIF))
                             v.AddOrAdjustMatchingWeld(wlength, 7, False)
-                            wlength = Bems1.T
+                            wlength = beam.T
                             '--additional plate right
                             v.AddOrAdjustMatchingWeld(wlength, 10, False)
                             '--second plate left
                             v.AddOrAdjustMatchingWeld(wlength, 4, False)
-                            wlength = (Bems1.bf / 2 - Bems1.k) / Math.Abs(Math.Cos(AngDIF))
+                            wlength = (beam.bf / 2 - beam.k) / Math.Abs(Math.Cos(AngDIF))
                             v.AddOrAdjustMatchingWeld(wlength, 3, False)
                             v.AddOrAdjustMatchingWeld(wlength, 5, False)
                         End If
