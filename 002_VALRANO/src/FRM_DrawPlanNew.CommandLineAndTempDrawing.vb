@@ -130,10 +130,10 @@ Partial Public Class FRM_DrawPlanNew
                 Dim TempYn As Integer = 0
                 ProjectPlanDraw.DrawPlan_WaleBasic(g, TempYn, tempWaleSeg, P3.WaleSections, P3.WallPerimeters, P3.DesignSections, P3.NODES, MyG, Project3D.GeneralInfo, MyHeight, MyWidth, MyXo, MyYo, SCLP, SCL, P3.NODES_VAR, False, False, False, P3)
 
-                Dim MyVeretex As List(Of MOD_Draw2DPlan.NODE) = tempWaleSeg.GetStartEndNodes(P3.NODES, P3.NODES_VAR, P3.WallPerimeters)
+                Dim waleEnds As List(Of MOD_Draw2DPlan.NODE) = tempWaleSeg.GetStartEndNodes(P3.NODES, P3.NODES_VAR, P3.WallPerimeters)
                 ' Y starts as the direction of the existing wale. It is replaced by the wall
                 ' segment angle if a brace line is detected below.
-                Y = FindAnglefromX(MyVeretex(1), MyVeretex(0))
+                Y = FindAnglefromX(waleEnds(1), waleEnds(0))
                 InsPoint.X = MyClickedX(0)
                 InsPoint.Y = MyClickedY(0)
 
@@ -141,17 +141,17 @@ Partial Public Class FRM_DrawPlanNew
                 InsPoint.Y = Ycur
                 ' PointB holds the existing wale's midpoint here as the reference for the normal
                 ' check. It is overwritten once the new wale ends are computed.
-                PointB.X = 0.5 * (MyVeretex(0).X + MyVeretex(1).X)
-                PointB.Y = 0.5 * (MyVeretex(0).Y + MyVeretex(1).Y)
-                Dim A1 As Double = FindAngle_From3Points(PointB.X, PointB.Y, MyVeretex(1).X, MyVeretex(1).Y, InsPoint.X, InsPoint.Y)
+                PointB.X = 0.5 * (waleEnds(0).X + waleEnds(1).X)
+                PointB.Y = 0.5 * (waleEnds(0).Y + waleEnds(1).Y)
+                Dim A1 As Double = FindAngle_From3Points(PointB.X, PointB.Y, waleEnds(1).X, waleEnds(1).Y, InsPoint.X, InsPoint.Y)
                 '-----------------------
                 If WaleStrutAddConfiguration.KeepNormal Then
                     'Check Deviation from 90 degrees 
-                    Dim DevationFromNormal As Boolean = Abs(Sin(A1)) >= 0.9
+                    Dim nearNormal As Boolean = Abs(Sin(A1)) >= 0.9
                     ' Abs(Sin(A1)) >= 0.9 holds within about 64° to 116° of the wale direction.
                     ' Inside that band the cursor is projected onto the exact normal through the
                     ' midpoint.
-                    If DevationFromNormal Then
+                    If nearNormal Then
                         A1 = Y - PI / 2
                         FindProjectionPointToLine(PointB.Y, PointB.X, A1, Xcur, Ycur, InsPoint.X, InsPoint.Y)
                     End If
@@ -224,7 +224,7 @@ Partial Public Class FRM_DrawPlanNew
                 Next
 
                 Dim nstr = MyPositions.Count - 1
-                Dim Ldm As Double = Node_DistancePlan(MyVeretex(0), MyVeretex(1))
+                Dim Ldm As Double = Node_DistancePlan(waleEnds(0), waleEnds(1))
 
                 ' Arrays run 0 to Count-1. With no positions nstr is -1, the arrays are empty and
                 ' both loops draw nothing.
@@ -234,8 +234,8 @@ Partial Public Class FRM_DrawPlanNew
 
                     ' Each strut start is interpolated along the existing wale at its distance
                     ' from vertex 0.
-                    StrutPtsWale(MyP).X = MyVeretex(0).X + MyPositions(MyP) * (MyVeretex(1).X - MyVeretex(0).X) / Ldm
-                    StrutPtsWale(MyP).Y = MyVeretex(0).Y + MyPositions(MyP) * (MyVeretex(1).Y - MyVeretex(0).Y) / Ldm
+                    StrutPtsWale(MyP).X = waleEnds(0).X + MyPositions(MyP) * (waleEnds(1).X - waleEnds(0).X) / Ldm
+                    StrutPtsWale(MyP).Y = waleEnds(0).Y + MyPositions(MyP) * (waleEnds(1).Y - waleEnds(0).Y) / Ldm
 
                     ' Offsets are measured from the centre, position minus Ldm/2, so the struts
                     ' span the existing wale's length Ldm centred on the cursor, not L.

@@ -19,8 +19,8 @@ Partial Public Class FRM_DrawPlanNew
         Dim myD As DetectionCollection
         Dim N As Integer = -1
         Dim ItemTxt As String
-        Dim HitAnWEB As Boolean
-        N = P3.UpdateDetectedItems(MyN, Me.myG, Me.MouseCur, myD, HitAnWEB, ItemTxt, False)
+        Dim selectedItemChanged As Boolean
+        N = P3.UpdateDetectedItems(MyN, Me.myG, Me.MouseCur, myD, selectedItemChanged, ItemTxt, False)
 
         ' A result of 0 takes the path for struts, anchors, wales, perimeters and the other plan
         ' objects below. A negative result deletes nothing.
@@ -201,18 +201,18 @@ Partial Public Class FRM_DrawPlanNew
     End Sub
 
     ''' <summary>
-    ''' Sets the picked items active (tempB True) or inactive over a stage range built from MyN and
+    ''' Sets the picked items active (makeActive True) or inactive over a stage range built from MyN and
     ''' DIR. DIR -1 covers stage 0 to MyN, 0 covers only MyN, 1 covers MyN to the last stage, and 2
     ''' covers every stage. Picking always uses the selected tab, so MyN can differ from the stage
     ''' the item was picked in.
     ''' </summary>
-    Private Sub Handle_Activate_Deactivate(ByRef MyN As Integer, ByRef DIR As Integer, ByRef tempB As Boolean, ByRef P3 As Project3D_Deep)
+    Private Sub Handle_Activate_Deactivate(ByRef MyN As Integer, ByRef DIR As Integer, ByRef makeActive As Boolean, ByRef P3 As Project3D_Deep)
 
         Dim myD As DetectionCollection = New DetectionCollection
         Dim N As Integer = -1
         Dim ItemTxt As String
-        Dim HitAnWEB As Boolean
-        N = P3.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, HitAnWEB, ItemTxt, False)
+        Dim selectedItemChanged As Boolean
+        N = P3.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, selectedItemChanged, ItemTxt, False)
 
         If N >= 0 Then
             ' The flag is cleared before anything is toggled, even when nothing picked matches a
@@ -220,33 +220,33 @@ Partial Public Class FRM_DrawPlanNew
             P3.Frame3DisCalculated = False
             Dim Istage As New Integer
             'struts
-            Dim myStr As Integer = MyN
-            ' myStr and myWal start at MyN and change only in the DIR cases, so DIR 0 keeps both
+            Dim firstStage As Integer = MyN
+            ' firstStage and lastStage start at MyN and change only in the DIR cases, so DIR 0 keeps both
             ' at MyN for every item type.
-            Dim myWal As Integer = MyN
+            Dim lastStage As Integer = MyN
             If Not myD.valDETstr3D Is Nothing Then
                 If myD.valDETstr3D.Count > 0 Then
                     N = myD.valDETstr3D(0)
                     Select Case DIR
                         Case -1
-                            myStr = 0
+                            firstStage = 0
                         Case 0
 
                         Case 1
-                            myWal = Project3D.Struts3D(myD.valDETstr3D(0)).IsActive.GetUpperBound(0)
+                            lastStage = Project3D.Struts3D(myD.valDETstr3D(0)).IsActive.GetUpperBound(0)
                         Case 2
-                            myStr = 0
-                            myWal = Project3D.Struts3D(myD.valDETstr3D(0)).IsActive.GetUpperBound(0)
+                            firstStage = 0
+                            lastStage = Project3D.Struts3D(myD.valDETstr3D(0)).IsActive.GetUpperBound(0)
                     End Select
 
 
-                    For i = myStr To myWal
+                    For i = firstStage To lastStage
                         ' Stages past the end of IsActive are clamped onto its last element. With
                         ' an upper bound of 4 and MyN = 6, DIR 0 writes IsActive(4), and DIR -1
                         ' writes stages 0 to 4 and then stage 4 twice more.
                         Istage = Math.Min(i, Project3D.Struts3D(myD.valDETstr3D(0)).IsActive.GetUpperBound(0))
 
-                        Project3D.Struts3D(myD.valDETstr3D(0)).IsActive(Istage) = tempB
+                        Project3D.Struts3D(myD.valDETstr3D(0)).IsActive(Istage) = makeActive
                     Next
                     Me.Invalidate()
                 End If
@@ -257,20 +257,20 @@ Partial Public Class FRM_DrawPlanNew
                     N = myD.valDETanch3D(0)
                     Select Case DIR
                         Case -1
-                            myStr = 0
+                            firstStage = 0
                         Case 0
 
                         Case 1
-                            myWal = P3.Anchors3D(myD.valDETanch3D(0)).IsActive.GetUpperBound(0)
+                            lastStage = P3.Anchors3D(myD.valDETanch3D(0)).IsActive.GetUpperBound(0)
                         Case 2
-                            myStr = 0
-                            myWal = P3.Anchors3D(myD.valDETanch3D(0)).IsActive.GetUpperBound(0)
+                            firstStage = 0
+                            lastStage = P3.Anchors3D(myD.valDETanch3D(0)).IsActive.GetUpperBound(0)
                     End Select
 
 
-                    For i = myStr To myWal
+                    For i = firstStage To lastStage
                         Istage = Math.Min(i, P3.Anchors3D(myD.valDETanch3D(0)).IsActive.GetUpperBound(0))
-                        P3.Anchors3D(myD.valDETanch3D(0)).IsActive(Istage) = tempB
+                        P3.Anchors3D(myD.valDETanch3D(0)).IsActive(Istage) = makeActive
                     Next
                     Me.Invalidate()
                 End If
@@ -281,20 +281,20 @@ Partial Public Class FRM_DrawPlanNew
                     N = myD.valDETwales3D(0)
                     Select Case DIR
                         Case -1
-                            myStr = 0
+                            firstStage = 0
                         Case 0
 
                         Case 1
-                            myWal = P3.WaleSegments(myD.valDETwales3D(0)).IsActive.GetUpperBound(0)
+                            lastStage = P3.WaleSegments(myD.valDETwales3D(0)).IsActive.GetUpperBound(0)
                         Case 2
-                            myStr = 0
-                            myWal = P3.WaleSegments(myD.valDETwales3D(0)).IsActive.GetUpperBound(0)
+                            firstStage = 0
+                            lastStage = P3.WaleSegments(myD.valDETwales3D(0)).IsActive.GetUpperBound(0)
                     End Select
 
 
-                    For i = myStr To myWal
+                    For i = firstStage To lastStage
                         Istage = Math.Min(i, P3.WaleSegments(myD.valDETwales3D(0)).IsActive.GetUpperBound(0))
-                        P3.WaleSegments(myD.valDETwales3D(0)).IsActive(Istage) = tempB
+                        P3.WaleSegments(myD.valDETwales3D(0)).IsActive(Istage) = makeActive
                     Next
                     Me.Invalidate()
                 End If
@@ -305,21 +305,21 @@ Partial Public Class FRM_DrawPlanNew
                     Dim myUtil As Integer = myD.valUtils(0)
                     Select Case DIR
                         Case -1
-                            myStr = 0
+                            firstStage = 0
                         Case 0
 
                         Case 1
                             ' Utilities and embankments have no IsActive array here, so the range
                             ' ends at the last stage tab. It is passed on as first and last stage.
-                            myWal = Me.TBC_Stages.TabCount - 1
+                            lastStage = Me.TBC_Stages.TabCount - 1
                         Case 2
-                            myStr = 0
-                            myWal = Me.TBC_Stages.TabCount - 1
+                            firstStage = 0
+                            lastStage = Me.TBC_Stages.TabCount - 1
                     End Select
-                    If tempB Then
-                        P3.UtilityNetworks(myUtil).ActivateFromStage(myStr, myWal)
+                    If makeActive Then
+                        P3.UtilityNetworks(myUtil).ActivateFromStage(firstStage, lastStage)
                     Else
-                        P3.UtilityNetworks(myUtil).DeactivateFromStage(myStr, myWal)
+                        P3.UtilityNetworks(myUtil).DeactivateFromStage(firstStage, lastStage)
                     End If
                 End If
             End If
@@ -329,19 +329,19 @@ Partial Public Class FRM_DrawPlanNew
                     Dim myE As Integer = myD.valEmbank(0)
                     Select Case DIR
                         Case -1
-                            myStr = 0
+                            firstStage = 0
                         Case 0
 
                         Case 1
-                            myWal = Me.TBC_Stages.TabCount - 1
+                            lastStage = Me.TBC_Stages.TabCount - 1
                         Case 2
-                            myStr = 0
-                            myWal = Me.TBC_Stages.TabCount - 1
+                            firstStage = 0
+                            lastStage = Me.TBC_Stages.TabCount - 1
                     End Select
-                    If tempB Then
-                        P3.EmbankmentLines(myE).ActivateFromStage(myStr, myWal)
+                    If makeActive Then
+                        P3.EmbankmentLines(myE).ActivateFromStage(firstStage, lastStage)
                     Else
-                        P3.EmbankmentLines(myE).DeactivateFromStage(myStr, myWal)
+                        P3.EmbankmentLines(myE).DeactivateFromStage(firstStage, lastStage)
                     End If
                 End If
             End If
@@ -350,16 +350,16 @@ Partial Public Class FRM_DrawPlanNew
                 If Not Project3D.HideExtrudedStructures Then
                     If myD.valEXTbuildings.Count > 0 Then
                         Dim myE As Integer = myD.valEXTbuildings(0)
-                        If tempB Then
+                        If makeActive Then
                             ' Deactivate holds a single stage index, not a per-stage array.
-                            ' Activating pulls it down to myStr - 1 but never below -1: with
-                            ' Deactivate 5 and myStr 3 it becomes 2, and with myStr 0 it becomes
-                            ' -1. Deactivating sets it to myStr. DIR reaches this block only
-                            ' through myStr, and the end of the range is ignored.
-                            Project3D.ExtrudedStructures(myE).Deactivate = Math.Min(Project3D.ExtrudedStructures(myE).Deactivate, myStr - 1)
+                            ' Activating pulls it down to firstStage - 1 but never below -1: with
+                            ' Deactivate 5 and firstStage 3 it becomes 2, and with firstStage 0 it becomes
+                            ' -1. Deactivating sets it to firstStage. DIR reaches this block only
+                            ' through firstStage, and the end of the range is ignored.
+                            Project3D.ExtrudedStructures(myE).Deactivate = Math.Min(Project3D.ExtrudedStructures(myE).Deactivate, firstStage - 1)
                             Project3D.ExtrudedStructures(myE).Deactivate = Math.Max(Project3D.ExtrudedStructures(myE).Deactivate, -1)
                         Else
-                            Project3D.ExtrudedStructures(myE).Deactivate = myStr
+                            Project3D.ExtrudedStructures(myE).Deactivate = firstStage
                         End If
                     End If
                 End If
@@ -426,8 +426,8 @@ Partial Public Class FRM_DrawPlanNew
         Dim myD As DetectionCollection = New DetectionCollection
         Dim N As Integer = -1
         Dim ItemTxt As String
-        Dim HitAnWEB As Boolean
-        N = Project3D.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, HitAnWEB, ItemTxt, False)
+        Dim selectedItemChanged As Boolean
+        N = Project3D.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, selectedItemChanged, ItemTxt, False)
         Dim CONNEMSG As String
         ' Connections take precedence. When detection returns a connection list, struts and walers
         ' are not optimized.
@@ -502,8 +502,8 @@ Partial Public Class FRM_DrawPlanNew
 
                 Dim myD As DetectionCollection = New DetectionCollection
                 Dim ItemTxt As String
-                Dim HitAnWEB As Boolean
-                N = Project3D.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, HitAnWEB, ItemTxt, False)
+                Dim selectedItemChanged As Boolean
+                N = Project3D.UpdateDetectedItems(Me.TBC_Stages.SelectedIndex, Me.myG, Me.MouseCurSelected, myD, selectedItemChanged, ItemTxt, False)
 
                 ' Picked utilities are subtracted from N. A negative remainder shows no report.
                 If Not myD.valUtils Is Nothing Then N -= myD.valUtils.Count

@@ -30,10 +30,10 @@ Partial Public Class FRM_DrawPlanNew
 
             If obj.valDetBorings3D.Count > 0 Then
                 Dim iBor As Integer = obj.valDetBorings3D(0)
-                Dim dummy As New LayerData(iBor, nDesignSection, True, True)
+                Dim boringForm As New LayerData(iBor, nDesignSection, True, True)
                 ' Only an accepted boring edit resets every design section. A cancelled edit
                 ' leaves them as they are.
-                If dummy.GetVals Then
+                If boringForm.GetVals Then
                     P3.ResetALLDesignSections()
                 End If
             End If
@@ -228,8 +228,8 @@ Partial Public Class FRM_DrawPlanNew
             End If
             If obj.valEmbank IsNot Nothing Then
                 If obj.valEmbank.Count > 0 Then
-                    Dim dummy As New FRM_Embankment3D(P3.EmbankmentLines(obj.valEmbank(0)))
-                    If dummy.GetVals Then
+                    Dim embankmentForm As New FRM_Embankment3D(P3.EmbankmentLines(obj.valEmbank(0)))
+                    If embankmentForm.GetVals Then
                         Me.Invalidate()
                     Else
                     End If
@@ -370,13 +370,13 @@ Partial Public Class FRM_DrawPlanNew
                         If obj.valBasementWalls.Count = 1 Then
 
                         Else
-                            ' dummy.val indexes obj.valBasementWalls directly, so
+                            ' wallPicker.val indexes obj.valBasementWalls directly, so
                             ' ReturnListOfItems must list the walls in the same order. A negative
                             ' value means nothing was picked.
                             Dim lst As List(Of String) = MOD_BasementWall.BasementWall.ReturnListOfItems(P3.BasementWalls, obj.valBasementWalls)
-                            Dim dummy As New FRM_SelectFromList(lst, 0)
-                            If dummy.val >= 0 Then
-                                Dim iVal As Integer = obj.valBasementWalls(dummy.val)
+                            Dim wallPicker As New FRM_SelectFromList(lst, 0)
+                            If wallPicker.val >= 0 Then
+                                Dim iVal As Integer = obj.valBasementWalls(wallPicker.val)
                                 Dim myFrm As New FRM_BasementWall(P3.BasementWalls(iVal), P3)
                                 Me.Invalidate()
                             Else

@@ -14,7 +14,7 @@ Imports GMap.NET.WindowsForms.Markers
 Partial Public Class FRM_DrawPlanNew
     Inherits System.Windows.Forms.UserControl
 
-    Private Sub HandleEnterPress(ByRef tempS1 As String)
+    Private Sub HandleEnterPress(ByRef commandText As String)
         Dim NewNode As MOD_Draw2DPlan.NODE
         Dim i, uB As Integer
         ' Current stage of the active design section, used as the stage for the generated area
@@ -22,7 +22,7 @@ Partial Public Class FRM_DrawPlanNew
         Dim DetectedItemIndex As Integer = Project3D.DesignSections(nSectionCur).StageCur
         Dim F As FRM_3DWallItem
 
-        ' This branch does not exit, so the tempS1 checks below still run after an area load is
+        ' This branch does not exit, so the commandText checks below still run after an area load is
         ' finished.
         If IsActive("PushAddUniformAreaLoad") Then
             uB = MyClickedX.GetUpperBound(0)
@@ -53,9 +53,9 @@ Partial Public Class FRM_DrawPlanNew
 
         ' Prefixes are compared in upper case, so the typed command is matched without regard to
         ' case.
-        If tempS1.ToUpper.StartsWith("WALLITEM") Then
-            F = New FRM_3DWallItem(tempS1, 0, 0)
-        ElseIf tempS1.ToUpper.StartsWith("ROTATE STRUCTURES") Then
+        If commandText.ToUpper.StartsWith("WALLITEM") Then
+            F = New FRM_3DWallItem(commandText, 0, 0)
+        ElseIf commandText.ToUpper.StartsWith("ROTATE STRUCTURES") Then
             ' The negated map reference angle is passed as the rotation.
             Dim RefAxisRad As Double = Mod_Math.RAD(-Project3D.MapRef.RefTheta)
 
@@ -64,12 +64,12 @@ Partial Public Class FRM_DrawPlanNew
                                               NewNode, RefAxisRad)
 
         Else
-            If tempS1.ToUpper.StartsWith("MOVE STRUCTURE ELEVATIONS") Then
+            If commandText.ToUpper.StartsWith("MOVE STRUCTURE ELEVATIONS") Then
                 Dim Spl() As String
                 ' The elevation must be the fourth space-separated token, e.g. "MOVE STRUCTURE
                 ' ELEVATIONS 12.5" gives Spl(3) = "12.5". A missing or non-numeric token throws,
                 ' the catch swallows it, and the checks below still run without moving anything.
-                Spl = tempS1.Split(" ")
+                Spl = commandText.Split(" ")
                 Try
                     Dim BaseEL As Double = CDbl(Spl(3))
                     ExtrudedStructure.MoveElevations(BaseEL, Project3D.ExtrudedStructures)

@@ -402,12 +402,12 @@ Partial Public Class FRM_DrawPlanNew
 
                 If e.Button = MouseButtons.Right Then
 
-                    Dim Dtions As New DetectionCollection
+                    Dim detections As New DetectionCollection
                     Dim tStage As Integer = TBC_Stages.SelectedIndex
                     ' Priority on right click: utility lines, then subway lines, then stations,
                     ' then cross sections, then the support menu. Each Exit Sub stops lower
                     ' entries from replacing the selection.
-                    Dim detectIndex As Integer = Project3D.UpdateDetectedItems(tStage, myG, MouseCur, Dtions, tf, nj, False)
+                    Dim detectIndex As Integer = Project3D.UpdateDetectedItems(tStage, myG, MouseCur, detections, tf, nj, False)
 
                     If detectIndex >= 0 Then
 
@@ -415,10 +415,10 @@ Partial Public Class FRM_DrawPlanNew
                         MouseCurSelected.X = MouseCur.X
                         MouseCurSelected.Y = MouseCur.Y
 
-                        If Dtions.valUtilityLines IsNot Nothing Then
-                            If Dtions.valUtilityLines.Count > 0 Then
+                        If detections.valUtilityLines IsNot Nothing Then
+                            If detections.valUtilityLines.Count > 0 Then
 
-                                SEL_i = Dtions.valUtilityLines(0)
+                                SEL_i = detections.valUtilityLines(0)
                                 SEL_T = SEL_ITEM_UTILITYLINE
 
                                 CNTM_SubwayAlignment.Show(Me, MouseCur)
@@ -427,10 +427,10 @@ Partial Public Class FRM_DrawPlanNew
 
                         End If
 
-                        If Dtions.valSubwayLines IsNot Nothing Then
-                            If Dtions.valSubwayLines.Count > 0 Then
+                        If detections.valSubwayLines IsNot Nothing Then
+                            If detections.valSubwayLines.Count > 0 Then
 
-                                SEL_i = Dtions.valSubwayLines(0)
+                                SEL_i = detections.valSubwayLines(0)
                                 SEL_T = SEL_ITEM_SUBWAYLINE
 
                                 CNTM_SubwayAlignment.Show(Me, MouseCur)
@@ -438,11 +438,11 @@ Partial Public Class FRM_DrawPlanNew
                             End If
                         End If
 
-                        If Dtions.valSubStations IsNot Nothing Then
-                            If Dtions.valSubStations.Count > 0 Then
+                        If detections.valSubStations IsNot Nothing Then
+                            If detections.valSubStations.Count > 0 Then
 
-                                SEL_i = Dtions.valSubStations(0).Index1
-                                Sel_j = Dtions.valSubStations(0).Index2
+                                SEL_i = detections.valSubStations(0).Index1
+                                Sel_j = detections.valSubStations(0).Index2
 
                                 SEL_T = SEL_ITEM_SUBWAYSTATION
 
@@ -451,11 +451,11 @@ Partial Public Class FRM_DrawPlanNew
                             End If
                         End If
 
-                        If Dtions.valCrossSec IsNot Nothing Then
-                            If Dtions.valCrossSec.Count > 0 Then
+                        If detections.valCrossSec IsNot Nothing Then
+                            If detections.valCrossSec.Count > 0 Then
 
                                 ' Cross sections set only SEL_i. SEL_T keeps its earlier value.
-                                SEL_i = Dtions.valCrossSec(0)
+                                SEL_i = detections.valCrossSec(0)
 
                                 CNTM_Sections.Show(Me, MouseCur)
                                 Exit Sub
@@ -470,9 +470,9 @@ Partial Public Class FRM_DrawPlanNew
 
                 ElseIf e.Button = MouseButtons.Left And e.Clicks = 1 Then
 
-                    Dim Dtions As New DetectionCollection
+                    Dim detections As New DetectionCollection
                     Dim tStage As Integer = TBC_Stages.SelectedIndex
-                    Dim detectIndex As Integer = Project3D.UpdateDetectedItems(tStage, myG, MouseCur, Dtions, tfChnPath, nj, False)
+                    Dim detectIndex As Integer = Project3D.UpdateDetectedItems(tStage, myG, MouseCur, detections, tfChnPath, nj, False)
 
                     ' Monitoring items are handled only when a site is loaded.
                     If MOD_InclinoViewer.MySite IsNot Nothing Then
@@ -529,9 +529,9 @@ Partial Public Class FRM_DrawPlanNew
                             End If
                         End If
 
-                        If Dtions.valTopo.Count > 0 Then
+                        If detections.valTopo.Count > 0 Then
 
-                            Dim selectedsetdetectionpath As MOD_TopoMonitoringDrawing.TopoMeasurementSetDetectionPath = MOD_InclinoViewer.MySite.TopoDetection(Dtions.valTopo(0))
+                            Dim selectedsetdetectionpath As MOD_TopoMonitoringDrawing.TopoMeasurementSetDetectionPath = MOD_InclinoViewer.MySite.TopoDetection(detections.valTopo(0))
                             ' Each click flips the checked state. Checked adds or regenerates the
                             ' graph at the click point. Unchecked removes it.
                             selectedsetdetectionpath.DetectPath.IsChecked = Not selectedsetdetectionpath.DetectPath.IsChecked
@@ -567,9 +567,9 @@ Partial Public Class FRM_DrawPlanNew
 
                         End If
 
-                        If Dtions.valSens.Count > 0 Then
+                        If detections.valSens.Count > 0 Then
 
-                            Dim selectedsensor As MOD_TiltMeter.SensorCollection = MOD_InclinoViewer.MySite.Sensors(Dtions.valSens(0))
+                            Dim selectedsensor As MOD_TiltMeter.SensorCollection = MOD_InclinoViewer.MySite.Sensors(detections.valSens(0))
                             selectedsensor.DetectPath.IsChecked = Not selectedsensor.DetectPath.IsChecked
 
                             If selectedsensor.DetectPath.IsChecked Then
@@ -607,14 +607,14 @@ Partial Public Class FRM_DrawPlanNew
 
                         End If
 
-                        If Dtions.valINCL.Count > 0 Then
+                        If detections.valINCL.Count > 0 Then
 
-                            Dim selectedinclinmeter As Inclino = MOD_InclinoViewer.MySite.Inclinometers(Dtions.valINCL(0))
+                            Dim selectedinclinmeter As Inclino = MOD_InclinoViewer.MySite.Inclinometers(detections.valINCL(0))
                             selectedinclinmeter.DetectPath.IsChecked = Not selectedinclinmeter.DetectPath.IsChecked
 
                             If selectedinclinmeter.DetectPath.IsChecked Then
 
-                                InclinoGraphController.AddUpdateGraph(MOD_InclinoViewer.MyOptions.DisplayDate, Xcur + 5, Ycur, MOD_InclinoViewer.MySite, MOD_3D_Project.Project3D.GeneralInfo, Dtions.valINCL(0), selectedinclinmeter)
+                                InclinoGraphController.AddUpdateGraph(MOD_InclinoViewer.MyOptions.DisplayDate, Xcur + 5, Ycur, MOD_InclinoViewer.MySite, MOD_3D_Project.Project3D.GeneralInfo, detections.valINCL(0), selectedinclinmeter)
 
                                 Me.Refresh()
 
@@ -622,7 +622,7 @@ Partial Public Class FRM_DrawPlanNew
 
                             Else
 
-                                Dim inclinotodelete As InclinoGraphContainer = InclinoGraphController.FindItem(Dtions.valINCL(0))
+                                Dim inclinotodelete As InclinoGraphContainer = InclinoGraphController.FindItem(detections.valINCL(0))
 
                                 If Not inclinotodelete Is Nothing Then
 
@@ -638,9 +638,9 @@ Partial Public Class FRM_DrawPlanNew
 
                     If DeepCommandManager.IsActive("PushDraw2DDesignSectionsAtTunnels") Then
 
-                        If Dtions.valUtils IsNot Nothing Then
+                        If detections.valUtils IsNot Nothing Then
 
-                            If Dtions.valUtils.Count > 0 Then
+                            If detections.valUtils.Count > 0 Then
 
                                 ' Default interval and model width. Unit system 1 uses larger
                                 ' defaults: 300 and 150 instead of 100 and 50.
@@ -690,13 +690,13 @@ Partial Public Class FRM_DrawPlanNew
                                 End If
 
 
-                                Dim Util As UtilityNetwork = MOD_3D_Project.Project3D.UtilityNetworks(Dtions.valUtils(0))
+                                Dim Util As UtilityNetwork = MOD_3D_Project.Project3D.UtilityNetworks(detections.valUtils(0))
 
-                                MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughTunnelRegularIntevals(Util, interval, sectionwidth, MOD_3D_Project.Project3D, Dtions.valUtils(0), IsTunnelGenerated, TUN, -1)
+                                MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughTunnelRegularIntevals(Util, interval, sectionwidth, MOD_3D_Project.Project3D, detections.valUtils(0), IsTunnelGenerated, TUN, -1)
 
                                 ' The Util passed to the generator is stored back at the same
                                 ' index.
-                                MOD_3D_Project.Project3D.UtilityNetworks(Dtions.valUtils(0)) = Util
+                                MOD_3D_Project.Project3D.UtilityNetworks(detections.valUtils(0)) = Util
 
 
                                 Me.Refresh()
@@ -711,9 +711,9 @@ Partial Public Class FRM_DrawPlanNew
 
                     If DeepCommandManager.IsActive("PushDraw2DDesignSectionsAtEmbankment") Then
 
-                        If Dtions.valEmbank IsNot Nothing Then
+                        If detections.valEmbank IsNot Nothing Then
 
-                            If Dtions.valEmbank.Count > 0 Then
+                            If detections.valEmbank.Count > 0 Then
 
                                 ' Embankment defaults are 25 and 50, or 50 and 150 in unit system
                                 ' 1.
@@ -771,10 +771,10 @@ Partial Public Class FRM_DrawPlanNew
                                     Doembankment = True
                                 End If
 
-                                Dim Util As UtilityNetwork = MOD_3D_Project.Project3D.EmbankmentLines(Dtions.valEmbank(0))
+                                Dim Util As UtilityNetwork = MOD_3D_Project.Project3D.EmbankmentLines(detections.valEmbank(0))
                                 ' The index is kept so the result can be stored back into the same
                                 ' slot after generation.
-                                Dim tEmb As Integer = Dtions.valEmbank(0)
+                                Dim tEmb As Integer = detections.valEmbank(0)
                                 MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(Util, interval, sectionwidth, MOD_3D_Project.Project3D, -1, isflood, lpl, rwl, Doembankment)
 
                                 MOD_3D_Project.Project3D.EmbankmentLines(tEmb) = Util
@@ -817,16 +817,16 @@ Partial Public Class FRM_DrawPlanNew
                         TempSubwayLine.AddPoint(subcoords, alignmenttype)
                     ElseIf DeepCommandManager.IsActive("PushDrawSubwayStationAtLine") Then
 
-                        If Dtions.valSubwayLines IsNot Nothing Then
+                        If detections.valSubwayLines IsNot Nothing Then
 
-                            If Dtions.valSubwayLines.Count > 0 Then
+                            If detections.valSubwayLines.Count > 0 Then
 
                                 tempStationIsVisible = True
 
                                 ' The subway line is fixed on the first click. Later clicks keep
                                 ' it, even on another line.
                                 If ClickIs = 0 Then
-                                    currentSubwayLineIndx = Dtions.valSubwayLines(0)
+                                    currentSubwayLineIndx = detections.valSubwayLines(0)
                                 End If
                                 HandleAddingStationTemp(False)
 

@@ -163,13 +163,13 @@ Partial Public Class FRM_DrawPlanNew
         On Error GoTo 1
 
 
-        Dim Igood As List(Of Integer) = New List(Of Integer)
-        Dim Igood2 As List(Of Integer) = New List(Of Integer)
+        Dim hitWales As List(Of Integer) = New List(Of Integer)
+        Dim hitStruts As List(Of Integer) = New List(Of Integer)
 
         Dim k As Integer
         Dim m As Integer
         Dim i As Integer
-        Dim mygood As Boolean
+        Dim changeOccurred As Boolean
 
         Dim tempOFF As Double
         Dim isChanged As Boolean
@@ -186,14 +186,14 @@ Partial Public Class FRM_DrawPlanNew
             tempYcur = MouseCur.Y
             ' The hit test uses the integer position in MouseCur, while the offsets below use
             ' myXcur and myYcur.
-            Igood = P3.DetectWaleSegments3D(P3.WaleSegments, tempXcur, tempYcur, mygood, False, k, P3.D3_CurrentLevel)
+            hitWales = P3.DetectWaleSegments3D(P3.WaleSegments, tempXcur, tempYcur, changeOccurred, False, k, P3.D3_CurrentLevel)
             tempStrut3D.GENERALTYPE = 0
-            If Igood.Count > 0 Then
+            If hitWales.Count > 0 Then
                 ClickIs += 1
                 ReDim MyClickedX(0), MyClickedY(0), MyClickedItem(0)
                 MyClickedX(0) = myXcur
                 MyClickedY(0) = myYcur
-                N = Igood(0)
+                N = hitWales(0)
                 MyClickedItem(0) = N
                 ReDim tempStrut3D.IsActive(0)
                 tempStrut3D.IsActive(0) = True
@@ -224,12 +224,12 @@ Partial Public Class FRM_DrawPlanNew
             End If
 
         ElseIf ClickIs = 1 Then
-            Igood = P3.DetectWaleSegments3D(P3.WaleSegments, MouseCur.X, MouseCur.Y, False, False, k, P3.D3_CurrentLevel)
+            hitWales = P3.DetectWaleSegments3D(P3.WaleSegments, MouseCur.X, MouseCur.Y, False, False, k, P3.D3_CurrentLevel)
 
-            If Igood.Count > 0 Then
+            If hitWales.Count > 0 Then
                 ' A second click on the same waler is ignored and ClickIs stays 1, so the user can
                 ' still pick another waler.
-                If Igood(0) = MyClickedItem(0) Then
+                If hitWales(0) = MyClickedItem(0) Then
                     Exit Sub
                 Else
                     ClickIs = 0
@@ -239,10 +239,10 @@ Partial Public Class FRM_DrawPlanNew
                 ReDim Preserve MyClickedX(1), MyClickedY(1), MyClickedItem(1)
                 MyClickedX(1) = myXcur
                 MyClickedY(1) = myYcur
-                MyClickedItem(1) = Igood(0)
+                MyClickedItem(1) = hitWales(0)
                 ' A valid second click ends the tool.
                 DeepCommandManager.ResetAllCommand()
-                N = Igood(0)
+                N = hitWales(0)
 
                 tempOFF = P3.WaleSegments(N).DistanceFromPoint(myXcur, myYcur, True, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, True)
                 SN = P3.WaleSegments(N).DistanceFromPoint(myXcur, myYcur, False, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, True)
@@ -275,19 +275,19 @@ Partial Public Class FRM_DrawPlanNew
             Else
                 ' A second click off every waler falls back to hitting an existing strut, which
                 ' makes a splay strut from it.
-                Igood2 = P3.DetectStrut3D(Project3D.Struts3D, MouseCur.X, MouseCur.Y, False, False, k, P3.D3_CurrentLevel)
+                hitStruts = P3.DetectStrut3D(Project3D.Struts3D, MouseCur.X, MouseCur.Y, False, False, k, P3.D3_CurrentLevel)
 
-                If Igood2.Count > 0 Then
+                If hitStruts.Count > 0 Then
 
                     ClickIs = 0
 
                     ReDim Preserve MyClickedX(1), MyClickedY(1), MyClickedItem(1)
                     MyClickedX(1) = myXcur
                     MyClickedY(1) = myYcur
-                    MyClickedItem(1) = Igood2(0)
+                    MyClickedItem(1) = hitStruts(0)
                     DeepCommandManager.ResetAllCommand()
 
-                    With Project3D.Struts3D(Igood2(0))
+                    With Project3D.Struts3D(hitStruts(0))
                         ' The offsets below are measured from N1xx and N2xx as this call leaves
                         ' them.
                         .SetStartAndEndNodes(N1xx, N2xx, P3.NODES, Xoffsx, yoffsx, P3.WallPerimeters, P3.WaleSegments, False, P3, False, False)
@@ -321,7 +321,7 @@ Partial Public Class FRM_DrawPlanNew
                     k = Me.TBC_Stages.SelectedIndex
                     k = Math.Max(k, 0)
 
-                    tempStrut3D.Add_NewStrutSplay3D(Project3D.Struts3D, k, m, Project3D.Struts3D(Igood2(0)).Tag, Project3D)
+                    tempStrut3D.Add_NewStrutSplay3D(Project3D.Struts3D, k, m, Project3D.Struts3D(hitStruts(0)).Tag, Project3D)
                     i = Project3D.Struts3D.Count - 1
                     ' The type goes back to 0 so the next strut starts as a regular one.
                     tempStrut3D.GENERALTYPE = 0
@@ -342,11 +342,11 @@ Partial Public Class FRM_DrawPlanNew
         On Error GoTo 1
 
 
-        Dim Igood As List(Of Integer)
+        Dim hitWales As List(Of Integer)
         Dim k As Integer
         Dim m As Integer
         Dim i As Integer
-        Dim mygood As Boolean
+        Dim changeOccurred As Boolean
 
         Dim tempXcur, tempYcur As Integer, tempX4, tempY4 As Double
         Dim isChanged As Boolean
@@ -359,13 +359,13 @@ Partial Public Class FRM_DrawPlanNew
             tempXcur = MouseCur.X
             tempYcur = MouseCur.Y
 
-            Igood = P3.DetectWaleSegments3D(P3.WaleSegments, tempXcur, tempYcur, mygood, False, k, P3.D3_CurrentLevel)
-            If Igood.Count > 0 Then
+            hitWales = P3.DetectWaleSegments3D(P3.WaleSegments, tempXcur, tempYcur, changeOccurred, False, k, P3.D3_CurrentLevel)
+            If hitWales.Count > 0 Then
                 ClickIs += 1
                 ReDim MyClickedX(0), MyClickedY(0), MyClickedItem(0)
                 MyClickedX(0) = myXcur
                 MyClickedY(0) = myYcur
-                m = Igood(0)
+                m = hitWales(0)
                 MyClickedItem(0) = m
                 ReDim tempAnchor3D.IsActive(0)
                 tempAnchor3D.IsActive(0) = True
@@ -386,10 +386,10 @@ Partial Public Class FRM_DrawPlanNew
             End If
 
         ElseIf ClickIs = 1 Then
-            Igood = P3.DetectWaleSegments3D(P3.WaleSegments, MouseCur.X, MouseCur.Y, False, False, k, P3.D3_CurrentLevel)
-            If Igood.Count > 0 Then
+            hitWales = P3.DetectWaleSegments3D(P3.WaleSegments, MouseCur.X, MouseCur.Y, False, False, k, P3.D3_CurrentLevel)
+            If hitWales.Count > 0 Then
                 ' A second click on the same waler is ignored and ClickIs stays 1.
-                If Igood(0) = MyClickedItem(0) Then
+                If hitWales(0) = MyClickedItem(0) Then
                     Exit Sub
                 Else
                     ClickIs = 0
@@ -398,9 +398,9 @@ Partial Public Class FRM_DrawPlanNew
                 ReDim Preserve MyClickedX(1), MyClickedY(1), MyClickedItem(1)
                 MyClickedX(1) = myXcur
                 MyClickedY(1) = myYcur
-                MyClickedItem(1) = Igood(0)
+                MyClickedItem(1) = hitWales(0)
                 DeepCommandManager.ResetAllCommand()
-                m = Igood(0)
+                m = hitWales(0)
                 Dim tempOFF As Double = P3.WaleSegments(m).DistanceFromPoint(myXcur, myYcur, True, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, True)
                 Dim SN As Double = P3.WaleSegments(m).DistanceFromPoint(myXcur, myYcur, False, P3.NODES, P3.NODES_VAR, P3.WallPerimeters, True)
                 ' A second waler makes a waler-to-waler anchor (end type 1). Its N2 is always that

@@ -148,13 +148,13 @@ Partial Public Class FRM_DrawPlanNew
 
 
             Dim Detections As DetectionCollection
-            Dim IsOnAnyWallPerimeter As Boolean
-            Dim WaleStruttTag As String, textmsg As String = ""
-            Dim Obj As Boolean
+            Dim selectedItemChanged As Boolean
+            Dim itemText As String, textmsg As String = ""
+            Dim solutionFound As Boolean
             Dim X As Integer = MouseCur.X
             Dim Y As Integer = MouseCur.Y
 
-            P3.UpdateDetectedItems(TBC_Stages.SelectedIndex, myG, MouseCur, Detections, IsOnAnyWallPerimeter, WaleStruttTag, False)
+            P3.UpdateDetectedItems(TBC_Stages.SelectedIndex, myG, MouseCur, Detections, selectedItemChanged, itemText, False)
 
             If Detections.valDETwales3D IsNot Nothing AndAlso Detections.valDETwales3D.Count > 0 Then
                 Dim MainIDX As Integer = Detections.valDETwales3D(0)
@@ -168,8 +168,8 @@ Partial Public Class FRM_DrawPlanNew
                         Predefined = P3.WallPerimeters(0).DS_Index
                     End If
 
-                    Obj = P3.WaleSegments(MainIDX).OptimizeWaler(P3.WaleSegments, P3.WaleSections, MainIDX, P3.DesignSections(0).DEEP_RED, P3.DesignSections(Predefined), P3)
-                    If Not Obj Then MsgBox("Optimization did not find a solution", , MyProgName & ":  Warning")
+                    solutionFound = P3.WaleSegments(MainIDX).OptimizeWaler(P3.WaleSegments, P3.WaleSections, MainIDX, P3.DesignSections(0).DEEP_RED, P3.DesignSections(Predefined), P3)
+                    If Not solutionFound Then MsgBox("Optimization did not find a solution", , MyProgName & ":  Warning")
 
 
                     ' Results are marked stale and the command is reset even when the optimization
@@ -189,8 +189,8 @@ Partial Public Class FRM_DrawPlanNew
                         Predefined = P3.WallPerimeters(0).DS_Index
                     End If
 
-                    Obj = Project3D.Struts3D(MainIDX).OptimizeStruts3D(P3.Struts3D, P3.Struts, MainIDX, P3.DesignSections(Predefined), P3)
-                    If Not Obj Then MsgBox("Optimization did not find a solution", , MyProgName & ":  Warning")
+                    solutionFound = Project3D.Struts3D(MainIDX).OptimizeStruts3D(P3.Struts3D, P3.Struts, MainIDX, P3.DesignSections(Predefined), P3)
+                    If Not solutionFound Then MsgBox("Optimization did not find a solution", , MyProgName & ":  Warning")
 
                     P3.Frame3DisCalculated = False
                     DeepCommandManager.ResetAllCommand()

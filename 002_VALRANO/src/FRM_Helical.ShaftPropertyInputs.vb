@@ -576,10 +576,10 @@ Partial Public Class FRM_Helical
    Handles TXT_Qshaft.Validated
         ErrorProvider1.SetError(sender, "")
         Dim I As Integer
-        Dim QQQ As Double
-        Dim OldQQQ As String = sender.text
+        Dim oldQshaft As Double
+        Dim typedQshaft As String = sender.text
         I = LST_Tiebacks.SelectedIndex
-        QQQ = Htemp(I).Qshaft
+        oldQshaft = Htemp(I).Qshaft
         ' The typed shaft capacity replaces the stored one directly, with no prompt.
         Htemp(I).Qshaft = sender.Text
     End Sub

@@ -85,7 +85,7 @@ nD:         Next
             End If
             If nG = 1 Then
                 Dim temps As String
-                temps = CStr(DGV_DSuserNew(1, nD).Value.ToString)
+                temps = DGV_DSuserNew(1, nD).Value.ToString
                 GetUserCombListVal(temps, nD)
             End If
         Catch ex As Exception

@@ -57,10 +57,10 @@ Partial Public Class FRM_TunnelSec
                             DGV_linings.Rows.Add(New String() {lin.name, DGV_USER_SECTION.Items(lin.SectionId), "edit"})
                         Next
                     Else
-                        Dim lll As Integer = L(k).GenericSection.ControlableSegmentsEx.Count
-                        For i = 0 To L(k).GenericSection.ControlableSegmentsIn(id - lll).linings.Count - 1
+                        Dim exteriorCount As Integer = L(k).GenericSection.ControlableSegmentsEx.Count
+                        For i = 0 To L(k).GenericSection.ControlableSegmentsIn(id - exteriorCount).linings.Count - 1
 
-                            Dim lin As segmentLining = L(k).GenericSection.ControlableSegmentsIn(id - lll).linings(i)
+                            Dim lin As segmentLining = L(k).GenericSection.ControlableSegmentsIn(id - exteriorCount).linings(i)
 
 
                             DGV_linings.Rows.Add(New String() {lin.name, DGV_USER_SECTION.Items(lin.SectionId), "edit"})

@@ -34,56 +34,56 @@ Partial Public Class FRM_Wizard
         End Try
     End Sub
     Private Sub Me_Convert_Units(ByVal MyU As Integer)
-        Dim Keep1 As MODprojectInfo.ProjectInformation
+        Dim unitLabels As MODprojectInfo.ProjectInformation
         ' ResetProjectInfo supplies the unit labels for MyU. Only the labels and defaults change
         ' here; values already typed in are not converted.
-        ResetProjectInfo(Keep1, MyU)
-        LAB_L1.Text = Keep1.UnitL
-        LAB_L2.Text = Keep1.UnitL
-        LAB_L3.Text = Keep1.UnitL
-        LAB_L4.Text = Keep1.UnitL
-        LAB_L5.Text = Keep1.UnitL
-        LAB_L6.Text = Keep1.UnitL
-        LAB_L7.Text = Keep1.UnitL
-        LAB_L8.Text = Keep1.UnitL
-        LAB_L9.Text = Keep1.UnitL
-        LAB_L10.Text = Keep1.UnitL
-        LAB_L11.Text = Keep1.UnitL
-        LAB_L12.Text = Keep1.UnitL
-        LAB_L13.Text = Keep1.UnitL
-        LAB_L14.Text = Keep1.UnitL
-        LAB_L15.Text = Keep1.UnitL
-        LAB_L16.Text = Keep1.UnitL
-        LAB_L19.Text = Keep1.UnitL
-        LAB_L20.Text = Keep1.UnitL
-        LAB_L21.Text = Keep1.UnitL
-        LAB_L40.Text = Keep1.UnitL
-        LAB_L41.Text = Keep1.UnitL
-        LAB_L42.Text = Keep1.UnitL
-        LAB_L46.Text = Keep1.UnitL
-        LAB_DX40.Text = Keep1.UnitD
-        LAB_DX41.Text = Keep1.UnitD
-        LAB_SP1.Text = Keep1.UnitF & "/" & Keep1.UnitD
-        LAB_Q1.Text = Keep1.UnitS
-        LAB_Q2.Text = Keep1.UnitS
-        LAB_Q3.Text = Keep1.UnitS
-        LAB_Q4.Text = Keep1.UnitS
-        Label37.Text = Keep1.UnitL
-        LAB_L60.Text = Keep1.UnitL
-        LAB_L61.Text = Keep1.UnitL
-        LAB_L62.Text = Keep1.UnitL
-        LAB_L63.Text = Keep1.UnitL
-        LAB_L64.Text = Keep1.UnitL
-        LAB_L65.Text = Keep1.UnitL
-        LAB_L66.Text = Keep1.UnitL
-        LAB_L70.Text = Keep1.UnitL
-        LAB_L71.Text = Keep1.UnitL
-        LAB_L72.Text = Keep1.UnitL
-        LAB_L73.Text = Keep1.UnitL
-        LAB_L73.Text = Keep1.UnitL
-        LAB_WL1.Text = Keep1.UnitWL
-        LAB_WL2.Text = Keep1.UnitWL
-        LAB_WL3.Text = Keep1.UnitWL
+        ResetProjectInfo(unitLabels, MyU)
+        LAB_L1.Text = unitLabels.UnitL
+        LAB_L2.Text = unitLabels.UnitL
+        LAB_L3.Text = unitLabels.UnitL
+        LAB_L4.Text = unitLabels.UnitL
+        LAB_L5.Text = unitLabels.UnitL
+        LAB_L6.Text = unitLabels.UnitL
+        LAB_L7.Text = unitLabels.UnitL
+        LAB_L8.Text = unitLabels.UnitL
+        LAB_L9.Text = unitLabels.UnitL
+        LAB_L10.Text = unitLabels.UnitL
+        LAB_L11.Text = unitLabels.UnitL
+        LAB_L12.Text = unitLabels.UnitL
+        LAB_L13.Text = unitLabels.UnitL
+        LAB_L14.Text = unitLabels.UnitL
+        LAB_L15.Text = unitLabels.UnitL
+        LAB_L16.Text = unitLabels.UnitL
+        LAB_L19.Text = unitLabels.UnitL
+        LAB_L20.Text = unitLabels.UnitL
+        LAB_L21.Text = unitLabels.UnitL
+        LAB_L40.Text = unitLabels.UnitL
+        LAB_L41.Text = unitLabels.UnitL
+        LAB_L42.Text = unitLabels.UnitL
+        LAB_L46.Text = unitLabels.UnitL
+        LAB_DX40.Text = unitLabels.UnitD
+        LAB_DX41.Text = unitLabels.UnitD
+        LAB_SP1.Text = unitLabels.UnitF & "/" & unitLabels.UnitD
+        LAB_Q1.Text = unitLabels.UnitS
+        LAB_Q2.Text = unitLabels.UnitS
+        LAB_Q3.Text = unitLabels.UnitS
+        LAB_Q4.Text = unitLabels.UnitS
+        Label37.Text = unitLabels.UnitL
+        LAB_L60.Text = unitLabels.UnitL
+        LAB_L61.Text = unitLabels.UnitL
+        LAB_L62.Text = unitLabels.UnitL
+        LAB_L63.Text = unitLabels.UnitL
+        LAB_L64.Text = unitLabels.UnitL
+        LAB_L65.Text = unitLabels.UnitL
+        LAB_L66.Text = unitLabels.UnitL
+        LAB_L70.Text = unitLabels.UnitL
+        LAB_L71.Text = unitLabels.UnitL
+        LAB_L72.Text = unitLabels.UnitL
+        LAB_L73.Text = unitLabels.UnitL
+        LAB_L73.Text = unitLabels.UnitL
+        LAB_WL1.Text = unitLabels.UnitWL
+        LAB_WL2.Text = unitLabels.UnitWL
+        LAB_WL3.Text = unitLabels.UnitWL
         ' MyU = 1 uses the larger set of default dimensions and loads. Every other unit system
         ' shares the second set.
         If MyU = 1 Then

@@ -159,13 +159,13 @@ NEXTSTEP:
             Next
 
             Dim NSL1 As Integer
-            Dim KK2 As Integer
+            Dim tiebackIndex As Integer
             NSL1 = DS.GetNumberOfStages()
             ' The loop stops before the appended lower-surface entry.
             For i = 0 To PropOV1.GetUpperBound(0) - 1
                 If DS.Supports(PropOV1(i)).Type = 0 Then
-                    KK2 = DS.Supports(PropOV1(i)).Index
-                    If NM(KK2) > 0 Then
+                    tiebackIndex = DS.Supports(PropOV1(i)).Index
+                    If NM(tiebackIndex) > 0 Then
                         ' Prestress is written only at the first stage where the support is
                         ' active.
                         For j = 0 To NSL1

@@ -447,7 +447,7 @@ Partial Public Class Tunnel_Wizard
 
         Ykr = Ykr + y0
 
-        Dim rockbolddepth = CDbl(TXT_SEM_rockboltDepth.Text)
+        Dim rockboltDepth = CDbl(TXT_SEM_rockboltDepth.Text)
         Dim boltpen As New Pen(Brushes.Black, 0.3)
 
         Dim sectionroof As Double = getRfrom3points(-bWidth / 2, 0, 0, tHeight, bWidth / 2, 0)
@@ -459,14 +459,14 @@ Partial Public Class Tunnel_Wizard
 
 
         'parete verticale
-        If rockbolddepth <= tHeight Then
-            y2 = Ykr / 2 - rockbolddepth
+        If rockboltDepth <= tHeight Then
+            y2 = Ykr / 2 - rockboltDepth
             x2 = 0
             x1 = Ykr / 2 - sectionroof
             x0 = getxFromY(y2, sectionroof, x2, x1)
 
             'caso parete verticale
-            x1 = sectionroof - rockbolddepth
+            x1 = sectionroof - rockboltDepth
             y1 = 0
             y2 = 0
             t0 = getThetaOverall(x0, x1, y1, sectionroof, sectionroof, y2)
@@ -475,7 +475,7 @@ Partial Public Class Tunnel_Wizard
             step_b = 2 * t0 * sectionroof / (CDbl(TXT_SEM_Nrb.Text) - 1)
 
 
-            y2 = sectionroof - rockbolddepth
+            y2 = sectionroof - rockboltDepth
 
             t1 = getPhiAtPoint(x0, y2, sectionroof)
             stepsloped = CDbl(TXT_SEM_Nrb.Text) - 1
@@ -513,7 +513,7 @@ Partial Public Class Tunnel_Wizard
                 r0 = sectionroof * getThetaOverall(x1, y1, x2, sectionroof, sectionroof, y2)
             Else
                 'divisione parete vr1
-                Dim rfill As Double = (bHeight + tHeight - rockbolddepth) / bHeight
+                Dim rfill As Double = (bHeight + tHeight - rockboltDepth) / bHeight
                 r0 = Math.Sqrt((bWidth / 2 - tWidth / 2) ^ 2 + (bHeight) ^ 2)
                 ' Spreads N-1 gaps over the whole bolted outline, which is both wall parts plus
                 ' both crown halves, hence the factor 2. Wall part 1, a0 5 and N 7 give a spacing
@@ -526,7 +526,7 @@ Partial Public Class Tunnel_Wizard
 
                 For t = 0 To Math.Floor((1 - rfill) * r0 / horDistance)
                     t1 = t * horDistance / ((1 - rfill) * r0)
-                    ' When rockbolddepth equals tHeight + bHeight, the bolted wall length is zero
+                    ' When rockboltDepth equals tHeight + bHeight, the bolted wall length is zero
                     ' and t1 above is 0/0, which is NaN. This resets t1 so the single bolt sits at
                     ' the wall foot.
                     If Math.Floor((1 - rfill) * r0 / horDistance) = 0 Then t1 = 0

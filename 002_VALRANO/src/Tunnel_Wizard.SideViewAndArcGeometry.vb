@@ -291,26 +291,26 @@ Partial Public Class Tunnel_Wizard
             If (phiInt > Max(phi2, phi1) Or phiInt < Min(phi2, phi1)) Then
                 'the internal angle exists on the other side.
                 ' in case of 90 deg h/5 minimum steps
-                Dim stepsNumer As Integer = Max(15, Ceiling((2 * PI - Abs(phi2 - phi1)) / 2 / 3.14 * 360 / 15))
-                For i = 1 To stepsNumer
-                    Dim cyclindirection As Double = 1
-                    If (phi2 > phi1) Then cyclindirection = -1
-                    Dim phiNew As Double = phi1 + cyclindirection * (i / stepsNumer * (2 * PI - Abs(phi2 - phi1)))
+                Dim stepCount As Integer = Max(15, Ceiling((2 * PI - Abs(phi2 - phi1)) / 2 / 3.14 * 360 / 15))
+                For i = 1 To stepCount
+                    Dim sweepDirection As Double = 1
+                    If (phi2 > phi1) Then sweepDirection = -1
+                    Dim phiNew As Double = phi1 + sweepDirection * (i / stepCount * (2 * PI - Abs(phi2 - phi1)))
                     xp.Add(Xint1 + Cos(phiNew) * dd)
                     zp.Add(Yint1 + Sin(phiNew) * dd)
                 Next
 
             Else
                 ' in case of 90 deg h/5 minimum steps
-                Dim stepsNumer As Integer = Max(7, Ceiling(Abs(phi2 - phi1) / 2 / 3.14 * 360 / 15))
+                Dim stepCount As Integer = Max(7, Ceiling(Abs(phi2 - phi1) / 2 / 3.14 * 360 / 15))
                 'the internal angle exists between start and end angles
                 'scale from Point1 to Point2
                 'sweep out with the angle 
-                For i = 1 To stepsNumer
+                For i = 1 To stepCount
                     ' This is the direct sweep, with at least 7 points; a 90° span gives 7.
                     ' Because i starts at 1, the start point is never repeated, and i =
-                    ' stepsNumer lands exactly on the end point.
-                    Dim phiNew As Double = phi1 + ((i / stepsNumer) * (phi2 - phi1))
+                    ' stepCount lands exactly on the end point.
+                    Dim phiNew As Double = phi1 + ((i / stepCount) * (phi2 - phi1))
                     xp.Add(Xint1 + Cos(phiNew) * dd)
                     zp.Add(Yint1 + Sin(phiNew) * dd)
                 Next
@@ -397,23 +397,23 @@ Partial Public Class Tunnel_Wizard
 
             If (CorrectArc) Then
                 'the internal angle exists on the other side.
-                Dim stepsNumer As Integer = Max(15, Ceiling((2 * PI - Abs(phi2 - phi1)) / 2 / 3.14 * 360 / 15))
-                For i = 1 To stepsNumer
-                    Dim cyclindirection As Double = 1
-                    If (phi2 > phi1) Then cyclindirection = -1
-                    Dim phiNew As Double = phi1 + cyclindirection * (i / stepsNumer * (2 * PI - Abs(phi2 - phi1)))
+                Dim stepCount As Integer = Max(15, Ceiling((2 * PI - Abs(phi2 - phi1)) / 2 / 3.14 * 360 / 15))
+                For i = 1 To stepCount
+                    Dim sweepDirection As Double = 1
+                    If (phi2 > phi1) Then sweepDirection = -1
+                    Dim phiNew As Double = phi1 + sweepDirection * (i / stepCount * (2 * PI - Abs(phi2 - phi1)))
                     xp.Add(xc + Cos(phiNew) * R)
                     zp.Add(yc + Sin(phiNew) * R)
                 Next
 
             Else
                 ' in case of 90 deg h/5 minimum steps
-                Dim stepsNumer As Integer = Max(7, Ceiling(Abs(phi2 - phi1) / 2 / 3.14 * 360 / 15))
+                Dim stepCount As Integer = Max(7, Ceiling(Abs(phi2 - phi1) / 2 / 3.14 * 360 / 15))
                 'the internal angle exists between start and end angles
                 'scale from Point1 to Point2
                 'sweep out with the angle 
-                For i = 1 To stepsNumer
-                    Dim phiNew As Double = phi1 + ((i / stepsNumer) * (phi2 - phi1))
+                For i = 1 To stepCount
+                    Dim phiNew As Double = phi1 + ((i / stepCount) * (phi2 - phi1))
                     xp.Add(xc + Cos(phiNew) * R)
                     zp.Add(yc + Sin(phiNew) * R)
                 Next
@@ -494,15 +494,15 @@ Partial Public Class Tunnel_Wizard
 
             If (CorrectArc) Then
                 'the internal angle exists on the other side.
-                Dim stepsNumer As Integer = Max(15, Ceiling((2 * PI - Abs(phi2 - phi1)) / 2 / 3.14 * 360 / 15))
-                Dim cyclindirection As Double = 1
-                If (phi2 > phi1) Then cyclindirection = -1
-                Dim phiNew As Double = phi1 + cyclindirection * 0.5 * (2 * PI - Abs(phi2 - phi1))
+                Dim stepCount As Integer = Max(15, Ceiling((2 * PI - Abs(phi2 - phi1)) / 2 / 3.14 * 360 / 15))
+                Dim sweepDirection As Double = 1
+                If (phi2 > phi1) Then sweepDirection = -1
+                Dim phiNew As Double = phi1 + sweepDirection * 0.5 * (2 * PI - Abs(phi2 - phi1))
                 xint = xc + Cos(phiNew) * R
                 zint = yc + Sin(phiNew) * R
             Else
                 ' in case of 90 deg h/5 minimum steps
-                Dim stepsNumer As Integer = Max(7, Ceiling(Abs(phi2 - phi1) / 2 / 3.14 * 360 / 15))
+                Dim stepCount As Integer = Max(7, Ceiling(Abs(phi2 - phi1) / 2 / 3.14 * 360 / 15))
                 'the internal angle exists between start and end angles
                 'scale from Point1 to Point2
                 'sweep out with the angle 
