@@ -55,7 +55,7 @@ Partial Public Class FemSolver
 
                 'elements degrees of freedom idices (and slaves)
                 Dim MappedNodes(elementdofs - 1) As Integer
-                Dim vari As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)
+                Dim eldu As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)
 
                 For i = 0 To elements(el).NumNodes - 1
                     'initial dof position of the node
@@ -68,7 +68,7 @@ Partial Public Class FemSolver
                         ' ids and initialDof are 1-based, hence the - 1 terms.
                         MappedNodes(ndof * i + j) = MappingScheme(nodedofs + j)
                         'displacement of the node
-                        vari(ndof * i + j, 0) = du(nodedofs + j)
+                        eldu(ndof * i + j, 0) = du(nodedofs + j)
                     Next
                 Next
 
@@ -88,11 +88,11 @@ Partial Public Class FemSolver
                 Dim locforce As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)    'Vector f
                 If SolverAlgorithm = 1 Then
 
-                    elements(el).calculateStiffnessForceElastic(vari, locstiffness, locforce)
+                    elements(el).calculateStiffnessForceElastic(eldu, locstiffness, locforce)
 
                 Else
 
-                    elements(el).calculateStiffnessForce(vari, locstiffness, locforce)
+                    elements(el).calculateStiffnessForce(eldu, locstiffness, locforce)
 
                 End If
 
@@ -347,14 +347,14 @@ Partial Public Class FemSolver
 
                 'elements degrees of freedom idices (and slaves)
                 Dim MappedNodes(elementdofs - 1) As Integer
-                Dim vari As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)
+                Dim eldu As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)
 
                 For i = 0 To elements(el).NumNodes - 1
                     'copy the dofs to the local vector of total degrees
                     For j = 0 To elements(el).NumDofs - 1
                         MappedNodes(elements(el).NumDofs * i + j) = MappingScheme(Nodes(elements(el).nodesId(i) - 1).initialDof - 1 + j)
                         'displacement of the node
-                        vari(elements(el).NumDofs * i + j, 0) = du(Nodes(elements(el).nodesId(i) - 1).initialDof - 1 + j)
+                        eldu(elements(el).NumDofs * i + j, 0) = du(Nodes(elements(el).nodesId(i) - 1).initialDof - 1 + j)
                     Next
                 Next
 
@@ -368,7 +368,7 @@ Partial Public Class FemSolver
                 'create the local stiffness matrix assuming that it will be stored in the MATrow and MATval 
                 Dim locstiffness As DenseMatrix = DenseMatrix.Create(elementdofs, elementdofs, 0)
                 Dim locforce As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)    'Vector f
-                elements(el).calculateStiffnessForce(vari, locstiffness, locforce)
+                elements(el).calculateStiffnessForce(eldu, locstiffness, locforce)
 
                 ' assemble the local stiffness matrix to the global stiffness matrix
                 'row is the idx (mind the reverse stiffness storage, from csr to csc)
@@ -528,7 +528,7 @@ Partial Public Class FemSolver
 
                 'elements degrees of freedom idices (and slaves)
                 Dim MappedNodes(elementdofs - 1) As Integer
-                Dim vari As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)
+                Dim eldu As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)
 
                 For i = 0 To nnodes - 1
                     'initial dof position of the node
@@ -537,7 +537,7 @@ Partial Public Class FemSolver
                     'copy the dofs to the local vector of total degrees
                     For j = 0 To ndof - 1
                         MappedNodes(ndof * i + j) = MappingScheme(nodedofs + j)
-                        vari(ndof * i + j, 0) = du(nodedofs + j)
+                        eldu(ndof * i + j, 0) = du(nodedofs + j)
                     Next
 
 
@@ -551,7 +551,7 @@ Partial Public Class FemSolver
 
                 Dim locforce As DenseMatrix = DenseMatrix.Create(elementdofs, 1, 0)    'Vector f
 
-                elements(el).calculateForce(vari, locforce)
+                elements(el).calculateForce(eldu, locforce)
 
 
                 ' assemble the local force vector to the global force vector

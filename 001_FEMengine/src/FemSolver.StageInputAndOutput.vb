@@ -208,14 +208,14 @@ Partial Public Class FemSolver
                                              stringArray(3), stringArray(4), stringArray(5), stringArray(6))
                 FemStages(stage).permeabilityBoundaries.Add(permBoundaryElement)
             ElseIf stringArray(0) = "InitialWatertable" Then
-                Dim watercoord, wateralph As New List(Of Double)
+                Dim watercoord, waterLevel As New List(Of Double)
                 ' The tokens after the tag are coordinate/value pairs. For example, 3 pairs make 7
                 ' tokens: upper bound 6 gives 6/2-1 = 2, so iWT runs over 0..2.
                 For iWT As Integer = 0 To stringArray.GetUpperBound(0) / 2 - 1
                     watercoord.Add(stringArray(1 + iWT * 2))
-                    wateralph.Add(stringArray(2 + iWT * 2))
+                    waterLevel.Add(stringArray(2 + iWT * 2))
                 Next
-                FemStages(stage).watertableInit = New WaterTable(watercoord, wateralph)
+                FemStages(stage).watertableInit = New WaterTable(watercoord, waterLevel)
             ElseIf stringArray(0) = "Seepage" Then
                 FemStages(stage).SeepageNodes.Add(stringArray(1))
             Else

@@ -411,14 +411,14 @@ Partial Public Class FemSolver
         'assembly matrix most cases and solve iteratively till the stage is solved.
 
         Dim toleranceAll As New List(Of Double)
-        Dim i10 As Integer
-        Dim Tattr(0 To NfreeDofs) As Integer   'assembly initialization
-        Dim Tcoef(0 To 1) As Integer      'assembly initialization
+        Dim NNZ As Integer
+        Dim rowStart(0 To NfreeDofs) As Integer   'assembly initialization
+        Dim colIndex(0 To 1) As Integer      'assembly initialization
         Dim Tval(0 To 1) As Double        'assembly initialization
 
         ' The stiffness is assembled once per call and reused for every iteration; only the
         ' residual is rebuilt.
-        assemble_initial_stiffness(Tattr, Tcoef, Tval, i10)  'initial tangent matrix
+        assemble_initial_stiffness(rowStart, colIndex, Tval, NNZ)  'initial tangent matrix
 
         Dim du0(0 To NfreeDofs - 1) As Double
         ' Not < rather than >=, so a NaN tolerance left by a failed algorithm still enters the loop and fails.
@@ -434,7 +434,7 @@ Partial Public Class FemSolver
                 Exit While
             End If
 
-            solve_step(du, du0, Tcoef, Tattr, Tval, i10)
+            solve_step(du, du0, colIndex, rowStart, Tval, NNZ)
 
             iterations += 1
             toleranceAll.Add(tolerance)
@@ -459,10 +459,10 @@ Partial Public Class FemSolver
         ' Starting above krylovSteps makes the first pass assemble the stiffness.
         Dim kk As Integer = krylovSteps + 1
 
-        Dim Tatt(0 To NfreeDofs) As Integer   'assembly initialization
-        Dim Tcoef(0 To 1) As Integer           'at least a value is needed (row size is at least 2)
+        Dim rowStart(0 To NfreeDofs) As Integer   'assembly initialization
+        Dim colIndex(0 To 1) As Integer           'at least a value is needed (row size is at least 2)
         Dim Tval(0 To 1) As Double        'assembly initialization
-        Dim i10 As Integer
+        Dim NNZ As Integer
 
         Dim Uk(0 To NfreeDofs - 1, 0 To krylovSteps) As Double
         Dim Wk(0 To NfreeDofs - 1, 0 To krylovSteps) As Double
@@ -485,10 +485,10 @@ Partial Public Class FemSolver
         While tolerance >= SubstepingTolerance * RelativeTolDenominator
 
             If kk > krylovSteps Then
-                assemble_initial_stiffness(Tatt, Tcoef, Tval, i10)
+                assemble_initial_stiffness(rowStart, colIndex, Tval, NNZ)
                 kk = 0
             End If
-            solve_step_Krylov(deltaKrylov, fres, Tcoef, Tatt, Tval, i10)
+            solve_step_Krylov(deltaKrylov, fres, colIndex, rowStart, Tval, NNZ)
 
             iterations += 1
 

@@ -362,25 +362,25 @@ Partial Module MOD_DeepCommandCenter
             NewS0 = DS.Staging(0).Clone
 
             ' The new wall sits left of the current left edge by the gap from wall 0 to its right
-            ' surface. ZZ10 then adds wall 0's left width beyond it. Example: wall X=10,
-            ' SurfaceL(0).X=0 and SurfaceR(0).X=11 give ZZ=-1 and ZZ10=-11.
-            Dim ZZ As Double = DS.Staging(0).S(0).SurfaceL(0).X - (DS.Staging(0).S(0).SurfaceR(0).X - DS.Staging(0).MyWall.X)
-            Dim ZZ10 As Double = ZZ - (DS.Staging(0).MyWall.X - DS.Staging(0).S(0).SurfaceL(0).X)
+            ' surface. newLeftEdgeX then adds wall 0's left width beyond it. Example: wall X=10,
+            ' SurfaceL(0).X=0 and SurfaceR(0).X=11 give newWallX=-1 and newLeftEdgeX=-11.
+            Dim newWallX As Double = DS.Staging(0).S(0).SurfaceL(0).X - (DS.Staging(0).S(0).SurfaceR(0).X - DS.Staging(0).MyWall.X)
+            Dim newLeftEdgeX As Double = newWallX - (DS.Staging(0).MyWall.X - DS.Staging(0).S(0).SurfaceL(0).X)
             Dim Y0 As Double
-            NewS0.MyWall.X = ZZ
+            NewS0.MyWall.X = newWallX
             NewS0.MyWall.Y = DS.Staging(0).S(0).SurfaceL(0).Y
 
             Dim I, J As Integer
             J = DS.GetNumberOfStages
             For I = 0 To J
                 ' The new wall's right side takes wall 0's left ground. Its own left ground is
-                ' flat at that ground's first level, from ZZ10 to ZZ.
+                ' flat at that ground's first level, from newLeftEdgeX to newWallX.
                 Copy_Surface(DS.Staging(0).S(I).SurfaceL, NewS0.S(I).SurfaceR)
                 Y0 = DS.Staging(0).S(I).SurfaceL(0).Y
                 ReDim NewS0.S(I).SurfaceL(1)
 
-                NewS0.S(I).SurfaceL(0).X = ZZ10
-                NewS0.S(I).SurfaceL(1).X = ZZ
+                NewS0.S(I).SurfaceL(0).X = newLeftEdgeX
+                NewS0.S(I).SurfaceL(1).X = newWallX
                 NewS0.S(I).SurfaceL(0).Y = Y0
                 NewS0.S(I).SurfaceL(1).Y = Y0
 
@@ -419,8 +419,8 @@ Partial Module MOD_DeepCommandCenter
             DS.Staging.Insert(0, NewS0)
             DS.UseRightWall = True
 
-            DS.ProjectInfo.Left = ZZ10
-            DS.MyInfo.Left = ZZ10
+            DS.ProjectInfo.Left = newLeftEdgeX
+            DS.MyInfo.Left = newLeftEdgeX
 
         End Sub
         ''' <summary>

@@ -9,11 +9,11 @@ Partial Module MOD_DeepCommandCenter
             Public iSP As Integer
         End Structure
 
-        Public Shared Sub AddCrossSection(ByRef s As SurfaceLine, ByRef g As Project3D_Deep, ByRef s2 As List(Of GMap.NET.PointLatLng), Optional ByVal ForceType As Integer = -1)
-            Dim count As Integer = g.GeoSections.Count
+        Public Shared Sub AddCrossSection(ByRef s As SurfaceLine, ByRef P3 As Project3D_Deep, ByRef s2 As List(Of GMap.NET.PointLatLng), Optional ByVal ForceType As Integer = -1)
+            Dim count As Integer = P3.GeoSections.Count
             ' count is always at least 1, so the path name always gets the number suffix.
             count += 1
-            Dim cs As New CrossSectionPlan(g.GetNextGeoSectionTag) With {
+            Dim cs As New CrossSectionPlan(P3.GetNextGeoSectionTag) With {
                .Name = count
             }
             If count > 0 Then cs.Path.Name = cs.Path.Name & " " & count
@@ -39,7 +39,7 @@ Partial Module MOD_DeepCommandCenter
             ' The section is added to the project only when the dialog confirms it. Otherwise it
             ' is discarded.
             If f.GetVals Then
-                g.GeoSections.Add(cs)
+                P3.GeoSections.Add(cs)
                 cs.Path.IsOpen = True
             End If
         End Sub

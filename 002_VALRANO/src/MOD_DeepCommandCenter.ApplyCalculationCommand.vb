@@ -164,7 +164,7 @@ Partial Module MOD_DeepCommandCenter
         ''' FOR CODES 37 AND 38. A CODE THAT IS NOT LISTED CHANGES NOTHING.
         ''' </summary>
         Sub Apply_CalculationCommand(ByRef DS As DesignSection, ByVal MyN1 As Integer, ByVal nB As Integer, ByVal VALID As Boolean, ByVal MySIDE As Integer, ByVal ApplyToAllStagesB As Boolean, ByVal ApplyToAllWallsB As Boolean, ByVal WallNumber As Integer, ByRef ValueParameterInteger As Integer)
-            Dim iB, nE, i, j, nWalls As Integer, CDub As Double
+            Dim iB, nE, i, j, nWalls As Integer, higherWaterEL As Double
             iB = MyN1
             nE = MyN1
             i = MyN1
@@ -360,9 +360,9 @@ Partial Module MOD_DeepCommandCenter
                     ' WITH A LINING, ZEXC AND Z ARE BOTH RAISED TO THE LARGER OF THE TWO. FOR
                     ' EXAMPLE, ZEXC 10 AND Z 12 BECOME 12 AND 12. TYPE IS THEN FORCED TO 2 WHETHER
                     ' THE LINING WAS TURNED ON OR OFF.
-                    CDub = Max(DS.Water(0, i).Zexc, DS.Water(0, i).Z)
-                    DS.Water(0, i).Zexc = CDub
-                    DS.Water(0, i).Z = CDub
+                    higherWaterEL = Max(DS.Water(0, i).Zexc, DS.Water(0, i).Z)
+                    DS.Water(0, i).Zexc = higherWaterEL
+                    DS.Water(0, i).Z = higherWaterEL
                     DS.Water(0, i).Type = 2
                 End If
                 If nB = 36 Then DS.Staging(0).S(i).IncludeWallFrictionForClays = VALID
@@ -514,9 +514,9 @@ Partial Module MOD_DeepCommandCenter
                     If nB = 32 Then DS.Staging(1).S(i).WedgeSettings.UseWedgeOptimization = VALID
                     If nB = 35 Then
                         DS.Water(1, i).UseLining = VALID
-                        CDub = Max(DS.Water(1, i).Zexc, DS.Water(1, i).Z)
-                        DS.Water(1, i).Zexc = CDub
-                        DS.Water(1, i).Z = CDub
+                        higherWaterEL = Max(DS.Water(1, i).Zexc, DS.Water(1, i).Z)
+                        DS.Water(1, i).Zexc = higherWaterEL
+                        DS.Water(1, i).Z = higherWaterEL
                         DS.Water(1, i).Type = 2
                         ' THE LEFT WALL'S ZEXC AND THE RIGHT WALL'S Z ARE THEN PUT AT THE LARGER
                         ' OF THE TWO. FOR EXAMPLE, 8 AND 12 BECOME 12 AND 12. WHEN THEY ARE
@@ -524,9 +524,9 @@ Partial Module MOD_DeepCommandCenter
                         If DS.Water(0, i).Zexc = DS.Water(1, i).Z Then
 
                         Else
-                            CDub = Max(DS.Water(0, i).Zexc, DS.Water(1, i).Z)
-                            DS.Water(0, i).Zexc = CDub
-                            DS.Water(1, i).Z = CDub
+                            higherWaterEL = Max(DS.Water(0, i).Zexc, DS.Water(1, i).Z)
+                            DS.Water(0, i).Zexc = higherWaterEL
+                            DS.Water(1, i).Z = higherWaterEL
                         End If
                     End If
                 End If

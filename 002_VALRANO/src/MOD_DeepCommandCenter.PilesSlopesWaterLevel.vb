@@ -39,8 +39,8 @@ Partial Module MOD_DeepCommandCenter
 
                         If OptAskMakeVertical Then
                             Dim MyMessage As String = "Would you like to make the pile element vertical?"
-                            Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
-                            If DialogResul = vbYes Then
+                            Dim answer As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
+                            If answer = vbYes Then
                                 MySupportElement.x2 = x(0)
                                 ' PI/2 * 180/PI is simply 90 degrees.
                                 MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
@@ -131,8 +131,8 @@ Partial Module MOD_DeepCommandCenter
 
                                 If OptAskMakeVertical Then
                                     Dim MyMessage As String = "Would you like to make the pile element vertical?"
-                                    Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
-                                    If DialogResul = vbYes Then
+                                    Dim answer As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
+                                    If answer = vbYes Then
                                         MySupportElement.x2 = x(0)
                                         MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                                     Else
@@ -208,8 +208,8 @@ Partial Module MOD_DeepCommandCenter
 
                             If OptAskMakeVertical Then
                                 Dim MyMessage As String = "Would you like to make the pile element vertical?"
-                                Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
-                                If DialogResul = vbYes Then
+                                Dim answer As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
+                                If answer = vbYes Then
                                     MySupportElement.x2 = x(0)
                                     MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                                 Else
@@ -270,8 +270,8 @@ Partial Module MOD_DeepCommandCenter
 
                         If OptAskMakeVertical Then
                             Dim MyMessage As String = "Would you like to make the pile element vertical?"
-                            Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
-                            If DialogResul = vbYes Then
+                            Dim answer As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
+                            If answer = vbYes Then
                                 MySupportElement.x2 = x(0)
                                 MySupportElement.Angle = Math.PI / 2 * 180 / Math.PI
                             Else
@@ -369,8 +369,8 @@ Partial Module MOD_DeepCommandCenter
 
             If OptAskMakeHorizontal Then
                 Dim MyMessage As String = "Would you like to make the slab element horizontal?"
-                Dim DialogResul As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
-                If DialogResul = vbYes Then
+                Dim answer As MsgBoxResult = MsgBox(MyMessage, vbYesNo, MyProgName + ":  Option")
+                If answer = vbYes Then
                     MySupportElement.z2 = y(0)
                 End If
                 MySupportElement.x2 = x(1)

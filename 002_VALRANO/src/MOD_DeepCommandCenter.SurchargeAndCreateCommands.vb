@@ -268,8 +268,8 @@ Partial Module MOD_DeepCommandCenter
             Dim NumberOfStages As Integer = DS.Nstages
             Dim I As Integer
             MySUR.Add(New Surcharge)
-            Dim RR As Integer = MySUR.Count - 1
-            MySUR(RR).Name = RR
+            Dim newIndex As Integer = MySUR.Count - 1
+            MySUR(newIndex).Name = newIndex
             Dim tmpX2 As Double = MyX2
             ' Swapped so that X(0) <= X(1).
             If MyX1 > MyX2 Then
@@ -277,42 +277,42 @@ Partial Module MOD_DeepCommandCenter
                 MyX2 = MyX1
                 MyX1 = tmpX2
             End If
-            ReDim Preserve MySUR(RR).X(1)
-            MySUR(RR).X(0) = MyX1
-            MySUR(RR).X(1) = MyX2
+            ReDim Preserve MySUR(newIndex).X(1)
+            MySUR(newIndex).X(0) = MyX1
+            MySUR(newIndex).X(1) = MyX2
             ' The side is judged by the left edge against the first wall's stage 0 position.
             If MyX1 <= DS.Staging(0).MyWall.X Then
-                MySUR(RR).IsAtLeft = True
+                MySUR(newIndex).IsAtLeft = True
             Else
-                MySUR(RR).IsAtLeft = False
+                MySUR(newIndex).IsAtLeft = False
             End If
-            MySUR(RR).IsSurface = True
-            MySUR(RR).IsElastic = True
-            MySUR(RR).IsOnWall = False
-            MySUR(RR).KeepBehindWall = False
+            MySUR(newIndex).IsSurface = True
+            MySUR(newIndex).IsElastic = True
+            MySUR(newIndex).IsOnWall = False
+            MySUR(newIndex).KeepBehindWall = False
             ' XkeepBack is the gap from the first wall to the load's nearer edge: X2 for a load on
             ' the left, X1 for one on the right. A wall at 0 and a load from -32 to -2 give 2.
-            If MySUR(RR).IsAtLeft Then
-                MySUR(RR).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX2)
+            If MySUR(newIndex).IsAtLeft Then
+                MySUR(newIndex).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX2)
             Else
-                MySUR(RR).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX1)
+                MySUR(newIndex).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX1)
             End If
             ' Per-stage arrays run from 0 to NumberOfStages inclusive, one slot more than the
             ' count.
-            ReDim MySUR(RR).IsActive(NumberOfStages)
-            ReDim Preserve MySUR(RR).qX(1, NumberOfStages)
-            ReDim Preserve MySUR(RR).qZ(1, NumberOfStages)
-            ReDim Preserve MySUR(RR).Z(1, NumberOfStages)
+            ReDim MySUR(newIndex).IsActive(NumberOfStages)
+            ReDim Preserve MySUR(newIndex).qX(1, NumberOfStages)
+            ReDim Preserve MySUR(newIndex).qZ(1, NumberOfStages)
+            ReDim Preserve MySUR(newIndex).Z(1, NumberOfStages)
             For I = 0 To NumberOfStages
-                MySUR(RR).qX(0, I) = MyQx
-                MySUR(RR).qX(1, I) = MyQx
-                MySUR(RR).qZ(0, I) = MyQz
-                MySUR(RR).qZ(1, I) = MyQz
+                MySUR(newIndex).qX(0, I) = MyQx
+                MySUR(newIndex).qX(1, I) = MyQx
+                MySUR(newIndex).qZ(0, I) = MyQz
+                MySUR(newIndex).qZ(1, I) = MyQz
                 ' Every stage starts inactive before ActivateSurcharge is applied with StageCur.
-                MySUR(RR).IsActive(I) = False
-                AdjustSurfaceSurcharge(MySUR(RR), DS)
+                MySUR(newIndex).IsActive(I) = False
+                AdjustSurfaceSurcharge(MySUR(newIndex), DS)
             Next
-            ActivateSurcharge(MySUR(RR), True, StageCur, NumberOfStages)
+            ActivateSurcharge(MySUR(newIndex), True, StageCur, NumberOfStages)
         End Sub
         Public Sub HandleAddWallSurcharge(ByRef MyVC As MyVoiceCommandActionResult, ByRef DS As DesignSection, ByRef MyN As Integer)
             Dim Xdrive As Double = 0.24
@@ -386,8 +386,8 @@ Partial Module MOD_DeepCommandCenter
             Dim NumberOfStages As Integer = DS.Nstages
             Dim I As Integer
             MySUR.Add(New Surcharge)
-            Dim RR As Integer = MySUR.Count - 1
-            MySUR(RR).Name = RR
+            Dim newIndex As Integer = MySUR.Count - 1
+            MySUR(newIndex).Name = newIndex
             Dim tmpX2 As Double = MyX2
             ' Y1 is made the upper elevation, with tmpX2 reused as the temporary. Equal values are
             ' swapped with no effect.
@@ -396,37 +396,37 @@ Partial Module MOD_DeepCommandCenter
                 MyY2 = MyY1
                 MyY1 = tmpX2
             End If
-            ReDim Preserve MySUR(RR).X(1)
-            MySUR(RR).WallIndex = Windx
-            MySUR(RR).X(0) = MyX1
-            MySUR(RR).X(1) = MyX2
+            ReDim Preserve MySUR(newIndex).X(1)
+            MySUR(newIndex).WallIndex = Windx
+            MySUR(newIndex).X(0) = MyX1
+            MySUR(newIndex).X(1) = MyX2
             ' Wall loads are always flagged as left, so XkeepBack is measured to X2.
-            MySUR(RR).IsAtLeft = True
-            MySUR(RR).IsSurface = False
-            MySUR(RR).IsElastic = True
-            MySUR(RR).IsOnWall = True
-            MySUR(RR).KeepBehindWall = False
-            If MySUR(RR).IsAtLeft Then
-                MySUR(RR).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX2)
+            MySUR(newIndex).IsAtLeft = True
+            MySUR(newIndex).IsSurface = False
+            MySUR(newIndex).IsElastic = True
+            MySUR(newIndex).IsOnWall = True
+            MySUR(newIndex).KeepBehindWall = False
+            If MySUR(newIndex).IsAtLeft Then
+                MySUR(newIndex).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX2)
             Else
-                MySUR(RR).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX1)
+                MySUR(newIndex).XkeepBack = Abs(DS.Staging(0).MyWall.X - MyX1)
             End If
-            ReDim MySUR(RR).IsActive(NumberOfStages)
-            ReDim Preserve MySUR(RR).qX(1, NumberOfStages)
-            ReDim Preserve MySUR(RR).qZ(1, NumberOfStages)
-            ReDim Preserve MySUR(RR).Z(1, NumberOfStages)
+            ReDim MySUR(newIndex).IsActive(NumberOfStages)
+            ReDim Preserve MySUR(newIndex).qX(1, NumberOfStages)
+            ReDim Preserve MySUR(newIndex).qZ(1, NumberOfStages)
+            ReDim Preserve MySUR(newIndex).Z(1, NumberOfStages)
             For I = 0 To NumberOfStages
                 ' Unlike surface loads, Z is filled here with the band top and bottom for every
                 ' stage.
-                MySUR(RR).Z(0, I) = MyY1
-                MySUR(RR).Z(1, I) = MyY2
-                MySUR(RR).qX(0, I) = MyQx
-                MySUR(RR).qX(1, I) = MyQx
-                MySUR(RR).qZ(0, I) = MyQz
-                MySUR(RR).qZ(1, I) = MyQz
-                MySUR(RR).IsActive(I) = False
+                MySUR(newIndex).Z(0, I) = MyY1
+                MySUR(newIndex).Z(1, I) = MyY2
+                MySUR(newIndex).qX(0, I) = MyQx
+                MySUR(newIndex).qX(1, I) = MyQx
+                MySUR(newIndex).qZ(0, I) = MyQz
+                MySUR(newIndex).qZ(1, I) = MyQz
+                MySUR(newIndex).IsActive(I) = False
             Next
-            ActivateSurcharge(MySUR(RR), True, StageCur, NumberOfStages)
+            ActivateSurcharge(MySUR(newIndex), True, StageCur, NumberOfStages)
         End Sub
         Public Sub AddNewTrainSurchargeWithForm(ByRef P3 As Project3D_Deep, ByRef DS() As DesignSection, DS_Index As Integer, MyX1 As Double, ByRef StageCur As Integer, Optional LaunchForm As Boolean = False)
             ' Trains are stored on the parent section, while bitmaps are redrawn for DS_Index.
@@ -452,12 +452,12 @@ Partial Module MOD_DeepCommandCenter
             End If
             Dim TT As New TrainTrackLoad()
             TT.HasEmbankment = True
-            ' The rail level sits DefEvelation above the ground at X1: ground 100 gives 103, or
+            ' The rail level sits DefElevation above the ground at X1: ground 100 gives 103, or
             ' 100.9 when UnitSystem > 1.
-            Dim DefEvelation As Double = 3
-            If P3.GeneralInfo.UnitSystem > 1 Then DefEvelation = 0.9
+            Dim DefElevation As Double = 3
+            If P3.GeneralInfo.UnitSystem > 1 Then DefElevation = 0.9
             Dim MyZground As Double = Y_SurfaceGeneral(StageCur, MyX1, DS, P3)
-            Dim MyEL As Double = MyZground + DefEvelation
+            Dim MyEL As Double = MyZground + DefElevation
             TT.EL = MyEL
             TT.HasEmbankment = True
             TT.SetDefatultDoubleTrackWithEmbankment(DS.ProjectInfo)

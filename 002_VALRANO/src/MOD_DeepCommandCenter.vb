@@ -350,16 +350,16 @@ Partial Module MOD_DeepCommandCenter
 
         Public Sub SetSurfaceLevelRight(ByRef DS As DesignSection, ByRef VAL As Double, ByRef MyN As Integer, ByRef iW As Integer, ByRef P3 As Project3D_Deep, Optional OptSetLevel As Boolean = True)
 
-            Dim NOW As Integer = DS.GetNumberOfWalls
+            Dim NofWalls As Integer = DS.GetNumberOfWalls
 
             ' With a following wall, its left ground is set too, keeping the ground between the
             ' two walls at one level. Without OptSetLevel only a single point changes.
             If OptSetLevel Then
                 DS.SetLevelSurface(VAL, 1, iW, MyN, MyN, P3)
-                If iW < NOW Then DS.SetLevelSurface(VAL, -1, iW + 1, MyN, MyN, P3)
+                If iW < NofWalls Then DS.SetLevelSurface(VAL, -1, iW + 1, MyN, MyN, P3)
             Else
                 DS.Staging(iW).S(MyN).SurfaceR(0).Y = VAL
-                If iW < NOW Then DS.Staging(iW + 1).S(MyN).SurfaceL(DS.Staging(iW + 1).S(MyN).SurfaceL.GetUpperBound(0)).Y = VAL
+                If iW < NofWalls Then DS.Staging(iW + 1).S(MyN).SurfaceL(DS.Staging(iW + 1).S(MyN).SurfaceL.GetUpperBound(0)).Y = VAL
             End If
 
             Recheck_StagesAndItems(DS, iW, P3)

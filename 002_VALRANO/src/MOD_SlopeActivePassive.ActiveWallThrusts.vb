@@ -496,19 +496,19 @@ Partial Module MOD_SlopeActivePassive
             Dim HwallActive As Double = ELsurfaceActive - ST.WallBottomActive
             Dim HslopeActive As Double = ELsurfaceActive - Math.Min(ST.SurfaceL(ST.SurfaceL.GetUpperBound(0)).Y, ST.SurfaceR(0).Y)
 
-            Dim yyy As Double
+            Dim LengthConsider As Double
 
             If UseHwall3D = True Then
-                yyy = HwallActive * Limit3DHP
+                LengthConsider = HwallActive * Limit3DHP
             Else
-                yyy = HslopeActive * Limit3DHP
+                LengthConsider = HslopeActive * Limit3DHP
             End If
 
             ' Example: wall height 20 with Limit3DHP 0.5 gives a depth of 10 below the surface,
             ' unless Width3D is smaller.
-            yyy = Math.Min(yyy, If(Width3D = 0, 10000.0#, Width3D))
+            LengthConsider = Math.Min(LengthConsider, If(Width3D = 0, 10000.0#, Width3D))
 
-            Dim ELw As Double = ELsurfaceActive - yyy
+            Dim ELw As Double = ELsurfaceActive - LengthConsider
 
             Dim iLimit As Integer = Find_iAtEL(MyW, ELw)
 

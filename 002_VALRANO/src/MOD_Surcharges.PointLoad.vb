@@ -10,7 +10,7 @@ Partial Module MOD_Surcharges
         ''' only when no crossing is found or an exception occurs first.
         ''' </summary>
         Public Function InteresectedPointList(ByRef MyN1 As Integer, ByRef Xint As Double, ByRef Yint As Double, ByRef THETArad As Double, ByRef Xmin As Double, ByRef Xmax As Double, ByRef xPoints() As Double) As Boolean
-            Dim Xdummy() As Double
+            Dim xCrossings() As Double
             Dim j As Integer
             Dim MyN As Integer = Math.Min(MyN1, IsActive.GetUpperBound(0))
             Try
@@ -41,32 +41,32 @@ Partial Module MOD_Surcharges
 
                     If Pint Is Nothing Then Return False
                     If Pint.Count = 0 Then Return False
-                    ReDim Xdummy(Pint.Count - 1)
+                    ReDim xCrossings(Pint.Count - 1)
                     For j = 0 To Pint.Count - 1
                         ' Each crossing is moved to the origin, rotated by THETArad and moved
                         ' back, and only its x is kept.
                         Pint(j).move((-Xint), (-Yint), 0)
                         Pint(j).rotateRad(THETArad)
                         Pint(j).move((Xint), (Yint), 0)
-                        Xdummy(j) = Pint(j).x
+                        xCrossings(j) = Pint(j).x
                     Next
                     ' Only the end values are compared; the list is reversed so that it starts at
                     ' the smaller one.
-                    If Xdummy(0) > Xdummy(Pint.Count - 1) Then
-                        Array_ReverseOrder(Xdummy)
+                    If xCrossings(0) > xCrossings(Pint.Count - 1) Then
+                        Array_ReverseOrder(xCrossings)
                     End If
                     InteresectedPointList = True
                 Else 'Horizontal Wall
                     ' With the coordinate arrays passed in swapped order, the closed path is cut
                     ' along the horizontal line at Yint.
-                    InteresectedPointList = Inter_ClosedPath_MultiYatX(ytemp, xtemp, Xdummy, Yint, True)
+                    InteresectedPointList = Inter_ClosedPath_MultiYatX(ytemp, xtemp, xCrossings, Yint, True)
                 End If
                 If InteresectedPointList Then
                     ' A repeated first crossing is dropped so the same position is not listed
                     ' twice.
-                    If Xdummy(0) = Xdummy(1) Then
+                    If xCrossings(0) = xCrossings(1) Then
                         Dim p1 As Integer = 0
-                        Array_RemoveItem(Xdummy, p1)
+                        Array_RemoveItem(xCrossings, p1)
                     End If
                 End If
             Catch ex As Exception
@@ -75,15 +75,15 @@ Partial Module MOD_Surcharges
             ' True is still returned with xPoints left unchanged when there are fewer than two
             ' crossings or the whole span lies outside [Xmin, Xmax]. Callers cannot take True to
             ' mean xPoints was rewritten.
-            If Xdummy.GetUpperBound(0) < 1 Then GoTo FinishSub
-            Dim Myj As Integer = Xdummy.GetUpperBound(0)
-            If Xdummy(0) <= Xmin And Xdummy(Myj) <= Xmin Then GoTo FinishSub
-            If Xdummy(0) >= Xmax And Xdummy(Myj) >= Xmax Then GoTo FinishSub
+            If xCrossings.GetUpperBound(0) < 1 Then GoTo FinishSub
+            Dim Myj As Integer = xCrossings.GetUpperBound(0)
+            If xCrossings(0) <= Xmin And xCrossings(Myj) <= Xmin Then GoTo FinishSub
+            If xCrossings(0) >= Xmax And xCrossings(Myj) >= Xmax Then GoTo FinishSub
             ReDim xPoints(Myj)
             For j = 0 To Myj
                 ' Crossings are clamped into the wall range, e.g. Xmin=0, Xmax=10 and crossings
                 ' -3, 4, 12 give 0, 4, 10.
-                xPoints(j) = Math.Max(Xmin, Xdummy(j))
+                xPoints(j) = Math.Max(Xmin, xCrossings(j))
                 xPoints(j) = Math.Min(Xmax, xPoints(j))
             Next
 FinishSub:

@@ -152,24 +152,24 @@ Partial Module MOD_Surcharges
 
     Public Sub SurchargeGrid_Add(ByRef U() As SurchargeGrid, ByRef MyN As Integer, ByRef nST As Integer, ByRef Z1 As Double, ByRef X1 As Double, ByRef Y1 As Double, ByRef DX As Double, ByRef DY As Double, ByRef nX As Double, ByRef nY As Double)
         Dim I As Integer
-        Dim N8 As Integer
+        Dim lastIndex As Integer
         Try
             ' An array that is Nothing throws here, which makes the first grid index 0.
-            N8 = U.GetUpperBound(0)
+            lastIndex = U.GetUpperBound(0)
         Catch ex As Exception
-            N8 = -1
+            lastIndex = -1
         End Try
         Try
-            N8 += 1
-            ReDim Preserve U(N8)
-            If N8 = 0 Then
-                U(N8) = New SurchargeGrid("Surcharge Grid " & CStr(N8), MyN, nST, nX, nY, X1, Y1, Z1, DX, DY, 0, True)
+            lastIndex += 1
+            ReDim Preserve U(lastIndex)
+            If lastIndex = 0 Then
+                U(lastIndex) = New SurchargeGrid("Surcharge Grid " & CStr(lastIndex), MyN, nST, nX, nY, X1, Y1, Z1, DX, DY, 0, True)
             Else
-                U(N8) = New SurchargeGrid("Surcharge Grid " & CStr(N8), MyN, nST, nX, nY, X1, Y1, Z1, DX, DY, 0, True)
+                U(lastIndex) = New SurchargeGrid("Surcharge Grid " & CStr(lastIndex), MyN, nST, nX, nY, X1, Y1, Z1, DX, DY, 0, True)
                 ' A new grid takes its settings from the previous grid.
-                U(N8 - 1).CopyTo(U(N8))
+                U(lastIndex - 1).CopyTo(U(lastIndex))
                 ' The name is set after CopyTo so it stays based on the new grid's own index.
-                U(N8).Name = "Surcharge Grid " & CStr(N8)
+                U(lastIndex).Name = "Surcharge Grid " & CStr(lastIndex)
             End If
         Catch ex As Exception
         End Try

@@ -24,8 +24,8 @@ Partial Class systematicInteractor
                 If supp.Type = 0 Then 'tiebacks
 
                     Dim E As Double = DS.GetTiebackEA(supp.MySupport, True, Project3D.Tiebacks, Project3D.RebarSteel)
-                    Dim MG As Double, Ft As Double
-                    DS.GetTiebackEAgrout(supp.MySupport, MG, Ft, True, Project3D.Tiebacks, Project3D.Concrete)
+                    Dim groutD As Double, groutEA As Double
+                    DS.GetTiebackEAgrout(supp.MySupport, groutD, groutEA, True, Project3D.Tiebacks, Project3D.Concrete)
 
                     Dim Xm As Double = supp.x1
                     Dim Zm As Double = supp.z1
@@ -49,9 +49,9 @@ Partial Class systematicInteractor
 
                     Dim X2 = Xm - (supp.Lfree + supp.Lfix) * Math.Cos(supp.Angle / 360 * 2 * Math.PI)
                     Dim Z2 = Zm - (supp.Lfree + supp.Lfix) * Math.Sin(supp.Angle / 360 * 2 * Math.PI)
-                    ' Ft + E / MG is Double division, so an MG of 0 gives Infinity or NaN rather
+                    ' groutEA + E / groutD is Double division, so a groutD of 0 gives Infinity or NaN rather
                     ' than an exception.
-                    Me.SupportElements.Add(New FEtiedown(Xm, Zm, X1, Z1, X2, Z2, E, 1, MG, Ft + E / MG, supp.MySupport.IsPrestressed, supp.MySupport.Prestress, supp.S, supp.ConnectStartItemTag, supp.ConnectionTypeStart))
+                    Me.SupportElements.Add(New FEtiedown(Xm, Zm, X1, Z1, X2, Z2, E, 1, groutD, groutEA + E / groutD, supp.MySupport.IsPrestressed, supp.MySupport.Prestress, supp.S, supp.ConnectStartItemTag, supp.ConnectionTypeStart))
                     SupportElements(SupportElements.Count - 1).addTAG(supp.Tag)
                     SupportElements(SupportElements.Count - 1).createMeshRefinement(3)
 

@@ -31,7 +31,7 @@ Partial Class systematicInteractor
             Dim topsurface As FEsurfaces = CalculateTopSurface()
             For Each Sup As MOD_Supports.Support In DS.Supports
 
-                Dim X1, X2, EA, Z2, cc, L, EI As Double
+                Dim X1, X2, EA, Z2, groutD, groutEA, EI As Double
                 If Sup.WallIndex > -1 Then
 
                     ' Retaining walls of these two pile types take the support's own X. All others
@@ -66,7 +66,7 @@ Partial Class systematicInteractor
                         If EA = 0 Then
                             MsgBox("structural properties of support " & Sup.Tag & " are equal to 0.", MsgBoxStyle.Exclamation)
                         End If
-                        DS.GetTiebackEAgrout(Sup, cc, L, True, Project3D.Tiebacks, Project3D.Concrete)
+                        DS.GetTiebackEAgrout(Sup, groutD, groutEA, True, Project3D.Tiebacks, Project3D.Concrete)
 
                         If Sup.WallIndexEnd > -1 Then
                             Supports.Add(New FETieRod(X1, Sup.Z, X2, Sup.Z, EA, 1, Sup.WallIndex, Sup.WallIndexEnd, Sup.IsPrestressed, Sup.Prestress, Sup.S, TolGeo, False, -1))
@@ -101,9 +101,9 @@ Partial Class systematicInteractor
                                 ' point.
                                 Zb = Sup.Z - (Sup.Lfree + Sup.Lfix) * Sin(Sup.Angle / 360 * 2 * PI)
                                 Xb = X1 - (Sup.Lfree + Sup.Lfix) * Cos(Sup.Angle / 360 * 2 * PI)
-                                ' If cc is 0, EA / cc gives Infinity (NaN if EA is also 0) in
+                                ' If groutD is 0, EA / groutD gives Infinity (NaN if EA is also 0) in
                                 ' Double arithmetic rather than throwing.
-                                Supports.Add(New FEtieback(X1, Sup.Z, Xa, Z2, Xb, Zb, EA, 1, cc, L + EA / cc, Sup.WallIndex, TolGeo, Sup.IsPrestressed, Sup.Prestress, Sup.S))
+                                Supports.Add(New FEtieback(X1, Sup.Z, Xa, Z2, Xb, Zb, EA, 1, groutD, groutEA + EA / groutD, Sup.WallIndex, TolGeo, Sup.IsPrestressed, Sup.Prestress, Sup.S))
                                 Supports(Supports.Count - 1).createMeshRefinement(5, walls, gravitywalls)
 
                                 Supports(Supports.Count - 1).CheckForNodesAboveSoil(walls, gravitywalls, topsurface)

@@ -331,16 +331,16 @@ Partial Friend Class systematicInteractor
 
             postProcessTriangles = CreatePostProcessTriangles(url, DSindex, stg, DS)
 
-            Dim Xfen As New List(Of Double)
-            Dim Zfen As New List(Of Double)
+            Dim surfaceX As New List(Of Double)
+            Dim surfaceZ As New List(Of Double)
             ' Each surface segment gets 9 points (k = 0 to 8), so shared vertices appear twice.
             ' Example: 3 surface x values give 18 points. Z runs from yR of the start vertex to yL
             ' of the end vertex, which follows steps where a vertex has two elevations.
             For i As Integer = 0 To StageSurfaces(stg).x.Count() - 2
                 For k As Integer = 0 To 8
 
-                    Xfen.Add(StageSurfaces(stg).x(i) + k / 8 * (StageSurfaces(stg).x(i + 1) - StageSurfaces(stg).x(i)))
-                    Zfen.Add(StageSurfaces(stg).yR(i) + k / 8 * (StageSurfaces(stg).yL(i + 1) - StageSurfaces(stg).yR(i)))
+                    surfaceX.Add(StageSurfaces(stg).x(i) + k / 8 * (StageSurfaces(stg).x(i + 1) - StageSurfaces(stg).x(i)))
+                    surfaceZ.Add(StageSurfaces(stg).yR(i) + k / 8 * (StageSurfaces(stg).yL(i + 1) - StageSurfaces(stg).yR(i)))
 
                     ' P, ELw and DXPT are appended to on every call. The index k below assumes
                     ' these lists were empty when the stage started.
@@ -353,17 +353,17 @@ Partial Friend Class systematicInteractor
             Next
 
 
-            For k As Integer = 0 To Xfen.Count() - 1
+            For k As Integer = 0 To surfaceX.Count() - 1
                 'search the actual surface point inside of any resulting triangle
                 For l As Integer = 0 To postProcessTriangles.Count() - 1
                     If postProcessTriangles(l).active Then
-                        If postProcessTriangles(l).PointInTriangle(Xfen(k), Zfen(k)) Then
+                        If postProcessTriangles(l).PointInTriangle(surfaceX(k), surfaceZ(k)) Then
                             'then add value on the surface point results
-                            postProcessTriangles(l).GetValuesAtPoint(Xfen(k), Zfen(k), wtoutput1, wtoutput2, wtoutput3, wtoutput4, wtoutput5, wtoutput6)
+                            postProcessTriangles(l).GetValuesAtPoint(surfaceX(k), surfaceZ(k), wtoutput1, wtoutput2, wtoutput3, wtoutput4, wtoutput5, wtoutput6)
 
                             Dim newp As New NODE
-                            newp.X = Xfen(k)
-                            newp.Z = Zfen(k)
+                            newp.X = surfaceX(k)
+                            newp.Z = surfaceZ(k)
                             newp.Y = wtoutput6
                             ' Points outside every active triangle keep a default NODE and a DXPT
                             ' of 0.
