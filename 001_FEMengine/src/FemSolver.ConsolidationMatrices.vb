@@ -363,9 +363,9 @@ Partial Public Class FemSolver
             For i = 0 To NDofs - 1
                 du(i) = du(i) + du_with(i)
             Next
-            ' Only the first Nconsolfree + NconsolConstrained entries of dp change; later entries
-            ' keep their values.
-            For i = 0 To Nconsolfree + NconsolConstrained - 1
+            ' dp and dp_with_i_solver are both in original node order, so every node is taken;
+            ' constrained and inactive nodes add zero.
+            For i = 0 To Nconsolfree + NconsolConstrained + NconsolInactive - 1
                 dp(i) = dp(i) + dp_with_i_solver(i)
             Next
         Else

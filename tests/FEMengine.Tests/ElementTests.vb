@@ -147,6 +147,27 @@ Public Class ElementTests
     End Sub
 
     ''' <summary>
+    ''' The consolidation model with node 1 out of the pressure solution (NodeDeactivateCons) in the
+    ''' consolidation stage: the free node 85 then lies past the first 84 pressure rows, and it
+    ''' drains as before, so the top elements 31 and 32 keep next to no excess pressure.
+    ''' </summary>
+    <Fact>
+    Public Sub Consolidation_DeactivatedPressureNode_LastFreeNodeStillDrains()
+        Dim model = FemEngineRunTests.NewReportDir()
+        For Each f In Directory.GetFiles(FemEngineRunTests.Model("consolidation"))
+            IO.File.Copy(f, Path.Combine(model, Path.GetFileName(f)))
+        Next
+        Dim stages = Path.Combine(model, "stages.txt")
+        IO.File.WriteAllText(stages, IO.File.ReadAllText(stages).Replace("ImposedPressure 84 0", "ImposedPressure 84 0" & vbLf & "NodeDeactivateCons 1"))
+        Dim s2 = FemEngineRunTests.ReadNumbers(Path.Combine(Run(model, "0"), "OUTstress2.txt"))
+        For e = 30 To 31
+            For k = 10 To 15
+                Assert.InRange(s2(e)(k), -3.0, 0.5)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Reactions balance the loads in every stage of the consolidation model: the column weight
     ''' 160, then 160 + 2 m x 50 kPa of traction (also after consolidation), then 2 m x 60 kPa.
     ''' </summary>
