@@ -422,6 +422,7 @@ Partial Module MOD_RCsolver_Calculations
 
             Dim pw_min, s, pw As Double
             Dim s_final As String
+            VRdc = Return_VRDC(Return_VRD1(MyCE, CRdc, k_shear, pl, scp, d, bw, MyCE.Fc, 0.15, TempS, MyI, MyXML), Return_VRD2(MyCE, k_shear, MyCE.Fc, scp, d, bw, 0.15, TempS, MyI, MyXML), TempS, MyI, MyXML)
 
             Is_Shear_reinf_needed(Ved, VRdc, TempS, ShearReinfNeeded, True, MyXML)
 

@@ -105,4 +105,30 @@ Public Class RcDesignTests
         Assert.Equal(B.Sections(0).Sv, B.Sections(1).Sv, 6)
     End Sub
 
+    <Fact>
+    Public Sub Ec2BeamEndCarriesASmallShearOnTheConcrete()
+        ' The same beam under EC2 with 100 kNm and 50 kN: the concrete alone carries at least
+        ' VRd,c = 0.035 k^1.5 fck^0.5 bw d = 0.035 * 1.598^1.5 * 30^0.5 * 300 * 560 = 65 kN (k = 1 +
+        ' sqrt(200 / 560)), so the ends need no shear reinforcement.
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CurrentConcreteCode = MOD_RCsolver_Calculations.RCsolver.Code_EC2_GENERAL
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        For k As Integer = 0 To 2
+            B.Load_Min(k).Mxx = 100 : B.Load_Max(k).Mxx = 100
+            B.Load_Min(k).Vyy = 50 : B.Load_Max(k).Vyy = 50
+        Next
+        Dim OK As Boolean
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, New MOD_XmlResults.MyXML_Result, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(B.IsCalculated)
+        Assert.Contains("Shear reinforcement is not needed", RC.Calc_progress_S_Beam_Shear_Left)
+        Assert.Contains("Shear reinforcement is not needed", RC.Calc_progress_S_Beam_Shear_Right)
+    End Sub
+
 End Class
