@@ -261,7 +261,7 @@ Partial Public Class FRM_DrawPlanNew
                             Me.PosTempNode.X = Me.Xcur
                             Me.PosTempNode.Y = Me.Ycur
                         End If
-                        SEL_T = SEL_ITEM_SENSORGRAPH
+                        SEL_T = SEL_ITEM_INCLINOGRAPH
                         SEL_i = IT(0)
                         Return True
                     End If

@@ -454,4 +454,29 @@ Public Class PlanJobTests
         Assert.Equal("T 8x10", T(2, 3))
     End Sub
 
+    ' The plan's private member Name of V, called with Args.
+    Private Shared Function CallPlan(ByVal V As FRM_DrawPlanNew, ByVal Name As String, ParamArray Args() As Object) As Object
+        Return GetType(FRM_DrawPlanNew).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(V, Args)
+    End Function
+
+    ' Job: a left click on an inclinometer graph on the plan (FRM_DrawPlanNew.Handle_InclinoGraphs_Clicks)
+    ' selects it for dragging as an inclinometer graph, as a press on it does, not as a sensor graph.
+    <Fact>
+    Public Sub InclinometerGraphClickedOnThePlanIsSelectedAsOne()
+        MainWindowTests.InMainWindow(TestProjects.WizardProject(), Sub(Main)
+            Dim V As FRM_DrawPlanNew = Main.PlanView
+            MOD_InclinoViewer.MySite = New Saite With {.Name = "Site"}
+            Try
+                V.InclinoGraphController.Items.Add(New InclinoGraphContainer With {.InclinoIndex = 0})
+                V.InclinoGraphController.Items(0).MyGraph.MyDetectPath = New MOD_NewDrawingFunctions.DetectionPath(0, 0, 100, 100)
+                GetType(FRM_DrawPlanNew).GetField("MouseCur", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(V, New Point(50, 50))
+                Assert.True(CBool(CallPlan(V, "Handle_InclinoGraphs_Clicks", True, False, "")))
+                Assert.Equal(FRM_DrawPlanNew.SEL_ITEM_INCLINOGRAPH, V.SEL_T)
+                Assert.Equal(0, V.SEL_i)
+            Finally
+                MOD_InclinoViewer.MySite = Nothing
+            End Try
+        End Sub)
+    End Sub
+
 End Class
