@@ -266,11 +266,7 @@ Partial Public Class FRM_DrawPlanNew
                     ' From the second click on, the next move asks once, then ends the command and
                     ' resets the click count.
                     If Not ClickIs < 2 Then
-                        Dim msg As String = "Would you like to create a new design section from this line?"
-                        MsgBox(msg, MsgBoxStyle.YesNo, MyProgName & ": Warning")
-                        ClickIs = 0
-                        tempLineIsVisible = False
-                        DeepCommandManager.ResetAllCommand()
+                        Handle_Draw_2D_DesignSectionComplete(Project3D)
                     End If
                 End If
             End If

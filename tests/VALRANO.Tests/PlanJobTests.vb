@@ -479,4 +479,29 @@ Public Class PlanJobTests
         End Sub)
     End Sub
 
+    ' Job: "Draw 2D design section" with the plan on the map (FRM_DrawPlanNew.Me_Move_GMP): after the
+    ' second point the mouse moves out across the wall, and "Yes" to creating a design section from the
+    ' line adds one.
+    <Fact>
+    Public Sub DesignSectionLineOnTheMapAnsweredYesAddsASection()
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            Dim V As FRM_DrawPlanNew = Main.PlanView
+            V.Refresh()
+            Dim n As Integer = P3.DesignSections.Length
+            Dim Xs = Enumerable.Range(0, 4).Select(Function(k) P3.NODES(k).X).ToList, Ys = Enumerable.Range(0, 4).Select(Function(k) P3.NODES(k).Y).ToList
+            Dim B = P3.NODES(0).DetectPath.GRP.GetBounds(), C = P3.NODES(2).DetectPath.GRP.GetBounds()
+            Dim L = CType(GetType(FRM_DrawPlanNew).GetField("tempLINE", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(V), ModBorings.SurfaceLine)
+            L.PT = {New ModMain.Dpoint With {.X = Xs.Average, .Y = Ys.Average}, New ModMain.Dpoint}
+            GetType(FRM_DrawPlanNew).GetField("ClickIs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(V, 2)
+            DeepCommandManager.Activate("PushDraw2DDesignsSection")
+            Dim Pt As New Point(CInt(2 * C.X - B.X), CInt((B.Y + C.Y) / 2))
+            Using DataTableTests.Answer("Yes")
+                CallPlan(V, "Me_Move_GMP", V, New MouseEventArgs(MouseButtons.None, 0, Pt.X, Pt.Y, 0))
+            End Using
+            DeepCommandManager.ResetAllCommand()
+            Assert.Equal(n + 1, P3.DesignSections.Length)
+        End Sub)
+    End Sub
+
 End Class
