@@ -368,7 +368,8 @@ Partial Public Class FRM_DrawPlanNew
                 If obj.valBasementWalls IsNot Nothing Then
                     If obj.valBasementWalls.Count > 0 Then
                         If obj.valBasementWalls.Count = 1 Then
-
+                            Dim myFrm As New FRM_BasementWall(P3.BasementWalls(obj.valBasementWalls(0)), P3)
+                            Me.Invalidate()
                         Else
                             ' wallPicker.val indexes obj.valBasementWalls directly, so
                             ' ReturnListOfItems must list the walls in the same order. A negative

@@ -504,4 +504,16 @@ Public Class PlanJobTests
         End Sub)
     End Sub
 
+    ' Job: a double-click on the plan where one basement wall and a design section line meet
+    ' (FRM_DrawPlanNew.HandleDoubleClickItemDetected with two items): the wall's editor opens.
+    <Fact>
+    Public Sub BasementWallDoubleClickedWithAnotherItemOpensItsEditor()
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            P3.BasementWalls.Add(New MOD_BasementWall.BasementWall With {.NAME = "BW 1"})
+            Dim D As New DetectionCollection With {.valDS = New List(Of Integer) From {0}, .valBasementWalls = New List(Of Integer) From {0}}
+            FormTests.OnDialog(Of FRM_BasementWall)(Sub(F) F.BTN_Cancel.PerformClick(), Sub() CallPlan(Main.PlanView, "HandleDoubleClickItemDetected", 1, D, P3))
+        End Sub)
+    End Sub
+
 End Class
