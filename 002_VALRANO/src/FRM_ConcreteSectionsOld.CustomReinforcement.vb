@@ -165,12 +165,13 @@ L4:
 
 
     Private Sub TOG_Add_Line_PressedChanged(sender As Object, e As EventArgs) Handles TOG_Add_Line.PressedChanged
-        ' Cleared first, so a released toggle leaves no drawing command active.
+        ' Cleared first, so a released toggle leaves no drawing command active; a pressed one sets
+        ' its command after releasing the others, whose handlers clear it.
         COMM_Current = 0
         If TOG_Add_Line.Pressed = True Then
-            COMM_Current = COMM_Draw_RebarLine
             TOG_Add_Single.Pressed = False
             TOG_Add_Circular.Pressed = False
+            COMM_Current = COMM_Draw_RebarLine
             tempBars = Nothing
         End If
 
@@ -180,10 +181,10 @@ L4:
     Private Sub TOG_Add_Single_PressedChanged(sender As Object, e As EventArgs) Handles TOG_Add_Single.PressedChanged
         COMM_Current = 0
         If TOG_Add_Single.Pressed = True Then
-            COMM_Current = COMM_Draw_RebarSingle
             TOG_Add_Line.Pressed = False
 
             TOG_Add_Circular.Pressed = False
+            COMM_Current = COMM_Draw_RebarSingle
             tempBars = Nothing
         End If
 
@@ -192,9 +193,9 @@ L4:
     Private Sub TOG_Add_Circular_PressedChanged(sender As Object, e As EventArgs) Handles TOG_Add_Circular.PressedChanged
         COMM_Current = 0
         If TOG_Add_Circular.Pressed = True Then
-            COMM_Current = COMM_Draw_RebarCircle
             TOG_Add_Line.Pressed = False
             TOG_Add_Single.Pressed = False
+            COMM_Current = COMM_Draw_RebarCircle
             tempBars = Nothing
         End If
     End Sub

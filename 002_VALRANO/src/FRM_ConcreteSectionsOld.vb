@@ -46,13 +46,12 @@ Partial Public Class FRM_ConcreteSectionsOld
     Private SCL As Double 'value used as scale factor for drawing the section
 
     ''' <summary>
-    ''' Integer fields start at 0, the value this comment gives to selection, so the form begins in
-    ''' selection mode until another value is assigned.
+    ''' COMM_Current starts at 0, selection, until a drawing toggle sets one of the command codes.
     ''' </summary>
     Private COMM_Current As Integer '0 is selection
-    Private COMM_Draw_RebarLine As Integer 'increments every time a line or grid is drawn
-    Private COMM_Draw_RebarSingle As Integer 'increments every time a single rebar is drawn
-    Private COMM_Draw_RebarCircle As Integer 'increments every time a rebar circle is drawn
+    Private COMM_Draw_RebarLine As Integer = 1 'command: draw a line or grid of rebars
+    Private COMM_Draw_RebarSingle As Integer = 2 'command: place a single rebar
+    Private COMM_Draw_RebarCircle As Integer = 3 'command: draw a rebar circle
     ''' <summary>
     ''' This array is also Nothing until the first allocation. Growing it with ReDim without
     ''' Preserve would discard rebars already placed.

@@ -59,6 +59,39 @@ Public Class RcSolverRuleTests
         Assert.Equal(18, MyRCsolver.ACI_Column_MinimumReinforcement(S, New MOD_XmlResults.MyXML_Result, P3.GeneralInfo), 3)
     End Sub
 
+    ' Job: the editor's drawing toggles. Pressing the single-bar toggle after the line toggle leaves the
+    ' single-bar command on (releasing the line toggle cleared it), and one click on the drawing places
+    ' one bar, listed as a user group.
+    <Fact>
+    Public Sub EditorPlacesASingleBarAfterSwitchingFromTheLineToggle()
+        Dim P3 = NewRcProject()
+        P3.DesignSections = {New MOD_DesignSectionClass.DesignSection}
+        Dim Shown As Boolean = False, Groups As Integer = -1
+        Dim Tm As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                    Dim E As FRM_ConcreteSectionsOld = TryCast(F, FRM_ConcreteSectionsOld)
+                                    If E Is Nothing Then
+                                        If F.Visible Then F.Close()
+                                    ElseIf E.Visible AndAlso Not Shown Then
+                                        Shown = True
+                                        E.TOG_Add_Line.Pressed = True
+                                        E.TOG_Add_Single.Pressed = True
+                                        Dim Click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 40, 40, 0)
+                                        FormTests.OnDialog(Of FRM_ReinforcementLayerEdit)(Sub(D) D.Close(), Sub() GetType(FRM_ConcreteSectionsOld).GetMethod("PIC_Draw1_MouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(E, {E.PIC_Draw1, Click}))
+                                        Groups = E.DGV_User.Rows.Cast(Of System.Windows.Forms.DataGridViewRow).Count(Function(R) Not R.IsNewRow)
+                                        E.BTNOk.PerformClick()
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+        FormTests.OnDialog(Of Form)(Nothing, Sub()
+                                                 Dim Editor As New FRM_ConcreteSectionsOld(1, 0)
+                                             End Sub)
+        Tm.Stop()
+        Assert.Equal(1, Groups)
+    End Sub
+
     <Fact>
     Public Sub AciColumnFromTheChartsCarriesItsLoadWithPhi()
         ' 45 x 40 cm (bending over the 40), bars at the four corners 4 cm in (d1/h 0.10), f'c 30, fy 500,
