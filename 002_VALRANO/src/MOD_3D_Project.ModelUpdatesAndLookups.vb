@@ -397,9 +397,9 @@ Partial Module MOD_3D_Project
             Return MyIND
 
         End Function
-        Public Function GetNextGeoSectionTag() As Integer
+        Public Function GetNextGeoSectionTag() As String
             Dim sTAG As String = "GEOS_" & Me.GetNextAvailableGeoSectionIndex
-            Return Nothing
+            Return sTAG
         End Function
 
         Public Sub SetBoringCounters()

@@ -204,4 +204,22 @@ Public Class EmbankmentAndSubwayPlanTests
         End Using
     End Sub
 
+    ' Job: the subway line editor's "regenerate geotechnical section" (double-click a line on the plan)
+    ' makes the line's long section, and refreshes it the next time. Two lines get a section each, with
+    ' tags of their own, so refreshing the second one leaves the first line's section on its own path.
+    <Fact>
+    Public Sub EachSubwayLineRefreshesItsOwnLongSection()
+        Dim P3 = TestProjects.SandProject()
+        For Each Y In {0.0, 50.0}
+            Dim U As New MOD_SubwayAlignment.SubwayAlignment("S" & Y)
+            U.AddPoint(New Node3D With {.X = 0, .Y = Y, .Z = 80}, 0)
+            U.AddPoint(New Node3D With {.X = 100, .Y = Y, .Z = 80}, 0)
+            P3.SubwayLines.Add(U)
+            FormTests.OnDialog(Of FRM_CrossSectionPlan)(Sub(F) F.BTN_OK.PerformClick(), Sub() MOD_3D_Wizard.WizardDeepEX3D.GenerateGeotechSectionsAlongSubwayLine(U, 0.0, 0, P3))
+        Next
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateGeotechSectionsAlongSubwayLine(P3.SubwayLines(1), 0.0, 0, P3)
+        Assert.Equal({"GEOS_0", "GEOS_1"}, P3.GeoSections.Select(Function(C) C.Tag))
+        Assert.Equal({0.0, 50.0}, P3.GeoSections.Select(Function(C) C.Path.PT(0).Y))
+    End Sub
+
 End Class
