@@ -565,22 +565,23 @@ LH1:
         End Sub
 
         ''' <summary>
-        ''' Distances are measured in plan only. Any non-negative result from the projection test
-        ''' counts as a hit. Utility polylines join the N1 points of consecutive items, and entries
-        ''' with a single item are skipped.
+        ''' Distances are measured in plan only. The projection test counts as a hit when P projects
+        ''' onto the segment within LSEARCH of it. Utility polylines join the N1 points of
+        ''' consecutive items, and entries with a single item are skipped.
         ''' </summary>
         Public Function PointIsWithinDistanceFromWallTunnels(ByRef P As NODE, ByRef LSEARCH As Double) As Boolean
             For Each PER In Me.WallPerimeters
                 For Each S In PER.SEGS
                     Dim N1 = S.GetStartVertexDX(Me.NODES, Me.NODES_VAR)
-                    Dim N2 = S.GetStartVertexDX(Me.NODES, Me.NODES_VAR)
+                    Dim N2 = S.GetEndVertexDX(Me.NODES, Me.NODES_VAR)
                     If Node_DistancePlan(N1, P) <= LSEARCH Then
                         Return True
                     End If
                     If Node_DistancePlan(N2, P) <= LSEARCH Then
                         Return True
                     End If
-                    If PointIntersectionWithinLineDistanceProjection(N1, N2, P) >= 0 Then
+                    Dim D As Double = PointIntersectionWithinLineDistanceProjection(N1, N2, P)
+                    If D >= 0 AndAlso D <= LSEARCH Then
                         Return True
                     End If
                 Next
@@ -597,7 +598,8 @@ LH1:
                             If Node_DistancePlan(N2, P) <= LSEARCH Then
                                 Return True
                             End If
-                            If PointIntersectionWithinLineDistanceProjection(N1, N2, P) >= 0 Then
+                            Dim D As Double = PointIntersectionWithinLineDistanceProjection(N1, N2, P)
+                            If D >= 0 AndAlso D <= LSEARCH Then
                                 Return True
                             End If
                         Next

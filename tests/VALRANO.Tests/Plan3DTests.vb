@@ -50,4 +50,22 @@ Public Class Plan3DTests
         Assert.Equal(24.0 / 3.280839895013123, B.SuggestedBasementHeight(MyI), 9)
     End Sub
 
+    ' Job: marking the buildings to assess for damage, those within the search distance 10 of a wall.
+    ' The wall runs from (0, 0) to (100, 0): a building 5 past its end (105, 0) and one 5 off its middle
+    ' (50, 5) are assessed, one 40 off its middle (50, 40) is not.
+    <Fact>
+    Public Sub BuildingsNearAWallAreAssessed()
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        ReDim P3.NODES(1)
+        P3.NODES(1).X = 100
+        Dim WP As New MOD_WallPerimeters.WallPerimeter(False, P3)
+        WP.SEGS.Add(New MOD_WallPerimeters.WallSegment("S0") With {.N1 = 0, .N2 = 1})
+        P3.WallPerimeters.Add(WP)
+        For Each XY In {(105, 0), (50, 5), (50, 40)}
+            P3.ExtrudedStructures.Add(New MOD_ExtrudedStructure.ExtrudedStructure With {.AveLocation = New MOD_Draw2DPlan.NODE With {.X = XY.Item1, .Y = XY.Item2}})
+        Next
+        P3.SetExtrudedStructuresWithinSearchDistance(10.0)
+        Assert.Equal({True, True, False}, P3.ExtrudedStructures.Select(Function(S) S.DamageAnalysisMode <> 0))
+    End Sub
+
 End Class
