@@ -15,7 +15,7 @@ Partial Module MOD_3D_ProjectDraw
         Public Shared Sub DrawPlan_Strut(ByRef g As Graphics, ByRef MySP As Support, ByRef MyStrut As Strut, ByRef MyStage As Integer, ByVal Xo As Integer, ByVal Yo As Integer, ByRef Ycoord As Double, ByRef MyG As GraphSetting, ByRef MyI As ProjectInformation, _
                                     ByRef DS As DesignSection, ByRef Xcoord As Double, ByRef THETArad As Double, ByRef P3 As Project3D_Deep)
 
-            Dim StrutIndex As Integer
+            Dim StrutIndex As Integer = MySP.Index
 
             Dim MyPenPL As New Pen(Color.DimGray)
             Dim MyPenCJ As New Pen(Color.DimGray)

@@ -20,4 +20,25 @@ Public Class PlanAngleTests
         Assert.False(Path.IsVisible(275, 100))
     End Sub
 
+    ' Job: the supports of a design section drawn in plan (DrawPlan_Supports draws each strut support
+    ' through DrawPlan_Strut). A support on the project's second strut, a double member 2 apart, is
+    ' drawn as two members at 1 on either side of its axis, not as the first strut's single member.
+    <Fact>
+    Public Sub StrutSupportIsDrawnAsItsOwnStrut()
+        Dim BM As New MOD_SteelBeams.SteelBeam With {.Type = 0, .D = 60, .bf = 30, .tf = 2, .tw = 1}
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        P3.Struts = {New MOD_Struts.Strut With {.BM = BM}, New MOD_Struts.Strut With {.BM = BM, .IsDoubleMember = True, .Hspace = 2}}
+        Dim SP As New MOD_Supports.Support With {.Index = 1, .IsActive = {True}, .Lfree = 20}
+        Dim G As New MODgraphs.GraphSetting With {.Xmin = 0, .Xmax = 40, .Ymin = -10, .Ymax = 30, .ScaleX = 10, .ScaleY = 10}
+        Dim MyI As MODprojectInfo.ProjectInformation
+        ModMain.ResetProjectInfo(MyI, 2)
+        Using Bmp As New Bitmap(400, 400), gr As Graphics = Graphics.FromImage(Bmp)
+            MOD_3D_ProjectDraw.ProjectPlanDraw.DrawPlan_Strut(gr, SP, P3.Struts(1), 0, 0, 0, 10.0, G, MyI, Nothing, 5.0, 0.0, P3)
+            ' the axis Y = 10 at screen y 200, the members at Y = 11 and 9 (y 190 and 210), halfway along
+            Assert.Equal(0, Bmp.GetPixel(100, 200).A)
+            Assert.NotEqual(0, Bmp.GetPixel(100, 190).A)
+            Assert.NotEqual(0, Bmp.GetPixel(100, 210).A)
+        End Using
+    End Sub
+
 End Class
