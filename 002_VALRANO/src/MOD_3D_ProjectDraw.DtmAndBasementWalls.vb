@@ -77,7 +77,7 @@ Partial Module MOD_3D_ProjectDraw
                 Dim DLong As Double
                 Dim DLat As Double
                 DLong = MOD_MapReferences.MapReference.DistanceToLongitudeDifferenceDegrees(P3.MapRef.RefLatitude, FocusPT.X - P3.MapRef.RefX, P3.GeneralInfo)
-                DLat = MOD_MapReferences.MapReference.DistanceToLongitudeDifferenceDegrees(P3.MapRef.RefLatitude, FocusPT.Y - P3.MapRef.RefY, P3.GeneralInfo)
+                DLat = (FocusPT.Y - P3.MapRef.RefY) / MOD_MapReferences.MapReference.LatitudeToLength(1, P3.GeneralInfo)
                 Dim MyZlong = P3.MapRef.RefLongitude + DLong
                 Dim MyZlat = P3.MapRef.RefLatitude + DLat
                 If OptResetGMP Then gmp.Position = New GMap.NET.PointLatLng(MyZlat, MyZlong)
@@ -85,7 +85,7 @@ Partial Module MOD_3D_ProjectDraw
                 Dim DXmeters As Double
                 Dim DYmeters As Double
                 DXmeters = MOD_MapReferences.MapReference.LongitudeToLength(FocusPT.X - P3.MapRef.RefLongitude, P3.GeneralInfo, FocusPT.Y)
-                DYmeters = MOD_MapReferences.MapReference.LongitudeToLength(FocusPT.Y - P3.MapRef.RefLatitude, P3.GeneralInfo, FocusPT.Y)
+                DYmeters = MOD_MapReferences.MapReference.LatitudeToLength(FocusPT.Y - P3.MapRef.RefLatitude, P3.GeneralInfo)
                 If OptResetGMP Then gmp.Position = New GMap.NET.PointLatLng(FocusPT.Y, FocusPT.X)
                 Xmeters = P3.MapRef.RefX + DXmeters
                 yMeters = P3.MapRef.RefY + DYmeters

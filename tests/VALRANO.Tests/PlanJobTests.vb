@@ -338,6 +338,20 @@ Public Class PlanJobTests
         End Using
     End Sub
 
+    ' Job: the map image centred on a plan point (GenerateGMAPimage with the focus in project units):
+    ' with the reference point (1000, 2000) at 40 N 20 E, the point 100 m east and 50 m north of it
+    ' centres the map at the same lat/long as the plan draws it on the map above.
+    <Fact>
+    Public Sub MapImageIsCentredOnTheLatLongOfItsFocusPoint()
+        Dim P3 = TestProjects.SandProject()
+        P3.MapRef.RefLatitude = 40.0 : P3.MapRef.RefLongitude = 20.0 : P3.MapRef.RefX = 1000.0 : P3.MapRef.RefY = 2000.0
+        Using GMP As New GMap.NET.WindowsForms.GMapControl With {.Width = 800, .Height = 600}, Bmp As New Bitmap(800, 600), Gr As Graphics = Graphics.FromImage(Bmp)
+            MOD_3D_ProjectDraw.ProjectPlanDraw.GenerateGMAPimage(P3, 0, Nothing, 800, 600, New ModMain.Dpoint With {.X = 1100.0, .Y = 2050.0}, False, 200.0, GMP, Gr, True, 17.0, Nothing)
+            Assert.Equal(40.0 + MOD_MapReferences.MapReference.DistanceToLongitudeDifferenceDegrees(0.0, 50.0, P3.GeneralInfo), GMP.Position.Lat, 9)
+            Assert.Equal(20.0 + MOD_MapReferences.MapReference.DistanceToLongitudeDifferenceDegrees(40.0, 100.0, P3.GeneralInfo), GMP.Position.Lng, 9)
+        End Using
+    End Sub
+
     ' Job: an anchor of the plan from a waler to a plan node (its end set on a node in its dialog): the
     ' anchor, drawn or put in the 3D frame, ends on that node and keeps it.
     <Fact>
