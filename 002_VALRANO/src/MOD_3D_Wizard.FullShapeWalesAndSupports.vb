@@ -26,12 +26,11 @@ Partial Friend Module MOD_3D_Wizard
                 Exit Sub
 
             Else
-                ' Bounds are seeded from node 0 of PERS(1), then widened from perimeters 1 onward.
-                ' PERS(0) is not read on this path.
-                Call WizardDeepEX3D.Gen3D_SetXYCoordFromPerimeterNode(0, PERS(1), NN, NV, xmin, ymin)
+                ' Bounds are seeded from node 0 of PERS(0), then widened over every perimeter.
+                Call WizardDeepEX3D.Gen3D_SetXYCoordFromPerimeterNode(0, PERS(0), NN, NV, xmin, ymin)
 
                 xmax = xmin : ymax = ymin
-                For iP1 = 1 To PERS.Count - 1
+                For iP1 = 0 To PERS.Count - 1
                     If PERS(iP1).N1 IsNot Nothing Then
                         N1 = PERS(iP1).N1.GetUpperBound(0)
                         If N1 > 0 Then
