@@ -105,6 +105,11 @@ Partial Public Class FRM_DrawPlanNew
                 ResetAllCommand()
                 Handle_Embankment_Alignment_Completed(tempLINE, True)
 
+            ElseIf IsActive("PushDraw2DDesignsSection") Then
+                i = tempLINE.PT.GetUpperBound(0) - 1
+                If i > 0 Then ReDim Preserve tempLINE.PT(i)
+                Handle_Draw_2D_DesignSectionComplete(Project3D)
+
             ElseIf IsActive("PushDrawMapRegion") And IsGMAP Then
                 ResetAllCommand()
                 Project3D.ProjectRegion = DeepCommandCenters.AddProjectAreaPerimeter(tempGMPPT, tempLINE)

@@ -495,9 +495,9 @@ Public Class PlanJobTests
 
     ' Job: "Draw 2D design section" with the plan on the map (FRM_DrawPlanNew.Me_Move_GMP): after the
     ' second point the mouse moves out across the wall, and "Yes" to creating a design section from the
-    ' line adds one.
+    ' line adds one; on the project plan Enter (HandleEnterPress) ends the line and asks the same.
     <Fact>
-    Public Sub DesignSectionLineOnTheMapAnsweredYesAddsASection()
+    Public Sub DesignSectionLineAnsweredYesAddsASection()
         Dim P3 = TestProjects.WizardProject()
         MainWindowTests.InMainWindow(P3, Sub(Main)
             Dim V As FRM_DrawPlanNew = Main.PlanView
@@ -515,6 +515,13 @@ Public Class PlanJobTests
             End Using
             DeepCommandManager.ResetAllCommand()
             Assert.Equal(n + 1, P3.DesignSections.Length)
+            ' On the plan, Enter ends the line (two clicks and the point following the cursor) and asks.
+            L.PT = {New ModMain.Dpoint With {.X = Xs.Min - 5, .Y = Ys.Average}, New ModMain.Dpoint With {.X = Xs.Max + 5, .Y = Ys.Average}, New ModMain.Dpoint With {.X = Xs.Max + 5, .Y = Ys.Max + 20}}
+            DeepCommandManager.Activate("PushDraw2DDesignsSection")
+            Using DataTableTests.Answer("Yes")
+                CallPlan(V, "HandleEnterPress", " ")
+            End Using
+            Assert.Equal(n + 2, P3.DesignSections.Length)
         End Sub)
     End Sub
 
