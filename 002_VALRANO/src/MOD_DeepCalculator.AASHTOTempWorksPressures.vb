@@ -298,10 +298,10 @@ Partial Module MOD_DeepCalculator
         ST.MinPressureOpts.SetSpringMinR(MyW, MyN, Side, ST, DS, Windex)
 
         Dim SaMax, HTotal, FAPressureMult As Double
-        ' With this flag set, every derivation below is skipped. Only the final
-        ' FHWA_DistributePressures runs, with whatever SaMax holds.
+        ' With this flag set, every derivation below is skipped: qMax is the user factor times the
+        ' excavation height, as in FHWA_PRESSURES, and goes straight to FHWA_DistributePressures.
         If ST.Drive_KaTrap_UseHdefinition Then
-            'Calculated above
+            SaMax = H * ST.Drive_TwoStep_RM1
         Else
             ' If both friction and cohesion of the single layer are zero, no branch runs and SaMax
             ' stays 0.

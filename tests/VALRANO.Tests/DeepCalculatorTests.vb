@@ -240,6 +240,24 @@ Public Class DeepCalculatorTests
         Assert.Equal(q, CDbl(R.SpLJ(i).R(2)), 0.01)
     End Sub
 
+    ' Job: the AASHTO temporary-works pressures (Drive_PressureMethod 14) with the peak given as
+    ' a factor times the dig depth (Drive_KaTrap_UseHdefinition), as FHWA_PRESSURES takes it: the
+    ' wizard's section, ground at 100, one tieback at 98, dug to 96; factor 5 gives a plateau of
+    ' 5 x 4 = 20 kPa on the driving side (the peak stayed 0: no pressure above the dig).
+    <Fact>
+    Public Sub AashtoPressuresWithTheUserHeightFactorReachTheirPeak()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 96.0, 94.0, New List(Of Double) From {98.0}, 2.5, 4.0)
+        Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages()
+        For Each S As MOD_StageClass.Stage In DS.Staging(0).S
+            S.Drive_PressureMethod = 14 : S.Drive_KaTrap_UseHdefinition = True : S.Drive_TwoStep_RM1 = 5.0
+        Next
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Dim R = DS.Staging(0).Wres
+        Assert.Equal(96.0, R.EL(R.iExc(n)), 6)
+        Assert.Equal(20.0, Enumerable.Range(0, R.iExc(n) + 1).Max(Function(i) CDbl(R.SpLI(i).R(n))), 6)
+    End Sub
+
     ' Job: a horizontal line load on the wall in the free earth cantilever (Place_LineLoadQ): 10
     ' kN/m at El. 98.8, which is a wall node, on the sand dug 4 m to El. 96 adds its moment
     ' 10 x 2.8 = 28 kN-m/m at the excavation level, once.
