@@ -372,7 +372,7 @@ Partial Module MOD_DeepCalculator
 
 
             DS.LayerLines(0).GenerateEquivalentBoringAtX(0, BL2X, DS, ZeroSurface, MySoils, P3)
-            SearchLayer = ModMain.LayerAt_XYZ(BL1X, BL1X, MyW.EL(i), MyST(0), ZeroSurface, Winst, DS, False, Soils, P3)
+            SearchLayer = ModMain.LayerAt_XYZ(BL2X, BL2X, MyW.EL(i), MyST(0), ZeroSurface, Winst, DS, False, Soils, P3)
 
             LayerP = SearchLayer
             If LayerP < 0 Then LayerP = 1
@@ -502,7 +502,7 @@ Partial Module MOD_DeepCalculator
             BL2X = BL2X + 0.01
 
             DS.LayerLines(0).GenerateEquivalentBoringAtX(0, BL2X, DS, ZeroSurface, MySoils, P3)
-            SearchLayer = ModMain.LayerAt_XYZ(BL1X, BL1X, MyW.EL(i), MyST(0), ZeroSurface, Winst, DS, False, Soils, P3)
+            SearchLayer = ModMain.LayerAt_XYZ(BL2X, BL2X, MyW.EL(i), MyST(0), ZeroSurface, Winst, DS, False, Soils, P3)
 
             LayerP = SearchLayer
             If LayerP < 0 Then LayerP = 1
