@@ -43,6 +43,7 @@ Partial Module MOD_RT_WALL
                         If myS.FR > 0 Then
                             Fd = MyW.SpLI(i).Fr(MyN)
 
+                            Ua = MyW.SpLI(i).R(MyN)
                             ui = R.RL(j).sxi(i, MyN)
 
                             If MyST.UseWallFRA = True Then
