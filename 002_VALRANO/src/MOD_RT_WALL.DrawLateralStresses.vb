@@ -108,11 +108,11 @@ Partial Module MOD_RT_WALL
                                 Dim j2 As Integer
                                 i2 = CInt(Xo + (R.RL(nL).xp(k) - MyG.Xmin) * Xsgr - Math.Abs(R.RL(nL).sxi(k, MyN)) * SCLDraw * R.RL(nL).xDir(k))
                                 ' A horizontal step at depth j1 joins the sxj and sxi values of
-                                ' the same point; the next sloped segment starts from i1, not i2.
+                                ' the same point; the next sloped segment starts from i2.
                                 g.DrawLine(MyPen, i1, j1, i2, j1)
 
 
-                                i = i1
+                                i = i2
                                 j = j1
 
 
@@ -124,7 +124,7 @@ Partial Module MOD_RT_WALL
                                     ii = CInt(Xo + (R.RL(nL).xp(k) - MyG.Xmin) * Xsgr)
                                     jj = j
 
-                                    MODgraphs.Draw_Arrow_FromTo(g, i, j, ii, jj, Math.Round(R.RL(nL).sxj(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
+                                    MODgraphs.Draw_Arrow_FromTo(g, i1, j, ii, jj, Math.Round(R.RL(nL).sxj(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
 
 
                                     count = 0
@@ -145,14 +145,14 @@ Partial Module MOD_RT_WALL
                             jj = j
 
 
-                            MODgraphs.Draw_Arrow_FromTo(g, i, j, ii, jj, Math.Round(R.RL(nL).sxj(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
+                            MODgraphs.Draw_Arrow_FromTo(g, i1, j, ii, jj, Math.Round(R.RL(nL).sxj(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
 
 
                             If MOD_DrawDeepEX2D.Show_MinMax Then
 
                                 If Not Math.Round(R.RL(nL).sxj(k, MyN), 3) = 0 Then
                                     arrowhead = Math.Round(R.RL(nL).sxj(k, MyN), 3)
-                                    g.DrawString(arrowhead, MyFont, solidBrushGray1, i, j)
+                                    g.DrawString(arrowhead, MyFont, solidBrushGray1, i1, j)
                                 End If
                             End If
 
@@ -203,7 +203,7 @@ Partial Module MOD_RT_WALL
                                 i2 = CInt(Xo + (R.RL(nL).xp(k) - MyG.Xmin) * Xsgr - Math.Abs(R.RL(nL).sxj(k, MyN)) * SCLDraw * R.RL(nL).xDir(k))
                                 g.DrawLine(MyPen, i1, j1, i2, j1)
 
-                                i = i1
+                                i = i2
                                 j = j1
 
                                 If count = nrow Then
@@ -212,7 +212,7 @@ Partial Module MOD_RT_WALL
 
                                     jj = j
 
-                                    MODgraphs.Draw_Arrow_FromTo(g, i, j, ii, jj, Math.Round(R.RL(nL).sxi(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
+                                    MODgraphs.Draw_Arrow_FromTo(g, i1, j, ii, jj, Math.Round(R.RL(nL).sxi(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
 
 
                                     count = 0
@@ -232,14 +232,14 @@ Partial Module MOD_RT_WALL
                             jj = j
 
 
-                            MODgraphs.Draw_Arrow_FromTo(g, i, j, ii, jj, Math.Round(R.RL(nL).sxi(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
+                            MODgraphs.Draw_Arrow_FromTo(g, i1, j, ii, jj, Math.Round(R.RL(nL).sxi(k, MyN), 3), False, Color.Black, MyFont, solidBrushBlack)
 
 
                             If MOD_DrawDeepEX2D.Show_MinMax Then
 
                                 If Not Math.Round(R.RL(nL).sxi(k, MyN), 3) = 0 Then
                                     arrowhead = Math.Round(R.RL(nL).sxi(k, MyN), 3)
-                                    g.DrawString(arrowhead, MyFont, solidBrushGray1, i, j)
+                                    g.DrawString(arrowhead, MyFont, solidBrushGray1, i1, j)
                                 End If
                             End If
 
