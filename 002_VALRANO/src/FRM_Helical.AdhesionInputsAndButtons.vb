@@ -356,6 +356,7 @@ Partial Public Class FRM_Helical
                 Next
                 ipos = ipos - 1
                 ReDim Preserve Htemp(ipos)
+                DeletedAnchors.Add(n)
                 LST_Tiebacks.Items.RemoveAt(n)
                 ' The selection moves to the new last entry, not to the neighbour of the deleted
                 ' one.
@@ -424,10 +425,13 @@ Partial Public Class FRM_Helical
                         For j = 0 To p3.DesignSections(iSec).Supports.Count - 1
                             If p3.DesignSections(iSec).Supports(j).Type = SupportType.Anchor_Isolated Then
                                 If p3.DesignSections(iSec).Supports(j).IsHelicalAnchor Then     'verifichiamo se appartiene a questa categoria
-                                    ' Support indices past the new last anchor are clamped onto
-                                    ' it. Example: five anchors cut to three gives an upper bound
-                                    ' of 2, so a support with index 4 becomes 2. Indices within
-                                    ' range are left unchanged.
+                                    ' Each deletion moved the later anchors down one slot, so
+                                    ' the supports on them move down with them. Indices still
+                                    ' past the new last anchor (the last one deleted) are
+                                    ' clamped onto it.
+                                    For Each iDel As Integer In DeletedAnchors
+                                        If p3.DesignSections(iSec).Supports(j).Index > iDel Then p3.DesignSections(iSec).Supports(j).Index -= 1
+                                    Next
                                     p3.DesignSections(iSec).Supports(j).Index = Math.Min(p3.DesignSections(iSec).Supports(j).Index, nTieback)
                                 End If
                             End If

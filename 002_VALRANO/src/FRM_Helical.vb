@@ -49,6 +49,11 @@ Partial Public Class FRM_Helical
     ''' sure it has been sized.
     ''' </summary>
     Dim Htemp() As MOD_Helical.Helical_Anchor
+    ''' <summary>
+    ''' The positions deleted from Htemp, in the order of deletion, so that OK can move the
+    ''' supports' indices down as the anchors were moved.
+    ''' </summary>
+    Dim DeletedAnchors As New List(Of Integer)
 
     ''' <summary>
     ''' Starts at 0 for each new form instance, so 0 is the value seen until something assigns it.

@@ -70,4 +70,30 @@ Public Class SupportTests
         Assert.Equal(PS.aC2, PS.AdhesionFactor(PS, PS.Clim2), 9)
     End Sub
 
+    ' Job: Helical anchors... with four anchors H0 to H3 (a 5 cm shaft grouted to 10 cm, which every
+    ' field accepts): the first is deleted (Yes) and OK pressed. A helical support on H2 must still
+    ' be on H2, now at index 1, not on H3.
+    <Fact>
+    Public Sub DeletingAHelicalAnchorKeepsTheSupportsOnTheLaterOnes()
+        Dim P3 = TestProjects.WizardProject()
+        ModMain.IsCalculated = False
+        ReDim P3.HelicalAnchors(3)
+        For i As Integer = 0 To 3
+            P3.HelicalAnchors(i) = New MOD_Helical.Helical_Anchor With {.Name = "H" & i, .Dp = 5, .Tp = 0.25, .ShaftGroutDiameter = 10}
+        Next
+        Dim Sp = P3.DesignSections(0).Supports(0)
+        Sp.Type = MOD_Supports.SupportType.Anchor_Isolated : Sp.IsHelicalAnchor = True : Sp.Index = 2
+        Dim Yes = DataTableTests.Answer("Yes")
+        FormTests.OnDialog(Of FRM_Helical)(Sub(D)
+                                               D.LST_Tiebacks.SelectedIndex = 0
+                                               D.RBTN_Delete1.PerformClick()
+                                               D.BTNOk.PerformClick()
+                                           End Sub, Sub()
+                                                        Dim E As New FRM_Helical(0, 0)
+                                                    End Sub)
+        Yes.Dispose()
+        Assert.Equal(3, P3.HelicalAnchors.Length)
+        Assert.Equal("H2", P3.HelicalAnchors(Sp.Index).Name)
+    End Sub
+
 End Class
