@@ -432,9 +432,9 @@ Partial Public Class FRM_TunnelSec
         ' The preset value is read from the Tag of the menu item that was clicked.
         Dim val As Double = DirectCast(sender, Object).tag
 
-        ' In metric units the preset is multiplied by 3.3. Example: a tag of 1E-10 becomes
-        ' 3.3E-10.
-        If (MOD_3D_Project.Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.SI) Then
+        ' The presets are in m/sec. In US units (ft/sec) the preset is multiplied by 3.3.
+        ' Example: a tag of 1E-10 becomes 3.3E-10.
+        If (MOD_3D_Project.Project3D.GeneralInfo.UnitSystem = eUNIT_SYSTEM.US) Then
             val *= 3.3
         End If
         Me.TXT_Permeability.Text = val

@@ -57,6 +57,22 @@ Public Class TunnelTests
         Return PT
     End Function
 
+    ' Job: Tunnel sections..., Permeability presets (given in m/sec): in an SI project "Concrete
+    ' lining 10E-10 m/sec" stores 1E-10 m/sec in the section.
+    <Fact>
+    Public Sub PermeabilityPresetKeepsItsValueInMetres()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = Nothing
+        NewProject(P3)
+        P3.Linings.Add(New reinforcedConcreteLining("Lining 1"))
+        FormTests.OnDialog(Of FRM_TunnelSec)(Sub(F)
+                                                  F.ConcreteLining10E10MsecToolStripMenuItem.PerformClick()
+                                                  F.BTNOk.PerformClick()
+                                              End Sub, Sub()
+                                                           Dim F As New FRM_TunnelSec(P3.TunnelSections, 0)
+                                                       End Sub)
+        Assert.Equal(0.0000000001, P3.TunnelSections.Single.Permeability, 15)
+    End Sub
+
     ' Job: tunnel settlements. The trough at the surface is the Gaussian trough of the volume
     ' loss: V = VL pi r^2 = 0.2827 m2 for 1 %, width i = K z with K = 1 / (sqrt(2 pi) tan(45 - phi/2))
     ' = 0.7197 for phi 32 and z = 20, so i = 14.39 and Smax = V / (sqrt(2 pi) i) = 0.784 cm; every
