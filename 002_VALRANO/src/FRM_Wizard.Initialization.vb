@@ -34,7 +34,7 @@ Partial Public Class FRM_Wizard
             TXT_Top.Text = MyW1.Top
             TXT_GWT.Text = Project3D.DesignSections(nSectionCur).Water(0, 0).Z
         Else
-            TXT_D.Text = ProblemType_QuayWallSegmental
+            TXT_D.Text = 15
             TXT_Hwall.Text = 20
             TXT_B.Text = 25
             TXT_Top.Text = MyW1.Top
@@ -46,7 +46,7 @@ Partial Public Class FRM_Wizard
         TXT_Spas.Text = Project3D.WallSections(MyW1.MyWallIndex).Spass
         TXT_Dwall.Text = Project3D.WallSections(MyW1.MyWallIndex).W
         If MyU = 1 Then
-            TXT_Lb.Text = ProblemType_QuayWallSegmental
+            TXT_Lb.Text = 15
             TXT_Lfix.Text = 25
         Else
             TXT_Lb.Text = 5
@@ -75,13 +75,13 @@ Partial Public Class FRM_Wizard
             TXT_Q_Behind.Text = 2
             TXT_LQ1.Text = 10
             TXT_LQ2.Text = 10
-            TXT_LQ_Triang.Text = ProblemType_QuayWallSegmental
+            TXT_LQ_Triang.Text = 15
         Else
-            TXT_q1.Text = ProblemType_SegmentedUnderpin
+            TXT_q1.Text = 12
             TXT_q2.Text = 5
-            TXT_Qtriang.Text = ProblemType_QuayWallSegmental
+            TXT_Qtriang.Text = 15
 
-            TXT_Q_STRIP.Text = ProblemType_QuayWallSegmental
+            TXT_Q_STRIP.Text = 15
             TXT_Q_STRIP_L.Text = 6
             TXT_Q_Behind.Text = 1
             TXT_LQ1.Text = 3.5

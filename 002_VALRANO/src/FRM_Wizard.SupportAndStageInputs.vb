@@ -71,9 +71,7 @@ Partial Public Class FRM_Wizard
                     End If
                     nAns = MsgBox(sMyMsg, MsgBoxStyle.YesNo, sWarnTitle)
                     If nAns = MsgBoxResult.Yes Then
-                        ' Writes the value of ProblemType_QuayWallSegmental, which is 15, into the
-                        ' field as the suggested fixed length in feet.
-                        sender.Text = ProblemType_QuayWallSegmental
+                        sender.Text = 15
                     End If
                 End If
             Else

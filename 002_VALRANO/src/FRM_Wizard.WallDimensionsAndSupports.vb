@@ -469,7 +469,7 @@ Partial Public Class FRM_Wizard
 
                 If Project3D.GeneralInfo.UnitSystem = 1 Then
                     With TXT_S
-                        .Text = ProblemType_QuayWallSegmental
+                        .Text = 15
                     End With
                 Else
                     With TXT_S
