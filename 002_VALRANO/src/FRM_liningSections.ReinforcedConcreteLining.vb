@@ -108,11 +108,13 @@ Partial Class FRM_liningSections
             section.hasLatticebeam = False
             section.hasrib = True
             section.HasSprayin = False
+            loadformToSectionRib(section)
         ElseIf a = GAL_Linings.Items(4).TooltipText.ToString() Then
             section.hasLatticebeam = False
             section.hasrib = True
             section.HasSprayin = True
             section.Ws = TXT_Ws.Text
+            loadformToSectionRib(section)
         End If
         section.concId = CBX_ConcMat.SelectedIndex
         section.steelrebarId = CBX_RebarMat.SelectedIndex

@@ -37,6 +37,32 @@ Public Class DataTableTests
         Assert.True(L.Ieq > t ^ 3 / 12)
     End Sub
 
+    ' Job: a steel-rib lining. In Lining sections... the user makes lining 1 "concrete with steel
+    ' ribs", types a rib spacing of 1.5, picks another bottom bar, goes on to lining 2 and presses
+    ' OK (closing the form shows "Use numerical value." notes, answered OK): lining 1 keeps the
+    ' spacing.
+    <Fact>
+    Public Sub RibLiningKeepsTheRibSpacingTypedIn()
+        Dim P3 = TestProjects.SandProject()
+        MyRCsolver.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        P3.Linings.Clear()
+        P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 1"))
+        P3.Linings.Add(New MOD_Tunnels.reinforcedConcreteLining("Lining 2"))
+        Dim Ok = Answer("OK")
+        FormTests.OnDialog(Of FRM_liningSections)(Sub(F)
+                                                      Dim G = Find(Of Elegant.Ui.Gallery)(F, "GAL_Linings")
+                                                      G.SelectedItem = G.Items(3)
+                                                      Find(Of Elegant.Ui.TextBox)(F, "TXT_RibS").Text = "1.5"
+                                                      Find(Of ComboBox)(F, "CBX_Rbot").SelectedIndex = 2
+                                                      Find(Of ListBox)(F, "LST").SelectedIndex = 1
+                                                      Find(Of Button)(F, "BTNOk").PerformClick()
+                                                  End Sub, Sub() Call New FRM_liningSections(0).ShowDialog())
+        Ok.Dispose()
+        Dim L = CType(P3.Linings(0), MOD_Tunnels.reinforcedConcreteLining)
+        Assert.True(L.hasrib)
+        Assert.Equal(1.5, L.Srib)
+    End Sub
+
     ' Presses the button of a message box on the way (Mono's message box is a form with buttons).
     Friend Shared Function Answer(ByVal Text As String) As Timer
         Dim Tm As New Timer With {.Interval = 100}
