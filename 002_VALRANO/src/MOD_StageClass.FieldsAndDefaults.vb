@@ -474,12 +474,14 @@ Partial Module MOD_StageClass
                 ' constants by the ratio of UnitConvert(1).S to the current system's factor.
                 ' UnitSystem - 1 must be a valid UnitConvert index.
                 Dim fval As Double = (UnitConvert(1).S / UnitConvert(DS.ProjectInfo.UnitSystem - 1).S)
-                ' Rounded to two decimals. With fval = 1 this gives RM1 = 3.77, and the line below
-                ' gives RM2 = 1.89.
-                Drive_TwoStep_RM1 = Math.Round(3.771653543307086 * fval, 2)
+                ' Rounded to one decimal more than the system's stresses, so that MPa (m_MN) keep
+                ' their digits. With fval = 1 (SI) this gives RM1 = 3.77, and the line below gives
+                ' RM2 = 1.89.
+                Dim nDec As Integer = UnitConvert(DS.ProjectInfo.UnitSystem - 1).rS + 1
+                Drive_TwoStep_RM1 = Math.Round(3.771653543307086 * fval, nDec)
                 ' This constant is exactly half of RM1's, so RM2 starts at half of RM1 in every
                 ' unit system, matching 0.012 against 0.024.
-                Drive_TwoStep_RM2 = Math.Round(1.885826771653543 * fval, 2)
+                Drive_TwoStep_RM2 = Math.Round(1.885826771653543 * fval, nDec)
             End If
             '
             DriveType_PressuresBelowGrade = DriveType_Normal_BelowSubgrade '0

@@ -22,6 +22,15 @@ Public Class UnitTests
         Assert.Equal(3.0, C.TOL_MIN, 6)
     End Sub
 
+    ' Job: a new design section's default stage methods in m/MN units: the two-step apparent
+    ' pressure factors RM1 and RM2 (3.77 and 1.89 kPa/m in SI) are 0.00377 and 0.00189 MPa/m.
+    <Fact>
+    Public Sub TwoStepPressureDefaultsKeepTheirDigitsInMPa()
+        Dim St = TestProjects.SandProject(eUNIT_SYSTEM.m_MN).DesignSections(0).Staging(0).S(0)
+        Assert.Equal(0.00377, St.Drive_TwoStep_RM1, 9)
+        Assert.Equal(0.00189, St.Drive_TwoStep_RM2, 9)
+    End Sub
+
     ' Job: the same cantilever analysed in SI, in US and in cm_kN units gives the same wall moment
     ' and top deflection once converted. A sand (phi 32, 19 kN/m3 = 120.95 pcf) dug 2 and 4 m
     ' (6.56 and 13.12 ft) in front of a sheet pile of 100 cm4/m (0.734 in4/ft); each project is
