@@ -316,6 +316,7 @@ Partial Module MOD_Struts3D
                         End With
                     Case 1
                         With P3.HydraulicStruts(SP_Index).MainStrutSection
+                            out = .BM.bf
                             If .BM.Type = BeamType.Angle Then
                                 out = .BM.D
                             ElseIf .BM.IsFlat = True Then

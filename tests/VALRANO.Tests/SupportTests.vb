@@ -96,4 +96,19 @@ Public Class SupportTests
         Assert.Equal("H2", P3.HelicalAnchors(Sp.Index).Name)
     End Sub
 
+    ' Job: plan width of a 3D strut, which places the truss ends and sizes the connectors. A
+    ' hydraulic strut whose main section is an upright W beam (bf 30, D 60 cm) is as wide in plan
+    ' as its flange, 0.3 m, as a steel strut of that beam is.
+    <Fact>
+    Public Sub HydraulicStrutOfABeamIsAsWideAsItsFlange()
+        Dim P3 = TestProjects.SandProject()
+        Dim BM As New MOD_SteelBeams.SteelBeam With {.Type = 0, .D = 60, .bf = 30, .tf = 2, .tw = 1}
+        P3.Struts(0).BM = BM
+        P3.HydraulicStruts.Add(New MOD_HydraulicStruts.HydraulicStrut With {.MainStrutSection = New MOD_Struts.Strut With {.BM = BM}})
+        Dim Steel As New MOD_Struts3D.Strut3DD With {.StrutSectionType = 0, .SP_Index = 0}
+        Dim Hyd As New MOD_Struts3D.Strut3DD With {.StrutSectionType = 1, .SP_Index = 0}
+        Assert.Equal(0.3, Steel.PlanWidth(P3), 9)
+        Assert.Equal(Steel.PlanWidth(P3), Hyd.PlanWidth(P3), 9)
+    End Sub
+
 End Class
