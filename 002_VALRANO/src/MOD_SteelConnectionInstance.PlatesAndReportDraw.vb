@@ -315,7 +315,7 @@ Partial Module MOD_SteelConnectionInstance
                                         End If
                                         ' Flange outstand beyond the web face: bf 300 and tw 10
                                         ' give 145.
-                                        Dim PROP_E As Double = 0.5 * (P3.WaleSections(WF1.WP_Index).BM.bf - P3.WaleSections(WF1.WP_Index).BM.tw)
+                                        Dim PROP_E As Double = 0.5 * (P3.WaleSections(WF1.WL_Index).BM.bf - P3.WaleSections(WF1.WL_Index).BM.tw)
 
                                         SetStiffeners(v, WF1, strt, P3.WallPerimeters, P3.NODES, P3.NODES_VAR, Continue_CoverPlates, P3.WaleSegments, MyI, PROTOTYPE.Stiffeners(0).T, PROTOTYPE.Stiffeners(0).Weld, PROP_E, P3)
 

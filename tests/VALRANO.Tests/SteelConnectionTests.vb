@@ -65,4 +65,34 @@ Public Class SteelConnectionTests
         Assert.Equal(4, P3.SteelConnections(0).Stiffeners.Count)
     End Sub
 
+    ' Job: steel connections, a strut connection with stiffeners copied to the other connections
+    ' on struts of its section (MatchStrutConnections). The walers (wall segments 0 and 2 of
+    ' perimeter 0) are of the project's second wale section, bf 40 and tw 2: the stiffeners copied
+    ' to the second strut are as high as that section's flange outstand, (40 - 2) / 2 = 19, not
+    ' the first section's.
+    <Fact>
+    Public Sub MatchedConnectionTakesTheStiffenerHeightOfItsWaleSection()
+        Dim P3 = TestProjects.WizardProject()
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        ReDim Preserve P3.WaleSections(1)
+        P3.WaleSections(1) = P3.WaleSections(0)
+        P3.WaleSections(1).BM.bf = 40 : P3.WaleSections(1).BM.tw = 2
+        For Each k In {0, 2}
+            P3.WallPerimeters(0).AddWalerSegment(P3.WaleSegments, True, P3)
+            With P3.WaleSegments.Last
+                .Name = "W" & k : .WS_Index = k : .WL_Index = 1 : .N1 = P3.WallPerimeters(0).SEGS(k).N1 : .N2 = P3.WallPerimeters(0).SEGS(k).N2 : .Z = 97
+            End With
+        Next
+        For Each Off In {7, 10}
+            Dim T As New MOD_Struts3D.Strut3DD(True, P3) With {.Name = "S" & Off, .UseWaleN1 = True, .N1 = P3.WaleSegments(0).N1, .OFFset1 = Off, .UseWaleN2 = True, .WL2_Index = 1, .N2 = P3.WaleSegments(1).N2, .OFFset2 = Off}
+            T.Add_NewStrut3D(P3.Struts3D, 1, P3.DesignSections(0).GetNumberOfStages, P3)
+            MOD_SteelConnectionInstance.SteelConnectionGenerator.SetStartStrutConnection(P3.SteelConnections, P3.WaleSegments, P3.Struts3D.Last, P3.WallPerimeters, P3.GeneralInfo, P3.NODES, P3.NODES_VAR, True, P3)
+        Next
+        Assert.True(P3.SteelConnections(0).Stiffeners.Count > 0)
+
+        MOD_SteelConnectionInstance.SteelConnectionGenerator.MatchStrutConnections(P3.SteelConnections(0), P3.SteelConnections, P3.GeneralInfo, P3.BearingPlates, P3)
+        Assert.Equal(19.0, P3.SteelConnections(1).Stiffeners(0).Height, 9)
+    End Sub
+
 End Class
