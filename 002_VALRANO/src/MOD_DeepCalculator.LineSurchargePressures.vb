@@ -74,7 +74,7 @@ Partial Module MOD_DeepCalculator
                         End If
                     ElseIf OptUseDistributionAngle = 6 Then
                         MyXML.Add_SimpleText("Line load effects computed with WMATA ACM 2015 Plate A-6B Methods.")
-                        WMATA_METHODS.CalculateLineLoad(MyL, MyN, DR_Side, MyST, MyWsec, DS, TempUserCode, SoilCase1, UseStandardFactorB, StandardFactor, LF, Winst, P3)
+                        WMATA_METHODS.CalculateLineLoad(MyL, MyN, DR_Side, MyST, MyW, DS, TempUserCode, SoilCase1, UseStandardFactorB, StandardFactor, LF, Winst, P3)
                     Else
                         Dim OptFlag As Boolean = False
                         Dim UseOption4 As Boolean

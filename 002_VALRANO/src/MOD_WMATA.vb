@@ -454,14 +454,14 @@ Module MOD_WMATA
         End Sub
 
         Public Shared Sub CalculateLineLoad(ByRef S As LineLoad, ByRef MyN As Integer, ByRef DR_SIDE As Integer, ByRef ST As Stage,
-                                            ByRef MyW As Wall, ByRef DS As DesignSection, ByRef tempUserCode As General_SoilCode,
+                                            ByRef MyW As WallResults, ByRef DS As DesignSection, ByRef tempUserCode As General_SoilCode,
                                             ByRef SoilCaseIndx As Integer, ByRef UseStandardFactorB As Boolean,
                                             ByRef StandardFactor As Double, ByRef LF As Double, ByRef Winst As WallInstance,
                                             ByRef P3 As Project3D_Deep)
             Dim mySurface As New SlidingSurface()
             Dim Xlim As Double
             mySurface = SetInflunceZoneAsSlidingSurface(MyN, ST, Winst, DR_SIDE, DS, Xlim, P3)        'Set InfluenceZone
-            CalculateLineLoad(S, MyN, DR_SIDE, ST, MyW, DS, tempUserCode, SoilCaseIndx, UseStandardFactorB, StandardFactor, LF, Winst, P3)
+            CalculateLineLoad(S, MyN, DR_SIDE, ST, MyW, DS, tempUserCode, SoilCaseIndx, UseStandardFactorB, StandardFactor, LF, mySurface, P3)
         End Sub
         Public Shared Sub CalculateLineLoad(ByRef S As LineLoad, ByRef MyN As Integer, ByRef DR_SIDE As Integer, ByRef ST As Stage, ByRef MyW As WallResults, ByRef DS As DesignSection, ByRef tempUserCode As General_SoilCode, ByRef SoilCaseIndx As Integer, ByRef UseStandardFactorB As Boolean, ByRef StandardFactor As Double, ByRef LF As Double, ByRef inS As SlidingSurface, ByRef P3 As Project3D_Deep)
             'MOD_GENERAL_SLOPE_STABLE ASSUMES 45 DEG SPREAD PLANE
