@@ -109,7 +109,7 @@ Partial Module MOD_Warnings
             compare = STW(Index).CompareToValue(STW(Index), V)
             If compare Then STW(Index).AddFromStandardWarning(W, STW(Index), DS_Index, -1, -1, SoilIndex, SoilRef, V, SoilRef)
             V = S.Su
-            Index = 33 'Su (undrained shear strength): below safe reange => WARNING
+            Index = 34 'Su (undrained shear strength): below safe reange => WARNING
             compare = STW(Index).CompareToValue(STW(Index), V)
             If compare Then STW(Index).AddFromStandardWarning(W, STW(Index), DS_Index, -1, -1, SoilIndex, SoilRef, V, SoilRef)
         End If

@@ -78,6 +78,17 @@ Public Class AnalysisChecksTests
         Assert.Equal("40", DS.MyWarnings.Single(Function(W) W.BaseID = 35).Value)
     End Sub
 
+    ' Job: the standard warnings, for a clay. An undrained strength of 600 kPa, above the table's
+    ' 500, is warned once (33); one of 5 kPa, below its 12, gets the low-strength warning (34).
+    <Fact>
+    Public Sub ClayUndrainedStrengthOutsideTheUsualRangeIsWarnedOnce()
+        For Each Su As Double In {600.0, 5.0}
+            Dim P3 = TestProjects.SandProject(Sand:=New MODsoils.Soil With {.Name = "Clay", .SoilType = 1, .FR = 20, .Su = Su, .Gt = 19, .Gd = 15})
+            Dim DS As DesignSection = Analyze(P3)
+            Assert.Equal(If(Su > 500, {33}, {34}), DS.MyWarnings.Where(Function(W) W.BaseID = 33 Or W.BaseID = 34).Select(Function(W) W.BaseID).ToArray)
+        Next
+    End Sub
+
     ' Job: the wizard's pressure choices. "German EAB (From active pressures)" gives the stages with
     ' a support the EAB method (10); "WMATA" the WMATA pressures (11) with the WMATA beam analysis (4).
     <Fact>
