@@ -515,7 +515,7 @@ Partial Module MOD_DeepCommandCenter
         ''' Sets a wall condition on the parent section, then on every section linked to it, and
         ''' resets the calculated state of each.
         ''' </summary>
-        Public Sub ApplyWallConditionDS(ByRef DS() As DesignSection, ByRef DSIndex As Integer, ByRef Windex As Boolean, ByRef iST As Integer, ByRef MyCondition As Integer, OptAskApplyToAllStages As Boolean, OptApplyToAllStages As Boolean, OptApplyToAllWalls As Boolean, OptAskApplyToAllWalls As Boolean)
+        Public Sub ApplyWallConditionDS(ByRef DS() As DesignSection, ByRef DSIndex As Integer, ByRef Windex As Integer, ByRef iST As Integer, ByRef MyCondition As Integer, OptAskApplyToAllStages As Boolean, OptApplyToAllStages As Boolean, OptApplyToAllWalls As Boolean, OptAskApplyToAllWalls As Boolean)
 
 
             Dim MyDsParent As Integer
@@ -551,7 +551,7 @@ Partial Module MOD_DeepCommandCenter
         ''' Writes MyCondition over the resolved wall and stage ranges, asking the user where the
         ''' options allow.
         ''' </summary>
-        Public Sub ApplyWallCondition(ByRef DS As DesignSection, ByRef Windex As Boolean, ByRef iST As Integer, ByRef MyCondition As Integer, ByRef OptAskApplyToAllStages As Boolean, ByRef OptApplyToAllStages As Boolean, ByRef OptApplyToAllWalls As Boolean, ByRef OptAskAllWalls As Boolean)
+        Public Sub ApplyWallCondition(ByRef DS As DesignSection, ByRef Windex As Integer, ByRef iST As Integer, ByRef MyCondition As Integer, ByRef OptAskApplyToAllStages As Boolean, ByRef OptApplyToAllStages As Boolean, ByRef OptApplyToAllWalls As Boolean, ByRef OptAskAllWalls As Boolean)
 
             Dim W1 As Integer
             Dim W2 As Integer

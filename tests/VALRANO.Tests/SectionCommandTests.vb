@@ -227,4 +227,19 @@ Public Class SectionCommandTests
         Assert.Equal(Math.Min(G + 2, Top), DS.Staging(1).S(0).SurfaceL.Last.Y, 6)
     End Sub
 
+    ' Job: a wall condition set through the command center on the right wall (wall 1) alone, in
+    ' stage 0: that wall's stage takes it, the left wall keeps its own and the index stays 1.
+    <Fact>
+    Public Sub WallConditionGoesToTheWallNamed()
+        Dim P3 = TestProjects.SandProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        Command(P3, "add right wall")
+        Dim W As Integer = 1
+        Dim CC As New MOD_DeepCommandCenter.DeepCommandCenters
+        CC.ApplyWallConditionDS(P3.DesignSections, 0, W, 0, 1, False, False, False, False)
+        Assert.Equal(1, DS.Staging(1).S(0).WallConditions)
+        Assert.Equal(0, DS.Staging(0).S(0).WallConditions)
+        Assert.Equal(1, W)
+    End Sub
+
 End Class
