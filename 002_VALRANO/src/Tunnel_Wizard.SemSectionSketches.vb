@@ -511,6 +511,8 @@ Partial Public Class Tunnel_Wizard
                 x2 = 0
                 y2 = 0
                 r0 = sectionroof * getThetaOverall(x1, y1, x2, sectionroof, sectionroof, y2)
+                ' Curved walls carry no bolts: N-1 gaps over both crown halves, as addAllRockbolts.
+                horDistance = r0 / (CDbl(TXT_SEM_Nrb.Text) - 1) * 2
             Else
                 'divisione parete vr1
                 Dim rfill As Double = (bHeight + tHeight - rockboltDepth) / bHeight

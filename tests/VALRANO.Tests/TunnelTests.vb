@@ -300,4 +300,28 @@ Public Class TunnelTests
         Assert.Equal(CDbl(W.TXT_HDD_pipeRadius.Text), P3.TunnelSections.Single(Function(q) q.Tag = T.SectionTag).r)
     End Sub
 
+    ' Job: the SEM sketch of the same wizard. With the SI defaults (curved lower walls, Kb 0.15) and
+    ' rock bolts down to 10, below the crown height of 8, ticking the rock bolts redraws the section
+    ' with the bolts spread over the crown.
+    <Fact>
+    Public Sub SemSketchDrawsRockBoltsReachingBelowTheCrownOfCurvedWalls()
+        Dim P3 = TestProjects.SandProject()
+        P3.Linings.Add(New reinforcedConcreteLining("Lining 1"))
+        Dim W As New Tunnel_Wizard(P3.DesignSections(0))
+        W.TXT_SEM_rockboltDepth.Text = "10"
+        W.CHK_useRockbolts.Checked = True
+        Dim Scale As Double = W.SEM_getScale(W.PCB_SEM_section)
+        Dim Ink = Function() As Integer
+                      Using bm As New Bitmap(W.PCB_SEM_section.Width, W.PCB_SEM_section.Height), g = Graphics.FromImage(bm)
+                          W.drawSEMSection(W.PCB_SEM_section, g, Scale)
+                          Return Enumerable.Range(0, bm.Width * bm.Height).Count(Function(k) bm.GetPixel(k Mod bm.Width, k \ bm.Width).R < 128)
+                      End Using
+                  End Function
+        Dim WithBolts As Integer = Ink()
+        W.CHK_useRockbolts.Checked = False
+        Dim Without As Integer = Ink()
+        W.Dispose()
+        Assert.True(WithBolts > Without + 50, WithBolts & " " & Without)
+    End Sub
+
 End Class
