@@ -80,7 +80,7 @@ Partial Class systematicInteractor
                 P2x = P_2 * Math.Cos(beta)
                 P2y = P_2 * Math.Sin(beta)
                 'the normals are aligned from node 1 to node 2
-                If x_1 = Me.SoilElements(soilid).N1.x Then
+                If Me.SoilElements(soilid).N1.x < Me.SoilElements(soilid).N2.x Then
                     ' There are twelve values after the 1-based element id: three y-pairs, then
                     ' three x-pairs. Side 1-2 fills the first pair of each group, side 3-1 the
                     ' second, and side 2-3 the third.
@@ -130,7 +130,7 @@ Partial Class systematicInteractor
                 P2x = P_2 * Math.Cos(beta)
                 P2y = P_2 * Math.Sin(beta)
                 'the normals are aligned from node 1 to node 2
-                If x_1 = Me.SoilElements(soilid).N1.x Then
+                If Me.SoilElements(soilid).N1.x < Me.SoilElements(soilid).N3.x Then
                     outputfile.WriteLine("Traction " & soilid + 1 & " 0 0 " & P1y & " " & P2y & " 0 0 " & " 0 0 " & P1x & " " & P2x & " 0 0 ")
                 Else
                     outputfile.WriteLine("Traction " & soilid + 1 & " 0 0 " & P2y & " " & P1y & " 0 0 " & " 0 0 " & P2x & " " & P1x & " 0 0 ")
@@ -177,7 +177,7 @@ Partial Class systematicInteractor
                 P2x = P_2 * Math.Cos(beta)
                 P2y = P_2 * Math.Sin(beta)
                 'the normals are aligned from node 1 to node 2
-                If x_1 = Me.SoilElements(soilid).N2.x Then
+                If Me.SoilElements(soilid).N2.x < Me.SoilElements(soilid).N3.x Then
                     outputfile.WriteLine("Traction " & soilid + 1 & " 0 0 0 0 " & P1y & " " & P2y & " 0 0 0 0 " & P1x & " " & P2x)
                 Else
                     outputfile.WriteLine("Traction " & soilid + 1 & " 0 0 0 0 " & P2y & " " & P1y & " 0 0 0 0 " & P2x & " " & P1x)
