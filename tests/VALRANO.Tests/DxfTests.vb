@@ -64,6 +64,24 @@ Public Class DxfTests
         End Try
     End Sub
 
+    ' Job: DXF import and export of the drawing. An arc of a DXF file (centre 5, 5, radius 2, from
+    ' 30 to 90 degrees) is imported into a drawing and exported again as the same arc.
+    <Fact>
+    Public Sub ImportedArcIsExportedAsTheSameArc()
+        Dim Src As New netDxf.DxfDocument
+        Src.AddEntity(New netDxf.Entities.Arc(New netDxf.Vector3(5, 5, 0), 2, 30, 90))
+        Dim fin = Path.Combine(Path.GetTempPath(), "valrano_arc_" & Guid.NewGuid().ToString("N") & ".dxf"), fout = fin & ".out.dxf"
+        Src.Save(fin, False)
+        Dim pr As New CalnotoCad.classProject("arc")
+        Dim IO As New CalnotoCad.netDXF_IO
+        IO.import(pr, fin, "")
+        IO.export(pr, fout, pr.settings.baseTxtHt)
+        Dim A = netDxf.DxfDocument.Load(fout).Arcs.Single()
+        File.Delete(fin) : File.Delete(fout)
+        Assert.Equal(30.0, (A.StartAngle Mod 360 + 360) Mod 360, 6)
+        Assert.Equal(90.0, (A.EndAngle Mod 360 + 360) Mod 360, 6)
+    End Sub
+
     Private Class DxfEntity
         Public Kind As String, Where As String, Layer As String = "", Name As String = ""
         Public X As New List(Of Double), Y As New List(Of Double)

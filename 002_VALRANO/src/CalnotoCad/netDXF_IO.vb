@@ -62,8 +62,10 @@ Friend Class netDXF_IO
         outEntity.center.y = inEntity.Center.Y
         outEntity.center.z = inEntity.Center.Z
         outEntity.radius = inEntity.Radius
-        outEntity.startAngle = inEntity.StartAngle
-        outEntity.endAngle = inEntity.EndAngle
+        ' Into the arc's own angles, which the export writes from -startAngle sweeping
+        ' endAngle - startAngle counter-clockwise: 30 to 90 is kept as -30 and 30.
+        outEntity.startAngle = -inEntity.StartAngle
+        outEntity.endAngle = inEntity.EndAngle - 2 * inEntity.StartAngle
         Return outEntity
     End Function
     Function readLine(ByVal inline As Line) As sLineType
