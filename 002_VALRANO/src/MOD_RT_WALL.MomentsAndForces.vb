@@ -549,8 +549,9 @@ Partial Module MOD_RT_WALL
                                             ' segment adds no friction.
                                             If Cos(Fri_Angle + PI / 2 - R.RL(I).an(Ic)) = 0 Then
                                             ElseIf Fri_Angle > 0 Then
-                                                FrSoil_XY = FrSoil_XY + (Mri * Tan(Fri_Angle + PI / 2 - R.RL(I).an(Ic)) + R.RL(I).ci(Ic) * DeltaX * Fr_Soil_withAdhession)
-                                                MrSoil_XY = MrSoil_XY + Mri * Abs(Xc - BC)
+                                                Fdi = Mri * Tan(Fri_Angle + PI / 2 - R.RL(I).an(Ic)) + R.RL(I).ci(Ic) * DeltaX * Fr_Soil_withAdhession
+                                                FrSoil_XY = FrSoil_XY + Fdi
+                                                MrSoil_XY = MrSoil_XY + Fdi * Abs(Xc - BC)
                                             End If
                                         End If
                                     Else

@@ -263,4 +263,24 @@ Public Class GravityWallTests
         Assert.Equal(uR(0), uR(1), 6)
     End Sub
 
+    ' Job: wall friction on a gravity wall driven from the right: the block of TestProjects dug 3 on the
+    ' left instead, wall friction 20 degrees. The thrust's vertical part on the back face, 39.36 tan 20 =
+    ' 14.32 kN/m, resists with its arm B = 2: 28.65 kN-m/m (it took the horizontal thrust, 78.71), and
+    ' the overturning factor is that of the block driven from the left, 4.518 (it was 5.472).
+    <Fact>
+    Public Sub WallFrictionOnARightDrivingFaceResistsWithItsVerticalForce()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages()
+        For Each C As String In {"excavate right -3", "excavate left 3"}
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(C), P3.DesignSections, 0, 0, False)
+        Next
+        DS.Staging(0).MyWall.DFrictionType = 2 : DS.Staging(0).MyWall.DFR = 20
+        DS.Staging(0).S(n).UseWallFRA = True
+        Dim Log As String = Analyze(P3)
+        Dim Res = DS.Staging(0).RT_Wal.MyResults
+        Assert.Equal(Res.FXdr_SoilX(n) * Math.Tan(20 * Math.PI / 180), Res.FY_SoilXY(n), 6)
+        Assert.Equal(2 * Res.FY_SoilXY(n), Res.Mres_SoilXY(n), 6)
+        Assert.Contains("overturning safety factor 4.518,", Log)
+    End Sub
+
 End Class
