@@ -215,17 +215,17 @@ Partial Module MOD_DeepCalculator
 
                     result = SZ_LineLoad(L(i).Px(MyN), L(i).Pz(MyN), v, DZ, DX, L(i).IsSurface)
                     Call SetSoilCaseLoadFactors(L(i).Type, s, FSP, FSF)
-                    ' Both branches add result * FSP to SZ. Only non-permanent loads also
+                    ' Both branches add result * FSP to SZ. Only permanent loads also
                     ' accumulate into qPermCalc, which is not reset here, so the caller must start
                     ' it at 0.
                     If LoadType.IsPermanent(L(i).Type) = True Then
                         'This is a permanent earth load sigma=QperCalc*(1+sin(phi))
                         SZ = SZ + result * FSP
+                        'Permanent ccomponent
+                        qPermCalc = qPermCalc + result * FSP
                     Else
                         'total load for EL_
                         SZ = SZ + result * FSP
-                        'Permanent ccomponent
-                        qPermCalc = qPermCalc + result * FSP
                     End If
                 End If
             Next i

@@ -392,6 +392,23 @@ Public Class DeepCalculatorTests
         Assert.Equal(5.0, R.QpresI(i, 1), 0.1)
     End Sub
 
+    ' Job: the vertical stress of line loads at a point (Calculate_SZ_LineLoads_AtPoint) and its
+    ' permanent part. A dead and a live line load of 10 kN/m each on the ground at El. 100 above a
+    ' point at El. 98 give Boussinesq's 2 P z^3 / (pi z^4) = 10 / pi each, factored by 1.35 and 1.5:
+    ' 9.07 kPa in all, of which the dead load's 4.30 is permanent (the live load's 4.77 was taken).
+    <Fact>
+    Public Sub LineLoadsPermanentStressIsThatOfThePermanentLoads()
+        Dim L As New List(Of MOD_LineLoads.LineLoad)
+        For Each T As Integer In {MOD_LoadTypes.LoadTypes.DeadLoad, MOD_LoadTypes.LoadTypes.LiveLoad}
+            L.Add(New MOD_LineLoads.LineLoad With {.X = 5.0, .Z = {100.0}, .Pz = {10.0}, .Px = {0.0}, .IsActive = {True}, .Type = T})
+        Next
+        Dim S As New MOD_SoilCodes.SoilCodeCase With {.F_LP = 1.35, .F_LPfavor = 1.0, .F_LV = 1.5, .F_LVfavor = 0}
+        Dim qPerm As Double = 0
+        Dim SZ As Double = MOD_DeepCalculator.Calculate_SZ_LineLoads_AtPoint(0, L, 5.0, 0, 98.0, 0.3, Nothing, Nothing, qPerm, S)
+        Assert.Equal(2.85 * 10 / Math.PI, SZ, 6)
+        Assert.Equal(1.35 * 10 / Math.PI, qPerm, 6)
+    End Sub
+
     ' Job: a strip surcharge on the right side in the analysis with the one-way distribution
     ' (approach 2, Ka x qV; Surcharge_ApplySVE_toQ). 10 kPa on the ground (100) right of the wall,
     ' dug 4 m on the left, sand (phi 30) on looser sand (phi 20) from El. 89.8: at that node the
