@@ -398,13 +398,13 @@ CantileverFullFixity:
                             ' whose top and bottom bracket the load elevation.
                             If PxWall_ll <= MyW.EL(tempi - 1) And PxWall_ll >= MyW.EL(tempi) Then
                                 Dim strip = MyW.EL(tempi - 1) - MyW.EL(tempi)
-                                If PxWall_ll > MyW.EL(tempi) + strip Then
+                                If PxWall_ll > MyW.EL(tempi) + strip / 2 Then
                                     If MyW.EL(tempi - 1) >= ElPass Then
                                         KELEV = MyW.S
                                     Else
                                         KELEV = MyW.Sact
                                     End If
-                                    QL(tempi - 1) = QL(tempi - 1) + (DS.LineLoads(ILL).Px(MyN)) * KaUsed
+                                    QL(tempi - 1) = QL(tempi - 1) + (DS.LineLoads(ILL).Px(MyN)) * KELEV * KaUsed
                                     Exit For
                                 Else
                                     If MyW.EL(tempi) >= ElPass Then

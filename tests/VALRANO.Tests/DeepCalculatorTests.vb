@@ -282,6 +282,29 @@ Public Class DeepCalculatorTests
         Assert.Equal(28.0, Mexc(1) - Mexc(0), 3)
     End Sub
 
+    ' Job: a horizontal line load on the wall between nodes (Place_LineLoadQ) goes to the nearer
+    ' node. The sand dug 4 m to El. 96 has wall nodes 0.3 apart from the top (100, 99.7 ... 99.1,
+    ' 98.8): 10 kN/m at the top adds 10 x 4 = 40 kN-m/m at the excavation level and at El. 99.05
+    ' 10 x 3.1 = 31 (each went to the node below: 37 and 28).
+    <Fact>
+    Public Sub WallLineLoadGoesToTheNearerNode()
+        Dim Z() As Double = {100.0, 99.05}, Expected() As Double = {40.0, 31.0}
+        For j As Integer = 0 To 1
+            Dim Mexc(1) As Double
+            For k As Integer = 0 To 1
+                Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+                Dim DS As DesignSection = P3.DesignSections(0)
+                MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+                If k = 1 Then DS.AddNewWallLineLoad(DS.Staging(0).Wres.x, Z(j), 0, 10.0, 0)
+                MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+                Dim R = DS.Staging(0).Wres
+                Assert.Equal(96.0, R.EL(R.iExc(0)), 6)
+                Mexc(k) = R.M(R.iExc(0), 0)
+            Next
+            Assert.Equal(Expected(j), Mexc(1) - Mexc(0), 3)
+        Next
+    End Sub
+
     ' A soil change of the active pressure (VAR 5: Ka set to 0.5 on the driving side, stage 0) on
     ' the sand dug 4 m reaches the free-earth cantilever: Kp = tan^2(61) = 3.2546, y = 4 sqrt(Ka) /
     ' (sqrt(Kp) - sqrt(Ka)) = 2.5785, Mmax = 19 (Ka (4 + y)^3 - Kp y^3) / 6 = 274.1 kN-m/m, against
