@@ -15,8 +15,8 @@ Partial Module MOD_RT_WALL
 
     ''' <summary>
     ''' Sums forces and moments about (Xc, Yc) for stage MyN over every region in R.RL, split into
-    ''' driving and resisting parts. If anything throws, the Catch leaves every ByRef output
-    ''' unassigned, so they keep the values the caller passed in.
+    ''' driving and resisting parts. If anything throws, the Catch throws it on to the caller, so
+    ''' no stability check goes on with the outputs left at the values the caller passed in.
     ''' </summary>
     Public Sub Calc_RT_Wall_M_F_OverPier(ByRef MyN As Integer, _
                                      ByRef R As RT_Wall, _
@@ -553,7 +553,7 @@ skip_RL:
 
 
         Catch ex As Exception
-
+            Throw
 
         End Try
 
