@@ -236,8 +236,8 @@ Partial Module MOD_RT_WALL
     ''' <summary>
     ''' Sums soil, water, wave and surcharge forces and moments over every boundary line of the
     ''' block, about the point (Xc, Yc). All totals are locals that start at zero on each call. The
-    ''' ByRef outputs are written only after the loop completes, so an exception leaves them as the
-    ''' caller passed them.
+    ''' ByRef outputs are written only after the loop completes; an exception is thrown on to the
+    ''' caller, so no stability check goes on with the outputs as the caller passed them.
     ''' </summary>
     Public Sub Calc_RT_Wall_M_F_Over(ByRef MyN As Integer, ByRef R As RT_Wall, ByRef ST As Stage, ByRef DR_Side As Integer, ByRef Mdr As Double, ByRef Mres As Double, ByRef FXdr As Double, ByRef FXres As Double, ByRef Nres As Double, ByRef Xres As Double, ByRef Xc As Double, ByRef Yc As Double, ByRef MyW As WallInstance, _
                                                 ByRef Nres_Soil As Double, _
@@ -868,7 +868,7 @@ Partial Module MOD_RT_WALL
             M_FX_RES_Wave = FRwave_X_M
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
