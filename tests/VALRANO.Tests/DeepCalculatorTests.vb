@@ -499,6 +499,22 @@ Public Class DeepCalculatorTests
         Next
     End Sub
 
+    ' Job: a surface line load of 20 kN/m at the wall on the sand dug 4 m, with the section's WMATA
+    ' surcharge approach (6): the section calculates and the load presses on the wall (the WMATA
+    ' line load called itself until the stack overflowed).
+    <Fact>
+    Public Sub WmataLineLoadPressesOnTheWall()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+        DS.AddNewWallLineLoad(DS.Staging(0).MyWall.X, 100.0, 20.0, 0, 0)
+        DS.LineLoads(0).IsOnWall = False : DS.LineLoads(0).IsSurface = True
+        DS.OptUseDistributionSurchargeApproachLEM = 6
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Dim R = DS.Staging(0).Wres
+        Assert.True(Enumerable.Range(0, R.Nd + 1).Max(Function(i) CDbl(R.QpresI(i, 0))) > 0)
+    End Sub
+
     ' Job: the CALTRANS cantilever deflection method of an anchored wall
     ' (MOD_Walls.CALTRANS_AdjustAnchWallDisplacements) where the required toe, 8 below the dig at
     ' El. 95, lies below the wall bottom at 90. The deflections (k^2 at node k, El. 100 - k) are
