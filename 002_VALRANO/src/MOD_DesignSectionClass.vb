@@ -782,7 +782,8 @@ Module MOD_DesignSectionClass
             Next
         End Sub
 
-        ''' <summary>Walls active in stage MyN whose width, from X to X + W, holds X.</summary>
+        ''' <summary>Walls active in stage MyN whose width, from X to X + W, holds X; where none does,
+        ''' the nearest active walls left and right of X, whose soil holds X.</summary>
         Public Function ListOfWallsAtX(ByVal X As Double, ByVal MyN As Integer) As List(Of Integer)
             Dim L As New List(Of Integer)
             Const Tol As Double = 0.001
@@ -792,6 +793,18 @@ Module MOD_DesignSectionClass
                     If MyN < 0 OrElse MyN > GetNumberOfStages() OrElse WallIsActive(MyN, w) Then L.Add(w)
                 End If
             Next
+            If L.Count = 0 Then
+                Dim wL As Integer = -1, wR As Integer = -1
+                For w As Integer = 0 To GetNumberOfWalls()
+                    If MyN < 0 OrElse MyN > GetNumberOfStages() OrElse WallIsActive(MyN, w) Then
+                        Dim WX As Double = Staging(w).MyWall.X
+                        If WX < X AndAlso (wL < 0 OrElse WX > Staging(wL).MyWall.X) Then wL = w
+                        If WX > X AndAlso (wR < 0 OrElse WX < Staging(wR).MyWall.X) Then wR = w
+                    End If
+                Next
+                If wL >= 0 Then L.Add(wL)
+                If wR >= 0 Then L.Add(wR)
+            End If
             Return L
         End Function
         ''' <summary>Wall indexes ordered from the highest wall top down.</summary>

@@ -415,6 +415,20 @@ Public Class DeepCalculatorTests
         Assert.Equal(5.0, R.QpresI(i, 1), 0.1)
     End Sub
 
+    ' Job: a surface line load of 20 kN/m 3 m behind the wall of the sand dug 4 m presses on the
+    ' wall (a load off the wall's own width reached no wall, so it gave no pressure).
+    <Fact>
+    Public Sub LineLoadBehindTheWallPressesOnIt()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+        DS.AddNewWallLineLoad(DS.Staging(0).MyWall.X - 3.0, 100.0, 20.0, 0, 0)
+        DS.LineLoads(0).IsOnWall = False : DS.LineLoads(0).IsSurface = True
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Dim R = DS.Staging(0).Wres
+        Assert.True(Enumerable.Range(0, R.Nd + 1).Max(Function(i) CDbl(R.QpresI(i, 0))) > 0)
+    End Sub
+
     ' Job: the vertical stress of line loads at a point (Calculate_SZ_LineLoads_AtPoint) and its
     ' permanent part. A dead and a live line load of 10 kN/m each on the ground at El. 100 above a
     ' point at El. 98 give Boussinesq's 2 P z^3 / (pi z^4) = 10 / pi each, factored by 1.35 and 1.5:
