@@ -153,7 +153,7 @@ L4:
             For k As Integer = 0 To C.UserRebars.Count - 1
 
                 D.Rows.Add()
-
+                D.Rows(k).Tag = k
 
                 D.Item(0, k).Value = "Group " & k + 1
                 D.Item(1, k).Value = C.UserRebars(k).nBars & " bars " & C.UserRebars(k).R.Name
@@ -237,9 +237,9 @@ L4:
     Private Sub DGV_User_RowDeleted(sender As Object, e As DataGridViewRowEventArgs) Handles DGV_User.UserDeletedRow
         On Error Resume Next
         Dim ss As Integer = LST_ConcreteSections.SelectedIndex
-        ' Removes the layer at the current row, then refills the grid so the group labels
-        ' renumber.
-        MyC1(ss).DeleteUserReinforcementLayer(DGV_User.CurrentRow.Index)
+        ' Removes the layer of the deleted row (its Tag holds the layer's index, as the row has
+        ' left the grid), then refills the grid so the group labels renumber.
+        MyC1(ss).DeleteUserReinforcementLayer(e.Row.Tag)
         UpdateUserGrid(MyC1(ss), DGV_User)
 
         PIC_Draw1.Invalidate()

@@ -92,6 +92,42 @@ Public Class RcSolverRuleTests
         Assert.Equal(1, Groups)
     End Sub
 
+    ' Job: the editor's user groups of 1, 2 and 3 bars; the user deletes the last row of the grid (the
+    ' grid takes it out and raises UserDeletedRow, as on Delete): the 3-bar group goes, the others stay.
+    <Fact>
+    Public Sub EditorDeletesTheUserGroupOfTheDeletedRow()
+        Dim P3 = NewRcProject()
+        P3.DesignSections = {New MOD_DesignSectionClass.DesignSection}
+        MyRCsolver.GeneralMode = 1 ' user reinforcement layout
+        Dim S As ConcreteSection = MOD_ConcreteElements.Sections_Columns(0)
+        S.UseUserRebars = True
+        S.UserRebars = Enumerable.Range(1, 3).Select(Function(n) New ReinforcementLayer With {.R = S.RStop(0).R, .nBars = n}).ToList
+        Dim Shown As Boolean = False
+        Dim Tm As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                    Dim E As FRM_ConcreteSectionsOld = TryCast(F, FRM_ConcreteSectionsOld)
+                                    If E Is Nothing Then
+                                        If F.Visible Then F.Close()
+                                    ElseIf E.Visible AndAlso Not Shown Then
+                                        Shown = True
+                                        E.DGV_User.CurrentCell = E.DGV_User(0, 2)
+                                        Dim Row = E.DGV_User.Rows(2)
+                                        E.DGV_User.Rows.Remove(Row)
+                                        GetType(System.Windows.Forms.DataGridView).GetMethod("OnUserDeletedRow", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(E.DGV_User, {New System.Windows.Forms.DataGridViewRowEventArgs(Row)})
+                                        E.BTNOk.PerformClick()
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+        FormTests.OnDialog(Of Form)(Nothing, Sub()
+                                                 Dim Editor As New FRM_ConcreteSectionsOld(1, 0)
+                                             End Sub)
+        Tm.Stop()
+        Assert.True(Shown)
+        Assert.Equal({1.0, 2.0}, MOD_ConcreteElements.Sections_Columns(0).UserRebars.Select(Function(L) L.nBars))
+    End Sub
+
     <Fact>
     Public Sub AciColumnFromTheChartsCarriesItsLoadWithPhi()
         ' 45 x 40 cm (bending over the 40), bars at the four corners 4 cm in (d1/h 0.10), f'c 30, fy 500,
