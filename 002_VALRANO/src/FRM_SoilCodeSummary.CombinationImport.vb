@@ -309,8 +309,8 @@ jump1:
             DataLine = AllFileText.Substring(i, j - i)
             i = i + DataLine.Length + 2
 
-            ' Each record holds 42 fields in grid column order. Fields 0 to 40 end with a tab and
-            ' field 41 ends with vbCrLf.
+            ' Each record holds 47 fields (or 42, without columns 42 to 46) in grid column order.
+            ' Fields 0 to 40 end with a tab and the last field ends with vbCrLf.
             Do
                 j = AllFileText.IndexOf(vbTab, i) 'line is delimited with tabs
                 ' DataLine is the text from i up to j, so i moves to just past the tab. If a tab
@@ -482,11 +482,13 @@ jump1:
                 i += DataLine.Length + 1
                 j = AllFileText.IndexOf(vbCrLf, i) 'last value ends the line
                 DataLine = AllFileText.Substring(i, j - i)
-                Param41 = DataLine
+                ' Field 41, then fields 42 to 46 where the record holds them.
+                Dim LastFields() As Double = Array.ConvertAll(DataLine.Split(vbTab), Function(t) CDbl(t))
+                Param41 = LastFields(0)
                 i += DataLine.Length + 2
                 k += 1
 
-                ' The row is added only after all 42 fields have parsed, so a record that fails
+                ' The row is added only after all the fields have parsed, so a record that fails
                 ' partway never leaves a half-filled row.
                 DGR.Rows.Add()
                 Dim row As Integer
@@ -533,6 +535,9 @@ jump1:
                 DGR.Item(39, row).Value = Param39
                 DGR.Item(40, row).Value = Param40
                 DGR.Item(41, row).Value = Param41
+                For c As Integer = 1 To LastFields.GetUpperBound(0)
+                    DGR.Item(41 + c, row).Value = LastFields(c)
+                Next
 
                 If k > Local_Count Then GoTo jump2
             Loop

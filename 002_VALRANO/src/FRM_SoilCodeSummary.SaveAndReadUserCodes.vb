@@ -118,17 +118,17 @@ Partial Public Class FRM_SoilCodeSummary
                 FS_Geosynthetics_Eq = DGR.Item(41, I).Value
 
 
-                ' Each row writes grid columns 0 to 41 in order, 42 tab-separated fields. Columns
-                ' 42 to 46 are read by GetUserMultipleCodes but are not written here. Doubles are
-                ' turned into text with the current culture, so the decimal separator depends on
-                ' the machine's regional settings.
+                ' Each row writes grid columns 0 to 46 in order, 47 tab-separated fields. Doubles
+                ' are turned into text with the current culture, so the decimal separator depends
+                ' on the machine's regional settings.
                 A = A & C & vbTab & B & vbTab & CaseService & vbTab & FR & vbTab & CC & vbTab & Su & vbTab & Fwall & vbTab & FLV & vbTab
                 A = A & FLP & vbTab & F_Anch_T & vbTab & F_Anch_P & vbTab & EQ & vbTab & FgDstab & vbTab & FgStab & vbTab & Fres & vbTab
                 A = A & ActEarth & vbTab & F_Drive_Water & vbTab & Fres_Water & vbTab & FHYDstab & vbTab & FHYDdstab & vbTab & MultInParatie & vbTab & UseFwallSTR & vbTab
                 A = A & Use_F_Qskin & vbTab & FS_Qskin & vbTab
                 A = A & QskinNails & vbTab & F_PL & vbTab & FRnailM & vbTab & CnailM & vbTab & SuNailM & vbTab & USE_FSTR_NAILS & vbTab & FS_STR_NAILS & vbTab
                 A = A & DivEndStr & vbTab & UseFS_STR_SoinNailFacing & vbTab & FS_STR_SoilNailFacing & vbTab & FS_STR_SoilNailFacingPermanent & vbTab & UseSoilReinf_FS & vbTab
-                A = A & FS_SteelStrip_Static & vbTab & FS_SteelStrip_Eq & vbTab & FS_SteelGrid_Static & vbTab & FS_SteelGrid_Eq & vbTab & FS_Geosynthetics_Static & vbTab & FS_Geosynthetics_Eq & vbNewLine
+                A = A & FS_SteelStrip_Static & vbTab & FS_SteelStrip_Eq & vbTab & FS_SteelGrid_Static & vbTab & FS_SteelGrid_Eq & vbTab & FS_Geosynthetics_Static & vbTab & FS_Geosynthetics_Eq & vbTab
+                A = A & CDbl(DGR.Item(42, I).Value) & vbTab & CDbl(DGR.Item(43, I).Value) & vbTab & CDbl(DGR.Item(44, I).Value) & vbTab & CDbl(DGR.Item(45, I).Value) & vbTab & CDbl(DGR.Item(46, I).Value) & vbNewLine
 
             Next
 

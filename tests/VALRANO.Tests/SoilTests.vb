@@ -195,4 +195,38 @@ Public Class SoilTests
         Assert.Equal({"100:1", "98:2", "93:1"}, Layers)
     End Sub
 
+    ' Job: the user soil-code library of Soil codes and factors... The first combination, with "No net
+    ' water" ticked and FS bearing 1.4, FS sliding 1.3 and favourable variable and permanent factors
+    ' 0.9 and 0.8, is saved to the database (answering OK) and imported back (answering Yes to
+    ' replace the combinations): it keeps those five settings.
+    <Fact>
+    Public Sub UserSoilCodeLibraryKeepsTheNetWaterBearingSlidingAndFavourableFactors()
+        TestProjects.SandProject()
+        MOD_SoilCodes.Set_DefaultSoilCodes(MOD_SoilCodes.SoilCodes)
+        Dim Db As String = ModMain.ParentDirectory & "TXTdata\SoilCodeDatabase.txt"
+        Dim Shipped() As Byte = IO.File.ReadAllBytes(Db)
+        Dim Back() As Object = Nothing
+        Try
+            FormTests.OnDialog(Of FRM_SoilCodeSummary)(Sub(F)
+                                                           Dim G = CType(F.Controls.Find("DGR", True).Single(), DataGridView)
+                                                           G(42, 0).Value = True : G(43, 0).Value = 1.4 : G(44, 0).Value = 1.3 : G(45, 0).Value = 0.9 : G(46, 0).Value = 0.8
+                                                           Using DataTableTests.Answer("OK")
+                                                               CType(F.Controls.Find("BTN_SaveDatabase", True).Single(), Button).PerformClick()
+                                                           End Using
+                                                           G.Rows.Clear()
+                                                           Using DataTableTests.Answer("Yes")
+                                                               CType(F.Controls.Find("BTN_ImportDatabase", True).Single(), Button).PerformClick()
+                                                           End Using
+                                                           Back = Enumerable.Range(42, 5).Select(Function(c) G(c, 0).Value).ToArray()
+                                                           F.Close()
+                                                       End Sub, Sub()
+                                                                    Dim F As New FRM_SoilCodeSummary(0, True)
+                                                                End Sub)
+        Finally
+            IO.File.WriteAllBytes(Db, Shipped)
+        End Try
+        Assert.True(CBool(Back(0)))
+        Assert.Equal({1.4, 1.3, 0.9, 0.8}, Back.Skip(1).Select(Function(v) CDbl(v)))
+    End Sub
+
 End Class
