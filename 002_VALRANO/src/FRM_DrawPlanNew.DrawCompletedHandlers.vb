@@ -265,6 +265,7 @@ Partial Public Class FRM_DrawPlanNew
         Dim ElevationDefault = Math.Round(Project3D.DesignSections(0).Staging(0).S(0).SurfaceL(0).Y - 30, 0)
         Dim FRM As New FRM_GenericInput("Tunnel elevation", "Enter tunnel elevation", ElevationDefault)
         FRM.ShowDialog()
+        If FRM.getValue = "" Then ClickIs = 0 : s.PT = New Dpoint(0) {} : Exit Sub
         ElevationDefault = FRM.getValue
 
         ' A default tunnel section is created when none exists, so index 0 is valid below.
@@ -375,6 +376,7 @@ Partial Public Class FRM_DrawPlanNew
         ElevationDefault = Math.Round(Project3D.DesignSections(0).Staging(0).S(0).SurfaceL(0).Y + ElevationDefault, 0)
         Dim FRM As New FRM_GenericInput("Embankment elevation", "Enter top embankment elevation", ElevationDefault)
         FRM.ShowDialog()
+        If FRM.getValue = "" Then ClickIs = 0 : s.PT = New Dpoint(0) {} : Exit Sub
         ElevationDefault = FRM.getValue
 
         If Project3D.EmbankmentTemplates.Count = 0 Then
@@ -383,7 +385,7 @@ Partial Public Class FRM_DrawPlanNew
             ET.TOP_EL = ElevationDefault
             ET.TAG = Project3D.GetNextEmbankmentTemplateTag()
             Dim FRM_ET = New FRM_EmbankmentTemplate(ET)
-            If FRM_ET.GetVals = False Then Exit Sub
+            If FRM_ET.GetVals = False Then ClickIs = 0 : s.PT = New Dpoint(0) {} : Exit Sub
             Project3D.EmbankmentTemplates.Add(ET)
         End If
 

@@ -222,4 +222,42 @@ Public Class EmbankmentAndSubwayPlanTests
         Assert.Equal({0.0, 50.0}, P3.GeoSections.Select(Function(C) C.Path.PT(0).Y))
     End Sub
 
+    ' Job: "Draw Embankment Alignment" (or "Add Tunnel 3D") on the plan in a project with no embankment
+    ' template, ended by Enter in the command box: the elevation prompt is cancelled, or answered OK and
+    ' the template form cancelled, so no template, embankment or tunnel is added, and the next line
+    ' drawn starts at its own first click.
+    <Theory>
+    <InlineData("PushDrawEmbankmentAlignment", True)>
+    <InlineData("PushDrawEmbankmentAlignment", False)>
+    <InlineData("PushAddTunnel3D", True)>
+    Public Sub LineWithItsElevationOrTemplateCancelledAddsNothing(ByVal Command As String, ByVal CancelElevation As Boolean)
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            Dim V As FRM_DrawPlanNew = Main.PlanView
+            Dim Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim L = CType(GetType(FRM_DrawPlanNew).GetField("tempLINE", Flags).GetValue(V), ModBorings.SurfaceLine)
+            L.PT = {New ModMain.Dpoint With {.X = 0, .Y = 0}, New ModMain.Dpoint With {.X = 50, .Y = 0}, New ModMain.Dpoint With {.X = 60, .Y = 0}}
+            GetType(FRM_DrawPlanNew).GetField("ClickIs", Flags).SetValue(V, 3)
+            Dim Tm As New Timer With {.Interval = 100}
+            AddHandler Tm.Tick, Sub()
+                                    For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If Not F.Visible Then Continue For
+                                        If TypeOf F Is FRM_GenericInput Then Call If(CancelElevation, CType(F, FRM_GenericInput).BTN_Cancel, CType(F, FRM_GenericInput).BTN_OK).PerformClick()
+                                        If TypeOf F Is FRM_EmbankmentTemplate Then CType(F, FRM_EmbankmentTemplate).BTNCancel.PerformClick()
+                                    Next
+                                End Sub
+            Tm.Start()
+            DeepCommandManager.Activate(Command)
+            GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(V.MTXT_Command, {New KeyEventArgs(Keys.Enter)})
+            Tm.Stop()
+            Assert.Empty(P3.EmbankmentTemplates)
+            Assert.Empty(P3.EmbankmentLines)
+            Assert.Empty(P3.UtilityNetworks)
+            DeepCommandManager.Activate(Command)
+            GetType(FRM_DrawPlanNew).GetMethod("Handle_ClickDrawTemporaryLine", Flags).Invoke(V, {5.0, 5.0, P3})
+            DeepCommandManager.ResetAllCommand()
+            Assert.Equal({5.0, 5.0}, L.PT.Select(Function(P) P.X))
+        End Sub)
+    End Sub
+
 End Class
