@@ -82,6 +82,22 @@ Public Class DxfTests
         Assert.Equal(90.0, (A.EndAngle Mod 360 + 360) Mod 360, 6)
     End Sub
 
+    ' Fault: the surveyed points of a drawing are exported as inserts of one shared block whose
+    ' height and code are set point by point; a point at height 0 without a code that follows one at
+    ' 12.5 with code "A" must not carry that point's height and code.
+    <Fact>
+    Public Sub SurveyedPointWithoutHeightAndCodeDoesNotTakeThoseOfThePointBefore()
+        Dim pr As New CalnotoCad.classProject("topo")
+        pr.entities.addPoint(New CalnotoCad.sTopoPointType(New CalnotoCad.sVertexType(1, 1, 12.5)) With {.name = "P1", .pcode = "A"})
+        pr.entities.addPoint(New CalnotoCad.sTopoPointType(New CalnotoCad.sVertexType(5, 1, 0)) With {.name = "P2"})
+        Dim fname = Path.Combine(Path.GetTempPath(), "valrano_topo_" & Guid.NewGuid().ToString("N") & ".dxf")
+        Call New CalnotoCad.netDXF_IO().export(pr, fname, pr.settings.baseTxtHt)
+        Dim P2 = netDxf.DxfDocument.Load(fname).Inserts.Single(Function(i) i.Position.X = 5)
+        File.Delete(fname)
+        Assert.Equal("", If(P2.Attributes.Single(Function(a) a.Tag = "ht").Value, ""))
+        Assert.Equal("", If(P2.Attributes.Single(Function(a) a.Tag = "pcode").Value, ""))
+    End Sub
+
     Private Class DxfEntity
         Public Kind As String, Where As String, Layer As String = "", Name As String = ""
         Public X As New List(Of Double), Y As New List(Of Double)

@@ -763,18 +763,19 @@ Friend Class netDXF_IO
                     ' stay ahead of the Insert constructor.
                     sblk.AttributeDefinitions.Item("name").Value = topoPt.name
                     ' The height is written with three decimals, so 12.3456 becomes "12.346". A z
-                    ' of exactly 0 or a cleared flag leaves the value untouched here.
-                    If topoPt.position.z <> 0 And drawStationHT Then sblk.AttributeDefinitions.Item("ht").Value = String.Format("{0:0.000}", topoPt.position.z)
+                    ' of exactly 0 or a cleared flag writes no height, and a point without a code
+                    ' no code, so neither is left over from the point before.
+                    If topoPt.position.z <> 0 And drawStationHT Then sblk.AttributeDefinitions.Item("ht").Value = String.Format("{0:0.000}", topoPt.position.z) Else sblk.AttributeDefinitions.Item("ht").Value = Nothing
 
-                    If Not IsNothing(topoPt.pcode) And drawPtCode Then sblk.AttributeDefinitions.Item("pcode").Value = topoPt.pcode
+                    If Not IsNothing(topoPt.pcode) And drawPtCode Then sblk.AttributeDefinitions.Item("pcode").Value = topoPt.pcode Else sblk.AttributeDefinitions.Item("pcode").Value = Nothing
 
                     pnt = New netDxf.Entities.Insert(sblk, New Vector3(topoPt.position.x, topoPt.position.y, ptz))
                     pnt.Layer = New Tables.Layer("STASEIS")
                 Else
                     blk.AttributeDefinitions.Item("name").Value = topoPt.name
-                    If topoPt.position.z <> 0 And drawPtHt Then blk.AttributeDefinitions.Item("ht").Value = String.Format("{0:0.000}", topoPt.position.z)
+                    If topoPt.position.z <> 0 And drawPtHt Then blk.AttributeDefinitions.Item("ht").Value = String.Format("{0:0.000}", topoPt.position.z) Else blk.AttributeDefinitions.Item("ht").Value = Nothing
 
-                    If Not IsNothing(topoPt.pcode) And drawPtCode Then blk.AttributeDefinitions.Item("pcode").Value = topoPt.pcode
+                    If Not IsNothing(topoPt.pcode) And drawPtCode Then blk.AttributeDefinitions.Item("pcode").Value = topoPt.pcode Else blk.AttributeDefinitions.Item("pcode").Value = Nothing
 
                     pnt = New netDxf.Entities.Insert(blk, New Vector3(topoPt.position.x, topoPt.position.y, ptz))
                     pnt.Layer = New Tables.Layer("SHMEIA")
