@@ -60,6 +60,8 @@ Public Class FRM_PileSettings
             TXT_FSall.Text = MyT.FSallow
             TXT_FSeq.Text = MyT.FSeq
             TXT_FSbear.Text = MyT.FSbear
+            ' The setting is a fraction of compression skin friction; the box shows it in percent.
+            TXT_TensionPR.Text = MyT.TensionRP * 100
             'skin friction limit
             CHK_LimitSkin.Checked = MyT.LimitSkinFriction
             TXT_mLIM.Text = MyT.mSkin
@@ -489,6 +491,7 @@ Public Class FRM_PileSettings
         myT.FSallow = CDbl(TXT_FSall.Text)
         myT.FSeq = CDbl(TXT_FSeq.Text)
         myT.FSbear = CDbl(TXT_FSbear.Text)
+        myT.TensionRP = CDbl(TXT_TensionPR.Text) / 100
         'skin friction limit
         myT.LimitSkinFriction = CHK_LimitSkin.Checked
         myT.mSkin = CDbl(TXT_mLIM.Text)

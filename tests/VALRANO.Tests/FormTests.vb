@@ -173,6 +173,26 @@ Public Class FormTests
         Assert.Equal(2.5, P3.Struts(0).Hspace)
     End Sub
 
+    ' Fault: the pile settings dialog (Design section, Pile settings) shows the share of skin
+    ' friction taken in tension as a percentage of the setting (0.3 is 30) and OK keeps the
+    ' percentage typed (40 gives 0.4).
+    <Fact>
+    Public Sub PileSettingsShowAndKeepTheTensionPercentage()
+        Dim P3 = NewSection()
+        MOD_Piles.Reset_PileSettings(2)
+        MOD_Piles.PileSettings(0).TensionRP = 0.3
+        Dim Shown As String = Nothing
+        OnDialog(Of FRM_PileSettings)(Sub(F)
+                                          Shown = F.TXT_TensionPR.Text
+                                          F.TXT_TensionPR.Text = "40"
+                                          F.BTNok.PerformClick()
+                                      End Sub, Sub()
+                                              Dim D As New FRM_PileSettings(0)
+                                          End Sub)
+        Assert.Equal("30", Shown)
+        Assert.Equal(0.4, MOD_Piles.PileSettings(0).TensionRP, 9)
+    End Sub
+
     ' Job: picking one of the sections an optimization found. MyVAL is the position picked; a
     ' cancelled pick keeps the position handed in.
     <Fact>
