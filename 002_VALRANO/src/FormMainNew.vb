@@ -148,7 +148,7 @@ Public Class FormMainNew
                                                           Dim F As New FRM_SheetPileCorrosion(nDesignSection, 0)
                                                       End Sub)
         Entry(MenuSection, "Pile settings...", Sub()
-                                                   Dim F As New FRM_PileSettings(nDesignSection)
+                                                   Dim F As New FRM_PileSettings(0) ' the project's one pile setting (MOD_Piles.Reset_PileSettings)
                                                End Sub)
         Entry(MenuSection, "FE stage options...", Sub()
                                                       Dim F As New FRM_FEM_ARC_LENGTH(nDesignSection, Project3D.DesignSections(nDesignSection).StageCur)

@@ -208,6 +208,25 @@ Public Class MainWindowTests
         End Try
     End Sub
 
+    ' Fault: Design section > Pile settings... with the second section current opened the pile
+    ' settings at the section's index, past the project's one pile setting, and threw.
+    <Fact>
+    Public Sub PileSettingsOpenWithTheSecondSectionCurrent()
+        Dim P3 = TestProjects.WizardProject()
+        Dim U = TestProjects.EmbankmentLine(P3, 20)
+        MOD_3D_Wizard.WizardDeepEX3D.GenerateSectionsThroughEmbankmentRegularIntevals(U, 10.0, 50.0, P3, -1, False, 0, 0, True)
+        MOD_Piles.Reset_PileSettings(2)
+        ModMain.nDesignSection = 1
+        Try
+            InMainWindow(P3, Sub(Main)
+                Dim Item = CType(Main.MenuMain.Items(1), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).First(Function(I) I.Text = "Pile settings...")
+                FormTests.OnDialog(Of FRM_PileSettings)(Sub(F) F.BTNok.PerformClick(), Sub() Item.PerformClick())
+                             End Sub)
+        Finally
+            ModMain.nDesignSection = 0
+        End Try
+    End Sub
+
     ' Job: the FE stress contour values after the FE analysis of a section (DesignSection.PerformFEM,
     ' on the section of FemTests): the stresses, heads and pore pressures at the mesh nodes of each
     ' calculated stage go to the calculation log, a header row and then three rows a mesh triangle.
