@@ -69,6 +69,12 @@ Partial Module MOD_Walls
             .P = MyWres.P(iCritL, nCritL)
         End With
 
+        'Find the Stresscheck on the left, for the wall's present thickness
+        Dim LDw As Double = p3.GeneralInfo.ConvLD
+        Dim THw As Double = MyW.W * LDw
+        Dim SideCheck As New MOD_TimberDesign.TimberPileSTRdesign
+        Call SideCheck.Analyze(THw, LDw * THw, SCL.Lx, BLL, SCL, DS.ProjectInfo, p3.Timber(MyW.TimberMatIndex), TimberCodes(DS.TimberCodeIndex), LDw, 1, SCL.Lx, False, DS.Staging(Windex).S(nCritL).WallConditions = 1, False, 0, 0)
+
         'Moment at Panel Joint
         With SCR
             .Kx = 1.0
@@ -89,6 +95,9 @@ Partial Module MOD_Walls
             .Mx = Math.Abs(MyWres.M(iCritR, nCritR))
             .P = MyWres.P(iCritR, nCritR)
         End With
+
+        'Find the Stresscheck on the right
+        Call SideCheck.Analyze(THw, LDw * THw, SCR.Lx, BLR, SCR, DS.ProjectInfo, p3.Timber(MyW.TimberMatIndex), TimberCodes(DS.TimberCodeIndex), LDw, 1, SCR.Lx, False, DS.Staging(Windex).S(nCritR).WallConditions = 1, False, 0, 0)
 
 
         'Determine Local Buckling Capacity

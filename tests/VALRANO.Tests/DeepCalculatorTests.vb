@@ -566,4 +566,19 @@ Public Class DeepCalculatorTests
         Assert.Equal(0.038, W.W, 9)
     End Sub
 
+    ' Job: the same redesign where the left critical point (node 1) carries 3 kN-m/m and the right
+    ' one (node 0) almost nothing: the left governs, so the wall gets the 4 in = 10.2 cm that 3
+    ' kN-m/m asks (the side checks were never made, so the right side's 3.8 cm was always taken).
+    <Fact>
+    Public Sub TimberSheetPileRedesignTakesTheLeftPointWhenItGoverns()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        MOD_TimberDesign.SetUpTimberDesignCodes()
+        Dim R As New MOD_WallTemplate.WallResults
+        ReDim R.M(1, 0), R.P(1, 0), R.VI(1, 0), R.VJ(1, 0)
+        R.M(0, 0) = 0.01 : R.M(1, 0) = 3.0
+        Dim W As MOD_Walls.Wall = P3.WallSections(0)
+        Assert.True(MOD_Walls.Redesign_Wall_TimberSheetPile(W, 0, 1, 0, 0, 1.0, 1.0, 0, New MOD_Redesign.DEEP_Redesign, 2, P3.DesignSections(0), 0, R, False, P3))
+        Assert.Equal(0.102, W.W, 9)
+    End Sub
+
 End Class
