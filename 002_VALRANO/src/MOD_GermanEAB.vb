@@ -163,9 +163,8 @@ Module MOD_GermanEAB
             Dim iSP1 As Integer = Find_iAtEL(MyW, DS.Supports(LSUP(0)).Z)
             Dim iSP2 As Integer = Find_iAtEL(MyW, DS.Supports(LSUP(1)).Z)
             Dim S_LIMIT_E As Double = 1.2
-            ' The length limit on the top support depends on the unit system: 1.2 by default, 4.0
-            ' for SI.
-            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
+            ' The length limit on the top support is 1.2 m, or 4.0 ft in US units.
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.US Then S_LIMIT_E = 4.0
             Dim Z1 As Double = DS.Supports(LSUP(0)).Z
             Dim Z2 As Double = DS.Supports(LSUP(1)).Z
             Dim r1 As Double = (EL_SUR - Z1) / T_SUR
@@ -435,7 +434,7 @@ Module MOD_GermanEAB
             Dim iSP1 As Integer = Find_iAtEL(MyW, DS.Supports(LSUP(0)).Z)
             Dim iSP2 As Integer = Find_iAtEL(MyW, DS.Supports(LSUP(1)).Z)
             Dim S_LIMIT_E As Double = 1.2
-            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.SI Then S_LIMIT_E = 4.0
+            If DS.ProjectInfo.UnitSystem = eUNIT_SYSTEM.US Then S_LIMIT_E = 4.0
             Dim Z1 As Double = DS.Supports(LSUP(0)).Z
             Dim Z2 As Double = DS.Supports(LSUP(1)).Z
             Dim r1 As Double = (EL_SUR - Z1) / T_SUR

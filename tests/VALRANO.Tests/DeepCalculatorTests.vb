@@ -581,4 +581,25 @@ Public Class DeepCalculatorTests
         Assert.Equal(0.102, W.W, 9)
     End Sub
 
+    ' Job: the German EAB pressures (Drive_PressureMethod 10) of a sheet-pile wall with two
+    ' tiebacks in a US project: sand phi 32, 120 pcf, dug from 100 to 60 ft, tiebacks at 97 and 85.
+    ' The top one lies 3 ft down (0.075 H, within the 4 ft limit), the second in the upper half, so
+    ' the driving pressures are scaled 1.2 between the tiebacks and 0.8 below them (the limit was
+    ' 1.2 ft in US units, so a trapezoid was placed instead).
+    <Fact>
+    Public Sub EabWallInFeetWithItsTopTiebackThreeFeetDownTakesTheTopSupportCase()
+        Dim P3 = TestProjects.SandProject(1, New MODsoils.Soil With {.Name = "Sand", .FR = 32, .gt = 120, .gd = 120})
+        Dim Wiz As New FRM_Wizard(0, 100.0, 60.0, 40.0, New List(Of Double) From {97.0, 85.0}, 8.0, 20.0)
+        Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages()
+        For Each S As MOD_StageClass.Stage In DS.Staging(0).S
+            S.Drive_PressureMethod = 10
+        Next
+        MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+        Dim R = DS.Staging(0).Wres
+        Dim i1 As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 97.0) < 0.001)
+        Dim i2 As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 85.0) < 0.001)
+        Assert.Equal(1.2 * R.SpLI(i1).R(n), CDbl(R.SpLJ(i1).R(n)), 6)
+        Assert.Equal(0.8 * R.SpLI(i1).R(n), CDbl(R.SpLJ(i2).R(n)), 6)
+    End Sub
+
 End Class
