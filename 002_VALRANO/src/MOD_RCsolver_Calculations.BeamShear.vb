@@ -386,19 +386,17 @@ Partial Module MOD_RCsolver_Calculations
         End Sub
 
         Public Sub Calculate_Shear_Reinforcement_for_Beam_Section(ByRef MyCE As ConcreteSection, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyCode As ConcreteCode, ByRef MyXML As MyXML_Result, ByRef SectionIsAdequateForShearB As Boolean, ByRef IsTopReinforcement As Boolean, ByRef Naxial As Double, ByRef VED As Double, ByRef VE1 As Double, ByRef ElementType As Integer, ByRef Mu As Double)
-            ' Only the EC2 path sets the flag to True unconditionally. The ACI routine sets it
-            ' through its ByRef argument, and the AS3600 branch does nothing, leaving it
-            ' unchanged.
+            ' The ACI and EC2 routines set the flag through their ByRef argument, and the AS3600
+            ' branch does nothing, leaving it unchanged.
             If MyCode.IsACI Then
                 Calculate_Shear_Reinforcement_for_Beam_Section_ACI(MyCE, TempS, MyI, MyCode, SectionIsAdequateForShearB, MyXML, False, VED, VE1, Naxial, Mu, VED)
             ElseIf MyCode.IsEC2 Then
-                Calculate_Shear_Reinforcement_for_Beam_Section_EC2(MyCE, TempS, MyI, MyCode, MyXML, IsTopReinforcement, Naxial, VED, VE1, ElementType)
-                SectionIsAdequateForShearB = True
+                Calculate_Shear_Reinforcement_for_Beam_Section_EC2(MyCE, TempS, MyI, MyCode, MyXML, IsTopReinforcement, Naxial, VED, VE1, ElementType, SectionIsAdequateForShearB)
             ElseIf MyCode.IsAS3600 Then
             End If
         End Sub
 
-        Public Sub Calculate_Shear_Reinforcement_for_Beam_Section_EC2(ByRef MyCE As ConcreteSection, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyCode As ConcreteCode, ByRef MyXML As MyXML_Result, ByRef IsTopReinforcement As Boolean, ByRef Naxial As Double, ByRef VE2 As Double, ByRef VE1 As Double, ByRef ElementType As Integer)
+        Public Sub Calculate_Shear_Reinforcement_for_Beam_Section_EC2(ByRef MyCE As ConcreteSection, ByRef TempS As String, ByRef MyI As ProjectInformation, ByRef MyCode As ConcreteCode, ByRef MyXML As MyXML_Result, ByRef IsTopReinforcement As Boolean, ByRef Naxial As Double, ByRef VE2 As Double, ByRef VE1 As Double, ByRef ElementType As Integer, ByRef SectionIsAdequateForShearB As Boolean)
             Dim VRdc As Double
             Dim Ved As Double
             Dim VRdmax As Double
@@ -443,6 +441,8 @@ Partial Module MOD_RCsolver_Calculations
                 ' computed from the untruncated s.
                 s_final = Return_Placed_Shear_Reinf_String(MyCE, Asw, bw, pw_min, MyCE.Sv, z, TempS, MyI, MyXML, ElementType)
             End If
+            ' The section is adequate unless the shear exceeds the strut crushing capacity VRd,max.
+            SectionIsAdequateForShearB = Not VRdmaxExceeded
         End Sub
 
 #End Region

@@ -131,4 +131,32 @@ Public Class RcDesignTests
         Assert.Contains("Shear reinforcement is not needed", RC.Calc_progress_S_Beam_Shear_Right)
     End Sub
 
+
+    <Fact>
+    Public Sub Ec2BeamEndBeyondTheStrutCrushingCapacityIsNotAdequate()
+        ' The same beam under EC2 with 100 kNm and 1000 kN: the shear exceeds VRd,max = bw z v1 fcd /
+        ' (cot 45 + tan 45) = 931 kN, so the section is reported not adequate for shear and no stirrups
+        ' are placed (it was taken as adequate, and the stirrups laid out at the spacing 0 stopped the
+        ' design with an overflow).
+        Dim P3 As New MOD_3D_Project.Project3D_Deep
+        MOD_3D_Project.Project3D = P3
+        ModMain.ResetProjectInfo(P3.GeneralInfo, eUNIT_SYSTEM.SI)
+        Dim RC As New MOD_RCsolver_Calculations.RCsolver
+        RC.CurrentConcreteCode = MOD_RCsolver_Calculations.RCsolver.Code_EC2_GENERAL
+        RC.CreateDefaultProject(eUNIT_SYSTEM.SI, P3)
+        RC.Problem_Type = MOD_RCsolver_Calculations.RCsolver.Problem_Type_Beams
+        Dim B As MOD_ConcreteElements.ConcreteElement = MOD_ConcreteElements.Elements_Beams(0)
+        For k As Integer = 0 To 2
+            B.Load_Min(k).Mxx = 100 : B.Load_Max(k).Mxx = 100
+            B.Load_Min(k).Vyy = 1000 : B.Load_Max(k).Vyy = 1000
+        Next
+        Dim OK As Boolean, X As New MOD_XmlResults.MyXML_Result
+
+        RC.AnalyzeConcreteElementsForAllItems(False, True, OK, X, P3.Concrete, P3.RebarSteel, P3.GeneralInfo)
+
+        Assert.True(OK)
+        Assert.Contains("Section is not adequate for shear", String.Join("", X.MyRow))
+        Assert.Null(B.ShearReinfPosition)
+    End Sub
+
 End Class
