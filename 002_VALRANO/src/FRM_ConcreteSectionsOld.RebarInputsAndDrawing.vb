@@ -38,7 +38,7 @@ jmp1:
 
         Try
             Me.MyC1(i).RStop(0).R = RebarFrom(Rebars, st)
-            Me.MyC1(i).RStop(0).Ast = Math.Round(Me.MyC1(i).RStop(0).N * MyC1(i).RStop(0).Ast, 3)
+            Me.MyC1(i).RStop(0).Ast = Math.Round(Me.MyC1(i).RStop(0).N * MyC1(i).RStop(0).R.Ast, 3)
             ' When nWgeneral is 1, the bottom layer is made the same as the top layer.
             If nWgeneral = 1 Then
                 Me.MyC1(i).RSbot(0) = Me.MyC1(i).RStop(0)
