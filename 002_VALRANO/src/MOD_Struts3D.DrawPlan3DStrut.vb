@@ -57,6 +57,9 @@ Partial Module MOD_Struts3D
                     Dim Len1, Len2 As Double
                     Dim i As Integer
                     Dim totalmember As Integer
+                    ' The strut whose ends are drawn: this one, then a copy of it at dist1/dist2
+                    ' for each further member of a multiple.
+                    Dim M As Strut3DD = Me
 
                     Do
                         Dim DrawLine1, DrawLine2 As Boolean
@@ -64,11 +67,11 @@ Partial Module MOD_Struts3D
                         ' This call fills NODE1/NODE2, AngN1/AngN2 and the DrawLine flags.
                         ' NODE1ex/NODE2ex are computed only when a flag is set, and are read only
                         ' as the start points of the connection stubs.
-                        SetStartAndEndNodes(NODE1, NODE2, NN, AngN1, AngN2, WP, WLS, True, P3, DrawLine1, DrawLine2)
+                        M.SetStartAndEndNodes(NODE1, NODE2, NN, AngN1, AngN2, WP, WLS, True, P3, DrawLine1, DrawLine2)
 
                         Dim BearingPlateDir2 As Double = MOD_Math.FindAnglefromX(NODE2, NODE1) 'The direction that the bearing plate is attached in respect to the strut
                         If DrawLine1 = True Or DrawLine2 = True Then
-                            SetStartAndEndNodes(NODE1ex, NODE2ex, NN, AngN1, AngN2, WP, WLS, False, P3, False, False)
+                            M.SetStartAndEndNodes(NODE1ex, NODE2ex, NN, AngN1, AngN2, WP, WLS, False, P3, False, False)
                         End If
 
                         If .UseWaleN1 Then
@@ -450,13 +453,20 @@ Partial Module MOD_Struts3D
                         ' other strut is drawn exactly once.
                         If Not (.GenMultiple And .UseWaleN1 And .UseWaleN2) Then Exit Do
 
-                        totalmember = CInt((Len1 - .OFFset1) / .S)
-                        totalmember = Math.Min(totalmember, (Len2 - .OFFset2) / .S)
+                        ' The members repeat every S along both wales as far as both reach.
+                        Len1 = WLS(.WL1_Index).ReturnLength(NN, P3.NODES_VAR, WP)
+                        Len2 = WLS(.WL2_Index).ReturnLength(NN, P3.NODES_VAR, WP)
+                        totalmember = Int((Len1 - .OFFset1) / .S)
+                        totalmember = Math.Min(totalmember, Int((Len2 - .OFFset2) / .S))
                         totalmember += 1
                         i += 1
                         If i >= totalmember Then Exit Do
                         dist1 += .S
                         dist2 += .S
+                        M = New Strut3DD
+                        CopyTo(M, True)
+                        M.OFFset1 = dist1
+                        M.OFFset2 = dist2
 
                     Loop
                 End With

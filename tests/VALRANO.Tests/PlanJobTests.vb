@@ -537,4 +537,23 @@ Public Class PlanJobTests
         End Sub)
     End Sub
 
+    ' Job: a strut between two walers (30 m long) ticked to generate multiple struts, 5 m apart, in its
+    ' dialog: the plan draws one every 5 m from 7 m along the walers as far as they reach, the last at
+    ' 27 m, where a single strut placed 27 m along each would be.
+    <Fact>
+    Public Sub MultipleStrutIsDrawnAlongItsWalers()
+        Dim P3 = TestProjects.WizardProject()
+        MainWindowTests.InMainWindow(P3, Sub(Main)
+            AddStrutBetweenTwoWalers(P3)
+            Dim V As FRM_DrawPlanNew = Main.PlanView, S = P3.Struts3D(0)
+            V.TBC_Stages.SelectedIndex = 3
+            S.GenMultiple = True : S.S = 5
+            V.Refresh()
+            Dim Multiple = S.DetectPath.GRP.GetBounds()
+            S.GenMultiple = False : S.OFFset1 = 27 : S.OFFset2 = 27
+            V.Refresh()
+            Assert.Equal(S.DetectPath.GRP.GetBounds(), Multiple)
+        End Sub)
+    End Sub
+
 End Class
