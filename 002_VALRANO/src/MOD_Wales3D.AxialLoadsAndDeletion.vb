@@ -406,9 +406,8 @@ L0:
         Public Function Return_EA(ByRef MyI As ProjectInformation, ByRef P3 As Project3D_Deep) As Double
             Select Case Me.WalerSectionType
                 Case 1 'hydraulic walers
-                    ' Reads area and modulus from HydraulicStruts at WL_Index, not
-                    ' HydraulicWalers.
-                    Return P3.HydraulicStruts(WL_Index).MainStrutSection.BM.A * P3.HydraulicStruts(WL_Index).MainStrutSection.BM.E * MyI.ConvFY
+                    ' Area (all beams) and modulus of the main beam, as ReturnI takes its inertia.
+                    Return P3.HydraulicWalers(WL_Index).MainSection.A * If(P3.HydraulicWalers(WL_Index).UseMultipleBeams, Math.Max(1, P3.HydraulicWalers(WL_Index).nBeams), 1) * P3.HydraulicWalers(WL_Index).MainSection.E * MyI.ConvFY
                 Case 0
                     Return WaleSection_EA(P3.WaleSections(WL_Index), MyI, P3)
                 Case 2

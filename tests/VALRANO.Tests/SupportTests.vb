@@ -111,4 +111,23 @@ Public Class SupportTests
         Assert.Equal(Steel.PlanWidth(P3), Hyd.PlanWidth(P3), 9)
     End Sub
 
+    ' Job: Calculate > Support loads from load cells, with a strain gauge on a hydraulic waler (the project
+    ' holds the waler and no hydraulic strut): the waler's force is the measured strain times the
+    ' axial stiffness of the waler's main beam, 0.0005 x A 100 x E 2000 x ConvFY.
+    <Fact>
+    Public Sub StrainGaugeOnAHydraulicWalerGivesStrainTimesItsMainBeamEA()
+        Dim P3 = TestProjects.SandProject()
+        P3.HydraulicWalers.Add(New MOD_HydraulicWales.HydraulicWale With {.MainSection = New MOD_SteelBeams.SteelBeam With {.A = 100, .E = 2000}})
+        P3.WaleSegments.Add(New MOD_Wales3D.WaleSegment(False, 1, Nothing) With {.Tag = "W_1", .WalerSectionType = 1, .WL_Index = 0})
+        Dim SG As New MOD_TiltMeter.SensorCollection With {.TAG = "SG", .GeneralType = MOD_TiltMeter.ENUM_GENERAL_TYPE.STRAIN_GAUGE}
+        SG.Readings.Add(New MOD_TiltMeter.SensorReading With {.DATE_READ = #3/1/2026#})
+        SG.Readings(0).READ.Add(New MOD_TiltMeter.ChannelReading With {.DELTA = 0.0005})
+        SG.ProcessedData.Add(New MOD_TiltMeter.ProcessedChannel With {.ChannelIndex = 0})
+        Dim Site As New Saite
+        Site.Sensors.Add(SG)
+        Dim Con As New SensorToSupportConnector With {.TYPE = OBJECT_TYPE.WALE, .ITEM_TAG = "W_1"}
+        Con.SENSOR_CONNECT.Add(New SensorLocationConnection With {.SensorTag = "SG", .ChannelIndex = 0})
+        Assert.Equal(0.0005 * 100 * 2000 * P3.GeneralInfo.ConvFY, MOD_SensorSupportCalculator.SensorSupportCalculator.ReturnDesignForce(Con, P3, #3/1/2026#, Site), 9)
+    End Sub
+
 End Class
