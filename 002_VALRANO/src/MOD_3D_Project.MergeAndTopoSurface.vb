@@ -239,9 +239,10 @@ Partial Module MOD_3D_Project
                 ' into this project with Me as the owner.
                 P.DesignSections(i).Copy_DesignSection(New_Des, True, True, True, True, True, True, True, True, True, True, False, True, True, P)
                 New_Des.BoringIndex = BorM(New_Des.BoringIndex)
-                ' A negative LinkIndex means no link and is left unchanged.
+                ' A negative LinkIndex means no link and is left unchanged. P's section k lands at
+                ' CurrentCount + 1 + k.
                 If New_Des.LinkIndex >= 0 Then
-                    New_Des.LinkIndex += CurrentCount
+                    New_Des.LinkIndex += CurrentCount + 1
                 End If
                 Dim SC As Integer = New_Des.GetNumberOfWalls
                 ' The loop runs to GetNumberOfWalls inclusive.

@@ -68,4 +68,21 @@ Public Class Plan3DTests
         Assert.Equal({True, True, False}, P3.ExtrudedStructures.Select(Function(S) S.DamageAnalysisMode <> 0))
     End Sub
 
+    ' Job: File > Merge design sections from project. The merged project's second section is linked
+    ' to its first; merged after this project's one section, they become sections 1 and 2, and the
+    ' second stays linked to the first of them, section 1.
+    <Fact>
+    Public Sub MergedLinkedSectionStaysLinkedToItsMergedParent()
+        Dim P = TestProjects.SandProject()
+        MOD_Wales.SetDefaultWales(P.WaleSections, P)
+        MOD_DesignSections.ADD_DesignSectionEmpty(P.DesignSections, False, P)
+        P.DesignSections(1).LinkToDesignSection = True
+        P.DesignSections(1).LinkIndex = 0
+        Dim P3 = TestProjects.SandProject()
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        P3.MergeOtherProject2D(P)
+        Assert.Equal(3, P3.DesignSections.Length)
+        Assert.Equal(1, MOD_DesignSections.GetMyDSparent(P3.DesignSections, 2))
+    End Sub
+
 End Class
