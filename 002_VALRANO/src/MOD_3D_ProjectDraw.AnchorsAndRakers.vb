@@ -234,7 +234,7 @@ Partial Module MOD_3D_ProjectDraw
 
                                                 n1 = WS(MySP(i).WS_Index2).N1
                                                 n2 = WS(MySP(i).WS_Index2).N2
-                                                If WP(myWP).SEGS(Nseg).IsVar1 = False Then
+                                                If WS(MySP(i).WS_Index2).IsVar1 = False Then
                                                     ND3 = NN(n1)
                                                 Else
                                                     ND3.X = NV(n1).X
@@ -242,7 +242,7 @@ Partial Module MOD_3D_ProjectDraw
                                                     ND3.Z = WS(MySP(i).WS_Index2).Z
                                                 End If
 
-                                                If WP(myWP).SEGS(Nseg).IsVar2 = False Then
+                                                If WS(MySP(i).WS_Index2).IsVar2 = False Then
                                                     ND4 = NN(n2)
                                                 Else
                                                     ND4.X = NV(n2).X
