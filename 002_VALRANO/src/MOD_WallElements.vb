@@ -39,6 +39,7 @@ Module MOD_WallElements
         Public Shear_MinShearAreaCode() As Double
         Public Shear_MaxSpaceV() As Double
         Public Shear_MinSpaceV() As Double
+        Public Shear_ShearAreaProvided() As Double
 
         Public Sub New()
         End Sub
@@ -83,7 +84,7 @@ Module MOD_WallElements
             Dim Old As Integer = If(IsActive Is Nothing, -1, IsActive.GetUpperBound(0))
             ReDim Preserve IsActive(nST), WallProperty(nST), HasFS_Buckling_Hoop(nST), FS_HoopBuck(nST)
             ReDim Preserve Shear_ReinforcementIsChecked(nST), Shear_MeetsMinArea(nST), Shear_MeetsSpacing(nST)
-            ReDim Preserve Shear_MinShearAreaCode(nST), Shear_MaxSpaceV(nST), Shear_MinSpaceV(nST)
+            ReDim Preserve Shear_MinShearAreaCode(nST), Shear_MaxSpaceV(nST), Shear_MinSpaceV(nST), Shear_ShearAreaProvided(nST)
             For i As Integer = Math.Max(Old + 1, 1) To nST
                 IsActive(i) = IsActive(i - 1)
                 WallProperty(i) = WallProperty(i - 1)
@@ -97,7 +98,7 @@ Module MOD_WallElements
             If EL Is Nothing OrElse EL.GetUpperBound(0) <> nEL Then ReDim Preserve EL(nEL)
             ReDim HasFS_Buckling_Hoop(nST), FS_HoopBuck(nST)
             ReDim Shear_ReinforcementIsChecked(nST), Shear_MeetsMinArea(nST), Shear_MeetsSpacing(nST)
-            ReDim Shear_MinShearAreaCode(nST), Shear_MaxSpaceV(nST), Shear_MinSpaceV(nST)
+            ReDim Shear_MinShearAreaCode(nST), Shear_MaxSpaceV(nST), Shear_MinSpaceV(nST), Shear_ShearAreaProvided(nST)
             If IsActive Is Nothing OrElse IsActive.GetUpperBound(0) < nST Then ResetStages(nST)
         End Sub
 
@@ -330,6 +331,10 @@ Module MOD_WallElements
                     If R.VultR IsNot Nothing Then VultR(j, i) = R.VultR(j, i)
                     If R.VultL IsNot Nothing Then VultL(j, i) = R.VultL(j, i)
                 Next
+                ' the shear reinforcement checks of the element's section, for its warnings
+                Shear_ReinforcementIsChecked(i) = R.Shear_ReinforcementIsChecked : Shear_MeetsMinArea(i) = R.Shear_MeetsMinArea : Shear_MeetsSpacing(i) = R.Shear_MeetsSpacing
+                Shear_MinShearAreaCode(i) = R.Shear_MinShearAreaCode : Shear_MaxSpaceV(i) = R.Shear_MaxSpaceV : Shear_MinSpaceV(i) = R.Shear_MinSpaceV
+                Shear_ShearAreaProvided(i) = R.Shear_ShearAreaProvided
             Next
         End Sub
 

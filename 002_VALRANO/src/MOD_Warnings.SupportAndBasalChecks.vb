@@ -313,7 +313,9 @@ Partial Module MOD_Warnings
             ' The minimum-area warning 85 is only raised when the code gives a minimum area of
             ' zero or more.
             If IsValid = False And WL.Shear_MinShearAreaCode >= 0 Then
-                ' Wall numbers in the text are 1-based, so iW = 0 reads "(1 Wall)".
+                ' Wall numbers in the text are 1-based, so iW = 0 reads "(1 Wall)". The current
+                ' value is the shear area the wall provides.
+                V = Math.Round(WL.Shear_ShearAreaProvided, 5)
                 STW(iR).AddFromStandardWarning(W, STW(iR), DS_Index, 0, -1, iW, " (" & iW + 1 & " Wall)", V, " (" & iW + 1 & " Wall)")
                 ' Recommend holds the code value rounded to 5 decimals.
                 W(W.Count - 1).Recommend = Math.Round(WL.Shear_MinShearAreaCode, 5)

@@ -390,7 +390,8 @@ Partial Module MOD_Warnings
                     ' A negative code minimum area raises no warning.
                     If val1 = False And WL.Shear_MinShearAreaCode(Icomb) >= 0.0# Then
                         ' The wall number is shown 1-based, and stage -1 ties the warning to no
-                        ' stage.
+                        ' stage. The current value is the shear area the element provides.
+                        curstate = Math.Round(WL.Shear_ShearAreaProvided(Icomb), 5)
                         STW(indx).AddFromStandardWarning(W, STW(indx), DS_Index, 0, -1, iW, " (" & iW + 1 & " Wall)", _
                                                                curstate, " (" & iWEL & " Wall element)")
                         ' The table recommendation is replaced by the computed minimum area.

@@ -208,4 +208,25 @@ Public Class AnalysisChecksTests
         Assert.InRange(T.AASHTO_MnB_Rect(S, 10, 30, 10, 2, 10000, I), 0.9 * T.Mn_Section(S, 10, I), T.Mn_Section(S, 10, I))
     End Sub
 
+    ' Job: the standard warnings, for the shear reinforcement of a diaphragm wall. The new
+    ' section's wall made a diaphragm wall of the default 100 cm strip with two-leg stirrups at
+    ' 12 cm, with a wall element of the same section from 100 to 97, dug 4 below the ground at
+    ' 100 in a stage without a wall factor of safety: the stirrups are below the code minimum
+    ' area, so the analysis gives warning 85 for the wall and for the element, each with the area
+    ' the stirrups provide (0.03333 per unit length) as its current value.
+    <Fact>
+    Public Sub DiaphragmWallBelowMinimumShearAreaShowsItsArea()
+        Dim P3 = TestProjects.SandProject()
+        P3.WallSections(0).WallType = E_WallType.ConcreteDiaphragm : P3.WallSections(0).WallTypeClassIndex = 20
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
+        MOD_WallElements.AddNewWallElement(DS, 0, 0, DS.Staging(0).MyWall.X, 100, 97)
+        DS.Staging(0).S(0).UseWallFS = False
+        Analyze(P3)
+
+        Dim W85 = DS.MyWarnings.Where(Function(W) W.BaseID = 85).ToList
+        Assert.Equal(2, W85.Count)
+        Assert.All(W85, Sub(W) Assert.Equal(0.03333, CDbl(W.Value), 9))
+    End Sub
+
 End Class
