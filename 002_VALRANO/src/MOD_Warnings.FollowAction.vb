@@ -145,15 +145,15 @@ Partial Module MOD_Warnings
                     W.IsResolved = True
                 Case Is = 35
                     SL(W.Index).gt = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS35 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS35 As New SoilData(W.DSindex, W.Index, True) : FS35.ShowDialog()
                     W.IsResolved = True
                 Case Is = 36
                     SL(W.Index).gd = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS36 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS36 As New SoilData(W.DSindex, W.Index, True) : FS36.ShowDialog()
                     W.IsResolved = True
                 Case Is = 37
                     SL(W.Index).gt = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS37 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS37 As New SoilData(W.DSindex, W.Index, True) : FS37.ShowDialog()
                     W.IsResolved = True
                 Case Is = 38
                     SL(W.Index).gd = CDbl(W.ValueRec)
@@ -161,7 +161,7 @@ Partial Module MOD_Warnings
                     W.IsResolved = True
                 Case Is = 39
                     SL(W.Index).gt = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS39 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS39 As New SoilData(W.DSindex, W.Index, True) : FS39.ShowDialog()
                     W.IsResolved = True
                 Case Is = 40
                     SL(W.Index).gd = CDbl(W.ValueRec)
@@ -181,7 +181,7 @@ Partial Module MOD_Warnings
                     W.IsResolved = True
                 Case Is = 44
                     SL(W.Index).gd = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS44 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS44 As New SoilData(W.DSindex, W.Index, True) : FS44.ShowDialog()
                     W.IsResolved = True
                 Case Is = 45
                     SL(W.Index).gt = CDbl(W.ValueRec)
@@ -193,7 +193,7 @@ Partial Module MOD_Warnings
                     W.IsResolved = True
                 Case Is = 47
                     SL(W.Index).gt = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS47 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS47 As New SoilData(W.DSindex, W.Index, True) : FS47.ShowDialog()
                     W.IsResolved = True
                 Case Is = 48
                     SL(W.Index).gd = CDbl(W.ValueRec)
@@ -328,7 +328,7 @@ Partial Module MOD_Warnings
                     W.IsResolved = True
                 Case Is = 74
                     SL(W.Index).KpCV = CDbl(W.ValueRec)
-                    If LaunchFormB = True Then Dim FS74 As New SoilData(W.DSindex, W.Index, True)
+                    If LaunchFormB = True Then Dim FS74 As New SoilData(W.DSindex, W.Index, True) : FS74.ShowDialog()
                     W.IsResolved = True
                 Case Is = 75
                     SL(W.Index).KpP = CDbl(W.ValueRec)

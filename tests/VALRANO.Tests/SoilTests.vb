@@ -229,4 +229,22 @@ Public Class SoilTests
         Assert.Equal({1.4, 1.3, 0.9, 0.8}, Back.Skip(1).Select(Function(v) CDbl(v)))
     End Sub
 
+    ' Job: following a soil warning with its form (the warning list's follow action). Warning 35
+    ' on the sand's total unit weight, with 23 suggested, sets it and opens the soils form, which
+    ' shows the new value; OK keeps it.
+    <Fact>
+    Public Sub SoilWeightWarningFollowedOpensTheSoilsForm()
+        Dim P3 = TestProjects.SandProject()
+        Dim W As New MOD_Warnings.Warning With {.BaseID = 35, .DSindex = 0, .Index = 1, .ValueRec = "23"}
+        Dim Shown As String = ""
+        FormTests.OnDialog(Of SoilData)(Sub(F)
+                                            Shown = CStr(F.DGV.Rows(1).Cells("Gt").Value)
+                                            F.BTN_OK.PerformClick()
+                                        End Sub,
+                                        Sub() W.FollowAction(W, P3.DesignSections, P3.Soils, P3.Struts, Nothing, P3.Tiebacks, True, False, P3))
+        Assert.Equal("23", Shown)
+        Assert.True(W.IsResolved)
+        Assert.Equal(23.0, P3.Soils(1).gt)
+    End Sub
+
 End Class
