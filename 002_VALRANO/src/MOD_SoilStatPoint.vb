@@ -234,7 +234,7 @@ Module MOD_SoilStatPoint
                 Case SoilStatPoint.Input_PRESSL : Return 3
                 Case SoilStatPoint.Input_OCR : Return 3
             End Select
-            Return ""
+            Return 0
         End Function
 
         ''' <summary>

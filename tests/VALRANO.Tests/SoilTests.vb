@@ -247,4 +247,15 @@ Public Class SoilTests
         Assert.Equal(23.0, P3.Soils(1).gt)
     End Sub
 
+    ' Job: the soil statistics points. A point estimated without an SPT input has none to show:
+    ' the lookup gives type -1 and value 0, which rounds with 0 digits to 0.
+    <Fact>
+    Public Sub MissingInputOfAStatisticsPointRoundsToZero()
+        Dim P As New MOD_SoilStatPoint.SoilStatPoint
+        P.InputVals.Add(New MOD_SoilStatPoint.SoilInputVal With {.Type = MOD_SoilStatPoint.SoilStatPoint.Input_Depth, .val = 3})
+        Dim Q = P.ReturnInputValByType(MOD_SoilStatPoint.SoilStatPoint.Input_SPT)
+        Assert.Equal(-1, Q.Type)
+        Assert.Equal(0.0, Math.Round(Q.val, MOD_SoilStatPoint.SoilStatPoint.ReturnRoundDigits(Q.Type)))
+    End Sub
+
 End Class
