@@ -315,6 +315,7 @@ Module MOD_WallElements
                 Dim nStL As Integer = nSt
                 R.RedimWallResults(nStL, nD)
                 R.RedimCapacityAndStressCheckResults(nD, nStL, True)
+                R.Reset_Wall_XMLresults(nD, nStL) ' the capacity routines write their report rows
                 R.EL = CType(EL.Clone(), Double())
                 R.Top = Top : R.L = L
                 Dim Pax(nD) As Double

@@ -211,9 +211,9 @@ Public Class AnalysisChecksTests
     ' Job: the standard warnings, for the shear reinforcement of a diaphragm wall. The new
     ' section's wall made a diaphragm wall of the default 100 cm strip with two-leg stirrups at
     ' 12 cm, with a wall element of the same section from 100 to 97, dug 4 below the ground at
-    ' 100 in a stage without a wall factor of safety: the stirrups are below the code minimum
-    ' area, so the analysis gives warning 85 for the wall and for the element, each with the area
-    ' the stirrups provide (0.03333 per unit length) as its current value.
+    ' 100 (the stage's wall factor of safety 1.5): the stirrups are below the code minimum area,
+    ' so the analysis gives warning 85 for the wall and for the element, each with the area the
+    ' stirrups provide (0.03333 per unit length) as its current value.
     <Fact>
     Public Sub DiaphragmWallBelowMinimumShearAreaShowsItsArea()
         Dim P3 = TestProjects.SandProject()
@@ -221,7 +221,6 @@ Public Class AnalysisChecksTests
         Dim DS As DesignSection = P3.DesignSections(0)
         MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate right 4"), P3.DesignSections, 0, 0, False)
         MOD_WallElements.AddNewWallElement(DS, 0, 0, DS.Staging(0).MyWall.X, 100, 97)
-        DS.Staging(0).S(0).UseWallFS = False
         Analyze(P3)
 
         Dim W85 = DS.MyWarnings.Where(Function(W) W.BaseID = 85).ToList
