@@ -672,7 +672,7 @@ NEXT_UP_RT:
 
                 L2 = R.RL.GetUpperBound(0)
 
-                Dim PressureL, PressureR, y_slice As Double
+                Dim PressureL, PressureR, y_slice, PressureLast As Double
                 Dim XrlFrom, XrlTo As Double
                 ' BF is the footing width projected with THETA. For example, Bx = 2, By = 1 and
                 ' THETA = 90 give BF = 2.
@@ -698,6 +698,7 @@ NEXT_UP_RT:
                             ' the lateral pass below.
                             If R.RL(L1).xp(0) = R.RL(L1).xp(i2) Then GoTo NEXT_RL_f
 
+                            PressureLast = 0
                             For i1 = 0 To i2 - 1
 
                                 PressureL = 0
@@ -733,12 +734,14 @@ NEXT_UP_RT:
                                     avgDX = Abs(XrlFrom - XrlTo)
                                     PressureL = PressureR / avgDX
                                     PressureR = PressureR / avgDX
-                                    ' qy is overwritten here, while qx below is accumulated with
-                                    ' +=. Both ends get the same value, so the segment carries a
-                                    ' uniform pressure.
-                                    R.RL(L1).qy(i1, MyN) = PressureL
-                                    R.RL(L1).qy(i1 + 1, MyN) = PressureR
+                                    ' qy adds to what the other footings and the strip loads
+                                    ' put there, as qx below does. Both ends get the same value,
+                                    ' so the segment carries a uniform pressure; its start node
+                                    ' takes it in place of the previous segment's end value.
+                                    R.RL(L1).qy(i1, MyN) += PressureL - PressureLast
+                                    R.RL(L1).qy(i1 + 1, MyN) += PressureR
                                 End If
+                                PressureLast = PressureR
 
 
                             Next

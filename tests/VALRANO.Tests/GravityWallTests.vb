@@ -283,4 +283,30 @@ Public Class GravityWallTests
         Assert.Contains("overturning safety factor 4.518,", Log)
     End Sub
 
+    ' Job: footings behind the wizard's "Caisson walls" (tile 14), height 10, sized by Yes. Two footings
+    ' 1.5 x 1.5 at 1 left of the wall stand over its heel (-1.5 to 0 at -6), which the wizard's strip load
+    ' (15 kPa from -7 to -1) loads too. Of 100 kN each, they load the heel as one footing of 200 kN does,
+    ' on top of the strip load (the last footing took the place of the first one and of the strip load).
+    <Fact>
+    Public Sub TwoFootingsOverAHeelAreBothCarried()
+        Dim P3 = WizardWall(14, True, "10")
+        Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages()
+        For k As Integer = 0 To 1
+            Dim F As New MOD_Footings.Footing
+            F.SetDefault(-1.0, DS.Staging(0).MyWall.Top, k, 0, Nothing, 2, Nothing, n, P3)
+            P3.Footings.Add(F)
+        Next
+        Dim Qy = Function(P1 As Double, P2 As Double) As Double()
+                     P3.Footings(0).P = Enumerable.Repeat(P1, n + 1).ToArray
+                     P3.Footings(1).P = Enumerable.Repeat(P2, n + 1).ToArray
+                     Analyze(P3)
+                     Return DS.Staging(0).RT_Wal.RL.Where(Function(L) L.qy IsNot Nothing).SelectMany(Function(L) L.qy.Cast(Of Double)).ToArray
+                 End Function
+        Dim Strip = Qy(0, 0), One = Qy(200, 0), Two = Qy(100, 100)
+        Assert.True(Enumerable.Range(0, Strip.Length).Any(Function(i) One(i) > Strip(i) + 1))
+        For i As Integer = 0 To One.Length - 1
+            Assert.Equal(One(i), Two(i), 9)
+        Next
+    End Sub
+
 End Class
