@@ -427,7 +427,7 @@ Nye:
 
         ' Supports other than Type 2 leave every output as it came in.
         If SP.Type = 2 Then
-            If P3.Struts(ISP).BM.Type = BeamType.RectangularTube Then
+            If P3.Struts(ISP).BM.Type = BeamType.WSection Then
                 'H-Pile case
                 If P3.Struts(ISP).BM.IsFlat Then
                     DX = P3.Struts(ISP).BM.bf / convLD
