@@ -439,7 +439,7 @@ Nye:
                     Ipile = P3.Struts(ISP).BM.Ixx / xp
                 End If
             End If
-            If P3.Struts(ISP).BM.Type = BeamType.RectangularTube Then
+            If P3.Struts(ISP).BM.Type = BeamType.RectangularTube Or P3.Struts(ISP).BM.Type = BeamType.CircularPipe Then
                 DX = P3.Struts(ISP).BM.D / convLD
                 DY = DX
                 Ipile = P3.Struts(ISP).BM.Ixx / xp

@@ -283,25 +283,28 @@ Public Class GravityWallTests
         Assert.Contains("overturning safety factor 4.518,", Log)
     End Sub
 
-    ' Job: H-piles under a gravity wall: the block of TestProjects on two rakers of the steel table's
-    ' HP310X79 (an I shape) under its base at 0.5 and 1.5, set at 70 degrees in the support's screen.
-    ' Between them the piles take the net horizontal force on the block, 46.7 - 30.92 = 15.78 kN/m times
-    ' their spacing 4: 63.14 kN, and each a moment (the H-pile got no width or inertia: NaN).
+    ' Job: H-piles and pipe piles under a gravity wall: the block of TestProjects on two rakers of the
+    ' steel table's HP310X79 (an I shape), then PIPE12STD, under its base at 0.5 and 1.5, set at 70 degrees
+    ' in the support's screen. Between them the piles take the net horizontal force on the block, 46.7 -
+    ' 30.92 = 15.78 kN/m times their spacing 4: 63.14 kN, and each a moment (the H-pile and the pipe got
+    ' no width or inertia: NaN).
     <Fact>
-    Public Sub HPilesUnderAGravityWallTakeItsNetHorizontalForce()
-        Dim P3 = TestProjects.GravityBlockProject()
-        Dim DS As DesignSection = P3.DesignSections(0)
-        P3.Struts(0) = New MOD_Struts.Strut With {.Name = "HP310X79", .BM = New MOD_SteelBeams.SteelBeam With {.E = P3.Steel(0).E, .Fy = P3.Steel(0).Ft(0)}}
-        Assert.True(MOD_SteelBeams.GetSteelBeamFromDataBaseNew("HP310X79", P3.Struts(0).BM, True, 2, True))
-        For Each X As Double In {0.5, 1.5}
-            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("add raker at elevation 96"), P3.DesignSections, 0, 0, False)
-            DS.Supports.Last.X = X : DS.Supports.Last.Angle = 70
+    Public Sub SteelPilesUnderAGravityWallTakeItsNetHorizontalForce()
+        For Each Section As String In {"HP310X79", "PIPE12STD"}
+            Dim P3 = TestProjects.GravityBlockProject()
+            Dim DS As DesignSection = P3.DesignSections(0)
+            P3.Struts(0) = New MOD_Struts.Strut With {.Name = Section, .BM = New MOD_SteelBeams.SteelBeam With {.E = P3.Steel(0).E, .Fy = P3.Steel(0).Ft(0)}}
+            Assert.True(MOD_SteelBeams.GetSteelBeamFromDataBaseNew(Section, P3.Struts(0).BM, True, 2, True))
+            For Each X As Double In {0.5, 1.5}
+                MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("add raker at elevation 96"), P3.DesignSections, 0, 0, False)
+                DS.Supports.Last.X = X : DS.Supports.Last.Angle = 70
+            Next
+            Analyze(P3)
+            Dim Res = DS.Staging(0).RT_Wal.MyResults, P1 = DS.Supports(0), P2 = DS.Supports(1)
+            Assert.Equal(4.0, P1.S)
+            Assert.Equal((Res.FxDR(0) - Res.FXres(0)) * 4, P1.Flat(0) + P2.Flat(0), 6)
+            Assert.True(P1.M(0) > 0 AndAlso P2.M(0) > 0, Section)
         Next
-        Analyze(P3)
-        Dim Res = DS.Staging(0).RT_Wal.MyResults, P1 = DS.Supports(0), P2 = DS.Supports(1)
-        Assert.Equal(4.0, P1.S)
-        Assert.Equal((Res.FxDR(0) - Res.FXres(0)) * 4, P1.Flat(0) + P2.Flat(0), 6)
-        Assert.True(P1.M(0) > 0 AndAlso P2.M(0) > 0)
     End Sub
 
     ' Job: footings behind the wizard's "Caisson walls" (tile 14), height 10, sized by Yes. Two footings
