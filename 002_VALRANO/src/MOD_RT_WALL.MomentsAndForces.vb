@@ -73,32 +73,39 @@ Partial Module MOD_RT_WALL
                             MyW.SpLI(i).Sa(MyN) = ui * Ba / Ka
                         End If
                     End If
-
-                    If MyW.SpLJ(i).IsActive(MyN) = True Then
-                        If MyW.SpLJ(i).Fr(MyN) > 0 Then
-                            Fd = MyW.SpLJ(i).Fr(MyN)
-
-                            Ua = MyW.SpLJ(i).R(MyN)
-                            ui = MyW.SpLJ(i).Sa(MyN)
-                            If MyST.UseWallFRA = True Then
-                                Re = Return_ActiveWallFrictionDeltaRAD(MyWi, Fd)
-                            Else
-                                Re = 0
-                            End If
-
-                            Ka = (1 - Sin(Fd)) / (1 + Sin(Fd))
-                            Ba = Cos(Fd) * Cos(Fd) / (Cos(Re) * (1 + Sqrt(Sin(Re + Fd) * Sin(Fd) / Cos(Re))) ^ 2)
-                            Ba = Sin(backFaceAngle + Fd) * Sin(backFaceAngle + Fd) / (Sin(backFaceAngle) * Sin(backFaceAngle) * Sin(backFaceAngle - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(backFaceAngle - Re) * Sin(backFaceAngle)))) ^ 2)
-                            Ba *= Sin(backFaceAngle - Re)
-
-                            MyW.SpLJ(i).R(MyN) = Ua * Ba / Ka
-                            MyW.SpLJ(i).Sa(MyN) = ui * Ba / Ka
-
-                        End If
-                    End If
-
                 Next i
             Next j
+
+            ' The outer springs belong to the wall's nodes, not to a line, so each is rescaled
+            ' once, as on the right side.
+            For i = 0 To MyW.Nd
+
+                backFaceAngle = MyW.BL(i)
+
+                If MyW.SpLJ(i).IsActive(MyN) = True Then
+                    If MyW.SpLJ(i).Fr(MyN) > 0 Then
+                        Fd = MyW.SpLJ(i).Fr(MyN)
+
+                        Ua = MyW.SpLJ(i).R(MyN)
+                        ui = MyW.SpLJ(i).Sa(MyN)
+                        If MyST.UseWallFRA = True Then
+                            Re = Return_ActiveWallFrictionDeltaRAD(MyWi, Fd)
+                        Else
+                            Re = 0
+                        End If
+
+                        Ka = (1 - Sin(Fd)) / (1 + Sin(Fd))
+                        Ba = Cos(Fd) * Cos(Fd) / (Cos(Re) * (1 + Sqrt(Sin(Re + Fd) * Sin(Fd) / Cos(Re))) ^ 2)
+                        Ba = Sin(backFaceAngle + Fd) * Sin(backFaceAngle + Fd) / (Sin(backFaceAngle) * Sin(backFaceAngle) * Sin(backFaceAngle - Re) * (1 + Sqrt(Sin(Fd + Re) * Sin(Fd) / (Sin(backFaceAngle - Re) * Sin(backFaceAngle)))) ^ 2)
+                        Ba *= Sin(backFaceAngle - Re)
+
+                        MyW.SpLJ(i).R(MyN) = Ua * Ba / Ka
+                        MyW.SpLJ(i).Sa(MyN) = ui * Ba / Ka
+
+                    End If
+                End If
+
+            Next i
         End If
 
         If DR_Side = 1 Then
