@@ -357,7 +357,7 @@ FindL:
                     If xLeft > 1 Then
                         Dim Angulo2 As Double
 
-                        Dim Angulo3 As Double = Mod_Math.FindAnglefromX(R.x(xLeft), R.y(xLeft + 1), R.x(xLeft - 1), R.y(xLeft - 1))
+                        Dim Angulo3 As Double = Mod_Math.FindAnglefromX(R.x(xLeft), R.y(xLeft), R.x(xLeft - 1), R.y(xLeft - 1))
                         For jj = xLeft - 1 To 0 Step -1
                             Angulo2 = Mod_Math.FindAnglefromX(R.x(jj + 1), R.y(jj + 1), R.x(jj), R.y(jj))
                             If Angulo2 < 0 Then Continue For
@@ -368,7 +368,7 @@ FindL:
                             End If
                         Next
                     ElseIf xLeft = 1 Then
-                        Dim Angulo3 As Double = Mod_Math.FindAnglefromX(R.x(xLeft), R.y(xLeft + 1), R.x(xLeft - 1), R.y(xLeft - 1))
+                        Dim Angulo3 As Double = Mod_Math.FindAnglefromX(R.x(xLeft), R.y(xLeft), R.x(xLeft - 1), R.y(xLeft - 1))
                         W.BL(i) = Angulo3
                     End If
 
