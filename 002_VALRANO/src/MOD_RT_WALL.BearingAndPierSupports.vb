@@ -329,9 +329,9 @@ Nye:
                 IsCompression = True
             End If
             Pult = PILE_FindAxialCapacity(MyN, SP(NpLList(i)), R.y(0), MyB, MyW, ST, GWT, MySoils, tempUserCode, 40, DS, LimitSkin, mSkin, IsCompression, MyU, R, PileSettings(0), UseCustomLineMode, Wres, MyScratch, P3)
-            ' Tension capacity is cut to TensionRP percent. For example, 500 with 70 gives
-            ' 350.
-            If IsTension Then Pult *= PileSettings(0).TensionRP / 100
+            ' Tension capacity is cut to the TensionRP share (a fraction, as in MOD_Piles). For
+            ' example, 500 with 0.7 gives 350.
+            If IsTension Then Pult *= PileSettings(0).TensionRP
             SP(NpLList(i)).PultGEO(MyN) = Pult
             SP(NpLList(i)).PallGEO(MyN) = SP(NpLList(i)).PultGEO(MyN) / FSall
         Next
