@@ -267,7 +267,7 @@ SkipWallCheck1a:
             If K >= 0 Then
                 For I = 0 To K
                     If DS.Supports(I).WallIndex = 0 Or DS.Supports(I).WallIndexEnd = 0 Then
-                        If DS.Supports(I).IsActive(J) = True Then
+                        If DS.Supports(I).IsActive(MyN) = True Then
                             TestExists = True : GoTo SkipWallCheck
                         End If
                     End If
@@ -277,7 +277,7 @@ SkipWallCheck1a:
                 TestExists = False
             End If
 
-            If TestExists = True Then
+            If TestExists = False Then
                 J = 60
                 NewValue = "Ka"
                 Call STW(J).AddFromStandardWarning(W, STW(J), DS_Index, Windex, MyN, MyN, ID, NewValue, ID)

@@ -89,6 +89,26 @@ Public Class AnalysisChecksTests
         Next
     End Sub
 
+    ' Job: the standard warnings, for active pressures on a wall with no support. The wizard's
+    ' tieback section (ground 100, dig to 94, tieback at 97) in a conventional analysis with active
+    ' driving pressures: each stage where the tieback does not act yet gets warning 60, the others
+    ' none (no stage got it: it was given only where a support acted, and then skipped).
+    <Fact>
+    Public Sub ActivePressuresOnAWallWithoutSupportsAreWarned()
+        Dim P3 = TestProjects.SandProject()
+        Dim Wiz As New FRM_Wizard(0, 100.0, 94.0, 90.0, New List(Of Double) From {97.0}, 2.5, 5.0)
+        Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages
+        DS.UseConventional = True
+        For i As Integer = 0 To n
+            DS.Staging(0).S(i).Drive_PressureMethod = 0
+        Next
+        Analyze(P3)
+        Dim Free = Enumerable.Range(0, n + 1).Where(Function(i) Not DS.Supports(0).IsActive(i)).ToArray
+        Assert.NotEmpty(Free)
+        Assert.True(Free.Length <= n)
+        Assert.Equal(Free, DS.MyWarnings.Where(Function(W) W.BaseID = 60).Select(Function(W) W.StageNo).ToArray)
+    End Sub
+
     ' Job: the wizard's pressure choices. "German EAB (From active pressures)" gives the stages with
     ' a support the EAB method (10); "WMATA" the WMATA pressures (11) with the WMATA beam analysis (4).
     <Fact>
