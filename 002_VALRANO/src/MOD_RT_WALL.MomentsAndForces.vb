@@ -375,17 +375,21 @@ Partial Module MOD_RT_WALL
                                 BL = 0.5 * (R.RL(I).xp(Ic + 1) + R.RL(I).xp(Ic))
                                 BC = BL
                                 Top = 0.5 * (R.RL(I).yp(Ic + 1) + R.RL(I).yp(Ic))
+                                LINko = Xc - BL
+                                ' The lever arm of the vertical forces is mirrored for the right
+                                ' side, so moments stay positive toward the resisting direction.
+                                If DR_Side = 1 Then LINko = BL - Xc
 
                                 ' Average vertical soil stress times horizontal length gives the
                                 ' vertical force. For stresses 10 and 20 over 2 m, this is 15*2 =
                                 ' 30.
                                 Mri = 0.5 * (R.RL(I).sy(Ic, MyN) + R.RL(I).sy(Ic + 1, MyN)) * DeltaY
                                 NRsoil = NRsoil + Mri
-                                Mws_RES = Mws_RES + Mri * (Xc - BL)
+                                Mws_RES = Mws_RES + Mri * LINko
 
                                 Fr_Soil = Fr_Soil + Mri
                                 ' This moment uses an absolute arm, while Mws_RES keeps the sign
-                                ' of Xc - BL.
+                                ' of the mirrored arm LINko.
                                 Mri_Soil = Mri_Soil + Mri * Abs(Xc - BL)
 
                                 '**************************
@@ -398,17 +402,17 @@ Partial Module MOD_RT_WALL
                                 If R.UseDriveAtBackEdge = False Then
                                     NRsoil = NRsoil + Fri
                                     NRsoil = NRsoil + Wave
-                                    Mws_RES = Mws_RES + Fri * (Xc - BL)
-                                    Mws_RES = Mws_RES + Wave * (Xc - BL)
+                                    Mws_RES = Mws_RES + Fri * LINko
+                                    Mws_RES = Mws_RES + Wave * LINko
 
                                     NRw_UP = NRw_UP + Fri
-                                    Mwater_RES = Mwater_RES + Fri * (Xc - BL)
+                                    Mwater_RES = Mwater_RES + Fri * LINko
                                 Else
                                     NRsoil = NRsoil + Fri
 
-                                    Mws_RES = Mws_RES + Fri * (Xc - BL)
+                                    Mws_RES = Mws_RES + Fri * LINko
                                     NRw_UP = NRw_UP + Fri
-                                    Mwater_RES = Mwater_RES + Fri * (Xc - BL)
+                                    Mwater_RES = Mwater_RES + Fri * LINko
                                 End If
 
                                 If Wave <> 0 Then
@@ -441,10 +445,6 @@ Partial Module MOD_RT_WALL
                                 '***************************
 
                                 Frj = 0.5 * (R.RL(I).qy(Ic, MyN) + R.RL(I).qy(Ic + 1, MyN)) * DeltaY
-                                LINko = Xc - BL
-                                ' The lever arm is mirrored for the right side, so moments stay
-                                ' positive toward the resisting direction.
-                                If DR_Side = 1 Then LINko = BL - Xc
 
                                 ' Positive vertical surcharge resists. Zero or negative surcharge
                                 ' is counted as driving with its sign flipped.

@@ -283,6 +283,30 @@ Public Class GravityWallTests
         Assert.Contains("overturning safety factor 4.518,", Log)
     End Sub
 
+    ' Job: overturning of a gravity wall driven from the right: the block of TestProjects made a T, 4
+    ' wide with a stem 2 wide on a base 1 thick (ledges from -1 to 0 and 2 to 3 at 97), dug 3 on the
+    ' left, water at 99 on both sides. The water on each ledge, 2 x 1 x 9.81 = 19.62 kN/m, resists
+    ' about the left toe with arms 0.5 and 3.5: 78.48 kN-m/m, and the overturning factor is that of the
+    ' wall driven from the left, 2.99 (the arms were not mirrored: -78.48 and 1.698).
+    <Fact>
+    Public Sub WaterOnTheLedgesOfAWallDrivenFromTheRightResists()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages()
+        For Each C As String In {"excavate right -3", "excavate left 3"}
+            MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(C), P3.DesignSections, 0, 0, False)
+        Next
+        For Each R As MOD_RT_WALL.RT_Wall In {P3.RT_WallSections(0), DS.Staging(0).RT_Wal}
+            R.B = 4.0 : R.Xs = 1.0 : R.Ts = 2.0 : R.Th = 1.0 : R.Tt = 1.0
+        Next
+        MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, DS.Staging(0).MyWall, DS.ProjectInfo, P3)
+        For i As Integer = 0 To n
+            DS.Staging(0).S(i).Water.Z = 99 : DS.Staging(0).S(i).Water.Zexc = 99
+        Next
+        Dim Log As String = Analyze(P3)
+        Assert.Equal(78.48, DS.Staging(0).RT_Wal.MyResults.Mres_WaterY(n), 6)
+        Assert.Contains("overturning safety factor 2.994,", Log)
+    End Sub
+
     ' Job: H-piles and pipe piles under a gravity wall: the block of TestProjects on two rakers of the
     ' steel table's HP310X79 (an I shape), then PIPE12STD, under its base at 0.5 and 1.5, set at 70 degrees
     ' in the support's screen. Between them the piles take the net horizontal force on the block, 46.7 -
