@@ -241,11 +241,10 @@ Module MOD_StripSurcharges 'surcharges
             w.WriteElementString("IsFieldSurcharge", CStr(IsFieldSurcharge))
             w.WriteElementString("CutOffAboveElevation", CStr(CutOffAboveElevation))
             w.WriteElementString("KeepBehindWall", CStr(KeepBehindWall))
-            ' CStr here and CDbl on reading both follow the current culture. A file reads back
-            ' correctly only under a culture with the same decimal separator.
-            w.WriteElementString("XkeepBack", CStr(XkeepBack))
-            w.WriteElementString("X0", CStr(X(0)))
-            w.WriteElementString("X1", CStr(X(1)))
+            ' Numbers are written in invariant culture, so a file reads back under any culture.
+            w.WriteElementString("XkeepBack", MOD_XML.DblToText(XkeepBack))
+            w.WriteElementString("X0", MOD_XML.DblToText(X(0)))
+            w.WriteElementString("X1", MOD_XML.DblToText(X(1)))
 
             Dim nStages As Integer = IsActive.GetUpperBound(0)
             ' Stores the upper bound, not the count. For example, 4 stages are stored as 3. It is
@@ -255,12 +254,12 @@ Module MOD_StripSurcharges 'surcharges
                 w.WriteStartElement("StageData")
                 w.WriteAttributeString("Number", CStr(I))
                 w.WriteElementString("IsActive", CStr(IsActive(I)))
-                w.WriteElementString("Z0", CStr(Z(0, I)))
-                w.WriteElementString("Z1", CStr(Z(1, I)))
-                w.WriteElementString("qZ0", CStr(qZ(0, I)))
-                w.WriteElementString("qZ1", CStr(qZ(1, I)))
-                w.WriteElementString("qX0", CStr(qX(0, I)))
-                w.WriteElementString("qX1", CStr(qX(1, I)))
+                w.WriteElementString("Z0", MOD_XML.DblToText(Z(0, I)))
+                w.WriteElementString("Z1", MOD_XML.DblToText(Z(1, I)))
+                w.WriteElementString("qZ0", MOD_XML.DblToText(qZ(0, I)))
+                w.WriteElementString("qZ1", MOD_XML.DblToText(qZ(1, I)))
+                w.WriteElementString("qX0", MOD_XML.DblToText(qX(0, I)))
+                w.WriteElementString("qX1", MOD_XML.DblToText(qX(1, I)))
                 w.WriteEndElement() 'stageDAta
             Next
             w.WriteEndElement() 'StripSurcharge
@@ -293,11 +292,11 @@ Module MOD_StripSurcharges 'surcharges
                     Case "KeepBehindWall"
                         Me.KeepBehindWall = CBool(X2.InnerText.ToString)
                     Case "XkeepBack"
-                        Me.XkeepBack = CDbl(X2.InnerText.ToString)
+                        Me.XkeepBack = MOD_XML.TextToDbl(X2.InnerText)
                     Case "X0"
-                        Me.X(0) = CDbl(X2.InnerText.ToString)
+                        Me.X(0) = MOD_XML.TextToDbl(X2.InnerText)
                     Case "X1"
-                        Me.X(1) = CDbl(X2.InnerText.ToString)
+                        Me.X(1) = MOD_XML.TextToDbl(X2.InnerText)
                     Case "Stages"
                         Dim Nstages As Integer = CInt(X2.InnerText.ToString)
                         RedimPreserveStages(Nstages)
@@ -310,17 +309,17 @@ Module MOD_StripSurcharges 'surcharges
                                 Case "IsActive"
                                     IsActive(Num) = CBool(NS.InnerText.ToString)
                                 Case "Z0"
-                                    Z(0, Num) = CDbl(NS.InnerText.ToString)
+                                    Z(0, Num) = MOD_XML.TextToDbl(NS.InnerText)
                                 Case "Z1"
-                                    Z(1, Num) = CDbl(NS.InnerText.ToString)
+                                    Z(1, Num) = MOD_XML.TextToDbl(NS.InnerText)
                                 Case "qZ0"
-                                    qZ(0, Num) = CDbl(NS.InnerText.ToString)
+                                    qZ(0, Num) = MOD_XML.TextToDbl(NS.InnerText)
                                 Case "qZ1"
-                                    qZ(1, Num) = CDbl(NS.InnerText.ToString)
+                                    qZ(1, Num) = MOD_XML.TextToDbl(NS.InnerText)
                                 Case "qX0"
-                                    qX(0, Num) = CDbl(NS.InnerText.ToString)
+                                    qX(0, Num) = MOD_XML.TextToDbl(NS.InnerText)
                                 Case "qX1"
-                                    qX(1, Num) = CDbl(NS.InnerText.ToString)
+                                    qX(1, Num) = MOD_XML.TextToDbl(NS.InnerText)
                             End Select
                         Next
                 End Select

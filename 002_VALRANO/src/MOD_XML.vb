@@ -33,12 +33,12 @@ Module MOD_XML
     End Sub
 
 #Region "Value text"
-    Private Function DblToText(ByVal V As Double) As String
+    Public Function DblToText(ByVal V As Double) As String
         Return V.ToString("R", CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>Reads a number written by DblToText; text in the current culture is accepted too.</summary>
-    Private Function TextToDbl(ByVal T As String) As Double
+    Public Function TextToDbl(ByVal T As String) As Double
         Dim V As Double
         If Double.TryParse(T, NumberStyles.Float, CultureInfo.InvariantCulture, V) Then Return V
         Return CDbl(T)

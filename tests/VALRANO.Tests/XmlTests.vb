@@ -156,4 +156,31 @@ Public Class XmlTests
         Assert.Equal(1, P3.DesignSections(1).Staging(0).MyWall.MyWallIndex)
     End Sub
 
+    ' Job: a strip surcharge written to the project file under a culture with decimal commas
+    ' (de-DE) and read back under one with decimal points: its ends (-20.5 to -2.5) and its
+    ' pressure (10.5) come back as they were.
+    <Fact>
+    Public Sub StripSurchargeSavedUnderADecimalCommaCultureReadsBack()
+        Dim P3 = TestProjects.SandProject()
+        Dim One As Integer = 1
+        MOD_DeepCommandCenter.DeepCommandCenter.AddNewSurfaceSurcharge(P3.DesignSections(0).Surcharges, -20.5, 100.0, -2.5, 100.0, 10.5, 0.0, P3.DesignSections(0), One)
+        Dim sb As New Text.StringBuilder
+        Dim C = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Using w = XmlWriter.Create(sb)
+                MOD_StripSurcharges.Surcharge.WriteXMLlist(w, "Surcharges", P3.DesignSections(0).Surcharges)
+            End Using
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim doc As New XmlDocument
+            doc.LoadXml(sb.ToString)
+            Dim L As New List(Of MOD_StripSurcharges.Surcharge)
+            MOD_StripSurcharges.Surcharge.ReadXMLlist(doc.DocumentElement.ChildNodes, L)
+            Assert.Equal({-20.5, -2.5}, L(0).X)
+            Assert.Equal(10.5, L(0).qZ(0, 0))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = C
+        End Try
+    End Sub
+
 End Class
