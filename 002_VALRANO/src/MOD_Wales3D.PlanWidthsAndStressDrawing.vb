@@ -49,11 +49,11 @@ Partial Module MOD_Wales3D
             Dim MyWL As Integer
             Dim AzBase As Double = 90
             Dim Located As Boolean
+            MyWL = WL_Index
             Try
                 'Angle and width of Wale
                 MyDS = WP(WP_Index).DS_Index
                 MySP = SP_Index
-                MyWL = WL_Index
                 If DS(MyDS).Supports(MySP).Type = 0 Then
                     If WS(MyWL).Auto_Angle = True Then
                         AzBase = DS(MyDS).Supports(MySP).Angle
@@ -65,8 +65,8 @@ Partial Module MOD_Wales3D
                 End If
             Catch ex As Exception
             End Try
-            ' If the lookup above threw, AzBase stays 90, Located stays False and the indices keep
-            ' whatever was set before the failure.
+            ' If the lookup above threw, AzBase stays 90 and Located stays False; the width is still
+            ' that of the waler's own section.
             Dim Wl1 As Double
             Select Case WalerSectionType
                 Case 0 'Standard Member
@@ -134,11 +134,11 @@ Partial Module MOD_Wales3D
 
             ' AzHeader is an output and starts at 90; only the located branches below change it.
             AzHeader = 90
+            MyWL = WL_Index
             Try
                 'Angle and width of Wale
                 MyDS = WP(WP_Index).DS_Index
                 MySP = SP_Index
-                MyWL = WL_Index
                 If DS(MyDS).Supports(MySP).Type = 0 Then
                     If WS(MyWL).Auto_Angle = True Then
                         AzBase = DS(MyDS).Supports(MySP).Angle

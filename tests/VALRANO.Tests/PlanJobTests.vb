@@ -556,4 +556,24 @@ Public Class PlanJobTests
         End Sub)
     End Sub
 
+    ' Job: the net length of a strut between two walers (a hydraulic strut's autocomplete,
+    ' Strut3DD.Return_NetLengthMinusWalersAndConnectors). The walers face each other on plan nodes
+    ' 10 apart, on no wall perimeter, and use the project's second waler section, 60 cm wide: the strut loses
+    ' 0.6 m at each end and is 8.8 m long.
+    <Fact>
+    Public Sub StrutBetweenWalersOffAPerimeterLosesTheirSectionWidths()
+        Dim P3 = TestProjects.SandProject()
+        MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
+        ReDim Preserve P3.WaleSections(1)
+        MOD_Wales.WaleSection_Copy(P3.WaleSections(0), P3.WaleSections(1))
+        P3.WaleSections(1).BM.bf = 60
+        ReDim P3.NODES(3)
+        P3.NODES(1).X = 30 : P3.NODES(2).Y = 10 : P3.NODES(3).X = 30 : P3.NODES(3).Y = 10
+        For Each k In {(1, 0), (2, 3)}
+            P3.WaleSegments.Add(New MOD_Wales3D.WaleSegment(True, P3) With {.N1 = k.Item1, .N2 = k.Item2, .WL_Index = 1, .Z = 97})
+        Next
+        Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = 0, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = 2, .OFFset2 = 7}
+        Assert.Equal(8.8, T.Return_NetLengthMinusWalersAndConnectors(P3.NODES, P3.GeneralInfo, 0, 0, False, P3.WaleSegments, 0, P3), 9)
+    End Sub
+
 End Class
