@@ -116,13 +116,12 @@ Partial Module MOD_Wales3D
                         AzBase = 90 - WS(MyWL).Beta
                     End If
                 End If
-                ' This override sits inside the Try, so if any lookup above throws, CustomAngle is
-                ' skipped and the default 90 is returned.
-                If UseCustomAngle = True Then
-                    AzBase = 90 - CustomAngle
-                End If
             Catch ex As Exception
             End Try
+            ' The custom angle holds even when a lookup above throws.
+            If UseCustomAngle = True Then
+                AzBase = 90 - CustomAngle
+            End If
             Return AzBase
         End Function
 

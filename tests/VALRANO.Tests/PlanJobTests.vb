@@ -559,9 +559,10 @@ Public Class PlanJobTests
     ' Job: the net length of a strut between two walers (a hydraulic strut's autocomplete,
     ' Strut3DD.Return_NetLengthMinusWalersAndConnectors). The walers face each other on plan nodes
     ' 10 apart, on no wall perimeter, and use the project's second waler section, 60 cm wide: the strut loses
-    ' 0.6 m at each end and is 8.8 m long.
+    ' 0.6 m at each end and is 8.8 m long. Such a waler given a custom angle of 30 degrees (its
+    ' azimuth 60) carries it into the axial loads from its supports.
     <Fact>
-    Public Sub StrutBetweenWalersOffAPerimeterLosesTheirSectionWidths()
+    Public Sub WalersOffAPerimeterKeepTheirSectionAndCustomAngle()
         Dim P3 = TestProjects.SandProject()
         MOD_Wales.SetDefaultWales(P3.WaleSections, P3)
         ReDim Preserve P3.WaleSections(1)
@@ -574,6 +575,8 @@ Public Class PlanJobTests
         Next
         Dim T As New Strut3DD(True, P3) With {.UseWaleN1 = True, .N1 = 0, .OFFset1 = 7, .UseWaleN2 = True, .WL2_Index = 1, .N2 = 2, .OFFset2 = 7}
         Assert.Equal(8.8, T.Return_NetLengthMinusWalersAndConnectors(P3.NODES, P3.GeneralInfo, 0, 0, False, P3.WaleSegments, 0, P3), 9)
+        P3.WaleSegments(0).UseCustomAngle = True : P3.WaleSegments(0).CustomAngle = 30
+        Assert.Equal(60.0, P3.WaleSegments(0).WaleSegment_AzAngle(P3.WaleSections, P3.DesignSections, P3.WallPerimeters))
     End Sub
 
 End Class
