@@ -129,10 +129,15 @@ Partial Module MOD_Wales3D
                         N = Math.Min(MyN1, A3(NarrType(I)).IsActive.GetUpperBound(0))
                         SN = A3(NarrType(I)).Name
 
+                        ' The anchor's plan angle at the end on this waler; its force is held in
+                        ' FxST whichever end bears on the waler.
                         Select Case NarrElementToDrawIndex(I)
                             Case 0
+                                SupportWalerAngle = A3(NarrType(I)).MyAngle(P3.NODES, P3.WaleSegments, True)
                                 SupportReact = A3(NarrType(I)).MySupport.FxST(N) * Math.Abs(Math.Cos(A3(NarrType(I)).angleZ * Math.PI / 180))
                             Case 1
+                                SupportWalerAngle = A3(NarrType(I)).MyAngle(P3.NODES, P3.WaleSegments, False)
+                                SupportReact = A3(NarrType(I)).MySupport.FxST(N) * Math.Abs(Math.Cos(A3(NarrType(I)).angleZ * Math.PI / 180))
                         End Select
 
                         ' For anchors, Rmax shows the same value as the drawn reaction.
