@@ -790,15 +790,17 @@ Friend Class netDXF_IO
     End Sub
     ''' <summary>
     ''' The whole file is loaded just to list its layout names, and load exceptions are not caught
-    ''' here.
+    ''' here. A file the library returns no document for gives an empty list.
     ''' </summary>
     Friend Function getAvailableLayouts(ByVal fname As String) As List(Of String)
         Dim outLst As New List(Of String)
         Dim dxfDoc As DxfDocument
         dxfDoc = DxfDocument.Load(fname)
-        For Each Lytype As Objects.Layout In dxfDoc.Layouts
-            outLst.Add(Lytype.Name)
-        Next
+        If Not dxfDoc Is Nothing Then
+            For Each Lytype As Objects.Layout In dxfDoc.Layouts
+                outLst.Add(Lytype.Name)
+            Next
+        End If
         Return outLst
     End Function
 End Class
