@@ -1820,13 +1820,13 @@ Module MOD_TunnelSettlementCalcs
                         'approximate elongated section with a circular section
 
                         Dim CUT As PerimeterLine = GetTunnelOuterPerimeter(TI, MyN)
-                        If CUT Is Nothing Then Exit Sub
+                        If CUT Is Nothing Then Continue For
 
                         Dim EL_TOP_TUN As Double = CUT.GetMaxY
                         Dim EL_BOT_TUN As Double = CUT.GetMinY
 
                         Dim EL_WL As Double = Water_EL(MyN, TI.x, DS, WLindxT)
-                        If EL_WL <= EL_BOT_TUN Then Exit Sub
+                        If EL_WL <= EL_BOT_TUN Then Continue For
 
                         Dim ELIndx As Integer = MyB.LayerIndexAtEL(EL_TOP_TUN)
                         'get general soil condition (over three points, ground surface, tunnel crown, tunnel invert.

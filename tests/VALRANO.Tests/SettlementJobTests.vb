@@ -165,4 +165,38 @@ Public Class SettlementJobTests
         Main.Dispose()
     End Sub
 
+    ' Job: permeable tunnels drawing the water down. A second TBM tunnel (x 50, elevation 70) added by the
+    ' wizard, both tunnels permeable (water drawn down to them) and the water at 80: tunnel 1 (invert
+    ' 82.5) lies above it, tunnel 2 below. The analysis draws the water over tunnel 2 down to its axis,
+    ' and the ground there settles under the rise of effective stress in the sand (E 20000) down to the
+    ' section's bottom at 0, 9.81 (10 x 70 + 10^2 / 2) / 20000 = 36.79 cm, besides the two troughs (0.38).
+    <Fact>
+    Public Sub WaterDrawnDownToAPermeableTunnelSettlesTheGround()
+        Dim Main As FormMainNew = Nothing
+        Dim P3 = TunnelProject(Main)
+        Dim DS = P3.DesignSections(0)
+        Dim W As New Tunnel_Wizard(DS)
+        W.txt_tbm_xc.Text = "50"
+        W.TXT_tbm_zc.Text = "70"
+        W.TXT_TBM_radius.Text = "2.5"
+        W.TXT_TBM1_totalsoilloss.Text = "1"
+        W.CBX_TBM_startingstage.SelectedIndex = 0
+        W.addTunnels()
+        W.Dispose()
+        For Each T In DS.TunnelInstances
+            T.WaterBoundaries = 1
+        Next
+        For n = 0 To DS.GetNumberOfStages
+            DS.Staging(0).S(n).Water.Z = 80
+            DS.Staging(0).S(n).Water.Zexc = 80
+        Next
+        Click(Main, "Tunnel settlement analysis on/off")
+        Click(Main, "Analyze current design section")
+        Dim M = System.Text.RegularExpressions.Regex.Match(Main.TXT_Anal_PRG.Text, "Tunnel settlements, stage 2: Smax = (\S+) cm at x = (\S+)")
+        Assert.InRange(CDbl(M.Groups(1).Value), 36.79 + 0.3, 36.79 + 0.4)
+        Assert.InRange(CDbl(M.Groups(2).Value), 47.5, 52.5)
+        Assert.Equal(70, DS.TunnelSettlementResults.Last.ELw.Min, 6)
+        Main.Dispose()
+    End Sub
+
 End Class
