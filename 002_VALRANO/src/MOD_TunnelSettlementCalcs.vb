@@ -2226,7 +2226,7 @@ Module MOD_TunnelSettlementCalcs
             'Step 1: equivalent tunnel dimension
             Dim tmT As Double = Asett * 4 / Perimeter
             'find a point of expected interaction
-            Dim iLim As Double
+            Dim iLim As Double = DS.ProjectInfo.Bottom
             iLim = Math.Min(iLim, EL_BOT_TUN - tmT)
             'check at all bottom levels
             For iL As Integer = MyB.MyLayers.Count - 1 To ELINDX1 Step -1

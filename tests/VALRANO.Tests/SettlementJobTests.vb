@@ -109,6 +109,25 @@ Public Class SettlementJobTests
         Main.Dispose()
     End Sub
 
+    ' The sand project's start plan and ground model (MOD_Draw2DPlan.SetDefault3D) and a tunnel line of
+    ' the default tunnel section (radius 3) through the plan points XY (x, y pairs) at elevation 80, with
+    ' 1 % volume loss from stage 0 (its stage properties), as the plan commands make them; the line.
+    Private Shared Function TunnelLine(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal ParamArray XY() As Double) As MOD_UtilityLines.UtilityNetwork
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim TS As New MOD_Tunnels.TunnelSection(True)
+        TS.SetDefault(P3.GeneralInfo)
+        P3.TunnelSections.Add(TS)
+        Dim S As New ModBorings.SurfaceLine With {.PT = New Dpoint(XY.Length \ 2 - 1) {}}
+        For k As Integer = 0 To S.PT.Length - 1
+            S.PT(k).X = XY(2 * k) : S.PT(k).Y = XY(2 * k + 1)
+        Next
+        Dim T As New MOD_UtilityLines.UtilityNetwork(True) With {.NAME = "Tunnel 1"}
+        T.AddFromSurfaceLine(S, 80, TS, P3.GeneralInfo, P3.Linings)
+        T.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
+        P3.UtilityNetworks.Add(T)
+        Return T
+    End Function
+
     ' Job: a utility line over a tunnel line of the project. A tunnel line (the default tunnel section) along
     ' plan y at x 20, elevation 80, with 1 % volume loss from stage 0 (its stage properties), and a utility
     ' line across it at y 20, as the plan commands make them; the project settlements and the damage run
@@ -117,17 +136,7 @@ Public Class SettlementJobTests
     <Fact>
     Public Sub UtilityLineOverATunnelLineGetsItsSettlement()
         Dim P3 = TestProjects.SandProject()
-        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3) ' the start's plan and ground model
-        Dim TS As New MOD_Tunnels.TunnelSection(True)
-        TS.SetDefault(P3.GeneralInfo)
-        P3.TunnelSections.Add(TS)
-        Dim S As New ModBorings.SurfaceLine With {.PT = New Dpoint(1) {}}
-        S.PT(0).X = 20 : S.PT(0).Y = 60
-        S.PT(1).X = 20 : S.PT(1).Y = -20
-        Dim T As New MOD_UtilityLines.UtilityNetwork(True) With {.NAME = "Tunnel 1"}
-        T.AddFromSurfaceLine(S, 80, TS, P3.GeneralInfo, P3.Linings)
-        T.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
-        P3.UtilityNetworks.Add(T)
+        TunnelLine(P3, 20, 60, 20, -20)
         Dim U As New MOD_SubwayAlignment.SubwayAlignment("UT_1") With {.Name = "Utility 1", .TYPE = ENUM_LineType.utility}
         U.AddPoint(-20, 20)
         U.AddPoint(60, 20)
@@ -143,6 +152,27 @@ Public Class SettlementJobTests
         Dim M = System.Text.RegularExpressions.Regex.Match(Main.TXT_Anal_PRG.Text, "Utility 1, stage 0: largest settlement (\S+),")
         Assert.True(M.Success)
         Assert.InRange(CDbl(M.Groups(1).Value), 0.95 * Smax, 1.01 * Smax)
+        Main.Dispose()
+    End Sub
+
+    ' Job: drawdown along a tunnel line of the project. The tunnel line of the utility test drains (water
+    ' drawn down to it from stage 0), the water at 95 and the section's model bottom at 40. The water over
+    ' the axis falls to it (80), and the ground there settles by the Gaussian trough (0.784 cm) and under
+    ' the rise of effective stress in the sand (E 20000) down to the bottom: 9.81 (15 x 40 + 15^2 / 2) /
+    ' 20000 = 34.95 cm.
+    <Fact>
+    Public Sub DrainingTunnelLineDrawsTheWaterDownToTheModelBottom()
+        Dim P3 = TestProjects.SandProject()
+        TunnelLine(P3, 20, 60, 20, -20).Items(0).StageProperties(0).DrainageMode = MOD_UtilityLines.ItemStageProperties.DrainageMode_Drained
+        Dim DS = P3.DesignSections(0)
+        DS.Staging(0).S(0).Water.Z = 95
+        DS.Staging(0).S(0).Water.Zexc = 95
+        DS.ProjectInfo.Bottom = 40
+        Dim Main As New FormMainNew
+        Click(Main, "Tunnel and drawdown settlements (project)")
+        Dim Over = MOD_BuildingDamage.GlobalSettlements3D.StageSettl(0).pointList.Where(Function(q) Math.Abs(q.x - 20) < 0.5).ToList()
+        Assert.NotEmpty(Over)
+        Assert.All(Over, Sub(q) Assert.InRange(q.DV, 0.784 + 34.95 - 0.02, 0.784 + 34.95 + 0.02))
         Main.Dispose()
     End Sub
 
