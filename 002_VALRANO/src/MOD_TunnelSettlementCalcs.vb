@@ -2370,7 +2370,7 @@ Module MOD_TunnelSettlementCalcs
                     Dim nX As Double = o.GetStationXposAtnode(New Node3D() With {.X = o.Items(i).N1.x, .Y = o.Items(i).N1.y}, LnodeList)
                     '2) add to the listOfXpos
                     Dim tempLoc As Integer = -1
-                    Dim AlreadyListed As Boolean
+                    Dim AlreadyListed As Boolean = False
                     If Not ListOfXpos.Contains(nX) Then
                         For n As Integer = 0 To ListOfXpos.Count - 1
                             ' Stations equal to three decimals count as already listed and are not

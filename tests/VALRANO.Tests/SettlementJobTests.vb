@@ -176,6 +176,24 @@ Public Class SettlementJobTests
         Main.Dispose()
     End Sub
 
+    ' Job: a tunnel line that takes its settlements from the section it crosses. The line (x 20, vertices at
+    ' y -40, 0.0002, 40 and 80) crosses the analysed section of the tunnel project (its trough: Smax 0.724
+    ' cm at stage 2) at y 0, by the second vertex to within 1e-3; the project settlements from the window:
+    ' the ground across the whole line, past that vertex too, settles by the section's trough.
+    <Fact>
+    Public Sub TunnelLineTakesTheSectionTroughAlongAllItsVertices()
+        Dim Main As FormMainNew = Nothing
+        Dim P3 = TunnelProject(Main)
+        Click(Main, "Tunnel settlement analysis on/off")
+        Click(Main, "Analyze current design section")
+        TunnelLine(P3, 20, -40, 20, 0.0002, 20, 40, 20, 80).Items(0).SettlementAnalysisType = 1
+        Click(Main, "Tunnel and drawdown settlements (project)")
+        Dim Rows = MOD_BuildingDamage.GlobalSettlements3D.StageSettl(2).pointList.GroupBy(Function(q) Math.Round(q.y)).ToList()
+        Assert.True(Rows.Count > 4)
+        Assert.All(Rows, Sub(R) Assert.InRange(R.Max(Function(q) q.DV), 0.98 * 0.724, 1.01 * 0.724))
+        Main.Dispose()
+    End Sub
+
     ' Job: load-cell readings and the support load. Two load cells on strut STR_1, read on 1 and 10 March
     ' (A 400 then 500, B 300 then 200) and linked to it (B with partial factor 3) from the window; the run
     ' takes the latest readings and logs the strut's load, the largest of its cells: 500 on 10 March.
