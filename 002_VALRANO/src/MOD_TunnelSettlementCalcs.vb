@@ -1838,7 +1838,7 @@ Module MOD_TunnelSettlementCalcs
                         Dim iSOIL As Integer = MyB.MyLayers(ELIndx).LayerIndx
                         Dim iSOIL0 As Integer = MyB.MyLayers(ELINDX0).LayerIndx
                         Dim iSOIL1 As Integer = MyB.MyLayers(ELINDX1).LayerIndx
-                        Dim AfectWIthDraw As Boolean
+                        Dim AfectWIthDraw As Boolean = False
                         ' Drawdown applies only if at least one of crown, axis or invert is not
                         ' clay.
                         If MySoils(iSOIL0).SoilType <> SoilType.CLAY Then AfectWIthDraw = True

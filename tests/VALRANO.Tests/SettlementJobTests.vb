@@ -176,6 +176,45 @@ Public Class SettlementJobTests
         Main.Dispose()
     End Sub
 
+    ' Job: a tunnel in clay draws no water down. Below 75 the boring turns to clay; tunnel 1 (x 20,
+    ' elevation 85) in the sand above and a second TBM tunnel (x 50, elevation 60) wholly in the clay are
+    ' both permeable, the water at 95. Only tunnel 1 draws the water down, to the Dupuit curve over the clay
+    ' (flow base 75, H 20, H0 10, R0 2.5, reach 300), and the water over tunnel 2 stays on that curve.
+    <Fact>
+    Public Sub TunnelInClayDrawsNoWaterDown()
+        Dim Main As FormMainNew = Nothing
+        Dim P3 = TunnelProject(Main)
+        Dim DS = P3.DesignSections(0)
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Clay", .SoilType = SoilType.CLAY, .Su = 50, .Gt = 18, .Gd = 18}
+        P3.Borings(DS.BoringIndex).MyLayers.Add(New MOD_BoringClass.SoilLayer With {.EL = 75, .LayerIndx = 2})
+        Dim W As New Tunnel_Wizard(DS)
+        W.txt_tbm_xc.Text = "50"
+        W.TXT_tbm_zc.Text = "60"
+        W.TXT_TBM_radius.Text = "2.5"
+        W.TXT_TBM1_totalsoilloss.Text = "1"
+        W.CBX_TBM_startingstage.SelectedIndex = 0
+        W.addTunnels()
+        W.Dispose()
+        For Each T In DS.TunnelInstances
+            T.WaterBoundaries = 1
+        Next
+        For n = 0 To DS.GetNumberOfStages
+            DS.Staging(0).S(n).Water.Z = 95
+            DS.Staging(0).S(n).Water.Zexc = 95
+        Next
+        Click(Main, "Tunnel settlement analysis on/off")
+        Click(Main, "Analyze current design section")
+        Dim R = DS.TunnelSettlementResults.Last
+        Dim Over = Enumerable.Range(0, R.P.Count).Where(Function(k) Math.Abs(R.P(k).X - 50) < 2.5).ToList()
+        Assert.NotEmpty(Over)
+        For Each k In Over
+            Dim Dupuit As Double = 75 + Math.Sqrt(10 ^ 2 + (20 ^ 2 - 10 ^ 2) * Math.Log((R.P(k).X - 20) / 2.5) / Math.Log(300 / 2.5))
+            Assert.Equal(Dupuit, R.ELw(k), 1)
+        Next
+        Main.Dispose()
+    End Sub
+
     ' Job: a tunnel line that takes its settlements from the section it crosses. The line (x 20, vertices at
     ' y -40, 0.0002, 40 and 80) crosses the analysed section of the tunnel project (its trough: Smax 0.724
     ' cm at stage 2) at y 0, by the second vertex to within 1e-3; the project settlements from the window:
