@@ -1911,7 +1911,7 @@ Module MOD_TunnelSettlementCalcs
                     For ni As Integer = 0 To PT.Count - 1
                         ELwaterDown.Add(ELWW(ni))
                         Dim B1 As Boring = DS.BoringAtX(PT(ni).X, MyN, MySoils, P3.Borings, P3)
-                        Dim SVE As Double = DrawDownSettlement(MyB, DS.Water(0).g, PT(ni).Z, ELW0(ni), ELWW(ni), MySoils, botEL, DS.ProjectInfo, bottom_comp)
+                        Dim SVE As Double = DrawDownSettlement(B1, DS.Water(0).g, PT(ni).Z, ELW0(ni), ELWW(ni), MySoils, botEL, DS.ProjectInfo, bottom_comp)
                         MoveNode(PT(ni), 0.0#, SVE)
                     Next
                 End If

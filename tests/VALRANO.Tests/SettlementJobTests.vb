@@ -256,7 +256,8 @@ Public Class SettlementJobTests
     ' wizard, both tunnels permeable (water drawn down to them) and the water at 80: tunnel 1 (invert
     ' 82.5) lies above it, tunnel 2 below. The analysis draws the water over tunnel 2 down to its axis,
     ' and the ground there settles under the rise of effective stress in the sand (E 20000) down to the
-    ' section's bottom at 0, 9.81 (10 x 70 + 10^2 / 2) / 20000 = 36.79 cm, besides the two troughs (0.38).
+    ' section's bottom at 0, 9.81 (10 x 70 + 10^2 / 2) / 20000 = 36.79 cm, besides the two troughs (0.38);
+    ' with the soil given by a layer line (custom line mode), a sand of E 40000, by half as much.
     <Fact>
     Public Sub WaterDrawnDownToAPermeableTunnelSettlesTheGround()
         Dim Main As FormMainNew = Nothing
@@ -283,6 +284,13 @@ Public Class SettlementJobTests
         Assert.InRange(CDbl(M.Groups(1).Value), 36.79 + 0.3, 36.79 + 0.4)
         Assert.InRange(CDbl(M.Groups(2).Value), 47.5, 52.5)
         Assert.Equal(70, DS.TunnelSettlementResults.Last.ELw.Min, 6)
+        ReDim Preserve P3.Soils(2)
+        P3.Soils(2) = New MODsoils.Soil With {.Name = "Dense sand", .FR = 32, .Gt = 20, .Gd = 19, .E = 40000}
+        DS.LayerLines.Add(New ModBorings.SurfaceLine With {.PT = {New Dpoint With {.X = -100, .Y = 100}, New Dpoint With {.X = 100, .Y = 100}}, .Index = 2})
+        DS.UseCustomLineMode = True
+        Click(Main, "Analyze current design section")
+        M = System.Text.RegularExpressions.Regex.Match(Main.TXT_Anal_PRG.Text, "Tunnel settlements, stage 2: Smax = (\S+) cm", System.Text.RegularExpressions.RegexOptions.RightToLeft)
+        Assert.InRange(CDbl(M.Groups(1).Value), 36.79 / 2 + 0.3, 36.79 / 2 + 0.4)
         Main.Dispose()
     End Sub
 
