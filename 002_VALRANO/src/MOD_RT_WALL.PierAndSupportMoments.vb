@@ -80,7 +80,7 @@ Partial Module MOD_RT_WALL
         Try
 
             Dim t2_wall, t2, b, W, kp, L, M As Double
-            Dim Lrl, Ypr, Xpr, xcg As Double
+            Dim Lrl, Ypr, Xpr, xcg, Xarm As Double
             Dim s, z, idx1 As Integer
 
             ' An empty RL gives an upper bound of -1, so the loop does not run and all outputs
@@ -128,6 +128,10 @@ Partial Module MOD_RT_WALL
                                 Xpr = 0.5 * (R.RL(s).xp(i + 1) + R.RL(s).xp(i))
                                 xcg = Xpr
                                 Ypr = 0.5 * (R.RL(s).yp(i + 1) + R.RL(s).yp(i))
+                                ' The arm of the vertical forces is mirrored for the right side, as
+                                ' in Calc_RT_Wall_M_F_Over, so weights on the wall resist about Xc.
+                                Xarm = Xc - Xpr
+                                If DR_Side = 1 Then Xarm = Xpr - Xc
 
 
                                 '*************************************************************************
@@ -139,7 +143,7 @@ Partial Module MOD_RT_WALL
                                 ' the absolute arm, so the soil component can exceed the soil
                                 ' share of Mres_t.
                                 Nres_t = Nres_t + t2_wall
-                                Mres_t = Mres_t + t2_wall * (Xc - Xpr)
+                                Mres_t = Mres_t + t2_wall * Xarm
 
                                 Nres_Soil_t = Nres_Soil_t + t2_wall
                                 Mres_SoilY_t = Mres_SoilY_t + t2_wall * Abs((Xc - Xpr))
@@ -150,18 +154,18 @@ Partial Module MOD_RT_WALL
                                 If R.UseDriveAtBackEdge = False Then
 
                                     Nres_t = Nres_t + t2
-                                    Mres_t = Mres_t + t2 * (Xc - Xpr)
+                                    Mres_t = Mres_t + t2 * Xarm
 
                                     Nres_Water_t = Nres_Water_t + t2
-                                    Mres_WaterY_t = Mres_WaterY_t + t2 * (Xc - Xpr)
+                                    Mres_WaterY_t = Mres_WaterY_t + t2 * Xarm
 
                                 Else
 
                                     Nres_t = Nres_t + t2
-                                    Mres_t = Mres_t + t2 * (Xc - Xpr)
+                                    Mres_t = Mres_t + t2 * Xarm
 
                                     Nres_Water_t = Nres_Water_t + t2
-                                    Mres_WaterY_t = Mres_WaterY_t + t2 * (Xc - Xpr)
+                                    Mres_WaterY_t = Mres_WaterY_t + t2 * Xarm
 
                                 End If
 
@@ -174,18 +178,18 @@ Partial Module MOD_RT_WALL
                                 If t2 > 0 Then
 
                                     Nres_t = Nres_t + t2
-                                    Mres_t = Mres_t + t2 * (Xc - Xpr)
+                                    Mres_t = Mres_t + t2 * Xarm
 
                                     Nres_Loads_t = Nres_Loads_t + t2
-                                    Mres_LoadsY_t = Mres_LoadsY_t + t2 * (Xc - Xpr)
+                                    Mres_LoadsY_t = Mres_LoadsY_t + t2 * Xarm
 
                                 Else
 
                                     Ndr_t = Ndr_t - t2
-                                    Mdr_t = Mdr_t - t2 * (Xc - Xpr)
+                                    Mdr_t = Mdr_t - t2 * Xarm
 
                                     Ndr_Loads_t = Ndr_Loads_t - t2
-                                    Mdrive_loadsY_t = Mdrive_loadsY_t - t2 * (Xc - Xpr)
+                                    Mdrive_loadsY_t = Mdrive_loadsY_t - t2 * Xarm
 
                                 End If
 
@@ -447,16 +451,19 @@ Partial Module MOD_RT_WALL
                                 M = Abs(R.RL(s).yp(i + 1) - R.RL(s).yp(i))
                                 Xpr = 0.5 * (R.RL(s).xp(i + 1) + R.RL(s).xp(i))
                                 Ypr = 0.5 * (R.RL(s).yp(i + 1) + R.RL(s).yp(i))
+                                ' Mirrored for the right side as above, so the uplift drives.
+                                Xarm = Xc - Xpr
+                                If DR_Side = 1 Then Xarm = Xpr - Xc
 
                                 t2 = 0.5 * (R.RL(s).up(i, MyN) + R.RL(s).up(i + 1, MyN)) * L * Width_F
 
                                 ' All water pressure under key or bottom regions counts as driving
                                 ' uplift. For example, up of 10 and 14 over L 2 gives 24.
                                 Ndr_t = Ndr_t + t2
-                                Mdr_t = Mdr_t + t2 * (Xc - Xpr)
+                                Mdr_t = Mdr_t + t2 * Xarm
 
                                 FYwater_UP_t = FYwater_UP_t + t2
-                                Mdr_WaterY_t = Mdr_WaterY_t + t2 * (Xc - Xpr)
+                                Mdr_WaterY_t = Mdr_WaterY_t + t2 * Xarm
 
                                 ' Horizontal water is added only for segments with vertical
                                 ' extent, and no moment is summed for it in this branch.

@@ -307,6 +307,36 @@ Public Class GravityWallTests
         Assert.Contains("overturning safety factor 2.994,", Log)
     End Sub
 
+    ' Job: the same T wall set over piers (header blocks 1 wide at spacing 1), dug 3 on the right, then
+    ' on the left. About the toe away from the driving side the water on the ledges resists, 78.48
+    ' kN-m/m, and the uplift under the base drives, 9.81 x 3 x 4 x 2 = 235.44; the overturning factor
+    ' driven from the right, 2.998, is that driven from the left, 2.989 (the arms were not mirrored:
+    ' -78.48, -235.44 and -5.677).
+    <Fact>
+    Public Sub WaterOnTheLedgesOfAWallOverPiersResistsFromEitherSide()
+        Dim FS As New List(Of Double)
+        For Each Cs As String() In New String()() {New String() {}, New String() {"excavate right -3", "excavate left 3"}}
+            Dim P3 = TestProjects.GravityBlockProject()
+            Dim DS As DesignSection = P3.DesignSections(0), n As Integer = DS.GetNumberOfStages()
+            For Each C As String In Cs
+                MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult(C), P3.DesignSections, 0, 0, False)
+            Next
+            For Each R As MOD_RT_WALL.RT_Wall In {P3.RT_WallSections(0), DS.Staging(0).RT_Wal}
+                R.B = 4.0 : R.Xs = 1.0 : R.Ts = 2.0 : R.Th = 1.0 : R.Tt = 1.0
+                R.GeneralType = 1 : R.WidthH = 1.0 : R.SpaceH = 1.0 : R.Sact = 1.0 : R.Spass = 1.0
+            Next
+            MOD_RT_WALL.Set_RT_WallPath(DS.Staging(0).RT_Wal, DS.Staging(0).MyWall, DS.ProjectInfo, P3)
+            For i As Integer = 0 To n
+                DS.Staging(0).S(i).Water.Z = 99 : DS.Staging(0).S(i).Water.Zexc = 99
+            Next
+            Analyze(P3)
+            Assert.Equal(78.48, DS.Staging(0).RT_Wal.MyResults.Mres_WaterY(n), 6)
+            Assert.Equal(235.44, DS.Staging(0).RT_Wal.MyResults.Mdrive_WaterY(n), 6)
+            FS.Add(DS.Staging(0).S(n).ToeFSrot)
+        Next
+        Assert.InRange(FS(1), FS(0) - 0.01, FS(0) + 0.01)
+    End Sub
+
     ' Job: H-piles and pipe piles under a gravity wall: the block of TestProjects on two rakers of the
     ' steel table's HP310X79 (an I shape), then PIPE12STD, under its base at 0.5 and 1.5, set at 70 degrees
     ' in the support's screen. Between them the piles take the net horizontal force on the block, 46.7 -
