@@ -542,13 +542,15 @@ here1:
                 Else
                     Dim ValBottomVal As Double = 1 / 8
                     ' Rescales wL²/8 span moments to wL²/WLbyVAL. Example: WLbyVAL = 10 gives 8/10
-                    ' = 0.8.
+                    ' = 0.8. Only the simple-span part is scaled: the top span keeps the straight
+                    ' line of the cantilever moment at the first support, which falls to zero at
+                    ' the second.
                     If MyST.CALTRANS_Settings.WLbyVAL > 0 Then ValBottomVal = (1 / MyST.CALTRANS_Settings.WLbyVAL) / ValBottomVal
                     MyXML.Add_SimpleEqual("Simple span moments adjusted by val", "m", Math.Round(ValBottomVal, 4), " ")
                     MyXML.Add_FractionTwoByOne("CALTRANS advanced options M", "span", "w", "", "", "L", "", "2", Math.Round(MyST.CALTRANS_Settings.WLbyVAL, 3), "", "", " adjusted simple span bending", "")
-                    For i = Temp_El.GetUpperBound(0) - 1 To 1 Step -1
+                    For i = Temp_El.GetUpperBound(0) - 1 To 0 Step -1
                         For j = Temp_El(i + 1) To Temp_El(i) Step -1
-                            mM0(j) *= ValBottomVal
+                            mM0(j) = ValBottomVal * mM0(j) + (1 - ValBottomVal) * mM0(Temp_El(i)) * (MyW.EL(j) - MyW.EL(Temp_El(i + 1))) / (MyW.EL(Temp_El(i)) - MyW.EL(Temp_El(i + 1)))
                         Next j
                     Next i
                 End If

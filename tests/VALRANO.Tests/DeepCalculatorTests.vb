@@ -602,4 +602,29 @@ Public Class DeepCalculatorTests
         Assert.Equal(0.8 * R.SpLI(i1).R(n), CDbl(R.SpLJ(i2).R(n)), 6)
     End Sub
 
+    ' Job: the California Trenching and Shoring Manual beam analysis (WallBeamAnalysisType 3) with
+    ' the span moments taken as wL^2/10 (OptModifyWL2, WLbyVAL 10) instead of wL^2/8: the wizard's
+    ' section with tiebacks at 97 and 93, dug below the second. The simple-span part of every span
+    ' is scaled by 8/10, the top one between the two tiebacks too (it stayed at the wL^2/8 value);
+    ' there the straight line of the cantilever moment at 97, falling to 0 at 93, is kept.
+    <Fact>
+    Public Sub ShoringManualSpanMomentsAreRescaledInTheTopSpanToo()
+        Dim Mtop(1), Mmid(1), Lin As Double
+        For k As Integer = 0 To 1
+            Dim P3 = TestProjects.WizardProject()
+            Dim DS As DesignSection = P3.DesignSections(0), N As Integer = DS.GetNumberOfStages() - 1
+            For Each S As MOD_StageClass.Stage In DS.Staging(0).S
+                S.WallBeamAnalysisType = 3 : S.CALTRANS_Settings.OptModifyWL2 = True : S.CALTRANS_Settings.WLbyVAL = 8 + 2 * k
+            Next
+            MOD_DeepCalculator.DeepCalculator.CalculateALLnew(P3, Nothing, DS, New TextBox, New TextBox, 0, Nothing, 0, Nothing, True, False)
+            Dim R = DS.Staging(0).Wres
+            Dim i1 As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 97.0) < 0.001), i2 As Integer = Array.FindIndex(R.EL, Function(e) Math.Abs(e - 93.0) < 0.001)
+            Mtop(k) = R.M(i1, N) : Mmid(k) = R.M((i1 + i2) \ 2, N)
+            Lin = (R.EL((i1 + i2) \ 2) - 93.0) / 4.0
+        Next
+        Assert.True(Math.Abs(Mmid(0)) > 1.0)
+        Assert.Equal(Mtop(0), Mtop(1), 6)
+        Assert.Equal(0.8 * (Mmid(0) - Lin * Mtop(0)) + Lin * Mtop(0), Mmid(1), 6)
+    End Sub
+
 End Class
