@@ -1040,7 +1040,7 @@ Module MOD_WavePressures
                     pu_base = 0.5 * (1 + Math.Cos(BRAD)) * L_3 * a_star * a_3 * g * Hd
                     pu_base_seaward = p2_seaward
                 Case DesignMethod_Allsop
-                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3)
+                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3, SIDE)
                     Dim SLOPE As Double
                     If SIDE <= 0 Then
                         ' Slope from the two outermost points of the profile on the wave side. A
@@ -1062,7 +1062,7 @@ Module MOD_WavePressures
                     pu_base = p2_bot
                     pu_base_seaward = p2_seaward
                 Case DesignMethod_Cuomo_2010
-                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3)
+                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3, SIDE)
                     ' Cuomo applies only for 0.5 < aboveTOP < 1.3 and 2 < Tavg < 3.7. Outside
                     ' that, the Sainflou values set just above stand, pu_base stays as passed in,
                     ' and the uplift steps at the end are skipped.
@@ -1096,7 +1096,7 @@ Module MOD_WavePressures
                     p2_bot = 1.2 * aboveTOP * g
                     pu_base = p2_bot
                 Case Else
-                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3)
+                    SetSainFlouValues(g, StA, DS, MyN, Windex, Lwave, ELW, aboveTOP, EL_TOP, EL_MAX, ELBOT, p1_max, p2_bot, p3_lowWave, EL_3, MyXML, SeaWaveMethod, p2_seaward, P3, SIDE)
                     pu_base = p2_bot
                     pu_base_seaward = p2_seaward
             End Select
@@ -1118,7 +1118,7 @@ Module MOD_WavePressures
         ''' Profile is zero at ELW + Hinc + ho, p1 at ELW + ho and po at the wall base. For a
         ''' trough, p3 is at ELW + ho - Hinc.
         ''' </summary>
-        Public Sub SetSainFlouValues(ByRef pg_water As Double, ByRef ST As MOD_StageClass.Stage, ByRef DS As MOD_DesignSectionClass.DesignSection, ByRef MyN As Integer, ByRef Windex As Integer, ByRef Lwave As Double, ByRef ELW As Double, ByRef d_water As Double, ByRef EL_TOP As Double, ByRef EL_MAX As Double, ByRef ELBOT As Double, ByRef p1_max As Double, ByRef p2_bot As Double, ByRef p3_lowWave As Double, ByRef EL_3 As Double, ByRef MyXML As MOD_XmlResults.myXML_RESULT, Method_Seaward As Integer, ByRef p2_bot_seaward As Double, ByRef P3 As MOD_3D_Project.Project3D_Deep)
+        Public Sub SetSainFlouValues(ByRef pg_water As Double, ByRef ST As MOD_StageClass.Stage, ByRef DS As MOD_DesignSectionClass.DesignSection, ByRef MyN As Integer, ByRef Windex As Integer, ByRef Lwave As Double, ByRef ELW As Double, ByRef d_water As Double, ByRef EL_TOP As Double, ByRef EL_MAX As Double, ByRef ELBOT As Double, ByRef p1_max As Double, ByRef p2_bot As Double, ByRef p3_lowWave As Double, ByRef EL_3 As Double, ByRef MyXML As MOD_XmlResults.myXML_RESULT, Method_Seaward As Integer, ByRef p2_bot_seaward As Double, ByRef P3 As MOD_3D_Project.Project3D_Deep, ByRef MySide As Integer)
             Dim Hinc As Double = Return_Hinc()
             Dim Hwave As Double = H
             Dim ho, po As Double
@@ -1126,7 +1126,7 @@ Module MOD_WavePressures
             Dim d_far As Double
 
             Dim BFOR_SFac As Double = 2.5
-            If Side = -1 Then
+            If MySide = -1 Then
                 d_far = DS.Staging(Windex).MyWall.X
                 d_far = d_far - BFOR_SFac * Lwave
                 d_far = Math.Max(d_far, ST.SurfaceL(0).X)

@@ -627,4 +627,22 @@ Public Class DeepCalculatorTests
         Assert.Equal(0.8 * (Mmid(0) - Lin * Mtop(0)) + Lin * Mtop(0), Mmid(1), 6)
     End Sub
 
+    ' Job: the Sainflou wave pressures (GenerateWavePressureBaseValues) with the waves on the left
+    ' (SIDE -1): the sand dug 4 on the left, still water at 101. The wave's clapotis height ho =
+    ' pi Hi^2 / L cosh(2 pi d / L) takes the depth d 5 of the foreshore on the wave's (left) side,
+    ' Hi = 2.2 Hs = 6.6 and L 100, so the pressure stops Hi + ho above the still water; the depth
+    ' was read on the right, 1 deep.
+    <Fact>
+    Public Sub SainflouWavesOnTheLeftTakeTheLeftForeshoreDepth()
+        Dim P3 As MOD_3D_Project.Project3D_Deep = NewProject()
+        Dim DS As DesignSection = P3.DesignSections(0)
+        MOD_DeepCommandCenter.DeepCommandCenter.HandleVoiceCommandResult(P3, New MOD_DeepSpeech.MyVoiceCommandActionResult("excavate left 4"), P3.DesignSections, 0, 0, False)
+        Dim WS = DS.Staging(0).S(0).WaveSettings
+        WS.DesignMethod = MOD_WavePressures.WaveAnalysisSettings.DesignMethod_SainFlou
+        Dim ELTOP, ELMAX, ELBOT, p1, p2, p3w, EL3, p2s, pu, pus As Double
+        WS.GenerateWavePressureBaseValues(0, DS, 0, 101.0, 96.0, New MOD_XmlResults.myXML_RESULT, -1, ELTOP, ELMAX, ELBOT, p1, p2, p3w, EL3, WS.DesignMethod, p2s, pu, pus, P3)
+        Dim ho As Double = Math.PI * 6.6 ^ 2 / 100 * Math.Cosh(2 * Math.PI * 5 / 100)
+        Assert.Equal(101.0 + 6.6 + ho, ELTOP, 6)
+    End Sub
+
 End Class
