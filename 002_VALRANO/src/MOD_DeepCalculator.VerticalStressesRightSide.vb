@@ -586,7 +586,7 @@ Partial Module MOD_DeepCalculator
 
                 If R.Type <> 14 Then
 
-                    If R.y(1) = R.y(2) And R.y(2) > MyW.X Then
+                    If R.y(1) = R.y(2) And R.x(2) > MyW.X Then
                         If R.y(3) <= WP(m).Y Then
                             m = m + 1
                             ReDim Preserve WP(m)

@@ -602,6 +602,21 @@ Public Class DeepCalculatorTests
         Assert.Equal(0.8 * R.SpLI(i1).R(n), CDbl(R.SpLJ(i2).R(n)), 6)
     End Sub
 
+    ' Job: the ground surface across a cantilever retaining wall (Y_Surface of a gravity-wall
+    ' section). The wall of TestProjects with a heel 1 behind its 0.5 thick stem, its base 0.5
+    ' thick, backfilled to its top (100) and dug to 97 in front: inside the stem the surface runs
+    ' from the backfill at the back face to the dug ground at the front face, 98.5 midway. It
+    ' dipped to the heel top (96.75) whenever the heel top's elevation was above the wall's X.
+    <Fact>
+    Public Sub GroundSurfaceAcrossARetainingWallStemDoesNotDipToItsHeel()
+        Dim P3 = TestProjects.GravityBlockProject()
+        Dim DS As DesignSection = P3.DesignSections(0), W = DS.Staging(0).MyWall, R = DS.Staging(0).RT_Wal
+        R.Xs = 1.0 : R.B = 3.0 : R.Th = 0.5 : R.Ts = 0.5 : R.Tt = 0.5
+        MOD_RT_WALL.Set_RT_WallPath(R, W, DS.ProjectInfo, P3)
+        MOD_RT_WALL.Recheck_StagePoints_RT_Wall(DS.Staging(0).S, R, W)
+        Assert.Equal(98.5, MOD_DeepCalculator.Y_Surface(0, W.X + 0.25, DS, P3), 6)
+    End Sub
+
     ' Job: the California Trenching and Shoring Manual beam analysis (WallBeamAnalysisType 3) with
     ' the span moments taken as wL^2/10 (OptModifyWL2, WLbyVAL 10) instead of wL^2/8: the wizard's
     ' section with tiebacks at 97 and 93, dug below the second. The simple-span part of every span
