@@ -519,7 +519,9 @@ Partial Module MOD_DeepCalculator
 
                             MODIFY_WALLsprings_Change(0, DS.Staging(0).Wres, DS.Soil_Changes, DS.Staging(0).S, DS.ProjectInfo.UnitSystem, SoilsInitial, DS.ProjectInfo, P3.Soils)
                         Catch ex As Exception
-
+                            Calc_Message = "Wall 0 change soil property commands were not applied: " & ex.Message
+                            If (MyScratch IsNot Nothing) Then MyScratch.WriteMSG("    " & Calc_Message)
+                            Update_TXTbox(TXT_Msg, Calc_Message & vbCrLf)
                         End Try
 
 SC2:                    'Reset Support arrays if required.

@@ -15,8 +15,8 @@ Partial Module MOD_DeepCalculator
     ''' Applies the stage soil-change records in SL to the soil springs of wall MyW, writing into
     ''' MyW in place. The order is fixed: friction (VAR 4), then cohesion (VAR 3), then
     ''' drained/undrained flags (VAR 11, 12), then factored undrained strength for all undrained
-    ''' springs, then user undrained strength (VAR 12, then VAR 8). Any exception ends the routine
-    ''' without a report and keeps whatever was already written.
+    ''' springs, then user undrained strength (VAR 12, then VAR 8). Any exception ends the routine,
+    ''' keeps whatever was already written and goes on to the caller, which reports it.
     ''' </summary>
     Public Sub MODIFY_WALLsprings_Change(ByRef Windex As Integer, ByRef MyW As MOD_WallTemplate.WallResults, ByRef SL As List(Of MOD_PARATIE.SOIL_CHANGE), ByRef ST As List(Of MOD_StageClass.Stage), ByRef MyU As Integer, ByRef MySoils() As MODsoils.Soil, ByRef MyI As MODprojectInfo.ProjectInformation, ByRef Soils() As MODsoils.Soil)
         ' An empty change list leaves every spring untouched.
@@ -685,7 +685,7 @@ Partial Module MOD_DeepCalculator
 
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
