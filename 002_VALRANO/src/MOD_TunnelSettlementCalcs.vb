@@ -1271,14 +1271,14 @@ Module MOD_TunnelSettlementCalcs
 
             'loop upword from ELINDEX0
             Dim Nlay As Integer = ELIndx
-            ' clDEPTH1 is the height from the crown up to the lower of the water level and the EL
-            ' of the crown's layer.
+            ' clDEPTH1 is the height from the crown up to the lower of the water level and the top
+            ' of the clay: the crown's layer and the clay layers right above it.
             Dim clDEPTH1 As Double = Math.Min(EL_WL, MyB.MyLayers(ELIndx).EL) - EL_TOP_TUN
             For iL As Integer = ELIndx To 1 Step -1
                 If MySoils(MyB.MyLayers(iL).LayerIndx).SoilType <> SoilType.CLAY Then Exit For
                 'it's a clay layer
-                Nlay = ELIndx
-                clDEPTH1 = Math.Max(clDEPTH1, Math.Min(EL_WL, MyB.MyLayers(ELIndx).EL) - EL_TOP_TUN)
+                Nlay = iL
+                clDEPTH1 = Math.Max(clDEPTH1, Math.Min(EL_WL, MyB.MyLayers(iL).EL) - EL_TOP_TUN)
             Next
 
             'Kx,Kz. coefficient of lateral earth pressure and coefficient of poisson porosity??
@@ -1676,8 +1676,8 @@ Module MOD_TunnelSettlementCalcs
             For iL As Integer = ELIndx To 1 Step -1
                 If MySoils(MyB.MyLayers(iL).LayerIndx).SoilType <> SoilType.CLAY Then Exit For
                 'it's a clay layer
-                Nlay = ELIndx
-                clDEPTH1 = Math.Max(clDEPTH1, Math.Min(EL_WL, MyB.MyLayers(ELIndx).EL) - EL_TOP_TUN)
+                Nlay = iL
+                clDEPTH1 = Math.Max(clDEPTH1, Math.Min(EL_WL, MyB.MyLayers(iL).EL) - EL_TOP_TUN)
             Next
 
             'Kx,Kz. coefficient of lateral earth pressure and coefficient of poisson porosity??

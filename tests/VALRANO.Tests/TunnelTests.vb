@@ -324,4 +324,32 @@ Public Class TunnelTests
         Assert.True(WithBolts > Without + 50, WithBolts & " " & Without)
     End Sub
 
+
+
+    ' Job: consolidation settlements. The tunnel of 1 % volume loss (radius 3, axis 80, 365 days of
+    ' consolidation in stage 0) in clay from 100 down, water at 98: the clay drains over the whole
+    ' height from the crown up to the water, so the consolidation settlement is the same when that
+    ' clay is one layer or two layers of the same clay (split at 90); and it adds to the volume loss.
+    <Fact>
+    Public Sub ClayConsolidationSettlementDrainsThroughAllTheClayAboveTheCrown()
+        Dim R As New List(Of Double)
+        For Each c In {"no consolidation", "one layer", "split at 90"}
+            Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Clay", .SoilType = SoilType.CLAY, .FR = 25, .Gt = 18, .Gd = 18, .E = 10000, .Kx = 0.000000001, .Kz = 0.000000001})
+            Dim DS As DesignSection = P3.DesignSections(0)
+            If c = "split at 90" Then P3.Borings(1).BoringInsertLayer(1, 90)
+            Dim T As TunnelInstance = NewTunnel(P3, DS, 0.01)
+            T.StageParam(0).ConsolidationTime = 365
+            Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(0)
+            ST.TunnelOpts.PerformAnalysis = True
+            ST.TunnelOpts.IncludeConsolidation = c <> "no consolidation"
+            ST.Water.Z = 98
+            ST.Water.Zexc = 98
+            DS.Staging(0).Water.g = 10
+            MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateTunnelSettlementsAllStages(DS, P3.Borings(1), P3.Soils, P3)
+            R.Add(DS.TunnelSettlementResults(0).GetMaxDY)
+        Next
+        Assert.True(R(1) > 2 * R(0), String.Join(" ", R))
+        Assert.Equal(R(1), R(2), 6)
+    End Sub
+
 End Class
