@@ -1225,13 +1225,14 @@ Module MOD_TunnelSettlementCalcs
         End Sub
 
         ''' <summary>
-        ''' Consolidation settlement for one tunnel on a 2D section, using the section's boring.
+        ''' Consolidation settlement for one tunnel on a 2D section, using the section's boring, or
+        ''' in custom line mode the boring that the layer lines make at the tunnel axis.
         ''' </summary>
         Public Shared Sub SetClayConsolidationSettlement2D(ByRef PT As List(Of NODE), ByRef T As TunnelInstance, ByRef MyN As Integer, ByRef DS As DesignSection, ByRef MySoils() As Soil, ByRef VlossPercent As Double, ByRef kTunnelPerm As Double, ByRef TimeC As Double, ByRef P3 As Project3D_Deep, ByRef tempUserCode As General_SoilCode, ByRef DXPT As List(Of Double))
             Dim MyB As New Boring(False)
             P3.Borings(DS.BoringIndex).CopyTo(MyB, False, False)
 
-            If DS.UseCustomLineMode Then DS.BoringAtX(T.x, MyN, MySoils, P3.Borings, P3)
+            If DS.UseCustomLineMode Then MyB = DS.BoringAtX(T.x, MyN, MySoils, P3.Borings, P3)
 
             SetClayConsolidationSettlement2DBase(PT, T, MyN, DS, MySoils, VlossPercent, kTunnelPerm, TimeC, P3, tempUserCode, MyB, DXPT)
         End Sub

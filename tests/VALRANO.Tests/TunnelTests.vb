@@ -329,14 +329,22 @@ Public Class TunnelTests
     ' Job: consolidation settlements. The tunnel of 1 % volume loss (radius 3, axis 80, 365 days of
     ' consolidation in stage 0) in clay from 100 down, water at 98: the clay drains over the whole
     ' height from the crown up to the water, so the consolidation settlement is the same when that
-    ' clay is one layer or two layers of the same clay (split at 90); and it adds to the volume loss.
+    ' clay is one layer or two layers of the same clay (split at 90), or the section's layer line of
+    ' that clay (custom line mode) over a boring of sand; and it adds to the volume loss.
     <Fact>
     Public Sub ClayConsolidationSettlementDrainsThroughAllTheClayAboveTheCrown()
         Dim R As New List(Of Double)
-        For Each c In {"no consolidation", "one layer", "split at 90"}
+        For Each c In {"no consolidation", "one layer", "split at 90", "layer line"}
             Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Clay", .SoilType = SoilType.CLAY, .FR = 25, .Gt = 18, .Gd = 18, .E = 10000, .Kx = 0.000000001, .Kz = 0.000000001})
             Dim DS As DesignSection = P3.DesignSections(0)
             If c = "split at 90" Then P3.Borings(1).BoringInsertLayer(1, 90)
+            If c = "layer line" Then
+                ReDim Preserve P3.Soils(2)
+                P3.Soils(2) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
+                P3.Borings(1).MyLayers(1).LayerIndx = 2
+                DS.UseCustomLineMode = True
+                DS.LayerLines.Add(New ModBorings.SurfaceLine With {.Index = 1, .PT = {New Dpoint With {.X = -200, .Y = 100}, New Dpoint With {.X = 300, .Y = 100}}})
+            End If
             Dim T As TunnelInstance = NewTunnel(P3, DS, 0.01)
             T.StageParam(0).ConsolidationTime = 365
             Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(0)
@@ -350,6 +358,7 @@ Public Class TunnelTests
         Next
         Assert.True(R(1) > 2 * R(0), String.Join(" ", R))
         Assert.Equal(R(1), R(2), 6)
+        Assert.Equal(R(1), R(3), 6)
     End Sub
 
 End Class
