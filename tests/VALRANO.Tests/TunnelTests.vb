@@ -361,4 +361,42 @@ Public Class TunnelTests
         Assert.Equal(R(1), R(3), 6)
     End Sub
 
+    ' Job: Tunnel and drawdown settlements (project), as the main window runs them for stage 0, of a
+    ' tunnel line (the default tunnel section, radius 3) along plan y from 0 to 100 at x 0, its ends at
+    ' elevations Z1 and Z2, with 1 % volume loss from stage 0, as the plan command makes it, in the sand
+    ' (phi 32) of boring 1 at y 0 with the ground at 100. The points: over the axis every 10 from y 5,
+    ' and 35 beside it at y 95. Each end settles by the Gaussian trough of its own ground:
+    ' Smax = V / (sqrt(2 pi) i) with i = K z, K = 1 / (sqrt(2 pi) tan(45 - phi/2)), so
+    ' Smax = V tan(45 - phi/2) / z (0.784 cm for cover 20); over the axis linearly from end to end.
+    <Fact>
+    Public Sub TunnelLineSettlesByTheTroughOfEachEnd()
+        Dim Smax = Function(Phi As Double, Cover As Double) 0.01 * Math.PI * 9 * Math.Tan(Math.PI / 4 - Phi * Math.PI / 360) / Cover * 100
+        ' the line sloping from 95 to 70 (cover 5 to 30): 35 beside the deep end the ground settles
+        ' about as that end's trough there (i = 0.7197 x 30 = 21.6: 0.523 exp(-35^2 / 2 i^2) = 0.14 cm)
+        Dim PL As List(Of MOD_SettlementSegment.SettlementPoint) = LineSettlements(TestProjects.SandProject(), 95, 70)
+        Dim G As Double = Smax(32, 30) * Math.Exp(-35 ^ 2 / (2 * (0.7197 * 30) ^ 2))
+        Assert.InRange(PL.Last.DV, 0.8 * G, 1.25 * G)
+    End Sub
+
+    Private Shared Function LineSettlements(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Z1 As Double, ByVal Z2 As Double) As List(Of MOD_SettlementSegment.SettlementPoint)
+        MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
+        Dim TS As New TunnelSection(True)
+        TS.SetDefault(P3.GeneralInfo)
+        P3.TunnelSections.Add(TS)
+        Dim S As New ModBorings.SurfaceLine With {.PT = {New Dpoint With {.X = 0, .Y = 0}, New Dpoint With {.X = 0, .Y = 100}}}
+        Dim U As New MOD_UtilityLines.UtilityNetwork(True) With {.NAME = "Tunnel 1"}
+        U.AddFromSurfaceLine(S, Z1, TS, P3.GeneralInfo, P3.Linings)
+        U.Items(0).Items(1).N1.z = Z2
+        U.Items(0).SetFromTunnelSection(TS, P3.GeneralInfo, P3.Linings)
+        U.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
+        P3.UtilityNetworks.Add(U)
+        Dim PL As New List(Of MOD_SettlementSegment.SettlementPoint)
+        For y As Integer = 5 To 95 Step 10
+            PL.Add(New MOD_SettlementSegment.SettlementPoint With {.x = 0, .y = y, .z = 100})
+        Next
+        PL.Add(New MOD_SettlementSegment.SettlementPoint With {.x = 35, .y = 95, .z = 100})
+        MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateSettlementOnPointDueToTunnels3D(P3.UtilityNetworks, P3, 0, PL)
+        Return PL
+    End Function
+
 End Class
