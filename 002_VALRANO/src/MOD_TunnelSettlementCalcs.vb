@@ -749,7 +749,7 @@ Module MOD_TunnelSettlementCalcs
                                                 Dim MyB1 As New Boring(False)
                                                 MyB1 = GetApplicableBoring(o, P3, o.Items(m), m, True)
                                                 Dim MyB2 As New Boring(False)
-                                                MyB2 = GetApplicableBoring(o, P3, o.Items(m + 1), m, True)
+                                                MyB2 = GetApplicableBoring(o, P3, o.Items(m + 1), m + 1, True)
 
                                                 Dim V1 As Double = t1.ReturnVolumelossPercent
                                                 Dim V2 As Double = t2.ReturnVolumelossPercent

@@ -376,9 +376,21 @@ Public Class TunnelTests
         Dim PL As List(Of MOD_SettlementSegment.SettlementPoint) = LineSettlements(TestProjects.SandProject(), 95, 70)
         Dim G As Double = Smax(32, 30) * Math.Exp(-35 ^ 2 / (2 * (0.7197 * 30) ^ 2))
         Assert.InRange(PL.Last.DV, 0.8 * G, 1.25 * G)
+
+        ' a long geological section along the line (as the 3D wizard makes it), and boring 2 of the
+        ' sand at y 100 with the ground at 110: the axis settles from 0.784 to 0.523 cm (cover 30)
+        Dim P3 = TestProjects.SandProject()
+        Dim B As New MOD_BoringClass.Boring(False) With {.Y = 100}
+        B.MyLayers(1).EL = 110
+        P3.Borings.Add(B)
+        PL = LineSettlements(P3, 80, 80, True)
+        For k = 0 To 9
+            Dim S As Double = Smax(32, 20) + (Smax(32, 30) - Smax(32, 20)) * PL(k).y / 100
+            Assert.InRange(PL(k).DV, 0.98 * S, 1.02 * S)
+        Next
     End Sub
 
-    Private Shared Function LineSettlements(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Z1 As Double, ByVal Z2 As Double) As List(Of MOD_SettlementSegment.SettlementPoint)
+    Private Shared Function LineSettlements(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Z1 As Double, ByVal Z2 As Double, Optional ByVal GeoSection As Boolean = False) As List(Of MOD_SettlementSegment.SettlementPoint)
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         Dim TS As New TunnelSection(True)
         TS.SetDefault(P3.GeneralInfo)
@@ -390,6 +402,7 @@ Public Class TunnelTests
         U.Items(0).SetFromTunnelSection(TS, P3.GeneralInfo, P3.Linings)
         U.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
         P3.UtilityNetworks.Add(U)
+        If GeoSection Then FormTests.OnDialog(Of FRM_CrossSectionPlan)(Sub(F) F.BTN_OK.PerformClick(), Sub() MOD_3D_Wizard.WizardDeepEX3D.GenerateGeotechSectionsAlongTunnel(U, P3))
         Dim PL As New List(Of MOD_SettlementSegment.SettlementPoint)
         For y As Integer = 5 To 95 Step 10
             PL.Add(New MOD_SettlementSegment.SettlementPoint With {.x = 0, .y = y, .z = 100})
