@@ -950,7 +950,7 @@ Module MOD_TunnelSettlementCalcs
             PTsur2 = SettlementPoint.GenerateSettlementPointsAlongLinePlan(SurfaceArea(3), SurfaceArea(2), DX)
 
             SetSettlementOnArrayPointsFromCutPerimeter2D(CUT1, VlossP1, PTsur1, P3.GeneralInfo, maxB, MyB1, P3.Soils, thetaMIN)
-            SetSettlementOnArrayPointsFromCutPerimeter2D(CUT2, VlossP2, PTsur2, P3.GeneralInfo, maxB, MyB1, P3.Soils, thetaMIN)
+            SetSettlementOnArrayPointsFromCutPerimeter2D(CUT2, VlossP2, PTsur2, P3.GeneralInfo, maxB, MyB2, P3.Soils, thetaMIN)
 
 
             'create DXPL for each surface

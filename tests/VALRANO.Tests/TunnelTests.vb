@@ -377,16 +377,23 @@ Public Class TunnelTests
         Dim G As Double = Smax(32, 30) * Math.Exp(-35 ^ 2 / (2 * (0.7197 * 30) ^ 2))
         Assert.InRange(PL.Last.DV, 0.8 * G, 1.25 * G)
 
-        ' a long geological section along the line (as the 3D wizard makes it), and boring 2 of the
-        ' sand at y 100 with the ground at 110: the axis settles from 0.784 to 0.523 cm (cover 30)
-        Dim P3 = TestProjects.SandProject()
-        Dim B As New MOD_BoringClass.Boring(False) With {.Y = 100}
-        B.MyLayers(1).EL = 110
-        P3.Borings.Add(B)
-        PL = LineSettlements(P3, 80, 80, True)
-        For k = 0 To 9
-            Dim S As Double = Smax(32, 20) + (Smax(32, 30) - Smax(32, 20)) * PL(k).y / 100
-            Assert.InRange(PL(k).DV, 0.98 * S, 1.02 * S)
+        ' over the axis from end 1 (0.784 cm) to end 2, which takes its own boring 2 at y 100: the
+        ' nearest boring, of sand of phi 20 (K = 0.570: 0.990 cm); or of the sand with the ground at 110
+        ' (cover 30: 0.523 cm), the boring of a long geological section along the line (as the 3D
+        ' wizard makes it)
+        For Each c In {New With {.Phi = 20.0, .EL = 100.0, .Geo = False}, New With {.Phi = 32.0, .EL = 110.0, .Geo = True}}
+            Dim P3 = TestProjects.SandProject()
+            ReDim Preserve P3.Soils(2)
+            P3.Soils(2) = New MODsoils.Soil With {.Name = "Sand 2", .FR = c.Phi, .Gt = 20, .Gd = 19}
+            Dim B As New MOD_BoringClass.Boring(False) With {.Y = 100}
+            B.MyLayers(1).EL = c.EL
+            B.MyLayers(1).LayerIndx = 2
+            P3.Borings.Add(B)
+            PL = LineSettlements(P3, 80, 80, c.Geo)
+            For k = 0 To 9
+                Dim S As Double = Smax(32, 20) + (Smax(c.Phi, c.EL - 80) - Smax(32, 20)) * PL(k).y / 100
+                Assert.InRange(PL(k).DV, 0.98 * S, 1.02 * S)
+            Next
         Next
     End Sub
 
