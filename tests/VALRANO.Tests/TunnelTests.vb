@@ -330,14 +330,24 @@ Public Class TunnelTests
     ' consolidation in stage 0) in clay from 100 down, water at 98: the clay drains over the whole
     ' height from the crown up to the water, so the consolidation settlement is the same when that
     ' clay is one layer or two layers of the same clay (split at 90), or the section's layer line of
-    ' that clay (custom line mode) over a boring of sand; and it adds to the volume loss.
+    ' that clay (custom line mode) over a boring of sand; and it adds to the volume loss. The same
+    ' for a tunnel line of the project at 80 in that clay (see TunnelLineSettlesByTheTroughOfEachEnd)
+    ' with 365 days of consolidation, which settles over its axis as the tunnel of the section.
     <Fact>
     Public Sub ClayConsolidationSettlementDrainsThroughAllTheClayAboveTheCrown()
+        Dim Clay = Function(c As String)
+                       Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Clay", .SoilType = SoilType.CLAY, .FR = 25, .Gt = 18, .Gd = 18, .E = 10000, .Kx = 0.000000001, .Kz = 0.000000001})
+                       If c = "split at 90" Then P3.Borings(1).BoringInsertLayer(1, 90)
+                       Dim ST As MOD_StageClass.Stage = P3.DesignSections(0).Staging(0).S(0)
+                       ST.Water.Z = 98
+                       ST.Water.Zexc = 98
+                       P3.DesignSections(0).Staging(0).Water.g = 10
+                       Return P3
+                   End Function
         Dim R As New List(Of Double)
         For Each c In {"no consolidation", "one layer", "split at 90", "layer line"}
-            Dim P3 = TestProjects.SandProject(2, New MODsoils.Soil With {.Name = "Clay", .SoilType = SoilType.CLAY, .FR = 25, .Gt = 18, .Gd = 18, .E = 10000, .Kx = 0.000000001, .Kz = 0.000000001})
+            Dim P3 = Clay(c)
             Dim DS As DesignSection = P3.DesignSections(0)
-            If c = "split at 90" Then P3.Borings(1).BoringInsertLayer(1, 90)
             If c = "layer line" Then
                 ReDim Preserve P3.Soils(2)
                 P3.Soils(2) = New MODsoils.Soil With {.Name = "Sand", .FR = 32, .Gt = 20, .Gd = 19}
@@ -350,22 +360,30 @@ Public Class TunnelTests
             Dim ST As MOD_StageClass.Stage = DS.Staging(0).S(0)
             ST.TunnelOpts.PerformAnalysis = True
             ST.TunnelOpts.IncludeConsolidation = c <> "no consolidation"
-            ST.Water.Z = 98
-            ST.Water.Zexc = 98
-            DS.Staging(0).Water.g = 10
             MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateTunnelSettlementsAllStages(DS, P3.Borings(1), P3.Soils, P3)
             R.Add(DS.TunnelSettlementResults(0).GetMaxDY)
         Next
         Assert.True(R(1) > 2 * R(0), String.Join(" ", R))
         Assert.Equal(R(1), R(2), 6)
         Assert.Equal(R(1), R(3), 6)
+        Dim R3 As New List(Of Double)
+        For Each c In {"no consolidation", "one layer", "split at 90"}
+            Dim PL = LineSettlements(Clay(c), 80, 80, False, If(c = "no consolidation", 0, 365))
+            R3.Add(PL(4).DV)
+        Next
+        Assert.True(R3(1) > 2 * R3(0), String.Join(" ", R3))
+        Assert.Equal(R(1), R3(1), 2)
+        Assert.Equal(R3(1), R3(2), 6)
+        ' and the tunnel line sloping from 95 to 70 (cover 5 to 30): 100 beside its deep end, within
+        ' that end's reach (15 x its cover) but beyond the shallow end's (75), the clay settles (0.14 cm)
+        Assert.True(LineSettlements(Clay("one layer"), 95, 70, False, 365)(10).DV > 0.1)
     End Sub
 
     ' Job: Tunnel and drawdown settlements (project), as the main window runs them for stage 0, of a
     ' tunnel line (the default tunnel section, radius 3) along plan y from 0 to 100 at x 0, its ends at
     ' elevations Z1 and Z2, with 1 % volume loss from stage 0, as the plan command makes it, in the sand
     ' (phi 32) of boring 1 at y 0 with the ground at 100. The points: over the axis every 10 from y 5,
-    ' and 35 beside it at y 95. Each end settles by the Gaussian trough of its own ground:
+    ' and 100 and 35 beside it at y 95. Each end settles by the Gaussian trough of its own ground:
     ' Smax = V / (sqrt(2 pi) i) with i = K z, K = 1 / (sqrt(2 pi) tan(45 - phi/2)), so
     ' Smax = V tan(45 - phi/2) / z (0.784 cm for cover 20); over the axis linearly from end to end.
     <Fact>
@@ -397,7 +415,7 @@ Public Class TunnelTests
         Next
     End Sub
 
-    Private Shared Function LineSettlements(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Z1 As Double, ByVal Z2 As Double, Optional ByVal GeoSection As Boolean = False) As List(Of MOD_SettlementSegment.SettlementPoint)
+    Private Shared Function LineSettlements(ByVal P3 As MOD_3D_Project.Project3D_Deep, ByVal Z1 As Double, ByVal Z2 As Double, Optional ByVal GeoSection As Boolean = False, Optional ByVal Days As Double = 0) As List(Of MOD_SettlementSegment.SettlementPoint)
         MOD_Draw2DPlan.SetDefault3D(P3.DesignSections(0), P3)
         Dim TS As New TunnelSection(True)
         TS.SetDefault(P3.GeneralInfo)
@@ -407,13 +425,14 @@ Public Class TunnelTests
         U.AddFromSurfaceLine(S, Z1, TS, P3.GeneralInfo, P3.Linings)
         U.Items(0).Items(1).N1.z = Z2
         U.Items(0).SetFromTunnelSection(TS, P3.GeneralInfo, P3.Linings)
-        U.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1})
+        U.Items(0).StageProperties.Add(New MOD_UtilityLines.ItemStageProperties With {.MyN = 0, .UseVolumeLoss = True, .VolumeLossPercent = 1, .HasConsolidationTime = Days > 0, .TotalConsolidationTime = Days})
         P3.UtilityNetworks.Add(U)
         If GeoSection Then FormTests.OnDialog(Of FRM_CrossSectionPlan)(Sub(F) F.BTN_OK.PerformClick(), Sub() MOD_3D_Wizard.WizardDeepEX3D.GenerateGeotechSectionsAlongTunnel(U, P3))
         Dim PL As New List(Of MOD_SettlementSegment.SettlementPoint)
         For y As Integer = 5 To 95 Step 10
             PL.Add(New MOD_SettlementSegment.SettlementPoint With {.x = 0, .y = y, .z = 100})
         Next
+        PL.Add(New MOD_SettlementSegment.SettlementPoint With {.x = 100, .y = 95, .z = 100})
         PL.Add(New MOD_SettlementSegment.SettlementPoint With {.x = 35, .y = 95, .z = 100})
         MOD_TunnelSettlementCalcs.TunnelSettlementCalculator.CalculateSettlementOnPointDueToTunnels3D(P3.UtilityNetworks, P3, 0, PL)
         Return PL
