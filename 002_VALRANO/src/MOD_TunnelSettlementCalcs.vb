@@ -2008,8 +2008,8 @@ Module MOD_TunnelSettlementCalcs
             OffsetLeft1 = Math.Min(OffsetLeft1, -MinOffset)
             OffsetRight1 = Math.Max(OffsetRight1, MinOffset)
 
-            Dim OffsetLeft2 As Double = -OffsetLeftFactor * (MyB2.MyLayers(1).EL - N1.z)
-            Dim OffsetRight2 As Double = OffsetRightFactor * (MyB2.MyLayers(1).EL - N1.z)
+            Dim OffsetLeft2 As Double = -OffsetLeftFactor * (MyB2.MyLayers(1).EL - N2.z)
+            Dim OffsetRight2 As Double = OffsetRightFactor * (MyB2.MyLayers(1).EL - N2.z)
             OffsetLeft2 = Math.Min(OffsetLeft2, -MinOffset)
             OffsetRight2 = Math.Max(OffsetRight2, MinOffset)
 

@@ -159,21 +159,33 @@ Public Class SettlementJobTests
     ' drawn down to it from stage 0), the water at 95 and the section's model bottom at 40. The water over
     ' the axis falls to it (80), and the ground there settles by the Gaussian trough (0.784 cm) and under
     ' the rise of effective stress in the sand (E 20000) down to the bottom: 9.81 (15 x 40 + 15^2 / 2) /
-    ' 20000 = 34.95 cm.
+    ' 20000 = 34.95 cm. The line sloping from 98 at y 60 to 60 at y -20 (cover 2 to 40) draws the water
+    ' down across 50 x the cover of each end: at the row of points nearest the deep end (y -0.1, out to
+    ' 5 x its cover of 30.5), beyond the shallow end's reach (100) too, the ground settles (6 cm and more).
     <Fact>
     Public Sub DrainingTunnelLineDrawsTheWaterDownToTheModelBottom()
-        Dim P3 = TestProjects.SandProject()
-        TunnelLine(P3, 20, 60, 20, -20).Items(0).StageProperties(0).DrainageMode = MOD_UtilityLines.ItemStageProperties.DrainageMode_Drained
-        Dim DS = P3.DesignSections(0)
-        DS.Staging(0).S(0).Water.Z = 95
-        DS.Staging(0).S(0).Water.Zexc = 95
-        DS.ProjectInfo.Bottom = 40
-        Dim Main As New FormMainNew
-        Click(Main, "Tunnel and drawdown settlements (project)")
-        Dim Over = MOD_BuildingDamage.GlobalSettlements3D.StageSettl(0).pointList.Where(Function(q) Math.Abs(q.x - 20) < 0.5).ToList()
+        Dim Drain = Function(Z1 As Double, Z2 As Double)
+                        Dim P3 = TestProjects.SandProject()
+                        Dim T = TunnelLine(P3, 20, 60, 20, -20).Items(0)
+                        T.StageProperties(0).DrainageMode = MOD_UtilityLines.ItemStageProperties.DrainageMode_Drained
+                        T.Items(0).N1.z = Z1
+                        T.Items(1).N1.z = Z2
+                        T.SetFromTunnelSection(P3.TunnelSections.Last, P3.GeneralInfo, P3.Linings)
+                        Dim DS = P3.DesignSections(0)
+                        DS.Staging(0).S(0).Water.Z = 95
+                        DS.Staging(0).S(0).Water.Zexc = 95
+                        DS.ProjectInfo.Bottom = 40
+                        Dim Main As New FormMainNew
+                        Click(Main, "Tunnel and drawdown settlements (project)")
+                        Main.Dispose()
+                        Return MOD_BuildingDamage.GlobalSettlements3D.StageSettl(0).pointList
+                    End Function
+        Dim Over = Drain(80, 80).Where(Function(q) Math.Abs(q.x - 20) < 0.5).ToList()
         Assert.NotEmpty(Over)
         Assert.All(Over, Sub(q) Assert.InRange(q.DV, 0.784 + 34.95 - 0.02, 0.784 + 34.95 + 0.02))
-        Main.Dispose()
+        Dim Beside = Drain(98, 60).Where(Function(q) q.y < 0 AndAlso Math.Abs(q.x - 20) > 105).ToList()
+        Assert.True(Beside.Count > 6)
+        Assert.All(Beside, Sub(q) Assert.True(q.DV > 5, q.x & ": " & q.DV))
     End Sub
 
     ' Job: a tunnel in clay draws no water down. Below 75 the boring turns to clay; tunnel 1 (x 20,
