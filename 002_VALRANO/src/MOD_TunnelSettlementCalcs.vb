@@ -2511,7 +2511,7 @@ Module MOD_TunnelSettlementCalcs
             XR1 = Settl1.P(Settl1.P.Count - 1).X - Settl1.xREF
 
             XL2 = -(Settl2.xREF - Settl2.P(0).X)
-            XR2 = Settl2.P(Settl2.P.Count - 2).X - Settl2.xREF
+            XR2 = Settl2.P(Settl2.P.Count - 1).X - Settl2.xREF
 
             'create pL1 and pL2
             Dim SurfaceArea As New List(Of NODE)

@@ -230,7 +230,8 @@ Public Class SettlementJobTests
     ' Job: a tunnel line that takes its settlements from the section it crosses. The line (x 20, vertices at
     ' y -40, 0.0002, 40 and 80) crosses the analysed section of the tunnel project (its trough: Smax 0.724
     ' cm at stage 2) at y 0, by the second vertex to within 1e-3; the project settlements from the window:
-    ' the ground across the whole line, past that vertex too, settles by the section's trough.
+    ' the ground across the whole line, past that vertex too, settles by the section's trough: each row
+    ' across the line, midway between vertices too, point by point as the row at the section.
     <Fact>
     Public Sub TunnelLineTakesTheSectionTroughAlongAllItsVertices()
         Dim Main As FormMainNew = Nothing
@@ -242,6 +243,8 @@ Public Class SettlementJobTests
         Dim Rows = MOD_BuildingDamage.GlobalSettlements3D.StageSettl(2).pointList.GroupBy(Function(q) Math.Round(q.y)).ToList()
         Assert.True(Rows.Count > 4)
         Assert.All(Rows, Sub(R) Assert.InRange(R.Max(Function(q) q.DV), 0.98 * 0.724, 1.01 * 0.724))
+        Dim AtSection = Rows.Single(Function(R) R.Key = 0).ToDictionary(Function(q) Math.Round(q.x), Function(q) q.DV)
+        Assert.All(Rows.SelectMany(Function(R) R), Sub(q) Assert.Equal(AtSection(Math.Round(q.x)), q.DV, 4))
         Main.Dispose()
     End Sub
 
